@@ -1,0 +1,4 @@
+Imports log4net
+
+Namespace BO.API.PayBureau.Helper
+End Namespace

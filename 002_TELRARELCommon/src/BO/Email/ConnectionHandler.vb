@@ -1,0 +1,4 @@
+Imports log4net
+
+Namespace BO.Email
+End Namespace

@@ -1,0 +1,119 @@
+Imports System.Collections.Concurrent
+Imports Microsoft.Data
+
+Namespace DAL.Silos.ChangeLog_ReportList
+Public Class API
+
+	Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+
+	Public Sub New(appDbCredentials As DAL.Framework.AppDBCredentials)
+		_appDbCredentials = appDbCredentials
+	End Sub
+
+	Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String = "ChangeLog_ReportList"
+	Public ReadOnly Property CacheExists(id As Long) As Boolean
+		Get
+			' True only when exactly one cached item has this ID.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+	Public Function [Get](
+			Optional TaxReturnID As Int32? = Nothing
+		) As CacheItem
+		Dim Item As New CacheItem(TaxReturnID)
+		Item.ProcName = "usp_GetChangeLog_ReportList"
+		Item.RootName = "ChangeLog_ReportList"
+		Item.RootDisplayName = "ChangeLog_ReportList"
+
+		Dim strUser As String = Nothing
+
+		Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+		Try
+			'The retrieval process excludes Expired cached items
+			For Each expiredItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
+				CacheItemList.TryTake(expiredItem)
+			Next
+
+			'Return unexpired cached master data if found
+			For Each cachedItem In CacheItemList.OrderByDescending(Function(x) x.ExpiryDateTime)
+				' Both branches reuse an item only on an exact TaxReturnID match, so truncated and
+				' full results are reused alike.
+				If cachedItem.IsMaxRows Then
+					If Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.TaxReturnID, TaxReturnID) Then Continue For
+					Item = cachedItem
+					Exit For
+				Else
+					If Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.TaxReturnID, TaxReturnID) Then
+						Item = cachedItem
+						Exit For
+					End If
+				End If
+			Next
+
+			' Items added below always carry MasterData, so Nothing here means no cache hit.
+			If Item.MasterData Is Nothing Then
+				Item.CacheItemID = DateTime.Now.Ticks
+				Item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.TableID.ChangeLog_ReportList) 'seconds
+				Item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.TableID.ChangeLog_ReportList)
+				Item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.TableID.ChangeLog_ReportList)
+
+				Dim cn As New Framework.Connection
+				Dim cmd As SqlClient.SqlCommand, da As New SqlClient.SqlDataAdapter, dt As New DataTable, startTicks As Long = DateTime.Now.Ticks
+
+				' SQLParameters builds a fresh list on each read, so the command gets separate
+				' parameter objects from this stored list.
+				Item.Parameters = Item.SQLParameters
+
+				Try
+					Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+					If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+
+					'get the data
+					cmd = New SqlClient.SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Item.QueryTimeout, .CommandText = Item.ProcName}
+					cmd.Parameters.AddRange(Item.SQLParameters.ToArray)
+					da.SelectCommand = cmd
+					dt.BeginLoadData()
+					da.Fill(dt)
+					dt.EndLoadData()
+					'trim datatable if MaxRows set
+					If dt.Rows.Count > Item.MaxRows Then
+						Item.IsMaxRows = True
+						dt = dt.AsEnumerable.Take(Item.MaxRows).CopyToDataTable
+					End If
+
+					'set results
+					Item.MasterData = dt
+
+					' Only successful loads are cached, so a failed query runs again on the next
+					' call.
+					CacheItemList.Add(Item)
+
+					Item.Finalise(strUser, startTicks)
+
+				Catch ex As SqlClient.SqlException
+					Item.Finalise(strUser, startTicks, sqlEx:=ex)
+				Catch ex As Exception
+					Item.Finalise(strUser, startTicks, ex:=ex)
+				Finally
+					If cn IsNot Nothing Then cn.CloseConn()
+					cn.Dispose()
+					da.Dispose()
+				End Try
+
+				If Not Item.Success Then Return Item
+			End If
+
+			' This also fires on cache hits, each time a truncated item is returned.
+			If Item.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(Item)
+
+			Return Item
+
+		Finally
+			' This runs on every path, including cache hits where the hourglass was never shown.
+			Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace DAL.Silos.ClientExtensionType_ByProjectID
+End Namespace

@@ -1,0 +1,67 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace DAL.Silos.Client_List
+
+''' <summary>
+''' Column names of the client-list result. ApplyLinq reads the five id columns as nullable Int32
+''' and ISACTIVE as Boolean. These are writable fields, not constants.
+''' </summary>
+Public Module Fields
+
+	Public ADMINUID As String = "ADMINUID"
+
+	Public ADMINUSERDISPLAYNAME As String = "ADMINUSERDISPLAYNAME"
+
+	Public AFFILIATIONID As String = "AFFILIATIONID"
+
+	Public AFFILIATIONNAME As String = "AFFILIATIONNAME"
+
+	Public CLIENTID As String = "CLIENTID"
+
+	Public CLIENTREF As String = "CLIENTREF"
+
+	Public EMAILADDRESS As String = "EMAILADDRESS"
+
+	Public ISNOTVERIFIED As String = "ISNOTVERIFIED"
+
+	Public OFFICEID As String = "OFFICEID"
+
+	Public OFFICENAME As String = "OFFICENAME"
+
+	Public PROJECTCOUNT As String = "PROJECTCOUNT"
+
+	Public SALESPERSONUID As String = "SALESPERSONUID"
+
+	Public SALESPERSONUSERDISPLAYNAME As String = "SALESPERSONUSERDISPLAYNAME"
+
+	Public TAXCONTACTUID As String = "TAXCONTACTUID"
+
+	Public TAXCONTACTUSERDISPLAYNAME As String = "TAXCONTACTUSERDISPLAYNAME"
+
+	Public TAXRETURNCOUNT As String = "TAXRETURNCOUNT"
+
+	Public DBUSERID As String = "DBUSERID"
+
+	Public HASUSER As String = "HASUSER"
+
+	Public CLIENTNAME As String = "CLIENTNAME"
+
+	Public LEGACYPROJECTCOUNT As String = "LEGACYPROJECTCOUNT"
+
+	Public DISPLAYNAME As String = "DISPLAYNAME"
+
+	Public HASTWOFACTOR As String = "HASTWOFACTOR"
+
+	Public CANHAVEADMINPASSWORDRESET As String = "CANHAVEADMINPASSWORDRESET"
+
+	Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+
+	Public USERSTATUSNAME As String = "USERSTATUSNAME"
+
+	Public ISACTIVE As String = "ISACTIVE"
+
+	Public CANHAVETWOFACTORAUTHENTICATOREMAIL As String = "CANHAVETWOFACTORAUTHENTICATOREMAIL"
+
+End Module
+
+End Namespace

@@ -1,0 +1,5 @@
+Namespace DAL.Silos.Currency
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Namespace DAL.Silos.CurrentVersion
+Public Class CacheExpiry
+    Public Shared Sub ExpireSaveRelatedCache()
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace DAL.Silos.DBUser_Search
+''' <summary>
+''' Has no members; expiry is held on each item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,192 @@
+Imports TELRAREL.Common.DAL.Framework
+Imports Microsoft.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports System.ComponentModel
+Imports System.Data.DataTableExtensions
+
+
+Namespace DAL.Silos.ExchangeRate_InvalidImport
+
+	''' <summary>
+	''' Each instance keeps its own cache list, so results are shared only through the same API
+	''' instance.
+	''' </summary>
+	Public Class API
+
+#Region " Cache Settings "
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+
+		Friend Property CacheItemList As BlockingCollection(Of CacheItem) = _
+   New BlockingCollection(Of CacheItem)
+
+		Friend Property CacheName As String = "ExchangeRate_InvalidImport"
+
+		Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+			Get
+				Return CacheItemList.Where(Function(i) i.CacheItemID = id).Count = 1
+			End Get
+		End Property
+
+#End Region
+
+		Sub New(ByVal appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+
+		Function [Get]() As CacheItem
+
+			Dim item As New CacheItem
+			item.ProcName = "usp_GetExchangeRate_InvalidImport"
+			item.RootName = "ExchangeRate_InvalidImport"
+			item.RootDisplayName = "ExchangeRate_InvalidImport"
+
+			Dim ErrorMessage As String = Nothing
+			Helpers.RENNONOR.LastActivityDateTime = Date.Now
+
+			Try
+				'Clear expired cache items
+				For Each c As CacheItem In CacheItemList.Where(Function(citem) citem.ExpiryDateTime <= Date.Now)
+					CacheItemList.TryTake(c)
+				Next
+
+				For Each c As CacheItem In CacheItemList.OrderByDescending(Function(misc) misc.ExpiryDateTime)
+					item = c
+					Exit For
+				Next
+
+				If item.MasterData Is Nothing Then
+					item.CacheItemID = Date.Now.Ticks
+					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21431)
+					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21431)
+					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21431)
+
+					Dim Db As New Connection
+					Dim Command As SqlCommand
+					Dim DA As New SqlDataAdapter
+					Dim DT As New DataTable
+
+					Dim ProcessStartDateTime As Long = Date.Now.Ticks
+
+					item.Parameters = item.SQLParameters
+
+					Try
+						Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+						If Not Db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Db.ConnectionError)
+
+						Command = New SqlCommand
+						Command.Connection = Db.Conn
+						Command.CommandType = Data.CommandType.StoredProcedure
+						Command.CommandTimeout = item.QueryTimeout
+						Command.CommandText = item.ProcName
+
+						Command.Parameters.AddRange(item.SQLParameters.ToArray)
+
+						DA.SelectCommand = Command
+						DT.BeginLoadData()
+						DA.Fill(DT)
+						DT.EndLoadData()
+
+
+						Dim rowCount As Integer = DT.Rows.Count
+						' When MaxRows is Nothing the comparison yields Nothing and nothing is
+						' trimmed. Example: 800 rows with MaxRows 500 keeps the first 500 in
+						' procedure order and marks the item IsMaxRows.
+						If rowCount > item.MaxRows Then
+							item.IsMaxRows = True
+							' A MaxRows of zero or below leaves Take empty, and CopyToDataTable
+							' then throws into the general catch.
+							DT = (From row In DT.AsEnumerable() Take item.MaxRows.Value).CopyToDataTable()
+						End If
+
+						item.MasterData = DT
+
+						CacheItemList.Add(item)
+
+						item.Finalise(ErrorMessage, ProcessStartDateTime, Nothing, Nothing, Nothing, False)
+
+					Catch sqlex As SqlException
+						' This catch must stay ahead of the Exception catch because SqlException
+						' derives from Exception; each goes to its own Finalise argument.
+						item.Finalise(ErrorMessage, ProcessStartDateTime, Nothing, Nothing, sqlex, False)
+					Catch ex As Exception
+						item.Finalise(ErrorMessage, ProcessStartDateTime, Nothing, ex, Nothing, False)
+					Finally
+						If Db IsNot Nothing Then
+							Db.CloseConn()
+						End If
+						Db.Dispose()
+						DA.Dispose()
+					End Try
+
+					' A failed load returns here, skipping the max-rows handler; the outer Finally
+					' still hides the hourglass.
+					If Not item.Success Then Return item
+
+				End If
+
+				If item.IsMaxRows Then
+					' This also runs for cached results, so a capped result fires the handler on
+					' every read that reuses it.
+					Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+				End If
+
+				Return item
+			Finally
+				Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+
+		End Function
+
+	End Class
+
+#Region " Cache Expiration "
+
+	Public Class CacheExpiry
+
+	End Class
+
+#End Region
+
+#Region " CacheItem "
+
+	Public Class CacheItem
+		Inherits TELRAREL.Common.DAL.Framework.CacheItem
+
+		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+			Get
+				Dim ccspList As New List(Of SqlParameter)
+
+				Return ccspList
+			End Get
+		End Property
+
+		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+			Get
+				Dim ccspList As New List(Of SqlParameter)
+
+				ccspList.AddRange(SQLParameters)
+
+				Return ccspList
+			End Get
+		End Property
+
+
+	End Class
+
+#End Region
+
+	Public Module Fields
+		Public CALENDARYEAR As String = "CALENDARYEAR"
+		Public CURRENCYCODE As String = "CURRENCYCODE"
+		Public ERRORMESSAGE As String = "ERRORMESSAGE"
+		Public EXCHANGERATE As String = "EXCHANGERATE"
+		Public IMPORTID As String = "IMPORTID"
+		Public ROWNO As String = "ROWNO"
+		Public SHORTERRORMESSAGE As String = "SHORTERRORMESSAGE"
+		Public TREASURYEXCHANGERATE As String = "TREASURYEXCHANGERATE"
+		Public EXCHANGERATESOURCENAME As String = "EXCHANGERATESOURCENAME"
+		Public TREASURYEXCHANGERATESOURCENAME As String = "TREASURYEXCHANGERATESOURCENAME"
+	End Module
+
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace DAL.Silos.ExpenseType
+''' <summary>
+''' This class is empty and nothing in this silo uses it.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,10 @@
+Namespace DAL.Silos.FBARAccountType
+
+  ''' <summary>
+  ''' Holds no members; expiry lives on each cache item as CacheExpiryMins and ExpiryDateTime.
+  ''' </summary>
+  Public Class CacheExpiry
+
+  End Class
+
+End Namespace

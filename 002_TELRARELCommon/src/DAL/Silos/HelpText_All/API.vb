@@ -1,0 +1,42 @@
+Imports TELRAREL.Common.DAL.Silos.HelpText_All
+Imports System.Data.Common
+Imports System.Web
+
+Namespace DAL.Silos.HelpText_All
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.HelpText_All)
+
+''' <summary>
+''' AppDBService.HelpText_All creates this handler on its first read and hands
+''' DBConnection.AppDbCredentials to the static-list base unchanged.
+''' </summary>
+Public Sub New(ByVal cred As DBConnection)
+  MyBase.New(cred)
+End Sub
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

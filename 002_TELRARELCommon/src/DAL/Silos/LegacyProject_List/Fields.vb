@@ -1,0 +1,38 @@
+Namespace DAL.Silos.LegacyProject_List
+
+Public Module Fields
+        Public ADMINUID As string = "ADMINUID"
+        Public FILEHOLDERUID As string = "FILEHOLDERUID"
+        Public ISNOTCOMPLETE As string = "ISNOTCOMPLETE"
+        Public LEGACYPROJECTID As string = "LEGACYPROJECTID"
+        Public OFFICENAME As string = "OFFICENAME"
+        Public PROJECTCOMPLEXITYID As string = "PROJECTCOMPLEXITYID"
+        Public PROJECTNAME As string = "PROJECTNAME"
+        Public PROJECTSTATUS As string = "PROJECTSTATUS"
+        Public PROJECTTYPEID As string = "PROJECTTYPEID"
+        Public TAXCONTACTUID As string = "TAXCONTACTUID"
+        Public FILTERTAXYEAR As string = "FILTERTAXYEAR"
+        Public CLIENTID As string = "CLIENTID"
+        Public OFFICEID As string = "OFFICEID"
+        Public ENDPOINTTEXT As string = "ENDPOINTTEXT"
+        Public ADMINUSERDISPLAYNAME As string = "ADMINUSERDISPLAYNAME"
+        Public CLIENTREF As string = "CLIENTREF"
+        Public FILEHOLDERUSERDISPLAYNAME As string = "FILEHOLDERUSERDISPLAYNAME"
+        Public PROJECTCOMPLEXITYNAME As string = "PROJECTCOMPLEXITYNAME"
+        Public TAXCONTACTUSERDISPLAYNAME As string = "TAXCONTACTUSERDISPLAYNAME"
+        Public TAXYEARTEXT As string = "TAXYEARTEXT"
+        Public CLIENTNAME As string = "CLIENTNAME"
+        Public PROJECTTYPECODE As string = "PROJECTTYPECODE"
+        Public FRONTLOADERUSERDISPLAYNAME As string = "FRONTLOADERUSERDISPLAYNAME"
+        Public PREPARERUSERDISPLAYNAME As string = "PREPARERUSERDISPLAYNAME"
+        Public REVIEWERUSERDISPLAYNAME As string = "REVIEWERUSERDISPLAYNAME"
+        Public SIGNERUSERDISPLAYNAME As string = "SIGNERUSERDISPLAYNAME"
+        Public LEGACYPROJECTSTATUSID As string = "LEGACYPROJECTSTATUSID"
+        Public HASPROJECT As string = "HASPROJECT"
+        Public PROJECTID As string = "PROJECTID"
+        Public ISCONVERTIBLE As String = "ISCONVERTIBLE"
+        Public TEAMMEMBERUID As String = "TEAMMEMBERUID"
+        Public TAXAUTHORITYNAME As String = "TAXAUTHORITYNAME"
+End Module
+
+End Namespace

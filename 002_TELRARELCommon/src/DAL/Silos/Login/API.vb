@@ -1,0 +1,30 @@
+Namespace DAL.Silos.Login
+Partial Public Class API : Inherits DALBaseFactoryGet(Of Login_DAO, Common.Login) : Implements IDAL(Of Common.Login), ISaveableDAL, IDeleteableDAL, ILookupListDAL
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

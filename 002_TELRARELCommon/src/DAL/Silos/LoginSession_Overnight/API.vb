@@ -1,0 +1,34 @@
+Imports TELRAREL.Common.DAL.Silos.LoginSession_Overnight
+Imports TELRAREL.Common.DAL
+Imports System.Data.Common
+
+Namespace DAL.Silos.LoginSession_Overnight
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LoginSession_Overnight)
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

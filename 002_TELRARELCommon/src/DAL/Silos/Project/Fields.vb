@@ -1,0 +1,83 @@
+Namespace DAL.Silos.Project
+
+''' <summary>
+''' Column name strings for project data. Each value spells its member name exactly. These are
+''' Public fields, not constants, so any code can reassign one at run time, and every reader then
+''' sees the new name.
+''' </summary>
+Public Module Fields
+#Region "Properties"
+
+  Public CCHFORMID As String = "CCHFORMID"
+  Public FILINGMETHODID As String = "FILINGMETHODID"
+  Public FORMQTY As String = "FORMQTY"
+  Public ORIGINALDUEDATE As String = "ORIGINALDUEDATE"
+  Public PARENTPROJECTID As String = "PARENTPROJECTID"
+  Public PROJECTCOMPLEXITYID As String = "PROJECTCOMPLEXITYID"
+  ''' <summary>
+  ''' A lookup sees the string value, not the member name. Renaming a member changes no lookup, but
+  ''' editing a value changes every lookup that uses it.
+  ''' </summary>
+  Public PROJECTID As String = "PROJECTID"
+  Public PROJECTNAME As String = "PROJECTNAME"
+  Public PROJECTTYPEID As String = "PROJECTTYPEID"
+  Public TAXYEARFROM As String = "TAXYEARFROM"
+  Public TAXYEARTO As String = "TAXYEARTO"
+  Public CLIENTID As String = "CLIENTID"
+  Public FILINGMETHODNAME As String = "FILINGMETHODNAME"
+  Public OFFICENAME As String = "OFFICENAME"
+  Public PROJECTCOMPLEXITYNAME As String = "PROJECTCOMPLEXITYNAME"
+  Public TAXAUTHORITYNAME As String = "TAXAUTHORITYNAME"
+  Public TAXYEARTEXT As String = "TAXYEARTEXT"
+  Public WORKFLOWTYPENAME As String = "WORKFLOWTYPENAME"
+  Public CURRENTCOUNTRYNAME As String = "CURRENTCOUNTRYNAME"
+  Public PROJECTFULLNAME As String = "PROJECTFULLNAME"
+  Public CLIENTNAME As String = "CLIENTNAME"
+  Public PROJECTTYPEFULLNAME As String = "PROJECTTYPEFULLNAME"
+  Public ASSIGNEDTOTEAMROLENAME As String = "ASSIGNEDTOTEAMROLENAME"
+  Public ASSIGNEDTOWORKFLOWSTATUSNAME As String = "ASSIGNEDTOWORKFLOWSTATUSNAME"
+  Public PROJECTCOMPLEXITYNOTES As String = "PROJECTCOMPLEXITYNOTES"
+  Public HASPARENTPROJECT As String = "HASPARENTPROJECT"
+  Public INHOUSEDAYS As String = "INHOUSEDAYS"
+  Public INHOUSEKPIDAYS As String = "INHOUSEKPIDAYS"
+  Public INHOUSEKPISTATUSNAME As String = "INHOUSEKPISTATUSNAME"
+  Public ROLEKPIDAYS As String = "ROLEKPIDAYS"
+  Public ROLEKPISTATUSNAME As String = "ROLEKPISTATUSNAME"
+  Public TEAMROLEDAYS As String = "TEAMROLEDAYS"
+  Public KPIDELIVERYDATE As String = "KPIDELIVERYDATE"
+  Public CLIENTEXTENSIONTYPECOUNT As String = "CLIENTEXTENSIONTYPECOUNT"
+  Public ROLEKPITRAFFICLIGHTID As String = "ROLEKPITRAFFICLIGHTID"
+  Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+  Public HASRELATEDPROJECT As String = "HASRELATEDPROJECT"
+  Public RELATEDPROJECTCOUNT As String = "RELATEDPROJECTCOUNT"
+  Public INHOUSEKPITRAFFICLIGHTID As String = "INHOUSEKPITRAFFICLIGHTID"
+  Public PROJECTSTATUSNAME As String = "PROJECTSTATUSNAME"
+  Public PROJECTACTIONCOUNT As String = "PROJECTACTIONCOUNT"
+  Public ASSIGNEDTOUID As String = "ASSIGNEDTOUID"
+  Public ASSIGNEDTOTEAMROLEID As String = "ASSIGNEDTOTEAMROLEID"
+  Public COMPOSITEDUEDATE As String = "COMPOSITEDUEDATE"
+  Public ISURGENT As String = "ISURGENT"
+  Public NOTES As String = "NOTES"
+  Public COMPOSITETAXYEARTO As String = "COMPOSITETAXYEARTO"
+  Public HASTAXRETURN As String = "HASTAXRETURN"
+  Public PARENTPROJECTSHORTNAME As String = "PARENTPROJECTSHORTNAME"
+  Public CLIENTREF As String = "CLIENTREF"
+  Public LEGACYPROJECTID As String = "LEGACYPROJECTID"
+  Public ISNOTCOMPLETE As String = "ISNOTCOMPLETE"
+  Public ISCOMPLETE As String = "ISCOMPLETE"
+  Public HASLEGACYPROJECT As String = "HASLEGACYPROJECT"
+  Public CHILDPROJECTCOUNT As String = "CHILDPROJECTCOUNT"
+  Public HASCHILDPROJECT As String = "HASCHILDPROJECT"
+  Public RELATEDLEGACYPROJECTCOUNT As String = "RELATEDLEGACYPROJECTCOUNT"
+  Public HASRELATEDLEGACYPROJECT As String = "HASRELATEDLEGACYPROJECT"
+  Public PROJECTQUALITYCOUNT As String = "PROJECTQUALITYCOUNT"
+  ''' <summary>
+  ''' The value must stay identical to the member name so the two stay interchangeable. Correct the
+  ''' spelling in both or in neither.
+  ''' </summary>
+  Public PROJECTANDAFFLIATIONFULLNAME As String = "PROJECTANDAFFLIATIONFULLNAME"
+#End Region
+
+End Module
+
+End Namespace

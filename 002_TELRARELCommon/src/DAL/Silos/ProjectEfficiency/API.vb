@@ -1,0 +1,185 @@
+Option Strict On
+
+Namespace DAL.Silos.ProjectEfficiency
+Public Class API
+    Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+    Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "ProjectEfficiency"
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function [Get](Optional ByVal ProjectEfficiencyID As Integer? = Nothing) As CacheItem
+
+        Dim CacheItem As New CacheItem(ProjectEfficiencyID)
+        CacheItem.ProcName = "usp_GetProjectEfficiency"
+        CacheItem.RootName = "ProjectEfficiency"
+        CacheItem.RootDisplayName = "ProjectEfficiency"
+        Dim ApplicationLog As String = Nothing
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Try
+
+
+            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+                ' CacheExpiry - remove expired item from list
+                CacheItemList.TryTake(item)
+            Next
+
+            ' now get non-expired item (if it exists)
+            For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+
+                If item.IsMaxRows Then
+                    If Common.Helpers.GeneralHelpers.ExactMatch(item.ProjectEfficiencyID, ProjectEfficiencyID) Then
+                        CacheItem = item
+                        Exit For
+                    End If
+                Else
+                    If Common.Helpers.GeneralHelpers.ExactMatch(item.ProjectEfficiencyID, ProjectEfficiencyID) Then
+
+                        CacheItem = item
+                        Exit For
+                    End If
+                End If
+            Next
+
+
+            If CacheItem.MasterData Is Nothing Then
+
+                CacheItem.CacheItemID = DateTime.Now.Ticks
+                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19513)
+                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19513)
+                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19513)
+                Dim DBConnection As New Framework.Connection
+
+                Dim SQLDataAdapter1 As New Microsoft.Data.SqlClient.SqlDataAdapter
+                Dim CacheData As New DataTable
+
+                Dim PerformanceStartTicks As Long = Date.Now.Ticks
+
+                CacheItem.Parameters = CacheItem.SQLParameters
+                Try
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    If Not DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBConnection.ConnectionError)
+
+                    Dim SQLCommand1 As New Microsoft.Data.SqlClient.SqlCommand With {
+                                .Connection = DBConnection.Conn,
+                                .CommandType = CommandType.StoredProcedure,
+                                .CommandTimeout = CacheItem.QueryTimeout,
+                                .CommandText = CacheItem.ProcName}
+                    SQLCommand1.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+
+                    SQLDataAdapter1.SelectCommand = SQLCommand1
+
+                    CacheData.BeginLoadData()
+                    SQLDataAdapter1.Fill(CacheData)
+                    CacheData.EndLoadData()
+                    Dim RowCount As Integer = CacheData.Rows.Count
+                    ' MaxRows: cull records over MaxRows from data table
+                    If RowCount > CacheItem.MaxRows Then
+                        CacheItem.IsMaxRows = True
+                        CacheData = (From x In CacheData Take CInt(CacheItem.MaxRows)).CopyToDataTable
+                    End If
+
+
+                    CacheItem.MasterData = CacheData
+                    CacheItemList.Add(CacheItem)
+                    CacheItem.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, Nothing, Nothing, False)
+                Catch sx As Microsoft.Data.SqlClient.SqlException
+                    CacheItem.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, Nothing, sx, False)
+                Catch ex As Exception
+                    CacheItem.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, ex, Nothing, False)
+                Finally
+                    If DBConnection IsNot Nothing Then DBConnection.CloseConn()
+                    DBConnection.Dispose()
+
+                    SQLDataAdapter1.Dispose()
+
+                End Try
+                If Not CacheItem.Success Then
+                    Return CacheItem
+                End If
+            End If
+
+            If CacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheItem)
+            Return CacheItem
+
+        Finally
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+    Public Function Save(ByVal OverrideEfficiencyHours As Decimal?,
+ByVal ProjectEfficiencyID As Integer?,
+ByVal Notes As String,
+Optional ByVal ClientID As Integer? = Nothing) As Framework.ProcResult
+
+        Dim args As New List(Of Microsoft.Data.SqlClient.SqlParameter)
+        Dim ApplicationLog As String = Nothing
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+
+        Dim pr As New Framework.ProcResult
+        Try
+            args.Add(Common.DAL.Helpers.ParameterHelper.CreateParameter("OverrideEfficiencyHours", SqlDbType.Decimal, ParameterDirection.Input, OverrideEfficiencyHours))
+            args.Add(Common.DAL.Helpers.ParameterHelper.CreateParameter("ProjectEfficiencyID", SqlDbType.Int, ParameterDirection.InputOutput, ProjectEfficiencyID))
+            args.Add(Common.DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+
+            pr.ProcName = "usp_SaveProjectEfficiency"
+            pr.RootName = "ProjectEfficiency"
+            pr.Parameters = args
+            pr.ProcType = Constants.Enums.ProcType.SAVE
+
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+            Dim DBConnection As New Framework.Connection
+            Dim SQLCommand As Microsoft.Data.SqlClient.SqlCommand
+            Dim PerformanceStartTicks As Long = Date.Now.Ticks
+            Try
+                If Not DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBConnection.ConnectionError)
+
+                SQLCommand = New Microsoft.Data.SqlClient.SqlCommand With {
+                    .Connection = DBConnection.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18571),
+                    .CommandText = pr.ProcName}
+
+                SQLCommand.Parameters.AddRange(args.ToArray)
+
+                SQLCommand.ExecuteNonQuery()
+
+
+                If SQLCommand.Parameters("@ProjectEfficiencyID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for ProjectEfficiencyID")
+                Else
+                    pr.ReturnValue = DirectCast(SQLCommand.Parameters("@ProjectEfficiencyID").Value, Integer?)
+                End If
+                pr.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, Nothing, Nothing, False)
+
+            Catch sx As Microsoft.Data.SqlClient.SqlException
+                pr.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, Nothing, sx, False)
+            Catch ex As Exception
+                pr.Finalise(ApplicationLog, PerformanceStartTicks, Nothing, ex, Nothing, False)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                If DBConnection IsNot Nothing Then DBConnection.CloseConn()
+                DBConnection.Dispose()
+            End Try
+
+
+            Return pr
+
+        Finally
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+End Class
+
+End Namespace

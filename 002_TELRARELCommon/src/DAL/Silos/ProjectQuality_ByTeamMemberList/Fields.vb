@@ -1,0 +1,27 @@
+Namespace DAL.Silos.ProjectQuality_ByTeamMemberList
+    ''' <summary>
+    ''' Column names of the by-member result set. They must match the returned columns, and
+    ''' ApplyLinq reads TEAMMEMBERUID by this name. These fields are not ReadOnly, so assigning one
+    ''' changes the name for every reader.
+    ''' </summary>
+    Public Module Fields
+        Public AVERAGECOMMSQUALITYRATING As String = "AVERAGECOMMSQUALITYRATING"
+        Public AVERAGEPAPERQUALITYRATING As String = "AVERAGEPAPERQUALITYRATING"
+        Public AVERAGEPEERGROUPCOMMSQUALITYRATING As String = "AVERAGEPEERGROUPCOMMSQUALITYRATING"
+        Public AVERAGEPEERGROUPPAPERQUALITYRATING As String = "AVERAGEPEERGROUPPAPERQUALITYRATING"
+        Public AVERAGEPEERGROUPWORKQUALITYRATING As String = "AVERAGEPEERGROUPWORKQUALITYRATING"
+        Public AVERAGEWORKQUALITYRATING As String = "AVERAGEWORKQUALITYRATING"
+        Public JOBTITLEGROUPID As String = "JOBTITLEGROUPID"
+        Public JOBTITLEGROUPNAME As String = "JOBTITLEGROUPNAME"
+        Public PARENTUSERGROUPID As String = "PARENTUSERGROUPID"
+        Public PARENTUSERGROUPNAME As String = "PARENTUSERGROUPNAME"
+        Public TEAMMEMBERUID As String = "TEAMMEMBERUID"
+        Public TEAMMEMBERUSERDISPLAYNAME As String = "TEAMMEMBERUSERDISPLAYNAME"
+        Public LOCATIONID As String = "LOCATIONID"
+        Public LOCATIONNAME As String = "LOCATIONNAME"
+        Public JOBTITLENAME As String = "JOBTITLENAME"
+        Public AVERAGEPEERGROUPQUALITYRATING As String = "AVERAGEPEERGROUPQUALITYRATING"
+        Public AVERAGEQUALITYRATING As String = "AVERAGEQUALITYRATING"
+        Public TOTALRATINGCOUNT As String = "TOTALRATINGCOUNT"
+    End Module
+End Namespace

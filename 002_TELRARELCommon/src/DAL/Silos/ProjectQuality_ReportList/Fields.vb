@@ -1,0 +1,36 @@
+Namespace DAL.Silos.ProjectQuality_ReportList
+''' <summary>
+''' Column names of the stored procedure's result set. Renaming a column there means changing it
+''' here.
+''' </summary>
+Public Module Fields
+	Public AVERAGEQUALITYRATING As String = "AVERAGEQUALITYRATING"
+	Public ASSESSMENTNOTES As String = "ASSESSMENTNOTES"
+	Public COMMSQUALITYRATING As String = "COMMSQUALITYRATING"
+	''' <summary>
+	''' ApplyLinq reads the six ID filter columns, this one included, as Integer?, so they must hold
+	''' integers or nulls.
+	''' </summary>
+	Public JOBTITLEGROUPID As String = "JOBTITLEGROUPID"
+	Public JOBTITLEGROUPNAME As String = "JOBTITLEGROUPNAME"
+	Public PAPERQUALITYRATING As String = "PAPERQUALITYRATING"
+	Public PARENTUSERGROUPID As String = "PARENTUSERGROUPID"
+	Public PARENTUSERGROUPNAME As String = "PARENTUSERGROUPNAME"
+	Public PROJECTID As String = "PROJECTID"
+	Public PROJECTCOMPLETEDDATE As String = "PROJECTCOMPLETEDDATE"
+	Public PROJECTFULLNAME As String = "PROJECTFULLNAME"
+	Public PROJECTQUALITYID As String = "PROJECTQUALITYID"
+	Public SHORTASSESSMENTNOTES As String = "SHORTASSESSMENTNOTES"
+	Public LOCATIONID As String = "LOCATIONID"
+	Public LOCATIONNAME As String = "LOCATIONNAME"
+	Public JOBTITLENAME As String = "JOBTITLENAME"
+	Public COMPLETEDBYUID As String = "COMPLETEDBYUID"
+	Public COMPLETEDUSERDISPLAYNAME As String = "COMPLETEDUSERDISPLAYNAME"
+	Public QUALITYTEAMROLENAME As String = "QUALITYTEAMROLENAME"
+	Public TEAMMEMBERUID As String = "TEAMMEMBERUID"
+	Public TEAMMEMBERUSERDISPLAYNAME As String = "TEAMMEMBERUSERDISPLAYNAME"
+	Public TEAMROLEID As String = "TEAMROLEID"
+	Public TEAMROLENAME As String = "TEAMROLENAME"
+	Public WORKQUALITYRATING As String = "WORKQUALITYRATING"
+End Module
+End Namespace

@@ -1,0 +1,152 @@
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.Helpers
+Imports Microsoft.Data.SqlClient
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.ProjectStatus
+''' <summary>
+''' One cache per API instance. With no parameters, a single cached result serves every caller until
+''' it expires.
+''' </summary>
+Public Class API
+
+#Region " Private Instance Fields "
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+#End Region
+
+#Region " Constructors "
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+#Region " Properties "
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "ProjectStatus"
+#End Region
+
+#Region " Indexers "
+    ''' <summary>
+    ''' True only when exactly one cached item carries this ID. IDs are Date.Now.Ticks taken at load
+    ''' time.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+        Get
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region " Functions "
+
+    Public Function [Get]() As CacheItem
+
+        Dim CI As New CacheItem With {
+            .ProcName = "usp_GetProjectStatus",
+            .RootName = "ProjectStatus",
+            .RootDisplayName = "ProjectStatus"
+        }
+
+        Dim error_msg As String = Nothing
+
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+
+            'remove expired items from cache
+            For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(item)
+            Next
+
+            'return valid cache item from cache
+            For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
+                CI = item
+                Exit For
+            Next
+
+            'create cache
+            If CI.MasterData Is Nothing Then
+
+                CI.CacheItemID = Date.Now.Ticks
+                ' Timeout, expiry and row limit are looked up with one key on every load.
+                CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18057)
+                CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18057)
+                CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(18057)
+
+                Dim conn As New Connection
+                Dim sqa As New SqlDataAdapter
+                Dim tbl As New DataTable
+
+                Dim startTicks = Date.Now.Ticks
+                CI.Parameters = CI.SQLParameters
+
+                Try
+
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
+                    End If
+
+                    Dim cmd As New SqlCommand With {
+                        .Connection = conn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = CI.QueryTimeout,
+                        .CommandText = CI.ProcName
+                    }
+
+                    cmd.Parameters.AddRange(CI.SQLParameters.ToArray)
+                    sqa.SelectCommand = cmd
+                    tbl.BeginLoadData()
+                    sqa.Fill(tbl)
+                    tbl.EndLoadData()
+
+                    Dim sqlRows As Integer = tbl.Rows.Count
+                    ' With MaxRows 100 and 130 rows returned, the first 100 are kept and IsMaxRows
+                    ' is set.
+                    If sqlRows > CI.MaxRows Then
+                        CI.IsMaxRows = True
+                        tbl = (From row In tbl.AsEnumerable Take CI.MaxRows).CopyToDataTable
+                    End If
+
+                    CI.MasterData = tbl
+                    ' Only reached after a successful fill, so failed loads are never cached.
+                    CacheItemList.Add(CI)
+                    CI.Finalise(error_msg, startTicks, Nothing, Nothing, Nothing, False)
+
+                Catch Exp As SqlException
+
+                    CI.Finalise(error_msg, startTicks, Nothing, Nothing, Exp, False)
+
+                Catch Exp As Exception
+
+                    CI.Finalise(error_msg, startTicks, Nothing, Exp, Nothing, False)
+
+                Finally
+
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    sqa.Dispose()
+
+                End Try
+
+                ' Failed loads return here, without the max-rows callback.
+                If Not CI.Success Then Return CI
+
+            End If
+
+            If CI.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(CI)
+
+            Return CI
+
+        Finally
+            ' Runs on every exit, even when the hourglass was never shown.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
+End Class
+End Namespace

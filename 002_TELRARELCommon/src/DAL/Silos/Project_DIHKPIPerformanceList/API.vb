@@ -1,0 +1,44 @@
+Imports TELRAREL.Common.DAL.Silos.Project_DIHKPIPerformanceList
+Imports TELRAREL.Common.DAL
+Imports System.Data.Common
+Imports System.Web
+
+Namespace DAL.Silos.Project_DIHKPIPerformanceList
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIHKPIPerformanceList)
+
+	''' <summary>
+	''' AppDBService.Project_DIHKPIPerformanceList calls this only while its field is Nothing, so a
+	''' service object builds at most one of these.
+	''' </summary>
+	Public Sub New(ByVal Credentials As DBConnection)
+		MyBase.New(Credentials)
+
+  End Sub
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,44 @@
+Imports TELRAREL.Common.DAL.Silos.Project_DIHKPIPerformanceSummaryList
+Imports TELRAREL.Common.DAL
+Imports System.Data.Common
+Imports System.Web
+
+Namespace DAL.Silos.Project_DIHKPIPerformanceSummaryList
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIHKPIPerformanceSummaryList)
+
+	''' <summary>
+	''' Runs when AppDBService.Project_DIHKPIPerformanceSummaryList is first read. Later reads
+	''' return that same instance, so this does not run again.
+	''' </summary>
+	Public Sub New(ByVal Credentials As DBConnection)
+		MyBase.New(Credentials)
+
+  End Sub
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

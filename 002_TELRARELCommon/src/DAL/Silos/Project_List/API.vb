@@ -1,0 +1,38 @@
+Namespace DAL.Silos.Project_List
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_List)
+
+  ''' <summary>
+  ''' AppDBService.Project_List builds this on first read with DBConnection.AppDbCredentials and
+  ''' then keeps reusing it.
+  ''' </summary>
+  Public Sub New(cred As DBConnection)
+    MyBase.New(cred)
+  End Sub
+  
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,44 @@
+Imports TELRAREL.Common.DAL.Silos.Project_PipelinePerformanceByTeamRoleList
+Imports TELRAREL.Common.DAL
+Imports System.Data.Common
+Imports System.Web
+
+Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleList
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_PipelinePerformanceByTeamRoleList)
+
+  ''' <summary>
+  ''' AppDBService.Project_PipelinePerformanceByTeamRoleList calls this once per service object, on
+  ''' first read, and hands DBConnection.AppDbCredentials to the no-get base.
+  ''' </summary>
+  Public Sub New(ByVal Credentials As DBConnection)
+    MyBase.New(Credentials)
+
+  End Sub
+
+#Region "File-specific Properties and Features"
+
+#Region "Custom Popup Methods"
+#End Region
+
+#End Region
+
+#Region "Create, Copy and New Methods"
+#End Region
+
+#Region "File-specific Retrieval Methods"
+#End Region
+
+#Region "Save Methods"
+#End Region
+
+#Region "Delete Methods"
+#End Region
+
+#Region " Custom Public Methods "
+#End Region
+
+#Region " Custom Private Methods "
+#End Region
+
+End Class
+End Namespace

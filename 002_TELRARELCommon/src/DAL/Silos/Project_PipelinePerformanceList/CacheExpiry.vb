@@ -1,0 +1,11 @@
+Namespace DAL.Silos.Project_PipelinePerformanceList
+
+    ''' <summary>
+    ''' Declares no members. Expiry checks in API use ExpiryDateTime on each item.
+    ''' </summary>
+    Public Class CacheExpiry
+
+
+    End Class
+
+End Namespace

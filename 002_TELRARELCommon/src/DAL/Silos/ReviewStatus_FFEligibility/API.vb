@@ -1,0 +1,163 @@
+Imports Microsoft.Data.SqlClient
+
+Namespace DAL.Silos.ReviewStatus_FFEligibility
+Public Class API
+
+#Region "API"
+
+    Private ReadOnly _appDbCredentials As TELRAREL.Common.DAL.Framework.AppDBCredentials
+
+    ''' <summary>
+    ''' Constructor requires DB credentials relevant to this call.
+    ''' <example>
+    ''' appDbCredentials = New AppDBCredentials(authenticatedUser)
+    ''' Dim result = New ReviewStatus_FFEligibility.API(appDbCredentials).Get()
+    ''' </example>
+    ''' </summary>
+    ''' <param name="appDbCredentials"> Encapsulates DB credentials for this call.</param>
+    Public Sub New(appDbCredentials As TELRAREL.Common.DAL.Framework.AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+#Region "DAL Cache"
+
+    ''' <summary>
+    ''' The list belongs to this API instance, so a new instance starts with an empty cache.
+    ''' </summary>
+    Friend Property CacheItemList As New Collections.Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "ReviewStatus_FFEligibility"
+
+    ''' <summary>
+    ''' Determines if a unique cacheItem entry exists in the cacheItemList.
+    ''' </summary>
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one entry has this ID; duplicates give False.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+#End Region
+
+#Region "PROCEDURES"
+
+    Public Function [Get]() As CacheItem
+
+        Dim result As New CacheItem() With {.ProcName = "usp_GetReviewStatus_FFEligibility", .RootName = "ReviewStatus_FFEligibility", .RootDisplayName = "ReviewStatus_FFEligibility"}
+        Dim connectionError As String = Nothing
+        TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+        Try
+
+            ' EXPIRE OLD ITEMS FROM OUR DAL CACHE
+            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                CacheItemList.TryTake(expiredItem)
+            Next
+
+            ' SEE IF A PREVIOUSLY CALLED MASTER DATA SET EXISTS - ZERO RETURN PARAMETERS 
+            ' IF THE CACHE ENTRY EXISTS AND IS NOT EXPIRED WE DO NOT NEED TO ACCESS THE DB
+            For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                ' Entries carry no key, so any entry that survived expiry is reused,
+                ' latest-expiring first.
+                result = cachedItem
+                Exit For
+            Next
+
+            ' DAL CACHE - CACHE ITEM DOES NOT EXIST OR HAS EXPIRED - MUST RE-QUERY THE DB
+            If result.MasterData Is Nothing Then
+
+                result.CacheItemID = DateTime.Now.Ticks
+                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19066)
+                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19066)
+                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19066)
+
+                ' CREATE DB CONNECTION FOR THIS REQUEST
+                Dim appDbConnection As New TELRAREL.Common.DAL.Framework.Connection
+                Dim sqlCmd As SqlCommand
+                Dim sqlDa As New SqlDataAdapter
+                Dim dt As New DataTable
+
+                Dim startTicks = DateTime.Now.Ticks
+
+                ' CREATE SQL PARAMETERS LIST
+                result.Parameters = result.SQLParameters
+
+                Try
+
+                    ' SHOW GLOBAL HOURGLASS
+                    TELRAREL.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    If Not appDbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(appDbConnection.ConnectionError)
+                    Else
+
+                        ' EXECUTE THE PROC
+                        sqlCmd = New SqlCommand With {.Connection = appDbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                        ' SQLParameters is always empty here, so the proc runs with no parameters.
+                        sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
+
+                        ' FILL DATA TABLE FROM ADAPTER
+                        sqlDa.SelectCommand = sqlCmd
+                        dt.BeginLoadData()
+                        sqlDa.Fill(dt)
+                        dt.EndLoadData()
+
+                        Dim rowCount = dt.Rows.Count
+                        ' Caps the table at MaxRows; e.g. MaxRows 500 with 620 rows keeps the
+                        ' first 500. With MaxRows 0, CopyToDataTable throws on the empty sequence.
+                        If rowCount > result.MaxRows Then
+                            result.IsMaxRows = True
+                            dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable()
+
+                        End If
+
+                        result.MasterData = dt
+                        ' Only a successful fill reaches this line, so a failed query is never
+                        ' cached.
+                        CacheItemList.Add(result)
+
+                        ' APPLY FINALISE 
+                        result.Finalise(connectionError, startTicks, Nothing, Nothing, Nothing, False)
+
+                    End If
+
+                Catch ex As SqlException
+                    ' SQL EXCEPTION HANDLER
+                    result.Finalise(connectionError, startTicks, Nothing, Nothing, ex, False)
+
+                Catch ex As Exception
+                    result.Finalise(connectionError, startTicks, Nothing, ex, Nothing, False)
+
+                Finally
+
+                    appDbConnection?.CloseConn()
+                    appDbConnection.Dispose()
+                    sqlDa.Dispose()
+
+                End Try
+
+                ' On failure MasterData stays Nothing and the item is returned as is.
+                If Not result.Success Then Return result
+
+            End If
+
+            ' LOG WHEN WE HIT MAX ROWS FOR APP DIAGNOSTICS
+            If result.IsMaxRows Then TELRAREL.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+
+            ' Returns the cached item itself, not a copy, so callers share its DataTable with
+            ' later calls.
+            Return result
+
+        Finally
+            ' Runs on every exit, including cache hits where the hourglass was never shown.
+            TELRAREL.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace DAL.Silos.ReviewStatus_FFEligibility
+''' <summary>
+''' Holds no members; this silo defines no cache expiry of its own.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

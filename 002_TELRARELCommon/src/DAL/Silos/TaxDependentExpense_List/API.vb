@@ -1,0 +1,167 @@
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.Helpers
+Imports System.Collections.Concurrent
+Imports Microsoft.Data
+Namespace DAL.Silos.TaxDependentExpense_List
+''' <summary>
+''' Caches one result set per TaxReturnID value, including Nothing, and reuses it until its
+''' ExpiryDateTime passes.
+''' </summary>
+Public Class API
+  'Collection of CacheItems to store each instance of the result sets generated
+
+  Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+  'Used to identify cache entries attached to the SignalR group
+  Friend Property CacheName As String = "TaxDependentExpense_List"
+
+  'Used to specify credentials to Get data from the backend data store
+  Private ReadOnly _appDbCredentials As AppDBCredentials
+
+  'Test for the existence of a cache by searching cache metadata using an ID
+  Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      ' True only when exactly one entry carries this ID.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+    End Get
+  End Property
+
+  'Constructor
+  Public Sub New(appDbCredentials As AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  'Gets data and stores it in cache
+  Public Function [Get](
+    Optional TaxReturnID As Nullable(Of Int32) = Nothing
+  ) As CacheItem
+
+    Dim ciSearch As New CacheItem(TaxReturnID:=TaxReturnID)
+    ciSearch.ProcName = "usp_GetTaxDependentExpense_List"
+    ciSearch.RootName = "TaxDependentExpense_List"
+    ciSearch.RootDisplayName = "TaxDependentExpense_List"
+    Dim strUser As String = Nothing
+
+    RENNONOR.LastActivityDateTime = DateTime.Now
+    Try
+
+      'Remove any expired caches
+      For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+        CacheItemList.TryTake(item)
+      Next
+
+      'Search the cache list for the most recent cache entry
+      For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+        ' Both branches match on TaxReturnID alone, and the list is ordered by ExpiryDateTime
+        ' descending, so the entry that expires last wins.
+        If item.IsMaxRows Then
+          'Only match if the incoming MaxRows setting matches the cached value
+        If Not ExactMatch(item.TaxReturnID, TaxReturnID) Then Continue For
+          ciSearch = item
+          Exit For
+        Else
+          'Not IsMaxRows - match only on the cached value
+          If Not ExactMatch(item.TaxReturnID, TaxReturnID) Then Continue For
+          ciSearch = item
+          Exit For
+        End If
+      Next
+
+      ' MasterData is set before every Add, so a Nothing here means no cached entry matched.
+      If ciSearch.MasterData Is Nothing Then
+
+        'Sets the caching values
+        ciSearch.CacheItemID = DateTime.Now.Ticks
+        'Gets QueryTimeout from the config file
+        ciSearch.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(messageDALID:=17014)
+        'Gets CacheExpiryMins from the config file
+        ciSearch.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(messageDALID:=17014)
+        'Gets MaxRows from the config file
+        ciSearch.MaxRows = RENNONOR.DataLayer.GetMaxRows(messageDALID:=17014)
+
+        'Set up the db connection
+        Dim oConnection As New Connection
+        Dim sqlComm As SqlClient.SqlCommand
+        Dim sqlDA As New SqlClient.SqlDataAdapter
+        Dim dt As New DataTable
+        Dim intTS As Long = DateTime.Now.Ticks
+
+        'Show the hourglass is set (standard DML can take a while..)
+        ciSearch.Parameters = ciSearch.SQLParameters
+
+        ' The hourglass is shown only when the database is queried, but the outer Finally hides it
+        ' on every path.
+        Try
+          RENNONOR.ShowDALHourGlass?.Invoke
+          'Open the connection
+          If Not oConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                                      _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(oConnection.ConnectionError)
+          Else
+            'Set up command object
+            sqlComm = New SqlClient.SqlCommand
+            sqlComm.Connection = oConnection.Conn
+            sqlComm.CommandType = CommandType.StoredProcedure
+            sqlComm.CommandTimeout = ciSearch.QueryTimeout
+            sqlComm.CommandText = ciSearch.ProcName
+            sqlComm.Parameters.AddRange(ciSearch.SQLParameters.ToArray)
+
+            'Set up the data adapter
+            sqlDA.SelectCommand = sqlComm
+            dt.BeginLoadData()
+            sqlDA.Fill(dt)
+            dt.EndLoadData()
+
+            'Check MaxRows and trim the DataTable if necessary
+            Dim intRows = dt.Rows.Count
+            ' A Nothing MaxRows makes this comparison Nothing, so no trim happens. Example: with
+            ' MaxRows 500, a 620-row result keeps the first 500 rows and sets IsMaxRows.
+            If intRows > ciSearch.MaxRows Then
+              ciSearch.IsMaxRows = True
+              dt = dt.AsEnumerable().Take(ciSearch.MaxRows.Value).CopyToDataTable
+            End If
+
+            'Cache the result
+            ciSearch.MasterData = dt
+            ' Only a successful fill reaches Add, so a failed query is not cached and the next
+            ' call queries again.
+            CacheItemList.Add(ciSearch)
+            ciSearch.Finalise(strUser, intTS)
+
+          End If
+        Catch ex As SqlClient.SqlException
+          ' SQL errors and other errors go to different Finalise arguments.
+          ciSearch.Finalise(strUser, intTS, , , ex)
+        Catch ex As Exception
+          ciSearch.Finalise(strUser, intTS, , ex)
+        Finally
+          'Close the connection
+          If oConnection IsNot Nothing Then
+            oConnection.CloseConn()
+          End If
+          oConnection.Dispose()
+          sqlDA.Dispose()
+        End Try
+
+        ' A failed fetch returns here and skips the MaxRows handler.
+        If Not ciSearch.Success Then Return ciSearch
+
+      End If
+
+      'Before we return anything, compare the MaxRows attribute with the retrieved MasterData.
+      'If we have breached the rowcount set for the cacheitem, raise the flag for the UI to find out.
+      If ciSearch.IsMaxRows Then
+        RENNONOR.HandleDALIsMaxRows?.Invoke(ciSearch)
+      End If
+
+      Return ciSearch
+
+    Finally
+      'Hide the Hourglass
+      RENNONOR.HideDALHourGlass?.Invoke
+    End Try
+    
+  End Function
+
+End Class
+End Namespace

@@ -1,0 +1,31 @@
+Namespace DAL.Silos.TaxDependent_List
+''' <summary>
+''' Column keys for the dependant list table. These are public mutable fields, not constants, so
+''' assigning one changes the lookup for every caller.
+''' </summary>
+Public Module Fields
+    Public BIRTHDATE As String = "BIRTHDATE"
+    Public CLIENTID As String = "CLIENTID"
+    Public COMPOSITERELATIONSHIPTEXT As String = "COMPOSITERELATIONSHIPTEXT"
+    Public CONTRIBUTION_YNANSWERNAME As String = "CONTRIBUTION_YNANSWERNAME"
+    Public DEPENDENTAGE As String = "DEPENDENTAGE"
+    Public FIRSTNAME As String = "FIRSTNAME"
+    Public FTE_YNANSWERNAME As String = "FTE_YNANSWERNAME"
+    Public GREENCARD_YNANSWERNAME As String = "GREENCARD_YNANSWERNAME"
+    Public HOUSEHOLD_YNANSWERNAME As String = "HOUSEHOLD_YNANSWERNAME"
+    Public HOUSEHOLDDAYS As String = "HOUSEHOLDDAYS"
+    Public ISCHILDTAXCREDITQUALIFYINGDEPENDENT As String = "ISCHILDTAXCREDITQUALIFYINGDEPENDENT"
+    Public ISHEADOFHOUSEHOLDQUALIFYINGDEPENDENT As String = "ISHEADOFHOUSEHOLDQUALIFYINGDEPENDENT"
+    Public LASTNAME As String = "LASTNAME"
+    Public LIVEDWITH_YNANSWERNAME As String = "LIVEDWITH_YNANSWERNAME"
+    Public MIDDLENAME As String = "MIDDLENAME"
+    Public SOCIALSECURITYNO As String = "SOCIALSECURITYNO"
+    Public TAXDEPENDENTID As String = "TAXDEPENDENTID"
+    Public TAXRETURNID As String = "TAXRETURNID"
+    Public USCITIZEN_YNANSWERNAME As String = "USCITIZEN_YNANSWERNAME"
+    Public QUESTIONSTATUSNAME As String = "QUESTIONSTATUSNAME"
+    Public ENDDATE As String = "ENDDATE"
+    Public STARTDATE As String = "STARTDATE"
+    Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+End Module
+End Namespace

@@ -1,0 +1,5 @@
+Namespace DAL.Silos.TaxDividend_NonUSSimpleList
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,9 @@
+Namespace DAL.Silos.TaxEmployer_SimpleList
+
+''' <summary>
+''' Declares no members; expiry is checked against each item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Namespace DAL.Silos.TaxFBAR_CodeGen
+''' <summary>
+''' Has no members, and expiry is checked through each CacheItem's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

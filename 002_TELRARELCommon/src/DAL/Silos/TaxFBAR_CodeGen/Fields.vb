@@ -1,0 +1,48 @@
+Namespace DAL.Silos.TaxFBAR_CodeGen
+
+
+''' <summary>
+''' These are the column names in MasterData from usp_GetTaxFBAR_CodeGen, and rows are read by these
+''' strings, so each must match the procedure's output exactly.
+''' </summary>
+Public Module Fields
+
+#Region " Enumerations "
+
+#End Region
+
+#Region " SqlParameters "
+
+#End Region
+
+#Region " MasterData Fields "
+  Public ACCOUNTREF As String = "ACCOUNTREF"
+  Public BANKNAME As String = "BANKNAME"
+  Public BRANCHPOSTCODE As String = "BRANCHPOSTCODE"
+  Public BRANCHSTATECODE As String = "BRANCHSTATECODE"
+  Public BRANCHSTREETADDRESS As String = "BRANCHSTREETADDRESS"
+  Public BRANCHTOWN As String = "BRANCHTOWN"
+  Public CCHACCOUNTOWNERSHIPTYPENAME As String = "CCHACCOUNTOWNERSHIPTYPENAME"
+  Public CCHSIGNATUREAUTHORITYREFTYPENAME As String = "CCHSIGNATUREAUTHORITYREFTYPENAME"
+  Public CCHTSJTYPENAME As String = "CCHTSJTYPENAME"
+  Public CLOSEDTHISYEAR_ISYES As String = "CLOSEDTHISYEAR_ISYES"
+  Public COMPOSITENAMETEXT As String = "COMPOSITENAMETEXT"
+  Public COMPOSITERELATIONSHIPTEXT As String = "COMPOSITERELATIONSHIPTEXT"
+  Public OPENEDTHISYEAR_ISYES As String = "OPENEDTHISYEAR_ISYES"
+  Public SIGNATUREAUTHORITYFIRSTNAME As String = "SIGNATUREAUTHORITYFIRSTNAME"
+  Public SIGNATUREAUTHORITYREF As String = "SIGNATUREAUTHORITYREF"
+  Public TAXRETURNID As String = "TAXRETURNID"
+  Public USDHIGHESTPEAKBALANCE As String = "USDHIGHESTPEAKBALANCE"
+
+#Region " Class Extensions "
+  Public BRANCHCCH3166COUNTRYCODE As String = "BRANCHCCH3166COUNTRYCODE"
+  Public ACCOUNTDESCRIPTION As String = "ACCOUNTDESCRIPTION"
+  Public CCHEXPORTFBARACCOUNTTYPENAME As String = "CCHEXPORTFBARACCOUNTTYPENAME"
+
+
+#End Region
+
+#End Region
+
+End Module
+End Namespace

@@ -1,0 +1,172 @@
+Imports System.Collections.Concurrent
+Imports Microsoft.Data.SqlClient
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.DAL.Silos.TaxFileBy
+Imports TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields
+
+Namespace DAL.Silos.TaxFileBy
+
+''' <summary>
+''' Loads filing-method options, caches them per TaxFileByID and WorkflowTypeID, and returns
+''' filtered copies.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+    Friend Property CacheName As String = "TaxFileBy"
+
+    ''' <summary>
+    ''' True only when exactly one cached entry has this ID.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Function [Get](Optional TaxFileByID As Integer? = Nothing, Optional WorkflowTypeID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As CacheItem
+
+        Dim ci As New CacheItem(TaxFileByID, WorkflowTypeID)
+        ci.ProcName = "usp_GetTaxFileBy"
+        ci.RootName = "TaxFileBy"
+        ci.RootDisplayName = "TaxFileBy"
+
+        Dim composituteUserName As String = Nothing
+
+        LastActivityDateTime = Date.Now
+
+        Try
+
+            ' With row security on, a call without a WebUID returns before any query.
+            If IsRowSecurity Then
+                If WebUID Is Nothing Then
+                    ci.Finalise(Nothing, Nothing, Nothing, Nothing, Nothing, True)
+                    Return ci
+                End If
+            End If
+
+            If WebUID IsNot Nothing Then
+                Dim dtUser As TELRAREL.Common.DAL.Framework.CacheItem = DataLayer.DBUser_DALSecurity.Get(WebUID)
+                If dtUser.Success = False Then
+                    ci.Finalise(composituteUserName, Nothing, dtUser.ExtendedErrorMessage, Nothing, Nothing, False)
+                    Return ci
+                End If
+                ' Assumes a successful user lookup returns at least one row.
+                composituteUserName = dtUser.Data.Rows(0).Field(Of String)(COMPOSITEUSERNAME)
+            End If
+
+            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(item)
+            Next
+
+            For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+                If item.IsMaxRows Then
+                    ' A truncated entry lacks rows, so it is reused only when both IDs match.
+                    If Not item.TaxFileByID.ExactMatch(TaxFileByID) OrElse Not item.WorkflowTypeID.ExactMatch(WorkflowTypeID) Then
+                        Continue For
+                    Else
+                        ci = item
+                        Exit For
+                    End If
+                Else
+                    ' A complete entry loaded without a TaxFileByID holds every ID, so it serves
+                    ' any TaxFileByID for the same WorkflowTypeID; ApplyLinq narrows it
+                    ' afterwards.
+                    If Not item.TaxFileByID.HasValue OrElse item.TaxFileByID.ExactMatch(TaxFileByID) Then
+                        If item.WorkflowTypeID.ExactMatch(WorkflowTypeID) Then
+                            ci = item
+                            Exit For
+                        End If
+                    End If
+                End If
+            Next
+
+            If ci.MasterData Is Nothing Then
+
+                ci.CacheItemID = DateTime.Now.Ticks
+                ci.QueryTimeout = DataLayer.GetQueryTimeout(16554)
+                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(16554)
+                ci.MaxRows = DataLayer.GetMaxRows(16554)
+
+                Dim context As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
+                Dim dt As New DataTable
+
+                Dim queryExecStart As Long = DateTime.Now.Ticks
+                ' New parameter objects per read; a SqlParameter can sit in one collection only,
+                ' so the command gets its own set.
+                ci.Parameters = ci.SQLParameters
+
+                Try
+
+
+                    ShowDALHourGlass?.Invoke()
+
+                    If Not context.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(context.ConnectionError)
+                    End If
+                    cmd = New SqlCommand()
+                    cmd.Connection = context.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = ci.QueryTimeout
+                    cmd.CommandText = ci.ProcName
+                    cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
+                    dt.BeginLoadData()
+                    adapter.Fill(dt)
+                    dt.EndLoadData()
+                    Dim rowCount = dt.Rows.Count
+                    ' Rows past MaxRows are dropped and the entry flagged, e.g. a cap of 500 with
+                    ' 730 rows keeps the first 500.
+                    If rowCount > ci.MaxRows Then
+                        ci.IsMaxRows = True
+                        dt = dt.AsEnumerable().Take(ci.MaxRows).CopyToDataTable
+                    End If
+                    ci.MasterData = dt
+                    ' Only a successful fill is cached; failures are finalised but not added.
+                    CacheItemList.Add(ci)
+                    ci.Finalise(composituteUserName, queryExecStart, Nothing, Nothing, Nothing, False)
+
+                Catch ex As SqlException
+                    ci.Finalise(composituteUserName, queryExecStart, Nothing, Nothing, ex, False)
+                Catch ex As Exception
+                    ci.Finalise(composituteUserName, queryExecStart, Nothing, ex, Nothing, False)
+                Finally
+                    If Not context Is Nothing Then
+                        context.CloseConn()
+                    End If
+                    context.Dispose()
+                    adapter.Dispose()
+                End Try
+
+                If Not ci.Success Then
+                    Return ci
+                End If
+
+
+            End If
+
+            If ci.IsMaxRows Then
+                HandleDALIsMaxRows?.Invoke(ci)
+            End If
+
+            Return ci.ApplyLinq(TaxFileByID)
+
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+End Class
+
+End Namespace

@@ -1,0 +1,9 @@
+Namespace DAL.Silos.TaxFileBy
+
+''' <summary>
+''' Holds no members; entries expire through their own ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace DAL.Silos.TaxHousehold_SimpleList
+
+	Public Class CacheExpiry
+
+	End Class
+
+End Namespace

@@ -1,0 +1,9 @@
+Namespace DAL.Silos.TaxPFIC_SimpleList
+
+Public Class CacheExpiry
+
+
+
+End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace DAL.Silos.TaxPaymentType
+''' <summary>
+''' Declares no members; expiry times live on each cache item.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

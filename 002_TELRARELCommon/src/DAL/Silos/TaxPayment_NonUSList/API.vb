@@ -1,0 +1,165 @@
+Imports System.Collections.Concurrent
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.Helpers
+Imports Microsoft.Data.SqlClient
+
+Namespace DAL.Silos.TaxPayment_NonUSList
+
+''' <summary>
+''' Fetches a tax return's foreign payment rows through usp_GetTaxPayment_NonUSList and caches each
+''' result by TaxReturnID until it expires.
+''' </summary>
+Public Class API
+
+  Private ReadOnly _appDbCredentials As AppDBCredentials
+
+  Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "TaxPayment_NonUSList"
+
+  ''' <summary>
+  ''' True only when exactly one cached item has this ID, so two items that share a tick value give
+  ''' False.
+  ''' </summary>
+  Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+  Sub New(appDbCredentials As AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  Public Function [Get](
+    Optional TaxReturnID As Integer? = Nothing
+  ) As CacheItem
+
+    Dim resultItem As CacheItem = New CacheItem(TaxReturnID)
+
+    resultItem.ProcName = "usp_GetTaxPayment_NonUSList"
+    resultItem.RootName = "TaxPayment_NonUSList"
+    resultItem.RootDisplayName = "TaxPayment_NonUSList"
+
+    Dim CompositeWebLogin As String = Nothing
+
+    RENNONOR.LastActivityDateTime = DateTime.Now
+    Try
+
+      ' Expired items are dropped before the lookup, so an expired result is never reused.
+      For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+        CacheItemList.TryTake(expiredItem)
+      Next
+
+      ' The matching item that expires latest is reused; the match is by TaxReturnID through
+      ' ExactMatch.
+      For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+        If cachedItem.IsMaxRows Then
+          If ExactMatch(cachedItem.TaxReturnID, TaxReturnID) Then
+            resultItem = cachedItem
+            Exit For
+          End If
+        Else
+          If ExactMatch(cachedItem.TaxReturnID, TaxReturnID) Then
+            resultItem = cachedItem
+            Exit For
+          End If
+        End If
+      Next
+
+      ' No MasterData means no cache hit, so the data is loaded from the database.
+      If resultItem.MasterData Is Nothing Then
+
+        ' The ID comes from clock ticks, so two loads in the same tick would share an ID.
+        resultItem.CacheItemID = Date.Now.Ticks
+        ' Timeout, expiry and row cap are all read with the same settings key.
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18883)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18883)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18883)
+
+        Dim conn As Connection = New Connection
+        Dim command As SqlCommand
+        Dim dataAdapter As SqlDataAdapter = New SqlDataAdapter
+        Dim resultTable As DataTable = New DataTable
+        Dim startTicks As Long = Date.Now.Ticks
+
+        resultItem.Parameters = resultItem.SQLParameters
+
+        Try
+
+          If RENNONOR.ShowDALHourGlass IsNot Nothing Then
+            RENNONOR.ShowDALHourGlass.Invoke()
+          End If
+
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
+          End If
+
+          command = New SqlCommand With {
+            .Connection = conn.Conn,
+            .CommandType = CommandType.StoredProcedure,
+            .CommandTimeout = resultItem.QueryTimeout,
+            .CommandText = resultItem.ProcName
+          }
+          ' A fresh SQLParameters list is used here because a SqlParameter can belong to only one
+          ' command's collection.
+          command.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+
+          dataAdapter.SelectCommand = command
+          resultTable.BeginLoadData()
+          dataAdapter.Fill(resultTable)
+          resultTable.EndLoadData()
+
+          Dim rowCount As Integer = resultTable.Rows.Count
+          ' Only the first MaxRows rows are kept. For example, MaxRows 500 with 620 rows returned
+          ' keeps 500 and sets IsMaxRows.
+          If rowCount > resultItem.MaxRows Then
+            resultItem.IsMaxRows = True
+            resultTable = (From row In resultTable.AsEnumerable Take resultItem.MaxRows).CopyToDataTable()
+          End If
+
+          resultItem.MasterData = resultTable
+
+          ' The item is added only after Fill succeeds, so failed loads never enter the cache.
+          CacheItemList.Add(resultItem)
+          resultItem.Finalise(CompositeWebLogin, startTicks)
+        Catch ex As SqlException
+          resultItem.Finalise(CompositeWebLogin, startTicks, Nothing, Nothing, ex)
+        Catch ex As Exception
+          resultItem.Finalise(CompositeWebLogin, startTicks, Nothing, ex)
+        Finally
+          If conn IsNot Nothing Then
+            conn.CloseConn()
+          End If
+          conn.Dispose()
+          dataAdapter.Dispose()
+        End Try
+
+        ' A failed load returns here, so the max-rows handler is never invoked for it.
+        If Not resultItem.Success Then
+          Return resultItem
+        End If
+
+      End If
+
+      If resultItem.IsMaxRows Then
+        If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then
+          RENNONOR.HandleDALIsMaxRows.Invoke(resultItem)
+        End If
+      End If
+
+      ' This returns the cached instance itself, so changes the caller makes show up on later
+      ' cache hits.
+      Return resultItem
+
+    Finally
+      ' This runs on every exit, including cache hits where the hourglass was never shown.
+      If RENNONOR.HideDALHourGlass IsNot Nothing Then
+        RENNONOR.HideDALHourGlass.Invoke()
+      End If
+    End Try
+
+  End Function
+
+End Class
+
+End Namespace

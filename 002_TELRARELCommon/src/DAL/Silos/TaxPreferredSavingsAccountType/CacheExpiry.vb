@@ -1,0 +1,9 @@
+Namespace DAL.Silos.TaxPreferredSavingsAccountType
+
+Public Class CacheExpiry
+
+
+
+End Class
+
+End Namespace

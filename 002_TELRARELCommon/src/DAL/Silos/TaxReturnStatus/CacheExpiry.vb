@@ -1,0 +1,7 @@
+Namespace DAL.Silos.TaxReturnStatus
+    ''' <summary>
+    ''' Empty class with no members.
+    ''' </summary>
+    Public Class CacheExpiry
+    End Class
+End Namespace

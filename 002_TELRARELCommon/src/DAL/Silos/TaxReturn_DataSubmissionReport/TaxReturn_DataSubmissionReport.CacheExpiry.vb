@@ -1,0 +1,9 @@
+Namespace DAL.Silos.TaxReturn_DataSubmissionReport
+    ''' <summary>
+    ''' Has no members. Entry lifetime comes from CacheExpiryMins, set in API.Get.
+    ''' </summary>
+    Public Class CacheExpiry
+
+    End Class
+
+End Namespace

@@ -1,0 +1,31 @@
+Namespace DAL.Silos.TaxReturn_IRSStimulusPayment
+
+    ''' <summary>
+    ''' Column names in the result set, used with row.Field and the other accessors.
+    ''' </summary>
+    Public Module Fields
+
+    ''' <summary>
+    ''' ApplyLinq filters rows by this column against the user's row security client IDs.
+    ''' </summary>
+    Public CLIENTID As String = "CLIENTID"
+    Public IRSNOTICE1444YNANSWERID As String = "IRSNOTICE1444YNANSWERID"
+    Public IRSSTIMULUS2NDPAYMENTYNANSWERID As String = "IRSSTIMULUS2NDPAYMENTYNANSWERID"
+    Public IRSSTIMULUSPAYMENTYNANSWERID As String = "IRSSTIMULUSPAYMENTYNANSWERID"
+    Public TAXRETURNID As String = "TAXRETURNID"
+    Public TAXRETURNTYPEID As String = "TAXRETURNTYPEID"
+    Public TAXYEAR As String = "TAXYEAR"
+    Public HASTAXRETURNFILE_IRSNOTICE1444 As String = "HASTAXRETURNFILE_IRSNOTICE1444"
+    Public IRSSTIMULUS2NDPAYMENTAMT As String = "IRSSTIMULUS2NDPAYMENTAMT"
+    Public IRSSTIMULUSPAYMENTAMT As String = "IRSSTIMULUSPAYMENTAMT"
+    Public ISNOTVALIDNATIONALITY As String = "ISNOTVALIDNATIONALITY"
+    Public TAXRETURNSTATUSID_ISFINAL As String = "TAXRETURNSTATUSID_ISFINAL"
+    Public WINSCREENID As String = "WINSCREENID"
+    Public TAXRETURNSTATUSID_ISNOTOPEN As String = "TAXRETURNSTATUSID_ISNOTOPEN"
+    Public TAXRETURNFULLNAME As String = "TAXRETURNFULLNAME"
+    Public IRSSTIMULUS3RDPAYMENTAMT As String = "IRSSTIMULUS3RDPAYMENTAMT"
+    Public IRSSTIMULUS3RDPAYMENTYNANSWERID As String = "IRSSTIMULUS3RDPAYMENTYNANSWERID"
+
+End Module
+
+End Namespace

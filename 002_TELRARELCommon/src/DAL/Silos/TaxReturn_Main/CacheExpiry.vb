@@ -1,0 +1,398 @@
+Namespace DAL.Silos.TaxReturn_Main
+
+''' <summary>
+''' Holds only one shared routine and keeps no state of its own. Every cache it empties lives on a
+''' DataLayer type under Global.TELRAREL.Common.Helpers.RENNONOR, and the menu flag lives there as well.
+''' </summary>
+Public Class CacheExpiry
+
+  Public Shared Sub ExpireSaveRelatedCache()
+
+    ' Two different Helpers namespaces are in use on each line. DAL.Helpers.Extensions is looked
+    ' up from the enclosing TELRAREL.Common.DAL namespace. The cache owners are written from the root
+    ' through Global.TELRAREL.Common.Helpers.RENNONOR. Keep the two prefixes as they stand when adding
+    ' lines, or the name may resolve to the other Helpers.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Address.CacheItemList)
+    ' Apart from the flag, the lines follow the alphabetical order of the type names. Keep that
+    ' order, because it is the simplest way to spot a type or a variant that has no line.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.CalendarYear.CacheItemList)
+    ' Each export log is cleared together with its _EmailNotificationList. If only one were
+    ' cleared, a read after the save could pair a fresh log with the old notification list, or the
+    ' other way round.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.CCHClientExportLog.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.CCHClientExportLog_EmailNotificationList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.CCHTaxReturnExportLog.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.CCHTaxReturnExportLog_EmailNotificationList.CacheItemList)
+    ' ChangeLog has three caches: the single record, _List and _ReportList. All three go together,
+    ' so a report read after the save cannot show rows that the list no longer holds.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog_ReportList.CacheItemList)
+    ' The client caches cover the single record and every list, search and export view of it.
+    ' Clearing them as one group keeps a search or team-member list read after the save in line
+    ' with a single-client read.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_CCHExport.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_ProjectEfficienyList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_ReadyToSendToCCH.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_Search.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_TaxReturnReminderList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_TeamMemberList.CacheItemList)
+    ' The engagement letter caches, including the _IsTermsEmailRequired answer, are cleared with
+    ' the client block. A cached yes/no answer does not change when its source rows change, so it
+    ' has to be emptied as well.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBUser_WebEmailVerify.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.EngagementLetter.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.EngagementLetter_IsTermsEmailRequired.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.EngagementLetter_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.EngagementLetter_SimpleList.CacheItemList)
+    ' LegacyProject and Project are separate types with separate caches. Clearing one leaves the
+    ' other as it was.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.LegacyProject.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.LegacyProject_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_AtRiskList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_ChildList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_CurrentSimpleList.CacheItemList)
+    ' The KPI and pipeline performance caches hold summary and per-member lists apart from the
+    ' project rows. Emptying them here, in the same call, stops a summary from before the save
+    ' from sitting beside rows read after it.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIHKPIPerformanceByProjectComplexitySummaryList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIHKPIPerformanceList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIHKPIPerformanceSummaryList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIRKPIPerformanceList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_DIRKPIPerformanceSummaryList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_FileholderList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_PipelinePerformanceByTeamRoleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_PipelinePerformanceList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_RelatedList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Project_SimpleList.CacheItemList)
+    ' The efficiency caches are split by client, project and team member. Each split is its own
+    ' list, so each needs its own line.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency_ByClientList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency_ByProjectList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency_ByTeamMemberList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectEfficiency_TeamMemberPerformanceList.CacheItemList)
+    ' The quality caches include _Count, a cached number kept apart from the lists it counts.
+    ' Clearing the lists but not the count would leave a total that disagrees with the rows read
+    ' after the save.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_ByAssessorList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_ByTeamMemberList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_ByTeamMemberRoleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_Count.CacheItemList)
+    ' The menu-count flag is raised here, between the ProjectQuality_Count clear and the other
+    ' quality lists, not at the start or the end. Each statement runs in turn and none is wrapped
+    ' in Try/Catch. If any Clear above this line throws, the flag stays unset. If any Clear below
+    ' it throws, the flag is set while the caches further down still hold their old entries.
+    ' Moving this line changes which of those two outcomes a failing Clear leads to, so keep it
+    ' next to the count it goes with.
+    Global.TELRAREL.Common.Helpers.RENNONOR.IsRefreshMenuCount = True
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_ReportList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.ProjectQuality_ToDoList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAdvanceChildTaxCredit.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAdvanceChildTaxCredit_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAdvanceChildTaxCredit_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony_PaidList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony_PaidSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony_ReceivedList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxAlimony_ReceivedSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGain.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGain_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGain_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGain_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainProperty_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainProperty_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainProperty_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCharityContribution.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCharityContribution_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCharityContribution_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCharityContribution_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCompany.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCompany_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxCompany_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependent.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependent_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependent_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependent_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentExpense_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentExpense_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentExpense_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentProvider.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentProvider_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentProvider_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDependentProvider_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend_CodeGen.CacheItemList)
+    ' The US and NonUS variants are separate cache lists. Clearing one leaves the other untouched,
+    ' so both halves of every split appear here, in the list and the simple-list form.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxDividend_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployer.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployer_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployer_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployer_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployment_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployment_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmployment_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmploymentStockOption.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmploymentStockOption_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmploymentStockOption_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmploymentStockOption_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxEmploymentStockOption_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_FEIEExpenseSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_FEIEList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_NonUSExpenseSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_USExpenseSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxExpense_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxFBAR.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxFBAR_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxFBAR_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxFBAR_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_CodeGen.CacheItemList)
+    ' The gift caches are split by direction, from a company, from a person and to a person, and
+    ' each has a list and a simple-list form. All six go, along with _CodeGen and _TSJTypeCodeGen.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_FromCorpList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_FromCorpSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_FromPersonList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_FromPersonSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_ToPersonList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_ToPersonSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxGift_TSJTypeCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHomeHistory.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHomeHistory_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHomeHistory_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHomeHistory_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHousehold.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHousehold_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHousehold_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxHousehold_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxInterest_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxIRAContribution.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxIRAContribution_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxIRAContribution_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxIRAContribution_SimpleList.CacheItemList)
+    ' The payment caches mix lists with several CodeGen variants, one for each kind of US payment.
+    ' Each CodeGen is its own cache and needs its own line, like any list.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_IRSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_IRSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USEstimateCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USExtensionCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USStateList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USStatePriorYearBalanceCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USStateRefundCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPayment_USStateSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFIC.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFIC_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFIC_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFICSale.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFICSale_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPFICSale_SimpleList.CacheItemList)
+    ' The property expense caches have both _FullList and _List. They are two caches, and both are
+    ' cleared.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxProperty_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxProperty_GridList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxProperty_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyExpense_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyExpense_FullList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyExpense_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyImprovement.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyImprovement_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyImprovement_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxPropertyImprovement_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_AdvanceChildTaxCredit.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_AlimonyPaid.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_AlimonyReceived.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_BankAccount.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_BFR.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_CapitalGainProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_CapitalGainPropertyImprovement.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_CapitalGainPropertyRentalPeriod.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Client.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_CopyFromList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_CorrespondenceAddress.CacheItemList)
+    ' The data submission report and its _DataSubmissionReportRequired answer are cached apart
+    ' from each other. Clear both, so a cached "required" answer cannot outlive the report it was
+    ' based on.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_DataSubmissionReport.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_DataSubmissionReportRequired.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_DateLeftUS.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Dependent.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_DependentExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_EducationExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Expenses.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FATCAAsset.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FBAR.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FBARAsset.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FEIE.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FEIEExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FrontloadChecklistReport.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Gift.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Health.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_HomeHistory.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Household.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_HSAContribution.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_HSADistribution.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IPPIN.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IRAAccount.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IRSConsent1.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IRSConsent2.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IRSStimulusPayment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_ISA.CacheItemList)
+    ' These cached yes/no answers (_IsConfirmNotification, _IsConsentEmailRequired) are values
+    ' worked out and stored on their own. Like every derived cache here, they stay wrong after a
+    ' save unless they are emptied too.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IsConfirmNotification.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_IsConsentEmailRequired.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_LastTaxFileYear.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_LifeInsurance.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_MaritalStatus.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Nationality.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSCapitalGainNonProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSCompany.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSDividend.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSEmployerPension.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSEmployment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSEmploymentIncome.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSEmploymentStockOption.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSFund.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSInterest.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSPartnership.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSPrivatePension.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSSelfEmployment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSSelfEmploymentExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSSelfEmploymentVehicle.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSTaxPaid.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSTrust.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_NonUSUnemploymentBenefit.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_OtherInfo.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_PFIC.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_PFICSale.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_ProformaPendingList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_PropertyExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_PropertyImprovement.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_PropertyIncome.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_QualifiedHealthPlan.CacheItemList)
+    ' QuestionScreen, QuestionScreenCount, QuestionSet and the later ValidQuestionSet are four
+    ' separate caches. The count is stored apart from the screens it counts, so it has to be
+    ' cleared alongside them.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_QuestionScreen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_QuestionScreenCount.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_QuestionSet.CacheItemList)
+    ' TaxReturn_ReadyToSendToCCH pairs with Client_ReadyToSendToCCH further up. Both are cleared,
+    ' so the client view and the return view of the same state agree after a save.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_ResidentialAddress.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Search.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Simple.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_SIPP.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Start.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_StateFiling.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_StateFilingIdentity.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_SubTitleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_TermsConsent.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USCapitalGainNonProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USCharityContribution.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USDividend.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USEmploymentIncome.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USEmploymentStockOption.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USGovtPayment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USInterest.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USPartnership.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USProperty.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USRetirement.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USSelfEmployment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USSelfEmploymentExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USSelfEmploymentVehicle.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USStudentLoan.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USTaxPaid.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USTravel.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_USUnemploymentBenefit.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_ValidQuestionSet.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_VirtualCurrency.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_WebList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_WinScreenList.CacheItemList)
+    ' TaxReturnFile is a separate type from TaxReturn and has its own cache list. Clearing the
+    ' TaxReturn_ block above does not reach it.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturnFile.CacheItemList)
+    ' The self-employment caches have three families (the type itself, Expense and Vehicle). Each
+    ' family is split into US and NonUS, with list and simple-list forms, and this is the same
+    ' split used by the matching TaxReturn_ caches above.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmployment_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense_OtherCodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentExpense_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle_USList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxSelfEmploymentVehicle_USSimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxStateFiling.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxStateFiling_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxStateFiling_SimpleList.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxTrip.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxTrip_CodeGen.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxTrip_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxUnemploymentBenefit.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxUnemploymentBenefit_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxUnemploymentBenefit_SimpleList.CacheItemList)
+    ' The last group falls outside the Tax* types but is still cleared on every save: the
+    ' add-return list per year, the timesheets, the top data for a return and TSJType_Usage. Each
+    ' of these is read somewhere that a saved return can affect, so each stays in this routine.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxYear_AddTaxReturnList.CacheItemList)
+    ' Timesheet and Timesheet_List are cleared together, in line with the rule used for every
+    ' other type: the single-record cache and its list go in the same call.
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Timesheet.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.Timesheet_List.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TopData_TaxReturn.CacheItemList)
+    DAL.Helpers.Extensions.Clear(Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.TSJType_Usage.CacheItemList)
+
+  End Sub
+
+End Class
+
+End Namespace

@@ -1,0 +1,25 @@
+Namespace DAL.Silos.TaxReturn_NonUSEmployment
+
+  ''' <summary>
+  ''' Column names in the employment result table, read by name through Field(Of T). These are
+  ''' public fields, so reassigning one changes every lookup.
+  ''' </summary>
+  Public Module Fields
+    Public CLIENTID As String = "CLIENTID"
+    Public NONUSEMPLOYMENTYNANSWERID As String = "NONUSEMPLOYMENTYNANSWERID"
+    Public TAXRETURNID As String = "TAXRETURNID"
+    Public TAXYEAR As String = "TAXYEAR"
+    Public TAXRETURNTYPEID As String = "TAXRETURNTYPEID"
+    Public ISNOTVALIDNATIONALITY As String = "ISNOTVALIDNATIONALITY"
+    Public TAXRETURNSTATUSID_ISFINAL As String = "TAXRETURNSTATUSID_ISFINAL"
+    Public WINSCREENID As String = "WINSCREENID"
+    Public HASTAXEMPLOYER As String = "HASTAXEMPLOYER"
+    Public TAXRETURNSTATUSID_ISNOTOPEN As String = "TAXRETURNSTATUSID_ISNOTOPEN"
+    Public TAXRETURNFULLNAME As String = "TAXRETURNFULLNAME"
+    Public USDTOTALINCOMEAMT As String = "USDTOTALINCOMEAMT"
+    Public USDTOTALTAXAMT As String = "USDTOTALTAXAMT"
+    Public NONUSEMPLOYMENTSTOCKOPTIONFILEYNANSWERID As String = "NONUSEMPLOYMENTSTOCKOPTIONFILEYNANSWERID"
+    Public NONUSEMPLOYMENTSTOCKOPTIONYNANSWERID As String = "NONUSEMPLOYMENTSTOCKOPTIONYNANSWERID"
+  End Module
+
+End Namespace

@@ -1,0 +1,398 @@
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.DAL.Helpers
+
+Namespace DAL.Silos.TaxReturn_SIPP
+#Region "CacheExpiry"
+    ''' <summary>
+    ''' Holds a single shared method and no instance state, so callers use it without creating an
+    ''' object.
+    ''' </summary>
+    Public Class CacheExpiry
+        ''' <summary>
+        ''' Empties every listed cache on each call, whatever record was saved. A save of one return
+        ''' therefore drops cached data for all clients, projects and returns, and the next read of
+        ''' each list has to repopulate it. There is no argument to narrow the scope and no return
+        ''' value. There is no Try/Catch, so an exception from any Clear ends the method and leaves
+        ''' every later list in the sequence uncleared.
+        ''' </summary>
+        Public Shared Sub ExpireSaveRelatedCache()
+            ' Only the lists named below are emptied. A cache not listed here keeps serving what
+            ' it held before the save. When a new cached type reads data a tax return save can
+            ' change, it needs its own line here. Entries run in a largely alphabetical order by
+            ' type name, which makes a missing one easier to spot.
+            RENNONOR.DataLayer.Address.CacheItemList.Clear()
+            RENNONOR.DataLayer.CalendarYear.CacheItemList.Clear()
+            ' CCH export logs and their email notification lists are cleared along with the
+            ' records they refer to. Without this, an export status shown next to a freshly saved
+            ' client or return could come from the older cache.
+            RENNONOR.DataLayer.CCHClientExportLog.CacheItemList.Clear()
+            RENNONOR.DataLayer.CCHClientExportLog_EmailNotificationList.CacheItemList.Clear()
+            RENNONOR.DataLayer.CCHTaxReturnExportLog.CacheItemList.Clear()
+            RENNONOR.DataLayer.CCHTaxReturnExportLog_EmailNotificationList.CacheItemList.Clear()
+            ' All three change-log caches are cleared: the item, the list and the report list.
+            ' Clearing just one would let another view of the same log show entries that predate
+            ' the save.
+            RENNONOR.DataLayer.ChangeLog.CacheItemList.Clear()
+            RENNONOR.DataLayer.ChangeLog_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.ChangeLog_ReportList.CacheItemList.Clear()
+            ' Client caches include derived lists such as search results, ready-to-send, reminders
+            ' and team members. Each is held separately, so each needs its own Clear even though
+            ' they all draw on client data.
+            RENNONOR.DataLayer.Client.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_CCHExport.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_ProjectEfficienyList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_ReadyToSendToCCH.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_TaxReturnReminderList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_TeamMemberList.CacheItemList.Clear()
+            ' This email-verification cache is cleared here too, so any value it holds is re-read
+            ' after a save rather than kept from before it.
+            RENNONOR.DataLayer.DBUser_WebEmailVerify.CacheItemList.Clear()
+            ' Engagement letter caches, including the cached IsTermsEmailRequired result, are
+            ' cleared so that check is re-evaluated against current data.
+            RENNONOR.DataLayer.EngagementLetter.CacheItemList.Clear()
+            RENNONOR.DataLayer.EngagementLetter_IsTermsEmailRequired.CacheItemList.Clear()
+            RENNONOR.DataLayer.EngagementLetter_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.EngagementLetter_SimpleList.CacheItemList.Clear()
+            ' Legacy project entries are cleared alongside current projects, so views of either
+            ' kind stay in step after a save.
+            RENNONOR.DataLayer.LegacyProject.CacheItemList.Clear()
+            RENNONOR.DataLayer.LegacyProject_List.CacheItemList.Clear()
+            ' The project caches include KPI and pipeline summary lists. Every summary list is a
+            ' separate cache, so leaving one out would let its totals disagree with the detail
+            ' lists cleared around it.
+            RENNONOR.DataLayer.Project.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_AtRiskList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_ChildList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_CurrentSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIHKPIPerformanceByProjectComplexitySummaryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIHKPIPerformanceList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIHKPIPerformanceSummaryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIRKPIPerformanceList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_DIRKPIPerformanceSummaryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_FileholderList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_PipelinePerformanceByTeamRoleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_PipelinePerformanceList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_RelatedList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Project_SimpleList.CacheItemList.Clear()
+            ' Efficiency lists by client, project and team member are cleared together, so no
+            ' grouping shows figures computed before the save while another shows figures from
+            ' after.
+            RENNONOR.DataLayer.ProjectEfficiency.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectEfficiency_ByClientList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectEfficiency_ByProjectList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectEfficiency_ByTeamMemberList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectEfficiency_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectEfficiency_TeamMemberPerformanceList.CacheItemList.Clear()
+            ' The quality caches include a Count entry as well as lists and a to-do list. The
+            ' count and the lists are cleared as a group, so a refreshed list is never shown next
+            ' to an older cached count.
+            RENNONOR.DataLayer.ProjectQuality.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_ByAssessorList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_ByTeamMemberList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_ByTeamMemberRoleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_Count.CacheItemList.Clear()
+            ' The menu-count flag is raised partway through the clears, not at the end. If a Clear
+            ' call above this line throws, the flag is never set. If one below it throws, the flag
+            ' is already set but the remaining lists keep their old entries. Nothing in this
+            ' method resets the flag.
+            RENNONOR.IsRefreshMenuCount = True
+            RENNONOR.DataLayer.ProjectQuality_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_ReportList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProjectQuality_ToDoList.CacheItemList.Clear()
+            ' From here each Tax item type usually appears with several variants: the base entry,
+            ' a CodeGen entry, a List and a SimpleList, and sometimes US and NonUS versions. Each
+            ' variant has its own CacheItemList. Clearing only the base entry would leave the list
+            ' variants returning rows from before the save.
+            RENNONOR.DataLayer.TaxAdvanceChildTaxCredit.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAdvanceChildTaxCredit_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAdvanceChildTaxCredit_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony_PaidList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony_PaidSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony_ReceivedList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxAlimony_ReceivedSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGain.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGain_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGain_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGain_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainProperty_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainProperty_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainProperty_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCharityContribution.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCharityContribution_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCharityContribution_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCharityContribution_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCompany.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCompany_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxCompany_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependent.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependent_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependent_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependent_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentExpense_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentExpense_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentExpense_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentProvider.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentProvider_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentProvider_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDependentProvider_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxDividend_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployer.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployer_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployer_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployer_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployment_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployment_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmployment_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmploymentStockOption.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmploymentStockOption_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmploymentStockOption_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmploymentStockOption_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxEmploymentStockOption_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_FEIEExpenseSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_FEIEList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_NonUSExpenseSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_USExpenseSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxExpense_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxFBAR.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxFBAR_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxFBAR_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxFBAR_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_FromCorpList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_FromCorpSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_FromPersonList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_FromPersonSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_ToPersonList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxGift_ToPersonSimpleList.CacheItemList.Clear()
+            ' This TSJType CodeGen entry sits with the gift caches. The TSJType_Usage cache is
+            ' cleared separately at the end.
+            RENNONOR.DataLayer.TaxGift_TSJTypeCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHomeHistory.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHomeHistory_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHomeHistory_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHomeHistory_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHousehold.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHousehold_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHousehold_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxHousehold_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxInterest_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxIRAContribution.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxIRAContribution_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxIRAContribution_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxIRAContribution_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_IRSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_IRSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_NonUSSimpleList.CacheItemList.Clear()
+            ' Tax payment CodeGen entries for estimates, extensions, prior-year balance and
+            ' refunds are each their own cache and are cleared one by one.
+            RENNONOR.DataLayer.TaxPayment_USEstimateCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_USExtensionCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_USStateList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_USStatePriorYearBalanceCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_USStateRefundCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPayment_USStateSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFIC.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFIC_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFIC_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFICSale.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFICSale_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPFICSale_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxProperty_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxProperty_GridList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxProperty_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyExpense_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyExpense_FullList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyExpense_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyImprovement.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyImprovement_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyImprovement_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxPropertyImprovement_SimpleList.CacheItemList.Clear()
+            ' The TaxReturn base entry is followed by one entry per return section. Every section
+            ' is cleared, not only the one just edited, so screens that combine several sections
+            ' all read fresh data.
+            RENNONOR.DataLayer.TaxReturn.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_AdvanceChildTaxCredit.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_AlimonyPaid.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_AlimonyReceived.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_BankAccount.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_BFR.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_CapitalGainProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_CapitalGainPropertyImprovement.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_CapitalGainPropertyRentalPeriod.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Client.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_CopyFromList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_CorrespondenceAddress.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_DataSubmissionReport.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_DataSubmissionReportRequired.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_DateLeftUS.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Dependent.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_DependentExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_EducationExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Expenses.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FATCAAsset.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FBAR.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FBARAsset.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FEIE.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FEIEExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_FrontloadChecklistReport.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Gift.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Health.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_HomeHistory.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Household.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_HSAContribution.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_HSADistribution.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IPPIN.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IRAAccount.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IRSConsent1.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IRSConsent2.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IRSStimulusPayment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_ISA.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IsConfirmNotification.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_IsConsentEmailRequired.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_LastTaxFileYear.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_LifeInsurance.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_MaritalStatus.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Nationality.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSCapitalGainNonProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSCompany.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSDividend.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSEmployerPension.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSEmployment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSEmploymentIncome.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSEmploymentStockOption.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSFund.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSInterest.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSPartnership.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSPrivatePension.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSSelfEmployment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSSelfEmploymentExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSSelfEmploymentVehicle.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSTaxPaid.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSTrust.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_NonUSUnemploymentBenefit.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_OtherInfo.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_PFIC.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_PFICSale.CacheItemList.Clear()
+            ' The proforma pending list and the ready-to-send list are cleared here. A save can
+            ' change whether a return belongs in either list, so a cached copy could include or
+            ' leave out the wrong returns.
+            RENNONOR.DataLayer.TaxReturn_ProformaPendingList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_PropertyExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_PropertyImprovement.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_PropertyIncome.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_QualifiedHealthPlan.CacheItemList.Clear()
+            ' Question-screen caches, including the screen count and the valid question set, are
+            ' cleared together so a screen list and its count always come from the same read.
+            RENNONOR.DataLayer.TaxReturn_QuestionScreen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_QuestionScreenCount.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_QuestionSet.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_ResidentialAddress.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Simple.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_SIPP.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_Start.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_StateFiling.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_StateFilingIdentity.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_SubTitleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_TermsConsent.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USCapitalGainNonProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USCharityContribution.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USDividend.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USEmploymentIncome.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USEmploymentStockOption.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USGovtPayment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USInterest.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USPartnership.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USProperty.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USRetirement.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USSelfEmployment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USSelfEmploymentExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USSelfEmploymentVehicle.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USStudentLoan.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USTaxPaid.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USTravel.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_USUnemploymentBenefit.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_ValidQuestionSet.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_VirtualCurrency.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_WebList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxReturn_WinScreenList.CacheItemList.Clear()
+            ' Return file entries are cleared after all the return section caches, along with the
+            ' other per-type entries further down.
+            RENNONOR.DataLayer.TaxReturnFile.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmployment_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense_OtherCodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentExpense_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle_USList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxSelfEmploymentVehicle_USSimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxStateFiling.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxStateFiling_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxStateFiling_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxTrip.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxTrip_CodeGen.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxTrip_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxUnemploymentBenefit.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxUnemploymentBenefit_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.TaxUnemploymentBenefit_SimpleList.CacheItemList.Clear()
+            ' The list of tax years available for adding a return is cleared, since it can depend
+            ' on which returns already exist.
+            RENNONOR.DataLayer.TaxYear_AddTaxReturnList.CacheItemList.Clear()
+            ' Timesheet item and list caches are cleared even though the method concerns tax
+            ' return saves, so time views built on related records are reloaded too.
+            RENNONOR.DataLayer.Timesheet.CacheItemList.Clear()
+            RENNONOR.DataLayer.Timesheet_List.CacheItemList.Clear()
+            ' The top-data cache for tax returns is cleared with the others, so summary figures
+            ' are rebuilt from current data.
+            RENNONOR.DataLayer.TopData_TaxReturn.CacheItemList.Clear()
+            RENNONOR.DataLayer.TSJType_Usage.CacheItemList.Clear()
+        End Sub
+    End Class
+#End Region
+End Namespace

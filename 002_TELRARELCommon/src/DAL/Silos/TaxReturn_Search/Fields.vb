@@ -1,0 +1,11 @@
+Namespace DAL.Silos.TaxReturn_Search
+	Public Module Fields
+		Public DISPLAYNAME As String = "DISPLAYNAME",
+			TAXRETURNFULLNAME As String = "TAXRETURNFULLNAME",
+			TAXRETURNID As String = "TAXRETURNID",
+			TAXRETURNSTATUSNAME As String = "TAXRETURNSTATUSNAME",
+			TAXYEAR As String = "TAXYEAR",
+			TRAFFICLIGHTID As String = "TRAFFICLIGHTID",
+			EMAILADDRESS As String = "EMAILADDRESS"
+	End Module
+End Namespace

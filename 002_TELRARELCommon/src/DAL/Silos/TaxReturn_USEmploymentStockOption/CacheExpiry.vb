@@ -1,0 +1,7 @@
+Namespace DAL.Silos.TaxReturn_USEmploymentStockOption
+''' <summary>
+''' Holds no members; expiry is tracked by ExpiryDateTime on each cached item.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

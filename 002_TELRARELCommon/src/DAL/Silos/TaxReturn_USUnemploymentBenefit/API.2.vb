@@ -1,0 +1,2 @@
+Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
+End Namespace

@@ -1,0 +1,19 @@
+Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
+''' <summary>
+''' Column names as returned in MasterData. ApplyLinq filters on CLIENTID for row security.
+''' </summary>
+Public Module Fields
+    Public CLIENTID As String = "CLIENTID"
+    Public TAXRETURNID As String = "TAXRETURNID"
+    Public TAXRETURNTYPEID As String = "TAXRETURNTYPEID"
+    Public TAXYEAR As String = "TAXYEAR"
+    Public USUNEMPLOYMENTBENEFITYNANSWERID As String = "USUNEMPLOYMENTBENEFITYNANSWERID"
+    Public HASTAXRETURNFILE_USUNEMPLOYMENTBENEFIT As String = "HASTAXRETURNFILE_USUNEMPLOYMENTBENEFIT"
+    Public ISNOTVALIDNATIONALITY As String = "ISNOTVALIDNATIONALITY"
+    Public TAXRETURNSTATUSID_ISFINAL As String = "TAXRETURNSTATUSID_ISFINAL"
+    Public WINSCREENID As String = "WINSCREENID"
+    Public TAXRETURNSTATUSID_ISNOTOPEN As String = "TAXRETURNSTATUSID_ISNOTOPEN"
+    Public TAXRETURNFULLNAME As String = "TAXRETURNFULLNAME"
+
+End Module
+End Namespace

@@ -1,0 +1,9 @@
+Imports TELRAREL.Common.DAL.Bases
+
+Namespace DAL.Silos.VisaType
+''' <summary>
+''' Declares no members. Expiry is carried by each cached item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace ExchangeRateDate.List
+
+    ''' <summary>
+    ''' Both flags start False unless the caller sets them.
+    ''' </summary>
+    Public Class SpawnParameters
+        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+
+        Public Property HasSpawnCallValue As Boolean = False
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+
+    End Class
+
+
+End Namespace

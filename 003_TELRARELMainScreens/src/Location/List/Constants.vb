@@ -1,0 +1,13 @@
+Namespace Location.List
+
+Module Constants
+    Public Const FILTER_DATA As String = "FILTER_DATA"
+    Public Const TAB_GRID As String = "Grid"
+    Public Const GRID As String = "Grid"
+
+    ''' <summary>
+    ''' Same delete key value as JobTitle.List and the other list modules.
+    ''' </summary>
+    Public Const GRID_DELETEBUTTON As String = "GRID_DELETEBUTTON"
+End Module
+End Namespace

@@ -1,0 +1,18 @@
+Namespace ProjectQuality.Editor
+  ''' <summary>
+  ''' Routes control events to BusinessLogic. Configuration creates this only once, after Fields and
+  ''' BusinessLogic, so each handler is attached once.
+  ''' </summary>
+  Public Class Controller
+    Public Sub New(config As Configuration)
+      With config
+        AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+        AddHandler .Fields.AssessmentNotesTextBox.TextChanged, AddressOf .BusinessLogic.AssessmentNotesTextBox_TextChanged
+        AddHandler .Fields.CommsQualityRatingIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.CommsQualityRatingIDComboBox_SelectedValueChanged
+        AddHandler .Fields.PaperQualityRatingIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.PaperQualityRatingIDComboBox_SelectedValueChanged
+        AddHandler .Fields.WorkQualityRatingIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.WorkQualityRatingIDComboBox_SelectedValueChanged
+      End With
+    End Sub
+  End Class
+End Namespace

@@ -1,0 +1,31 @@
+Imports TELRAREL.Common
+
+Namespace ProjectQuality_TeamMemberPerformance.Details
+Friend Module TAB_PROJECTQUALITY_REPORT_FILTER_DATA
+
+    Public Property TeamRoleID_CACHEITEM As DAL.Framework.CacheItem
+
+    ''' <summary>
+    ''' Uses the same TeamRole cache check as the role tab filter but holds its own item, so
+    ''' clearing one leaves the other in place.
+    ''' </summary>
+    Public Function IsValid(fields As Fields) As Boolean
+
+        If fields.ProjectQuality_Report_TeamRoleIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Show Then
+            If TeamRoleID_CACHEITEM Is Nothing Then
+                Return False
+
+            ElseIf Not Helpers.RENNONOR.DataLayer. _
+                       TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) _
+                   OrElse TeamRoleID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+
+                TeamRoleID_CACHEITEM = Nothing
+                Return False
+            End If
+        End If
+
+        Return True
+    End Function
+
+End Module
+End Namespace

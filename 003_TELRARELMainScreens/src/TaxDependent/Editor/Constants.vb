@@ -1,0 +1,8 @@
+Namespace TaxDependent.Editor
+''' <summary>
+''' Main tab key for the dependent editor. It is scoped by this namespace.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

@@ -1,0 +1,8 @@
+Namespace TaxEmploymentStockOption_US.Editor
+''' <summary>
+''' Main tab key for the US stock option editor. It is scoped by this namespace.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

@@ -1,0 +1,8 @@
+Namespace TaxExpense_USExpense.Editor
+''' <summary>
+''' Main tab key for the US expense editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

@@ -1,0 +1,8 @@
+Namespace TaxGift_FromPerson.Editor
+''' <summary>
+''' Main tab key for the gift-from-person editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

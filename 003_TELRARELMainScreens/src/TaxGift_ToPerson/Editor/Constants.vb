@@ -1,0 +1,8 @@
+Namespace TaxGift_ToPerson.Editor
+''' <summary>
+''' Main tab key for the gift-to-person editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

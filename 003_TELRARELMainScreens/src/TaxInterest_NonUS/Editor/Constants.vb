@@ -1,0 +1,8 @@
+Namespace TaxInterest_NonUS.Editor
+''' <summary>
+''' Main tab key for the non-US interest editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

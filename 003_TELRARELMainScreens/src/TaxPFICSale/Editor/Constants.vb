@@ -1,0 +1,8 @@
+Namespace TaxPFICSale.Editor
+''' <summary>
+''' Main tab key for the PFIC sale editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

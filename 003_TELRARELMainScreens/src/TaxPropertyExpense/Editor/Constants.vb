@@ -1,0 +1,8 @@
+Namespace TaxPropertyExpense.Editor
+''' <summary>
+''' Main tab key for the property expense editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

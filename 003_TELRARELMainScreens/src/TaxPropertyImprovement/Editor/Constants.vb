@@ -1,0 +1,8 @@
+Namespace TaxPropertyImprovement.Editor
+''' <summary>
+''' Main tab key for the property improvement editor. It has no other ids.
+''' </summary>
+Module Constants
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace

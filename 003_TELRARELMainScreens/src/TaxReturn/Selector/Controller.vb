@@ -1,0 +1,24 @@
+Imports TELRAREL.Main.Screens.TaxReturn.Selector
+
+Namespace TaxReturn.Selector
+    Public Class Controller
+#Region "Constructor"
+        ''' <summary>
+        ''' Needs Fields and BusinessLogic to exist already; Configuration.Initialise creates them
+        ''' first.
+        ''' </summary>
+        Sub New(config As Configuration)
+            With config
+                AddHandler .Fields.SearchTextBox.Validated, AddressOf .BusinessLogic.SearchTextBox_Validated
+                ' Enter shares the Validated handler, so a search can run without leaving the box.
+                AddHandler .Fields.SearchTextBox.EnterKeyPressed, AddressOf .BusinessLogic.SearchTextBox_Validated
+                AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
+                AddHandler .Fields.Grid.RowDoubleClick, AddressOf .BusinessLogic.Grid_RowDoubleClick
+                AddHandler .Fields.MainClearButton.Click, AddressOf .BusinessLogic.ClearButton_Click
+                AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+            End With
+        End Sub
+
+#End Region
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace TaxReturn_IPPIN.Editor
+Module Constants
+    ''' <summary>
+    ''' Main tab key for the IPPIN editor. It has no other ids.
+    ''' </summary>
+    Public Const TAB_MAIN As String = "Main"
+End Module
+End Namespace
