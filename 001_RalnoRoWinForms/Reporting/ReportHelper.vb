@@ -1,0 +1,1 @@
+' RalnoRo.Reporting: the framework's report engine.
