@@ -1,7 +1,14 @@
 Namespace Helpers
 Public Class StyleHelper
     Private Shared ReadOnly rand As New Random()
-    Public Shared Function GetFont(fontSize As Single, Optional isBold As Boolean = False, Optional isItalic As Boolean = False) As Font
+    ''' <summary>The font sizes the screens use.</summary>
+    Public NotInheritable Class FontSizes
+        Public Const Size14 As Single = 14
+        Public Const Size12 As Single = 12
+        Public Const Size8Point25 As Single = 8.25
+        Public Const Size8 As Single = 8
+    End Class
+    Public Shared Function GetFont(Optional fontSize As Single = FontSizes.Size8Point25, Optional isBold As Boolean = False, Optional isItalic As Boolean = False) As Font
         Dim style As FontStyle = FontStyle.Regular
         If isBold Then
             ' Bold and Italic combine through Or, so both can be set.
@@ -12,6 +19,10 @@ Public Class StyleHelper
         End If
         ' Always Tahoma; each call creates a new Font that the caller owns and disposes.
         Return New Font(New FontFamily("Tahoma"), fontSize, style)
+    End Function
+    ' The same, under the argument names some callers use.
+    Public Shared Function GetFont(fontSize As Double, bold As Boolean, italic As Boolean) As Font
+        Return GetFont(CSng(fontSize), bold, italic)
     End Function
     Public Shared Function RandomColour() As Color
         ' Next(256) gives 0 to 255 per channel; alpha stays 255, so the colour is fully opaque.

@@ -9,7 +9,7 @@ Partial Public Class AppDBService
 	''' backing field back to Nothing or clears a flag, so an accessor, once built, is kept for the
 	''' life of this AppDBService instance.
 	''' </summary>
-	Private _project_PipelinePerformanceSummaryList As TELRAREL.Common.DAL.Silos.Project_PipelinePerformanceSummaryList.API
+	' Private _project_PipelinePerformanceSummaryList As TELRAREL.Common.DAL.Silos.Project_PipelinePerformanceSummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The first read constructs the accessor with the application credentials. Every later read
 	''' returns that same object.
@@ -32,7 +32,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _project_RelatedList As TELRAREL.Common.DAL.Silos.Project_RelatedList.API
+	' Private _project_RelatedList As TELRAREL.Common.DAL.Silos.Project_RelatedList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag never builds the accessor, so callers can ask whether it was used without
 	''' causing construction.
@@ -57,7 +57,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _project_SimpleList As TELRAREL.Common.DAL.Silos.Project_SimpleList.API
+	' Private _project_SimpleList As TELRAREL.Common.DAL.Silos.Project_SimpleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True once Project_SimpleList has been read, and it stays True.
 	''' </summary>
@@ -79,7 +79,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectAction As TELRAREL.Common.DAL.Silos.ProjectAction.API
+	' Private _projectAction As TELRAREL.Common.DAL.Silos.ProjectAction.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Querying this flag has no side effect. Only reading ProjectAction sets it.
 	''' </summary>
@@ -102,7 +102,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectAction_List As TELRAREL.Common.DAL.Silos.ProjectAction_List.API
+	' Private _projectAction_List As TELRAREL.Common.DAL.Silos.ProjectAction_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This turns True on the first read of ProjectAction_List and never returns to False.
 	''' </summary>
@@ -124,7 +124,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectComplexity As TELRAREL.Common.DAL.Silos.ProjectComplexity.API
+	' Private _projectComplexity As TELRAREL.Common.DAL.Silos.ProjectComplexity.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use without creating the accessor.
 	''' </summary>
@@ -146,7 +146,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectComplexityType As TELRAREL.Common.DAL.Silos.ProjectComplexityType.API
+	' Private _projectComplexityType As TELRAREL.Common.DAL.Silos.ProjectComplexityType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True the first time ProjectComplexityType is read.
 	''' </summary>
@@ -168,7 +168,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectComplexityValue As TELRAREL.Common.DAL.Silos.ProjectComplexityValue.API
+	' Private _projectComplexityValue As TELRAREL.Common.DAL.Silos.ProjectComplexityValue.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use without triggering construction.
 	''' </summary>
@@ -190,7 +190,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency As TELRAREL.Common.DAL.Silos.ProjectEfficiency.API
+	' Private _projectEfficiency As TELRAREL.Common.DAL.Silos.ProjectEfficiency.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Only a read of ProjectEfficiency sets this. Checking it is side-effect free.
 	''' </summary>
@@ -212,7 +212,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_ByClientList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByClientList.API
+	' Private _projectEfficiency_ByClientList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByClientList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until ProjectEfficiency_ByClientList is read.
 	''' </summary>
@@ -234,7 +234,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_ByProjectList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByProjectList.API
+	' Private _projectEfficiency_ByProjectList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByProjectList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag never creates the accessor.
 	''' </summary>
@@ -256,7 +256,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_ByTeamMemberList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByTeamMemberList.API
+	' Private _projectEfficiency_ByTeamMemberList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_ByTeamMemberList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after the first read of ProjectEfficiency_ByTeamMemberList.
 	''' </summary>
@@ -278,7 +278,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_List As TELRAREL.Common.DAL.Silos.ProjectEfficiency_List.API
+	' Private _projectEfficiency_List As TELRAREL.Common.DAL.Silos.ProjectEfficiency_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use only. It does not construct anything.
 	''' </summary>
@@ -300,7 +300,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_Refresh As TELRAREL.Common.DAL.Silos.ProjectEfficiency_Refresh.API
+	' Private _projectEfficiency_Refresh As TELRAREL.Common.DAL.Silos.ProjectEfficiency_Refresh.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once ProjectEfficiency_Refresh is read, and it is never cleared.
 	''' </summary>
@@ -322,7 +322,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectEfficiency_TeamMemberPerformanceList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_TeamMemberPerformanceList.API
+	' Private _projectEfficiency_TeamMemberPerformanceList As TELRAREL.Common.DAL.Silos.ProjectEfficiency_TeamMemberPerformanceList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Checking this flag leaves ProjectEfficiency_TeamMemberPerformanceList unbuilt.
 	''' </summary>
@@ -344,7 +344,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectPrice As TELRAREL.Common.DAL.Silos.ProjectPrice.API
+	' Private _projectPrice As TELRAREL.Common.DAL.Silos.ProjectPrice.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This flips to True only after ProjectPrice has been read.
 	''' </summary>
@@ -366,7 +366,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectPrice_Insert As TELRAREL.Common.DAL.Silos.ProjectPrice_Insert.API
+	' Private _projectPrice_Insert As TELRAREL.Common.DAL.Silos.ProjectPrice_Insert.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use without constructing ProjectPrice_Insert.
 	''' </summary>
@@ -388,7 +388,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality As TELRAREL.Common.DAL.Silos.ProjectQuality.API
+	' Private _projectQuality As TELRAREL.Common.DAL.Silos.ProjectQuality.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until ProjectQuality is read, then remains True.
 	''' </summary>
@@ -410,7 +410,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_ByAssessorList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByAssessorList.API
+	' Private _projectQuality_ByAssessorList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByAssessorList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is side-effect free. It does not create the accessor.
 	''' </summary>
@@ -432,7 +432,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_ByTeamMemberList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByTeamMemberList.API
+	' Private _projectQuality_ByTeamMemberList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByTeamMemberList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after the first read of ProjectQuality_ByTeamMemberList.
 	''' </summary>
@@ -454,7 +454,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_ByTeamMemberRoleList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByTeamMemberRoleList.API
+	' Private _projectQuality_ByTeamMemberRoleList As TELRAREL.Common.DAL.Silos.ProjectQuality_ByTeamMemberRoleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag does not build ProjectQuality_ByTeamMemberRoleList.
 	''' </summary>
@@ -476,7 +476,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_Count As TELRAREL.Common.DAL.Silos.ProjectQuality_Count.API
+	' Private _projectQuality_Count As TELRAREL.Common.DAL.Silos.ProjectQuality_Count.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once ProjectQuality_Count has been read.
 	''' </summary>
@@ -498,7 +498,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_List As TELRAREL.Common.DAL.Silos.ProjectQuality_List.API
+	' Private _projectQuality_List As TELRAREL.Common.DAL.Silos.ProjectQuality_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use without causing construction.
 	''' </summary>
@@ -520,7 +520,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_NotRequired As TELRAREL.Common.DAL.Silos.ProjectQuality_NotRequired.API
+	' Private _projectQuality_NotRequired As TELRAREL.Common.DAL.Silos.ProjectQuality_NotRequired.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after ProjectQuality_NotRequired is first read. It never resets.
 	''' </summary>
@@ -542,7 +542,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_Refresh As TELRAREL.Common.DAL.Silos.ProjectQuality_Refresh.API
+	' Private _projectQuality_Refresh As TELRAREL.Common.DAL.Silos.ProjectQuality_Refresh.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Querying this flag leaves ProjectQuality_Refresh unbuilt.
 	''' </summary>
@@ -564,7 +564,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_ReportList As TELRAREL.Common.DAL.Silos.ProjectQuality_ReportList.API
+	' Private _projectQuality_ReportList As TELRAREL.Common.DAL.Silos.ProjectQuality_ReportList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until ProjectQuality_ReportList is read.
 	''' </summary>
@@ -586,7 +586,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectQuality_ToDoList As TELRAREL.Common.DAL.Silos.ProjectQuality_ToDoList.API
+	' Private _projectQuality_ToDoList As TELRAREL.Common.DAL.Silos.ProjectQuality_ToDoList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use only. It has no side effect.
 	''' </summary>
@@ -608,7 +608,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectStatus As TELRAREL.Common.DAL.Silos.ProjectStatus.API
+	' Private _projectStatus As TELRAREL.Common.DAL.Silos.ProjectStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True once ProjectStatus has been read.
 	''' </summary>
@@ -630,7 +630,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectType As TELRAREL.Common.DAL.Silos.ProjectType.API
+	' Private _projectType As TELRAREL.Common.DAL.Silos.ProjectType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this does not create ProjectType.
 	''' </summary>
@@ -653,7 +653,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectType_SimpleList As TELRAREL.Common.DAL.Silos.ProjectType_SimpleList.API
+	' Private _projectType_SimpleList As TELRAREL.Common.DAL.Silos.ProjectType_SimpleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True after the first read of ProjectType_SimpleList.
 	''' </summary>
@@ -675,7 +675,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectTypeEfficiency As TELRAREL.Common.DAL.Silos.ProjectTypeEfficiency.API
+	' Private _projectTypeEfficiency As TELRAREL.Common.DAL.Silos.ProjectTypeEfficiency.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use without constructing ProjectTypeEfficiency.
 	''' </summary>
@@ -697,7 +697,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _projectTypeExtensionType As TELRAREL.Common.DAL.Silos.ProjectTypeExtensionType.API
+	' Private _projectTypeExtensionType As TELRAREL.Common.DAL.Silos.ProjectTypeExtensionType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until ProjectTypeExtensionType is read.
 	''' </summary>
@@ -719,7 +719,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _providerType As TELRAREL.Common.DAL.Silos.ProviderType.API
+	' Private _providerType As TELRAREL.Common.DAL.Silos.ProviderType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is side-effect free. Only a read of ProjectType sets it.
 	''' </summary>
@@ -741,7 +741,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _qualityDesc As TELRAREL.Common.DAL.Silos.QualityDesc.API
+	' Private _qualityDesc As TELRAREL.Common.DAL.Silos.QualityDesc.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after QualityDesc is first read.
 	''' </summary>
@@ -763,7 +763,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _qualityRating As TELRAREL.Common.DAL.Silos.QualityRating.API
+	' Private _qualityRating As TELRAREL.Common.DAL.Silos.QualityRating.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag never builds QualityRating.
 	''' </summary>
@@ -785,7 +785,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _questionInfoStatus As TELRAREL.Common.DAL.Silos.QuestionInfoStatus.API
+	' Private _questionInfoStatus As TELRAREL.Common.DAL.Silos.QuestionInfoStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once QuestionInfoStatus has been read.
 	''' </summary>
@@ -807,7 +807,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _questionScreen As TELRAREL.Common.DAL.Silos.QuestionScreen.API
+	' Private _questionScreen As TELRAREL.Common.DAL.Silos.QuestionScreen.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use without causing construction.
 	''' </summary>
@@ -829,7 +829,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _questionScreen_SortOrder As TELRAREL.Common.DAL.Silos.QuestionScreen_SortOrder.API
+	' Private _questionScreen_SortOrder As TELRAREL.Common.DAL.Silos.QuestionScreen_SortOrder.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until QuestionScreen_SortOrder is read.
 	''' </summary>
@@ -851,7 +851,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _questionSet As TELRAREL.Common.DAL.Silos.QuestionSet.API
+	' Private _questionSet As TELRAREL.Common.DAL.Silos.QuestionSet.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use only. It does not create QuestionSet.
 	''' </summary>
@@ -873,7 +873,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _refreshIndexes As TELRAREL.Common.DAL.Silos.RefreshIndexes.API
+	' Private _refreshIndexes As TELRAREL.Common.DAL.Silos.RefreshIndexes.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after the first read of RefreshIndexes.
 	''' </summary>
@@ -895,7 +895,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _refreshViews As TELRAREL.Common.DAL.Silos.RefreshViews.API
+	' Private _refreshViews As TELRAREL.Common.DAL.Silos.RefreshViews.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Querying this flag leaves RefreshViews unbuilt.
 	''' </summary>
@@ -917,7 +917,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _remoteServer As TELRAREL.Common.DAL.Silos.RemoteServer.API
+	' Private _remoteServer As TELRAREL.Common.DAL.Silos.RemoteServer.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once RemoteServer has been read.
 	''' </summary>
@@ -939,7 +939,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _remoteServer_UpdateScript As TELRAREL.Common.DAL.Silos.RemoteServer_UpdateScript.API
+	' Private _remoteServer_UpdateScript As TELRAREL.Common.DAL.Silos.RemoteServer_UpdateScript.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use without constructing RemoteServer_UpdateScript.
 	''' </summary>
@@ -961,7 +961,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _remoteServerType As TELRAREL.Common.DAL.Silos.RemoteServerType.API
+	' Private _remoteServerType As TELRAREL.Common.DAL.Silos.RemoteServerType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until RemoteServerType is read.
 	''' </summary>
@@ -983,7 +983,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _reportSection As TELRAREL.Common.DAL.Silos.ReportSection.API
+	' Private _reportSection As TELRAREL.Common.DAL.Silos.ReportSection.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is side-effect free. Only reading ReportSection sets it.
 	''' </summary>
@@ -1005,7 +1005,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _residenceStatus As TELRAREL.Common.DAL.Silos.ResidenceStatus.API
+	' Private _residenceStatus As TELRAREL.Common.DAL.Silos.ResidenceStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after ResidenceStatus is first read.
 	''' </summary>
@@ -1027,7 +1027,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _residenceType As TELRAREL.Common.DAL.Silos.ResidenceType.API
+	' Private _residenceType As TELRAREL.Common.DAL.Silos.ResidenceType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag never builds ResidenceType.
 	''' </summary>
@@ -1049,7 +1049,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _reviewStatus As TELRAREL.Common.DAL.Silos.ReviewStatus.API
+	' Private _reviewStatus As TELRAREL.Common.DAL.Silos.ReviewStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once ReviewStatus has been read.
 	''' </summary>
@@ -1071,7 +1071,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _reviewStatus_FFEligibility As TELRAREL.Common.DAL.Silos.ReviewStatus_FFEligibility.API
+	' Private _reviewStatus_FFEligibility As TELRAREL.Common.DAL.Silos.ReviewStatus_FFEligibility.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use without creating ReviewStatus_FFEligibility.
 	''' </summary>
@@ -1093,7 +1093,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _revokeAndGrant As TELRAREL.Common.DAL.Silos.RevokeAndGrant.API
+	' Private _revokeAndGrant As TELRAREL.Common.DAL.Silos.RevokeAndGrant.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until RevokeAndGrant is read, then remains True.
 	''' </summary>
@@ -1115,7 +1115,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _rowSecurity As TELRAREL.Common.DAL.Silos.RowSecurity.API
+	' Private _rowSecurity As TELRAREL.Common.DAL.Silos.RowSecurity.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This reports use only. It does not construct RowSecurity.
 	''' </summary>
@@ -1137,7 +1137,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _scheduleK1AvailabilityType As TELRAREL.Common.DAL.Silos.ScheduleK1AvailabilityType.API
+	' Private _scheduleK1AvailabilityType As TELRAREL.Common.DAL.Silos.ScheduleK1AvailabilityType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after the first read of ScheduleK1AvailabilityType.
 	''' </summary>
@@ -1159,7 +1159,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _serverEdition As TELRAREL.Common.DAL.Silos.ServerEdition.API
+	' Private _serverEdition As TELRAREL.Common.DAL.Silos.ServerEdition.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Querying this flag leaves ServerEdition unbuilt.
 	''' </summary>
@@ -1181,7 +1181,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _serviceLine As TELRAREL.Common.DAL.Silos.ServiceLine.API
+	' Private _serviceLine As TELRAREL.Common.DAL.Silos.ServiceLine.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once ServiceLine has been read.
 	''' </summary>
@@ -1203,7 +1203,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _serviceLineRole As TELRAREL.Common.DAL.Silos.ServiceLineRole.API
+	' Private _serviceLineRole As TELRAREL.Common.DAL.Silos.ServiceLineRole.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This checks use without constructing ServiceLineRole.
 	''' </summary>
@@ -1225,7 +1225,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _sex As TELRAREL.Common.DAL.Silos.Sex.API
+	' Private _sex As TELRAREL.Common.DAL.Silos.Sex.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This stays False until Sex is read.
 	''' </summary>
@@ -1247,7 +1247,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _signatureAuthorityRefType As TELRAREL.Common.DAL.Silos.SignatureAuthorityRefType.API
+	' Private _signatureAuthorityRefType As TELRAREL.Common.DAL.Silos.SignatureAuthorityRefType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Reading this flag never creates SignatureAuthorityRefType.
 	''' </summary>
@@ -1269,7 +1269,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _sIPType As TELRAREL.Common.DAL.Silos.SIPType.API
+	' Private _sIPType As TELRAREL.Common.DAL.Silos.SIPType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is True after SIPType is first read.
 	''' </summary>
@@ -1291,7 +1291,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _spouseDeduction As TELRAREL.Common.DAL.Silos.SpouseDeduction.API
+	' Private _spouseDeduction As TELRAREL.Common.DAL.Silos.SpouseDeduction.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This becomes True once SpouseDeduction has been read.
 	''' </summary>
@@ -1313,7 +1313,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private _sQLAccess As TELRAREL.Common.DAL.Silos.SQLAccess.API
+	' Private _sQLAccess As TELRAREL.Common.DAL.Silos.SQLAccess.API ' repeat: declared in AppDBService.vb
 	Public ReadOnly Property SQLAccess_IsInstantiated() As Boolean
 		Get
 			Return _sQLAccess_IsInstantiated

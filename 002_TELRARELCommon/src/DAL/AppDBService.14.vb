@@ -22,12 +22,12 @@ Partial Public Class AppDBService
     ''' _IsInstantiated property only returns the flag, so it can be checked without creating
     ''' anything.
     ''' </summary>
-    Private _taxHomeHistory_SimpleList As Silos.TaxHomeHistory_SimpleList.API
+    ' Private _taxHomeHistory_SimpleList As Silos.TaxHomeHistory_SimpleList.API ' repeat: declared in AppDBService.vb
     ''' <summary>
     ''' Stays False until the getter below has completed once. Nothing in this getter ever sets it
     ''' back to False.
     ''' </summary>
-    Private _taxHomeHistory_SimpleList_IsInstantiated As Boolean
+    ' Private _taxHomeHistory_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     ''' <summary>
     ''' Reports whether TaxHomeHistory_SimpleList has been read successfully, without triggering
     ''' creation.
@@ -59,8 +59,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxHousehold As Silos.TaxHousehold.API
-    Private _taxHousehold_IsInstantiated As Boolean
+    ' Private _taxHousehold As Silos.TaxHousehold.API ' repeat: declared in AppDBService.vb
+    ' Private _taxHousehold_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxHousehold_IsInstantiated As Boolean
         Get
             Return _taxHousehold_IsInstantiated
@@ -81,8 +81,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxHousehold_CodeGen As Silos.TaxHousehold_CodeGen.API
-    Private _taxHousehold_CodeGen_IsInstantiated As Boolean
+    ' Private _taxHousehold_CodeGen As Silos.TaxHousehold_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxHousehold_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxHousehold_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxHousehold_CodeGen_IsInstantiated
@@ -102,8 +102,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxHousehold_List As Silos.TaxHousehold_List.API
-    Private _taxHousehold_List_IsInstantiated As Boolean
+    ' Private _taxHousehold_List As Silos.TaxHousehold_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxHousehold_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxHousehold_List_IsInstantiated As Boolean
         Get
             Return _taxHousehold_List_IsInstantiated
@@ -124,8 +124,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxHousehold_SimpleList As Silos.TaxHousehold_SimpleList.API
-    Private _taxHousehold_SimpleList_IsInstantiated As Boolean
+    ' Private _taxHousehold_SimpleList As Silos.TaxHousehold_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxHousehold_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxHousehold_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxHousehold_SimpleList_IsInstantiated
@@ -146,8 +146,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest As Silos.TaxInterest.API
-    Private _taxInterest_IsInstantiated As Boolean
+    ' Private _taxInterest As Silos.TaxInterest.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_IsInstantiated As Boolean
         Get
             Return _taxInterest_IsInstantiated
@@ -167,8 +167,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_CodeGen As Silos.TaxInterest_CodeGen.API
-    Private _taxInterest_CodeGen_IsInstantiated As Boolean
+    ' Private _taxInterest_CodeGen As Silos.TaxInterest_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxInterest_CodeGen_IsInstantiated
@@ -188,8 +188,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_NonUS As Silos.TaxInterest_NonUS.API
-    Private _taxInterest_NonUS_IsInstantiated As Boolean
+    ' Private _taxInterest_NonUS As Silos.TaxInterest_NonUS.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_NonUS_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_NonUS_IsInstantiated As Boolean
         Get
             Return _taxInterest_NonUS_IsInstantiated
@@ -209,8 +209,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_NonUSList As Silos.TaxInterest_NonUSList.API
-    Private _taxInterest_NonUSList_IsInstantiated As Boolean
+    ' Private _taxInterest_NonUSList As Silos.TaxInterest_NonUSList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_NonUSList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_NonUSList_IsInstantiated As Boolean
         Get
             Return _taxInterest_NonUSList_IsInstantiated
@@ -230,8 +230,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_NonUSSimpleList As Silos.TaxInterest_NonUSSimpleList.API
-    Private _taxInterest_NonUSSimpleList_IsInstantiated As Boolean
+    ' Private _taxInterest_NonUSSimpleList As Silos.TaxInterest_NonUSSimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_NonUSSimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_NonUSSimpleList_IsInstantiated As Boolean
         Get
             Return _taxInterest_NonUSSimpleList_IsInstantiated
@@ -251,8 +251,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_US As Silos.TaxInterest_US.API
-    Private _taxInterest_US_IsInstantiated As Boolean
+    ' Private _taxInterest_US As Silos.TaxInterest_US.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_US_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_US_IsInstantiated As Boolean
         Get
             Return _taxInterest_US_IsInstantiated
@@ -272,8 +272,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_USList As Silos.TaxInterest_USList.API
-    Private _taxInterest_USList_IsInstantiated As Boolean
+    ' Private _taxInterest_USList As Silos.TaxInterest_USList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_USList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_USList_IsInstantiated As Boolean
         Get
             Return _taxInterest_USList_IsInstantiated
@@ -293,8 +293,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxInterest_USSimpleList As Silos.TaxInterest_USSimpleList.API
-    Private _taxInterest_USSimpleList_IsInstantiated As Boolean
+    ' Private _taxInterest_USSimpleList As Silos.TaxInterest_USSimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxInterest_USSimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxInterest_USSimpleList_IsInstantiated As Boolean
         Get
             Return _taxInterest_USSimpleList_IsInstantiated
@@ -314,8 +314,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxIRAContribution As Silos.TaxIRAContribution.API
-    Private _taxIRAContribution_IsInstantiated As Boolean
+    ' Private _taxIRAContribution As Silos.TaxIRAContribution.API ' repeat: declared in AppDBService.vb
+    ' Private _taxIRAContribution_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxIRAContribution_IsInstantiated As Boolean
         Get
             Return _taxIRAContribution_IsInstantiated
@@ -335,8 +335,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxIRAContribution_CodeGen As Silos.TaxIRAContribution_CodeGen.API
-    Private _taxIRAContribution_CodeGen_IsInstantiated As Boolean
+    ' Private _taxIRAContribution_CodeGen As Silos.TaxIRAContribution_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxIRAContribution_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxIRAContribution_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxIRAContribution_CodeGen_IsInstantiated
@@ -356,8 +356,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxIRAContribution_List As Silos.TaxIRAContribution_List.API
-    Private _taxIRAContribution_List_IsInstantiated As Boolean
+    ' Private _taxIRAContribution_List As Silos.TaxIRAContribution_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxIRAContribution_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxIRAContribution_List_IsInstantiated As Boolean
         Get
             Return _taxIRAContribution_List_IsInstantiated
@@ -377,8 +377,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxIRAContribution_SimpleList As Silos.TaxIRAContribution_SimpleList.API
-    Private _taxIRAContribution_SimpleList_IsInstantiated As Boolean
+    ' Private _taxIRAContribution_SimpleList As Silos.TaxIRAContribution_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxIRAContribution_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxIRAContribution_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxIRAContribution_SimpleList_IsInstantiated
@@ -398,8 +398,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment As Silos.TaxPayment.API
-    Private _taxPayment_IsInstantiated As Boolean
+    ' Private _taxPayment As Silos.TaxPayment.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_IsInstantiated As Boolean
         Get
             Return _taxPayment_IsInstantiated
@@ -419,8 +419,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_IRS As Silos.TaxPayment_IRS.API
-    Private _taxPayment_IRS_IsInstantiated As Boolean
+    ' Private _taxPayment_IRS As Silos.TaxPayment_IRS.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_IRS_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_IRS_IsInstantiated As Boolean
         Get
             Return _taxPayment_IRS_IsInstantiated
@@ -440,8 +440,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_IRSList As Silos.TaxPayment_IRSList.API
-    Private _taxPayment_IRSList_IsInstantiated As Boolean
+    ' Private _taxPayment_IRSList As Silos.TaxPayment_IRSList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_IRSList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_IRSList_IsInstantiated As Boolean
         Get
             Return _taxPayment_IRSList_IsInstantiated
@@ -461,8 +461,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_IRSSimpleList As Silos.TaxPayment_IRSSimpleList.API
-    Private _taxPayment_IRSSimpleList_IsInstantiated As Boolean
+    ' Private _taxPayment_IRSSimpleList As Silos.TaxPayment_IRSSimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_IRSSimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_IRSSimpleList_IsInstantiated As Boolean
         Get
             Return _taxPayment_IRSSimpleList_IsInstantiated
@@ -482,8 +482,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_NonUS As Silos.TaxPayment_NonUS.API
-    Private _taxPayment_NonUS_IsInstantiated As Boolean
+    ' Private _taxPayment_NonUS As Silos.TaxPayment_NonUS.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_NonUS_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_NonUS_IsInstantiated As Boolean
         Get
             Return _taxPayment_NonUS_IsInstantiated
@@ -503,8 +503,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_NonUSList As Silos.TaxPayment_NonUSList.API
-    Private _taxPayment_NonUSList_IsInstantiated As Boolean
+    ' Private _taxPayment_NonUSList As Silos.TaxPayment_NonUSList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_NonUSList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_NonUSList_IsInstantiated As Boolean
         Get
             Return _taxPayment_NonUSList_IsInstantiated
@@ -524,8 +524,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_NonUSSimpleList As Silos.TaxPayment_NonUSSimpleList.API
-    Private _taxPayment_NonUSSimpleList_IsInstantiated As Boolean
+    ' Private _taxPayment_NonUSSimpleList As Silos.TaxPayment_NonUSSimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_NonUSSimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_NonUSSimpleList_IsInstantiated As Boolean
         Get
             Return _taxPayment_NonUSSimpleList_IsInstantiated
@@ -545,8 +545,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USEstimateCodeGen As Silos.TaxPayment_USEstimateCodeGen.API
-    Private _taxPayment_USEstimateCodeGen_IsInstantiated As Boolean
+    ' Private _taxPayment_USEstimateCodeGen As Silos.TaxPayment_USEstimateCodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USEstimateCodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USEstimateCodeGen_IsInstantiated As Boolean
         Get
             Return _taxPayment_USEstimateCodeGen_IsInstantiated
@@ -567,8 +567,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USExtensionCodeGen As Silos.TaxPayment_USExtensionCodeGen.API
-    Private _taxPayment_USExtensionCodeGen_IsInstantiated As Boolean
+    ' Private _taxPayment_USExtensionCodeGen As Silos.TaxPayment_USExtensionCodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USExtensionCodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USExtensionCodeGen_IsInstantiated As Boolean
         Get
             Return _taxPayment_USExtensionCodeGen_IsInstantiated
@@ -588,8 +588,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USState As Silos.TaxPayment_USState.API
-    Private _taxPayment_USState_IsInstantiated As Boolean
+    ' Private _taxPayment_USState As Silos.TaxPayment_USState.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USState_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USState_IsInstantiated As Boolean
         Get
             Return _taxPayment_USState_IsInstantiated
@@ -609,8 +609,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USStateList As Silos.TaxPayment_USStateList.API
-    Private _taxPayment_USStateList_IsInstantiated As Boolean
+    ' Private _taxPayment_USStateList As Silos.TaxPayment_USStateList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USStateList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USStateList_IsInstantiated As Boolean
         Get
             Return _taxPayment_USStateList_IsInstantiated
@@ -630,8 +630,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USStatePriorYearBalanceCodeGen As Silos.TaxPayment_USStatePriorYearBalanceCodeGen.API
-    Private _taxPayment_USStatePriorYearBalanceCodeGen_IsInstantiated As Boolean
+    ' Private _taxPayment_USStatePriorYearBalanceCodeGen As Silos.TaxPayment_USStatePriorYearBalanceCodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USStatePriorYearBalanceCodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USStatePriorYearBalanceCodeGen_IsInstantiated As Boolean
         Get
             Return _taxPayment_USStatePriorYearBalanceCodeGen_IsInstantiated
@@ -651,8 +651,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USStateRefundCodeGen As Silos.TaxPayment_USStateRefundCodeGen.API
-    Private _taxPayment_USStateRefundCodeGen_IsInstantiated As Boolean
+    ' Private _taxPayment_USStateRefundCodeGen As Silos.TaxPayment_USStateRefundCodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USStateRefundCodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USStateRefundCodeGen_IsInstantiated As Boolean
         Get
             Return _taxPayment_USStateRefundCodeGen_IsInstantiated
@@ -672,8 +672,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPayment_USStateSimpleList As Silos.TaxPayment_USStateSimpleList.API
-    Private _taxPayment_USStateSimpleList_IsInstantiated As Boolean
+    ' Private _taxPayment_USStateSimpleList As Silos.TaxPayment_USStateSimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPayment_USStateSimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPayment_USStateSimpleList_IsInstantiated As Boolean
         Get
             Return _taxPayment_USStateSimpleList_IsInstantiated
@@ -693,8 +693,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPaymentType As Silos.TaxPaymentType.API
-    Private _taxPaymentType_IsInstantiated As Boolean
+    ' Private _taxPaymentType As Silos.TaxPaymentType.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPaymentType_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPaymentType_IsInstantiated As Boolean
         Get
             Return _taxPaymentType_IsInstantiated
@@ -714,8 +714,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPeriod As Silos.TaxPeriod.API
-    Private _taxPeriod_IsInstantiated As Boolean
+    ' Private _taxPeriod As Silos.TaxPeriod.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPeriod_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPeriod_IsInstantiated As Boolean
         Get
             Return _taxPeriod_IsInstantiated
@@ -735,8 +735,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFIC As Silos.TaxPFIC.API
-    Private _taxPFIC_IsInstantiated As Boolean
+    ' Private _taxPFIC As Silos.TaxPFIC.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFIC_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFIC_IsInstantiated As Boolean
         Get
             Return _taxPFIC_IsInstantiated
@@ -756,8 +756,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFIC_CalcTotals As Silos.TaxPFIC_CalcTotals.API
-    Private _taxPFIC_CalcTotals_IsInstantiated As Boolean
+    ' Private _taxPFIC_CalcTotals As Silos.TaxPFIC_CalcTotals.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFIC_CalcTotals_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFIC_CalcTotals_IsInstantiated As Boolean
         Get
             Return _taxPFIC_CalcTotals_IsInstantiated
@@ -777,8 +777,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFIC_List As Silos.TaxPFIC_List.API
-    Private _taxPFIC_List_IsInstantiated As Boolean
+    ' Private _taxPFIC_List As Silos.TaxPFIC_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFIC_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFIC_List_IsInstantiated As Boolean
         Get
             Return _taxPFIC_List_IsInstantiated
@@ -798,8 +798,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFIC_SimpleList As Silos.TaxPFIC_SimpleList.API
-    Private _taxPFIC_SimpleList_IsInstantiated As Boolean
+    ' Private _taxPFIC_SimpleList As Silos.TaxPFIC_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFIC_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFIC_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxPFIC_SimpleList_IsInstantiated
@@ -819,8 +819,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFICSale As Silos.TaxPFICSale.API
-    Private _taxPFICSale_IsInstantiated As Boolean
+    ' Private _taxPFICSale As Silos.TaxPFICSale.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFICSale_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFICSale_IsInstantiated As Boolean
         Get
             Return _taxPFICSale_IsInstantiated
@@ -840,8 +840,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFICSale_List As Silos.TaxPFICSale_List.API
-    Private _taxPFICSale_List_IsInstantiated As Boolean
+    ' Private _taxPFICSale_List As Silos.TaxPFICSale_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFICSale_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFICSale_List_IsInstantiated As Boolean
         Get
             Return _taxPFICSale_List_IsInstantiated
@@ -861,8 +861,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPFICSale_SimpleList As Silos.TaxPFICSale_SimpleList.API
-    Private _taxPFICSale_SimpleList_IsInstantiated As Boolean
+    ' Private _taxPFICSale_SimpleList As Silos.TaxPFICSale_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPFICSale_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPFICSale_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxPFICSale_SimpleList_IsInstantiated
@@ -882,8 +882,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPreferredSavingsAccountType As Silos.TaxPreferredSavingsAccountType.API
-    Private _taxPreferredSavingsAccountType_IsInstantiated As Boolean
+    ' Private _taxPreferredSavingsAccountType As Silos.TaxPreferredSavingsAccountType.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPreferredSavingsAccountType_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPreferredSavingsAccountType_IsInstantiated As Boolean
         Get
             Return _taxPreferredSavingsAccountType_IsInstantiated
@@ -903,8 +903,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxProperty As Silos.TaxProperty.API
-    Private _taxProperty_IsInstantiated As Boolean
+    ' Private _taxProperty As Silos.TaxProperty.API ' repeat: declared in AppDBService.vb
+    ' Private _taxProperty_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxProperty_IsInstantiated As Boolean
         Get
             Return _taxProperty_IsInstantiated
@@ -924,8 +924,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxProperty_CodeGen As Silos.TaxProperty_CodeGen.API
-    Private _taxProperty_CodeGen_IsInstantiated As Boolean
+    ' Private _taxProperty_CodeGen As Silos.TaxProperty_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxProperty_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxProperty_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxProperty_CodeGen_IsInstantiated
@@ -945,8 +945,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxProperty_GridList As Silos.TaxProperty_GridList.API
-    Private _taxProperty_GridList_IsInstantiated As Boolean
+    ' Private _taxProperty_GridList As Silos.TaxProperty_GridList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxProperty_GridList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxProperty_GridList_IsInstantiated As Boolean
         Get
             Return _taxProperty_GridList_IsInstantiated
@@ -966,8 +966,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxProperty_SimpleList As Silos.TaxProperty_SimpleList.API
-    Private _taxProperty_SimpleList_IsInstantiated As Boolean
+    ' Private _taxProperty_SimpleList As Silos.TaxProperty_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxProperty_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxProperty_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxProperty_SimpleList_IsInstantiated
@@ -987,8 +987,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyExpense As Silos.TaxPropertyExpense.API
-    Private _taxPropertyExpense_IsInstantiated As Boolean
+    ' Private _taxPropertyExpense As Silos.TaxPropertyExpense.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyExpense_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyExpense_IsInstantiated As Boolean
         Get
             Return _taxPropertyExpense_IsInstantiated
@@ -1008,8 +1008,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyExpense_CodeGen As Silos.TaxPropertyExpense_CodeGen.API
-    Private _taxPropertyExpense_CodeGen_IsInstantiated As Boolean
+    ' Private _taxPropertyExpense_CodeGen As Silos.TaxPropertyExpense_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyExpense_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyExpense_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxPropertyExpense_CodeGen_IsInstantiated
@@ -1029,8 +1029,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyExpense_FullList As Silos.TaxPropertyExpense_FullList.API
-    Private _taxPropertyExpense_FullList_IsInstantiated As Boolean
+    ' Private _taxPropertyExpense_FullList As Silos.TaxPropertyExpense_FullList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyExpense_FullList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyExpense_FullList_IsInstantiated As Boolean
         Get
             Return _taxPropertyExpense_FullList_IsInstantiated
@@ -1050,8 +1050,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyExpense_List As Silos.TaxPropertyExpense_List.API
-    Private _taxPropertyExpense_List_IsInstantiated As Boolean
+    ' Private _taxPropertyExpense_List As Silos.TaxPropertyExpense_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyExpense_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyExpense_List_IsInstantiated As Boolean
         Get
             Return _taxPropertyExpense_List_IsInstantiated
@@ -1071,8 +1071,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyImprovement As Silos.TaxPropertyImprovement.API
-    Private _taxPropertyImprovement_IsInstantiated As Boolean
+    ' Private _taxPropertyImprovement As Silos.TaxPropertyImprovement.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyImprovement_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyImprovement_IsInstantiated As Boolean
         Get
             Return _taxPropertyImprovement_IsInstantiated
@@ -1092,8 +1092,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyImprovement_CodeGen As Silos.TaxPropertyImprovement_CodeGen.API
-    Private _taxPropertyImprovement_CodeGen_IsInstantiated As Boolean
+    ' Private _taxPropertyImprovement_CodeGen As Silos.TaxPropertyImprovement_CodeGen.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyImprovement_CodeGen_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyImprovement_CodeGen_IsInstantiated As Boolean
         Get
             Return _taxPropertyImprovement_CodeGen_IsInstantiated
@@ -1113,8 +1113,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyImprovement_List As Silos.TaxPropertyImprovement_List.API
-    Private _taxPropertyImprovement_List_IsInstantiated As Boolean
+    ' Private _taxPropertyImprovement_List As Silos.TaxPropertyImprovement_List.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyImprovement_List_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyImprovement_List_IsInstantiated As Boolean
         Get
             Return _taxPropertyImprovement_List_IsInstantiated
@@ -1134,8 +1134,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxPropertyImprovement_SimpleList As Silos.TaxPropertyImprovement_SimpleList.API
-    Private _taxPropertyImprovement_SimpleList_IsInstantiated As Boolean
+    ' Private _taxPropertyImprovement_SimpleList As Silos.TaxPropertyImprovement_SimpleList.API ' repeat: declared in AppDBService.vb
+    ' Private _taxPropertyImprovement_SimpleList_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxPropertyImprovement_SimpleList_IsInstantiated As Boolean
         Get
             Return _taxPropertyImprovement_SimpleList_IsInstantiated
@@ -1156,8 +1156,8 @@ Partial Public Class AppDBService
     End Property
 
 
-    Private _taxRelationship As Silos.TaxRelationship.API
-    Private _taxRelationship_IsInstantiated As Boolean
+    ' Private _taxRelationship As Silos.TaxRelationship.API ' repeat: declared in AppDBService.vb
+    ' Private _taxRelationship_IsInstantiated As Boolean ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxRelationship_IsInstantiated As Boolean
         Get
             Return _taxRelationship_IsInstantiated

@@ -7,7 +7,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn
   '
-  Private _taxReturn As TELRAREL.Common.DAL.Silos.TaxReturn.API
+  ' Private _taxReturn As TELRAREL.Common.DAL.Silos.TaxReturn.API ' repeat: declared in AppDBService.vb
   ''' <summary>
   ''' Reading this never creates the TaxReturn API. It only reports whether the TaxReturn property
   ''' has returned at least once.
@@ -37,7 +37,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_AdvanceChildTaxCredit
   '
-  Private _taxReturn_AdvanceChildTaxCredit As TELRAREL.Common.DAL.Silos.TaxReturn_AdvanceChildTaxCredit.API
+  ' Private _taxReturn_AdvanceChildTaxCredit As TELRAREL.Common.DAL.Silos.TaxReturn_AdvanceChildTaxCredit.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_AdvanceChildTaxCredit_IsInstantiated As Boolean
     Get
       Return _taxReturn_AdvanceChildTaxCredit_IsInstantiated
@@ -58,7 +58,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_AlimonyPaid
   '
-  Private _taxReturn_AlimonyPaid As TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyPaid.API
+  ' Private _taxReturn_AlimonyPaid As TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyPaid.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_AlimonyPaid_IsInstantiated As Boolean
     Get
       Return _taxReturn_AlimonyPaid_IsInstantiated
@@ -79,7 +79,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_AlimonyReceived
   '
-  Private _taxReturn_AlimonyReceived As TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyReceived.API
+  ' Private _taxReturn_AlimonyReceived As TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyReceived.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_AlimonyReceived_IsInstantiated As Boolean
     Get
       Return _taxReturn_AlimonyReceived_IsInstantiated
@@ -100,7 +100,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_BankAccount
   '
-  Private _taxReturn_BankAccount As TELRAREL.Common.DAL.Silos.TaxReturn_BankAccount.API
+  ' Private _taxReturn_BankAccount As TELRAREL.Common.DAL.Silos.TaxReturn_BankAccount.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_BankAccount_IsInstantiated As Boolean
     Get
       Return _taxReturn_BankAccount_IsInstantiated
@@ -121,7 +121,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_BFR
   '
-  Private _taxReturn_BFR As TELRAREL.Common.DAL.Silos.TaxReturn_BFR.API
+  ' Private _taxReturn_BFR As TELRAREL.Common.DAL.Silos.TaxReturn_BFR.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_BFR_IsInstantiated As Boolean
     Get
       Return _taxReturn_BFR_IsInstantiated
@@ -141,7 +141,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CalcTotals
   '
-  Private _taxReturn_CalcTotals As TELRAREL.Common.DAL.Silos.TaxReturn_CalcTotals.API
+  ' Private _taxReturn_CalcTotals As TELRAREL.Common.DAL.Silos.TaxReturn_CalcTotals.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CalcTotals_IsInstantiated As Boolean
     Get
       Return _taxReturn_CalcTotals_IsInstantiated
@@ -162,7 +162,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Cancel
   '
-  Private _taxReturn_Cancel As TELRAREL.Common.DAL.Silos.TaxReturn_Cancel.API
+  ' Private _taxReturn_Cancel As TELRAREL.Common.DAL.Silos.TaxReturn_Cancel.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Cancel_IsInstantiated As Boolean
     Get
       Return _taxReturn_Cancel_IsInstantiated
@@ -183,7 +183,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CapitalGainProperty
   '
-  Private _taxReturn_CapitalGainProperty As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainProperty.API
+  ' Private _taxReturn_CapitalGainProperty As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainProperty.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CapitalGainProperty_IsInstantiated As Boolean
     Get
       Return _taxReturn_CapitalGainProperty_IsInstantiated
@@ -204,7 +204,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CapitalGainPropertyImprovement
   '
-  Private _taxReturn_CapitalGainPropertyImprovement As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainPropertyImprovement.API
+  ' Private _taxReturn_CapitalGainPropertyImprovement As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainPropertyImprovement.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CapitalGainPropertyImprovement_IsInstantiated As Boolean
     Get
       Return _taxReturn_CapitalGainPropertyImprovement_IsInstantiated
@@ -225,7 +225,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CapitalGainPropertyRentalPeriod
   '
-  Private _taxReturn_CapitalGainPropertyRentalPeriod As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainPropertyRentalPeriod.API
+  ' Private _taxReturn_CapitalGainPropertyRentalPeriod As TELRAREL.Common.DAL.Silos.TaxReturn_CapitalGainPropertyRentalPeriod.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CapitalGainPropertyRentalPeriod_IsInstantiated As Boolean
     Get
       Return _taxReturn_CapitalGainPropertyRentalPeriod_IsInstantiated
@@ -245,7 +245,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Client
   '
-  Private _taxReturn_Client As TELRAREL.Common.DAL.Silos.TaxReturn_Client.API
+  ' Private _taxReturn_Client As TELRAREL.Common.DAL.Silos.TaxReturn_Client.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Client_IsInstantiated As Boolean
     Get
       Return _taxReturn_Client_IsInstantiated
@@ -265,7 +265,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Commit
   '
-  Private _taxReturn_Commit As TELRAREL.Common.DAL.Silos.TaxReturn_Commit.API
+  ' Private _taxReturn_Commit As TELRAREL.Common.DAL.Silos.TaxReturn_Commit.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Commit_IsInstantiated As Boolean
     Get
       Return _taxReturn_Commit_IsInstantiated
@@ -286,7 +286,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Complete
   '
-  Private _taxReturn_Complete As TELRAREL.Common.DAL.Silos.TaxReturn_Complete.API
+  ' Private _taxReturn_Complete As TELRAREL.Common.DAL.Silos.TaxReturn_Complete.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Complete_IsInstantiated As Boolean
     Get
       Return _taxReturn_Complete_IsInstantiated
@@ -306,7 +306,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Confirm
   '
-  Private _taxReturn_Confirm As TELRAREL.Common.DAL.Silos.TaxReturn_Confirm.API
+  ' Private _taxReturn_Confirm As TELRAREL.Common.DAL.Silos.TaxReturn_Confirm.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Confirm_IsInstantiated As Boolean
     Get
       Return _taxReturn_Confirm_IsInstantiated
@@ -327,7 +327,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_ConsentEmailSentDateTime
   '
-  Private _taxReturn_ConsentEmailSentDateTime As TELRAREL.Common.DAL.Silos.TaxReturn_ConsentEmailSentDateTime.API
+  ' Private _taxReturn_ConsentEmailSentDateTime As TELRAREL.Common.DAL.Silos.TaxReturn_ConsentEmailSentDateTime.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_ConsentEmailSentDateTime_IsInstantiated As Boolean
     Get
       Return _taxReturn_ConsentEmailSentDateTime_IsInstantiated
@@ -347,7 +347,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Copy
   '
-  Private _taxReturn_Copy As TELRAREL.Common.DAL.Silos.TaxReturn_Copy.API
+  ' Private _taxReturn_Copy As TELRAREL.Common.DAL.Silos.TaxReturn_Copy.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Copy_IsInstantiated As Boolean
     Get
       Return _taxReturn_Copy_IsInstantiated
@@ -367,7 +367,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CopyFromList
   '
-  Private _taxReturn_CopyFromList As TELRAREL.Common.DAL.Silos.TaxReturn_CopyFromList.API
+  ' Private _taxReturn_CopyFromList As TELRAREL.Common.DAL.Silos.TaxReturn_CopyFromList.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CopyFromList_IsInstantiated As Boolean
     Get
       Return _taxReturn_CopyFromList_IsInstantiated
@@ -387,7 +387,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_CorrespondenceAddress
   '
-  Private _taxReturn_CorrespondenceAddress As TELRAREL.Common.DAL.Silos.TaxReturn_CorrespondenceAddress.API
+  ' Private _taxReturn_CorrespondenceAddress As TELRAREL.Common.DAL.Silos.TaxReturn_CorrespondenceAddress.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_CorrespondenceAddress_IsInstantiated As Boolean
     Get
       Return _taxReturn_CorrespondenceAddress_IsInstantiated
@@ -407,7 +407,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_DataSubmissionReport
   '
-  Private _taxReturn_DataSubmissionReport As TELRAREL.Common.DAL.Silos.TaxReturn_DataSubmissionReport.API
+  ' Private _taxReturn_DataSubmissionReport As TELRAREL.Common.DAL.Silos.TaxReturn_DataSubmissionReport.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_DataSubmissionReport_IsInstantiated As Boolean
     Get
       Return _taxReturn_DataSubmissionReport_IsInstantiated
@@ -427,7 +427,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_DataSubmissionReportRequired
   '
-  Private _taxReturn_DataSubmissionReportRequired As TELRAREL.Common.DAL.Silos.TaxReturn_DataSubmissionReportRequired.API
+  ' Private _taxReturn_DataSubmissionReportRequired As TELRAREL.Common.DAL.Silos.TaxReturn_DataSubmissionReportRequired.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_DataSubmissionReportRequired_IsInstantiated As Boolean
     Get
       Return _taxReturn_DataSubmissionReportRequired_IsInstantiated
@@ -447,7 +447,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_DateLeftUS
   '
-  Private _taxReturn_DateLeftUS As TELRAREL.Common.DAL.Silos.TaxReturn_DateLeftUS.API
+  ' Private _taxReturn_DateLeftUS As TELRAREL.Common.DAL.Silos.TaxReturn_DateLeftUS.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_DateLeftUS_IsInstantiated As Boolean
     Get
       Return _taxReturn_DateLeftUS_IsInstantiated
@@ -467,7 +467,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Dependent
   '
-  Private _taxReturn_Dependent As TELRAREL.Common.DAL.Silos.TaxReturn_Dependent.API
+  ' Private _taxReturn_Dependent As TELRAREL.Common.DAL.Silos.TaxReturn_Dependent.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Dependent_IsInstantiated As Boolean
     Get
       Return _taxReturn_Dependent_IsInstantiated
@@ -487,7 +487,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_DependentExpense
   '
-  Private _taxReturn_DependentExpense As TELRAREL.Common.DAL.Silos.TaxReturn_DependentExpense.API
+  ' Private _taxReturn_DependentExpense As TELRAREL.Common.DAL.Silos.TaxReturn_DependentExpense.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_DependentExpense_IsInstantiated As Boolean
     Get
       Return _taxReturn_DependentExpense_IsInstantiated
@@ -507,7 +507,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_EducationExpense
   '
-  Private _taxReturn_EducationExpense As TELRAREL.Common.DAL.Silos.TaxReturn_EducationExpense.API
+  ' Private _taxReturn_EducationExpense As TELRAREL.Common.DAL.Silos.TaxReturn_EducationExpense.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_EducationExpense_IsInstantiated As Boolean
     Get
       Return _taxReturn_EducationExpense_IsInstantiated
@@ -527,7 +527,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Expenses
   '
-  Private _taxReturn_Expenses As TELRAREL.Common.DAL.Silos.TaxReturn_Expenses.API
+  ' Private _taxReturn_Expenses As TELRAREL.Common.DAL.Silos.TaxReturn_Expenses.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Expenses_IsInstantiated As Boolean
     Get
       Return _taxReturn_Expenses_IsInstantiated
@@ -547,7 +547,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FATCAAsset
   '
-  Private _taxReturn_FATCAAsset As TELRAREL.Common.DAL.Silos.TaxReturn_FATCAAsset.API
+  ' Private _taxReturn_FATCAAsset As TELRAREL.Common.DAL.Silos.TaxReturn_FATCAAsset.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FATCAAsset_IsInstantiated As Boolean
     Get
       Return _taxReturn_FATCAAsset_IsInstantiated
@@ -567,7 +567,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FBAR
   '
-  Private _taxReturn_FBAR As TELRAREL.Common.DAL.Silos.TaxReturn_FBAR.API
+  ' Private _taxReturn_FBAR As TELRAREL.Common.DAL.Silos.TaxReturn_FBAR.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FBAR_IsInstantiated As Boolean
     Get
       Return _taxReturn_FBAR_IsInstantiated
@@ -587,7 +587,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FBARAsset
   '
-  Private _taxReturn_FBARAsset As TELRAREL.Common.DAL.Silos.TaxReturn_FBARAsset.API
+  ' Private _taxReturn_FBARAsset As TELRAREL.Common.DAL.Silos.TaxReturn_FBARAsset.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FBARAsset_IsInstantiated As Boolean
     Get
       Return _taxReturn_FBARAsset_IsInstantiated
@@ -607,7 +607,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FEIE
   '
-  Private _taxReturn_FEIE As TELRAREL.Common.DAL.Silos.TaxReturn_FEIE.API
+  ' Private _taxReturn_FEIE As TELRAREL.Common.DAL.Silos.TaxReturn_FEIE.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FEIE_IsInstantiated As Boolean
     Get
       Return _taxReturn_FEIE_IsInstantiated
@@ -627,7 +627,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FEIEExpense
   '
-  Private _taxReturn_FEIEExpense As TELRAREL.Common.DAL.Silos.TaxReturn_FEIEExpense.API
+  ' Private _taxReturn_FEIEExpense As TELRAREL.Common.DAL.Silos.TaxReturn_FEIEExpense.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FEIEExpense_IsInstantiated As Boolean
     Get
       Return _taxReturn_FEIEExpense_IsInstantiated
@@ -647,7 +647,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Filing
   '
-  Private _taxReturn_Filing As TELRAREL.Common.DAL.Silos.TaxReturn_Filing.API
+  ' Private _taxReturn_Filing As TELRAREL.Common.DAL.Silos.TaxReturn_Filing.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Filing_IsInstantiated As Boolean
     Get
       Return _taxReturn_Filing_IsInstantiated
@@ -667,7 +667,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_FrontloadChecklistReport
   '
-  Private _taxReturn_FrontloadChecklistReport As TELRAREL.Common.DAL.Silos.TaxReturn_FrontloadChecklistReport.API
+  ' Private _taxReturn_FrontloadChecklistReport As TELRAREL.Common.DAL.Silos.TaxReturn_FrontloadChecklistReport.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_FrontloadChecklistReport_IsInstantiated As Boolean
     Get
       Return _taxReturn_FrontloadChecklistReport_IsInstantiated
@@ -687,7 +687,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Gift
   '
-  Private _taxReturn_Gift As TELRAREL.Common.DAL.Silos.TaxReturn_Gift.API
+  ' Private _taxReturn_Gift As TELRAREL.Common.DAL.Silos.TaxReturn_Gift.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Gift_IsInstantiated As Boolean
     Get
       Return _taxReturn_Gift_IsInstantiated
@@ -707,7 +707,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Health
   '
-  Private _taxReturn_Health As TELRAREL.Common.DAL.Silos.TaxReturn_Health.API
+  ' Private _taxReturn_Health As TELRAREL.Common.DAL.Silos.TaxReturn_Health.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Health_IsInstantiated As Boolean
     Get
       Return _taxReturn_Health_IsInstantiated
@@ -727,7 +727,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_HomeHistory
   '
-  Private _taxReturn_HomeHistory As TELRAREL.Common.DAL.Silos.TaxReturn_HomeHistory.API
+  ' Private _taxReturn_HomeHistory As TELRAREL.Common.DAL.Silos.TaxReturn_HomeHistory.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_HomeHistory_IsInstantiated As Boolean
     Get
       Return _taxReturn_HomeHistory_IsInstantiated
@@ -747,7 +747,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Household
   '
-  Private _taxReturn_Household As TELRAREL.Common.DAL.Silos.TaxReturn_Household.API
+  ' Private _taxReturn_Household As TELRAREL.Common.DAL.Silos.TaxReturn_Household.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Household_IsInstantiated As Boolean
     Get
       Return _taxReturn_Household_IsInstantiated
@@ -767,7 +767,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_HSAContribution
   '
-  Private _taxReturn_HSAContribution As TELRAREL.Common.DAL.Silos.TaxReturn_HSAContribution.API
+  ' Private _taxReturn_HSAContribution As TELRAREL.Common.DAL.Silos.TaxReturn_HSAContribution.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_HSAContribution_IsInstantiated As Boolean
     Get
       Return _taxReturn_HSAContribution_IsInstantiated
@@ -787,7 +787,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_HSADistribution
   '
-  Private _taxReturn_HSADistribution As TELRAREL.Common.DAL.Silos.TaxReturn_HSADistribution.API
+  ' Private _taxReturn_HSADistribution As TELRAREL.Common.DAL.Silos.TaxReturn_HSADistribution.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_HSADistribution_IsInstantiated As Boolean
     Get
       Return _taxReturn_HSADistribution_IsInstantiated
@@ -807,7 +807,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IPPIN
   '
-  Private _taxReturn_IPPIN As TELRAREL.Common.DAL.Silos.TaxReturn_IPPIN.API
+  ' Private _taxReturn_IPPIN As TELRAREL.Common.DAL.Silos.TaxReturn_IPPIN.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IPPIN_IsInstantiated As Boolean
     Get
       Return _taxReturn_IPPIN_IsInstantiated
@@ -827,7 +827,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IRAAccount
   '
-  Private _taxReturn_IRAAccount As TELRAREL.Common.DAL.Silos.TaxReturn_IRAAccount.API
+  ' Private _taxReturn_IRAAccount As TELRAREL.Common.DAL.Silos.TaxReturn_IRAAccount.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IRAAccount_IsInstantiated As Boolean
     Get
       Return _taxReturn_IRAAccount_IsInstantiated
@@ -847,7 +847,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IRSConsent1
   '
-  Private _taxReturn_IRSConsent1 As TELRAREL.Common.DAL.Silos.TaxReturn_IRSConsent1.API
+  ' Private _taxReturn_IRSConsent1 As TELRAREL.Common.DAL.Silos.TaxReturn_IRSConsent1.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IRSConsent1_IsInstantiated As Boolean
     Get
       Return _taxReturn_IRSConsent1_IsInstantiated
@@ -867,7 +867,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IRSConsent2
   '
-  Private _taxReturn_IRSConsent2 As TELRAREL.Common.DAL.Silos.TaxReturn_IRSConsent2.API
+  ' Private _taxReturn_IRSConsent2 As TELRAREL.Common.DAL.Silos.TaxReturn_IRSConsent2.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IRSConsent2_IsInstantiated As Boolean
     Get
       Return _taxReturn_IRSConsent2_IsInstantiated
@@ -887,7 +887,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IRSStimulusPayment
   '
-  Private _taxReturn_IRSStimulusPayment As TELRAREL.Common.DAL.Silos.TaxReturn_IRSStimulusPayment.API
+  ' Private _taxReturn_IRSStimulusPayment As TELRAREL.Common.DAL.Silos.TaxReturn_IRSStimulusPayment.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IRSStimulusPayment_IsInstantiated As Boolean
     Get
       Return _taxReturn_IRSStimulusPayment_IsInstantiated
@@ -907,7 +907,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_ISA
   '
-  Private _taxReturn_ISA As TELRAREL.Common.DAL.Silos.TaxReturn_ISA.API
+  ' Private _taxReturn_ISA As TELRAREL.Common.DAL.Silos.TaxReturn_ISA.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_ISA_IsInstantiated As Boolean
     Get
       Return _taxReturn_ISA_IsInstantiated
@@ -927,7 +927,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IsConfirmNotification
   '
-  Private _taxReturn_IsConfirmNotification As TELRAREL.Common.DAL.Silos.TaxReturn_IsConfirmNotification.API
+  ' Private _taxReturn_IsConfirmNotification As TELRAREL.Common.DAL.Silos.TaxReturn_IsConfirmNotification.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IsConfirmNotification_IsInstantiated As Boolean
     Get
       Return _taxReturn_IsConfirmNotification_IsInstantiated
@@ -947,7 +947,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_IsConsentEmailRequired
   '
-  Private _taxReturn_IsConsentEmailRequired As TELRAREL.Common.DAL.Silos.TaxReturn_IsConsentEmailRequired.API
+  ' Private _taxReturn_IsConsentEmailRequired As TELRAREL.Common.DAL.Silos.TaxReturn_IsConsentEmailRequired.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_IsConsentEmailRequired_IsInstantiated As Boolean
     Get
       Return _taxReturn_IsConsentEmailRequired_IsInstantiated
@@ -967,7 +967,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_LastTaxFileYear
   '
-  Private _taxReturn_LastTaxFileYear As TELRAREL.Common.DAL.Silos.TaxReturn_LastTaxFileYear.API
+  ' Private _taxReturn_LastTaxFileYear As TELRAREL.Common.DAL.Silos.TaxReturn_LastTaxFileYear.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_LastTaxFileYear_IsInstantiated As Boolean
     Get
       Return _taxReturn_LastTaxFileYear_IsInstantiated
@@ -987,7 +987,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_LifeInsurance
   '
-  Private _taxReturn_LifeInsurance As TELRAREL.Common.DAL.Silos.TaxReturn_LifeInsurance.API
+  ' Private _taxReturn_LifeInsurance As TELRAREL.Common.DAL.Silos.TaxReturn_LifeInsurance.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_LifeInsurance_IsInstantiated As Boolean
     Get
       Return _taxReturn_LifeInsurance_IsInstantiated
@@ -1007,7 +1007,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_List
   '
-  Private _taxReturn_List As TELRAREL.Common.DAL.Silos.TaxReturn_List.API
+  ' Private _taxReturn_List As TELRAREL.Common.DAL.Silos.TaxReturn_List.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_List_IsInstantiated As Boolean
     Get
       Return _taxReturn_List_IsInstantiated
@@ -1027,7 +1027,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_Main
   '
-  Private _taxReturn_Main As TELRAREL.Common.DAL.Silos.TaxReturn_Main.API
+  ' Private _taxReturn_Main As TELRAREL.Common.DAL.Silos.TaxReturn_Main.API ' repeat: declared in AppDBService.vb
   ReadOnly Property TaxReturn_Main_IsInstantiated As Boolean
     Get
       Return _taxReturn_Main_IsInstantiated
@@ -1047,7 +1047,7 @@ Partial Public Class AppDBService
   '
   ' TaxReturn_MaritalStatus
   '
-  Private _taxReturn_MaritalStatus As TELRAREL.Common.DAL.Silos.TaxReturn_MaritalStatus.API
+  ' Private _taxReturn_MaritalStatus As TELRAREL.Common.DAL.Silos.TaxReturn_MaritalStatus.API ' repeat: declared in AppDBService.vb
   ''' <summary>
   ''' Reading this creates no MaritalStatus API. It only returns the backing flag's current value.
   ''' </summary>

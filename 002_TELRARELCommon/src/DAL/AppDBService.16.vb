@@ -27,7 +27,7 @@ Namespace DAL
     ''' Nothing until TaxReturn_Nationality is first read. After that it always refers to the same
     ''' instance for this service.
     ''' </summary>
-    Private _taxReturn_Nationality As Silos.TaxReturn_Nationality.API
+    ' Private _taxReturn_Nationality As Silos.TaxReturn_Nationality.API ' repeat: declared in AppDBService.vb
     ''' <summary>
     ''' Reading this flag never creates the API object, so callers can test whether the section was
     ''' used without opening it. It is True only after TaxReturn_Nationality has been read without
@@ -56,7 +56,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSCapitalGainNonProperty As Silos.TaxReturn_NonUSCapitalGainNonProperty.API
+    ' Private _taxReturn_NonUSCapitalGainNonProperty As Silos.TaxReturn_NonUSCapitalGainNonProperty.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSCapitalGainNonProperty_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSCapitalGainNonProperty_IsInstantiated
@@ -75,7 +75,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSCompany As Silos.TaxReturn_NonUSCompany.API
+    ' Private _taxReturn_NonUSCompany As Silos.TaxReturn_NonUSCompany.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSCompany_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSCompany_IsInstantiated
@@ -94,7 +94,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSDividend As Silos.TaxReturn_NonUSDividend.API
+    ' Private _taxReturn_NonUSDividend As Silos.TaxReturn_NonUSDividend.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSDividend_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSDividend_IsInstantiated
@@ -113,7 +113,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSEmployerPension As Silos.TaxReturn_NonUSEmployerPension.API
+    ' Private _taxReturn_NonUSEmployerPension As Silos.TaxReturn_NonUSEmployerPension.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSEmployerPension_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSEmployerPension_IsInstantiated
@@ -132,7 +132,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSEmployment As Silos.TaxReturn_NonUSEmployment.API
+    ' Private _taxReturn_NonUSEmployment As Silos.TaxReturn_NonUSEmployment.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSEmployment_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSEmployment_IsInstantiated
@@ -151,7 +151,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSEmploymentIncome As Silos.TaxReturn_NonUSEmploymentIncome.API
+    ' Private _taxReturn_NonUSEmploymentIncome As Silos.TaxReturn_NonUSEmploymentIncome.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSEmploymentIncome_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSEmploymentIncome_IsInstantiated
@@ -170,7 +170,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSEmploymentStockOption As Silos.TaxReturn_NonUSEmploymentStockOption.API
+    ' Private _taxReturn_NonUSEmploymentStockOption As Silos.TaxReturn_NonUSEmploymentStockOption.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSEmploymentStockOption_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSEmploymentStockOption_IsInstantiated
@@ -189,7 +189,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSFund As Silos.TaxReturn_NonUSFund.API
+    ' Private _taxReturn_NonUSFund As Silos.TaxReturn_NonUSFund.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSFund_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSFund_IsInstantiated
@@ -207,7 +207,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSInterest As Silos.TaxReturn_NonUSInterest.API
+    ' Private _taxReturn_NonUSInterest As Silos.TaxReturn_NonUSInterest.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSInterest_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSInterest_IsInstantiated
@@ -226,7 +226,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSPartnership As Silos.TaxReturn_NonUSPartnership.API
+    ' Private _taxReturn_NonUSPartnership As Silos.TaxReturn_NonUSPartnership.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSPartnership_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSPartnership_IsInstantiated
@@ -245,7 +245,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSPrivatePension As Silos.TaxReturn_NonUSPrivatePension.API
+    ' Private _taxReturn_NonUSPrivatePension As Silos.TaxReturn_NonUSPrivatePension.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSPrivatePension_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSPrivatePension_IsInstantiated
@@ -263,7 +263,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSSelfEmployment As Silos.TaxReturn_NonUSSelfEmployment.API
+    ' Private _taxReturn_NonUSSelfEmployment As Silos.TaxReturn_NonUSSelfEmployment.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSSelfEmployment_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSSelfEmployment_IsInstantiated
@@ -281,7 +281,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSSelfEmploymentExpense As Silos.TaxReturn_NonUSSelfEmploymentExpense.API
+    ' Private _taxReturn_NonUSSelfEmploymentExpense As Silos.TaxReturn_NonUSSelfEmploymentExpense.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSSelfEmploymentExpense_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSSelfEmploymentExpense_IsInstantiated
@@ -299,7 +299,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSSelfEmploymentVehicle As Silos.TaxReturn_NonUSSelfEmploymentVehicle.API
+    ' Private _taxReturn_NonUSSelfEmploymentVehicle As Silos.TaxReturn_NonUSSelfEmploymentVehicle.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSSelfEmploymentVehicle_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSSelfEmploymentVehicle_IsInstantiated
@@ -318,7 +318,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSTaxPaid As Silos.TaxReturn_NonUSTaxPaid.API
+    ' Private _taxReturn_NonUSTaxPaid As Silos.TaxReturn_NonUSTaxPaid.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSTaxPaid_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSTaxPaid_IsInstantiated
@@ -337,7 +337,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSTrust As Silos.TaxReturn_NonUSTrust.API
+    ' Private _taxReturn_NonUSTrust As Silos.TaxReturn_NonUSTrust.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSTrust_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSTrust_IsInstantiated
@@ -356,7 +356,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_NonUSUnemploymentBenefit As Silos.TaxReturn_NonUSUnemploymentBenefit.API
+    ' Private _taxReturn_NonUSUnemploymentBenefit As Silos.TaxReturn_NonUSUnemploymentBenefit.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_NonUSUnemploymentBenefit_IsInstantiated As Boolean
       Get
         Return _taxReturn_NonUSUnemploymentBenefit_IsInstantiated
@@ -374,7 +374,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_OtherInfo As Silos.TaxReturn_OtherInfo.API
+    ' Private _taxReturn_OtherInfo As Silos.TaxReturn_OtherInfo.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_OtherInfo_IsInstantiated As Boolean
       Get
         Return _taxReturn_OtherInfo_IsInstantiated
@@ -393,7 +393,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_PFIC As Silos.TaxReturn_PFIC.API
+    ' Private _taxReturn_PFIC As Silos.TaxReturn_PFIC.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_PFIC_IsInstantiated As Boolean
       Get
         Return _taxReturn_PFIC_IsInstantiated
@@ -412,7 +412,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_PFICSale As Silos.TaxReturn_PFICSale.API
+    ' Private _taxReturn_PFICSale As Silos.TaxReturn_PFICSale.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_PFICSale_IsInstantiated As Boolean
       Get
         Return _taxReturn_PFICSale_IsInstantiated
@@ -431,7 +431,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_ProformaPendingList As Silos.TaxReturn_ProformaPendingList.API
+    ' Private _taxReturn_ProformaPendingList As Silos.TaxReturn_ProformaPendingList.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_ProformaPendingList_IsInstantiated As Boolean
       Get
         Return _taxReturn_ProformaPendingList_IsInstantiated
@@ -450,7 +450,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_PropertyExpense As Silos.TaxReturn_PropertyExpense.API
+    ' Private _taxReturn_PropertyExpense As Silos.TaxReturn_PropertyExpense.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_PropertyExpense_IsInstantiated As Boolean
       Get
         Return _taxReturn_PropertyExpense_IsInstantiated
@@ -469,7 +469,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_PropertyImprovement As Silos.TaxReturn_PropertyImprovement.API
+    ' Private _taxReturn_PropertyImprovement As Silos.TaxReturn_PropertyImprovement.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_PropertyImprovement_IsInstantiated As Boolean
       Get
         Return _taxReturn_PropertyImprovement_IsInstantiated
@@ -487,7 +487,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_PropertyIncome As Silos.TaxReturn_PropertyIncome.API
+    ' Private _taxReturn_PropertyIncome As Silos.TaxReturn_PropertyIncome.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_PropertyIncome_IsInstantiated As Boolean
       Get
         Return _taxReturn_PropertyIncome_IsInstantiated
@@ -505,7 +505,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_QualifiedHealthPlan As Silos.TaxReturn_QualifiedHealthPlan.API
+    ' Private _taxReturn_QualifiedHealthPlan As Silos.TaxReturn_QualifiedHealthPlan.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_QualifiedHealthPlan_IsInstantiated As Boolean
       Get
         Return _taxReturn_QualifiedHealthPlan_IsInstantiated
@@ -523,7 +523,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_QuestionScreen As Silos.TaxReturn_QuestionScreen.API
+    ' Private _taxReturn_QuestionScreen As Silos.TaxReturn_QuestionScreen.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_QuestionScreen_IsInstantiated As Boolean
       Get
         Return _taxReturn_QuestionScreen_IsInstantiated
@@ -542,7 +542,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_QuestionScreenCount As Silos.TaxReturn_QuestionScreenCount.API
+    ' Private _taxReturn_QuestionScreenCount As Silos.TaxReturn_QuestionScreenCount.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_QuestionScreenCount_IsInstantiated As Boolean
       Get
         Return _taxReturn_QuestionScreenCount_IsInstantiated
@@ -561,7 +561,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_QuestionSet As Silos.TaxReturn_QuestionSet.API
+    ' Private _taxReturn_QuestionSet As Silos.TaxReturn_QuestionSet.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_QuestionSet_IsInstantiated As Boolean
       Get
         Return _taxReturn_QuestionSet_IsInstantiated
@@ -580,7 +580,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_ReadyToSendToCCH As Silos.TaxReturn_ReadyToSendToCCH.API
+    ' Private _taxReturn_ReadyToSendToCCH As Silos.TaxReturn_ReadyToSendToCCH.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_ReadyToSendToCCH_IsInstantiated As Boolean
       Get
         Return _taxReturn_ReadyToSendToCCH_IsInstantiated
@@ -599,7 +599,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_ResetCCHExport As Silos.TaxReturn_ResetCCHExport.API
+    ' Private _taxReturn_ResetCCHExport As Silos.TaxReturn_ResetCCHExport.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_ResetCCHExport_IsInstantiated As Boolean
       Get
         Return _taxReturn_ResetCCHExport_IsInstantiated
@@ -618,7 +618,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_ResidentialAddress As Silos.TaxReturn_ResidentialAddress.API
+    ' Private _taxReturn_ResidentialAddress As Silos.TaxReturn_ResidentialAddress.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_ResidentialAddress_IsInstantiated As Boolean
       Get
         Return _taxReturn_ResidentialAddress_IsInstantiated
@@ -637,7 +637,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_Search As Silos.TaxReturn_Search.API
+    ' Private _taxReturn_Search As Silos.TaxReturn_Search.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_Search_IsInstantiated As Boolean
       Get
         Return _taxReturn_Search_IsInstantiated
@@ -655,7 +655,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_Simple As Silos.TaxReturn_Simple.API
+    ' Private _taxReturn_Simple As Silos.TaxReturn_Simple.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_Simple_IsInstantiated As Boolean
       Get
         Return _taxReturn_Simple_IsInstantiated
@@ -673,7 +673,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_SIPP As Silos.TaxReturn_SIPP.API
+    ' Private _taxReturn_SIPP As Silos.TaxReturn_SIPP.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_SIPP_IsInstantiated As Boolean
       Get
         Return _taxReturn_SIPP_IsInstantiated
@@ -691,7 +691,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_Start As Silos.TaxReturn_Start.API
+    ' Private _taxReturn_Start As Silos.TaxReturn_Start.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_Start_IsInstantiated As Boolean
       Get
         Return _taxReturn_Start_IsInstantiated
@@ -710,7 +710,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_StateFiling As Silos.TaxReturn_StateFiling.API
+    ' Private _taxReturn_StateFiling As Silos.TaxReturn_StateFiling.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_StateFiling_IsInstantiated As Boolean
       Get
         Return _taxReturn_StateFiling_IsInstantiated
@@ -729,7 +729,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_StateFilingIdentity As Silos.TaxReturn_StateFilingIdentity.API
+    ' Private _taxReturn_StateFilingIdentity As Silos.TaxReturn_StateFilingIdentity.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_StateFilingIdentity_IsInstantiated As Boolean
       Get
         Return _taxReturn_StateFilingIdentity_IsInstantiated
@@ -748,7 +748,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_SubTitleList As Silos.TaxReturn_SubTitleList.API
+    ' Private _taxReturn_SubTitleList As Silos.TaxReturn_SubTitleList.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_SubTitleList_IsInstantiated As Boolean
       Get
         Return _taxReturn_SubTitleList_IsInstantiated
@@ -766,7 +766,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_TermsConsent As Silos.TaxReturn_TermsConsent.API
+    ' Private _taxReturn_TermsConsent As Silos.TaxReturn_TermsConsent.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_TermsConsent_IsInstantiated As Boolean
       Get
         Return _taxReturn_TermsConsent_IsInstantiated
@@ -784,7 +784,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_UpdateName As Silos.TaxReturn_UpdateName.API
+    ' Private _taxReturn_UpdateName As Silos.TaxReturn_UpdateName.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_UpdateName_IsInstantiated As Boolean
       Get
         Return _taxReturn_UpdateName_IsInstantiated
@@ -803,7 +803,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USCapitalGainNonProperty As Silos.TaxReturn_USCapitalGainNonProperty.API
+    ' Private _taxReturn_USCapitalGainNonProperty As Silos.TaxReturn_USCapitalGainNonProperty.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USCapitalGainNonProperty_IsInstantiated As Boolean
       Get
         Return _taxReturn_USCapitalGainNonProperty_IsInstantiated
@@ -822,7 +822,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USCharityContribution As Silos.TaxReturn_USCharityContribution.API
+    ' Private _taxReturn_USCharityContribution As Silos.TaxReturn_USCharityContribution.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USCharityContribution_IsInstantiated As Boolean
       Get
         Return _taxReturn_USCharityContribution_IsInstantiated
@@ -841,7 +841,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USDividend As Silos.TaxReturn_USDividend.API
+    ' Private _taxReturn_USDividend As Silos.TaxReturn_USDividend.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USDividend_IsInstantiated As Boolean
       Get
         Return _taxReturn_USDividend_IsInstantiated
@@ -859,7 +859,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USEmploymentIncome As Silos.TaxReturn_USEmploymentIncome.API
+    ' Private _taxReturn_USEmploymentIncome As Silos.TaxReturn_USEmploymentIncome.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USEmploymentIncome_IsInstantiated As Boolean
       Get
         Return _taxReturn_USEmploymentIncome_IsInstantiated
@@ -877,7 +877,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USEmploymentStockOption As Silos.TaxReturn_USEmploymentStockOption.API
+    ' Private _taxReturn_USEmploymentStockOption As Silos.TaxReturn_USEmploymentStockOption.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USEmploymentStockOption_IsInstantiated As Boolean
       Get
         Return _taxReturn_USEmploymentStockOption_IsInstantiated
@@ -896,7 +896,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USGovtPayment As Silos.TaxReturn_USGovtPayment.API
+    ' Private _taxReturn_USGovtPayment As Silos.TaxReturn_USGovtPayment.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USGovtPayment_IsInstantiated As Boolean
       Get
         Return _taxReturn_USGovtPayment_IsInstantiated
@@ -914,7 +914,7 @@ Namespace DAL
       End Get
     End Property
 
-    Private _taxReturn_USInterest As Silos.TaxReturn_USInterest.API
+    ' Private _taxReturn_USInterest As Silos.TaxReturn_USInterest.API ' repeat: declared in AppDBService.vb
     Public ReadOnly Property TaxReturn_USInterest_IsInstantiated As Boolean
       Get
         Return _taxReturn_USInterest_IsInstantiated

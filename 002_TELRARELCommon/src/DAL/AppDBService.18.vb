@@ -10,7 +10,7 @@ Partial Public Class AppDBService
   ''' returns that same instance after that. Each accessor gets DBConnection.AppDbCredentials as it
   ''' stands at that first read.
   ''' </summary>
-  Private _taxStateFiling_List As TELRAREL.Common.DAL.Silos.TaxStateFiling_List.API
+  ' Private _taxStateFiling_List As TELRAREL.Common.DAL.Silos.TaxStateFiling_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxStateFiling_List() As TELRAREL.Common.DAL.Silos.TaxStateFiling_List.API
     Get
       ' This is the only place the accessor is built. An area that is never read never gets an
@@ -32,7 +32,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxStateFiling_SimpleList As TELRAREL.Common.DAL.Silos.TaxStateFiling_SimpleList.API
+  ' Private _taxStateFiling_SimpleList As TELRAREL.Common.DAL.Silos.TaxStateFiling_SimpleList.API ' repeat: declared in AppDBService.vb
   ''' <summary>
   ''' Reading this flag never builds the accessor, so it is a side-effect-free way to ask whether
   ''' the area has been used. On a fresh AppDBService it is False. After the first read of
@@ -57,7 +57,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxThreshold As TELRAREL.Common.DAL.Silos.TaxThreshold.API
+  ' Private _taxThreshold As TELRAREL.Common.DAL.Silos.TaxThreshold.API ' repeat: declared in AppDBService.vb
   ''' <summary>
   ''' Same meaning as the other _IsInstantiated readers: True only after TaxThreshold has been read
   ''' at least once through this AppDBService.
@@ -81,7 +81,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxThreshold_CaptionHelper As TELRAREL.Common.DAL.Silos.TaxThreshold_CaptionHelper.API
+  ' Private _taxThreshold_CaptionHelper As TELRAREL.Common.DAL.Silos.TaxThreshold_CaptionHelper.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxThreshold_CaptionHelper_IsInstantiated() As Boolean
     Get
       Return _taxThreshold_CaptionHelper_IsInstantiated
@@ -100,7 +100,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxTrip As TELRAREL.Common.DAL.Silos.TaxTrip.API
+  ' Private _taxTrip As TELRAREL.Common.DAL.Silos.TaxTrip.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxTrip_IsInstantiated() As Boolean
     Get
       Return _taxTrip_IsInstantiated
@@ -120,7 +120,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxTrip_CodeGen As TELRAREL.Common.DAL.Silos.TaxTrip_CodeGen.API
+  ' Private _taxTrip_CodeGen As TELRAREL.Common.DAL.Silos.TaxTrip_CodeGen.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxTrip_CodeGen_IsInstantiated() As Boolean
     Get
       Return _taxTrip_CodeGen_IsInstantiated
@@ -140,7 +140,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxTrip_List As TELRAREL.Common.DAL.Silos.TaxTrip_List.API
+  ' Private _taxTrip_List As TELRAREL.Common.DAL.Silos.TaxTrip_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxTrip_List_IsInstantiated() As Boolean
     Get
       Return _taxTrip_List_IsInstantiated
@@ -158,7 +158,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxType As TELRAREL.Common.DAL.Silos.TaxType.API
+  ' Private _taxType As TELRAREL.Common.DAL.Silos.TaxType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxType_IsInstantiated() As Boolean
     Get
       Return _taxType_IsInstantiated
@@ -174,7 +174,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxUnemploymentBenefit As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit.API
+  ' Private _taxUnemploymentBenefit As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxUnemploymentBenefit_IsInstantiated() As Boolean
     Get
       Return _taxUnemploymentBenefit_IsInstantiated
@@ -192,7 +192,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxUnemploymentBenefit_List As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit_List.API
+  ' Private _taxUnemploymentBenefit_List As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxUnemploymentBenefit_List_IsInstantiated() As Boolean
     Get
       Return _taxUnemploymentBenefit_List_IsInstantiated
@@ -208,7 +208,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxUnemploymentBenefit_SimpleList As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit_SimpleList.API
+  ' Private _taxUnemploymentBenefit_SimpleList As TELRAREL.Common.DAL.Silos.TaxUnemploymentBenefit_SimpleList.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxUnemploymentBenefit_SimpleList_IsInstantiated() As Boolean
     Get
       Return _taxUnemploymentBenefit_SimpleList_IsInstantiated
@@ -224,7 +224,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxYear_AddTaxReturnList As TELRAREL.Common.DAL.Silos.TaxYear_AddTaxReturnList.API
+  ' Private _taxYear_AddTaxReturnList As TELRAREL.Common.DAL.Silos.TaxYear_AddTaxReturnList.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxYear_AddTaxReturnList_IsInstantiated() As Boolean
     Get
       Return _taxYear_AddTaxReturnList_IsInstantiated
@@ -242,7 +242,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _taxYear_CCHTaxReturnImport As TELRAREL.Common.DAL.Silos.TaxYear_CCHTaxReturnImport.API
+  ' Private _taxYear_CCHTaxReturnImport As TELRAREL.Common.DAL.Silos.TaxYear_CCHTaxReturnImport.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TaxYear_CCHTaxReturnImport_IsInstantiated() As Boolean
     Get
       Return _taxYear_CCHTaxReturnImport_IsInstantiated
@@ -260,7 +260,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamHoliday As TELRAREL.Common.DAL.Silos.TeamHoliday.API
+  ' Private _teamHoliday As TELRAREL.Common.DAL.Silos.TeamHoliday.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamHoliday_IsInstantiated() As Boolean
     Get
       Return _teamHoliday_IsInstantiated
@@ -278,7 +278,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamHoliday_List As TELRAREL.Common.DAL.Silos.TeamHoliday_List.API
+  ' Private _teamHoliday_List As TELRAREL.Common.DAL.Silos.TeamHoliday_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamHoliday_List_IsInstantiated() As Boolean
     Get
       Return _teamHoliday_List_IsInstantiated
@@ -294,7 +294,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeave As TELRAREL.Common.DAL.Silos.TeamLeave.API
+  ' Private _teamLeave As TELRAREL.Common.DAL.Silos.TeamLeave.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeave_IsInstantiated() As Boolean
     Get
       Return _teamLeave_IsInstantiated
@@ -312,7 +312,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeave_Approve As TELRAREL.Common.DAL.Silos.TeamLeave_Approve.API
+  ' Private _teamLeave_Approve As TELRAREL.Common.DAL.Silos.TeamLeave_Approve.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeave_Approve_IsInstantiated() As Boolean
     Get
       Return _teamLeave_Approve_IsInstantiated
@@ -328,7 +328,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeave_List As TELRAREL.Common.DAL.Silos.TeamLeave_List.API
+  ' Private _teamLeave_List As TELRAREL.Common.DAL.Silos.TeamLeave_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeave_List_IsInstantiated() As Boolean
     Get
       Return _teamLeave_List_IsInstantiated
@@ -344,7 +344,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeaveAllowance As TELRAREL.Common.DAL.Silos.TeamLeaveAllowance.API
+  ' Private _teamLeaveAllowance As TELRAREL.Common.DAL.Silos.TeamLeaveAllowance.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeaveAllowance_IsInstantiated() As Boolean
     Get
       Return _teamLeaveAllowance_IsInstantiated
@@ -360,7 +360,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeaveAllowance_Refresh As TELRAREL.Common.DAL.Silos.TeamLeaveAllowance_Refresh.API
+  ' Private _teamLeaveAllowance_Refresh As TELRAREL.Common.DAL.Silos.TeamLeaveAllowance_Refresh.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeaveAllowance_Refresh_IsInstantiated() As Boolean
     Get
       Return _teamLeaveAllowance_Refresh_IsInstantiated
@@ -378,7 +378,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeaveBlackout As TELRAREL.Common.DAL.Silos.TeamLeaveBlackout.API
+  ' Private _teamLeaveBlackout As TELRAREL.Common.DAL.Silos.TeamLeaveBlackout.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeaveBlackout_IsInstantiated() As Boolean
     Get
       Return _teamLeaveBlackout_IsInstantiated
@@ -394,7 +394,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamLeaveType As TELRAREL.Common.DAL.Silos.TeamLeaveType.API
+  ' Private _teamLeaveType As TELRAREL.Common.DAL.Silos.TeamLeaveType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamLeaveType_IsInstantiated() As Boolean
     Get
       Return _teamLeaveType_IsInstantiated
@@ -410,7 +410,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _teamRole As TELRAREL.Common.DAL.Silos.TeamRole.API
+  ' Private _teamRole As TELRAREL.Common.DAL.Silos.TeamRole.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TeamRole_IsInstantiated() As Boolean
     Get
       Return _teamRole_IsInstantiated
@@ -426,7 +426,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _template As TELRAREL.Common.DAL.Silos.Template.API
+  ' Private _template As TELRAREL.Common.DAL.Silos.Template.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property Template_IsInstantiated() As Boolean
     Get
       Return _template_IsInstantiated
@@ -444,7 +444,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _templateFile As TELRAREL.Common.DAL.Silos.TemplateFile.API
+  ' Private _templateFile As TELRAREL.Common.DAL.Silos.TemplateFile.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TemplateFile_IsInstantiated() As Boolean
     Get
       Return _templateFile_IsInstantiated
@@ -460,7 +460,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _templateFragment As TELRAREL.Common.DAL.Silos.TemplateFragment.API
+  ' Private _templateFragment As TELRAREL.Common.DAL.Silos.TemplateFragment.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TemplateFragment_IsInstantiated() As Boolean
     Get
       Return _templateFragment_IsInstantiated
@@ -476,7 +476,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _templateSection As TELRAREL.Common.DAL.Silos.TemplateSection.API
+  ' Private _templateSection As TELRAREL.Common.DAL.Silos.TemplateSection.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TemplateSection_IsInstantiated() As Boolean
     Get
       Return _templateSection_IsInstantiated
@@ -492,7 +492,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheet As TELRAREL.Common.DAL.Silos.Timesheet.API
+  ' Private _timesheet As TELRAREL.Common.DAL.Silos.Timesheet.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property Timesheet_IsInstantiated() As Boolean
     Get
       Return _timesheet_IsInstantiated
@@ -510,7 +510,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheet_List As TELRAREL.Common.DAL.Silos.Timesheet_List.API
+  ' Private _timesheet_List As TELRAREL.Common.DAL.Silos.Timesheet_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property Timesheet_List_IsInstantiated() As Boolean
     Get
       Return _timesheet_List_IsInstantiated
@@ -526,7 +526,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheetKPI_List As TELRAREL.Common.DAL.Silos.TimesheetKPI_List.API
+  ' Private _timesheetKPI_List As TELRAREL.Common.DAL.Silos.TimesheetKPI_List.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimesheetKPI_List_IsInstantiated() As Boolean
     Get
       Return _timesheetKPI_List_IsInstantiated
@@ -542,7 +542,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheetKPI_Refresh As TELRAREL.Common.DAL.Silos.TimesheetKPI_Refresh.API
+  ' Private _timesheetKPI_Refresh As TELRAREL.Common.DAL.Silos.TimesheetKPI_Refresh.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimesheetKPI_Refresh_IsInstantiated() As Boolean
     Get
       Return _timesheetKPI_Refresh_IsInstantiated
@@ -559,7 +559,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheetKPI_SummaryList As TELRAREL.Common.DAL.Silos.TimesheetKPI_SummaryList.API
+  ' Private _timesheetKPI_SummaryList As TELRAREL.Common.DAL.Silos.TimesheetKPI_SummaryList.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimesheetKPI_SummaryList_IsInstantiated() As Boolean
     Get
       Return _timesheetKPI_SummaryList_IsInstantiated
@@ -575,7 +575,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheetSubType As TELRAREL.Common.DAL.Silos.TimesheetSubType.API
+  ' Private _timesheetSubType As TELRAREL.Common.DAL.Silos.TimesheetSubType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimesheetSubType_IsInstantiated() As Boolean
     Get
       Return _timesheetSubType_IsInstantiated
@@ -591,7 +591,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timesheetType As TELRAREL.Common.DAL.Silos.TimesheetType.API
+  ' Private _timesheetType As TELRAREL.Common.DAL.Silos.TimesheetType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimesheetType_IsInstantiated() As Boolean
     Get
       Return _timesheetType_IsInstantiated
@@ -607,7 +607,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _timeZone As TELRAREL.Common.DAL.Silos.TimeZone.API
+  ' Private _timeZone As TELRAREL.Common.DAL.Silos.TimeZone.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TimeZone_IsInstantiated() As Boolean
     Get
       Return _timeZone_IsInstantiated
@@ -625,7 +625,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _topData_TaxReturn As TELRAREL.Common.DAL.Silos.TopData_TaxReturn.API
+  ' Private _topData_TaxReturn As TELRAREL.Common.DAL.Silos.TopData_TaxReturn.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TopData_TaxReturn_IsInstantiated() As Boolean
     Get
       Return _topData_TaxReturn_IsInstantiated
@@ -641,7 +641,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _trafficLight As TELRAREL.Common.DAL.Silos.TrafficLight.API
+  ' Private _trafficLight As TELRAREL.Common.DAL.Silos.TrafficLight.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TrafficLight_IsInstantiated() As Boolean
     Get
       Return _trafficLight_IsInstantiated
@@ -657,7 +657,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _tSJType As TELRAREL.Common.DAL.Silos.TSJType.API
+  ' Private _tSJType As TELRAREL.Common.DAL.Silos.TSJType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TSJType_IsInstantiated() As Boolean
     Get
       Return _tSJType_IsInstantiated
@@ -674,7 +674,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _tSJType_Usage As TELRAREL.Common.DAL.Silos.TSJType_Usage.API
+  ' Private _tSJType_Usage As TELRAREL.Common.DAL.Silos.TSJType_Usage.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TSJType_Usage_IsInstantiated() As Boolean
     Get
       Return _tSJType_Usage_IsInstantiated
@@ -690,7 +690,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _twoFactorDevice As TELRAREL.Common.DAL.Silos.TwoFactorDevice.API
+  ' Private _twoFactorDevice As TELRAREL.Common.DAL.Silos.TwoFactorDevice.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TwoFactorDevice_IsInstantiated() As Boolean
     Get
       Return _twoFactorDevice_IsInstantiated
@@ -708,7 +708,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _twoFactorDevice_Overnight As TELRAREL.Common.DAL.Silos.TwoFactorDevice_Overnight.API
+  ' Private _twoFactorDevice_Overnight As TELRAREL.Common.DAL.Silos.TwoFactorDevice_Overnight.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TwoFactorDevice_Overnight_IsInstantiated() As Boolean
     Get
       Return _twoFactorDevice_Overnight_IsInstantiated
@@ -724,7 +724,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _twoFactorType As TELRAREL.Common.DAL.Silos.TwoFactorType.API
+  ' Private _twoFactorType As TELRAREL.Common.DAL.Silos.TwoFactorType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property TwoFactorType_IsInstantiated() As Boolean
     Get
       Return _twoFactorType_IsInstantiated
@@ -740,7 +740,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _userGroup As TELRAREL.Common.DAL.Silos.UserGroup.API
+  ' Private _userGroup As TELRAREL.Common.DAL.Silos.UserGroup.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property UserGroup_IsInstantiated() As Boolean
     Get
       Return _userGroup_IsInstantiated
@@ -756,7 +756,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _uSState As TELRAREL.Common.DAL.Silos.USState.API
+  ' Private _uSState As TELRAREL.Common.DAL.Silos.USState.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property USState_IsInstantiated() As Boolean
     Get
       Return _uSState_IsInstantiated
@@ -774,7 +774,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _visaType As TELRAREL.Common.DAL.Silos.VisaType.API
+  ' Private _visaType As TELRAREL.Common.DAL.Silos.VisaType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property VisaType_IsInstantiated() As Boolean
     Get
       Return _visaType_IsInstantiated
@@ -790,7 +790,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _websiteAction As TELRAREL.Common.DAL.Silos.WebsiteAction.API
+  ' Private _websiteAction As TELRAREL.Common.DAL.Silos.WebsiteAction.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WebsiteAction_IsInstantiated() As Boolean
     Get
       Return _websiteAction_IsInstantiated
@@ -806,7 +806,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _winScreen As TELRAREL.Common.DAL.Silos.WinScreen.API
+  ' Private _winScreen As TELRAREL.Common.DAL.Silos.WinScreen.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WinScreen_IsInstantiated() As Boolean
     Get
       Return _winScreen_IsInstantiated
@@ -824,7 +824,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _winScreen_SortOrder As TELRAREL.Common.DAL.Silos.WinScreen_SortOrder.API
+  ' Private _winScreen_SortOrder As TELRAREL.Common.DAL.Silos.WinScreen_SortOrder.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WinScreen_SortOrder_IsInstantiated() As Boolean
     Get
       Return _winScreen_SortOrder_IsInstantiated
@@ -840,7 +840,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowAction As TELRAREL.Common.DAL.Silos.WorkflowAction.API
+  ' Private _workflowAction As TELRAREL.Common.DAL.Silos.WorkflowAction.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowAction_IsInstantiated() As Boolean
     Get
       Return _workflowAction_IsInstantiated
@@ -858,7 +858,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowAction_Refresh As TELRAREL.Common.DAL.Silos.WorkflowAction_Refresh.API
+  ' Private _workflowAction_Refresh As TELRAREL.Common.DAL.Silos.WorkflowAction_Refresh.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowAction_Refresh_IsInstantiated() As Boolean
     Get
       Return _workflowAction_Refresh_IsInstantiated
@@ -874,7 +874,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowAction_SimpleList As TELRAREL.Common.DAL.Silos.WorkflowAction_SimpleList.API
+  ' Private _workflowAction_SimpleList As TELRAREL.Common.DAL.Silos.WorkflowAction_SimpleList.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowAction_SimpleList_IsInstantiated() As Boolean
     Get
       Return _workflowAction_SimpleList_IsInstantiated
@@ -890,7 +890,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowStatus As TELRAREL.Common.DAL.Silos.WorkflowStatus.API
+  ' Private _workflowStatus As TELRAREL.Common.DAL.Silos.WorkflowStatus.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowStatus_IsInstantiated() As Boolean
     Get
       Return _workflowStatus_IsInstantiated
@@ -907,7 +907,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowStatus_SimpleList As TELRAREL.Common.DAL.Silos.WorkflowStatus_SimpleList.API
+  ' Private _workflowStatus_SimpleList As TELRAREL.Common.DAL.Silos.WorkflowStatus_SimpleList.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowStatus_SimpleList_IsInstantiated() As Boolean
     Get
       Return _workflowStatus_SimpleList_IsInstantiated
@@ -923,7 +923,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowStatus_SortOrder As TELRAREL.Common.DAL.Silos.WorkflowStatus_SortOrder.API
+  ' Private _workflowStatus_SortOrder As TELRAREL.Common.DAL.Silos.WorkflowStatus_SortOrder.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowStatus_SortOrder_IsInstantiated() As Boolean
     Get
       Return _workflowStatus_SortOrder_IsInstantiated
@@ -939,7 +939,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workflowType As TELRAREL.Common.DAL.Silos.WorkflowType.API
+  ' Private _workflowType As TELRAREL.Common.DAL.Silos.WorkflowType.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkflowType_IsInstantiated() As Boolean
     Get
       Return _workflowType_IsInstantiated
@@ -955,7 +955,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _workPattern As TELRAREL.Common.DAL.Silos.WorkPattern.API
+  ' Private _workPattern As TELRAREL.Common.DAL.Silos.WorkPattern.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property WorkPattern_IsInstantiated() As Boolean
     Get
       Return _workPattern_IsInstantiated
@@ -971,7 +971,7 @@ Partial Public Class AppDBService
     End Get
   End Property
 
-  Private _yNAnswer As TELRAREL.Common.DAL.Silos.YNAnswer.API
+  ' Private _yNAnswer As TELRAREL.Common.DAL.Silos.YNAnswer.API ' repeat: declared in AppDBService.vb
   Public ReadOnly Property YNAnswer_IsInstantiated() As Boolean
     Get
       Return _yNAnswer_IsInstantiated

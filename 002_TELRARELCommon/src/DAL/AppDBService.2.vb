@@ -4,8 +4,10 @@ Imports TELRAREL.Common.DTO.Models
 
 Namespace DAL
     Partial Public Class AppDBService
+#If False Then ' repeat: DBConnection and APPNAMESPACE are declared in AppDBService.3.vb
         Public Property DBConnection As Connection
         Public Property APPNAMESPACE As String
+#End If
         Public Property IsAzure As Boolean
         Public Property IsLiveDatabase As Boolean
         Public Property IsLiveServer As Boolean

@@ -53,6 +53,7 @@ Partial Public Class AppDBService
     ''' plain field access with no synchronization in this class. Two threads using one instance can
     ''' therefore both observe False before either sets True.
     ''' </summary>
+#If False Then ' repeat: these flags are declared in AppDBService.vb
     Private _accountOwnershipType_IsInstantiated As Boolean = False
     Private _address_IsInstantiated As Boolean = False
     Private _address_Copy_IsInstantiated As Boolean = False
@@ -780,6 +781,7 @@ Partial Public Class AppDBService
     ''' position, not appended after this line.
     ''' </summary>
     Private _yNAnswer_IsInstantiated As Boolean = False
+#End If
     
 End Class
 End Namespace

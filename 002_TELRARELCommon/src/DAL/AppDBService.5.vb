@@ -3,11 +3,13 @@ Namespace DAL
 
     Partial Public Class AppDBService
 
+#If False Then ' repeat: DBConnection is declared in AppDBService.3.vb, the flags in AppDBService.2.vb
         Public Property DBConnection As Framework.Connection
         Public Property IsAzure As Boolean
 
         Public Property IsLiveDatabase As Boolean
         Public Property IsLiveServer As Boolean
+#End If
 
         ' open database connection
         Public Function OpenConn(dbServer As String, dbName As String, dbUser As String, dbUserPassword As String) As Boolean
@@ -90,10 +92,10 @@ Namespace DAL
         End Sub
 
         ' supplementary parameters
-        Private _dbProcDataData As DataTable
+        ' Private _dbProcDataData As DataTable ' repeat: declared in AppDBService.vb
 
         ' internals
-        Private _isInitialised As Boolean
+        ' Private _isInitialised As Boolean ' repeat: declared in AppDBService.vb
 
         Friend Function GetQueryTimeout(ProcID As Integer) As Integer
 
@@ -144,7 +146,7 @@ Namespace DAL
         End Function
 
         ' general errors
-        Public Property InfoMessage As Text.StringBuilder
+        ' Public Property InfoMessage As Text.StringBuilder ' repeat: InfoMessage is declared in AppDBService.3.vb
 
         Private Sub _
             Proc_InfoMessage(sender As Object, e As Microsoft.Data.SqlClient.SqlInfoMessageEventArgs)

@@ -10,7 +10,7 @@ Namespace DAL
         ''' follows the same order: create while the field is Nothing, set the matching flag, then
         ''' return the field.
         ''' </summary>
-        Private _dBUser_ClearPasswordReset As TELRAREL.Common.DAL.Silos.DBUser_ClearPasswordReset.API
+        ' Private _dBUser_ClearPasswordReset As TELRAREL.Common.DAL.Silos.DBUser_ClearPasswordReset.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' The first read builds the API from DBConnection.AppDbCredentials. Later reads hand back
         ''' that same object.
@@ -39,7 +39,7 @@ Namespace DAL
         ''' Holds the cached API for DBUser_DALSecurity. It is Nothing until the first read of that
         ''' property.
         ''' </summary>
-        Private _dBUser_DALSecurity As TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.API
+        ' Private _dBUser_DALSecurity As TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' The API is created on first read and reused afterwards. Its flag turns True only once
         ''' construction has succeeded.
@@ -71,7 +71,7 @@ Namespace DAL
         ''' <summary>
         ''' Holds the cached API for DBUser_DeleteIsNotVerified, Nothing until first read.
         ''' </summary>
-        Private _dBUser_DeleteIsNotVerified As TELRAREL.Common.DAL.Silos.DBUser_DeleteIsNotVerified.API
+        ' Private _dBUser_DeleteIsNotVerified As TELRAREL.Common.DAL.Silos.DBUser_DeleteIsNotVerified.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Same lazy pattern: build with AppDbCredentials on first read, then reuse.
         ''' </summary>
@@ -96,7 +96,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_ForcedLogOut As TELRAREL.Common.DAL.Silos.DBUser_ForcedLogOut.API
+        ' Private _dBUser_ForcedLogOut As TELRAREL.Common.DAL.Silos.DBUser_ForcedLogOut.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned for the life of this service.
         ''' </summary>
@@ -120,7 +120,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_ForcedLogOutDateTime As TELRAREL.Common.DAL.Silos.DBUser_ForcedLogOutDateTime.API
+        ' Private _dBUser_ForcedLogOutDateTime As TELRAREL.Common.DAL.Silos.DBUser_ForcedLogOutDateTime.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read from the credentials current at that moment, then reused.
         ''' </summary>
@@ -144,7 +144,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_Internal As TELRAREL.Common.DAL.Silos.DBUser_Internal.API
+        ' Private _dBUser_Internal As TELRAREL.Common.DAL.Silos.DBUser_Internal.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then reused. Credentials are captured only at that first
         ''' construction.
@@ -168,7 +168,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_IsAllPasswordResetEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsAllPasswordResetEmailPending.API
+        ' Private _dBUser_IsAllPasswordResetEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsAllPasswordResetEmailPending.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached. A constructor failure leaves the field Nothing, so the next
         ''' read retries.
@@ -192,7 +192,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_IsTwoFactorAuthenticatorEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsTwoFactorAuthenticatorEmailPending.API
+        ' Private _dBUser_IsTwoFactorAuthenticatorEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsTwoFactorAuthenticatorEmailPending.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per AppDBService instance.
         ''' </summary>
@@ -216,7 +216,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_IsVerifyEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsVerifyEmailPending.API
+        ' Private _dBUser_IsVerifyEmailPending As TELRAREL.Common.DAL.Silos.DBUser_IsVerifyEmailPending.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the cached instance is returned.
         ''' </summary>
@@ -239,7 +239,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_List As TELRAREL.Common.DAL.Silos.DBUser_List.API
+        ' Private _dBUser_List As TELRAREL.Common.DAL.Silos.DBUser_List.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then reused. Each AppDBService builds its own instance.
         ''' </summary>
@@ -262,7 +262,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_Options As TELRAREL.Common.DAL.Silos.DBUser_Options.API
+        ' Private _dBUser_Options As TELRAREL.Common.DAL.Silos.DBUser_Options.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created from AppDbCredentials and kept for reuse.
         ''' </summary>
@@ -285,7 +285,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_PasswordResetEmailSent As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetEmailSent.API
+        ' Private _dBUser_PasswordResetEmailSent As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetEmailSent.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached. Later reads skip construction.
         ''' </summary>
@@ -308,7 +308,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_PasswordResetRequest As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetRequest.API
+        ' Private _dBUser_PasswordResetRequest As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetRequest.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned.
         ''' </summary>
@@ -331,7 +331,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_PasswordResetRequestAll As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetRequestAll.API
+        ' Private _dBUser_PasswordResetRequestAll As TELRAREL.Common.DAL.Silos.DBUser_PasswordResetRequestAll.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per service instance.
         ''' </summary>
@@ -354,7 +354,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_Search As TELRAREL.Common.DAL.Silos.DBUser_Search.API
+        ' Private _dBUser_Search As TELRAREL.Common.DAL.Silos.DBUser_Search.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read with the credentials current then, and reused afterwards.
         ''' </summary>
@@ -377,7 +377,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_SimpleList As TELRAREL.Common.DAL.Silos.DBUser_SimpleList.API
+        ' Private _dBUser_SimpleList As TELRAREL.Common.DAL.Silos.DBUser_SimpleList.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -400,7 +400,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_SqlLoginAgentPassword As TELRAREL.Common.DAL.Silos.DBUser_SqlLoginAgentPassword.API
+        ' Private _dBUser_SqlLoginAgentPassword As TELRAREL.Common.DAL.Silos.DBUser_SqlLoginAgentPassword.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then reused. Credentials read later do not replace the ones it was
         ''' built with.
@@ -424,7 +424,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_SQLServerList As TELRAREL.Common.DAL.Silos.DBUser_SQLServerList.API
+        ' Private _dBUser_SQLServerList As TELRAREL.Common.DAL.Silos.DBUser_SQLServerList.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per AppDBService.
         ''' </summary>
@@ -447,7 +447,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TeamMember As TELRAREL.Common.DAL.Silos.DBUser_TeamMember.API
+        ' Private _dBUser_TeamMember As TELRAREL.Common.DAL.Silos.DBUser_TeamMember.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned.
         ''' </summary>
@@ -470,7 +470,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TeamMemberList As TELRAREL.Common.DAL.Silos.DBUser_TeamMemberList.API
+        ' Private _dBUser_TeamMemberList As TELRAREL.Common.DAL.Silos.DBUser_TeamMemberList.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -493,7 +493,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TeamRole As TELRAREL.Common.DAL.Silos.DBUser_TeamRole.API
+        ' Private _dBUser_TeamRole As TELRAREL.Common.DAL.Silos.DBUser_TeamRole.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -516,7 +516,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TwoFactorAccessCode As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAccessCode.API
+        ' Private _dBUser_TwoFactorAccessCode As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAccessCode.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per service instance.
         ''' </summary>
@@ -539,7 +539,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TwoFactorAccessCodeRequest As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAccessCodeRequest.API
+        ' Private _dBUser_TwoFactorAccessCodeRequest As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAccessCodeRequest.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the cached instance is returned.
         ''' </summary>
@@ -562,7 +562,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TwoFactorAuthenticatorEmailSent As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAuthenticatorEmailSent.API
+        ' Private _dBUser_TwoFactorAuthenticatorEmailSent As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAuthenticatorEmailSent.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -586,7 +586,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_TwoFactorAuthenticatorRequest As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAuthenticatorRequest.API
+        ' Private _dBUser_TwoFactorAuthenticatorRequest As TELRAREL.Common.DAL.Silos.DBUser_TwoFactorAuthenticatorRequest.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -609,7 +609,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_ValidateCode As TELRAREL.Common.DAL.Silos.DBUser_ValidateCode.API
+        ' Private _dBUser_ValidateCode As TELRAREL.Common.DAL.Silos.DBUser_ValidateCode.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created from AppDbCredentials and cached.
         ''' </summary>
@@ -632,7 +632,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_Verified As TELRAREL.Common.DAL.Silos.DBUser_Verified.API
+        ' Private _dBUser_Verified As TELRAREL.Common.DAL.Silos.DBUser_Verified.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned.
         ''' </summary>
@@ -655,7 +655,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_VerifyEmailSent As TELRAREL.Common.DAL.Silos.DBUser_VerifyEmailSent.API
+        ' Private _dBUser_VerifyEmailSent As TELRAREL.Common.DAL.Silos.DBUser_VerifyEmailSent.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per AppDBService.
         ''' </summary>
@@ -678,7 +678,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_VerifyRequest As TELRAREL.Common.DAL.Silos.DBUser_VerifyRequest.API
+        ' Private _dBUser_VerifyRequest As TELRAREL.Common.DAL.Silos.DBUser_VerifyRequest.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -701,7 +701,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUser_WebEmailVerify As TELRAREL.Common.DAL.Silos.DBUser_WebEmailVerify.API
+        ' Private _dBUser_WebEmailVerify As TELRAREL.Common.DAL.Silos.DBUser_WebEmailVerify.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -724,7 +724,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserPassword As TELRAREL.Common.DAL.Silos.DBUserPassword.API
+        ' Private _dBUserPassword As TELRAREL.Common.DAL.Silos.DBUserPassword.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the cached instance is returned.
         ''' </summary>
@@ -747,7 +747,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserPassword_IsCurrent As TELRAREL.Common.DAL.Silos.DBUserPassword_IsCurrent.API
+        ' Private _dBUserPassword_IsCurrent As TELRAREL.Common.DAL.Silos.DBUserPassword_IsCurrent.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per service instance.
         ''' </summary>
@@ -770,7 +770,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserPermission As TELRAREL.Common.DAL.Silos.DBUserPermission.API
+        ' Private _dBUserPermission As TELRAREL.Common.DAL.Silos.DBUserPermission.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -793,7 +793,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRole As TELRAREL.Common.DAL.Silos.DBUserRole.API
+        ' Private _dBUserRole As TELRAREL.Common.DAL.Silos.DBUserRole.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -816,7 +816,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRole_InvalidSQLRole As TELRAREL.Common.DAL.Silos.DBUserRole_InvalidSQLRole.API
+        ' Private _dBUserRole_InvalidSQLRole As TELRAREL.Common.DAL.Silos.DBUserRole_InvalidSQLRole.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned.
         ''' </summary>
@@ -839,7 +839,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRole_MissingSQLRole As TELRAREL.Common.DAL.Silos.DBUserRole_MissingSQLRole.API
+        ' Private _dBUserRole_MissingSQLRole As TELRAREL.Common.DAL.Silos.DBUserRole_MissingSQLRole.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per AppDBService.
         ''' </summary>
@@ -862,7 +862,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRoleSecurity As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity.API
+        ' Private _dBUserRoleSecurity As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -885,7 +885,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRoleSecurity_IsFullAccess As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_IsFullAccess.API
+        ' Private _dBUserRoleSecurity_IsFullAccess As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_IsFullAccess.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -909,7 +909,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRoleSecurity_List As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_List.API
+        ' Private _dBUserRoleSecurity_List As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_List.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the cached instance is returned.
         ''' </summary>
@@ -932,7 +932,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserRoleSecurity_Refresh As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_Refresh.API
+        ' Private _dBUserRoleSecurity_Refresh As TELRAREL.Common.DAL.Silos.DBUserRoleSecurity_Refresh.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per service instance.
         ''' </summary>
@@ -955,7 +955,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBUserTeamRole As TELRAREL.Common.DAL.Silos.DBUserTeamRole.API
+        ' Private _dBUserTeamRole As TELRAREL.Common.DAL.Silos.DBUserTeamRole.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -978,7 +978,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dBWebCacheExpiry As TELRAREL.Common.DAL.Silos.DBWebCacheExpiry.API
+        ' Private _dBWebCacheExpiry As TELRAREL.Common.DAL.Silos.DBWebCacheExpiry.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -1001,7 +1001,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _dropAllFunctions As TELRAREL.Common.DAL.Silos.DropAllFunctions.API
+        ' Private _dropAllFunctions As TELRAREL.Common.DAL.Silos.DropAllFunctions.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned. Reading the property is enough
         ''' to construct it.
@@ -1025,7 +1025,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _employerType As TELRAREL.Common.DAL.Silos.EmployerType.API
+        ' Private _employerType As TELRAREL.Common.DAL.Silos.EmployerType.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per AppDBService.
         ''' </summary>
@@ -1048,7 +1048,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter As TELRAREL.Common.DAL.Silos.EngagementLetter.API
+        ' Private _engagementLetter As TELRAREL.Common.DAL.Silos.EngagementLetter.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -1071,7 +1071,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_Accepted As TELRAREL.Common.DAL.Silos.EngagementLetter_Accepted.API
+        ' Private _engagementLetter_Accepted As TELRAREL.Common.DAL.Silos.EngagementLetter_Accepted.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -1094,7 +1094,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_Declined As TELRAREL.Common.DAL.Silos.EngagementLetter_Declined.API
+        ' Private _engagementLetter_Declined As TELRAREL.Common.DAL.Silos.EngagementLetter_Declined.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the cached instance is returned.
         ''' </summary>
@@ -1117,7 +1117,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_IsTermsEmailRequired As TELRAREL.Common.DAL.Silos.EngagementLetter_IsTermsEmailRequired.API
+        ' Private _engagementLetter_IsTermsEmailRequired As TELRAREL.Common.DAL.Silos.EngagementLetter_IsTermsEmailRequired.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached per service instance.
         ''' </summary>
@@ -1141,7 +1141,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_List As TELRAREL.Common.DAL.Silos.EngagementLetter_List.API
+        ' Private _engagementLetter_List As TELRAREL.Common.DAL.Silos.EngagementLetter_List.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read and reused afterwards.
         ''' </summary>
@@ -1164,7 +1164,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_NotRequired As TELRAREL.Common.DAL.Silos.EngagementLetter_NotRequired.API
+        ' Private _engagementLetter_NotRequired As TELRAREL.Common.DAL.Silos.EngagementLetter_NotRequired.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Lazily created and cached.
         ''' </summary>
@@ -1187,7 +1187,7 @@ Namespace DAL
             End Get
         End Property
 
-        Private _engagementLetter_ReadyToSend As TELRAREL.Common.DAL.Silos.EngagementLetter_ReadyToSend.API
+        ' Private _engagementLetter_ReadyToSend As TELRAREL.Common.DAL.Silos.EngagementLetter_ReadyToSend.API ' repeat: declared in AppDBService.vb
         ''' <summary>
         ''' Built on first read, then the same instance is returned.
         ''' </summary>

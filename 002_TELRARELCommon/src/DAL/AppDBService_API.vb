@@ -7,7 +7,7 @@ Partial Public Class AppDBService
 	''' Declared WithEvents, so any Handles clause for this handler elsewhere in the partial class
 	''' is attached when the field is assigned below.
 	''' </summary>
-	Private WithEvents _giftCorpType As DAL.Silos.GiftCorpType.API
+	' Private WithEvents _giftCorpType As DAL.Silos.GiftCorpType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' This is a lazy accessor. The first read builds the handler, and every later read returns
 	''' that same instance for the life of this service object.
@@ -24,7 +24,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _helpText As DAL.Silos.HelpText.API
+	' Private WithEvents _helpText As DAL.Silos.HelpText.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Same lazy pattern as GiftCorpType. The HelpText constructor hands the credentials to its
 	''' static-list base.
@@ -48,7 +48,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _helpText_All As DAL.Silos.HelpText_All.API
+	' Private WithEvents _helpText_All As DAL.Silos.HelpText_All.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Returns the single HelpText_All handler, building it on the first read.
 	''' </summary>
@@ -68,7 +68,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _hourOfDay As DAL.Silos.HourOfDay.API
+	' Private WithEvents _hourOfDay As DAL.Silos.HourOfDay.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the HourOfDay static-list handler on first read and reuses it afterwards.
 	''' </summary>
@@ -88,7 +88,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _hSACoverageType As DAL.Silos.HSACoverageType.API
+	' Private WithEvents _hSACoverageType As DAL.Silos.HSACoverageType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' HSACoverageType's handler is also an ILookupListDAL, and callers of that interface get this
 	''' same shared instance.
@@ -110,7 +110,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _identityType As DAL.Silos.IdentityType.API
+	' Private WithEvents _identityType As DAL.Silos.IdentityType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates the IdentityType lookup handler with the app credentials.
 	''' </summary>
@@ -130,7 +130,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _improvementType As DAL.Silos.ImprovementType.API
+	' Private WithEvents _improvementType As DAL.Silos.ImprovementType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' ImprovementType is created once here and then shared by every caller of this service.
 	''' </summary>
@@ -150,7 +150,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _incomeType As DAL.Silos.IncomeType.API
+	' Private WithEvents _incomeType As DAL.Silos.IncomeType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' IncomeType's lookup handler is built on demand, never when the service itself is
 	''' constructed.
@@ -171,7 +171,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _iRAType As DAL.Silos.IRAType.API
+	' Private WithEvents _iRAType As DAL.Silos.IRAType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Creates the IRAType handler on its first read; every later read returns the same object.
 	''' </summary>
@@ -191,7 +191,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _iSAType As DAL.Silos.ISAType.API
+	' Private WithEvents _iSAType As DAL.Silos.ISAType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' ISAType is built lazily with DBConnection.AppDbCredentials, like every handler in this
 	''' region.
@@ -212,7 +212,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _jobTitle As DAL.Silos.JobTitle.API
+	' Private WithEvents _jobTitle As DAL.Silos.JobTitle.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' JobTitle's lookup handler is shared; changes a caller makes to its state are seen by every
 	''' other caller of this service.
@@ -233,7 +233,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _jobTitleGroup As DAL.Silos.JobTitleGroup.API
+	' Private WithEvents _jobTitleGroup As DAL.Silos.JobTitleGroup.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' JobTitleGroup derives from the static-list base but, unlike JobTitle, is not declared as a
 	''' lookup-list handler.
@@ -254,7 +254,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _kPIReportStatus As DAL.Silos.KPIReportStatus.API
+	' Private WithEvents _kPIReportStatus As DAL.Silos.KPIReportStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the KPIReportStatus static-list handler on first read.
 	''' </summary>
@@ -274,7 +274,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _kPIStatus As DAL.Silos.KPIStatus.API
+	' Private WithEvents _kPIStatus As DAL.Silos.KPIStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The KPIStatus handler is created once per service object and then reused.
 	''' </summary>
@@ -294,7 +294,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _lastTaxFileYearType As DAL.Silos.LastTaxFileYearType.API
+	' Private WithEvents _lastTaxFileYearType As DAL.Silos.LastTaxFileYearType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LastTaxFileYearType is built lazily from the app credentials.
 	''' </summary>
@@ -314,7 +314,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _legacyProject As DAL.Silos.LegacyProject.API
+	' Private WithEvents _legacyProject As DAL.Silos.LegacyProject.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LegacyProject's handler supports save and delete, so the shared instance is also the one
 	''' that writes.
@@ -335,7 +335,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _legacyProject_CanNotBeConverted As DAL.Silos.LegacyProject_CanNotBeConverted.API
+	' Private WithEvents _legacyProject_CanNotBeConverted As DAL.Silos.LegacyProject_CanNotBeConverted.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the LegacyProject_CanNotBeConverted handler on first read with the app credentials.
 	''' </summary>
@@ -355,7 +355,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _legacyProject_List As DAL.Silos.LegacyProject_List.API
+	' Private WithEvents _legacyProject_List As DAL.Silos.LegacyProject_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LegacyProject_List is a static-list handler, created once and reused.
 	''' </summary>
@@ -375,7 +375,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _legacyProjectStatus As DAL.Silos.LegacyProjectStatus.API
+	' Private WithEvents _legacyProjectStatus As DAL.Silos.LegacyProjectStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates the LegacyProjectStatus list handler.
 	''' </summary>
@@ -395,7 +395,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _lifeInsuranceType As DAL.Silos.LifeInsuranceType.API
+	' Private WithEvents _lifeInsuranceType As DAL.Silos.LifeInsuranceType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LifeInsuranceType's lookup handler is built on demand and then shared.
 	''' </summary>
@@ -415,7 +415,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _livedWith As DAL.Silos.LivedWith.API
+	' Private WithEvents _livedWith As DAL.Silos.LivedWith.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LivedWith is created the first time it is read; later reads reuse it.
 	''' </summary>
@@ -435,7 +435,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _localDateTime As DAL.Silos.LocalDateTime.API
+	' Private WithEvents _localDateTime As DAL.Silos.LocalDateTime.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LocalDateTime uses the no-get base, yet it is still handed out through the same lazy
 	''' accessor.
@@ -456,7 +456,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _location As DAL.Silos.Location.API
+	' Private WithEvents _location As DAL.Silos.Location.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the Location handler on first read with the app credentials.
 	''' </summary>
@@ -476,7 +476,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _login As DAL.Silos.Login.API
+	' Private WithEvents _login As DAL.Silos.Login.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Login's handler saves, deletes and serves as a lookup list. Every caller shares this one
 	''' instance.
@@ -497,7 +497,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _loginSession As DAL.Silos.LoginSession.API
+	' Private WithEvents _loginSession As DAL.Silos.LoginSession.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LoginSession uses the no-get base and is built lazily here.
 	''' </summary>
@@ -517,7 +517,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _loginSession_Overnight As DAL.Silos.LoginSession_Overnight.API
+	' Private WithEvents _loginSession_Overnight As DAL.Silos.LoginSession_Overnight.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' LoginSession_Overnight is a static-list handler, distinct from LoginSession, with its own
 	''' field and flag.
@@ -538,7 +538,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _maritalStatus As DAL.Silos.MaritalStatus.API
+	' Private WithEvents _maritalStatus As DAL.Silos.MaritalStatus.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily builds the MaritalStatus lookup handler.
 	''' </summary>
@@ -558,7 +558,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _monthOfYear As DAL.Silos.MonthOfYear.API
+	' Private WithEvents _monthOfYear As DAL.Silos.MonthOfYear.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' MonthOfYear's lookup handler is built on first read and then reused.
 	''' </summary>
@@ -578,7 +578,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _nationalityType As DAL.Silos.NationalityType.API
+	' Private WithEvents _nationalityType As DAL.Silos.NationalityType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' NationalityType is created once here and then shared by every caller.
 	''' </summary>
@@ -598,7 +598,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _office As DAL.Silos.Office.API
+	' Private WithEvents _office As DAL.Silos.Office.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The Office handler saves and deletes. The single shared instance performs those writes for
 	''' every caller.
@@ -619,7 +619,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _office_List As DAL.Silos.Office_List.API
+	' Private WithEvents _office_List As DAL.Silos.Office_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Office_List is separate from Office and has its own lazily built instance.
 	''' </summary>
@@ -639,7 +639,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _office_SimpleList As DAL.Silos.Office_SimpleList.API
+	' Private WithEvents _office_SimpleList As DAL.Silos.Office_SimpleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Office_SimpleList is a third, independent office handler, built on first read.
 	''' </summary>
@@ -659,7 +659,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _overnight As DAL.Silos.Overnight.API
+	' Private WithEvents _overnight As DAL.Silos.Overnight.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the Overnight handler on first read. It is unrelated to the LoginSession_Overnight
 	''' instance.
@@ -680,7 +680,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _parentUserGroup As DAL.Silos.ParentUserGroup.API
+	' Private WithEvents _parentUserGroup As DAL.Silos.ParentUserGroup.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily builds the ParentUserGroup handler with the app credentials.
 	''' </summary>
@@ -700,7 +700,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _paymentBasisType As DAL.Silos.PaymentBasisType.API
+	' Private WithEvents _paymentBasisType As DAL.Silos.PaymentBasisType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' PaymentBasisType's lookup handler is created on demand and then shared.
 	''' </summary>
@@ -720,7 +720,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _pensionContributionType As DAL.Silos.PensionContributionType.API
+	' Private WithEvents _pensionContributionType As DAL.Silos.PensionContributionType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' PensionContributionType is a static-list handler, built once per service object.
 	''' </summary>
@@ -740,7 +740,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _pensionType As DAL.Silos.PensionType.API
+	' Private WithEvents _pensionType As DAL.Silos.PensionType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates the PensionType lookup handler.
 	''' </summary>
@@ -760,7 +760,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _permissions As DAL.Silos.Permissions.API
+	' Private WithEvents _permissions As DAL.Silos.Permissions.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The Permissions handler saves and deletes, and all callers of this service share the one
 	''' instance.
@@ -781,7 +781,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _permissions_Web As DAL.Silos.Permissions_Web.API
+	' Private WithEvents _permissions_Web As DAL.Silos.Permissions_Web.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Permissions_Web has its own handler, separate from Permissions, built on first read.
 	''' </summary>
@@ -801,7 +801,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _permissionType As DAL.Silos.PermissionType.API
+	' Private WithEvents _permissionType As DAL.Silos.PermissionType.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' PermissionType's lookup handler is created on demand.
 	''' </summary>
@@ -821,7 +821,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project As DAL.Silos.Project.API
+	' Private WithEvents _project As DAL.Silos.Project.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the Project handler on first read with the app credentials.
 	''' </summary>
@@ -841,7 +841,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_AssignedToUID As DAL.Silos.Project_AssignedToUID.API
+	' Private WithEvents _project_AssignedToUID As DAL.Silos.Project_AssignedToUID.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_AssignedToUID saves and deletes through this single shared instance.
 	''' </summary>
@@ -861,7 +861,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_AtRiskList As DAL.Silos.Project_AtRiskList.API
+	' Private WithEvents _project_AtRiskList As DAL.Silos.Project_AtRiskList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates the Project_AtRiskList handler.
 	''' </summary>
@@ -881,7 +881,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_CalcTotals As DAL.Silos.Project_CalcTotals.API
+	' Private WithEvents _project_CalcTotals As DAL.Silos.Project_CalcTotals.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_CalcTotals is built on first read and reused afterwards.
 	''' </summary>
@@ -901,7 +901,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_ChildList As DAL.Silos.Project_ChildList.API
+	' Private WithEvents _project_ChildList As DAL.Silos.Project_ChildList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the Project_ChildList handler on demand.
 	''' </summary>
@@ -921,7 +921,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_Copy As DAL.Silos.Project_Copy.API
+	' Private WithEvents _project_Copy As DAL.Silos.Project_Copy.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_Copy is created once per service object and then shared.
 	''' </summary>
@@ -941,7 +941,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_CurrentSimpleList As DAL.Silos.Project_CurrentSimpleList.API
+	' Private WithEvents _project_CurrentSimpleList As DAL.Silos.Project_CurrentSimpleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_CurrentSimpleList's lookup handler is built lazily.
 	''' </summary>
@@ -961,7 +961,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIHKPIPerformanceByProjectComplexitySummaryList As DAL.Silos.Project_DIHKPIPerformanceByProjectComplexitySummaryList.API
+	' Private WithEvents _project_DIHKPIPerformanceByProjectComplexitySummaryList As DAL.Silos.Project_DIHKPIPerformanceByProjectComplexitySummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds this report handler on first read. Its constructor passes the credentials to the
 	''' no-get base.
@@ -982,7 +982,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIHKPIPerformanceList As DAL.Silos.Project_DIHKPIPerformanceList.API
+	' Private WithEvents _project_DIHKPIPerformanceList As DAL.Silos.Project_DIHKPIPerformanceList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_DIHKPIPerformanceList is created on demand and then reused.
 	''' </summary>
@@ -1002,7 +1002,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIHKPIPerformanceSummaryList As DAL.Silos.Project_DIHKPIPerformanceSummaryList.API
+	' Private WithEvents _project_DIHKPIPerformanceSummaryList As DAL.Silos.Project_DIHKPIPerformanceSummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily builds the DIH summary report handler.
 	''' </summary>
@@ -1022,7 +1022,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIRKPIPerformanceByTeamMemberList As DAL.Silos.Project_DIRKPIPerformanceByTeamMemberList.API
+	' Private WithEvents _project_DIRKPIPerformanceByTeamMemberList As DAL.Silos.Project_DIRKPIPerformanceByTeamMemberList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The per-team-member DIR report handler is built on first read.
 	''' </summary>
@@ -1042,7 +1042,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIRKPIPerformanceByTeamMemberSummaryList As DAL.Silos.Project_DIRKPIPerformanceByTeamMemberSummaryList.API
+	' Private WithEvents _project_DIRKPIPerformanceByTeamMemberSummaryList As DAL.Silos.Project_DIRKPIPerformanceByTeamMemberSummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The team-member summary handler is a separate instance from the per-member list.
 	''' </summary>
@@ -1062,7 +1062,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIRKPIPerformanceList As DAL.Silos.Project_DIRKPIPerformanceList.API
+	' Private WithEvents _project_DIRKPIPerformanceList As DAL.Silos.Project_DIRKPIPerformanceList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds Project_DIRKPIPerformanceList on demand.
 	''' </summary>
@@ -1082,7 +1082,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_DIRKPIPerformanceSummaryList As DAL.Silos.Project_DIRKPIPerformanceSummaryList.API
+	' Private WithEvents _project_DIRKPIPerformanceSummaryList As DAL.Silos.Project_DIRKPIPerformanceSummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The DIR summary handler is created once and then shared.
 	''' </summary>
@@ -1102,7 +1102,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_FileholderList As DAL.Silos.Project_FileholderList.API
+	' Private WithEvents _project_FileholderList As DAL.Silos.Project_FileholderList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates the Project_FileholderList handler.
 	''' </summary>
@@ -1122,7 +1122,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_HasWorkFlowTypeChangedCount As DAL.Silos.Project_HasWorkFlowTypeChangedCount.API
+	' Private WithEvents _project_HasWorkFlowTypeChangedCount As DAL.Silos.Project_HasWorkFlowTypeChangedCount.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_HasWorkFlowTypeChangedCount is built on first read with the app credentials.
 	''' </summary>
@@ -1142,7 +1142,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_List As DAL.Silos.Project_List.API
+	' Private WithEvents _project_List As DAL.Silos.Project_List.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Project_List is created on demand and reused for the life of the service object.
 	''' </summary>
@@ -1162,7 +1162,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_PipelinePerformanceByTeamRoleList As DAL.Silos.Project_PipelinePerformanceByTeamRoleList.API
+	' Private WithEvents _project_PipelinePerformanceByTeamRoleList As DAL.Silos.Project_PipelinePerformanceByTeamRoleList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Builds the pipeline-by-team-role handler on first read.
 	''' </summary>
@@ -1182,7 +1182,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_PipelinePerformanceByTeamRoleSummaryList As DAL.Silos.Project_PipelinePerformanceByTeamRoleSummaryList.API
+	' Private WithEvents _project_PipelinePerformanceByTeamRoleSummaryList As DAL.Silos.Project_PipelinePerformanceByTeamRoleSummaryList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' The team-role summary handler is independent of the team-role list handler.
 	''' </summary>
@@ -1202,7 +1202,7 @@ Partial Public Class AppDBService
 		End Get
 	End Property
 
-	Private WithEvents _project_PipelinePerformanceList As DAL.Silos.Project_PipelinePerformanceList.API
+	' Private WithEvents _project_PipelinePerformanceList As DAL.Silos.Project_PipelinePerformanceList.API ' repeat: declared in AppDBService.vb
 	''' <summary>
 	''' Lazily creates Project_PipelinePerformanceList.
 	''' </summary>

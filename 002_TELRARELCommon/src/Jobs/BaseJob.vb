@@ -17,7 +17,7 @@ Namespace Jobs
     ''' them into the JobExecutionResult. Subclasses implement Execute and end by returning
     ''' JobCompletionResult or a JobCriticalErrorResult overload.
     ''' </summary>
-    Public MustInherit Class BaseJob
+    Partial Public MustInherit Class BaseJob
 
 #Region "Declarations"
 

@@ -1,4 +1,4 @@
-Namespace ClientExtensionType
+Namespace ClientExtensionType.Editor
 ''' <summary>
 ''' SpawnParameters object allows automatic processing of spawn call variables. Define the new variables here,
 ''' and the class will automatically parse the call variables from the spawn call. When the spawn call sequence is

@@ -1,4 +1,4 @@
-Namespace DBFragmentField
+Namespace DBFragmentField.Details
 Friend Module FILTER_PANEL_DATA
 
     Public Property FragmentID_CACHEITEM As Common.DAL.Framework.CacheItem

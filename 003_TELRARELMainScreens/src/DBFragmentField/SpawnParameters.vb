@@ -1,6 +1,6 @@
 Imports RalnoRo.WinForms.Interfaces
 
-Namespace DBFragmentField
+Namespace DBFragmentField.Details
 	
 	''' <summary>
 	''' Carries the screen's spawn options. Both flags are plain stored values with no validation,

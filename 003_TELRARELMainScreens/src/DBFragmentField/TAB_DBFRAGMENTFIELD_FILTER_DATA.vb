@@ -1,4 +1,4 @@
-Namespace DBFragmentField
+Namespace DBFragmentField.Details
 Friend Module TAB_DBFRAGMENTFIELD_FILTER_DATA
 
     Public Property ScreenControlID_CACHEITEM As Common.DAL.Framework.CacheItem

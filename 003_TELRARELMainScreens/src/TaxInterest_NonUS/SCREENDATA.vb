@@ -1,4 +1,4 @@
-Namespace TaxInterest_NonUS
+Namespace TaxInterest_NonUS.Editor
   ''' <summary>
   ''' Module members are shared, so each of these cache items is a single copy used by every
   ''' instance of this screen.

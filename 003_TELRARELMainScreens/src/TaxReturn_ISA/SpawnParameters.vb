@@ -1,4 +1,4 @@
-Namespace TaxReturn_ISA
+Namespace TaxReturn_ISA.Editor
 
 ''' <summary>
 ''' Values passed when the ISA screen is opened.

@@ -202,5 +202,76 @@ Public Class LayoutPanel : Inherits TableLayoutPanel
         Return newPanel
 
     End Function
+#Region "Components"
+    ''' <summary>
+    ''' The components API (AddComponent, AddSpacer) places each new component beside the last one
+    ''' when True, otherwise below it.
+    ''' </summary>
+    Public Property IsHorizontal As Boolean
+    Public Property HasBorder As Boolean
+        Get
+            Return Me.CellBorderStyle <> TableLayoutPanelCellBorderStyle.None
+        End Get
+        Set(value As Boolean)
+            Me.CellBorderStyle = If(value, TableLayoutPanelCellBorderStyle.Single, TableLayoutPanelCellBorderStyle.None)
+        End Set
+    End Property
+    ''' <summary>A dialog's button footer: it keeps to the bottom of its cell.</summary>
+    Public Property IsDialogFooter As Boolean
+        Get
+            Return Me.Dock = DockStyle.Bottom
+        End Get
+        Set(value As Boolean)
+            Me.Dock = If(value, DockStyle.Bottom, DockStyle.Fill)
+        End Set
+    End Property
+    ''' <summary>
+    ''' Adds a component after the last one. A component that resizes along the panel's direction
+    ''' takes the space left; the others keep their own size.
+    ''' </summary>
+    Public Sub AddComponent(component As Control, anchorAction As BaseControl.AnchorActions, Optional scaleAction As BaseControl.ScaleActions? = Nothing)
+        Dim isResizeVertical As Boolean = anchorAction = BaseControl.AnchorActions.Anchor_To_Container_And_Resize OrElse anchorAction = BaseControl.AnchorActions.Anchor_To_Container_And_Resize_Vertical
+        Dim isResizeHorizontal As Boolean = anchorAction = BaseControl.AnchorActions.Anchor_To_Container_And_Resize OrElse anchorAction = BaseControl.AnchorActions.Anchor_To_Container_And_Resize_Horizontal OrElse anchorAction = BaseControl.AnchorActions.Anchor_To_Container_Horizontally
+        Select Case anchorAction
+            Case BaseControl.AnchorActions.Anchor_To_Container_And_Resize, BaseControl.AnchorActions.Anchor_To_Container_And_Resize_Vertical
+                component.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+            Case BaseControl.AnchorActions.Anchor_To_Container_And_Resize_Horizontal, BaseControl.AnchorActions.Anchor_To_Container_Horizontally
+                component.Anchor = AnchorStyles.Left Or AnchorStyles.Right
+            Case BaseControl.AnchorActions.Centre_To_Container_Vertically
+                component.Anchor = AnchorStyles.Left
+            Case BaseControl.AnchorActions.Right_To_Container, BaseControl.AnchorActions.Right_To_Left_Of_Component
+                component.Anchor = AnchorStyles.Right
+        End Select
+        If scaleAction.HasValue AndAlso scaleAction.Value = BaseControl.ScaleActions.Scale_To_Fit Then
+            component.Dock = DockStyle.Fill
+        End If
+        If IsHorizontal Then
+            AddSlot(If(isResizeHorizontal, New ColumnStyle(SizeType.Percent, 100), New ColumnStyle(SizeType.AutoSize)), Nothing)
+        Else
+            AddSlot(Nothing, If(isResizeVertical, New RowStyle(SizeType.Percent, 100), New RowStyle(SizeType.AutoSize)))
+        End If
+        Me.Controls.Add(component, Me.ColumnCount - 1, Me.RowCount - 1)
+    End Sub
+    ''' <summary>Adds a fixed gap after the last component.</summary>
+    Public Sub AddSpacer(size As Integer)
+        If IsHorizontal Then
+            AddSlot(New ColumnStyle(SizeType.Absolute, size), Nothing)
+        Else
+            AddSlot(Nothing, New RowStyle(SizeType.Absolute, size))
+        End If
+    End Sub
+    ''' <summary>Adds one column (or row) with the given style after the last one.</summary>
+    Private Sub AddSlot(columnStyle As ColumnStyle, rowStyle As RowStyle)
+        If Me.RowCount = 0 Then Me.RowCount = 1
+        If Me.ColumnCount = 0 Then Me.ColumnCount = 1
+        If columnStyle IsNot Nothing Then
+            If Me.ColumnStyles.Count > 0 Then Me.ColumnCount += 1
+            Me.ColumnStyles.Add(columnStyle)
+        Else
+            If Me.RowStyles.Count > 0 Then Me.RowCount += 1
+            Me.RowStyles.Add(rowStyle)
+        End If
+    End Sub
+#End Region
 End Class
 End Namespace

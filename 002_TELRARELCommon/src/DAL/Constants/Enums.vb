@@ -1986,6 +1986,7 @@ Namespace DAL.Constants
       MalwareIdentified = 25
       SecurityIssue = 26
       WebDALInitialised = 27
+      Trace = 28 ' a successful call, logged with its timing
       ScreenRuntimeError = 29
       FileManagementError = 30
       WebApplicationException = 31

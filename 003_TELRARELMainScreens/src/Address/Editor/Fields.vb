@@ -23,7 +23,7 @@ Public Class Fields : Implements IFields
     ''' <summary>
     ''' Every instance starts with 4166 unless a caller assigns another value.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4166 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4166
 
     Private ReadOnly _cfg As Configuration
 

@@ -64,7 +64,7 @@ Namespace CCHClientExportLog.Details
           ElseIf e.KeyCode = Keys.F4 Then
 
 
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -308,7 +308,7 @@ Namespace CCHClientExportLog.Details
     Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
     End Sub
 

@@ -14,18 +14,18 @@ Public Class Fields
     Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
-    Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
     ''' <summary>
     ''' Nullable to satisfy the interface, but the constructor in this class always assigns it
     ''' before anything else.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer?
     ' Layout Tabs
     Public Property Tabs As TabStrip
     Public Property GridTab As Tab

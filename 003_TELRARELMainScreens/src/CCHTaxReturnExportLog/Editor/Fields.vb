@@ -6,9 +6,9 @@ Namespace CCHTaxReturnExportLog.Editor
 Public Class Fields
     Implements RalnoRo.WinForms.Interfaces.IFields
     Private ReadOnly _cfg As Configuration
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     Public Property AppScreenID As Integer? = 5508
     Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
     Public Property ClientName As String = Nothing

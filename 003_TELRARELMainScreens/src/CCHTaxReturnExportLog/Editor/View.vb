@@ -34,7 +34,7 @@ Public Class View
 		)
 		viewSections(0).AddViewColumn(
 			New ViewColumn With {
-				.Id = Constants.View.HEADER_PANEL,
+				.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
 				.BackColor = ApplicationColor,
 				.ForeColor = MAINFORMSV.ForeColor,
 				.Padding = New Padding(10, 10, 10, 10)
@@ -70,7 +70,7 @@ Public Class View
 		viewSections.Add(New ViewSection)
 		viewSections(1).AddViewColumn(
 			New ViewColumn With {
-				.Id = Constants.View.CONTENT_PANEL
+				.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
 			}
 		)
 		viewSections(1).ViewColumns(0).AddViewRow(
@@ -84,7 +84,7 @@ Public Class View
 			}
 		)
 
-		Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+		Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
 	End Function
 

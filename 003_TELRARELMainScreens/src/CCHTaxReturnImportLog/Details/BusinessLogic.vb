@@ -254,7 +254,7 @@ Namespace CCHTaxReturnImportLog.Details
                     ElseIf e.KeyCode = Keys.F4 Then
 
                         'Check if the filter panel is collapsed
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 
                             'Expand the filters panel
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
@@ -639,7 +639,7 @@ Namespace CCHTaxReturnImportLog.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
             'Select the first control in the layout panel
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 
         End Sub
 

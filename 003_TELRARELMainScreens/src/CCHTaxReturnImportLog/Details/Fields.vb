@@ -26,17 +26,17 @@ Namespace CCHTaxReturnImportLog.Details
 		Public Overloads Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Overloads Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Overloads Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
-		Public Overloads Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
-		Public Overloads Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-		Public Overloads Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-		Public Overloads Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-		Public Overloads Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+		Public Overloads Property FilterPanelClearButton As Buttons.Button
+		Public Overloads Property FilterPanelFilterButton As Buttons.Button
+		Public Overloads Property FilterPanelExpandedFilterLabel As Labels.Label
+		Public Overloads Property FilterPanelCollapsedFilterLabel As Labels.Label
+		Public Overloads Property FilterPanelCollapseButton As Buttons.Button
+		Public Overloads Property FilterPanelExpandButton As Buttons.Button
 
 		'Adding a secondary filter label to notify users if there is no data
-		Public Overloads Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+		Public Overloads Property Filter_ValidationLabel As Labels.Label
 
-		Public Overloads Property AppScreenID As Integer? = 5503 Implements IFields.AppScreenID
+		Public Overloads Property AppScreenID As Integer? = 5503
 
 #End Region
 

@@ -79,27 +79,27 @@ Namespace ChangeLog.Editor
         ''' </summary>
         Property HeaderPanelUserInfoLabel As Label Implements WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4177 Implements WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4177
 
         Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
         ''' <summary>
         ''' This fills IFields.EntityID and starts as Nothing.
         ''' </summary>
-        Public Property ChangeLogID As Integer? = Nothing Implements WinForms.Interfaces.IFields.EntityID
-        Property TrafficLightID As Integer? = Nothing Implements WinForms.Interfaces.IFields.TrafficLightID
+        Public Property ChangeLogID As Integer? = Nothing
+        Property TrafficLightID As Integer? = Nothing
 
-        Public Property AddedTextTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.AddedTextTextBox
-        Public Property AddedTextTextBox_Label As Label Implements WinForms.Interfaces.IFields.AddedTextTextBox_Label
-        Public Property ChangeLogTypeNameTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.ChangeLogTypeNameTextBox
-        Public Property ChangeLogTypeNameTextBox_Label As Label Implements WinForms.Interfaces.IFields.ChangeLogTypeNameTextBox_Label
-        Public Property ChangeTextTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.ChangeTextTextBox
-        Public Property ChangeTextTextBox_Label As Label Implements WinForms.Interfaces.IFields.ChangeTextTextBox_Label
-        Public Property ItemNameTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.ItemNameTextBox
-        Public Property ItemNameTextBox_Label As Label Implements WinForms.Interfaces.IFields.ItemNameTextBox_Label
-        Public Property ItemTypeNameTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.ItemTypeNameTextBox
-        Public Property ItemTypeNameTextBox_Label As Label Implements WinForms.Interfaces.IFields.ItemTypeNameTextBox_Label
-        Public Property ParentItemNameTextBox As NonMaskedTextBox Implements WinForms.Interfaces.IFields.ParentItemNameTextBox
-        Public Property ParentItemNameTextBox_Label As Label Implements WinForms.Interfaces.IFields.ParentItemNameTextBox_Label
+        Public Property AddedTextTextBox As NonMaskedTextBox
+        Public Property AddedTextTextBox_Label As Label
+        Public Property ChangeLogTypeNameTextBox As NonMaskedTextBox
+        Public Property ChangeLogTypeNameTextBox_Label As Label
+        Public Property ChangeTextTextBox As NonMaskedTextBox
+        Public Property ChangeTextTextBox_Label As Label
+        Public Property ItemNameTextBox As NonMaskedTextBox
+        Public Property ItemNameTextBox_Label As Label
+        Public Property ItemTypeNameTextBox As NonMaskedTextBox
+        Public Property ItemTypeNameTextBox_Label As Label
+        Public Property ParentItemNameTextBox As NonMaskedTextBox
+        Public Property ParentItemNameTextBox_Label As Label
 
 #End Region
 

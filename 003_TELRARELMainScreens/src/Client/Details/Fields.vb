@@ -261,170 +261,93 @@ Namespace Client.Details
 		Implements Interfaces.IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As  Controls.Labels.Label _
 		Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 4175 _
-		Implements Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4175
 
-		Public Property Tabs As TabStrip _
-		Implements Interfaces.IFields.Tabs
-		Public Property MainTab As Tab _
-		Implements Interfaces.IFields.MainTab
-		Public Property CCHExportErrorTab As Tab _
-		Implements Interfaces.IFields.CCHExportErrorTab
+		Public Property Tabs As TabStrip
+		Public Property MainTab As Tab
+		Public Property CCHExportErrorTab As Tab
 
-		Public Property MainSaveButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.MainCancelButton
-		Public Property DeleteButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.DeleteButton
-		Public Property MarkAsReadyToSendToCCHButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.MarkAsReadyToSendToCCHButton
-		Public Property AddProjectButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.AddProjectButton
-		Public Property Main_EditTaxReturnButton As  Controls.Buttons.Button _
-		Implements Interfaces.IFields.Main_EditTaxReturnButton
+		Public Property MainSaveButton As  Controls.Buttons.Button
+		Public Property MainCancelButton As  Controls.Buttons.Button
+		Public Property DeleteButton As  Controls.Buttons.Button
+		Public Property MarkAsReadyToSendToCCHButton As  Controls.Buttons.Button
+		Public Property AddProjectButton As  Controls.Buttons.Button
+		Public Property Main_EditTaxReturnButton As  Controls.Buttons.Button
 		''' <summary>
 		''' The state values below all start as Nothing. For the Boolean? and Integer? ones, Nothing
 		''' is a third state apart from False or 0, so readers must handle it separately.
 		''' </summary>
-		Public Property ClientExportStatusID_IsDuplicateSSN As Boolean? = Nothing _
-		Implements Interfaces.IFields.ClientExportStatusID_IsDuplicateSSN
-		Public Property ClientExportStatusID_IsNotVerified As Boolean? = Nothing _
-		Implements Interfaces.IFields.ClientExportStatusID_IsNotVerified
-		Public Property ClientID As Integer? = Nothing _
-		Implements Interfaces.IFields.ClientID
-		Public Property ClientName As String = Nothing _
-		Implements Interfaces.IFields.ClientName
-		Public Property HasNameMismatch As Boolean? = Nothing _
-		Implements Interfaces.IFields.HasNameMismatch
-		Public Property IsNotCCHFailure As Boolean? = Nothing _
-		Implements Interfaces.IFields.IsNotCCHFailure
-		Public Property IsReadyToSendToCCH As Boolean? = Nothing _
-		Implements Interfaces.IFields.IsReadyToSendToCCH
-		Public Property IsSentToCCH As Boolean? = Nothing _
-		Implements Interfaces.IFields.IsSentToCCH
-		Public Property IsTrainingOffice As Boolean? = Nothing _
-		Implements Interfaces.IFields.IsTrainingOffice
-		Public Property IsWebUser As Boolean? = Nothing _
-		Implements Interfaces.IFields.IsWebUser
-		Public Property LastConfirmedTaxReturnID As Integer? = Nothing _
-		Implements Interfaces.IFields.LastConfirmedTaxReturnID
+		Public Property ClientExportStatusID_IsDuplicateSSN As Boolean? = Nothing
+		Public Property ClientExportStatusID_IsNotVerified As Boolean? = Nothing
+		Public Property ClientID As Integer? = Nothing
+		Public Property ClientName As String = Nothing
+		Public Property HasNameMismatch As Boolean? = Nothing
+		Public Property IsNotCCHFailure As Boolean? = Nothing
+		Public Property IsReadyToSendToCCH As Boolean? = Nothing
+		Public Property IsSentToCCH As Boolean? = Nothing
+		Public Property IsTrainingOffice As Boolean? = Nothing
+		Public Property IsWebUser As Boolean? = Nothing
+		Public Property LastConfirmedTaxReturnID As Integer? = Nothing
 		''' <summary>
 		''' The Prev properties are plain state holders like the rest. Nothing in this class assigns
 		''' them after their initial Nothing.
 		''' </summary>
-		Public Property PrevEmailAddress As String = Nothing _
-		Implements Interfaces.IFields.PrevEmailAddress
-		Public Property PrevHasUser As Boolean? = Nothing _
-		Implements Interfaces.IFields.PrevHasUser
-		Public Property PrevOfficeID As Integer? = Nothing _
-		Implements Interfaces.IFields.PrevOfficeID
-		Public Property TrafficLightID As Integer? = Nothing _
-		Implements Interfaces.IFields.TrafficLightID
+		Public Property PrevEmailAddress As String = Nothing
+		Public Property PrevHasUser As Boolean? = Nothing
+		Public Property PrevOfficeID As Integer? = Nothing
+		Public Property TrafficLightID As Integer? = Nothing
 
-		Public Property AdminUIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.AdminUIDComboBox_Label
-		Public Property AdminUIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.AdminUIDComboBox
-		Public Property AffiliationIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.AffiliationIDComboBox_Label
-		Public Property AffiliationIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.AffiliationIDComboBox
-		Public Property BirthDateTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.BirthDateTextBox_Label
-		Public Property BirthDateTextBox As  Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?) _
-		Implements Interfaces.IFields.BirthDateTextBox
-		Public Property ClientExportStatusNameTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.ClientExportStatusNameTextBox_Label
-		Public Property ClientExportStatusNameTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.ClientExportStatusNameTextBox
-		Public Property ClientRefTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.ClientRefTextBox_Label
-		Public Property ClientRefTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.ClientRefTextBox
-		Public Property CompositeEmailAddressTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.CompositeEmailAddressTextBox_Label
-		Public Property CompositeEmailAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.CompositeEmailAddressTextBox
-		Public Property CompositeSocialSecurityNoTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.CompositeSocialSecurityNoTextBox_Label
-		Public Property CompositeSocialSecurityNoTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.CompositeSocialSecurityNoTextBox
-		Public Property CorrespondenceFullAddressTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.CorrespondenceFullAddressTextBox_Label
-		Public Property CorrespondenceFullAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.CorrespondenceFullAddressTextBox
-		Public Property CurrentCountryIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.CurrentCountryIDComboBox_Label
-		Public Property CurrentCountryIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.CurrentCountryIDComboBox
-		Public Property FirstNameTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.FirstNameTextBox_Label
-		Public Property FirstNameTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.FirstNameTextBox
-		Public Property HasTaxReturnReminderCheckBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.HasTaxReturnReminderCheckBox_Label
-		Public Property HasTaxReturnReminderCheckBox As  Controls.CheckBoxes.CheckBox _
-		Implements Interfaces.IFields.HasTaxReturnReminderCheckBox
-		Public Property HasTwoFactorCheckBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.HasTwoFactorCheckBox_Label
-		Public Property HasTwoFactorCheckBox As  Controls.CheckBoxes.CheckBox _
-		Implements Interfaces.IFields.HasTwoFactorCheckBox
-		Public Property HasUserCheckBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.HasUserCheckBox_Label
-		Public Property HasUserCheckBox As  Controls.CheckBoxes.CheckBox _
-		Implements Interfaces.IFields.HasUserCheckBox
-		Public Property IsActiveCheckBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.IsActiveCheckBox_Label
-		Public Property IsActiveCheckBox As  Controls.CheckBoxes.CheckBox _
-		Implements Interfaces.IFields.IsActiveCheckBox
-		Public Property LastConfirmedTaxYearTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.LastConfirmedTaxYearTextBox_Label
-		Public Property LastConfirmedTaxYearTextBox As  Controls.TextBoxes.MaskedNumericTextBox(Of Integer) _
-		Implements Interfaces.IFields.LastConfirmedTaxYearTextBox
-		Public Property LastNameTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.LastNameTextBox_Label
-		Public Property LastNameTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.LastNameTextBox
-		Public Property MiddleNameTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.MiddleNameTextBox_Label
-		Public Property MiddleNameTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.MiddleNameTextBox
-		Public Property OccupationTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.OccupationTextBox_Label
-		Public Property OccupationTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.OccupationTextBox
-		Public Property OfficeIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.OfficeIDComboBox_Label
-		Public Property OfficeIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.OfficeIDComboBox
-		Public Property PhoneCodeCountryIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.PhoneCodeCountryIDComboBox
-		Public Property PhoneNoTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.PhoneNoTextBox_Label
-		Public Property PhoneNoTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.PhoneNoTextBox
-		Public Property ResidentialFullAddressTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.ResidentialFullAddressTextBox_Label
-		Public Property ResidentialFullAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.ResidentialFullAddressTextBox
-		Public Property SalesPersonUIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.SalesPersonUIDComboBox_Label
-		Public Property SalesPersonUIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.SalesPersonUIDComboBox
-		Public Property SentToCCHTextTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.SentToCCHTextTextBox_Label
-		Public Property SentToCCHTextTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.SentToCCHTextTextBox
-		Public Property SpouseEmailAddressTextBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.SpouseEmailAddressTextBox_Label
-		Public Property SpouseEmailAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.SpouseEmailAddressTextBox
-		Public Property TaxContactUIDComboBox_Label As  Controls.Labels.Label _
-		Implements Interfaces.IFields.TaxContactUIDComboBox_Label
-		Public Property TaxContactUIDComboBox As  Controls.ComboBoxes.ComboBox _
-		Implements Interfaces.IFields.TaxContactUIDComboBox
-		Public Property CCHResponseTextTextBox As  Controls.TextBoxes.NonMaskedTextBox _
-		Implements Interfaces.IFields.CCHResponseTextTextBox
+		Public Property AdminUIDComboBox_Label As  Controls.Labels.Label
+		Public Property AdminUIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property AffiliationIDComboBox_Label As  Controls.Labels.Label
+		Public Property AffiliationIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property BirthDateTextBox_Label As  Controls.Labels.Label
+		Public Property BirthDateTextBox As  Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?)
+		Public Property ClientExportStatusNameTextBox_Label As  Controls.Labels.Label
+		Public Property ClientExportStatusNameTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property ClientRefTextBox_Label As  Controls.Labels.Label
+		Public Property ClientRefTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property CompositeEmailAddressTextBox_Label As  Controls.Labels.Label
+		Public Property CompositeEmailAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property CompositeSocialSecurityNoTextBox_Label As  Controls.Labels.Label
+		Public Property CompositeSocialSecurityNoTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property CorrespondenceFullAddressTextBox_Label As  Controls.Labels.Label
+		Public Property CorrespondenceFullAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property CurrentCountryIDComboBox_Label As  Controls.Labels.Label
+		Public Property CurrentCountryIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property FirstNameTextBox_Label As  Controls.Labels.Label
+		Public Property FirstNameTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property HasTaxReturnReminderCheckBox_Label As  Controls.Labels.Label
+		Public Property HasTaxReturnReminderCheckBox As  Controls.CheckBoxes.CheckBox
+		Public Property HasTwoFactorCheckBox_Label As  Controls.Labels.Label
+		Public Property HasTwoFactorCheckBox As  Controls.CheckBoxes.CheckBox
+		Public Property HasUserCheckBox_Label As  Controls.Labels.Label
+		Public Property HasUserCheckBox As  Controls.CheckBoxes.CheckBox
+		Public Property IsActiveCheckBox_Label As  Controls.Labels.Label
+		Public Property IsActiveCheckBox As  Controls.CheckBoxes.CheckBox
+		Public Property LastConfirmedTaxYearTextBox_Label As  Controls.Labels.Label
+		Public Property LastConfirmedTaxYearTextBox As  Controls.TextBoxes.MaskedNumericTextBox(Of Integer)
+		Public Property LastNameTextBox_Label As  Controls.Labels.Label
+		Public Property LastNameTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property MiddleNameTextBox_Label As  Controls.Labels.Label
+		Public Property MiddleNameTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property OccupationTextBox_Label As  Controls.Labels.Label
+		Public Property OccupationTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property OfficeIDComboBox_Label As  Controls.Labels.Label
+		Public Property OfficeIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property PhoneCodeCountryIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property PhoneNoTextBox_Label As  Controls.Labels.Label
+		Public Property PhoneNoTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property ResidentialFullAddressTextBox_Label As  Controls.Labels.Label
+		Public Property ResidentialFullAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property SalesPersonUIDComboBox_Label As  Controls.Labels.Label
+		Public Property SalesPersonUIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property SentToCCHTextTextBox_Label As  Controls.Labels.Label
+		Public Property SentToCCHTextTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property SpouseEmailAddressTextBox_Label As  Controls.Labels.Label
+		Public Property SpouseEmailAddressTextBox As  Controls.TextBoxes.NonMaskedTextBox
+		Public Property TaxContactUIDComboBox_Label As  Controls.Labels.Label
+		Public Property TaxContactUIDComboBox As  Controls.ComboBoxes.ComboBox
+		Public Property CCHResponseTextTextBox As  Controls.TextBoxes.NonMaskedTextBox
 	End Class
 End Namespace

@@ -37,13 +37,13 @@ Namespace Client.List
 
 #Region " Filter Panel "
 
-		Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-		Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-		Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-		Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-		Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-		Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-		Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+		Public Property FilterPanelClearButton As Button
+		Public Property FilterPanelFilterButton As Button
+		Public Property FilterPanelExpandedFilterLabel As Label
+		Public Property FilterPanelCollapsedFilterLabel As Label
+		Public Property FilterPanelCollapseButton As Button
+		Public Property FilterPanelExpandButton As Button
+		Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -51,14 +51,14 @@ Namespace Client.List
 
 #Region " AppScreenID "
 
-		Public Property AppScreenID As Integer? = 4167 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4167
 
 #End Region
 
 #Region " Tabs "
 
-		Public Property Tabs As TabStrip Implements IFields.Tabs
-		Public Property GridTab As Tab Implements IFields.GridTab
+		Public Property Tabs As TabStrip
+		Public Property GridTab As Tab
 
 #End Region
 

@@ -7,8 +7,9 @@ Public Class Fields
     Implements RalnoRo.WinForms.Interfaces.IFields
 
 #Region " Header "
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 #End Region
 

@@ -59,10 +59,10 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID() As Integer? = 4725 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-    Public Property MainSaveButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property AppScreenID() As Integer? = 4725
+    Public Property MainSaveButton() As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton() As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton() As RalnoRo.WinForms.Controls.Buttons.Button
 #Region "Properties Region"
     Public Property ClientExtensionTypeID() As Integer? = Nothing ' ClientExtensionType Data ID
     Public Property ClientID() As Integer? = Nothing ' ClientExtensionType Parent Data ID

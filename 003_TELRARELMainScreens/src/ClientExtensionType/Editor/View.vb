@@ -28,7 +28,7 @@ Public Class View
         ' The two 32-high title rows plus 10 top and 10 bottom padding take 84 of the 88, leaving
         ' 4 spare.
         viewSections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 88})
-        viewSections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+        viewSections(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
         ' Rows are reached by index in the order they were added, so ViewRows(0) is the title and
         ' ViewRows(1) the subtitle.
         viewSections(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
@@ -37,13 +37,13 @@ Public Class View
         viewSections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
 
         viewSections.Add(New ViewSection)
-        viewSections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+        viewSections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
         viewSections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {
                                                                 New ViewCell With {.Control = GetMainPanel(), .Padding = New Padding(5, 0, 5, 0)}
                                                             }
                                                         })
 
-        Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
     ''' <summary>

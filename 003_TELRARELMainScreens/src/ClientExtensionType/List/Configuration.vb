@@ -25,7 +25,7 @@ Namespace ClientExtensionType.List
 
         Friend ReadOnly Property Screen As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
         Friend ReadOnly Property BusinessLogic() As BusinessLogic
@@ -139,7 +139,7 @@ Namespace ClientExtensionType.List
                         If IsAbortAndClose Then Exit Sub
                         _businessLogic.Grid_RefreshControlPermissions()
                 End Select
-                With ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL)
+                With ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL)
                     .ResetScrollbars()
                 End With
                 _businessLogic.RefreshState()
@@ -215,7 +215,7 @@ Namespace ClientExtensionType.List
             Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
         End Sub
         Friend Sub SelectFirstFilter()
-            With ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL)
+            With ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
                 ' The search starts from the collapse button and wraps, so focus lands on the
                 ' first tab-stop control after it.
                 .SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -225,7 +225,7 @@ Namespace ClientExtensionType.List
             With Fields
                 ' If the content panel is not found, neither its visibility nor the collapse
                 ' button permission changes.
-                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 If Not contentPanel Is Nothing Then
                     contentPanel.Visible = isVisible
                     If isVisible Then

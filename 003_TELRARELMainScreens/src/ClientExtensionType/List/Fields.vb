@@ -311,18 +311,18 @@ Namespace ClientExtensionType.List
 
 #Region "FILTER PANEL FIELDS"
 
-		Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-		Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+		Public Property FilterPanelClearButton As Button
+		Public Property FilterPanelFilterButton As Button
 
-		Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+		Public Property FilterPanelExpandedFilterLabel As Label
 
-		Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+		Public Property FilterPanelCollapsedFilterLabel As Label
 
-		Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+		Public Property FilterPanelCollapseButton As Button
 
-		Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+		Public Property FilterPanelExpandButton As Button
 
-		Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+		Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -339,44 +339,44 @@ Namespace ClientExtensionType.List
 		''' Grid, it is not part of IFields.
 		''' </summary>
 		Public Property AppScreenID As Integer? = 4737
-		Public Property Tabs As TabStrip Implements IFields.Tabs
+		Public Property Tabs As TabStrip
 
 #Region "GRID TAB FIELDS"
 
 		Public Property GridTab As Tab
-		Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-		Public Property GridCancelButton As Button Implements IFields.GridCancelButton
+		Public Property GridSaveButton As Button
+		Public Property GridCancelButton As Button
 
 
-		Public Property ExportReportButton As Button Implements IFields.ExportReportButton
+		Public Property ExportReportButton As Button
 
 
-		Public Property ClientIDFilterSelector As NonMaskedTextBox Implements IFields.ClientIDFilterSelector
+		Public Property ClientIDFilterSelector As NonMaskedTextBox
 		''' <summary>
 		''' Starts as Nothing. Nothing in this class ties it to the text of ClientIDFilterSelector.
 		''' </summary>
-		Public Property ClientID As Integer? Implements IFields.ClientID
-		Public Property ClientIDFilterSelector_Button As Button Implements IFields.ClientIDFilterSelector_Button
-		Public Property ClientIDFilterSelector_Label As Label Implements IFields.ClientIDFilterSelector_Label
+		Public Property ClientID As Integer?
+		Public Property ClientIDFilterSelector_Button As Button
+		Public Property ClientIDFilterSelector_Label As Label
 
 
-		Public Property TaxYearFilterComboBox As ComboBox Implements IFields.TaxYearFilterComboBox
-		Public Property TaxYearFilterComboBox_Label As Label Implements IFields.TaxYearFilterComboBox_Label
+		Public Property TaxYearFilterComboBox As ComboBox
+		Public Property TaxYearFilterComboBox_Label As Label
 
-		Public Property TaxAuthorityIDFilterComboBox As ComboBox Implements IFields.TaxAuthorityIDFilterComboBox
-		Public Property TaxAuthorityIDFilterComboBox_Label As Label Implements IFields.TaxAuthorityIDFilterComboBox_Label
+		Public Property TaxAuthorityIDFilterComboBox As ComboBox
+		Public Property TaxAuthorityIDFilterComboBox_Label As Label
 
-		Public Property ExtensionTypeIDFilterComboBox As ComboBox Implements IFields.ExtensionTypeIDFilterComboBox
-		Public Property ExtensionTypeIDFilterComboBox_Label As Label Implements IFields.ExtensionTypeIDFilterComboBox_Label
+		Public Property ExtensionTypeIDFilterComboBox As ComboBox
+		Public Property ExtensionTypeIDFilterComboBox_Label As Label
 
-		Public Property TaxContactUIDFilterComboBox As ComboBox Implements IFields.TaxContactUIDFilterComboBox
-		Public Property TaxContactUIDFilterComboBox_Label As Label Implements IFields.TaxContactUIDFilterComboBox_Label
+		Public Property TaxContactUIDFilterComboBox As ComboBox
+		Public Property TaxContactUIDFilterComboBox_Label As Label
 
-		Public Property AdminUIDFilterComboBox As ComboBox Implements IFields.AdminUIDFilterComboBox
-		Public Property AdminUIDFilterComboBox_Label As Label Implements IFields.AdminUIDFilterComboBox_Label
+		Public Property AdminUIDFilterComboBox As ComboBox
+		Public Property AdminUIDFilterComboBox_Label As Label
 
-		Public Property ExtensionStatusIDFilterComboBox As ComboBox Implements IFields.ExtensionStatusIDFilterComboBox
-		Public Property ExtensionStatusIDFilterComboBox_Label As Label Implements IFields.ExtensionStatusIDFilterComboBox_Label
+		Public Property ExtensionStatusIDFilterComboBox As ComboBox
+		Public Property ExtensionStatusIDFilterComboBox_Label As Label
 
 
 		Public Property Grid As Grid

@@ -290,19 +290,19 @@ Namespace ClientPrice.Editor
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Nullable(Of Integer) = 4789 Implements IFields.AppScreenID
+        Public Property AppScreenID As Nullable(Of Integer) = 4789
         ''' <summary>
         ''' MainSaveButton Save Button
         ''' </summary>
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
         ''' <summary>
         ''' MainCancelButton Cancel Button
         ''' </summary>
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
         ''' <summary>
         ''' MainDeleteButton Delete Button
         ''' </summary>
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainDeleteButton As Button
         ''' <summary>
         ''' These values have no control of their own on this screen. Nothing means no value has
         ''' been set. The previous-year price and currency are kept apart from the current

@@ -22,8 +22,7 @@ Namespace ClientPrice.List
         Public Property HasVisibleFilterSpawnCallValue As Boolean _
         Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
-        Public Property CalendarYear As Integer? _
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.CalendarYear
+        Public Property CalendarYear As Integer?
             Get
                 Return _CalendarYear
             End Get
@@ -40,8 +39,7 @@ Namespace ClientPrice.List
             End Set
         End Property
 
-        Public Property ClientID As Integer? _
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.ClientID
+        Public Property ClientID As Integer?
             Get
                 Return _ClientID
             End Get

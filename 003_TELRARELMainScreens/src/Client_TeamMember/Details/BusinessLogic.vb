@@ -133,7 +133,7 @@ Public Class BusinessLogic
         ElseIf e.KeyCode = Keys.F4 Then
           ' A column width of 0 means the filter panel is collapsed, so the expand button is
           ' highlighted instead.
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -311,7 +311,7 @@ Public Class BusinessLogic
     With _cfg
 
       ' Moves focus into the content panel so it is not left in the collapsed filter panel.
-      .SelectNextControl(CType(.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
+      .SelectNextControl(CType(.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
 
     End With
 

@@ -88,7 +88,7 @@ Namespace Client_TeamMember.Details
 
         Public Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
-        Public Property HasVisibleFilterSpawnCallValue As Boolean
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 

@@ -164,9 +164,9 @@ Public Class Fields
 
 #End Region
 
-    Public Property AppScreenID As Integer? = 4121 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4121
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
 #Region " Screen - Entity Fields "
 

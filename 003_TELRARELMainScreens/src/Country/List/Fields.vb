@@ -26,7 +26,7 @@ Public Class Fields
   Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
   Public Property AppScreenID As Integer? = 4172
-  Public Property Tabs As TabStrip Implements IFields.Tabs
+  Public Property Tabs As TabStrip
   Public Property GridTab As Tab
   Public Property GridSaveButton As Button
   Public Property GridCancelButton As Button

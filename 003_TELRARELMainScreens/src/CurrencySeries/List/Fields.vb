@@ -159,23 +159,23 @@ Implements IFields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.BaseFields.Tabs
-    Public Property GridTab As Tab Implements IFields.BaseFields.GridTab
-    Public Property GridSaveButton As Button Implements IFields.BaseFields.GridSaveButton
-    Public Property GridCancelButton As Button Implements IFields.BaseFields.GridCancelButton
-    Public Property CurrencyIDFilterComboBox As ComboBox Implements IFields.CurrencyIDFilterComboBox
-    Public Property CurrencyIDFilterComboBox_Label As Label Implements IFields.CurrencyIDFilterComboBox_Label
-    Public Property ExchangeRateSourceIDFilterComboBox As ComboBox Implements IFields.ExchangeRateSourceIDFilterComboBox
-    Public Property ExchangeRateSourceIDFilterComboBox_Label As Label Implements IFields.ExchangeRateSourceIDFilterComboBox_Label
-    Public Property Grid As Grid Implements IFields.BaseFields.Grid
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
+    Public Property AppScreenID As Integer?
+    Public Property Tabs As TabStrip
+    Public Property GridTab As Tab
+    Public Property GridSaveButton As Button
+    Public Property GridCancelButton As Button
+    Public Property CurrencyIDFilterComboBox As ComboBox
+    Public Property CurrencyIDFilterComboBox_Label As Label
+    Public Property ExchangeRateSourceIDFilterComboBox As ComboBox
+    Public Property ExchangeRateSourceIDFilterComboBox_Label As Label
+    Public Property Grid As Grid
 
 End Class
 End Namespace

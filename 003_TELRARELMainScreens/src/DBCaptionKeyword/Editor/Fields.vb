@@ -47,11 +47,9 @@ Namespace DBCaptionKeyword.Editor
         ''' value, and because the property has a setter, callers can still replace or clear it
         ''' after construction.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 5368 _
-            Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 5368
 
-        Public Property MainCancelButton As Button _
-            Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
 #End Region
 

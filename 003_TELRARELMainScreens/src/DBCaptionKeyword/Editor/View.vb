@@ -47,7 +47,7 @@ Namespace DBCaptionKeyword.Editor
 
 			'Add a table to the top section for the Header.
 			sections(0).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {
-									  .Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor,
+									  .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor,
 									  .ForeColor = MAINFORMSV.ForeColor,
 									  .Padding = New Padding(10, 10, 10, 10)
 								  })
@@ -74,7 +74,7 @@ Namespace DBCaptionKeyword.Editor
 			sections.Add(New RalnoRo.WinForms.Layout.Views.ViewSection)
 			' This section gets no absolute height and holds a single cell for the main panel. The
 			' cell's 5-pixel left and right padding sits outside the field columns' own padding.
-			sections(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+			sections(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
 			'Add Content Row
 			sections(1).ViewColumns(0).AddViewRow(New RalnoRo.WinForms.Layout.Views.ViewRow With {
@@ -89,7 +89,7 @@ Namespace DBCaptionKeyword.Editor
 			Dim newScreenView = New RalnoRo.WinForms.Layout.Panels.LayoutPanel(sections, Nothing)
 			' The Id is set after construction because the LayoutPanel constructor takes only the
 			' sections and a second argument, which is passed as Nothing here.
-			newScreenView.Id = Constants.View.SCREEN_PANEL
+			newScreenView.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
 			Return newScreenView
 		End Function
 

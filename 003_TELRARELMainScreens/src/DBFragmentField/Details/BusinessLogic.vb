@@ -68,7 +68,7 @@ Namespace DBFragmentField.Details
                     If e.KeyCode = Keys.F4 Then
                         ' A filter panel column of width 0 means the panel is collapsed, so F4
                         ' expands it; otherwise F4 collapses it.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -400,7 +400,7 @@ Namespace DBFragmentField.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the first control in the content panel so keyboard
             ' use continues there.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -15,9 +15,9 @@ Namespace DBFragmentField.Editor
         ''' <summary>
         ''' The framework reads this fixed value through IFields to identify the screen.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 5479 Implements Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 5479
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
         ''' <summary>
         ''' Nothing means a new record. SortOrder has no control and is only carried from load to
         ''' save.

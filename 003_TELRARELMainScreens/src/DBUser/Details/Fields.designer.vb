@@ -22,19 +22,19 @@ Namespace DBUser.Details
 
 		Private ReadOnly _cfg As Configuration
 
-		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IHeaderPanel.HeaderPanelTitleLabel
-		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IHeaderPanel.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IHeaderPanel.HeaderPanelUserInfoLabel
+		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Int32? = 4116 Implements IAppScreenControl.AppScreenID
+		Public Property AppScreenID As Int32? = 4116
 
 
-		Public Property Tabs As TabStrip Implements ITabControl.Tabs
-		Public Property MainTab As Tab Implements ITabControl.MainTab
+		Public Property Tabs As TabStrip
+		Public Property MainTab As Tab
 		Public Property DBUserTeamRoleTab As Tab
 		Public Property TeamLeaveAllowanceTab As Tab
 
-		Public Property MainSaveButton As Controls.Buttons.Button Implements IFormControl.MainSaveButton
+		Public Property MainSaveButton As Controls.Buttons.Button
 		Public Property MainCancelButton As Controls.Buttons.Button
 		Public Property DBUserTeamRoleSaveButton As Controls.Buttons.Button
 		Public Property DBUserTeamRoleCancelButton As Controls.Buttons.Button

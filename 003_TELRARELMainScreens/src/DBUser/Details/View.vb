@@ -40,7 +40,7 @@ Namespace DBUser.Details
                 }
             ' ViewColumns(0) and the ViewRows indexes below depend on the order of the Add calls.
             ' Inserting a row earlier shifts every later index.
-            viewSections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+            viewSections(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
             viewSections(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
             ' The title takes the percent share of the first row, which leaves the fixed 300 cell
             ' for the user info on the right.
@@ -58,7 +58,7 @@ Namespace DBUser.Details
             viewSections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell)
 
             viewSections.Add(New ViewSection)
-            viewSections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            viewSections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
             ' GetMainPanel and the other two are passed without AddressOf, so they are called
             ' here. All three tab panels are built when CreateScreen runs, not when a tab is first
@@ -75,7 +75,7 @@ Namespace DBUser.Details
                                                                         })
 
 
-            Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

@@ -31,19 +31,19 @@ Namespace DBUser.List
 
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As Buttons.Button
 
-        Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As Buttons.Button
 
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Label
 
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Label
 
-        Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As Buttons.Button
 
-        Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As Buttons.Button
 
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Label
 
         ''' <summary>
         ''' Not part of IFields, so code that reaches this class only through the interface cannot
@@ -51,7 +51,7 @@ Namespace DBUser.List
         ''' </summary>
         Public Property AppScreenID As Integer? = 4133 'DB User List
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
         Public Property GridTab As Tab
 

@@ -16,18 +16,19 @@ Namespace DBUser.Selector
 
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property MainClearButton As Button Implements IFields.MainClearButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property HasFiltersChanged As Boolean Implements IFields.HasFiltersChanged
-        Public Property SearchTextBox_Label As Label Implements IFields.SearchTextBox_Label
-        Public Property SearchTextBox As NonMaskedTextBox Implements IFields.SearchTextBox
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property MainClearButton As Button
+        Public Property MainCancelButton As Button
+        Public Property HasFiltersChanged As Boolean
+        Public Property SearchTextBox_Label As Label
+        Public Property SearchTextBox As NonMaskedTextBox
         Public Property DBUserID As Integer? = Nothing
         Public Property DisplayName As String = Nothing
         Public Property Main_ProjectIDFilter As Integer?
         Public Property Main_TeamRoleIDFilter As Integer?
         Public Property Main_IsActiveFilter As Boolean
-        Public Property Grid As Grid Implements IFields.Grid
-        Public Property Grid_Label As Label Implements IFields.Grid_Label
+        Public Property Grid As Grid
+        Public Property Grid_Label As Label
 
 #End Region
 

@@ -49,14 +49,14 @@ Namespace EngagementLetter.Editor
       End With
     End Sub
 
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
     ''' <summary>
     ''' This label is not created in the constructor and starts as Nothing.
     ''' </summary>
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID As Integer? = 5354
 

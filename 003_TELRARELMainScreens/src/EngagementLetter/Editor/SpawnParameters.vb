@@ -4,8 +4,8 @@ Namespace EngagementLetter.Editor
 
   Public Class SpawnParameters : Implements ISpawnParameters
 
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 
     Private _EngagementLetterID As Integer? = Nothing

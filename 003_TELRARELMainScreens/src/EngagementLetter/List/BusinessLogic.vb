@@ -39,7 +39,7 @@ Namespace EngagementLetter.List
           If e.KeyCode() = Windows.Forms.Keys.F4 Then
             ' A width of 0 means the filter panel is collapsed, so F4 highlights the expand
             ' button. Otherwise it highlights the collapse button.
-            With App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL)
+            With App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
               If .Width = 0 Then
                 _cfg.Fields.FilterPanelExpandButton.Highlight()
               Else
@@ -194,7 +194,7 @@ Namespace EngagementLetter.List
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus goes to the first control in the content panel, so it doesn't stay
       ' inside the hidden filter panel.
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), Windows.Forms.TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)

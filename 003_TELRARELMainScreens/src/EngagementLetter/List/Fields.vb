@@ -335,18 +335,18 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
     ''' <summary>
     ''' Integer? so it can be Nothing; this constructor always sets it before anything else.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property AppScreenID As Integer?
+    Public Property Tabs As TabStrip
     Public Property GridTab As Tab
     '___________________ FILTERS
     Public Property CalendarYearFilterComboBox As ComboBox

@@ -33,7 +33,7 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 5849 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 5849
     Public Property MainSaveButton As Button
     Public Property MainCancelButton As Button
     Public Property ImportProgressTextBox As NonMaskedTextBox

@@ -180,23 +180,23 @@ Namespace ExchangeRate.List
 
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton As Button
 
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton As Button
 
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel As Label
 
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+    Public Property FilterPanelCollapsedFilterLabel As Label
 
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapseButton As Button
 
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelExpandButton As Button
 
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Label
 
     Public Property AppScreenID As Integer? = 4173 'ExchangeRate
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
     Public Property GridTab As Tab
 

@@ -32,7 +32,7 @@ Public Class View
         }
         ' The header rows total 32 + 32 + 29 = 93 px. With 10 px top and bottom padding that is
         ' 113 px, which leaves 5 px spare inside the 118 px section.
-        sections(0).AddViewColumn(New ViewColumn() With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+        sections(0).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
         sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 32})
         sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
         sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelUserInfoLabel, .WidthSizeType = SizeType.Absolute, .Width = 300})
@@ -43,14 +43,14 @@ Public Class View
         sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ViewExchangeRateImportButton, .WidthSizeType = SizeType.Absolute, .Width = 281, .Padding = New Padding(0, 0, 10, 0)})
         sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell())
         sections.Add(New ViewSection())
-        sections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
+        sections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
         ' This row is 41 px, the same height as the collapsed column's first row, so the collapse
         ' and expand buttons line up.
         sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.Padding = New Padding(0, 0, 2, 0), .HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells = New List(Of ViewCell) From {
             New ViewCell() With {.Control = _cfg.Fields.FilterPanelExpandedFilterLabel},
             New ViewCell() With {.Control = _cfg.Fields.FilterPanelCollapseButton, .WidthSizeType = SizeType.Absolute, .Width = 30}
         }})
-        sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.Id = Constants.View.FILTER_PANEL, .ViewCells = New List(Of ViewCell) From {
+        sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.Id = RalnoRo.WinForms.Constants.View.FILTER_PANEL, .ViewCells = New List(Of ViewCell) From {
             New ViewCell() With {.Control = GetFilterPanel()}
         }})
         sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 22, .ViewCells = New List(Of ViewCell) From {
@@ -63,7 +63,7 @@ Public Class View
         }})
         ' Starting at width 0 hides the collapsed column, so the screen opens with the filters
         ' expanded.
-        sections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0})
+        sections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0})
         sections(1).ViewColumns(1).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells = New List(Of ViewCell) From {
             New ViewCell() With {.Control = _cfg.Fields.FilterPanelExpandButton, .WidthSizeType = SizeType.Absolute, .Width = 30},
             New ViewCell()
@@ -73,13 +73,13 @@ Public Class View
         }})
         ' This must stay the third column added, because the next lines address it as
         ' ViewColumns(2).
-        sections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+        sections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
         ' The grid tab is registered under "Grid" here; Initialise selects it by that same key.
         _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
         sections(1).ViewColumns(2).AddViewRow(New ViewRow() With {.ViewCells = New List(Of ViewCell) From {
             New ViewCell() With {.Control = _cfg.Fields.Tabs.TabDock}
         }})
-        Return New RalnoRo.WinForms.Layout.Panels.LayoutPanel(sections, Nothing) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New RalnoRo.WinForms.Layout.Panels.LayoutPanel(sections, Nothing) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
     End Function
     Private Function GetGridPanel() As RalnoRo.WinForms.Layout.Panels.Panel
         Dim sections As New List(Of ViewSection) From {

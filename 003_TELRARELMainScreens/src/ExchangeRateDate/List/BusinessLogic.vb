@@ -103,7 +103,7 @@ Namespace ExchangeRateDate.List
                         End If
                     ElseIf e.KeyCode = Keys.F4 Then
                         'Copy this block - F4 for Collapse and Expand
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -279,7 +279,7 @@ Namespace ExchangeRateDate.List
         End Sub
         Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.CollapseFilterPanel(Me._cfg.IsContentShowing)
-            Me._cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls(0), Control))
+            Me._cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), Control))
         End Sub
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.ExpandFilterPanel(Me._cfg.IsContentShowing)

@@ -40,7 +40,7 @@ Namespace ExchangeRateImport.Details
         ''' </summary>
         Public Property AppScreenID As Integer? = 5850
 
-        Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+        Public Property Tabs As TabStrip
 
         Public Property ExchangeRate_ValidImportTab As Tab
         Public Property ExchangeRate_InvalidImportTab As Tab

@@ -91,7 +91,7 @@ Public Class Fields
 
 #Region " IFields Interface "
 
-  Public Property AppScreenID As Integer? = 5838 Implements IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 5838
 
 #End Region
 

@@ -93,7 +93,7 @@ Namespace ExtensionType.List
                 ElseIf e.KeyCode = Keys.F4 Then
                     ' A filter panel column width of 0 means the panel is collapsed. In that case
                     ' F4 highlights the expand button, otherwise the collapse button.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -346,7 +346,7 @@ Namespace ExtensionType.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' Focus moves to the first control of the content panel. This requires the panel to be
             ' a TableLayoutPanel with at least one control; otherwise the cast or the index fails.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -28,31 +28,31 @@ Namespace ExtensionType.List
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
 
-        Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelCollapseButton As Buttons.Button
+        Public Property FilterPanelExpandButton As Buttons.Button
 
 
-        Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Labels.Label
 
-        Public Property AppScreenID As Integer? = 4724 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4724
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
-        Public Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.GridTab
-        Public Property GridSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.GridSaveButton
-        Public Property GridCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.GridCancelButton
-        Public Property TaxAuthorityIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.TaxAuthorityIDFilterComboBox
-        Public Property TaxAuthorityIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TaxAuthorityIDFilterComboBox_Label
-        Public Property FilterProjectTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.FilterProjectTypeIDFilterComboBox
-        Public Property FilterProjectTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterProjectTypeIDFilterComboBox_Label
-        Public Property IsActiveFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsActiveFilterCheckBox
-        Public Property IsActiveFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.IsActiveFilterCheckBox_Label
-        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.Grid
+        Public Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab
+        Public Property GridSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property GridCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property TaxAuthorityIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property TaxAuthorityIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property FilterProjectTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property FilterProjectTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property IsActiveFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsActiveFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid
 
         ''' <summary>
         ''' These properties are Shared, so each new Fields instance replaces the column objects for

@@ -147,7 +147,7 @@ Namespace HelpText.Editor
 		''' This value comes from a property initialiser, so it is already set before the
 		''' constructor body runs.
 		''' </summary>
-		Public Property AppScreenID As Integer? = 5367 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 5367
 
 #End Region
 
@@ -169,14 +169,14 @@ Namespace HelpText.Editor
 
 #Region " Data Controls "
 
-        Public Property CaptionID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.CaptionID
-        Public Property ColumnFullName As String = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ColumnFullName
-        Public Property FileRefID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.FileRefID
+        Public Property CaptionID As Integer? = Nothing
+        Public Property ColumnFullName As String = Nothing
+        Public Property FileRefID As Integer? = Nothing
         ''' <summary>
         ''' This is a nullable Boolean, so Nothing means "not yet known" and is distinct from False.
         ''' </summary>
-        Public Property HasFileRefID As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.HasFileRefID
-        Public Property HelpTextID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.HelpTextID
+        Public Property HasFileRefID As Boolean? = Nothing
+        Public Property HelpTextID As Integer? = Nothing
 
         Public Property ColumnNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         Public Property ColumnNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox

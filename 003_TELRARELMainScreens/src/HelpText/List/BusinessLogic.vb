@@ -36,7 +36,7 @@ Namespace HelpText.List
           If e.KeyCode = Keys.F4 Then
             ' A width of 0 means the expanded filter panel is collapsed, so F4 points at the
             ' expand button. Otherwise it points at the collapse button.
-            If MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -176,7 +176,7 @@ Namespace HelpText.List
     Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves to the control after the first control of the content panel.
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

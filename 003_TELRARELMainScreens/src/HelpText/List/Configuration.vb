@@ -37,7 +37,7 @@ Namespace HelpText.List
 
     Friend ReadOnly Property Screen As Object
       Get
-        Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+        Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
       End Get
     End Property
 
@@ -193,7 +193,7 @@ Namespace HelpText.List
             If IsAbortAndClose Then Exit Sub
         End Select
 
-        ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+        ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
         SelectInitialControl()
 
@@ -285,13 +285,13 @@ Namespace HelpText.List
     Friend Sub SelectFirstFilter()
       ' The search starts after the collapse button, so focus lands on the first filter control
       ' that follows it.
-      DirectCast(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Windows.Forms.Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+      DirectCast(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Windows.Forms.Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
       With Fields
         Dim contentPanel As LayoutPanel
-        contentPanel = MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+        contentPanel = MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
         ' Does nothing when the content panel is not in the dock.
         If contentPanel Is Nothing Then Exit Sub
         contentPanel.Visible = isVisible

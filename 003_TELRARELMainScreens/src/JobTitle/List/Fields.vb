@@ -15,13 +15,13 @@ Public Class Fields
 
 #Region "Properties"
     ' Header
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     ''' <summary>
     ''' Its caption is fixed when this object is built and does not follow later changes to the
     ''' current user.
     ''' </summary>
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     ' Filters
     Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button

@@ -52,7 +52,7 @@ Namespace JobTitleGroup.List
 		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 4783 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4783
 
 		Private ReadOnly _cfg As Base.Configuration
 

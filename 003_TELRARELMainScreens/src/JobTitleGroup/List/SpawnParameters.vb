@@ -7,9 +7,9 @@ Namespace JobTitleGroup.List
 	Public Class SpawnParameters
 		Implements ISpawnParameters
 
-		Public Property HasSpawnCallValue As Boolean = False
+		Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
-		Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+		Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 	End Class
 

@@ -342,7 +342,7 @@ Namespace LegacyProject.Details
     ''' <summary>
     ''' The screen ID is declared nullable by IFields, but this class always gives it a value.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4742 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4742
 
     Public Property Tabs As TabStrip
     Public Property MainTab As Tab

@@ -56,7 +56,7 @@ Namespace LegacyProject.Details
       '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
       'Header
       '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-      mainSections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = mainFormSV.ApplicationColor, .ForeColor = mainFormSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+      mainSections(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = mainFormSV.ApplicationColor, .ForeColor = mainFormSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 
       ' ViewRows(n) refers to the nth row added to this column. Inserting or removing an
       ' AddViewRow call shifts every index after it.
@@ -83,7 +83,7 @@ Namespace LegacyProject.Details
       'Content
       '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
       mainSections.Add(New ViewSection)
-      mainSections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+      mainSections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
       ' The main panel is built and registered as the "Main" tab before the TabDock is placed in
       ' the content row. Initialise selects the tab by that same name.
       _cfg.Fields.Tabs.AddTabToTabDock("Main", GetMainPanel())
@@ -91,7 +91,7 @@ Namespace LegacyProject.Details
       mainSections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
       '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-      Return New LayoutPanel(mainSections) With {.Id = Constants.View.SCREEN_PANEL}
+      Return New LayoutPanel(mainSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 

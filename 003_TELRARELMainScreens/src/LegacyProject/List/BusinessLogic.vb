@@ -81,7 +81,7 @@ Namespace LegacyProject.List
 						
 					ElseIf e.KeyCode = System.Windows.Forms.Keys.F4 Then
 						'Toggle filter panel
-						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 							_cfg.Fields.FilterPanelExpandButton.Highlight()
 						Else
 							_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -216,7 +216,7 @@ Namespace LegacyProject.List
 			App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 			' Takes the first control of the content panel, which throws if the panel has none.
 			' Focus then moves to the control after it.
-			Dim label As Control = _cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls(0)
+			Dim label As Control = _cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0)
 			
 			_cfg.SelectNextControl(label, True)
 		End Sub

@@ -37,7 +37,7 @@ Namespace LegacyProject.List
 
         Friend ReadOnly Property Screen
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -223,7 +223,7 @@ Namespace LegacyProject.List
                 End Select
 
                 'If 'btnFilterOn_Click' is pressed then FilterPanel is in Expand state (Does not matter if Mid Screen Filters are dirty or clean)
-                ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 _businessLogic.RefreshState()
 
@@ -330,7 +330,7 @@ Namespace LegacyProject.List
         End Sub
 
         Friend Sub SelectFirstFilter()
-            Dim expandFilterPanel As LayoutPanel = ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL)
+            Dim expandFilterPanel As LayoutPanel = ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
             ' Starting from the collapse button and moving forward with wrap on, this focuses the
             ' first tab-stop control in the expanded filter panel.
             expandFilterPanel.SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)  'This effectively sets the focus to first available control in expanded Filter Panel .. :)
@@ -342,7 +342,7 @@ Namespace LegacyProject.List
         ''' </summary>
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Fields
-                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 If contentPanel IsNot Nothing Then
                     contentPanel.Visible = isVisible
                     'If filterButton is clicked, FilterPanel collapse button will be made available

@@ -34,9 +34,9 @@ Public Class Fields : Implements IFields
 
 #Region "HEADER PANEL"
 
-  Public Property HeaderPanelTitleLabel As Label
-  Public Property HeaderPanelSubTitleLabel As Label
-  Public Property HeaderPanelUserInfoLabel As Label
+  Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 #End Region
 

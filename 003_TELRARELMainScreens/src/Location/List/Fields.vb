@@ -258,35 +258,35 @@ Public Class Fields
 
     Public Overloads Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Overloads Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+    Public Overloads Property FilterPanelClearButton As Button
 
-    Public Overloads Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+    Public Overloads Property FilterPanelFilterButton As Button
 
-    Public Overloads Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+    Public Overloads Property FilterPanelExpandedFilterLabel As Label
 
-    Public Overloads Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+    Public Overloads Property FilterPanelCollapsedFilterLabel As Label
 
-    Public Overloads Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+    Public Overloads Property FilterPanelCollapseButton As Button
 
-    Public Overloads Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+    Public Overloads Property FilterPanelExpandButton As Button
 
-    Public Overloads Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Overloads Property Filter_ValidationLabel As Label
 
-    Public Overloads Property AppScreenID As Integer? = 4638 Implements IFields.AppScreenID
+    Public Overloads Property AppScreenID As Integer? = 4638
 
-    Public Overloads Property Tabs As TabStrip Implements IFields.Tabs
+    Public Overloads Property Tabs As TabStrip
 
-    Public Overloads Property GridTab As Tab Implements IFields.TabStrip_GridTab
+    Public Overloads Property GridTab As Tab
 
-    Public Overloads Property GridSaveButton As Button Implements IFields.GridSaveButton
+    Public Overloads Property GridSaveButton As Button
 
-    Public Overloads Property GridCancelButton As Button Implements IFields.GridCancelButton
+    Public Overloads Property GridCancelButton As Button
 
-    Public Overloads Property IsActiveFilterCheckBox As CheckBox Implements IFields.IsActiveFilterCheckBox
+    Public Overloads Property IsActiveFilterCheckBox As CheckBox
 
-    Public Overloads Property IsActiveFilterCheckBox_Label As Label Implements IFields.IsActiveFilterCheckBox_Label
+    Public Overloads Property IsActiveFilterCheckBox_Label As Label
 
-    Public Overloads Property Grid As Grid Implements IFields.Grid
+    Public Overloads Property Grid As Grid
 
 End Class
 End Namespace

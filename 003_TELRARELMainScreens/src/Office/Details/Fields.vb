@@ -27,45 +27,45 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4798 Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property AppScreenID As Integer? = 4798
+    Public Property Tabs As TabStrip
 
-    Public Property MainTab As Tab Implements IFields.MainTab
-    Public Property MainSaveButton As Controls.Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Controls.Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainTab As Tab
+    Public Property MainSaveButton As Controls.Buttons.Button
+    Public Property MainCancelButton As Controls.Buttons.Button
 
 
     ''' <summary>
     ''' Both start as Nothing, and this class never assigns them.
     ''' </summary>
-    Public Property IsEUST As Boolean? = Nothing Implements IFields.IsEUST
-    Public Property OfficeID As Integer? = Nothing Implements IFields.OfficeID
-    Public Property CurrencyIDComboBox_Label As Controls.Labels.Label Implements IFields.CurrencyIDComboBox_Label
-    Public Property CurrencyIDComboBox As ComboBoxes.ComboBox Implements IFields.CurrencyIDComboBox
-    Public Property EmailRemoteServerIDComboBox_Label As Controls.Labels.Label Implements IFields.EmailRemoteServerIDComboBox_Label
-    Public Property EmailRemoteServerIDComboBox As ComboBoxes.ComboBox Implements IFields.EmailRemoteServerIDComboBox
-    Public Property EmailSignatureTextBox_Label As Controls.Labels.Label Implements IFields.EmailSignatureTextBox_Label
-    Public Property EmailSignatureTextBox As NonMaskedTextBox Implements IFields.EmailSignatureTextBox
-    Public Property EngagementLetterAcceptanceTextTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterAcceptanceTextTextBox_Label
-    Public Property EngagementLetterAcceptanceTextTextBox As NonMaskedTextBox Implements IFields.EngagementLetterAcceptanceTextTextBox
-    Public Property EngagementLetterAcceptanceURLTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterAcceptanceURLTextBox_Label
-    Public Property EngagementLetterAcceptanceURLTextBox As NonMaskedTextBox Implements IFields.EngagementLetterAcceptanceURLTextBox
-    Public Property EngagementLetterInformationTextTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterInformationTextTextBox_Label
-    Public Property EngagementLetterInformationTextTextBox As NonMaskedTextBox Implements IFields.EngagementLetterInformationTextTextBox
-    Public Property EngagementLetterInformationURLTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterInformationURLTextBox_Label
-    Public Property EngagementLetterInformationURLTextBox As NonMaskedTextBox Implements IFields.EngagementLetterInformationURLTextBox
-    Public Property EngagementLetterTermsEmailTextTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterTermsEmailTextTextBox_Label
-    Public Property EngagementLetterTermsEmailTextTextBox As NonMaskedTextBox Implements IFields.EngagementLetterTermsEmailTextTextBox
-    Public Property EngagementLetterTermsInfoTextTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterTermsInfoTextTextBox_Label
-    Public Property EngagementLetterTermsInfoTextTextBox As NonMaskedTextBox Implements IFields.EngagementLetterTermsInfoTextTextBox
-    Public Property EngagementLetterTermsTextTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterTermsTextTextBox_Label
-    Public Property EngagementLetterTermsTextTextBox As NonMaskedTextBox Implements IFields.EngagementLetterTermsTextTextBox
-    Public Property EngagementLetterTermsURLTextBox_Label As Controls.Labels.Label Implements IFields.EngagementLetterTermsURLTextBox_Label
-    Public Property EngagementLetterTermsURLTextBox As NonMaskedTextBox Implements IFields.EngagementLetterTermsURLTextBox
-    Public Property OfficeNameTextBox_Label As Controls.Labels.Label Implements IFields.OfficeNameTextBox_Label
-    Public Property OfficeNameTextBox As NonMaskedTextBox Implements IFields.OfficeNameTextBox
-    Public Property PhoneNoTextBox_Label As Controls.Labels.Label Implements IFields.PhoneNoTextBox_Label
-    Public Property PhoneNoTextBox As NonMaskedTextBox Implements IFields.PhoneNoTextBox
+    Public Property IsEUST As Boolean? = Nothing
+    Public Property OfficeID As Integer? = Nothing
+    Public Property CurrencyIDComboBox_Label As Controls.Labels.Label
+    Public Property CurrencyIDComboBox As ComboBoxes.ComboBox
+    Public Property EmailRemoteServerIDComboBox_Label As Controls.Labels.Label
+    Public Property EmailRemoteServerIDComboBox As ComboBoxes.ComboBox
+    Public Property EmailSignatureTextBox_Label As Controls.Labels.Label
+    Public Property EmailSignatureTextBox As NonMaskedTextBox
+    Public Property EngagementLetterAcceptanceTextTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterAcceptanceTextTextBox As NonMaskedTextBox
+    Public Property EngagementLetterAcceptanceURLTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterAcceptanceURLTextBox As NonMaskedTextBox
+    Public Property EngagementLetterInformationTextTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterInformationTextTextBox As NonMaskedTextBox
+    Public Property EngagementLetterInformationURLTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterInformationURLTextBox As NonMaskedTextBox
+    Public Property EngagementLetterTermsEmailTextTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterTermsEmailTextTextBox As NonMaskedTextBox
+    Public Property EngagementLetterTermsInfoTextTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterTermsInfoTextTextBox As NonMaskedTextBox
+    Public Property EngagementLetterTermsTextTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterTermsTextTextBox As NonMaskedTextBox
+    Public Property EngagementLetterTermsURLTextBox_Label As Controls.Labels.Label
+    Public Property EngagementLetterTermsURLTextBox As NonMaskedTextBox
+    Public Property OfficeNameTextBox_Label As Controls.Labels.Label
+    Public Property OfficeNameTextBox As NonMaskedTextBox
+    Public Property PhoneNoTextBox_Label As Controls.Labels.Label
+    Public Property PhoneNoTextBox As NonMaskedTextBox
 
     Public Sub New(configuration As Configuration)
         _cfg = configuration

@@ -33,7 +33,7 @@ Public Class SpawnParameters
 #Region " INTERFACE - ISpawnParameters "
 
     Private _OfficeID As Integer?
-    Public Property OfficeID As Integer? Implements ISpawnParameters.OfficeID
+    Public Property OfficeID As Integer?
         Get
             Return _OfficeID
         End Get

@@ -27,9 +27,9 @@ Namespace Office.List
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As System.Nullable(Of Int32) = 4690 Implements IFields.AppScreenID
+		Public Property AppScreenID As System.Nullable(Of Int32) = 4690
 
-		Public Property Tabs As TabStrip Implements IFields.Tabs
+		Public Property Tabs As TabStrip
 
 #Region " Grid "
 		Public Property GridTab As Tab

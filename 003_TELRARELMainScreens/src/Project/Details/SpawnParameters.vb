@@ -4,8 +4,8 @@ Public Class SpawnParameters
     Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
 
     'spawn parameters
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _ProjectID As Integer? = Nothing
     Public Property ProjectID As Integer?

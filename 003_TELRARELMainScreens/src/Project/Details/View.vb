@@ -44,7 +44,7 @@ Namespace Project.Details
             ' means raising this value too.
             sections.Add(New ViewSection() With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 118})
             sections(0).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.HEADER_PANEL,
+                .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Windows.Forms.Padding(10, 10, 10, 10)
@@ -71,7 +71,7 @@ Namespace Project.Details
 
             sections.Add(New ViewSection)
             sections(1).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.CONTENT_PANEL
+                .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
                 })
 
             ' These keys are the strings later used to look tabs up, as Initialise does with
@@ -91,7 +91,7 @@ Namespace Project.Details
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
             Return New LayoutPanel(sections) With {
-                .Id = Constants.View.SCREEN_PANEL
+                .Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
             }
 
         End Function

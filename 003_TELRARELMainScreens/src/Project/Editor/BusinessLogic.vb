@@ -510,7 +510,7 @@ Namespace Project.Editor
 
 #Region "  Public Methods  "
 
-        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType,
+        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType,
                                                   Optional ByVal gridName As String = Nothing)
 
             With _cfg.Fields

@@ -288,56 +288,56 @@ Namespace Project.Editor
         ''' </summary>
         Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4662 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4662
 
-        Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Buttons.Button
 
-        Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Buttons.Button
 
-        Public Property LegacyProjectID As Integer? = Nothing Implements IFields.LegacyProjectID
+        Public Property LegacyProjectID As Integer? = Nothing
 
-        Public Property ProjectFullName As String = Nothing Implements IFields.ProjectFullName
+        Public Property ProjectFullName As String = Nothing
 
-        Public Property ProjectID As Integer? = Nothing Implements IFields.ProjectID
+        Public Property ProjectID As Integer? = Nothing
 
         ''' <summary>
         ''' As a nullable Boolean this has three states; Nothing is distinct from False.
         ''' </summary>
-        Public Property HasParentProject As Boolean? = Nothing Implements IFields.HasParentProject
+        Public Property HasParentProject As Boolean? = Nothing
 
-        Public Property CCHFormIDTextBox_Label As Label Implements IFields.CCHFormIDTextBox_Label
-        Public Property CCHFormIDTextBox As TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.CCHFormIDTextBox
-        Public Property ClientIDSelector_Label As Label Implements IFields.ClientIDSelector_Label
-        Public Property ClientIDSelector As TextBoxes.NonMaskedTextBox Implements IFields.ClientIDSelector
-        Public Property ClientIDSelector_Button As Buttons.Button Implements IFields.ClientIDSelector_Button
+        Public Property CCHFormIDTextBox_Label As Label
+        Public Property CCHFormIDTextBox As TextBoxes.MaskedNumericTextBox(Of Integer)
+        Public Property ClientIDSelector_Label As Label
+        Public Property ClientIDSelector As TextBoxes.NonMaskedTextBox
+        Public Property ClientIDSelector_Button As Buttons.Button
         ''' <summary>
         ''' Nothing means no client id is held, which is separate from what the selector box
         ''' displays.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-        Public Property FormQtyTextBox_Label As Label Implements IFields.FormQtyTextBox_Label
-        Public Property FormQtyTextBox As TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.FormQtyTextBox
-        Public Property IsUrgentCheckBox_Label As Label Implements IFields.IsUrgentCheckBox_Label
-        Public Property IsUrgentCheckBox As CheckBoxes.CheckBox Implements IFields.IsUrgentCheckBox
-        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
-        Public Property NotesTextBox As TextBoxes.NonMaskedTextBox Implements IFields.NotesTextBox
-        Public Property ProjectComplexityIDComboBox_Label As Label Implements IFields.ProjectComplexityIDComboBox_Label
-        Public Property ProjectComplexityIDComboBox As ComboBoxes.ComboBox Implements IFields.ProjectComplexityIDComboBox
-        Public Property ProjectComplexityNotesTextBox_Label As Label Implements IFields.ProjectComplexityNotesTextBox_Label
-        Public Property ProjectComplexityNotesTextBox As TextBoxes.NonMaskedTextBox Implements IFields.ProjectComplexityNotesTextBox
-        Public Property ProjectNameTextBox_Label As Label Implements IFields.ProjectNameTextBox_Label
-        Public Property ProjectNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.ProjectNameTextBox
-        Public Property ProjectTypeIDComboBox_Label As Label Implements IFields.ProjectTypeIDComboBox_Label
-        Public Property ProjectTypeIDComboBox As ComboBoxes.ComboBox Implements IFields.ProjectTypeIDComboBox
-        Public Property TaxYearFromComboBox_Label As Label Implements IFields.TaxYearFromComboBox_Label
-        Public Property TaxYearFromComboBox As ComboBoxes.ComboBox Implements IFields.TaxYearFromComboBox
-        Public Property TaxYearToComboBox_Label As Label Implements IFields.TaxYearToComboBox_Label
-        Public Property TaxYearToComboBox As ComboBoxes.ComboBox Implements IFields.TaxYearToComboBox
-        Public Property FilingMethodIDComboBox_Label As Label Implements IFields.FilingMethodIDComboBox_Label
-        Public Property FilingMethodIDComboBox As ComboBoxes.ComboBox Implements IFields.FilingMethodIDComboBox
-        Public Property OfficeNameTextBox_Label As Label Implements IFields.OfficeNameTextBox_Label
-        Public Property OfficeNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.OfficeNameTextBox
-        Public Property ParentProjectIDComboBox_Label As Label Implements IFields.ParentProjectIDComboBox_Label
-        Public Property ParentProjectIDComboBox As ComboBoxes.ComboBox Implements IFields.ParentProjectIDComboBox
+        Public Property ClientID As Integer? = Nothing
+        Public Property FormQtyTextBox_Label As Label
+        Public Property FormQtyTextBox As TextBoxes.MaskedNumericTextBox(Of Integer)
+        Public Property IsUrgentCheckBox_Label As Label
+        Public Property IsUrgentCheckBox As CheckBoxes.CheckBox
+        Public Property NotesTextBox_Label As Label
+        Public Property NotesTextBox As TextBoxes.NonMaskedTextBox
+        Public Property ProjectComplexityIDComboBox_Label As Label
+        Public Property ProjectComplexityIDComboBox As ComboBoxes.ComboBox
+        Public Property ProjectComplexityNotesTextBox_Label As Label
+        Public Property ProjectComplexityNotesTextBox As TextBoxes.NonMaskedTextBox
+        Public Property ProjectNameTextBox_Label As Label
+        Public Property ProjectNameTextBox As TextBoxes.NonMaskedTextBox
+        Public Property ProjectTypeIDComboBox_Label As Label
+        Public Property ProjectTypeIDComboBox As ComboBoxes.ComboBox
+        Public Property TaxYearFromComboBox_Label As Label
+        Public Property TaxYearFromComboBox As ComboBoxes.ComboBox
+        Public Property TaxYearToComboBox_Label As Label
+        Public Property TaxYearToComboBox As ComboBoxes.ComboBox
+        Public Property FilingMethodIDComboBox_Label As Label
+        Public Property FilingMethodIDComboBox As ComboBoxes.ComboBox
+        Public Property OfficeNameTextBox_Label As Label
+        Public Property OfficeNameTextBox As TextBoxes.NonMaskedTextBox
+        Public Property ParentProjectIDComboBox_Label As Label
+        Public Property ParentProjectIDComboBox As ComboBoxes.ComboBox
     End Class
 End Namespace

@@ -38,7 +38,7 @@ Public Class Configuration
     ''' </summary>
     Friend ReadOnly Property [Screen] As Object
         Get
-            Return Me.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+            Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 
@@ -291,7 +291,7 @@ Public Class Configuration
             End Select
 
 
-            Me.ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+            Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
             Me._businessLogic.RefreshState()
 
@@ -415,7 +415,7 @@ Public Class Configuration
     End Sub
 
     Friend Sub SelectFirstFilter()
-        With CType(Me.ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control)
+        With CType(Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control)
             ' The search starts after the collapse button, so the first tab stop that follows it
             ' in the expanded filter panel gets focus.
             .SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -429,7 +429,7 @@ Public Class Configuration
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
 
         With Me.Fields
-            Dim contentLayoutpanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+            Dim contentLayoutpanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
             If contentLayoutpanel IsNot Nothing Then
                 contentLayoutpanel.Visible = isVisible

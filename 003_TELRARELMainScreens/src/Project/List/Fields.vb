@@ -35,9 +35,9 @@ Namespace Project.List
 		Private ReadOnly _cfg As Configuration
 
 		' Header Panel Controls
-		Public Property HeaderPanelTitleLabel As Label
-		Public Property HeaderPanelSubTitleLabel As Label
-		Public Property HeaderPanelUserInfoLabel As Label
+		Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 		' Filter Panel Controls
 		Public Property FilterPanelClearButton As Button

@@ -185,7 +185,7 @@ Public Class SpawnParameters
     End Sub
 
     Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     ''' <summary>
     ''' Setting a value raises both flags. Setting Nothing stores Nothing but leaves the flags as

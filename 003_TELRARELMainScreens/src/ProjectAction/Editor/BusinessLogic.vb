@@ -176,7 +176,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.IsDirty = True
         ' Validity depends on the box, so permissions are refreshed before the state hides or
         ' shows the override controls.
-        Me.Main_RefreshControlPermissions(Constants.UserInteractionType.StateChanged)
+        Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.StateChanged)
         Me.RefreshState()
       End With
     Catch ex As Common.Structures.ScreenDataException
@@ -193,7 +193,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Me.Main_RefreshControlPermissions(Constants.UserInteractionType.StateChanged)
+        Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.StateChanged)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -209,7 +209,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Me.Main_RefreshControlPermissions(Constants.UserInteractionType.StateChanged)
+        Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.StateChanged)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -319,7 +319,7 @@ Public Class BusinessLogic
           .AssignToWorkflowStatusNameTextBox.Value = Nothing
         End If
         _cfg.DataBinder.IsDirty = True
-        Me.Main_RefreshControlPermissions(Constants.UserInteractionType.StateChanged)
+        Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.StateChanged)
         
         ' This runs after the role handler has already cleared the holder. A holder set here is
         ' therefore not wiped by the action change that led to it.
@@ -391,7 +391,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Me.Main_RefreshControlPermissions(Constants.UserInteractionType.StateChanged)
+        Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.StateChanged)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -411,7 +411,7 @@ Public Class BusinessLogic
   ''' Save becomes Change only when the data is dirty and valid, otherwise View. Cancel is always
   ''' usable, and its caption carries the "&amp;" Alt+C mnemonic only while there are changes.
   ''' </summary>
-  Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+  Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
     With _cfg.Fields
       Dim isDirty = _cfg.DataBinder.IsDirty
       Dim isValid As Boolean = True

@@ -126,47 +126,47 @@ Public Class Fields
     ''' This is the only ID given a value at construction. The record IDs below start as Nothing
     ''' until loaded.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4652 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4652
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
     ''' <summary>
     ''' Kept apart from AssignToTeamRoleID, so the earlier team role can still be compared with the
     ''' one now chosen.
     ''' </summary>
-    Public Property PrevAssignToTeamRoleID As Integer? = Nothing Implements IFields.PrevAssignToTeamRoleID
-    Public Property ProjectActionID As Integer? = Nothing Implements IFields.ProjectActionID
-    Public Property ProjectID As Integer? = Nothing Implements IFields.ProjectID
-    Public Property FrontloaderUID As Integer? = Nothing Implements IFields.FrontloaderUID
-    Public Property ProjectAndAffiliationFullName As String = Nothing Implements IFields.ProjectAndAffiliationFullName
-    Public Property WorkflowStatusID As Integer? = Nothing Implements IFields.WorkflowStatusID
-    Public Property WorkflowTypeID As Integer? = Nothing Implements IFields.WorkflowTypeID
-    Public Property AssignToTeamRoleID As Integer? = Nothing Implements IFields.AssignToTeamRoleID
+    Public Property PrevAssignToTeamRoleID As Integer? = Nothing
+    Public Property ProjectActionID As Integer? = Nothing
+    Public Property ProjectID As Integer? = Nothing
+    Public Property FrontloaderUID As Integer? = Nothing
+    Public Property ProjectAndAffiliationFullName As String = Nothing
+    Public Property WorkflowStatusID As Integer? = Nothing
+    Public Property WorkflowTypeID As Integer? = Nothing
+    Public Property AssignToTeamRoleID As Integer? = Nothing
     ''' <summary>
     ''' Nullable: Nothing means the state is not known, which is different from False.
     ''' </summary>
-    Public Property IsNotComplete As Boolean? = Nothing Implements IFields.IsNotComplete
-    Public Property IsOverrideAddedByCheckBox_Label As Label Implements IFields.IsOverrideAddedByCheckBox_Label
-    Public Property IsOverrideAddedByCheckBox As CheckBox Implements IFields.IsOverrideAddedByCheckBox
-    Public Property OverrideAddedByUIDComboBox_Label As Label Implements IFields.OverrideAddedByUIDComboBox_Label
-    Public Property OverrideAddedByUIDComboBox As ComboBox Implements IFields.OverrideAddedByUIDComboBox
-    Public Property OverrideAddedDateTimeDateTimePicker_Label As Label Implements IFields.OverrideAddedDateTimeDateTimePicker_Label
-    Public Property OverrideAddedDateTimeDateTimePicker As DateTimePicker Implements IFields.OverrideAddedDateTimeDateTimePicker
-    Public Property ProjectComplexityNameTextBox_Label As Label Implements IFields.ProjectComplexityNameTextBox_Label
-    Public Property ProjectComplexityNameTextBox As NonMaskedTextBox Implements IFields.ProjectComplexityNameTextBox
-    Public Property WorkflowActionIDComboBox_Label As Label Implements IFields.WorkflowActionIDComboBox_Label
-    Public Property WorkflowActionIDComboBox As ComboBox Implements IFields.WorkflowActionIDComboBox
-    Public Property WorkflowStatusNameTextBox_Label As Label Implements IFields.WorkflowStatusNameTextBox_Label
-    Public Property WorkflowStatusNameTextBox As NonMaskedTextBox Implements IFields.WorkflowStatusNameTextBox
-    Public Property WorkflowTypeNameTextBox_Label As Label Implements IFields.WorkflowTypeNameTextBox_Label
-    Public Property WorkflowTypeNameTextBox As NonMaskedTextBox Implements IFields.WorkflowTypeNameTextBox
-    Public Property AssignToTeamRoleNameTextBox_Label As Label Implements IFields.AssignToTeamRoleNameTextBox_Label
-    Public Property AssignToTeamRoleNameTextBox As NonMaskedTextBox Implements IFields.AssignToTeamRoleNameTextBox
-    Public Property AssignToUIDSelector_Label As Label Implements IFields.AssignToUIDSelector_Label
-    Public Property AssignToUIDSelector As NonMaskedTextBox Implements IFields.AssignToUIDSelector
-    Public Property AssignToUIDSelector_Button As Button Implements IFields.AssignToUIDSelector_Button
-    Public Property AssignToUID As Integer? = Nothing Implements IFields.AssignToUID
-    Public Property AssignToWorkflowStatusNameTextBox_Label As Label Implements IFields.AssignToWorkflowStatusNameTextBox_Label
-    Public Property AssignToWorkflowStatusNameTextBox As NonMaskedTextBox Implements IFields.AssignToWorkflowStatusNameTextBox
+    Public Property IsNotComplete As Boolean? = Nothing
+    Public Property IsOverrideAddedByCheckBox_Label As Label
+    Public Property IsOverrideAddedByCheckBox As CheckBox
+    Public Property OverrideAddedByUIDComboBox_Label As Label
+    Public Property OverrideAddedByUIDComboBox As ComboBox
+    Public Property OverrideAddedDateTimeDateTimePicker_Label As Label
+    Public Property OverrideAddedDateTimeDateTimePicker As DateTimePicker
+    Public Property ProjectComplexityNameTextBox_Label As Label
+    Public Property ProjectComplexityNameTextBox As NonMaskedTextBox
+    Public Property WorkflowActionIDComboBox_Label As Label
+    Public Property WorkflowActionIDComboBox As ComboBox
+    Public Property WorkflowStatusNameTextBox_Label As Label
+    Public Property WorkflowStatusNameTextBox As NonMaskedTextBox
+    Public Property WorkflowTypeNameTextBox_Label As Label
+    Public Property WorkflowTypeNameTextBox As NonMaskedTextBox
+    Public Property AssignToTeamRoleNameTextBox_Label As Label
+    Public Property AssignToTeamRoleNameTextBox As NonMaskedTextBox
+    Public Property AssignToUIDSelector_Label As Label
+    Public Property AssignToUIDSelector As NonMaskedTextBox
+    Public Property AssignToUIDSelector_Button As Button
+    Public Property AssignToUID As Integer? = Nothing
+    Public Property AssignToWorkflowStatusNameTextBox_Label As Label
+    Public Property AssignToWorkflowStatusNameTextBox As NonMaskedTextBox
 
 End Class
 End Namespace

@@ -13,7 +13,7 @@ Namespace ProjectAction.Editor
         Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         ' Primary key data
-        Public Property ProjectID As Integer? Implements ISpawnParameters.PrimaryKeyValue
+        Public Property ProjectID As Integer?
             Set(value As Integer?)
                 _ProjectID = value
                 ' Setting Nothing leaves HasSpawnCallValue unchanged, so once a project ID is

@@ -23,21 +23,21 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property GridTab As Tab Implements IFields.GridTab
-    Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-    Public Property GridCancelButton As Button Implements IFields.GridCancelButton
-    Public Property ProjectComplexityTypeIDFilterComboBox As ComboBox Implements IFields.ProjectComplexityTypeIDFilterComboBox
-    Public Property ProjectComplexityTypeIDFilterComboBox_Label As Label Implements IFields.ProjectComplexityTypeIDFilterComboBox_Label
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
+    Public Property AppScreenID As Integer?
+    Public Property Tabs As TabStrip
+    Public Property GridTab As Tab
+    Public Property GridSaveButton As Button
+    Public Property GridCancelButton As Button
+    Public Property ProjectComplexityTypeIDFilterComboBox As ComboBox
+    Public Property ProjectComplexityTypeIDFilterComboBox_Label As Label
+    Public Property Grid As Grid
 
     ''' <summary>
     ''' Everything is built in the constructor, so each new instance gets fresh controls. The shared

@@ -160,7 +160,7 @@ Namespace ProjectEfficiency.Details
             Case e.KeyCode = Keys.F4
               ' A zero column width is taken as the filter panel being collapsed, so the expand
               ' button is highlighted. Any other width highlights the collapse button.
-              Dim columnWidth As Single = App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width
+              Dim columnWidth As Single = App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width
               If columnWidth = 0 Then
                 _cfg.Fields.FilterPanelExpandButton.Highlight()
               Else
@@ -548,7 +548,7 @@ Namespace ProjectEfficiency.Details
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves from the content panel's first control. Controls(0) throws
       ' ArgumentOutOfRangeException if that panel has no controls.
-      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls(0), True)
+      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As System.Object, e As System.EventArgs)

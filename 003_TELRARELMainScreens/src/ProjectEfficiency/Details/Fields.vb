@@ -60,7 +60,7 @@ Namespace ProjectEfficiency.Details
         ' _____________________ FILTER PANEL ______________________________
 
         Private _FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelClearButton
             End Get
@@ -70,7 +70,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelFilterButton
             End Get
@@ -80,7 +80,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _FilterPanelExpandedFilterLabel As Label
-        Public Property FilterPanelExpandedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Label
             Get
                 Return _FilterPanelExpandedFilterLabel
             End Get
@@ -90,7 +90,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _FilterPanelCollapsedFilterLabel As Label
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Label
             Get
                 Return _FilterPanelCollapsedFilterLabel
             End Get
@@ -104,7 +104,7 @@ Namespace ProjectEfficiency.Details
         ''' labels above. This class does not switch their visibility or keep the pairs in step.
         ''' </summary>
         Private _FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelCollapseButton
             End Get
@@ -114,7 +114,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelExpandButton
             End Get
@@ -124,7 +124,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _Filter_ValidationLabel As Label
-        Public Property Filter_ValidationLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Label
             Get
                 Return _Filter_ValidationLabel
             End Get
@@ -158,7 +158,7 @@ Namespace ProjectEfficiency.Details
         ''' that a Tab stored in this class is one of the items of this TabStrip.
         ''' </summary>
         Private _Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
-        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
             Get
                 Return _Tabs
             End Get
@@ -174,7 +174,7 @@ Namespace ProjectEfficiency.Details
         ''' and filters in this class.
         ''' </summary>
         Private _ProjectEfficiency_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property ProjectEfficiency_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByTeamMemberTab
+        Public Property ProjectEfficiency_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return _ProjectEfficiency_ByTeamMemberTab
             End Get
@@ -184,7 +184,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClientTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property ProjectEfficiency_ByClientTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClientTab
+        Public Property ProjectEfficiency_ByClientTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return _ProjectEfficiency_ByClientTab
             End Get
@@ -194,7 +194,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByProjectTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property ProjectEfficiency_ByProjectTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByProjectTab
+        Public Property ProjectEfficiency_ByProjectTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return _ProjectEfficiency_ByProjectTab
             End Get
@@ -204,7 +204,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiencyTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property ProjectEfficiencyTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiencyTab
+        Public Property ProjectEfficiencyTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return _ProjectEfficiencyTab
             End Get
@@ -223,7 +223,7 @@ Namespace ProjectEfficiency.Details
         ''' them when the selected tab changes.
         ''' </summary>
         Private _ExportProjectEfficiency_ByTeamMemberButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProjectEfficiency_ByTeamMemberButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProjectEfficiency_ByTeamMemberButton
+        Public Property ExportProjectEfficiency_ByTeamMemberButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportProjectEfficiency_ByTeamMemberButton
             End Get
@@ -233,7 +233,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ExportProjectEfficiency_ByClientButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProjectEfficiency_ByClientButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProjectEfficiency_ByClientButton
+        Public Property ExportProjectEfficiency_ByClientButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportProjectEfficiency_ByClientButton
             End Get
@@ -243,7 +243,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ExportProjectEfficiency_ByProjectButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProjectEfficiency_ByProjectButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProjectEfficiency_ByProjectButton
+        Public Property ExportProjectEfficiency_ByProjectButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportProjectEfficiency_ByProjectButton
             End Get
@@ -253,7 +253,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ExportProjectEfficiencyButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProjectEfficiencyButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProjectEfficiencyButton
+        Public Property ExportProjectEfficiencyButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportProjectEfficiencyButton
             End Get
@@ -271,7 +271,7 @@ Namespace ProjectEfficiency.Details
         ''' two dates is left to the code that reads them.
         ''' </summary>
         Private _DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
-        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DateFromFilterDatePicker
+        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return _DateFromFilterDatePicker
             End Get
@@ -281,7 +281,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DateFromFilterDatePicker_Label
+        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _DateFromFilterDatePicker_Label
             End Get
@@ -291,7 +291,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
-        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DateToFilterDatePicker
+        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return _DateToFilterDatePicker
             End Get
@@ -301,7 +301,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DateToFilterDatePicker_Label
+        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _DateToFilterDatePicker_Label
             End Get
@@ -316,7 +316,7 @@ Namespace ProjectEfficiency.Details
         ''' makes them exclusive.
         ''' </summary>
         Private _IsCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
-        Public Property IsCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements RalnoRo.WinForms.Interfaces.IFields.IsCompleteFilterCheckBox
+        Public Property IsCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
             Get
                 Return _IsCompleteFilterCheckBox
             End Get
@@ -325,7 +325,7 @@ Namespace ProjectEfficiency.Details
             End Set
         End Property
         Private _IsCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property IsCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.IsCompleteFilterCheckBox_Label
+        Public Property IsCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _IsCompleteFilterCheckBox_Label
             End Get
@@ -335,7 +335,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _IsNotCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
-        Public Property IsNotCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements RalnoRo.WinForms.Interfaces.IFields.IsNotCompleteFilterCheckBox
+        Public Property IsNotCompleteFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
             Get
                 Return _IsNotCompleteFilterCheckBox
             End Get
@@ -344,7 +344,7 @@ Namespace ProjectEfficiency.Details
             End Set
         End Property
         Private _IsNotCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property IsNotCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.IsNotCompleteFilterCheckBox_Label
+        Public Property IsNotCompleteFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _IsNotCompleteFilterCheckBox_Label
             End Get
@@ -358,7 +358,7 @@ Namespace ProjectEfficiency.Details
         ''' assigned separately, so one can be set while the other is still Nothing.
         ''' </summary>
         Private _TeamMemberUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property TeamMemberUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.TeamMemberUIDFilterComboBox
+        Public Property TeamMemberUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _TeamMemberUIDFilterComboBox
             End Get
@@ -368,7 +368,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _TeamMemberUIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property TeamMemberUIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.TeamMemberUIDFilterComboBox_Label
+        Public Property TeamMemberUIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _TeamMemberUIDFilterComboBox_Label
             End Get
@@ -378,7 +378,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _LocationIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property LocationIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.LocationIDFilterComboBox
+        Public Property LocationIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _LocationIDFilterComboBox
             End Get
@@ -388,7 +388,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _LocationIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property LocationIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.LocationIDFilterComboBox_Label
+        Public Property LocationIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _LocationIDFilterComboBox_Label
             End Get
@@ -403,7 +403,7 @@ Namespace ProjectEfficiency.Details
         ''' label property. Setting or filling one has no effect on the other here.
         ''' </summary>
         Private _OfficeID_ServiceLineIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property OfficeID_ServiceLineIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.OfficeID_ServiceLineIDFilterComboBox
+        Public Property OfficeID_ServiceLineIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _OfficeID_ServiceLineIDFilterComboBox
             End Get
@@ -413,7 +413,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _OfficeID_ServiceLineIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property OfficeID_ServiceLineIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.OfficeID_ServiceLineIDFilterComboBox_Label
+        Public Property OfficeID_ServiceLineIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _OfficeID_ServiceLineIDFilterComboBox_Label
             End Get
@@ -423,7 +423,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.OfficeIDFilterComboBox
+        Public Property OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _OfficeIDFilterComboBox
             End Get
@@ -433,7 +433,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.OfficeIDFilterComboBox_Label
+        Public Property OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _OfficeIDFilterComboBox_Label
             End Get
@@ -444,7 +444,7 @@ Namespace ProjectEfficiency.Details
 
 
         Private _IsTeamMemberActiveFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
-        Public Property IsTeamMemberActiveFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements RalnoRo.WinForms.Interfaces.IFields.IsTeamMemberActiveFilterCheckBox
+        Public Property IsTeamMemberActiveFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
             Get
                 Return _IsTeamMemberActiveFilterCheckBox
             End Get
@@ -454,7 +454,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _IsTeamMemberActiveFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property IsTeamMemberActiveFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.IsTeamMemberActiveFilterCheckBox_Label
+        Public Property IsTeamMemberActiveFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _IsTeamMemberActiveFilterCheckBox_Label
             End Get
@@ -477,7 +477,7 @@ Namespace ProjectEfficiency.Details
         ''' with the other unless the same control is assigned to both.
         ''' </summary>
         Private _ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox
+        Public Property ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox
             End Get
@@ -487,7 +487,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByTeamMember_JobTitleGroupIDFilterComboBox_Label
             End Get
@@ -497,7 +497,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox
+        Public Property ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox
             End Get
@@ -507,7 +507,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByTeamMember_ParentUserGroupIDFilterComboBox_Label
             End Get
@@ -525,7 +525,7 @@ Namespace ProjectEfficiency.Details
         ''' filter property, and nothing here copies a selection between them.
         ''' </summary>
         Private _ProjectEfficiency_ByClient_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByClient_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_ClientIDFilterComboBox
+        Public Property ProjectEfficiency_ByClient_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByClient_ClientIDFilterComboBox
             End Get
@@ -535,7 +535,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClient_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByClient_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_ClientIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByClient_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByClient_ClientIDFilterComboBox_Label
             End Get
@@ -545,7 +545,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox
+        Public Property ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox
             End Get
@@ -555,7 +555,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByClient_JobTitleGroupIDFilterComboBox_Label
             End Get
@@ -565,7 +565,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox
+        Public Property ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox
             End Get
@@ -575,7 +575,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByClient_ParentUserGroupIDFilterComboBox_Label
             End Get
@@ -593,7 +593,7 @@ Namespace ProjectEfficiency.Details
         ''' class narrows the project list to the chosen client.
         ''' </summary>
         Private _ProjectEfficiency_ByProject_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByProject_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByProject_ClientIDFilterComboBox
+        Public Property ProjectEfficiency_ByProject_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByProject_ClientIDFilterComboBox
             End Get
@@ -603,7 +603,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByProject_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property ProjectEfficiency_ByProject_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByProject_ClientIDFilterComboBox_Label
+        Public Property ProjectEfficiency_ByProject_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _ProjectEfficiency_ByProject_ClientIDFilterComboBox_Label
             End Get
@@ -613,7 +613,7 @@ Namespace ProjectEfficiency.Details
         End Property
 
         Private _ProjectEfficiency_ByProject_ProjectIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property ProjectEfficiency_ByProject_ProjectIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ProjectEfficiency_ByProject_ProjectIDFilterComboBox
+        Public Property ProjectEfficiency_ByProject_ProjectIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return _ProjectEfficiency_ByProject_ProjectIDFilterComboBox
             End Get

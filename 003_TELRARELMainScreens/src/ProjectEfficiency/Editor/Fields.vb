@@ -20,9 +20,9 @@ Public Class Fields
 	Public Property HeaderPanelTitleLabel() As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 	Public Property HeaderPanelSubTitleLabel() As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 	Public Property HeaderPanelUserInfoLabel() As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-	Public Property AppScreenID() As Integer? = 5429 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-	Public Property MainSaveButton() As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-	Public Property MainCancelButton() As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+	Public Property AppScreenID() As Integer? = 5429
+	Public Property MainSaveButton() As Button
+	Public Property MainCancelButton() As Button
 	''' <summary>
 	''' Nothing means no record is loaded; it is set from SpawnParameters on the first load and from
 	''' the save result.

@@ -110,7 +110,7 @@ Namespace ProjectPrice.List
 					ElseIf e.KeyCode = Keys.F4 Then
 						' A filter column width of 0 means the panel is collapsed, so F4
 						' highlights the expand button; otherwise it highlights collapse.
-						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 							_cfg.Fields.FilterPanelExpandButton.Highlight()
 						Else
 							_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -262,7 +262,7 @@ Namespace ProjectPrice.List
 
 		Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 			App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-			_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+			_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 		End Sub
 
 		Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -31,13 +31,13 @@ Public Class Fields
   Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 #End Region
 #Region "Filter Panel"
-  Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-  Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-  Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-  Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-  Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-  Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-  Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+  Public Property FilterPanelClearButton As Button
+  Public Property FilterPanelFilterButton As Button
+  Public Property FilterPanelExpandedFilterLabel As Label
+  Public Property FilterPanelCollapsedFilterLabel As Label
+  Public Property FilterPanelCollapseButton As Button
+  Public Property FilterPanelExpandButton As Button
+  Public Property Filter_ValidationLabel As Label
 #End Region
 
   ''' <summary>
@@ -46,11 +46,11 @@ Public Class Fields
   ''' </summary>
   Public Property AppScreenID() As Integer? = 4785
 
-  Public Property Tabs() As TabStrip Implements IFields.Tabs
-  Public Property GridTab() As Tab Implements IFields.GridTab
-  Public Property GridSaveButton() As Button Implements IFields.GridSaveButton
-  Public Property GridCancelButton() As Button Implements IFields.GridCancelButton
-  Public Property ExportReportButton() As Button Implements IFields.ExportReportButton
+  Public Property Tabs() As TabStrip
+  Public Property GridTab() As Tab
+  Public Property GridSaveButton() As Button
+  Public Property GridCancelButton() As Button
+  Public Property ExportReportButton() As Button
   Public Property CalendarYearFilterComboBox() As ComboBox
   Public Property CalendarYearFilterComboBox_Label() As Label
   Public Property ProjectTypeIDFilterComboBox() As ComboBox

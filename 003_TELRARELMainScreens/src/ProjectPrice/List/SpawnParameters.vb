@@ -8,6 +8,6 @@ Namespace ProjectPrice.List
         ''' <summary>
         ''' Not part of ISpawnParameters, so callers need this concrete class to read it.
         ''' </summary>
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
     End Class
 End Namespace

@@ -28,11 +28,11 @@ Public Class Fields
 
 #Region " Header Fields "
 
-  Public Property HeaderPanelTitleLabel As Labels.Label
+  Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-  Public Property HeaderPanelSubTitleLabel As Labels.Label
+  Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
-  Public Property HeaderPanelUserInfoLabel As Labels.Label
+  Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
   Public Property FilterPanelClearButton As Buttons.Button
 

@@ -102,7 +102,7 @@ Namespace ProjectQuality_AssessorPerformance.Details
                     If e.KeyCode = Keys.F4 Then
                         ' A zero-width expanded filter column means the panel is collapsed. F4
                         ' therefore toggles by highlighting whichever button applies.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -313,7 +313,7 @@ Namespace ProjectQuality_AssessorPerformance.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             'Focus will be retained if clicking on the collapse button;
             'In order to enable keyboard navigation, override the reset of focus here
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), Control), True)
+            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), Control), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -53,79 +53,58 @@ Namespace ProjectQuality_AssessorPerformance.Details
     Public Property HeaderPanelUserInfoLabel As Label _
       Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property FilterPanelClearButton As Button _
-      Implements IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton As Button
 
-    Public Property FilterPanelFilterButton As Button _
-      Implements IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton As Button
 
-    Public Property FilterPanelExpandedFilterLabel As Label _
-      Implements IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel As Label
 
-    Public Property FilterPanelCollapsedFilterLabel As Label _
-      Implements IFields.FilterPanelCollapsedFilterLabel
+    Public Property FilterPanelCollapsedFilterLabel As Label
 
-    Public Property FilterPanelCollapseButton As Button _
-      Implements IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapseButton As Button
 
-    Public Property FilterPanelExpandButton As Button _
-      Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelExpandButton As Button
 
-    Public Property Filter_ValidationLabel As Label _
-      Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Label
 
 
     ''' <summary>
     ''' Nullable, but it starts with a fixed value, so it is Nothing only if a caller sets it so.
     ''' </summary>
     Public Property AppScreenID As Integer? _
-      = 5352 _
-      Implements IFields.AppScreenID
+      = 5352
 
 
     'Tabs
-    Public Property Tabs As TabStrip _
-      Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
-    Public Overloads Property ProjectQuality_ByAssessorTab As Tab _
-      Implements IFields.ProjectQuality_ByAssessorTab
+    Public Overloads Property ProjectQuality_ByAssessorTab As Tab
 
-    Public Overloads Property ProjectQuality_ReportTab As Tab _
-      Implements IFields.ProjectQuality_ReportTab
+    Public Overloads Property ProjectQuality_ReportTab As Tab
 
     'Export Buttons
-    Public Property ExportProjectQuality_ByAssessorButton As Button _
-      Implements IFields.ExportProjectQuality_ByAssessorButton
-    Public Property ExportProjectQuality_AssessorBreakdownButton As Button _
-      Implements IFields.ExportProjectQuality_AssessorBreakdownButton
+    Public Property ExportProjectQuality_ByAssessorButton As Button
+    Public Property ExportProjectQuality_AssessorBreakdownButton As Button
 
     'Date From
-    Public Property DateFromFilterDatePicker As DatePicker _
-      Implements IFields.DateFromFilterDatePicker
+    Public Property DateFromFilterDatePicker As DatePicker
 
-    Public Property DateFromFilterDatePicker_Label As Label _
-      Implements IFields.DateFromFilterDatePicker_Label
+    Public Property DateFromFilterDatePicker_Label As Label
 
     'Date To
-    Public Property DateToFilterDatePicker As DatePicker _
-      Implements IFields.DateToFilterDatePicker
+    Public Property DateToFilterDatePicker As DatePicker
 
-    Public Property DateToFilterDatePicker_Label As Label _
-      Implements IFields.DateToFilterDatePicker_Label
+    Public Property DateToFilterDatePicker_Label As Label
 
     'Assessor
-    Public Property ProjectQuality_Report_CompletedByUIDFilterComboBox As ComboBox _
-      Implements IFields.ProjectQuality_Report_CompletedByUIDFilterComboBox
+    Public Property ProjectQuality_Report_CompletedByUIDFilterComboBox As ComboBox
 
-    Public Property ProjectQuality_Report_CompletedByUIDFilterComboBox_Label As Label _
-      Implements IFields.ProjectQuality_Report_CompletedByUIDFilterComboBox_Label
+    Public Property ProjectQuality_Report_CompletedByUIDFilterComboBox_Label As Label
 
     'Grids
-    Public Overloads Property ProjectQuality_ByAssessorGrid As Grid _
-      Implements IFields.ProjectQuality_ByAssessorGrid
+    Public Overloads Property ProjectQuality_ByAssessorGrid As Grid
 
-    Public Overloads Property ProjectQuality_ReportGrid As Grid _
-      Implements IFields.ProjectQuality_ReportGrid
+    Public Overloads Property ProjectQuality_ReportGrid As Grid
 
 
 #End Region

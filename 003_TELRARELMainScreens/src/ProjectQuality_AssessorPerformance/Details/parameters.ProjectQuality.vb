@@ -18,8 +18,8 @@ Public Class SpawnParameters
         _ProjectQuality_Report_CompletedByUID = Nothing
     End Sub
 
-    Public Property HasSpawnCallValue() As Boolean
-    Public Property HasVisibleFilterSpawnCallValue() As Boolean
+    Public Property HasSpawnCallValue() As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue() As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _DateFrom As Date?
     Public Property DateFrom() As Date?

@@ -107,7 +107,7 @@ Public Class BusinessLogic
         Else If e.KeyCode = Keys.F4 Then
           ' A zero-width expanded filter column means the panel is collapsed, so F4 highlights
           ' Expand. Otherwise it highlights Collapse.
-          If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+          If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -380,7 +380,7 @@ Public Class BusinessLogic
     RalnoRo.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
     ' Focus moves to the first control of the content panel, because the filter panel it may have
     ' held is now hidden.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
   End Sub
 
   Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -26,13 +26,13 @@ Namespace ProjectQuality_TeamMemberPerformance.Details
 
         '*************************************** Start Header Panel Controls Declaration ********************************************
         <Category("Header")>
-        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
         <Category("Header")>
-        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
         <Category("Header")>
-        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         '*************************************** End Header Panel Controls Declaration ********************************************
 
         '*************************************** Start Filter Panel Controls Declaration ********************************************
@@ -59,12 +59,12 @@ Namespace ProjectQuality_TeamMemberPerformance.Details
         '*************************************** End Filter Panel Controls Declaration ********************************************
 
         '*************************************** Start Screen Level Controls Declaration ********************************************
-        Public Property AppScreenID As Integer? = 5047 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 5047
         '*************************************** End Screen Level Controls Declaration ********************************************
 
         '*************************************** Start Workspace Panel Controls Declaration ********************************************
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
         Public Property ProjectQuality_ByTeamMemberTab As Tab
 

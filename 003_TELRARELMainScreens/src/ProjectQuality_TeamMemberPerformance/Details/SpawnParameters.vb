@@ -13,7 +13,7 @@ Public Class SpawnParameters
     Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
     Property HasVisibleFilterSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
-    Public Property DateFrom As Date? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.DateFrom
+    Public Property DateFrom As Date?
         Set(value As Date?)
             _DateFrom = value
             If value.HasValue Then HasSpawnCallValue = True
@@ -25,7 +25,7 @@ Public Class SpawnParameters
     End Property
     Private _DateFrom As Date?
 
-    Public Property DateTo As Date? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.DateTo
+    Public Property DateTo As Date?
         Set(value As Date?)
             _DateTo = value
             If value.HasValue Then HasSpawnCallValue = True
@@ -76,7 +76,7 @@ Public Class SpawnParameters
     End Property
     Private _IsProjectQuality_ReportTab As Boolean? = False
 
-    Public Property JobTitleGroupID As Integer? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.JobTitleGroupID
+    Public Property JobTitleGroupID As Integer?
         Set(value As Integer?)
             _JobTitleGroupID = value
             If value.HasValue Then HasSpawnCallValue = True
@@ -88,7 +88,7 @@ Public Class SpawnParameters
     End Property
     Private _JobTitleGroupID As Integer?
 
-    Public Property LocationID As Integer? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.LocationID
+    Public Property LocationID As Integer?
         Set(value As Integer?)
             _LocationID = value
             If value.HasValue Then HasSpawnCallValue = True
@@ -100,7 +100,7 @@ Public Class SpawnParameters
     End Property
     Private _LocationID As Integer?
 
-    Public Property ParentUserGroupID As Integer? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.ParentUserGroupID
+    Public Property ParentUserGroupID As Integer?
         Set(value As Integer?)
             _ParentUserGroupID = value
             If value.HasValue Then HasSpawnCallValue = True
@@ -127,7 +127,7 @@ Public Class SpawnParameters
     End Property
     Private _ProjectQuality_Report_TeamRoleID As Integer?
 
-    Public Property TeamMemberUID As Integer? Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.TeamMemberUID
+    Public Property TeamMemberUID As Integer?
         Set(value As Integer?)
             _TeamMemberUID = value
             If value.HasValue Then HasSpawnCallValue = True

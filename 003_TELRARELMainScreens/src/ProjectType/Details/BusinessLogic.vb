@@ -113,14 +113,14 @@ Namespace ProjectType.Details
                 ' without revalidating each one.
                 row.Value(Fields.ProjectTypeEfficiencyGrid_Columns.COLUMN_ISVALID) = ProjectTypeEfficiencyGrid_RowIsValid(row)
             End If
-            Main_RefreshControlPermissions(Constants.UserInteractionType.GridKeyDown, _cfg.Fields.ProjectTypeEfficiencyGrid.Name)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.GridKeyDown, _cfg.Fields.ProjectTypeEfficiencyGrid.Name)
         End Sub
 
         Public Sub ProjectTypeExtensionTypeGrid_GridChanged(ByVal sender As Object, ByVal row As GridRow)
             If Not row Is Nothing Then
                 row.Value(Fields.ProjectTypeExtensionTypeGrid_Columns.COLUMN_ISVALID) = ProjectTypeExtensionTypeGrid_RowIsValid(row)
             End If
-            Main_RefreshControlPermissions(Constants.UserInteractionType.GridKeyDown, _cfg.Fields.ProjectTypeExtensionTypeGrid.Name)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.GridKeyDown, _cfg.Fields.ProjectTypeExtensionTypeGrid.Name)
         End Sub
 
         Public Sub ProjectTypeEfficiencyGrid_CellEditorInitialised(sender As Object, column As GridColumn, row As GridRow)
@@ -252,7 +252,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -269,7 +269,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -286,7 +286,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -303,7 +303,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -320,7 +320,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -337,7 +337,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -354,7 +354,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -371,7 +371,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -388,7 +388,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -405,7 +405,7 @@ Namespace ProjectType.Details
             Try
                 With _cfg
                     .DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ControlValueChanged, Nothing)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged, Nothing)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -422,7 +422,7 @@ Namespace ProjectType.Details
         ''' The combined dirty state is the form binder or either grid. Validity requires the main
         ''' fields and both grids to pass.
         ''' </summary>
-        Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+        Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
             With _cfg.Fields
                 Dim isDirty As Boolean = _cfg.DataBinder.IsDirty
                 If _cfg.Fields.ProjectTypeEfficiencyGrid.IsDirty Then isDirty = True
@@ -469,7 +469,7 @@ Namespace ProjectType.Details
                     ' locks the other grid and every main field but leaves the edited grid usable.
                     ' A field edit locks only the two grids. A button click, as from Cancel,
                     ' applies the lock to everything.
-                    If userInteractionType = Constants.UserInteractionType.GridKeyDown Then
+                    If userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.GridKeyDown Then
                         Main_SetScreenGridModalPermissionType(gridName, nonActivePermissionType)
                         .DefaultDueDayTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .DefaultDueMonthIDComboBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
@@ -481,10 +481,10 @@ Namespace ProjectType.Details
                         .ProjectTypeCodeTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .ProjectTypeNameTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .TaxAuthorityIDComboBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
-                    ElseIf userInteractionType = Constants.UserInteractionType.ControlValueChanged Then
+                    ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged Then
                         .ProjectTypeEfficiencyGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .ProjectTypeExtensionTypeGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
-                    ElseIf userInteractionType = Constants.UserInteractionType.ButtonClick Then
+                    ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ButtonClick Then
                         .ProjectTypeEfficiencyGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .ProjectTypeExtensionTypeGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .DefaultDueDayTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
@@ -715,7 +715,7 @@ Namespace ProjectType.Details
             With _cfg.Fields
                 If Not .ProjectTypeID.HasValue Then
                     _cfg.DataBinder.IsDirty = False
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.ButtonClick)
+                    Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ButtonClick)
                     MainForm.CloseScreen(_cfg)
                 Else
                     .ProjectTypeEfficiencyGrid.ResetCounts()

@@ -90,16 +90,16 @@ Namespace ProjectType.Details
 
 #Region "Layout Tabs"
 
-        Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
-        Public Property MainTab As Tab Implements Interfaces.IFields.MainTab
+        Public Property Tabs As TabStrip
+        Public Property MainTab As Tab
 
 #End Region
 
 #Region "Bottom Bar Controls"
 
-        Public Property MainSaveButton As Controls.Buttons.Button Implements Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As Controls.Buttons.Button Implements Interfaces.IFields.MainCancelButton
-        Public Property DeleteButton As Controls.Buttons.Button Implements Interfaces.IFields.DeleteButton
+        Public Property MainSaveButton As Controls.Buttons.Button
+        Public Property MainCancelButton As Controls.Buttons.Button
+        Public Property DeleteButton As Controls.Buttons.Button
 
 #End Region
 

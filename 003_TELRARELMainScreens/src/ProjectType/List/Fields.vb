@@ -125,15 +125,15 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
-    Public Property AppScreenID As Integer? = 4641 Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property FilterPanelClearButton As Buttons.Button
+    Public Property FilterPanelFilterButton As Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapseButton As Buttons.Button
+    Public Property FilterPanelExpandButton As Buttons.Button
+    Public Property Filter_ValidationLabel As Labels.Label
+    Public Property AppScreenID As Integer? = 4641
+    Public Property Tabs As TabStrip
 
     Public Property GridTab As Tab
     Public Property AddProjectTypeButton As Buttons.Button
@@ -145,7 +145,7 @@ Public Class Fields
     Public Property IsActiveFilterCheckBox As CheckBoxes.CheckBox
     Public Property IsActiveFilterCheckBox_Label As Labels.Label
 
-    Public Property Grid As Grids.Grid Implements IFields.Grid
+    Public Property Grid As Grids.Grid
     ''' <summary>
     ''' The column properties are Shared, so there is one set for all instances of Fields, and
     ''' building a second screen replaces the columns of the first. They stay Nothing until a Fields

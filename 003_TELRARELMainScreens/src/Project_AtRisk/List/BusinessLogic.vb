@@ -36,7 +36,7 @@ Namespace Project_AtRisk.List
                         ' A filter column width of 0 means the panel is collapsed. F4 then
                         ' highlights the expand button, otherwise the collapse button. Neither
                         ' button is clicked.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -145,7 +145,7 @@ Namespace Project_AtRisk.List
 
         Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -211,7 +211,7 @@ Namespace Project_AtRisk.List
                 End If
 
                 'DEV NOTE: Selects the top of the tab.
-                WFSV.MainForm.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+                WFSV.MainForm.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 SelectInitialControl()
                 If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
@@ -285,7 +285,7 @@ Namespace Project_AtRisk.List
         End Sub
 
         Friend Sub SelectFirstFilter()
-            Dim filterPanel As System.Windows.Forms.Control = CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing), System.Windows.Forms.Control)
+            Dim filterPanel As System.Windows.Forms.Control = CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), System.Windows.Forms.Control)
             ' The search starts after the collapse button, so focus goes to the first tab-stop
             ' control that follows it in the expanded filter panel.
             filterPanel.SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -293,7 +293,7 @@ Namespace Project_AtRisk.List
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Fields
-                Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 ' If the content panel is not found, neither its visibility nor the button
                 ' permission changes.
                 If panel IsNot Nothing Then

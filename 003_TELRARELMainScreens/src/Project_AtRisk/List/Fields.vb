@@ -25,9 +25,9 @@ Public Class Fields
 
 #Region " Segments "
 
-	Public Property HeaderPanelTitleLabel As Label
-	Public Property HeaderPanelSubTitleLabel As Label
-	Public Property HeaderPanelUserInfoLabel As Label
+	Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+	Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+	Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 	Public Property FilterPanelClearButton As Button
 	Public Property FilterPanelFilterButton As Button

@@ -253,7 +253,7 @@ Namespace Project_DIHKPIPerformance.Details
 					' the filter panel column has zero width, and the collapse button otherwise.
 					If e.KeyCode = Keys.F4 Then
 						If App.MainForm.ScreenDock.GetColumnByLayoutPanel _
-														  (View.EXPANDED_FILTER_PANEL).Width = 0 Then
+														  (RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 							_cfg.Fields.FilterPanelExpandButton.Highlight()
 						Else
 							_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -659,7 +659,7 @@ Namespace Project_DIHKPIPerformance.Details
 			  (
 			   DirectCast _
 				  (
-				   DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).
+				   DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).
 					  Controls(0), Control
 				  ),
 			   True

@@ -45,7 +45,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelClearButton As Controls.Buttons.Button
-    Public Property FilterPanelClearButton() As Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton() As Controls.Buttons.Button
         Get
             Return _FilterPanelClearButton
         End Get
@@ -55,7 +55,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelFilterButton As Controls.Buttons.Button
-    Public Property FilterPanelFilterButton() As Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton() As Controls.Buttons.Button
         Get
             Return _FilterPanelFilterButton
         End Get
@@ -65,7 +65,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelExpandedFilterLabel As Controls.Labels.Label
-    Public Property FilterPanelExpandedFilterLabel() As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel() As Controls.Labels.Label
         Get
             Return _FilterPanelExpandedFilterLabel
         End Get
@@ -75,7 +75,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelCollapsedFilterLabel As Controls.Labels.Label
-    Public Property FilterPanelCollapsedFilterLabel() As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+    Public Property FilterPanelCollapsedFilterLabel() As Controls.Labels.Label
         Get
             Return _FilterPanelCollapsedFilterLabel
         End Get
@@ -85,7 +85,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelCollapseButton As Controls.Buttons.Button
-    Public Property FilterPanelCollapseButton() As Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapseButton() As Controls.Buttons.Button
         Get
             Return _FilterPanelCollapseButton
         End Get
@@ -95,7 +95,7 @@ Partial Public Class Fields
     End Property
 
     Private _FilterPanelExpandButton As Controls.Buttons.Button
-    Public Property FilterPanelExpandButton() As Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+    Public Property FilterPanelExpandButton() As Controls.Buttons.Button
         Get
             Return _FilterPanelExpandButton
         End Get
@@ -105,7 +105,7 @@ Partial Public Class Fields
     End Property
 
     Private _Filter_ValidationLabel As Controls.Labels.Label
-    Public Property Filter_ValidationLabel() As Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel() As Controls.Labels.Label
         Get
             Return _Filter_ValidationLabel
         End Get
@@ -115,7 +115,7 @@ Partial Public Class Fields
     End Property
 
     Private _AppScreenID As Integer? = 4776
-    Public Property AppScreenID() As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID() As Integer?
         Get
             Return _AppScreenID
         End Get
@@ -125,7 +125,7 @@ Partial Public Class Fields
     End Property
 
     Private _Tabs As TabStrip
-    Public Property Tabs() As TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+    Public Property Tabs() As TabStrip
         Get
             Return _Tabs
         End Get

@@ -125,7 +125,7 @@ Namespace Project_DIRKPIPerformance.Details
                         ' A zero-width expanded filter column means the panel is collapsed, so the
                         ' expand button is highlighted. Otherwise the collapse button is
                         ' highlighted.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
                             Me._cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             Me._cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -328,7 +328,7 @@ Namespace Project_DIRKPIPerformance.Details
             App.MainForm.CollapseFilterPanel(Me._cfg.IsContentShowing)
             ' After the panel collapses, focus moves into the first control of the content panel,
             ' so keyboard input does not stay on the hidden filters.
-            Me._cfg.SelectNextControl(DirectCast(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+            Me._cfg.SelectNextControl(DirectCast(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
         End Sub
 
 

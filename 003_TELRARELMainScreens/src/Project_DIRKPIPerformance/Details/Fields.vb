@@ -356,7 +356,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._FilterPanelClearButton
             End Get
@@ -366,7 +366,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._FilterPanelFilterButton
             End Get
@@ -376,7 +376,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._FilterPanelExpandedFilterLabel
             End Get
@@ -386,7 +386,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._FilterPanelCollapsedFilterLabel
             End Get
@@ -396,7 +396,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._FilterPanelCollapseButton
             End Get
@@ -406,7 +406,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._FilterPanelExpandButton
             End Get
@@ -416,7 +416,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._Filter_ValidationLabel
             End Get
@@ -426,7 +426,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _AppScreenID As Integer?
-        Public Property AppScreenID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer?
             Get
                 Return Me._AppScreenID
             End Get
@@ -436,7 +436,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
-        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
             Get
                 Return Me._Tabs
             End Get
@@ -446,7 +446,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformanceSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property Project_DIRKPIPerformanceSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformanceSummaryTab
+        Public Property Project_DIRKPIPerformanceSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return Me._Project_DIRKPIPerformanceSummaryTab
             End Get
@@ -456,7 +456,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformanceTab As RalnoRo.WinForms.Layout.Tabs.Tab
-        Public Property Project_DIRKPIPerformanceTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformanceTab
+        Public Property Project_DIRKPIPerformanceTab As RalnoRo.WinForms.Layout.Tabs.Tab
             Get
                 Return Me._Project_DIRKPIPerformanceTab
             End Get
@@ -466,7 +466,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _ExportProject_DIRKPIPerformanceSummaryButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProject_DIRKPIPerformanceSummaryButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProject_DIRKPIPerformanceSummaryButton
+        Public Property ExportProject_DIRKPIPerformanceSummaryButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._ExportProject_DIRKPIPerformanceSummaryButton
             End Get
@@ -476,7 +476,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _ExportProject_DIRKPIPerformanceButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property ExportProject_DIRKPIPerformanceButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.ExportProject_DIRKPIPerformanceButton
+        Public Property ExportProject_DIRKPIPerformanceButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return Me._ExportProject_DIRKPIPerformanceButton
             End Get
@@ -486,7 +486,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
-        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DateFromFilterDatePicker
+        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return Me._DateFromFilterDatePicker
             End Get
@@ -496,7 +496,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DateFromFilterDatePicker_Label
+        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._DateFromFilterDatePicker_Label
             End Get
@@ -506,7 +506,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
-        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DateToFilterDatePicker
+        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return Me._DateToFilterDatePicker
             End Get
@@ -516,7 +516,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DateToFilterDatePicker_Label
+        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._DateToFilterDatePicker_Label
             End Get
@@ -526,7 +526,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.TeamRoleIDFilterComboBox
+        Public Property TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return Me._TeamRoleIDFilterComboBox
             End Get
@@ -536,7 +536,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.TeamRoleIDFilterComboBox_Label
+        Public Property TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._TeamRoleIDFilterComboBox_Label
             End Get
@@ -546,7 +546,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.OfficeIDFilterComboBox
+        Public Property OfficeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return Me._OfficeIDFilterComboBox
             End Get
@@ -556,7 +556,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.OfficeIDFilterComboBox_Label
+        Public Property OfficeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._OfficeIDFilterComboBox_Label
             End Get
@@ -566,7 +566,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _WorkflowTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property WorkflowTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.WorkflowTypeIDFilterComboBox
+        Public Property WorkflowTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return Me._WorkflowTypeIDFilterComboBox
             End Get
@@ -576,7 +576,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _WorkflowTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property WorkflowTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.WorkflowTypeIDFilterComboBox_Label
+        Public Property WorkflowTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._WorkflowTypeIDFilterComboBox_Label
             End Get
@@ -586,7 +586,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _HasNoParentProjectFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
-        Public Property HasNoParentProjectFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements RalnoRo.WinForms.Interfaces.IFields.HasNoParentProjectFilterCheckBox
+        Public Property HasNoParentProjectFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
             Get
                 Return Me._HasNoParentProjectFilterCheckBox
             End Get
@@ -596,7 +596,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _HasNoParentProjectFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property HasNoParentProjectFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HasNoParentProjectFilterCheckBox_Label
+        Public Property HasNoParentProjectFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._HasNoParentProjectFilterCheckBox_Label
             End Get
@@ -606,7 +606,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
-        Public Property Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox
+        Public Property Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
             Get
                 Return Me._Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox
             End Get
@@ -616,7 +616,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox_Label
+        Public Property Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return Me._Project_DIRKPIPerformance_RoleKPIReportStatusIDFilterComboBox_Label
             End Get
@@ -626,7 +626,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformanceSummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid
-        Public Property Project_DIRKPIPerformanceSummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformanceSummaryGrid
+        Public Property Project_DIRKPIPerformanceSummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid
             Get
                 Return Me._Project_DIRKPIPerformanceSummaryGrid
             End Get
@@ -636,7 +636,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Property
 
         Private _Project_DIRKPIPerformanceGrid As RalnoRo.WinForms.Controls.Grids.Grid
-        Public Property Project_DIRKPIPerformanceGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Project_DIRKPIPerformanceGrid
+        Public Property Project_DIRKPIPerformanceGrid As RalnoRo.WinForms.Controls.Grids.Grid
             Get
                 Return Me._Project_DIRKPIPerformanceGrid
             End Get

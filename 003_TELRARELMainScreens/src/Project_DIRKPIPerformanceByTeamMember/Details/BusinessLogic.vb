@@ -131,7 +131,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                     If e.KeyCode = Keys.F4 Then
                         ' A filter column width of 0 means the filter panel is collapsed, so the
                         ' expand button is highlighted. Otherwise the collapse button is.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -433,7 +433,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
             ' Select the first control on the screen content panel.
 
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
 
         End Sub
 

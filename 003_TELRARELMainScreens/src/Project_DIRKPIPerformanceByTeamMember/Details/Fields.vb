@@ -33,18 +33,18 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button  Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button  Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button  Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button  Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label  Implements IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
     ''' <summary>
     ''' Initialised in its declaration, so it holds this value before the constructor body runs.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4782  Implements IFields.AppScreenID
-    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip  Implements IFields.Tabs
+    Public Property AppScreenID As Integer? = 4782
+    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
     Public Property Project_DIRKPIPerformanceByTeamMemberSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab
     Public Property Project_DIRKPIPerformanceByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab
     Public Property ExportProject_DIRKPIPerformanceByTeamMemberSummaryButton As RalnoRo.WinForms.Controls.Buttons.Button

@@ -45,7 +45,7 @@ Public Class View
         'Add the header panel
         viewSections(0).AddViewColumn(
             New ViewColumn With {
-                    .Id = Constants.View.HEADER_PANEL,
+                    .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(10, 10, 10, 10)
@@ -137,7 +137,7 @@ Public Class View
         ' so only one is visible at a time. Any code that toggles them finds them by these Ids.
         viewSections(1).AddViewColumn(
             New ViewColumn With {
-                .Id = Constants.View.EXPANDED_FILTER_PANEL,
+                .Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .WidthSizeType = Windows.Forms.SizeType.Absolute,
@@ -169,7 +169,7 @@ Public Class View
         'Add the filter panel
         viewSections(1).ViewColumns(0).AddViewRow(
             New ViewRow With {
-                .Id = Constants.View.FILTER_PANEL,
+                .Id = RalnoRo.WinForms.Constants.View.FILTER_PANEL,
                 .ViewCells = New List(Of ViewCell) From {
                     New ViewCell With {
                         .Control = GetFilterPanel()
@@ -216,7 +216,7 @@ Public Class View
         'Add the collapsed filter panel
         viewSections(1).AddViewColumn(
             New ViewColumn With {
-                .Id = Constants.View.COLLAPSED_FILTER_PANEL,
+                .Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(5, 0, 2, 10),
@@ -262,7 +262,7 @@ Public Class View
         'Create a view panel for the content
         viewSections(1).AddViewColumn(
             New ViewColumn With {
-                .Id = Constants.View.CONTENT_PANEL
+                .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
             }
         )
 

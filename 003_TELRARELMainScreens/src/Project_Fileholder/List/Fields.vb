@@ -43,11 +43,11 @@ Namespace Project_Fileholder.List
 
 #Region " Label Fields "
 
-        Public Property HeaderPanelTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As Label
+        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
         Public Property FilterPanelClearButton As Button
 

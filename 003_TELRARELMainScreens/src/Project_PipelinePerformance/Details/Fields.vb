@@ -30,13 +30,13 @@ Namespace Project_PipelinePerformance.Details
 #End Region
 
 #Region " Filter controls "
-        Public Property FilterPanelClearButton As Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As Controls.Labels.Label
 #End Region
 
 #Region " Screen Tabs "
@@ -44,8 +44,8 @@ Namespace Project_PipelinePerformance.Details
         ''' Set by an inline initialiser, so the value is in place before the constructor body runs.
         ''' The property is nullable and writable, so callers can still change or clear it.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4772 Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property AppScreenID As Integer? = 4772
+        Public Property Tabs As TabStrip
 #End Region
 
         ''' <summary>

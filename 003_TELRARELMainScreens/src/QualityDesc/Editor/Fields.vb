@@ -16,9 +16,9 @@ Public Class Fields
 	''' Set once in the constructor; ReadOnly keeps it from being replaced afterwards.
 	''' </summary>
 	Private ReadOnly _cfg As Configuration
-    Public Property HeaderPanelTitleLabel As Labels.Label
-    Public Property HeaderPanelSubTitleLabel As Labels.Label
-    Public Property HeaderPanelUserInfoLabel As Labels.Label
+    Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     Public Property AppScreenID As Integer? = 5034
 
 #End Region 'HeaderControls

@@ -214,14 +214,14 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements WinForms.Interfaces.IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements WinForms.Interfaces.IFields.Filter_ValidationLabel
-    Public Property AppScreenID As Integer? = 5033 Implements WinForms.Interfaces.IFields.AppScreenID
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
+    Public Property AppScreenID As Integer? = 5033
 
     Public Property Tabs As TabStrip
     Public Property GridTab As Tab

@@ -87,7 +87,7 @@ Namespace QuestionScreen.List
                     If e.KeyCode = Keys.F4 Then
                         ' A zero-width filter column means the panel is collapsed, so F4 offers
                         ' the expand button; otherwise it offers the collapse button.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -296,7 +296,7 @@ Namespace QuestionScreen.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' Focus moves to the first content control so it does not stay inside the collapsed
             ' filter panel.
-            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 
         End Sub
 

@@ -17,13 +17,13 @@ Public Class Fields
     Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
     Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-    Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
+    Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-    Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-    Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-    Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+    Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Properties from here down that have no Implements clause are not part of IFields. Only code
@@ -35,8 +35,8 @@ Public Class Fields
     ''' Security records for this screen are keyed on the number, so it must stay fixed and unique
     ''' to this screen.
     ''' </summary>
-    Property AppScreenID As Integer? Implements IFields.AppScreenID
-    Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
+    Property AppScreenID As Integer?
+    Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
     Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab
     Property GridSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
     Property GridCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
@@ -44,7 +44,7 @@ Public Class Fields
     Property QuestionIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
     Property WinScreenIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
     Property WinScreenIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-    Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.Grid
+    Property Grid As RalnoRo.WinForms.Controls.Grids.Grid
 
     Public Sub New(configuration As Configuration)
         'Labels

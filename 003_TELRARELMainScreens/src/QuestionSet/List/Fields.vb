@@ -19,9 +19,9 @@ Public Class Fields
     Dim _cfg As Configuration
 
 #Region "Declarations"
-    Public Property HeaderPanelTitleLabel As Label
-    Public Property HeaderPanelSubTitleLabel As Label
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID As Integer? = 4891
 

@@ -80,7 +80,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -100,7 +100,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -120,7 +120,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -140,7 +140,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -160,7 +160,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -180,7 +180,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -200,7 +200,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -220,7 +220,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -240,7 +240,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -260,7 +260,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -280,7 +280,7 @@ Namespace RemoteServer.Editor
             _cfg.DataBinder.IsDirty = True
 
             ' Do not remove the below line unless the entire screen doesn't change state with this control
-            Main_RefreshControlPermissions(Constants.UserInteractionType.RefreshControlPermissions)
+            Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshControlPermissions)
           End With
         Catch ex As Structures.ScreenDataException
           .SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -296,7 +296,7 @@ Namespace RemoteServer.Editor
     ''' The save button is Enabled only when the data is dirty and Main_IsValid passes, and Hidden
     ''' otherwise. The cancel button is always Enabled.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
       With _cfg.Fields
         ' cache current dirty state
         Dim isDirty As Boolean = _cfg.DataBinder.IsDirty

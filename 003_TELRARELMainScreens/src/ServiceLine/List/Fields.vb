@@ -36,8 +36,8 @@ Namespace ServiceLine.List
         Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label _
             Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4711 Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property AppScreenID As Integer? = 4711
+        Public Property Tabs As TabStrip
 
         Public Property GridTab As Tab
         Public Property GridSaveButton As Controls.Buttons.Button

@@ -26,7 +26,7 @@ Namespace ServiceLineRole.List
 
         Friend ReadOnly Property Screen
             Get
-                Return Me.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -222,7 +222,7 @@ Namespace ServiceLineRole.List
 
 
 
-                ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 ' Select the Initial Control
                 SelectInitialControl()
@@ -328,12 +328,12 @@ Namespace ServiceLineRole.List
         Friend Sub SelectFirstFilter()
             ' Starts after the collapse button and moves forward over tab stops only, including
             ' nested controls and wrapping. This focuses the first filter in the expanded panel.
-            CType(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(CType(Fields.FilterPanelCollapseButton, Control), True, True, True, True)
+            CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(CType(Fields.FilterPanelCollapseButton, Control), True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Fields
-                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 ' If the content panel is not found, neither the visibility nor the collapse
                 ' button permission changes.
                 If contentPanel IsNot Nothing Then

@@ -40,7 +40,7 @@ Namespace Global.TELRAREL.Main
         End Property
 
         Private _ClientID As Integer? = Nothing
-        Public Property ClientID As Integer? Implements ISpawnParameters.ClientID
+        Public Property ClientID As Integer?
             Get
                 Return _ClientID
             End Get
@@ -52,7 +52,7 @@ Namespace Global.TELRAREL.Main
         End Property
 
         Private _ClientPriceID As Integer? = Nothing
-        Public Property ClientPriceID As Integer? Implements ISpawnParameters.ClientPriceID
+        Public Property ClientPriceID As Integer?
             Get
                 Return _ClientPriceID
             End Get
@@ -63,7 +63,7 @@ Namespace Global.TELRAREL.Main
         End Property
 
         Private _ProjectTypeID As Integer? = Nothing
-        Public Property ProjectTypeID As Integer? Implements ISpawnParameters.ProjectTypeID
+        Public Property ProjectTypeID As Integer?
             Get
                 Return _ProjectTypeID
             End Get

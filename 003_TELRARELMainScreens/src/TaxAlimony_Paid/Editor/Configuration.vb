@@ -219,7 +219,7 @@ Public Class Configuration
                 End If
             End If
 
-            _businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Display, Nothing)
+            _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Display, Nothing)
             _businessLogic.RefreshState()
             SelectInitialControl()
 

@@ -28,11 +28,11 @@ Namespace TaxAlimony_Paid.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4946 Implements IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property AppScreenID As Integer? = 4946
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
+        Public Property ClientID As Integer? = Nothing
         ''' <summary>
         ''' These nullable flags stay Nothing until assigned, so any check must tell Nothing apart
         ''' from False.
@@ -106,17 +106,17 @@ Namespace TaxAlimony_Paid.Editor
             TSJTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
         End Sub
 
-        Public Property AgreementDateDatePicker_Label As Label Implements IFields.AgreementDateDatePicker_Label
-        Public Property AgreementDateDatePicker As DatePicker Implements IFields.AgreementDateDatePicker
-        Public Property AlimonyAmtTextBox_Label As Label Implements IFields.AlimonyAmtTextBox_Label
-        Public Property AlimonyAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.AlimonyAmtTextBox
-        Public Property CurrencyIDComboBox_Label As Label Implements IFields.CurrencyIDComboBox_Label
-        Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
-        Public Property PriorYearAlimonyAmtUSDTextBox_Label As Label Implements IFields.PriorYearAlimonyAmtUSDTextBox_Label
-        Public Property PriorYearAlimonyAmtUSDTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements RalnoRo.WinForms.Interfaces.IFields.PriorYearAlimonyAmtUSDTextBox
-        Public Property SocialSecurityNoTextBox_Label As Label Implements IFields.SocialSecurityNoTextBox_Label
-        Public Property SocialSecurityNoTextBox As NonMaskedTextBox Implements IFields.SocialSecurityNoTextBox
-        Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
-        Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+        Public Property AgreementDateDatePicker_Label As Label
+        Public Property AgreementDateDatePicker As DatePicker
+        Public Property AlimonyAmtTextBox_Label As Label
+        Public Property AlimonyAmtTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property CurrencyIDComboBox_Label As Label
+        Public Property CurrencyIDComboBox As ComboBox
+        Public Property PriorYearAlimonyAmtUSDTextBox_Label As Label
+        Public Property PriorYearAlimonyAmtUSDTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property SocialSecurityNoTextBox_Label As Label
+        Public Property SocialSecurityNoTextBox As NonMaskedTextBox
+        Public Property TSJTypeIDComboBox_Label As Label
+        Public Property TSJTypeIDComboBox As ComboBox
     End Class
 End Namespace

@@ -15,17 +15,17 @@ Namespace TaxAlimony_Received.Editor
         ''' Unlike the other IDs, this has a value before any record is loaded, so every instance
         ''' reports the same screen number.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4945 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property AppScreenID As Integer? = 4945
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
         ''' <summary>
         ''' These stay Nothing until assigned, so callers must check HasValue rather than read
         ''' Nothing as zero or False.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
-        Public Property HasProformaData As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.HasProformaData
+        Public Property ClientID As Integer? = Nothing
+        Public Property HasProformaData As Boolean? = Nothing
         Public Property TaxAlimonyID As Integer? = Nothing
         Public Property TaxReturnID As Integer? = Nothing
         Public Property InclSpouse_IsNo As Boolean? = Nothing

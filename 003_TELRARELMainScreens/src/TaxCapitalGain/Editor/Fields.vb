@@ -20,10 +20,10 @@ Implements IFields
     Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4886 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Buttons.Button Implements IFields.MainDeleteButton
+    Public Property AppScreenID As Integer? = 4886
+    Public Property MainSaveButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
+    Public Property MainDeleteButton As Buttons.Button
 
 #End Region
 
@@ -240,13 +240,13 @@ Implements IFields
 
 #Region "Detail Component Subs"
 
-    Public Property DetailsPanelTitleLabel As Labels.Label Implements IFields.DetailsPanelTitleLabel
+    Public Property DetailsPanelTitleLabel As Labels.Label
 
     ''' <summary>
     ''' All of these start as Nothing until a record is loaded, so readers must handle the empty
     ''' case.
     ''' </summary>
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+    Public Property ClientID As Integer? = Nothing
     ''' <summary>
     ''' This property and the ones below it are not members of IFields. Code that holds only the
     ''' interface cannot reach them.
@@ -258,32 +258,32 @@ Implements IFields
     Public Property VersionNo As Integer? = Nothing
 
 
-    Public Property CountryIDComboBox_Label As Labels.Label Implements IFields.CountryIDComboBox_Label
-    Public Property CountryIDComboBox As ComboBoxes.ComboBox Implements IFields.CountryIDComboBox
+    Public Property CountryIDComboBox_Label As Labels.Label
+    Public Property CountryIDComboBox As ComboBoxes.ComboBox
 
-    Public Property CurrencyIDComboBox_Label As Labels.Label Implements IFields.CurrencyIDComboBox_Label
-    Public Property CurrencyIDComboBox As ComboBoxes.ComboBox Implements IFields.CurrencyIDComboBox
+    Public Property CurrencyIDComboBox_Label As Labels.Label
+    Public Property CurrencyIDComboBox As ComboBoxes.ComboBox
 
-    Public Property PurchaseDateDatePicker_Label As Labels.Label Implements IFields.PurchaseDateDatePicker_Label
-    Public Property PurchaseDateDatePicker As DateTimePickers.DatePicker Implements IFields.PurchaseDateDatePicker
+    Public Property PurchaseDateDatePicker_Label As Labels.Label
+    Public Property PurchaseDateDatePicker As DateTimePickers.DatePicker
 
-    Public Property PurchasePriceTextBox_Label As Labels.Label Implements IFields.PurchasePriceTextBox_Label
-    Public Property PurchasePriceTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.PurchasePriceTextBox
+    Public Property PurchasePriceTextBox_Label As Labels.Label
+    Public Property PurchasePriceTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal)
 
-    Public Property SaleDateDatePicker_Label As Labels.Label Implements IFields.SaleDateDatePicker_Label
-    Public Property SaleDateDatePicker As DateTimePickers.DatePicker Implements IFields.SaleDateDatePicker
+    Public Property SaleDateDatePicker_Label As Labels.Label
+    Public Property SaleDateDatePicker As DateTimePickers.DatePicker
 
-    Public Property SalePriceTextBox_Label As Labels.Label Implements IFields.SalePriceTextBox_Label
-    Public Property SalePriceTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.SalePriceTextBox
+    Public Property SalePriceTextBox_Label As Labels.Label
+    Public Property SalePriceTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal)
 
-    Public Property ShareNameTextBox_Label As Labels.Label Implements IFields.ShareNameTextBox_Label
-    Public Property ShareNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.ShareNameTextBox
+    Public Property ShareNameTextBox_Label As Labels.Label
+    Public Property ShareNameTextBox As TextBoxes.NonMaskedTextBox
 
-    Public Property ShareQtyTextBox_Label As Labels.Label Implements IFields.ShareQtyTextBox_Label
-    Public Property ShareQtyTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ShareQtyTextBox
+    Public Property ShareQtyTextBox_Label As Labels.Label
+    Public Property ShareQtyTextBox As TextBoxes.MaskedNumericTextBox(Of Decimal)
 
-    Public Property TSJTypeIDComboBox_Label As Labels.Label Implements IFields.TSJTypeIDComboBox_Label
-    Public Property TSJTypeIDComboBox As ComboBoxes.ComboBox Implements IFields.TSJTypeIDComboBox
+    Public Property TSJTypeIDComboBox_Label As Labels.Label
+    Public Property TSJTypeIDComboBox As ComboBoxes.ComboBox
 
 #End Region
 

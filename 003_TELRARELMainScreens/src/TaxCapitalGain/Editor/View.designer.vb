@@ -19,7 +19,7 @@ Namespace TaxCapitalGain.Editor
 
 			With viewSections(0)
 				.AddViewColumn(New Layout.Views.ViewColumn() With {
-					.Id = Constants.View.HEADER_PANEL,
+					.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
 					.BackColor = MAINFORMSV.ApplicationColor,
 					.ForeColor = MAINFORMSV.ForeColor,
 					.Padding = New Padding(10, 10, 10, 10)
@@ -50,7 +50,7 @@ Namespace TaxCapitalGain.Editor
 
 			With viewSections(1)
 				.AddViewColumn(New Layout.Views.ViewColumn() With {
-					.Id = Constants.View.CONTENT_PANEL
+					.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
 				})
 
 				.ViewColumns(0).AddViewRow(New Layout.Views.ViewRow() With {
@@ -64,7 +64,7 @@ Namespace TaxCapitalGain.Editor
 			End With
 
 			Return New Layout.Panels.LayoutPanel(viewSections) With {
-				.Id = Constants.View.SCREEN_PANEL
+				.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
 			}
 		End Function
 

@@ -46,7 +46,7 @@ Namespace TaxCapitalGainPropertyImprovement.Editor
         ''' with Nothing.
         ''' </summary>
         Private _AppScreenID As Integer? = 5502
-        Public Property AppScreenID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer?
             Get
                 Return _AppScreenID
             End Get
@@ -56,7 +56,7 @@ Namespace TaxCapitalGainPropertyImprovement.Editor
         End Property
 
         Private _MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainSaveButton
             End Get
@@ -65,7 +65,7 @@ Namespace TaxCapitalGainPropertyImprovement.Editor
             End Set
         End Property
         Private _MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainCancelButton
             End Get
@@ -74,7 +74,7 @@ Namespace TaxCapitalGainPropertyImprovement.Editor
             End Set
         End Property
         Private _MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainDeleteButton
             End Get

@@ -144,7 +144,7 @@ Public Class Configuration
 				_dataBinder.RefreshControls()
 			End If
 			Me.IsContentShowing = True
-			_businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Refresh)
+			_businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 			_businessLogic.RefreshState()
 			SelectInitialControl()
 			If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()

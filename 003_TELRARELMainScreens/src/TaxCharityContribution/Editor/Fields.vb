@@ -104,13 +104,13 @@ Namespace TaxCharityContribution.Editor
     Public Property HeaderPanelTitleLabel() As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel() As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel() As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID() As Integer? = 4960 Implements IFields.AppScreenID
+    Public Property AppScreenID() As Integer? = 4960
 
-    Public Property MainSaveButton() As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton() As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton() As Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton() As Button
+    Public Property MainCancelButton() As Button
+    Public Property MainDeleteButton() As Button
 
-    Public Property Main_EditAddressButton() As Button Implements IFields.Main_EditAddressButton
+    Public Property Main_EditAddressButton() As Button
 
 #End Region
 

@@ -27,10 +27,10 @@ Namespace TaxCompany.Editor
     ''' The screen ID starts with a fixed value and is exposed through IFields. The context IDs
     ''' below start as Nothing.
     ''' </summary>
-    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property AppScreenID As Integer? = 4959 Implements IFields.AppScreenID
+    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property AppScreenID As Integer? = 4959
 
-    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property MainSaveButton As Buttons.Button
+    <Attributes.Layout(Attributes.LayoutTypeEnum.None)> Public Property MainCancelButton As Buttons.Button
     ''' <summary>
     ''' Unlike Save and Close, this button is not part of IFields, so callers holding only the
     ''' interface cannot reach it.

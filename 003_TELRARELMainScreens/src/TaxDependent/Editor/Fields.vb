@@ -15,7 +15,7 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' Creates a new instance of the Fields class.
     ''' </summary>
     ''' <param name="configuration">The <see cref="RalnoRo.WinForms.Config.Configuration"/></param>
-    Public Sub New(configuration As RalnoRo.WinForms.Config.Configuration)
+    Public Sub New(configuration As Configuration)
 
         _cfg = configuration
 
@@ -211,25 +211,25 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' Gets or sets the AppScreenID.
     ''' </summary>
     ''' <value>The AppScreenID.</value>
-    Public Property AppScreenID As Integer? = 4158 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4158
 
     ''' <summary>
     ''' Gets or Sets the save button in the main panel for the editor.
     ''' </summary>
     ''' <returns>A Button property.</returns>
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Gets or Sets the cancel button in the main panel for the editor.
     ''' </summary>
     ''' <returns>A cancel button property.</returns>
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Gets or Sets the delete button in the main panel for the editor.
     ''' </summary>
     ''' <returns>A delete button property.</returns>
-    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Gets or sets the DependentFullName value.
@@ -285,204 +285,204 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A Label property.</returns>
-    Public Property BirthDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.BirthDateDatePicker_Label
+    Public Property BirthDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the client's date of birth datepicker on the clients tab for the maintenance screen.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A DatePicker property.</returns>
-    Public Property BirthDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.BirthDateDatePicker
+    Public Property BirthDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
 
     ''' <summary>
     ''' Gets or Sets the Social Security No. label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A label property.</returns>
-    Public Property CompositeSocialSecurityNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.CompositeSocialSecurityNoTextBox_Label
+    Public Property CompositeSocialSecurityNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the CompositeSocialSecurityNo textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A textbox property.</returns>
-    Public Property CompositeSocialSecurityNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.CompositeSocialSecurityNoTextBox
+    Public Property CompositeSocialSecurityNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' Gets or Sets the CTC Contributed min 50% Costs label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property ContributionYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ContributionYNAnswerIDComboBox_Label
+    Public Property ContributionYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the ContributionYNAnswerID combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property ContributionYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ContributionYNAnswerIDComboBox
+    Public Property ContributionYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Gets or Sets the end date datepicker label on the Partners tab for the maintenance screen.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A Label property.</returns>
-    Public Property EndDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.EndDateDatePicker_Label
+    Public Property EndDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the end date datepicker on the Partners tab for the maintenance screen.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A DatePicker property.</returns>
-    Public Property EndDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.EndDateDatePicker
+    Public Property EndDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
 
     ''' <summary>
     ''' Gets or Sets the First Name label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A label property.</returns>
-    Public Property FirstNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FirstNameTextBox_Label
+    Public Property FirstNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the FirstName textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A textbox property.</returns>
-    Public Property FirstNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.FirstNameTextBox
+    Public Property FirstNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' Gets or Sets the FTE Y/N label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property FTEYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FTEYNAnswerIDComboBox_Label
+    Public Property FTEYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the FTEYNAnswerID combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property FTEYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.FTEYNAnswerIDComboBox
+    Public Property FTEYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Gets or Sets the Green Card Y/N label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property GreenCardYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.GreenCardYNAnswerIDComboBox_Label
+    Public Property GreenCardYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the GreenCardYNAnswerID combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property GreenCardYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.GreenCardYNAnswerIDComboBox
+    Public Property GreenCardYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Gets or Sets the Resident Days label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A label property.</returns>
-    Public Property HouseholdDaysTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HouseholdDaysTextBox_Label
+    Public Property HouseholdDaysTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the HouseholdDays textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A textbox property.</returns>
-    Public Property HouseholdDaysTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) Implements RalnoRo.WinForms.Interfaces.IFields.HouseholdDaysTextBox
+    Public Property HouseholdDaysTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer)
 
     ''' <summary>
     ''' Gets or Sets the Household Y/N label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property HouseholdYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HouseholdYNAnswerIDComboBox_Label
+    Public Property HouseholdYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the HouseholdYNAnswerID combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property HouseholdYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.HouseholdYNAnswerIDComboBox
+    Public Property HouseholdYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Gets or Sets the Last Name label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A label property.</returns>
-    Public Property LastNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.LastNameTextBox_Label
+    Public Property LastNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the LastName textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A textbox property.</returns>
-    Public Property LastNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.LastNameTextBox
+    Public Property LastNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' Gets or Sets the Middle Name label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A label property.</returns>
-    Public Property MiddleNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.MiddleNameTextBox_Label
+    Public Property MiddleNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the MiddleName textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <returns>A textbox property.</returns>
-    Public Property MiddleNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.MiddleNameTextBox
+    Public Property MiddleNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' Gets or Sets the other relationship text label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property OtherRelationshipTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.OtherRelationshipTextTextBox_Label
+    Public Property OtherRelationshipTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the other relationship text textbox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A textbox property.</returns>
-    Public Property OtherRelationshipTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.OtherRelationshipTextTextBox
+    Public Property OtherRelationshipTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' Gets or Sets the start date datepicker label on the Partners tab for the maintenance screen.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A Label property.</returns>
-    Public Property StartDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.StartDateDatePicker_Label
+    Public Property StartDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the start date datepicker on the Partners tab for the maintenance screen.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A DatePicker property.</returns>
-    Public Property StartDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.StartDateDatePicker
+    Public Property StartDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
 
     ''' <summary>
     ''' Gets or Sets the Relationship Combobox label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property TaxRelationshipIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.TaxRelationshipIDComboBox_Label
+    Public Property TaxRelationshipIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the Relationship Combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property TaxRelationshipIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.TaxRelationshipIDComboBox
+    Public Property TaxRelationshipIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Gets or Sets the US Citizen Y/N label on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLLabel configuration element.</remarks>
     ''' <returns>A label property.</returns>
-    Public Property USCitizenYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.USCitizenYNAnswerIDComboBox_Label
+    Public Property USCitizenYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Gets or Sets the USCitizenYNAnswerID combobox on the Clients tab of the Dependent editor.
     ''' </summary>
     ''' <remarks>This is stored in the FDLControl configuration element.</remarks>
     ''' <returns>A combobox property.</returns>
-    Public Property USCitizenYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.USCitizenYNAnswerIDComboBox
+    Public Property USCitizenYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
 
 #End Region
@@ -493,7 +493,7 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' Holds the configuration given to the constructor. It is ReadOnly, so only the constructor
     ''' can assign it, and it keeps whatever reference was passed, including Nothing.
     ''' </summary>
-    Private ReadOnly _cfg As RalnoRo.WinForms.Config.Configuration
+    Private ReadOnly _cfg As Configuration
 
 #End Region
 End Class

@@ -160,7 +160,7 @@ Public Class Configuration
          End If
          IsContentShowing = True
 
-         _businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Other)
+         _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Other)
 
          Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
 

@@ -22,10 +22,10 @@ Namespace TaxDependentExpense.Editor
 		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 4160 Implements IFields.AppScreenID
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-		Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+		Public Property AppScreenID As Integer? = 4160
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
+		Public Property MainDeleteButton As Button
 
 		Public Property TaxDependentExpenseFullName As String = Nothing
 		Public Property TaxDependentExpenseID As Integer? = Nothing

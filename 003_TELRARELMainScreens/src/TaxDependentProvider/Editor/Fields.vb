@@ -10,7 +10,7 @@ Namespace TaxDependentProvider.Editor
 ''' fields. All except the header labels and Close are tied to the "TDO Submissions" security group.
 ''' </summary>
 Public Class Fields
-    Inherits RalnoRo.WinForms.Interfaces.IFields
+    Implements RalnoRo.WinForms.Interfaces.IFields
 
 #Region "PANEL HOLDER MAIN 1 -- HEADER BAR"
 

@@ -116,13 +116,13 @@ Public Class Fields : Implements IFields
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 
-    Public Property AppScreenID As Integer? = 4884 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4884
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Button
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainDeleteButton As Button
 
 #End Region
 
@@ -163,39 +163,39 @@ Public Class Fields : Implements IFields
 
 #Region "Fields Props"
 
-    Public Property CountryIDComboBox_Label As Label Implements IFields.CountryIDComboBox_Label
+    Public Property CountryIDComboBox_Label As Label
 
-    Public Property CountryIDComboBox As ComboBox Implements IFields.CountryIDComboBox
-
-
-    Public Property CurrencyIDComboBox_Label As Label Implements IFields.CurrencyIDComboBox_Label
-
-    Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
+    Public Property CountryIDComboBox As ComboBox
 
 
-    Public Property DividendAmtTextBox_Label As Label Implements IFields.DividendAmtTextBox_Label
+    Public Property CurrencyIDComboBox_Label As Label
 
-    Public Property DividendAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.DividendAmtTextBox
-
-
-    Public Property PayerNameTextBox_Label As Label Implements IFields.PayerNameTextBox_Label
-
-    Public Property PayerNameTextBox As NonMaskedTextBox Implements IFields.PayerNameTextBox
+    Public Property CurrencyIDComboBox As ComboBox
 
 
-    Public Property PriorYearDividendAmtUSDTextBox_Label As Label Implements IFields.PriorYearDividendAmtUSDTextBox_Label
+    Public Property DividendAmtTextBox_Label As Label
 
-    Public Property PriorYearDividendAmtUSDTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PriorYearDividendAmtUSDTextBox
-
-
-    Public Property TaxAmtTextBox_Label As Label Implements IFields.TaxAmtTextBox_Label
-
-    Public Property TaxAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.TaxAmtTextBox
+    Public Property DividendAmtTextBox As MaskedNumericTextBox(Of Decimal)
 
 
-    Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
+    Public Property PayerNameTextBox_Label As Label
 
-    Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+    Public Property PayerNameTextBox As NonMaskedTextBox
+
+
+    Public Property PriorYearDividendAmtUSDTextBox_Label As Label
+
+    Public Property PriorYearDividendAmtUSDTextBox As MaskedNumericTextBox(Of Decimal)
+
+
+    Public Property TaxAmtTextBox_Label As Label
+
+    Public Property TaxAmtTextBox As MaskedNumericTextBox(Of Decimal)
+
+
+    Public Property TSJTypeIDComboBox_Label As Label
+
+    Public Property TSJTypeIDComboBox As ComboBox
 
 #End Region
 

@@ -19,10 +19,10 @@ Public Class Fields
   ''' <summary>
   ''' Screen identifier reported through IFields. Every instance starts with this same value.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 4893 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-  Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+  Public Property AppScreenID As Integer? = 4893
+  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+  Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
   ''' <summary>
   ''' Nothing means not yet set. Nullable types keep an unloaded value distinct from zero or False.

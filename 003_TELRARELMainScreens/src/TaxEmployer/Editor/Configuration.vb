@@ -195,7 +195,7 @@ Namespace TaxEmployer.Editor
      End If
     End If
     With Me
-     .BusinessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Refresh, Nothing)
+     .BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
      .Fields.HeaderPanelSubTitleLabel.Caption = .DataBinder.GetScreenSubTitle
      .BusinessLogic.RefreshState()
      .SelectInitialControl()

@@ -139,12 +139,12 @@ Namespace TaxEmployer.Editor
 		''' </summary>
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 4332 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4332
 
 
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-		Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
+		Public Property MainDeleteButton As Button
 		''' <summary>
 		''' This button sits in the IFields region but implements no IFields member.
 		''' </summary>

@@ -19,7 +19,7 @@ Namespace TaxEmployment.Editor
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     ' Enable the following for security
-    Public Property AppScreenID As Integer? = 4834 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4834
 
     Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
     Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button

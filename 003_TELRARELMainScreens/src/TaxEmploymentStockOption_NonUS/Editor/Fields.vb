@@ -16,9 +16,9 @@ Public Class Fields
     ''' properties below start as Nothing until set.
     ''' </summary>
     Public Property AppScreenID As Integer? = 4835
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
     Public Property TaxEmploymentStockOptionID As Integer? = Nothing
     Public Property TaxReturnID As Integer? = Nothing
     ''' <summary>

@@ -111,13 +111,13 @@ Public Class Fields
 
    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-   Public Property AppScreenID() As Nullable(Of Integer) = 4180 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+   Public Property AppScreenID() As Nullable(Of Integer) = 4180
 
-   Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+   Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-   Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+   Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-   Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+   Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
    ''' <summary>
    ''' These IDs and flags stay Nothing until assigned elsewhere. Because they are Nullable, Nothing

@@ -167,7 +167,7 @@ Namespace TaxExpense_NonUSExpense.Editor
 		''' <summary>
 		''' Editor's security permission setup using a unique ID, with each Editor mapping to ScreenNames.AppScreenID
 		''' </summary>
-		Public Property AppScreenID As Int32? = 4976 Implements IFields.AppScreenID
+		Public Property AppScreenID As Int32? = 4976
 		''' <summary>
         ''' Main Save Button
         ''' </summary>

@@ -177,16 +177,16 @@ Public Class Fields
   Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 
-  Public Property AppScreenID As Integer? = 4977 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 4977
 
 
-  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 
-  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 
-  Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+  Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 
   Public Property CurrencyID As Integer?

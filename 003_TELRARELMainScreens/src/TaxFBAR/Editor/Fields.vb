@@ -31,15 +31,15 @@ Namespace TaxFBAR.Editor
     ''' This property starts at a fixed value, unlike the other nullable ids in this class, which
     ''' start as Nothing.
     ''' </summary>
-    Public Property AppScreenID As Int32? = 4996 Implements IFields.AppScreenID
+    Public Property AppScreenID As Int32? = 4996
 
 #Region "Main Panel Fields"
 
 #Region "Buttons"
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
-    Public Property Main_EditAddressButton As Button Implements IFields.Main_EditAddressButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
+    Public Property Main_EditAddressButton As Button
 #End Region
     ''' <summary>
     ''' BranchAddressID and HasProformaData are not part of IFields, so code holding only the
@@ -192,18 +192,18 @@ Namespace TaxFBAR.Editor
     ''' This pair and the two combo-box pairs after it are the only data controls exposed through
     ''' IFields.
     ''' </summary>
-    Public Property BranchFullAddressTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.BranchFullAddressTextBox_Label
-    Public Property BranchFullAddressTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.BranchFullAddressTextBox
+    Public Property BranchFullAddressTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property BranchFullAddressTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 #End Region
 
 #Region "FBARAccountTypeIDComboBox"
-    Public Property FBARAccountTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FBARAccountTypeIDComboBox_Label
-    Public Property FBARAccountTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.FBARAccountTypeIDComboBox
+    Public Property FBARAccountTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property FBARAccountTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 #End Region
 
 #Region "TaxPreferredSavingsAccountTypeIDComboBox"
-    Public Property TaxPreferredSavingsAccountTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TaxPreferredSavingsAccountTypeIDComboBox_Label
-    Public Property TaxPreferredSavingsAccountTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.TaxPreferredSavingsAccountTypeIDComboBox
+    Public Property TaxPreferredSavingsAccountTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property TaxPreferredSavingsAccountTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 #End Region
 
 

@@ -11,8 +11,8 @@ Public Class SpawnParameters
     ''' <summary>
     ''' Becomes True once either ID gets a value; setting an ID back to Nothing never resets it.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _TaxFBARID As Integer? = Nothing
     Public Property TaxFBARID As Integer?

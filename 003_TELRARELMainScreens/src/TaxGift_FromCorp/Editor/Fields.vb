@@ -292,9 +292,9 @@ Namespace TaxGift_FromCorp.Editor
         ''' it has no IFields Implements clause.
         ''' </summary>
         Public Property AppScreenID() As Integer? = CType(4969, Integer?)
-        Public Property MainSaveButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property MainDeleteButton() As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property MainSaveButton() As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton() As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainDeleteButton() As RalnoRo.WinForms.Controls.Buttons.Button
 
 #End Region
         ''' <summary>

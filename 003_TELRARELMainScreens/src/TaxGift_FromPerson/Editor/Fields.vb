@@ -20,11 +20,11 @@ Public Class Fields
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 4968 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4968
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
 #End Region
 

@@ -149,51 +149,51 @@ Namespace TaxGift_ToPerson.Editor
         ''' </summary>
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4161 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4161
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
         ''' <summary>
         ''' None of these values is assigned anywhere in this class, so each stays Nothing until set
         ''' from outside.
         ''' </summary>
-        Public Property GiftFullName As String = Nothing Implements IFields.GiftFullName
-        Public Property TaxGiftID As Integer? = Nothing Implements IFields.TaxGiftID
-        Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-        Public Property InclSpouse_IsNo As Boolean? = Nothing Implements IFields.InclSpouse_IsNo
-        Public Property TaxRelationshipID_IsOther As Boolean? = Nothing Implements IFields.TaxRelationshipID_IsOther
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-        Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+        Public Property GiftFullName As String = Nothing
+        Public Property TaxGiftID As Integer? = Nothing
+        Public Property TaxReturnID As Integer? = Nothing
+        Public Property InclSpouse_IsNo As Boolean? = Nothing
+        Public Property TaxRelationshipID_IsOther As Boolean? = Nothing
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+        Public Property VersionNo As Integer? = Nothing
 
 #Region "Dynamic Form Components"
-        Public Property CurrencyIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.CurrencyIDComboBox_Label
-        Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
+        Public Property CurrencyIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property CurrencyIDComboBox As ComboBox
 
-        Public Property GiftAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.GiftAmtTextBox_Label
-        Public Property GiftAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.GiftAmtTextBox
+        Public Property GiftAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GiftAmtTextBox As MaskedNumericTextBox(Of Decimal)
 
-        Public Property GiftDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.GiftDateDatePicker_Label
-        Public Property GiftDateDatePicker As DatePicker Implements IFields.GiftDateDatePicker
+        Public Property GiftDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GiftDateDatePicker As DatePicker
 
-        Public Property GiftDescTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.GiftDescTextBox_Label
-        Public Property GiftDescTextBox As NonMaskedTextBox Implements IFields.GiftDescTextBox
+        Public Property GiftDescTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GiftDescTextBox As NonMaskedTextBox
 
-        Public Property GiftReasonTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.GiftReasonTextTextBox_Label
-        Public Property GiftReasonTextTextBox As NonMaskedTextBox Implements IFields.GiftReasonTextTextBox
+        Public Property GiftReasonTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GiftReasonTextTextBox As NonMaskedTextBox
 
-        Public Property GiftToFromTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.GiftToFromTextTextBox_Label
-        Public Property GiftToFromTextTextBox As NonMaskedTextBox Implements IFields.GiftToFromTextTextBox
+        Public Property GiftToFromTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GiftToFromTextTextBox As NonMaskedTextBox
 
-        Public Property OtherRelationshipTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.OtherRelationshipTextTextBox_Label
-        Public Property OtherRelationshipTextTextBox As NonMaskedTextBox Implements IFields.OtherRelationshipTextTextBox
+        Public Property OtherRelationshipTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property OtherRelationshipTextTextBox As NonMaskedTextBox
 
-        Public Property TaxRelationshipIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TaxRelationshipIDComboBox_Label
-        Public Property TaxRelationshipIDComboBox As ComboBox Implements IFields.TaxRelationshipIDComboBox
+        Public Property TaxRelationshipIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property TaxRelationshipIDComboBox As ComboBox
 
-        Public Property TSJTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TSJTypeIDComboBox_Label
-        Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+        Public Property TSJTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property TSJTypeIDComboBox As ComboBox
 
 #End Region
 

@@ -76,9 +76,9 @@ Namespace TaxHomeHistory.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
         Public Property AppScreenID As Integer? = 5841
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
         ''' <summary>
         ''' These stay Nothing until the caller sets them, so Nothing means "not supplied" rather
         ''' than False or zero.
@@ -91,14 +91,14 @@ Namespace TaxHomeHistory.Editor
         Public Property InclSpouse_IsNo As Boolean? = Nothing
         Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-        Public Property CountryIDComboBox_Label As Label Implements IFields.CountryIDComboBox_Label
-        Public Property CountryIDComboBox As ComboBox Implements IFields.CountryIDComboBox
-        Public Property EndDateTextBox_Label As Label Implements IFields.EndDateTextBox_Label
-        Public Property EndDateTextBox As MaskedDateTimeTextBox(Of Date?) Implements IFields.EndDateTextBox
-        Public Property StartDateDatePicker_Label As Label Implements IFields.StartDateDatePicker_Label
-        Public Property StartDateDatePicker As DatePicker Implements IFields.StartDateDatePicker
-        Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
-        Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+        Public Property CountryIDComboBox_Label As Label
+        Public Property CountryIDComboBox As ComboBox
+        Public Property EndDateTextBox_Label As Label
+        Public Property EndDateTextBox As MaskedDateTimeTextBox(Of Date?)
+        Public Property StartDateDatePicker_Label As Label
+        Public Property StartDateDatePicker As DatePicker
+        Public Property TSJTypeIDComboBox_Label As Label
+        Public Property TSJTypeIDComboBox As ComboBox
 
     End Class
 

@@ -141,7 +141,7 @@ Public Class Fields
 	''' <summary>
 	''' Gets or sets the AppScreenID for this Screen
 	''' </summary>
-	Public Property AppScreenID As Integer? = 4157 Implements IFields.AppScreenID
+	Public Property AppScreenID As Integer? = 4157
 
 
 	''' <summary>
@@ -163,73 +163,73 @@ Public Class Fields
 	''' <summary>
 	''' Gets or sets the MainSaveButton for this Screen
 	''' </summary>
-	Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+	Public Property MainSaveButton As Button
 
 	''' <summary>
 	''' Gets or sets the MainCancelButton for this Screen
 	''' </summary>
-	Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+	Public Property MainCancelButton As Button
 
 	''' <summary>
 	''' Gets or sets the MainDeleteButton for this Screen
 	''' </summary>
-	Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+	Public Property MainDeleteButton As Button
 
 	''' <summary>
 	''' Gets or sets the HasProformaData for this Screen
 	''' </summary>
-	Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
+	Public Property HasProformaData As Boolean? = Nothing
 
 	''' <summary>
 	''' Gets or sets the HouseholdMemberName for this Screen
 	''' </summary>
-	Public Property HouseholdMemberName As String = Nothing Implements IFields.HouseholdMemberName
+	Public Property HouseholdMemberName As String = Nothing
 
 	''' <summary>
 	''' Gets or sets the TaxHouseholdID for this Screen
 	''' </summary>
-	Public Property TaxHouseholdID As Integer? = Nothing Implements IFields.TaxHouseholdID
+	Public Property TaxHouseholdID As Integer? = Nothing
 
 	''' <summary>
 	''' Gets or sets the TaxReturnID for this Screen
 	''' </summary>
-	Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
+	Public Property TaxReturnID As Integer? = Nothing
 
 	''' <summary>
 	''' Gets or sets the InclSpouse_IsNo for this Screen
 	''' </summary>
-	Public Property InclSpouse_IsNo As Boolean? = Nothing Implements IFields.InclSpouse_IsNo
+	Public Property InclSpouse_IsNo As Boolean? = Nothing
 
 	''' <summary>
 	''' Gets or sets the TaxReturnStatusID_IsFinal for this Screen
 	''' </summary>
-	Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
+	Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
 	''' <summary>
 	''' Gets or sets the VersionNo for this Screen
 	''' </summary>
-	Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+	Public Property VersionNo As Integer? = Nothing
 
 	''' <summary>
 	''' These control properties are settable, so replacing one after construction drops the
 	''' permission settings applied in New.
 	''' </summary>
-	Public Property EndDateDatePicker As DatePicker Implements IFields.EndDateDatePicker
-	Public Property EndDateDatePicker_Label As Label Implements IFields.EndDateDatePicker_Label
-	Public Property FirstNameTextBox As NonMaskedTextBox Implements IFields.FirstNameTextBox
-	Public Property FirstNameTextBox_Label As Label Implements IFields.FirstNameTextBox_Label
-	Public Property HouseholdDaysTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.HouseholdDaysTextBox
-	Public Property HouseholdDaysTextBox_Label As Label Implements IFields.HouseholdDaysTextBox_Label
-	Public Property LastNameTextBox As NonMaskedTextBox Implements IFields.LastNameTextBox
-	Public Property LastNameTextBox_Label As Label Implements IFields.LastNameTextBox_Label
-	Public Property OtherRelationshipTextTextBox As NonMaskedTextBox Implements IFields.OtherRelationshipTextTextBox
-	Public Property OtherRelationshipTextTextBox_Label As Label Implements IFields.OtherRelationshipTextTextBox_Label
-	Public Property StartDateDatePicker As DatePicker Implements IFields.StartDateDatePicker
-	Public Property StartDateDatePicker_Label As Label Implements IFields.StartDateDatePicker_Label
-	Public Property TaxRelationshipIDComboBox As ComboBox Implements IFields.TaxRelationshipIDComboBox
-	Public Property TaxRelationshipIDComboBox_Label As Label Implements IFields.TaxRelationshipIDComboBox_Label
-	Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
-	Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
+	Public Property EndDateDatePicker As DatePicker
+	Public Property EndDateDatePicker_Label As Label
+	Public Property FirstNameTextBox As NonMaskedTextBox
+	Public Property FirstNameTextBox_Label As Label
+	Public Property HouseholdDaysTextBox As MaskedNumericTextBox(Of Integer)
+	Public Property HouseholdDaysTextBox_Label As Label
+	Public Property LastNameTextBox As NonMaskedTextBox
+	Public Property LastNameTextBox_Label As Label
+	Public Property OtherRelationshipTextTextBox As NonMaskedTextBox
+	Public Property OtherRelationshipTextTextBox_Label As Label
+	Public Property StartDateDatePicker As DatePicker
+	Public Property StartDateDatePicker_Label As Label
+	Public Property TaxRelationshipIDComboBox As ComboBox
+	Public Property TaxRelationshipIDComboBox_Label As Label
+	Public Property TSJTypeIDComboBox As ComboBox
+	Public Property TSJTypeIDComboBox_Label As Label
 
 End Class
 End Namespace

@@ -75,18 +75,18 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
     ''' <summary>
     ''' These start as Nothing, meaning not yet known rather than zero.
     ''' </summary>
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+    Public Property ClientID As Integer? = Nothing
 
-    Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
+    Public Property HasProformaData As Boolean? = Nothing
 
     Public Property TaxIRAContributionID As Integer? = Nothing
     Public Property TaxReturnID As Integer? = Nothing

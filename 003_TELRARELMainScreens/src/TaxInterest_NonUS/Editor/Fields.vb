@@ -26,7 +26,7 @@ Namespace TaxInterest_NonUS.Editor
     ''' Fixed identifier for this screen. It is set as an initial value, so every new instance
     ''' carries it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4885 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4885
     ''' <summary>
     ''' These stay Nothing until the screen supplies them, so treat Nothing as not yet known rather
     ''' than as zero or False.
@@ -40,9 +40,9 @@ Namespace TaxInterest_NonUS.Editor
     Public Property VersionNo As Integer? = Nothing
 
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
     Public Property BankAccountNoTextBox_Label As Label
     Public Property BankAccountNoTextBox As NonMaskedTextBox

@@ -15,22 +15,22 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 4896 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4896
 
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' These start as Nothing, so "not yet set" stays distinct from False or zero.
     ''' </summary>
-    Public Property ClientID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
-    Public Property HasProformaData As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.HasProformaData
+    Public Property ClientID As Integer? = Nothing
+    Public Property HasProformaData As Boolean? = Nothing
     ''' <summary>
     ''' Exposed to the framework as PrimaryID. The properties from TaxReturnID down to VersionNo
     ''' belong to this screen only and are not part of IFields.
     ''' </summary>
-    Public Property TaxInterestID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.PrimaryID
+    Public Property TaxInterestID As Integer? = Nothing
     Public Property TaxReturnID As Integer? = Nothing
     Public Property Form1099YNAnswerID_IsNotYes As Boolean? = Nothing
     Public Property InclSpouse_IsNo As Boolean? = Nothing
@@ -42,20 +42,20 @@ Public Class Fields
     ''' Control_n_Label). When changing a slot number, change both Implements clauses together so
     ''' the pair stays matched.
     ''' </summary>
-    Public Property BankAccountNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_1_Label
-    Public Property BankAccountNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.Control_1
-    Public Property BankNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_2_Label
-    Public Property BankNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.Control_2
-    Public Property Form1099YNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_3_Label
-    Public Property Form1099YNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.Control_3
-    Public Property InterestAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_4_Label
-    Public Property InterestAmtTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements RalnoRo.WinForms.Interfaces.IFields.Control_4
-    Public Property PriorYearInterestAmtUSDTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_5_Label
-    Public Property PriorYearInterestAmtUSDTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements RalnoRo.WinForms.Interfaces.IFields.Control_5
-    Public Property TaxAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_6_Label
-    Public Property TaxAmtTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements RalnoRo.WinForms.Interfaces.IFields.Control_6
-    Public Property TSJTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Control_7_Label
-    Public Property TSJTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.Control_7
+    Public Property BankAccountNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property BankAccountNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property BankNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property BankNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property Form1099YNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property Form1099YNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Property InterestAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property InterestAmtTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+    Public Property PriorYearInterestAmtUSDTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property PriorYearInterestAmtUSDTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+    Public Property TaxAmtTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property TaxAmtTextBox As RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+    Public Property TSJTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property TSJTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     Public Sub New(configuration As Configuration)
 

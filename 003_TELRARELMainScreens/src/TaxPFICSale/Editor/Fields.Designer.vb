@@ -13,9 +13,9 @@ Namespace TaxPFICSale.Editor
 
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As Labels.Label
-        Public Property HeaderPanelSubTitleLabel As Labels.Label
-        Public Property HeaderPanelUserInfoLabel As Labels.Label
+        Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         Public Property AppScreenID As Integer? = 5004
         Public Property MainSaveButton As Buttons.Button
         Public Property MainCancelButton As Buttons.Button

@@ -73,30 +73,30 @@ Namespace TaxPayment_IRS.Editor
         ''' </summary>
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
         'General Controls Setup
-        Public Property AppScreenID As Integer? = 4972 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4972
         '----- Buttons
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
         '----- TaxPaymentID
-        Public Property TaxPaymentID As Integer? = Nothing Implements IFields.TaxPaymentID
-        Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-        Public Property InclSpouse_IsNo As Boolean? = Nothing Implements IFields.InclSpouse_IsNo
-        Public Property IsVersion2OrGreater As Boolean? = Nothing Implements IFields.IsVersion2OrGreater
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-        Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+        Public Property TaxPaymentID As Integer? = Nothing
+        Public Property TaxReturnID As Integer? = Nothing
+        Public Property InclSpouse_IsNo As Boolean? = Nothing
+        Public Property IsVersion2OrGreater As Boolean? = Nothing
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+        Public Property VersionNo As Integer? = Nothing
         '----- PaymentBasisTypeID
-        Public Property PaymentBasisTypeIDComboBox_Label As Label Implements IFields.PaymentBasisTypeIDComboBox_Label
-        Public Property PaymentBasisTypeIDComboBox As ComboBox Implements IFields.PaymentBasisTypeIDComboBox
+        Public Property PaymentBasisTypeIDComboBox_Label As Label
+        Public Property PaymentBasisTypeIDComboBox As ComboBox
         '----- TaxAmt
-        Public Property TaxAmtTextBox_Label As Label Implements IFields.TaxAmtTextBox_Label
-        Public Property TaxAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.TaxAmtTextBox
+        Public Property TaxAmtTextBox_Label As Label
+        Public Property TaxAmtTextBox As MaskedNumericTextBox(Of Decimal)
         '----- TaxDate
-        Public Property TaxDateDatePicker_Label As Label Implements IFields.TaxDateDatePicker_Label
-        Public Property TaxDateDatePicker As DatePicker Implements IFields.TaxDateDatePicker
+        Public Property TaxDateDatePicker_Label As Label
+        Public Property TaxDateDatePicker As DatePicker
         '----- TSJType
-        Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
-        Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+        Public Property TSJTypeIDComboBox_Label As Label
+        Public Property TSJTypeIDComboBox As ComboBox
 
     End Class
 

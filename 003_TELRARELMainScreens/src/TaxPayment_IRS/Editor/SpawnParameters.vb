@@ -27,7 +27,7 @@ Namespace TaxPayment_IRS.Editor
         Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         '(Name, Description, Key,PrimarySrchFld): ("TaxPaymentID", "TaxPayment", "Y", "Y")
-        Public Property TaxPaymentID As Integer? Implements ISpawnParameters.TaxPaymentID
+        Public Property TaxPaymentID As Integer?
             Get
                 Return _TaxPaymentID
             End Get
@@ -42,7 +42,7 @@ Namespace TaxPayment_IRS.Editor
         End Property
 
         '(Name, Description, Key): ("TaxReturnID", "TaxReturn", "Y")
-        Public Property TaxReturnID As Integer? Implements ISpawnParameters.TaxReturnID
+        Public Property TaxReturnID As Integer?
             Get
                 Return _TaxReturnID
             End Get

@@ -128,9 +128,9 @@ Namespace TaxPayment_NonUS.Editor
         ''' This value is not part of IFields.
         ''' </summary>
         Public Property AppScreenID As Integer? = 4162
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
 
         ''' <summary>

@@ -14,10 +14,10 @@ Public Class Fields
 	Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 	Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 	Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-	Public Property AppScreenID As Integer? = 4973 Implements IFields.AppScreenID
-	Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
-	Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
-	Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainDeleteButton
+	Public Property AppScreenID As Integer? = 4973
+	Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+	Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+	Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 	''' <summary>
 	''' These stay Nothing until assigned, so a caller can tell "not set" apart from zero or False.

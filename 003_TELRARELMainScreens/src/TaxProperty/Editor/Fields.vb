@@ -28,79 +28,79 @@ Namespace TaxProperty.Editor
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 4159 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4159
 
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-		Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
+		Public Property MainDeleteButton As Button
 
-		Public Property Main_EditAddressButton As Button Implements IFields.Main_EditAddressButton
+		Public Property Main_EditAddressButton As Button
 
 		''' <summary>
 		''' These are nullable so that "not yet set" (Nothing) is kept apart from False or 0. Code
 		''' that reads them must handle Nothing as well as a value.
 		''' </summary>
-		Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
-		Public Property PrevConvertToRentDate As Date? = Nothing Implements IFields.PrevConvertToRentDate
-		Public Property PropertyAddressID As Integer? = Nothing Implements IFields.PropertyAddressID
-		Public Property PropertyShortAddress As String = Nothing Implements IFields.PropertyShortAddress
-		Public Property TaxPropertyID As Integer? = Nothing Implements IFields.TaxPropertyID
-		Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-		Public Property CountryID_IsUK As Boolean? = Nothing Implements IFields.CountryID_IsUK
-		Public Property HasBeenRented As Boolean? = Nothing Implements IFields.HasBeenRented
-		Public Property HasBeenRentedAndNoProformaData As Boolean? = Nothing Implements IFields.HasBeenRentedAndNoProformaData
-		Public Property InclSpouse_IsNo As Boolean? = Nothing Implements IFields.InclSpouse_IsNo
-		Public Property IsVersion1 As Boolean? = Nothing Implements IFields.IsVersion1
-		Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-		Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+		Public Property HasProformaData As Boolean? = Nothing
+		Public Property PrevConvertToRentDate As Date? = Nothing
+		Public Property PropertyAddressID As Integer? = Nothing
+		Public Property PropertyShortAddress As String = Nothing
+		Public Property TaxPropertyID As Integer? = Nothing
+		Public Property TaxReturnID As Integer? = Nothing
+		Public Property CountryID_IsUK As Boolean? = Nothing
+		Public Property HasBeenRented As Boolean? = Nothing
+		Public Property HasBeenRentedAndNoProformaData As Boolean? = Nothing
+		Public Property InclSpouse_IsNo As Boolean? = Nothing
+		Public Property IsVersion1 As Boolean? = Nothing
+		Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+		Public Property VersionNo As Integer? = Nothing
 
 #Region "Field Properties"
 
-		Public Property ConvertToRentDateDatePicker_Label As Label Implements IFields.ConvertToRentDateDatePicker_Label
-		Public Property ConvertToRentDateDatePicker As DatePicker Implements IFields.ConvertToRentDateDatePicker
-		Public Property CurrencyIDComboBox_Label As Label Implements IFields.CurrencyIDComboBox_Label
-		Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
-		Public Property CurrentValueTextBox_Label As Label Implements IFields.CurrentValueTextBox_Label
-		Public Property CurrentValueTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.CurrentValueTextBox
-		Public Property EverRentedYNAnswerIDComboBox_Label As Label Implements IFields.EverRentedYNAnswerIDComboBox_Label
-		Public Property EverRentedYNAnswerIDComboBox As ComboBox Implements IFields.EverRentedYNAnswerIDComboBox
-		Public Property LandValueTextBox_Label As Label Implements IFields.LandValueTextBox_Label
-		Public Property LandValueTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.LandValueTextBox
-		Public Property OtherIncomeAmtTextBox_Label As Label Implements IFields.OtherIncomeAmtTextBox_Label
-		Public Property OtherIncomeAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.OtherIncomeAmtTextBox
-		Public Property OtherRelationshipTextTextBox_Label As Label Implements IFields.OtherRelationshipTextTextBox_Label
-		Public Property OtherRelationshipTextTextBox As NonMaskedTextBox Implements IFields.OtherRelationshipTextTextBox
-		Public Property OwnershipPercentTextBox_Label As Label Implements IFields.OwnershipPercentTextBox_Label
-		Public Property OwnershipPercentTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.OwnershipPercentTextBox
-		Public Property PriorYearOtherIncomeAmtUSDTextBox_Label As Label Implements IFields.PriorYearOtherIncomeAmtUSDTextBox_Label
-		Public Property PriorYearOtherIncomeAmtUSDTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PriorYearOtherIncomeAmtUSDTextBox
-		Public Property PriorYearRentAmtUSDTextBox_Label As Label Implements IFields.PriorYearRentAmtUSDTextBox_Label
-		Public Property PriorYearRentAmtUSDTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PriorYearRentAmtUSDTextBox
-		Public Property PropertyExpenseDocYNAnswerIDComboBox_Label As Label Implements IFields.PropertyExpenseDocYNAnswerIDComboBox_Label
-		Public Property PropertyExpenseDocYNAnswerIDComboBox As ComboBox Implements IFields.PropertyExpenseDocYNAnswerIDComboBox
-		Public Property PropertyExpenseYNAnswerIDComboBox_Label As Label Implements IFields.PropertyExpenseYNAnswerIDComboBox_Label
-		Public Property PropertyExpenseYNAnswerIDComboBox As ComboBox Implements IFields.PropertyExpenseYNAnswerIDComboBox
-		Public Property PropertyImprovementYNAnswerIDComboBox_Label As Label Implements IFields.PropertyImprovementYNAnswerIDComboBox_Label
-		Public Property PropertyImprovementYNAnswerIDComboBox As ComboBox Implements IFields.PropertyImprovementYNAnswerIDComboBox
-		Public Property PurchaseDateDatePicker_Label As Label Implements IFields.PurchaseDateDatePicker_Label
-		Public Property PurchaseDateDatePicker As DatePicker Implements IFields.PurchaseDateDatePicker
-		Public Property PurchasePriceTextBox_Label As Label Implements IFields.PurchasePriceTextBox_Label
-		Public Property PurchasePriceTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PurchasePriceTextBox
-		Public Property RentAmtTextBox_Label As Label Implements IFields.RentAmtTextBox_Label
-		Public Property RentAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.RentAmtTextBox
-		Public Property RentDaysTextBox_Label As Label Implements IFields.RentDaysTextBox_Label
-		Public Property RentDaysTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.RentDaysTextBox
-		Public Property ResidentDaysTextBox_Label As Label Implements IFields.ResidentDaysTextBox_Label
-		Public Property ResidentDaysTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.ResidentDaysTextBox
-		Public Property SharedOwnershipYNAnswerIDComboBox_Label As Label Implements IFields.SharedOwnershipYNAnswerIDComboBox_Label
-		Public Property SharedOwnershipYNAnswerIDComboBox As ComboBox Implements IFields.SharedOwnershipYNAnswerIDComboBox
-		Public Property TaxRelationshipIDComboBox_Label As Label Implements IFields.TaxRelationshipIDComboBox_Label
-		Public Property TaxRelationshipIDComboBox As ComboBox Implements IFields.TaxRelationshipIDComboBox
-		Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
-		Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
+		Public Property ConvertToRentDateDatePicker_Label As Label
+		Public Property ConvertToRentDateDatePicker As DatePicker
+		Public Property CurrencyIDComboBox_Label As Label
+		Public Property CurrencyIDComboBox As ComboBox
+		Public Property CurrentValueTextBox_Label As Label
+		Public Property CurrentValueTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property EverRentedYNAnswerIDComboBox_Label As Label
+		Public Property EverRentedYNAnswerIDComboBox As ComboBox
+		Public Property LandValueTextBox_Label As Label
+		Public Property LandValueTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property OtherIncomeAmtTextBox_Label As Label
+		Public Property OtherIncomeAmtTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property OtherRelationshipTextTextBox_Label As Label
+		Public Property OtherRelationshipTextTextBox As NonMaskedTextBox
+		Public Property OwnershipPercentTextBox_Label As Label
+		Public Property OwnershipPercentTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property PriorYearOtherIncomeAmtUSDTextBox_Label As Label
+		Public Property PriorYearOtherIncomeAmtUSDTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property PriorYearRentAmtUSDTextBox_Label As Label
+		Public Property PriorYearRentAmtUSDTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property PropertyExpenseDocYNAnswerIDComboBox_Label As Label
+		Public Property PropertyExpenseDocYNAnswerIDComboBox As ComboBox
+		Public Property PropertyExpenseYNAnswerIDComboBox_Label As Label
+		Public Property PropertyExpenseYNAnswerIDComboBox As ComboBox
+		Public Property PropertyImprovementYNAnswerIDComboBox_Label As Label
+		Public Property PropertyImprovementYNAnswerIDComboBox As ComboBox
+		Public Property PurchaseDateDatePicker_Label As Label
+		Public Property PurchaseDateDatePicker As DatePicker
+		Public Property PurchasePriceTextBox_Label As Label
+		Public Property PurchasePriceTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property RentAmtTextBox_Label As Label
+		Public Property RentAmtTextBox As MaskedNumericTextBox(Of Decimal)
+		Public Property RentDaysTextBox_Label As Label
+		Public Property RentDaysTextBox As MaskedNumericTextBox(Of Integer)
+		Public Property ResidentDaysTextBox_Label As Label
+		Public Property ResidentDaysTextBox As MaskedNumericTextBox(Of Integer)
+		Public Property SharedOwnershipYNAnswerIDComboBox_Label As Label
+		Public Property SharedOwnershipYNAnswerIDComboBox As ComboBox
+		Public Property TaxRelationshipIDComboBox_Label As Label
+		Public Property TaxRelationshipIDComboBox As ComboBox
+		Public Property TSJTypeIDComboBox_Label As Label
+		Public Property TSJTypeIDComboBox As ComboBox
 
-		Public Property PropertyFullAddressTextBox_Label As Label Implements IFields.PropertyFullAddressTextBox_Label
-		Public Property PropertyFullAddressTextBox As NonMaskedTextBox Implements IFields.PropertyFullAddressTextBox
+		Public Property PropertyFullAddressTextBox_Label As Label
+		Public Property PropertyFullAddressTextBox As NonMaskedTextBox
 
 
 #End Region

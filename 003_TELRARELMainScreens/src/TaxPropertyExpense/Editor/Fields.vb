@@ -14,10 +14,10 @@ Namespace TaxPropertyExpense.Editor
         Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 4350 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property MainDeleteButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property AppScreenID As Integer? = 4350
+        Public Property MainSaveButton As Buttons.Button
+        Public Property MainCancelButton As Buttons.Button
+        Public Property MainDeleteButton As Buttons.Button
         ''' <summary>
         ''' This and the three ID properties below start as Nothing, and the constructor never sets
         ''' them.

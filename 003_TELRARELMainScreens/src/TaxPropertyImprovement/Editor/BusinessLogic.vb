@@ -86,7 +86,7 @@ Public Class BusinessLogic
         ' Marking the entry dirty before refreshing permissions lets Save become allowed as soon
         ' as the entry is complete.
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChange)
+        Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChange)
       End With
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -100,7 +100,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChange)
+        Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChange)
       End With
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -114,7 +114,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChange)
+        Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChange)
       End With
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -137,7 +137,7 @@ Public Class BusinessLogic
           .OtherImprovementTextTextBox.Value = Nothing
         End If
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChange)
+        Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChange)
         Me.RefreshState()
       End With
     Catch ex As ScreenDataException
@@ -152,7 +152,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChange)
+        Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChange)
       End With
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -163,7 +163,7 @@ Public Class BusinessLogic
     End Try
   End Sub
 
-    Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
     With _cfg.Fields
       Dim TaxPropertyImprovement_Is_Dirty = _cfg.DataBinder.IsDirty
       Dim BusinessLogic_Is_Valid = True

@@ -25,21 +25,18 @@ Namespace TaxPropertyImprovement.Editor
         ''' Fixed screen identifier exposed through IFields. Keep it unchanged, because other code
         ''' may look the screen up by this value.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 5500 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property AppScreenID As Integer? = 5500
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 
         ''' <summary>
         ''' Both flags start as Nothing rather than False, so "not yet known" stays distinct from an
         ''' explicit False.
         ''' </summary>
-        Public Property HasProformaData As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.HasProformaData
-        Public Property IsActive As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.IsActive
+        Public Property HasProformaData As Boolean? = Nothing
+        Public Property IsActive As Boolean? = Nothing
         ''' <summary>
         ''' The two keys stay Nothing until assigned. A Nothing improvement key gives no existing
         ''' record to identify.

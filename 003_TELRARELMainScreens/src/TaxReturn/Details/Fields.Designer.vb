@@ -47,7 +47,7 @@ Partial Public Class Fields
 
 	Private _AppScreenID As Integer?
 
-	Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+	Public Property AppScreenID As Integer?
 		Get
 			Return _AppScreenID
 		End Get
@@ -57,7 +57,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _Tabs As Tabs.TabStrip
-	Public Property Tabs As Tabs.TabStrip Implements IFields.Tabs
+	Public Property Tabs As Tabs.TabStrip
 		Get
 			Return _Tabs
 		End Get
@@ -68,7 +68,7 @@ Partial Public Class Fields
 
 	Private _MainTab As Tabs.Tab
 
-	Public Property MainTab As Tabs.Tab Implements IFields.MainTab
+	Public Property MainTab As Tabs.Tab
 		Get
 			Return _MainTab
 		End Get
@@ -79,7 +79,7 @@ Partial Public Class Fields
 
 	Private _FilingTab As Tabs.Tab
 
-	Public Property FilingTab As Tabs.Tab Implements IFields.FilingTab
+	Public Property FilingTab As Tabs.Tab
 		Get
 			Return _FilingTab
 		End Get
@@ -89,7 +89,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturnComplexityTab As Tabs.Tab
-	Public Property TaxReturnComplexityTab As Tabs.Tab Implements IFields.TaxReturnComplexityTab
+	Public Property TaxReturnComplexityTab As Tabs.Tab
 		Get
 			Return _TaxReturnComplexityTab
 		End Get
@@ -100,7 +100,7 @@ Partial Public Class Fields
 
 	Private _CCHExportErrorTab As Tabs.Tab
 
-	Public Property CCHExportErrorTab As Tabs.Tab Implements IFields.CCHExportErrorTab
+	Public Property CCHExportErrorTab As Tabs.Tab
 		Get
 			Return _CCHExportErrorTab
 		End Get
@@ -111,7 +111,7 @@ Partial Public Class Fields
 
 	Private _TaxReturn_WinScreenTab As Tabs.Tab
 
-	Public Property TaxReturn_WinScreenTab As Tabs.Tab Implements IFields.TaxReturn_WinScreenTab
+	Public Property TaxReturn_WinScreenTab As Tabs.Tab
 		Get
 			Return _TaxReturn_WinScreenTab
 		End Get
@@ -121,7 +121,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _MainSaveButton As Buttons.Button
-	Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
+	Public Property MainSaveButton As Buttons.Button
 		Get
 			Return _MainSaveButton
 		End Get
@@ -131,7 +131,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _MainCancelButton As Buttons.Button
-	Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+	Public Property MainCancelButton As Buttons.Button
 		Get
 			Return _MainCancelButton
 		End Get
@@ -141,7 +141,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _FilingSaveButton As Buttons.Button
-	Public Property FilingSaveButton As Buttons.Button Implements IFields.FilingSaveButton
+	Public Property FilingSaveButton As Buttons.Button
 		Get
 			Return _FilingSaveButton
 		End Get
@@ -151,7 +151,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _FilingCancelButton As Buttons.Button
-	Public Property FilingCancelButton As Buttons.Button Implements IFields.FilingCancelButton
+	Public Property FilingCancelButton As Buttons.Button
 		Get
 			Return _FilingCancelButton
 		End Get
@@ -161,7 +161,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturnComplexitySaveButton As Buttons.Button
-	Public Property TaxReturnComplexitySaveButton As Buttons.Button Implements IFields.TaxReturnComplexitySaveButton
+	Public Property TaxReturnComplexitySaveButton As Buttons.Button
 		Get
 			Return _TaxReturnComplexitySaveButton
 		End Get
@@ -171,7 +171,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturnComplexityCancelButton As Buttons.Button
-	Public Property TaxReturnComplexityCancelButton As Buttons.Button Implements IFields.TaxReturnComplexityCancelButton
+	Public Property TaxReturnComplexityCancelButton As Buttons.Button
 		Get
 			Return _TaxReturnComplexityCancelButton
 		End Get
@@ -182,7 +182,7 @@ Partial Public Class Fields
 
 
 	Private _DeleteButton As Buttons.Button
-	Public Property DeleteButton As Buttons.Button Implements IFields.DeleteButton
+	Public Property DeleteButton As Buttons.Button
 		Get
 			Return _DeleteButton
 		End Get
@@ -192,7 +192,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _ConfirmButton As Buttons.Button
-	Public Property ConfirmButton As Buttons.Button Implements IFields.ConfirmButton
+	Public Property ConfirmButton As Buttons.Button
 		Get
 			Return _ConfirmButton
 		End Get
@@ -202,7 +202,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _CompleteButton As Buttons.Button
-	Public Property CompleteButton As Buttons.Button Implements IFields.CompleteButton
+	Public Property CompleteButton As Buttons.Button
 		Get
 			Return _CompleteButton
 		End Get
@@ -212,7 +212,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _CancelTaxReturnButton As Buttons.Button
-	Public Property CancelTaxReturnButton As Buttons.Button Implements IFields.CancelTaxReturnButton
+	Public Property CancelTaxReturnButton As Buttons.Button
 		Get
 			Return _CancelTaxReturnButton
 		End Get
@@ -222,7 +222,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _EditTaxReturnFileButton As Buttons.Button
-	Public Property EditTaxReturnFileButton As Buttons.Button Implements IFields.EditTaxReturnFileButton
+	Public Property EditTaxReturnFileButton As Buttons.Button
 		Get
 			Return _EditTaxReturnFileButton
 		End Get
@@ -232,7 +232,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _ViewChangeLogButton As Buttons.Button
-	Public Property ViewChangeLogButton As Buttons.Button Implements IFields.ViewChangeLogButton
+	Public Property ViewChangeLogButton As Buttons.Button
 		Get
 			Return _ViewChangeLogButton
 		End Get
@@ -242,7 +242,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _ViewProjectButton As Buttons.Button
-	Public Property ViewProjectButton As Buttons.Button Implements IFields.ViewProjectButton
+	Public Property ViewProjectButton As Buttons.Button
 		Get
 			Return _ViewProjectButton
 		End Get
@@ -252,7 +252,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _ExportFrontloadChecklistButton As Buttons.Button
-	Public Property ExportFrontloadChecklistButton As Buttons.Button Implements IFields.ExportFrontloadChecklistButton
+	Public Property ExportFrontloadChecklistButton As Buttons.Button
 		Get
 			Return _ExportFrontloadChecklistButton
 		End Get
@@ -263,7 +263,7 @@ Partial Public Class Fields
 
 	Private _Main_MarkAsReadyToSendToCCHButton As Buttons.Button
 
-	Public Property Main_MarkAsReadyToSendToCCHButton As Buttons.Button Implements IFields.Main_MarkAsReadyToSendToCCHButton
+	Public Property Main_MarkAsReadyToSendToCCHButton As Buttons.Button
 		Get
 			Return _Main_MarkAsReadyToSendToCCHButton
 		End Get
@@ -274,7 +274,7 @@ Partial Public Class Fields
 
 	Private _Main_EditClientButton As Buttons.Button
 
-	Public Property Main_EditClientButton As Buttons.Button Implements IFields.Main_EditClientButton
+	Public Property Main_EditClientButton As Buttons.Button
 		Get
 			Return _Main_EditClientButton
 		End Get
@@ -286,7 +286,7 @@ Partial Public Class Fields
 
 	Private _Main_ResetCCHExportStatusButton As Buttons.Button
 
-	Public Property Main_ResetCCHExportStatusButton As Buttons.Button Implements IFields.Main_ResetCCHExportStatusButton
+	Public Property Main_ResetCCHExportStatusButton As Buttons.Button
 		Get
 			Return _Main_ResetCCHExportStatusButton
 		End Get
@@ -296,7 +296,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturnComplexity_TaxReturnComplexity_RefreshButton As Buttons.Button
-	Public Property TaxReturnComplexity_TaxReturnComplexity_RefreshButton As Buttons.Button Implements IFields.TaxReturnComplexity_TaxReturnComplexity_RefreshButton
+	Public Property TaxReturnComplexity_TaxReturnComplexity_RefreshButton As Buttons.Button
 		Get
 			Return _TaxReturnComplexity_TaxReturnComplexity_RefreshButton
 		End Get
@@ -306,7 +306,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturn_WinScreen_QuestionIDFilterComboBox As ComboBoxes.ComboBox
-	Public Property TaxReturn_WinScreen_QuestionIDFilterComboBox As ComboBoxes.ComboBox Implements IFields.TaxReturn_WinScreen_QuestionIDFilterComboBox
+	Public Property TaxReturn_WinScreen_QuestionIDFilterComboBox As ComboBoxes.ComboBox
 		Get
 			Return _TaxReturn_WinScreen_QuestionIDFilterComboBox
 		End Get
@@ -316,7 +316,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxReturn_WinScreen_QuestionIDFilterComboBox_Label As Labels.Label
-	Public Property TaxReturn_WinScreen_QuestionIDFilterComboBox_Label As Labels.Label Implements IFields.TaxReturn_WinScreen_QuestionIDFilterComboBox_Label
+	Public Property TaxReturn_WinScreen_QuestionIDFilterComboBox_Label As Labels.Label
 		Get
 			Return _TaxReturn_WinScreen_QuestionIDFilterComboBox_Label
 		End Get
@@ -327,7 +327,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_HasNoError As Boolean?
 
-	Public Property CCHExportStatusID_HasNoError As Boolean? Implements IFields.CCHExportStatusID_HasNoError
+	Public Property CCHExportStatusID_HasNoError As Boolean?
 		Get
 			Return _CCHExportStatusID_HasNoError
 		End Get
@@ -338,7 +338,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_IsAllExportSuccess As Boolean?
 
-	Public Property CCHExportStatusID_IsAllExportSuccess As Boolean? Implements IFields.CCHExportStatusID_IsAllExportSuccess
+	Public Property CCHExportStatusID_IsAllExportSuccess As Boolean?
 		Get
 			Return _CCHExportStatusID_IsAllExportSuccess
 		End Get
@@ -349,7 +349,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_IsExportFailed As Boolean?
 
-	Public Property CCHExportStatusID_IsExportFailed As Boolean? Implements IFields.CCHExportStatusID_IsExportFailed
+	Public Property CCHExportStatusID_IsExportFailed As Boolean?
 		Get
 			Return _CCHExportStatusID_IsExportFailed
 		End Get
@@ -360,7 +360,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_IsExportSuccess As Boolean?
 
-	Public Property CCHExportStatusID_IsExportSuccess As Boolean? Implements IFields.CCHExportStatusID_IsExportSuccess
+	Public Property CCHExportStatusID_IsExportSuccess As Boolean?
 		Get
 			Return _CCHExportStatusID_IsExportSuccess
 		End Get
@@ -371,7 +371,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_IsExportWithWarning As Boolean?
 
-	Public Property CCHExportStatusID_IsExportWithWarning As Boolean? Implements IFields.CCHExportStatusID_IsExportWithWarning
+	Public Property CCHExportStatusID_IsExportWithWarning As Boolean?
 		Get
 			Return _CCHExportStatusID_IsExportWithWarning
 		End Get
@@ -382,7 +382,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusID_IsReadyToSendToCCH As Boolean?
 
-	Public Property CCHExportStatusID_IsReadyToSendToCCH As Boolean? Implements IFields.CCHExportStatusID_IsReadyToSendToCCH
+	Public Property CCHExportStatusID_IsReadyToSendToCCH As Boolean?
 		Get
 			Return _CCHExportStatusID_IsReadyToSendToCCH
 		End Get
@@ -393,7 +393,7 @@ Partial Public Class Fields
 
 	Private _CCHExportTrafficLightID As Integer?
 
-	Public Property CCHExportTrafficLightID As Integer? Implements IFields.CCHExportTrafficLightID
+	Public Property CCHExportTrafficLightID As Integer?
 		Get
 			Return _CCHExportTrafficLightID
 		End Get
@@ -404,7 +404,7 @@ Partial Public Class Fields
 
 	Private _ClientID As Integer?
 
-	Public Property ClientID As Integer? Implements IFields.ClientID
+	Public Property ClientID As Integer?
 		Get
 			Return _ClientID
 		End Get
@@ -415,7 +415,7 @@ Partial Public Class Fields
 
 	Private _ClientRef As String
 
-	Public Property ClientRef As String Implements IFields.ClientRef
+	Public Property ClientRef As String
 		Get
 			Return _ClientRef
 		End Get
@@ -426,7 +426,7 @@ Partial Public Class Fields
 
 	Private _HasNoMaritalStatus As Boolean?
 
-	Public Property HasNoMaritalStatus As Boolean? Implements IFields.HasNoMaritalStatus
+	Public Property HasNoMaritalStatus As Boolean?
 		Get
 			Return _HasNoMaritalStatus
 		End Get
@@ -437,7 +437,7 @@ Partial Public Class Fields
 
 	Private _HasNotExportProjectLastYear As Boolean?
 
-	Public Property HasNotExportProjectLastYear As Boolean? Implements IFields.HasNotExportProjectLastYear
+	Public Property HasNotExportProjectLastYear As Boolean?
 		Get
 			Return _HasNotExportProjectLastYear
 		End Get
@@ -448,7 +448,7 @@ Partial Public Class Fields
 
 	Private _HasProformaData As Boolean?
 
-	Public Property HasProformaData As Boolean? Implements IFields.HasProformaData
+	Public Property HasProformaData As Boolean?
 		Get
 			Return _HasProformaData
 		End Get
@@ -459,7 +459,7 @@ Partial Public Class Fields
 
 	Private _IsCancelled As Boolean?
 
-	Public Property IsCancelled As Boolean? Implements IFields.IsCancelled
+	Public Property IsCancelled As Boolean?
 		Get
 			Return _IsCancelled
 		End Get
@@ -470,7 +470,7 @@ Partial Public Class Fields
 
 	Private _IsClientSentToCCH As Boolean?
 
-	Public Property IsClientSentToCCH As Boolean? Implements IFields.IsClientSentToCCH
+	Public Property IsClientSentToCCH As Boolean?
 		Get
 			Return _IsClientSentToCCH
 		End Get
@@ -481,7 +481,7 @@ Partial Public Class Fields
 
 	Private _IsComplete As Boolean?
 
-	Public Property IsComplete As Boolean? Implements IFields.IsComplete
+	Public Property IsComplete As Boolean?
 		Get
 			Return _IsComplete
 		End Get
@@ -492,7 +492,7 @@ Partial Public Class Fields
 
 	Private _IsConfirmed As Boolean?
 
-	Public Property IsConfirmed As Boolean? Implements IFields.IsConfirmed
+	Public Property IsConfirmed As Boolean?
 		Get
 			Return _IsConfirmed
 		End Get
@@ -503,7 +503,7 @@ Partial Public Class Fields
 
 	Private _IsNotCancelled As Boolean?
 
-	Public Property IsNotCancelled As Boolean? Implements IFields.IsNotCancelled
+	Public Property IsNotCancelled As Boolean?
 		Get
 			Return _IsNotCancelled
 		End Get
@@ -514,7 +514,7 @@ Partial Public Class Fields
 
 	Private _IsNotComplete As Boolean?
 
-	Public Property IsNotComplete As Boolean? Implements IFields.IsNotComplete
+	Public Property IsNotComplete As Boolean?
 		Get
 			Return _IsNotComplete
 		End Get
@@ -525,7 +525,7 @@ Partial Public Class Fields
 
 	Private _IsNotConfirmed As Boolean?
 
-	Public Property IsNotConfirmed As Boolean? Implements IFields.IsNotConfirmed
+	Public Property IsNotConfirmed As Boolean?
 		Get
 			Return _IsNotConfirmed
 		End Get
@@ -536,7 +536,7 @@ Partial Public Class Fields
 
 	Private _IsNotReadyToSendToCCH As Boolean?
 
-	Public Property IsNotReadyToSendToCCH As Boolean? Implements IFields.IsNotReadyToSendToCCH
+	Public Property IsNotReadyToSendToCCH As Boolean?
 		Get
 			Return _IsNotReadyToSendToCCH
 		End Get
@@ -547,7 +547,7 @@ Partial Public Class Fields
 
 	Private _IsNotValidNationality As Boolean?
 
-	Public Property IsNotValidNationality As Boolean? Implements IFields.IsNotValidNationality
+	Public Property IsNotValidNationality As Boolean?
 		Get
 			Return _IsNotValidNationality
 		End Get
@@ -558,7 +558,7 @@ Partial Public Class Fields
 
 	Private _IsTrainingOffice As Boolean?
 
-	Public Property IsTrainingOffice As Boolean? Implements IFields.IsTrainingOffice
+	Public Property IsTrainingOffice As Boolean?
 		Get
 			Return _IsTrainingOffice
 		End Get
@@ -569,7 +569,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnID As Integer?
 
-	Public Property TaxReturnID As Integer? Implements IFields.TaxReturnID
+	Public Property TaxReturnID As Integer?
 		Get
 			Return _TaxReturnID
 		End Get
@@ -580,7 +580,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnShortName As String
 
-	Public Property TaxReturnShortName As String Implements IFields.TaxReturnShortName
+	Public Property TaxReturnShortName As String
 		Get
 			Return _TaxReturnShortName
 		End Get
@@ -592,7 +592,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsCancelled As Boolean?
 
-	Public Property TaxReturnStatusID_IsCancelled As Boolean? Implements IFields.TaxReturnStatusID_IsCancelled
+	Public Property TaxReturnStatusID_IsCancelled As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsCancelled
 		End Get
@@ -604,7 +604,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsComplete As Boolean?
 
-	Public Property TaxReturnStatusID_IsComplete As Boolean? Implements IFields.TaxReturnStatusID_IsComplete
+	Public Property TaxReturnStatusID_IsComplete As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsComplete
 		End Get
@@ -616,7 +616,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsFFEligibilityReview As Boolean?
 
-	Public Property TaxReturnStatusID_IsFFEligibilityReview As Boolean? Implements IFields.TaxReturnStatusID_IsFFEligibilityReview
+	Public Property TaxReturnStatusID_IsFFEligibilityReview As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsFFEligibilityReview
 		End Get
@@ -627,7 +627,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsFrontLoadReviewPassed As Boolean?
 
-	Public Property TaxReturnStatusID_IsFrontLoadReviewPassed As Boolean? Implements IFields.TaxReturnStatusID_IsFrontLoadReviewPassed
+	Public Property TaxReturnStatusID_IsFrontLoadReviewPassed As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsFrontLoadReviewPassed
 		End Get
@@ -638,7 +638,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsFrontLoadReviewRequired As Boolean?
 
-	Public Property TaxReturnStatusID_IsFrontLoadReviewRequired As Boolean? Implements IFields.TaxReturnStatusID_IsFrontLoadReviewRequired
+	Public Property TaxReturnStatusID_IsFrontLoadReviewRequired As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsFrontLoadReviewRequired
 		End Get
@@ -649,7 +649,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsInFrontLoadReview As Boolean?
 
-	Public Property TaxReturnStatusID_IsInFrontLoadReview As Boolean? Implements IFields.TaxReturnStatusID_IsInFrontLoadReview
+	Public Property TaxReturnStatusID_IsInFrontLoadReview As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsInFrontLoadReview
 		End Get
@@ -659,7 +659,7 @@ Partial Public Class Fields
 	End Property
 	Private _TaxReturnStatusID_IsOpen As Boolean?
 
-	Public Property TaxReturnStatusID_IsOpen As Boolean? Implements IFields.TaxReturnStatusID_IsOpen
+	Public Property TaxReturnStatusID_IsOpen As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsOpen
 		End Get
@@ -670,7 +670,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsProformaPending As Boolean?
 
-	Public Property TaxReturnStatusID_IsProformaPending As Boolean? Implements IFields.TaxReturnStatusID_IsProformaPending
+	Public Property TaxReturnStatusID_IsProformaPending As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsProformaPending
 		End Get
@@ -681,7 +681,7 @@ Partial Public Class Fields
 
 	Private _TaxReturnStatusID_IsRejected As Boolean?
 
-	Public Property TaxReturnStatusID_IsRejected As Boolean? Implements IFields.TaxReturnStatusID_IsRejected
+	Public Property TaxReturnStatusID_IsRejected As Boolean?
 		Get
 			Return _TaxReturnStatusID_IsRejected
 		End Get
@@ -691,7 +691,7 @@ Partial Public Class Fields
 	End Property
 	Private _TrafficLightID As Integer?
 
-	Public Property TrafficLightID As Integer? Implements IFields.TrafficLightID
+	Public Property TrafficLightID As Integer?
 		Get
 			Return _TrafficLightID
 		End Get
@@ -702,7 +702,7 @@ Partial Public Class Fields
 
 	Private _PrevProjectComplexityID As Integer?
 
-	Public Property PrevProjectComplexityID As Integer? Implements IFields.PrevProjectComplexityID
+	Public Property PrevProjectComplexityID As Integer?
 		Get
 			Return _PrevProjectComplexityID
 		End Get
@@ -713,7 +713,7 @@ Partial Public Class Fields
 
 	Private _ProjectComplexityID As Integer?
 
-	Public Property ProjectComplexityID As Integer? Implements IFields.ProjectComplexityID
+	Public Property ProjectComplexityID As Integer?
 		Get
 			Return _ProjectComplexityID
 		End Get
@@ -723,7 +723,7 @@ Partial Public Class Fields
 	End Property
 
 	Private _TaxPayer_Label As Labels.Label
-	Public Property TaxPayer_Label As Labels.Label Implements IFields.TaxPayer_Label
+	Public Property TaxPayer_Label As Labels.Label
 		Get
 			Return _TaxPayer_Label
 		End Get
@@ -734,7 +734,7 @@ Partial Public Class Fields
 
 	Private _Spouse_Label As Labels.Label
 
-	Public Property Spouse_Label As Labels.Label Implements IFields.Spouse_Label
+	Public Property Spouse_Label As Labels.Label
 		Get
 			Return _Spouse_Label
 		End Get
@@ -745,7 +745,7 @@ Partial Public Class Fields
 
 	Private _AddedDateTimeTextBox_Label As Labels.Label
 
-	Public Property AddedDateTimeTextBox_Label As Labels.Label Implements IFields.AddedDateTimeTextBox_Label
+	Public Property AddedDateTimeTextBox_Label As Labels.Label
 		Get
 			Return _AddedDateTimeTextBox_Label
 		End Get
@@ -756,7 +756,7 @@ Partial Public Class Fields
 
 	Private _AddedDateTimeTextBox As TextBoxes.MaskedDateTimeTextBox(Of Date?)
 
-	Public Property AddedDateTimeTextBox As TextBoxes.MaskedDateTimeTextBox(Of Date?) Implements IFields.AddedDateTimeTextBox
+	Public Property AddedDateTimeTextBox As TextBoxes.MaskedDateTimeTextBox(Of Date?)
 		Get
 			Return _AddedDateTimeTextBox
 		End Get
@@ -767,7 +767,7 @@ Partial Public Class Fields
 
 	Private _AdminUserDisplayNameTextBox_Label As Labels.Label
 
-	Public Property AdminUserDisplayNameTextBox_Label As Labels.Label Implements IFields.AdminUserDisplayNameTextBox_Label
+	Public Property AdminUserDisplayNameTextBox_Label As Labels.Label
 		Get
 			Return _AdminUserDisplayNameTextBox_Label
 		End Get
@@ -778,7 +778,7 @@ Partial Public Class Fields
 
 	Private _AdminUserDisplayNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property AdminUserDisplayNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.AdminUserDisplayNameTextBox
+	Public Property AdminUserDisplayNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _AdminUserDisplayNameTextBox
 		End Get
@@ -789,7 +789,7 @@ Partial Public Class Fields
 
 	Private _CalcFFEligibilityReviewStatusNameTextBox_Label As Labels.Label
 
-	Public Property CalcFFEligibilityReviewStatusNameTextBox_Label As Labels.Label Implements IFields.CalcFFEligibilityReviewStatusNameTextBox_Label
+	Public Property CalcFFEligibilityReviewStatusNameTextBox_Label As Labels.Label
 		Get
 			Return _CalcFFEligibilityReviewStatusNameTextBox_Label
 		End Get
@@ -800,7 +800,7 @@ Partial Public Class Fields
 
 	Private _CalcFFEligibilityReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CalcFFEligibilityReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CalcFFEligibilityReviewStatusNameTextBox
+	Public Property CalcFFEligibilityReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CalcFFEligibilityReviewStatusNameTextBox
 		End Get
@@ -811,7 +811,7 @@ Partial Public Class Fields
 
 	Private _CalcFrontLoadReviewStatusNameTextBox_Label As Labels.Label
 
-	Public Property CalcFrontLoadReviewStatusNameTextBox_Label As Labels.Label Implements IFields.CalcFrontLoadReviewStatusNameTextBox_Label
+	Public Property CalcFrontLoadReviewStatusNameTextBox_Label As Labels.Label
 		Get
 			Return _CalcFrontLoadReviewStatusNameTextBox_Label
 		End Get
@@ -822,7 +822,7 @@ Partial Public Class Fields
 
 	Private _CalcFrontLoadReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CalcFrontLoadReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CalcFrontLoadReviewStatusNameTextBox
+	Public Property CalcFrontLoadReviewStatusNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CalcFrontLoadReviewStatusNameTextBox
 		End Get
@@ -833,7 +833,7 @@ Partial Public Class Fields
 
 	Private _CCHBusinessUnitNameTextBox_Label As Labels.Label
 
-	Public Property CCHBusinessUnitNameTextBox_Label As Labels.Label Implements IFields.CCHBusinessUnitNameTextBox_Label
+	Public Property CCHBusinessUnitNameTextBox_Label As Labels.Label
 		Get
 			Return _CCHBusinessUnitNameTextBox_Label
 		End Get
@@ -844,7 +844,7 @@ Partial Public Class Fields
 
 	Private _CCHBusinessUnitNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHBusinessUnitNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHBusinessUnitNameTextBox
+	Public Property CCHBusinessUnitNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHBusinessUnitNameTextBox
 		End Get
@@ -855,7 +855,7 @@ Partial Public Class Fields
 
 	Private _CCHConfigurationSetNameTextBox_Label As Labels.Label
 
-	Public Property CCHConfigurationSetNameTextBox_Label As Labels.Label Implements IFields.CCHConfigurationSetNameTextBox_Label
+	Public Property CCHConfigurationSetNameTextBox_Label As Labels.Label
 		Get
 			Return _CCHConfigurationSetNameTextBox_Label
 		End Get
@@ -866,7 +866,7 @@ Partial Public Class Fields
 
 	Private _CCHConfigurationSetNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHConfigurationSetNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHConfigurationSetNameTextBox
+	Public Property CCHConfigurationSetNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHConfigurationSetNameTextBox
 		End Get
@@ -877,7 +877,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusNameTextBox_Label As Labels.Label
 
-	Public Property CCHExportStatusNameTextBox_Label As Labels.Label Implements IFields.CCHExportStatusNameTextBox_Label
+	Public Property CCHExportStatusNameTextBox_Label As Labels.Label
 		Get
 			Return _CCHExportStatusNameTextBox_Label
 		End Get
@@ -888,7 +888,7 @@ Partial Public Class Fields
 
 	Private _CCHExportStatusNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHExportStatusNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHExportStatusNameTextBox
+	Public Property CCHExportStatusNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHExportStatusNameTextBox
 		End Get
@@ -899,7 +899,7 @@ Partial Public Class Fields
 
 	Private _CCHOfficeNameTextBox_Label As Labels.Label
 
-	Public Property CCHOfficeNameTextBox_Label As Labels.Label Implements IFields.CCHOfficeNameTextBox_Label
+	Public Property CCHOfficeNameTextBox_Label As Labels.Label
 		Get
 			Return _CCHOfficeNameTextBox_Label
 		End Get
@@ -910,7 +910,7 @@ Partial Public Class Fields
 
 	Private _CCHOfficeNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHOfficeNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHOfficeNameTextBox
+	Public Property CCHOfficeNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHOfficeNameTextBox
 		End Get
@@ -921,7 +921,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnGroupNameTextBox_Label As Labels.Label
 
-	Public Property CCHReturnGroupNameTextBox_Label As Labels.Label Implements IFields.CCHReturnGroupNameTextBox_Label
+	Public Property CCHReturnGroupNameTextBox_Label As Labels.Label
 		Get
 			Return _CCHReturnGroupNameTextBox_Label
 		End Get
@@ -932,7 +932,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnGroupNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHReturnGroupNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHReturnGroupNameTextBox
+	Public Property CCHReturnGroupNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHReturnGroupNameTextBox
 		End Get
@@ -943,7 +943,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnIDTextBox_Label As Labels.Label
 
-	Public Property CCHReturnIDTextBox_Label As Labels.Label Implements IFields.CCHReturnIDTextBox_Label
+	Public Property CCHReturnIDTextBox_Label As Labels.Label
 		Get
 			Return _CCHReturnIDTextBox_Label
 		End Get
@@ -954,7 +954,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnIDTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property CCHReturnIDTextBox As TextBoxes.NonMaskedTextBox Implements IFields.CCHReturnIDTextBox
+	Public Property CCHReturnIDTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _CCHReturnIDTextBox
 		End Get
@@ -965,7 +965,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnVersionTextBox_Label As Labels.Label
 
-	Public Property CCHReturnVersionTextBox_Label As Labels.Label Implements IFields.CCHReturnVersionTextBox_Label
+	Public Property CCHReturnVersionTextBox_Label As Labels.Label
 		Get
 			Return _CCHReturnVersionTextBox_Label
 		End Get
@@ -976,7 +976,7 @@ Partial Public Class Fields
 
 	Private _CCHReturnVersionTextBox As TextBoxes.MaskedNumericTextBox(Of Integer)
 
-	Public Property CCHReturnVersionTextBox As TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.CCHReturnVersionTextBox
+	Public Property CCHReturnVersionTextBox As TextBoxes.MaskedNumericTextBox(Of Integer)
 		Get
 			Return _CCHReturnVersionTextBox
 		End Get
@@ -987,7 +987,7 @@ Partial Public Class Fields
 
 	Private _ClientFullNameTextBox_Label As Labels.Label
 
-	Public Property ClientFullNameTextBox_Label As Labels.Label Implements IFields.ClientFullNameTextBox_Label
+	Public Property ClientFullNameTextBox_Label As Labels.Label
 		Get
 			Return _ClientFullNameTextBox_Label
 		End Get
@@ -998,7 +998,7 @@ Partial Public Class Fields
 
 	Private _ClientFullNameTextBox As TextBoxes.NonMaskedTextBox
 
-	Public Property ClientFullNameTextBox As TextBoxes.NonMaskedTextBox Implements IFields.ClientFullNameTextBox
+	Public Property ClientFullNameTextBox As TextBoxes.NonMaskedTextBox
 		Get
 			Return _ClientFullNameTextBox
 		End Get

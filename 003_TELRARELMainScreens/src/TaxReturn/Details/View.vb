@@ -29,7 +29,7 @@ Partial Public Class View
         ' SPECIFY HEADER LAYOUT
         ' ################################################################################
 
-        sections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL,
+        sections(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                                                        .BackColor = MAINFORMSV.ApplicationColor,
                                                        .ForeColor = MAINFORMSV.ForeColor,
                                                        .Padding = New Padding(10, 10, 10, 10)})
@@ -63,7 +63,7 @@ Partial Public Class View
         sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell())
 
         sections.Add(New ViewSection())
-        sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+        sections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
         ' Tabs are filled before the TabDock is put into the content row, so the dock is already
         ' complete when it is laid out.
@@ -74,7 +74,7 @@ Partial Public Class View
         _cfg.Fields.Tabs.AddTabToTabDock("TaxReturn_WinScreen", GetTaxReturn_WinScreenPanel())
         sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-        Return New LayoutPanel(sections, Nothing) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(sections, Nothing) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 

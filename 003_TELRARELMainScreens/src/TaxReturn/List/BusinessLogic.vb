@@ -113,7 +113,7 @@ Public Class BusinessLogic
       If e.KeyCode = Keys.F4 Then           'f4
         ' F4 toggles the panel. A zero width filter column means it is collapsed, so the expand
         ' button is the one highlighted.
-        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
           _cfg.Fields.FilterPanelExpandButton.Highlight()
         Else
           _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -270,7 +270,7 @@ Public Class BusinessLogic
 
     ' The content panel must be a TableLayoutPanel with at least one child, otherwise the cast or
     ' Item(0) throws. Focus moves forward from that first child.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
   End Sub
 
   Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -331,26 +331,26 @@ Namespace TaxReturn.List
 
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+		Public Property FilterPanelClearButton As Button
 
-		Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+		Public Property FilterPanelFilterButton As Button
 
-		Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-		Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+		Public Property FilterPanelExpandedFilterLabel As Label
+		Public Property FilterPanelCollapsedFilterLabel As Label
 
-		Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-		Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+		Public Property FilterPanelCollapseButton As Button
+		Public Property FilterPanelExpandButton As Button
 
-		Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+		Public Property Filter_ValidationLabel As Label
 
 		''' <summary>
 		''' The value is set by the property initializer, and the constructor never changes it.
 		''' </summary>
-		Public Property AppScreenID As Integer? = 4141 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4141
 
-		Public Property Tabs As TabStrip Implements IFields.Tabs
+		Public Property Tabs As TabStrip
 
-		Public Property GridTab As Tab Implements IFields.GridTab
+		Public Property GridTab As Tab
 
 		Public Property AddTaxReturn_StartButton As Button
 
@@ -383,7 +383,7 @@ Namespace TaxReturn.List
 		Public Property SalesPersonUIDFilterComboBox As ComboBox
 		Public Property SalesPersonUIDFilterComboBox_Label As Label
 
-		Public Property Grid As Grid Implements IFields.Grid
+		Public Property Grid As Grid
 
 		#End Region
 

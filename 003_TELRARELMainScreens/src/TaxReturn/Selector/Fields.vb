@@ -18,14 +18,15 @@ Implements RalnoRo.WinForms.Interfaces.IFields
 
     Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property MainClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property MainClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 #End Region
 
 #Region "Filter"
 
-    Public Property SearchTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.SearchTextBox_Label
-    Public Property SearchTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.SearchTextBox
+    Public Property SearchTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property SearchTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
 #End Region
 
@@ -40,8 +41,8 @@ Implements RalnoRo.WinForms.Interfaces.IFields
 
 #Region "Grid"
 
-    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
-    Public Property Grid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Grid_Label
+    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property Grid_Label As RalnoRo.WinForms.Controls.Labels.Label
 
 #Region "Columns"
 

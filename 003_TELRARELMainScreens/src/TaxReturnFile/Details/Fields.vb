@@ -39,9 +39,9 @@ Namespace TaxReturnFile.Details
         Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 4170 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4170
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
         Public Property MainTab As Tab
         Public Property MainSaveButton As Button
         Public Property MainCancelButton As Button

@@ -40,7 +40,7 @@ Public Class Configuration
     Friend ReadOnly Property Screen()
         Get
             ' The content panel is looked up by id on every access, not cached.
-            Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+            Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 

@@ -38,7 +38,7 @@ Namespace TaxReturnType.Details
     ''' Reported through IFields. The constructor's App Screen ID region sets nothing, so this
     ''' initializer is the value every instance has.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4367 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4367
 
 #Region "Tabs"
 

@@ -26,7 +26,7 @@ Namespace TaxReturnTypeCaption.Editor
       ''' Set by its initializer, which runs before the body of New. It is the only shared member
       ''' given a value without the constructor.
       ''' </summary>
-      Public Property AppScreenID As Integer? = 4369 Implements IFields.AppScreenID
+      Public Property AppScreenID As Integer? = 4369
 
 #End Region
 

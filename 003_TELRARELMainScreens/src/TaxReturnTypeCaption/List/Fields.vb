@@ -16,13 +16,13 @@ Namespace TaxReturnTypeCaption.List
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
 
         ''' <summary>
         ''' This is nullable, so Nothing is a legal value, and its default is set here rather than
@@ -34,8 +34,8 @@ Namespace TaxReturnTypeCaption.List
         Public Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab
         Public Property ExportReportButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-        Public Property TaxReturnTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnTypeIDFilterComboBox
-        Public Property TaxReturnTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnTypeIDFilterComboBox_Label
+        Public Property TaxReturnTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property TaxReturnTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         Public Property QuestionIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
         Public Property QuestionIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         Public Property ScreenIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
@@ -45,7 +45,7 @@ Namespace TaxReturnTypeCaption.List
         Public Property IsNotMasterCaptionFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         Public Property IsNotExtraLabelFilterCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox
         Public Property IsNotExtraLabelFilterCheckBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-        Public Property DBSearchTextFilterTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.DBSearchTextFilterTextBox
+        Public Property DBSearchTextFilterTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
         Public Property DBSearchTextFilterTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         Public Property CopyQuestionInfoStatusIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
         Public Property CopyQuestionInfoStatusIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label

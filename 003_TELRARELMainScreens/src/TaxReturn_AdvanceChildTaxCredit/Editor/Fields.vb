@@ -28,9 +28,9 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Int32? = 4824 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Int32? = 4824
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
     Public Property Main_AddTaxAdvanceChildTaxCreditButton As Button
 
     '==================================================

@@ -153,9 +153,9 @@ _AlimonyPaidYNAnswerIDComboBox = New ComboBox With {
 #End Region
 
 #Region " Controls  "
-  Public Property HeaderPanelTitleLabel As Label
-  Public Property HeaderPanelSubTitleLabel As Label
-  Public Property HeaderPanelUserInfoLabel As Label
+  Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
   Public Property MainSaveButton As Button
   Public Property MainCancelButton As Button

@@ -138,7 +138,7 @@ Namespace TaxReturn_AlimonyReceived.Editor
 
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 4943 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4943
 
     Private _MainSaveButton As Button
     Public Property MainSaveButton As Button

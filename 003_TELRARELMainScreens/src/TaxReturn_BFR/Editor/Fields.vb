@@ -19,22 +19,22 @@ Namespace TaxReturn_BFR.Editor
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4867 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4867
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
     ''' <summary>
     ''' These values stay Nothing until RefreshControls runs. The Boolean flags are then set to
     ''' False until the row is read.
     ''' </summary>
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-    Public Property FEIE_IsYes As Boolean? = Nothing Implements IFields.FEIE_IsYes
-    Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
-    Public Property InclSpouse_IsNo As Boolean? = Nothing Implements IFields.InclSpouse_IsNo
-    Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
-    Public Property SpouseFEIE_IsYes As Boolean? = Nothing Implements IFields.SpouseFEIE_IsYes
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-    Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+    Public Property ClientID As Integer? = Nothing
+    Public Property FEIE_IsYes As Boolean? = Nothing
+    Public Property HasProformaData As Boolean? = Nothing
+    Public Property InclSpouse_IsNo As Boolean? = Nothing
+    Public Property IsNotValidNationality As Boolean? = Nothing
+    Public Property SpouseFEIE_IsYes As Boolean? = Nothing
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+    Public Property VersionNo As Integer? = Nothing
 
 #Region " Custom Screen Fields "
 

@@ -22,9 +22,9 @@ Public Class Fields : Implements IFields
     ''' Not created in the constructor, so it stays Nothing until assigned.
     ''' </summary>
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4813 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4813
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
     ''' <summary>
     ''' These start as Nothing, so Nothing means not yet known rather than zero or False.

@@ -26,11 +26,11 @@ Namespace TaxReturn_CapitalGainProperty.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4860 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4860
 
         '''''' CONTROL BUTTONS ''''''
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         Public Property Main_AddTaxCapitalGainPropertyButton As Button
 
@@ -53,7 +53,7 @@ Namespace TaxReturn_CapitalGainProperty.Editor
         Public Property CapitalGainPropertyYNAnswerIDComboBox_Label As Label
         Public Property CapitalGainPropertyYNAnswerIDComboBox As ComboBox
 
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
 
 #End Region
 

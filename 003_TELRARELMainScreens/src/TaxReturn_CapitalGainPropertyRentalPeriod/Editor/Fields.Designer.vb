@@ -21,9 +21,9 @@ Public Class Fields
 #End Region
 
 #Region "Sizable Panel: Header Panel Controls"
-    Public Property HeaderPanelTitleLabel As Label
-    Public Property HeaderPanelSubTitleLabel As Label
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 #End Region
 
 

@@ -79,7 +79,7 @@ Namespace TaxReturn_Client.Editor
 					' Any edit marks the data dirty, then re-evaluates the Save and Cancel
 					' buttons. The change handlers below all do the same.
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -98,7 +98,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -117,7 +117,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -136,7 +136,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -155,7 +155,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -174,7 +174,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -193,7 +193,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -212,7 +212,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -231,7 +231,7 @@ Namespace TaxReturn_Client.Editor
 
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.Others)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Others)
 
 				End With
 
@@ -250,7 +250,7 @@ Namespace TaxReturn_Client.Editor
 		''' is always enabled and reads "&amp;Cancel" only while there are unsaved edits. This sets
 		''' the modal permission layer; RefreshState sets the state layer.
 		''' </summary>
-		Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
 
 			With _cfg.Fields
 

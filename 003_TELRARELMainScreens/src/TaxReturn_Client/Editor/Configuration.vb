@@ -223,7 +223,7 @@ Namespace TaxReturn_Client.Editor
 				IsContentShowing = True
 
 				' Permissions are refreshed before state, and focus is set only after both.
-				_businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Initialised, Nothing)
+				_businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Initialised, Nothing)
 				_businessLogic.RefreshState()
 				
 				SelectInitialControl()

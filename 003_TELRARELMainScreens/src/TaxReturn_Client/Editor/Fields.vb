@@ -68,44 +68,44 @@ Public Class Fields
 
     'Controls on the screen
 
-    Public Property BirthDateDatePicker_Label As Label Implements IFields.BirthDateDatePicker_Label
-    Public Property BirthDateDatePicker As DatePicker Implements IFields.BirthDateDatePicker
+    Public Property BirthDateDatePicker_Label As Label
+    Public Property BirthDateDatePicker As DatePicker
 
 
-    Public Property CompositeSocialSecurityNoTextBox_Label As Label Implements IFields.CompositeSocialSecurityNoTextBox_Label
-    Public Property CompositeSocialSecurityNoTextBox As NonMaskedTextBox Implements IFields.CompositeSocialSecurityNoTextBox
+    Public Property CompositeSocialSecurityNoTextBox_Label As Label
+    Public Property CompositeSocialSecurityNoTextBox As NonMaskedTextBox
 
 
-    Public Property EmailAddressTextBox_Label As Label Implements IFields.EmailAddressTextBox_Label
-    Public Property EmailAddressTextBox As NonMaskedTextBox Implements IFields.EmailAddressTextBox
+    Public Property EmailAddressTextBox_Label As Label
+    Public Property EmailAddressTextBox As NonMaskedTextBox
 
 
-    Public Property FirstNameTextBox_Label As Label Implements IFields.FirstNameTextBox_Label
-    Public Property FirstNameTextBox As NonMaskedTextBox Implements IFields.FirstNameTextBox
+    Public Property FirstNameTextBox_Label As Label
+    Public Property FirstNameTextBox As NonMaskedTextBox
 
 
-    Public Property LastNameTextBox_Label As Label Implements IFields.LastNameTextBox_Label
-    Public Property LastNameTextBox As NonMaskedTextBox Implements IFields.LastNameTextBox
+    Public Property LastNameTextBox_Label As Label
+    Public Property LastNameTextBox As NonMaskedTextBox
 
 
-    Public Property MiddleNameTextBox_Label As Label Implements IFields.MiddleNameTextBox_Label
-    Public Property MiddleNameTextBox As NonMaskedTextBox Implements IFields.MiddleNameTextBox
+    Public Property MiddleNameTextBox_Label As Label
+    Public Property MiddleNameTextBox As NonMaskedTextBox
 
 
-    Public Property OccupationTextBox_Label As Label Implements IFields.OccupationTextBox_Label
-    Public Property OccupationTextBox As NonMaskedTextBox Implements IFields.OccupationTextBox
+    Public Property OccupationTextBox_Label As Label
+    Public Property OccupationTextBox As NonMaskedTextBox
 
 
-    Public Property PhoneCodeCountryIDComboBox_Label As Label Implements IFields.PhoneCodeCountryIDComboBox_Label
-    Public Property PhoneCodeCountryIDComboBox As ComboBox Implements IFields.PhoneCodeCountryIDComboBox
+    Public Property PhoneCodeCountryIDComboBox_Label As Label
+    Public Property PhoneCodeCountryIDComboBox As ComboBox
 
 
-    Public Property PhoneNoTextBox_Label As Label Implements IFields.PhoneNoTextBox_Label
-    Public Property PhoneNoTextBox As NonMaskedTextBox Implements IFields.PhoneNoTextBox
+    Public Property PhoneNoTextBox_Label As Label
+    Public Property PhoneNoTextBox As NonMaskedTextBox
 
 
-    Public Property SexIDComboBox_Label As Label Implements IFields.SexIDComboBox_Label
-    Public Property SexIDComboBox As ComboBox Implements IFields.SexIDComboBox
+    Public Property SexIDComboBox_Label As Label
+    Public Property SexIDComboBox As ComboBox
 
 
     ''' <summary>

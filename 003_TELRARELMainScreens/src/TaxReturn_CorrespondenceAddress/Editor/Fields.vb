@@ -187,16 +187,16 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
         Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 4816 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4816
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
         ''' <summary>
         ''' These values stay Nothing after construction. Nothing in this class assigns them.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
-        Public Property IsNotValidNationality As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.IsNotValidNationality
-        Public Property TaxReturnID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnID
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnStatusID_IsFinal
+        Public Property ClientID As Integer? = Nothing
+        Public Property IsNotValidNationality As Boolean? = Nothing
+        Public Property TaxReturnID As Integer? = Nothing
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 #End Region
 
         Public Property CorrespondenceAddressYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label

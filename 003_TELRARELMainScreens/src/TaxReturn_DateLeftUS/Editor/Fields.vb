@@ -124,9 +124,9 @@ Namespace TaxReturn_DateLeftUS.Editor
         ''' Among the values that are not controls, only AppScreenID starts with a value. The rest
         ''' start as Nothing.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4868 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4868
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
         Public Property ClientID As Integer? = Nothing
         ''' <summary>
         ''' These flags are nullable, so Nothing is a third state, neither True nor False. Code that

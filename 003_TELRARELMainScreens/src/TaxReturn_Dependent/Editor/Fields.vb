@@ -25,21 +25,21 @@ Namespace TaxReturn_Dependent.Editor
 
 		Private ReadOnly _cfg As Configuration
 
-		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Components.IHasHeaderPanel.HeaderPanelTitleLabel
+		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Components.IHasHeaderPanel.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
-		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Components.IHasHeaderPanel.HeaderPanelUserInfoLabel
+		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 		''' <summary>
 		''' Unlike the other nullable properties, this one starts with a fixed value for this screen
 		''' instead of Nothing.
 		''' </summary>
-		Public Property AppScreenID As Integer? = 4826 Implements RalnoRo.WinForms.Components.IHaveScreenState.AppScreenID
+		Public Property AppScreenID As Integer? = 4826
 
-		Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Components.IHasFormSaveButtonsBar.MainSaveButton
+		Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-		Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Components.IHasFormSaveButtonsBar.MainCancelButton
+		Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
 		Public Property Main_AddTaxDependentButton As RalnoRo.WinForms.Controls.Buttons.Button
 

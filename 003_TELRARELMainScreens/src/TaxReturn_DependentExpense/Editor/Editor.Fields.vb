@@ -24,9 +24,9 @@ Namespace TaxReturn_DependentExpense.Editor
 ''' </summary>
 Public Class Fields : Implements IFields
     Private ReadOnly _cfg As Configuration
-    Public Property HeaderPanelTitleLabel As Label
-    Public Property HeaderPanelSubTitleLabel As Label
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     ''' <summary>
     ''' Unlike the other nullable properties, this one has a default value. Changing it changes
     ''' which screen id the editor reports.

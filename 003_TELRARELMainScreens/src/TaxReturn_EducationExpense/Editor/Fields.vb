@@ -74,9 +74,9 @@ Namespace TaxReturn_EducationExpense.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4981 Implements IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4981
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' Common primary key that is shared across different screens for the same intance of a form.

@@ -234,7 +234,7 @@ Public Class Configuration
             ' computed from a failed load.
             If Me.IsAbortAndClose Then Exit Sub
 
-            Me.BusinessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.DataChanged)
+            Me.BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.DataChanged)
             Me.BusinessLogic.RefreshState()
 
             Me.SelectInitialControl()

@@ -150,9 +150,9 @@ Namespace TaxReturn_Expenses.Editor
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 4863 Implements IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4863
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
         Public Property Main_AddTaxExpense_USExpenseButton As Button
         Public Property Main_AddTaxExpense_NonUSExpenseButton As Button
 

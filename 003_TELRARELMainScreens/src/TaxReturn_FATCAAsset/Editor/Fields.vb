@@ -35,9 +35,9 @@ Public Class Fields
     ''' </summary>
     Public Property AppScreenID As Integer? = 4879
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Button
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
     'Client ID
     Public Property ClientID As Integer? = Nothing
@@ -51,13 +51,13 @@ Public Class Fields
 
     Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-    Public Property FATCAAssetYNAnswerIDComboBox_Label As Label Implements IFields.FATCAAssetYNAnswerIDComboBox_Label
+    Public Property FATCAAssetYNAnswerIDComboBox_Label As Label
 
-    Public Property FATCAAssetYNAnswerIDComboBox As ComboBox Implements IFields.FATCAAssetYNAnswerIDComboBox
+    Public Property FATCAAssetYNAnswerIDComboBox As ComboBox
 
-    Public Property FBARAssetCountryTextTextBox_Label As Label Implements IFields.FBARAssetCountryTextTextBox_Label
+    Public Property FBARAssetCountryTextTextBox_Label As Label
 
-    Public Property FBARAssetCountryTextTextBox As NonMaskedTextBox Implements IFields.FBARAssetCountryTextTextBox
+    Public Property FBARAssetCountryTextTextBox As NonMaskedTextBox
 
     Public Sub New(ByVal configuration As Editor.Configuration)
         _cfg = configuration

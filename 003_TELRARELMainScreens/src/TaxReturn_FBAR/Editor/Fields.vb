@@ -65,9 +65,9 @@ Namespace TaxReturn_FBAR.Editor
             Grid = New Grid("Grid", GetType(Grid_Columns), TaxFBAR_List.Fields.TAXFBARID, PermissionType.EditOnly, False, False, True, False, False, False, "TDO Submissions", False, , , , , True)
         End Sub
 
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
         Public Property AppScreenID As Integer? = 4998
         Public Property MainCancelButton As Button

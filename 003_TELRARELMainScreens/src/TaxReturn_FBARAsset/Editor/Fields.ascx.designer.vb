@@ -8,9 +8,9 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4878 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4878
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     Public Property ClientID As Integer?
     Public Property IsNotValidNationality As Boolean?

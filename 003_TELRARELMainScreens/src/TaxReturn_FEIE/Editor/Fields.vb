@@ -19,21 +19,21 @@ Public Class Fields
     ''' Set once here and never reassigned in either file, so this screen always reports the same
     ''' AppScreenID through IFields.
     ''' </summary>
-    Public Property AppScreenID As Int32? = 4866 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Int32? = 4866
 
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
     Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' These state values stay Nothing until RefreshControls runs. On first open it sets the
     ''' Booleans to False, and it fills them from the loaded row whenever TaxReturnID is set.
     ''' </summary>
-    Public Property ClientID As Int32? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
+    Public Property ClientID As Int32? = Nothing
     Public Property InclSpouse_IsNo As Boolean? = Nothing
     Public Property IsNotValidNationality As Boolean? = Nothing
     Public Property IsProformaFEIE As Boolean? = Nothing
     Public Property IsProformaSpouseFEIE As Boolean? = Nothing
-    Public Property TaxReturnID As Int32? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnID
+    Public Property TaxReturnID As Int32? = Nothing
     Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
     Public Property VersionNo As Int32? = Nothing
 

@@ -18,10 +18,10 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4965 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4965
     
-    Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
     Public Property Main_AddTaxExpense_FEIEExpenseButton As Buttons.Button
     
     Public Property ClientID As Integer? = Nothing

@@ -184,15 +184,15 @@ Public Class Fields
 
 #Region "Main-TabPage Fields:"
 
-  Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-  Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
   ''' <summary>
   ''' The constructor never creates this label, so it stays Nothing until assigned after
   ''' construction.
   ''' </summary>
-  Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
   Public Property AppScreenID As Integer? = 4877
 

@@ -18,14 +18,11 @@ Namespace TaxReturn_HSAContribution.Editor
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label _
             Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4921 _
-            Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4921
 
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
         Public Property IsNotValidNationality As Boolean? = Nothing
 

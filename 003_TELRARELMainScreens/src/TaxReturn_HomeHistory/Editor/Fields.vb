@@ -167,9 +167,9 @@ Namespace TaxReturn_HomeHistory.Editor
         ''' A fixed literal exposed through IFields.AppScreenID. Nothing else in this class reads
         ''' it.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 5843 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 5843
 
-        Public Property MainCancelButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
         Public Property Main_AddTaxHomeHistoryButton As Button
         ''' <summary>

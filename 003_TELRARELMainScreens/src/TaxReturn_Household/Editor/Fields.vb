@@ -74,9 +74,9 @@ Namespace TaxReturn_Household.Editor
         Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 4827 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4827
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
         Public Property Main_AddTaxHouseholdButton As Button
         ''' <summary>
         ''' These nullable flags start as Nothing, which keeps "not yet known" distinct from False.
@@ -88,7 +88,7 @@ Namespace TaxReturn_Household.Editor
         Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
         Public Property HouseholdYNAnswerIDComboBox_Label As Label
         Public Property HouseholdYNAnswerIDComboBox As ComboBox
-        Public Property Grid As Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+        Public Property Grid As Grid
 
         ''' <summary>
         ''' Columns are Shared properties on a structure, so there is one set per process, not one

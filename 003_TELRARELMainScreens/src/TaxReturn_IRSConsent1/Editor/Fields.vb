@@ -86,25 +86,25 @@ Namespace TaxReturn_IRSConsent1.Editor
 
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 5356 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 5356
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
 
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' The key values are nullable. Nothing means no record is loaded yet.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property ClientID As Integer? = Nothing
 
-        Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
+        Public Property TaxReturnID As Integer? = Nothing
 
         ''' <summary>
         ''' This stays Nothing until the first refresh sets it to True or False.
         ''' </summary>
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-        Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+        Public Property VersionNo As Integer? = Nothing
 
 
         Public Property IRSConsent1DateTimeTextBox_Label As Label

@@ -64,11 +64,11 @@ Public Class Fields
 	Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 	Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-	Public Property AppScreenID As Integer? = 5358 Implements IFields.AppScreenID
+	Public Property AppScreenID As Integer? = 5358
 
 
-	Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-	Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+	Public Property MainSaveButton As Button
+	Public Property MainCancelButton As Button
 
 	Public Property ClientID As Integer? = Nothing
 	Public Property TaxReturnID As Integer? = Nothing

@@ -211,10 +211,10 @@ Public Class Fields
     Public Property IRSStimulusPaymentYNAnswerIDComboBox As ComboBox
 
     ' Cancel (Close) Button for Details Tab (bottom-right) variable definition
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ' Save Button for Details Tab (bottom-right) variable definition
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 #End Region
 End Class
 End Namespace

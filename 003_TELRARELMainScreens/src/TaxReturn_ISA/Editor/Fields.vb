@@ -25,10 +25,10 @@ Public Class Fields
 
 #End Region
 
-    Public Property AppScreenID As Integer? = 4843 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4843
 
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Nothing means not yet set; readers must handle the unset state before using these values.

@@ -72,11 +72,11 @@ Public Class Fields
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     ' Screen Configuration
-    Public Property AppScreenID As Integer? = 4851 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4851
 
     ' Action Buttons
-    Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
 
     ' Filter Fields
 

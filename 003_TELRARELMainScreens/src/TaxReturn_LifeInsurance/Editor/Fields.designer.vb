@@ -74,15 +74,15 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 4845 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4845
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-    Public Property ClientID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
-    Public Property IsNotValidNationality As Boolean? Implements RalnoRo.WinForms.Interfaces.IFields.IsNotValidNationality
-    Public Property TaxReturnID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnStatusID_IsFinal
-    Public Property VersionNo As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.VersionNo
+    Public Property ClientID As Integer?
+    Public Property IsNotValidNationality As Boolean?
+    Public Property TaxReturnID As Integer?
+    Public Property TaxReturnStatusID_IsFinal As Boolean?
+    Public Property VersionNo As Integer?
 
     Public Property LifeInsuranceNotesTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
     Public Property LifeInsuranceNotesTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox

@@ -41,11 +41,11 @@ Namespace TaxReturn_MaritalStatus.Editor
         ''' This is the only state property that starts with a value rather than Nothing. Every new
         ''' instance reports this screen ID unless it is reassigned.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4817 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4817
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
 
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' This button is not part of IFields, unlike the Save and Close buttons. Code that only
@@ -61,135 +61,135 @@ Namespace TaxReturn_MaritalStatus.Editor
         ''' These state values are nullable and start as Nothing. Nothing means "not yet set", which
         ''' is distinct from False or zero, so callers must handle it before reading .Value.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property ClientID As Integer? = Nothing
 
-        Public Property HasPrevYearMaritalStatusData As Boolean? = Nothing Implements IFields.HasPrevYearMaritalStatusData
+        Public Property HasPrevYearMaritalStatusData As Boolean? = Nothing
 
-        Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
+        Public Property HasProformaData As Boolean? = Nothing
 
-        Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
+        Public Property IsNotValidNationality As Boolean? = Nothing
 
-        Public Property IsPlaceholderSpouseSocialSecurityNo As Boolean? = Nothing Implements IFields.IsPlaceholderSpouseSocialSecurityNo
+        Public Property IsPlaceholderSpouseSocialSecurityNo As Boolean? = Nothing
 
-        Public Property IsProformaMaritalStatus As Boolean? = Nothing Implements IFields.IsProformaMaritalStatus
+        Public Property IsProformaMaritalStatus As Boolean? = Nothing
 
-        Public Property PrevInclSpouseYNAnswerID As Integer? = Nothing Implements IFields.PrevInclSpouseYNAnswerID
+        Public Property PrevInclSpouseYNAnswerID As Integer? = Nothing
 
-        Public Property PrevIsProformaMaritalStatus As Boolean? = Nothing Implements IFields.PrevIsProformaMaritalStatus
+        Public Property PrevIsProformaMaritalStatus As Boolean? = Nothing
 
-        Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
+        Public Property TaxReturnID As Integer? = Nothing
 
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-        Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+        Public Property VersionNo As Integer? = Nothing
 
 #End Region
 
 #Region " Fields - Main Editor Fields & Properties "
 
-        Public Property CompositeSpouseSocialSecurityNoTextBox_Label As Label Implements IFields.CompositeSpouseSocialSecurityNoTextBox_Label
+        Public Property CompositeSpouseSocialSecurityNoTextBox_Label As Label
 
-        Public Property CompositeSpouseSocialSecurityNoTextBox As NonMaskedTextBox Implements IFields.CompositeSpouseSocialSecurityNoTextBox
+        Public Property CompositeSpouseSocialSecurityNoTextBox As NonMaskedTextBox
 
-        Public Property InclSpouseYNAnswerIDComboBox_Label As Label Implements IFields.InclSpouseYNAnswerIDComboBox_Label
+        Public Property InclSpouseYNAnswerIDComboBox_Label As Label
 
-        Public Property InclSpouseYNAnswerIDComboBox As ComboBox Implements IFields.InclSpouseYNAnswerIDComboBox
+        Public Property InclSpouseYNAnswerIDComboBox As ComboBox
 
-        Public Property MaritalStatusIDComboBox_Label As Label Implements IFields.MaritalStatusIDComboBox_Label
+        Public Property MaritalStatusIDComboBox_Label As Label
 
-        Public Property MaritalStatusIDComboBox As ComboBox Implements IFields.MaritalStatusIDComboBox
+        Public Property MaritalStatusIDComboBox As ComboBox
 
-        Public Property MaritalStatusTextTextBox_Label As Label Implements IFields.MaritalStatusTextTextBox_Label
+        Public Property MaritalStatusTextTextBox_Label As Label
 
-        Public Property MaritalStatusTextTextBox As NonMaskedTextBox Implements IFields.MaritalStatusTextTextBox
+        Public Property MaritalStatusTextTextBox As NonMaskedTextBox
 
-        Public Property SpouseAmericanOrGreenCardYNAnswerIDComboBox_Label As Label Implements IFields.SpouseAmericanOrGreenCardYNAnswerIDComboBox_Label
+        Public Property SpouseAmericanOrGreenCardYNAnswerIDComboBox_Label As Label
 
-        Public Property SpouseAmericanOrGreenCardYNAnswerIDComboBox As ComboBox Implements IFields.SpouseAmericanOrGreenCardYNAnswerIDComboBox
+        Public Property SpouseAmericanOrGreenCardYNAnswerIDComboBox As ComboBox
 
-        Public Property SpouseBirthDateDatePicker_Label As Label Implements IFields.SpouseBirthDateDatePicker_Label
+        Public Property SpouseBirthDateDatePicker_Label As Label
 
-        Public Property SpouseBirthDateDatePicker As DatePicker Implements IFields.SpouseBirthDateDatePicker
+        Public Property SpouseBirthDateDatePicker As DatePicker
 
-        Public Property SpouseDeductionIDComboBox_Label As Label Implements IFields.SpouseDeductionIDComboBox_Label
+        Public Property SpouseDeductionIDComboBox_Label As Label
 
-        Public Property SpouseDeductionIDComboBox As ComboBox Implements IFields.SpouseDeductionIDComboBox
+        Public Property SpouseDeductionIDComboBox As ComboBox
 
-        Public Property SpouseEmailAddressTextBox_Label As Label Implements IFields.SpouseEmailAddressTextBox_Label
+        Public Property SpouseEmailAddressTextBox_Label As Label
 
-        Public Property SpouseEmailAddressTextBox As NonMaskedTextBox Implements IFields.SpouseEmailAddressTextBox
+        Public Property SpouseEmailAddressTextBox As NonMaskedTextBox
 
-        Public Property SpouseFirstNameTextBox_Label As Label Implements IFields.SpouseFirstNameTextBox_Label
+        Public Property SpouseFirstNameTextBox_Label As Label
 
-        Public Property SpouseFirstNameTextBox As NonMaskedTextBox Implements IFields.SpouseFirstNameTextBox
+        Public Property SpouseFirstNameTextBox As NonMaskedTextBox
 
-        Public Property SpouseForeignIncomeYNAnswerIDComboBox_Label As Label Implements IFields.SpouseForeignIncomeYNAnswerIDComboBox_Label
+        Public Property SpouseForeignIncomeYNAnswerIDComboBox_Label As Label
 
-        Public Property SpouseForeignIncomeYNAnswerIDComboBox As ComboBox Implements IFields.SpouseForeignIncomeYNAnswerIDComboBox
+        Public Property SpouseForeignIncomeYNAnswerIDComboBox As ComboBox
 
-        Public Property SpouseGreenCardYNAnswerIDComboBox_Label As Label Implements IFields.SpouseGreenCardYNAnswerIDComboBox_Label
+        Public Property SpouseGreenCardYNAnswerIDComboBox_Label As Label
 
-        Public Property SpouseGreenCardYNAnswerIDComboBox As ComboBox Implements IFields.SpouseGreenCardYNAnswerIDComboBox
+        Public Property SpouseGreenCardYNAnswerIDComboBox As ComboBox
 
-        Public Property SpouseLastNameTextBox_Label As Label Implements IFields.SpouseLastNameTextBox_Label
+        Public Property SpouseLastNameTextBox_Label As Label
 
-        Public Property SpouseLastNameTextBox As NonMaskedTextBox Implements IFields.SpouseLastNameTextBox
+        Public Property SpouseLastNameTextBox As NonMaskedTextBox
 
-        Public Property SpouseLivedUSEndDateDatePicker_Label As Label Implements IFields.SpouseLivedUSEndDateDatePicker_Label
+        Public Property SpouseLivedUSEndDateDatePicker_Label As Label
 
-        Public Property SpouseLivedUSEndDateDatePicker As DatePicker Implements IFields.SpouseLivedUSEndDateDatePicker
+        Public Property SpouseLivedUSEndDateDatePicker As DatePicker
 
-        Public Property SpouseLivedUSStartDateDatePicker_Label As Label Implements IFields.SpouseLivedUSStartDateDatePicker_Label
+        Public Property SpouseLivedUSStartDateDatePicker_Label As Label
 
-        Public Property SpouseLivedUSStartDateDatePicker As DatePicker Implements IFields.SpouseLivedUSStartDateDatePicker
+        Public Property SpouseLivedUSStartDateDatePicker As DatePicker
 
-        Public Property SpouseLivedUSYNAnswerIDComboBox_Label As Label Implements IFields.SpouseLivedUSYNAnswerIDComboBox_Label
+        Public Property SpouseLivedUSYNAnswerIDComboBox_Label As Label
 
-        Public Property SpouseLivedUSYNAnswerIDComboBox As ComboBox Implements IFields.SpouseLivedUSYNAnswerIDComboBox
+        Public Property SpouseLivedUSYNAnswerIDComboBox As ComboBox
 
-        Public Property SpouseLivedWithEndDateDatePicker_Label As Label Implements IFields.SpouseLivedWithEndDateDatePicker_Label
+        Public Property SpouseLivedWithEndDateDatePicker_Label As Label
 
-        Public Property SpouseLivedWithEndDateDatePicker As DatePicker Implements IFields.SpouseLivedWithEndDateDatePicker
+        Public Property SpouseLivedWithEndDateDatePicker As DatePicker
 
-        Public Property SpouseLivedWithIDComboBox_Label As Label Implements IFields.SpouseLivedWithIDComboBox_Label
+        Public Property SpouseLivedWithIDComboBox_Label As Label
 
-        Public Property SpouseLivedWithIDComboBox As ComboBox Implements IFields.SpouseLivedWithIDComboBox
+        Public Property SpouseLivedWithIDComboBox As ComboBox
 
-        Public Property SpouseLivedWithStartDateDatePicker_Label As Label Implements IFields.SpouseLivedWithStartDateDatePicker_Label
+        Public Property SpouseLivedWithStartDateDatePicker_Label As Label
 
-        Public Property SpouseLivedWithStartDateDatePicker As DatePicker Implements IFields.SpouseLivedWithStartDateDatePicker
+        Public Property SpouseLivedWithStartDateDatePicker As DatePicker
 
-        Public Property SpouseMiddleNameTextBox_Label As Label Implements IFields.SpouseMiddleNameTextBox_Label
+        Public Property SpouseMiddleNameTextBox_Label As Label
 
-        Public Property SpouseMiddleNameTextBox As NonMaskedTextBox Implements IFields.SpouseMiddleNameTextBox
+        Public Property SpouseMiddleNameTextBox As NonMaskedTextBox
 
-        Public Property SpouseNationalityCountry1IDComboBox_Label As Label Implements IFields.SpouseNationalityCountry1IDComboBox_Label
+        Public Property SpouseNationalityCountry1IDComboBox_Label As Label
 
-        Public Property SpouseNationalityCountry1IDComboBox As ComboBox Implements IFields.SpouseNationalityCountry1IDComboBox
+        Public Property SpouseNationalityCountry1IDComboBox As ComboBox
 
-        Public Property SpouseNationalityCountry2IDComboBox_Label As Label Implements IFields.SpouseNationalityCountry2IDComboBox_Label
+        Public Property SpouseNationalityCountry2IDComboBox_Label As Label
 
-        Public Property SpouseNationalityCountry2IDComboBox As ComboBox Implements IFields.SpouseNationalityCountry2IDComboBox
+        Public Property SpouseNationalityCountry2IDComboBox As ComboBox
 
-        Public Property SpouseNationalityCountry3IDComboBox_Label As Label Implements IFields.SpouseNationalityCountry3IDComboBox_Label
+        Public Property SpouseNationalityCountry3IDComboBox_Label As Label
 
-        Public Property SpouseNationalityCountry3IDComboBox As ComboBox Implements IFields.SpouseNationalityCountry3IDComboBox
+        Public Property SpouseNationalityCountry3IDComboBox As ComboBox
 
-        Public Property SpouseNationalityTypeIDComboBox_Label As Label Implements IFields.SpouseNationalityTypeIDComboBox_Label
+        Public Property SpouseNationalityTypeIDComboBox_Label As Label
 
-        Public Property SpouseNationalityTypeIDComboBox As ComboBox Implements IFields.SpouseNationalityTypeIDComboBox
+        Public Property SpouseNationalityTypeIDComboBox As ComboBox
 
-        Public Property SpouseOccupationTextBox_Label As Label Implements IFields.SpouseOccupationTextBox_Label
+        Public Property SpouseOccupationTextBox_Label As Label
 
-        Public Property SpouseOccupationTextBox As NonMaskedTextBox Implements IFields.SpouseOccupationTextBox
+        Public Property SpouseOccupationTextBox As NonMaskedTextBox
 
-        Public Property SpouseVisaTypeIDComboBox_Label As Label Implements IFields.SpouseVisaTypeIDComboBox_Label
+        Public Property SpouseVisaTypeIDComboBox_Label As Label
 
-        Public Property SpouseVisaTypeIDComboBox As ComboBox Implements IFields.SpouseVisaTypeIDComboBox
+        Public Property SpouseVisaTypeIDComboBox As ComboBox
 
-        Public Property SpouseVisaTypeTextTextBox_Label As Label Implements IFields.SpouseVisaTypeTextTextBox_Label
+        Public Property SpouseVisaTypeTextTextBox_Label As Label
 
-        Public Property SpouseVisaTypeTextTextBox As NonMaskedTextBox Implements IFields.SpouseVisaTypeTextTextBox
+        Public Property SpouseVisaTypeTextTextBox As NonMaskedTextBox
 
 #End Region
 

@@ -24,58 +24,58 @@ Namespace TaxReturn_Nationality.Editor
 
 
         'Main
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-        Public Property Main_ClearProformaInfoButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.Main_ClearProformaInfoButton
+        Public Property Main_ClearProformaInfoButton As RalnoRo.WinForms.Controls.Buttons.Button
 
-        Public Property IsProformaNationality As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.IsProformaNationality
+        Public Property IsProformaNationality As Boolean? = Nothing
 
-        Public Property TaxReturnID As Nullable(Of Integer) = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnID
+        Public Property TaxReturnID As Nullable(Of Integer) = Nothing
 
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnStatusID_IsFinal
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-        Public Property VersionNo As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.VersionNo
+        Public Property VersionNo As Integer? = Nothing
 
-        Public Property ExpatriatedYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.ExpatriatedYNAnswerIDComboBox_Label
-        Public Property ExpatriatedYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.ExpatriatedYNAnswerIDComboBox
+        Public Property ExpatriatedYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property ExpatriatedYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property GreenCardYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.GreenCardYNAnswerIDComboBox_Label
-        Public Property GreenCardYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.GreenCardYNAnswerIDComboBox
+        Public Property GreenCardYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property GreenCardYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property LivedUSEndDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSEndDateDatePicker_Label
-        Public Property LivedUSEndDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSEndDateDatePicker
+        Public Property LivedUSEndDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property LivedUSEndDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
 
-        Public Property LivedUSStartDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSStartDateDatePicker_Label
-        Public Property LivedUSStartDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSStartDateDatePicker
+        Public Property LivedUSStartDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property LivedUSStartDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
 
-        Public Property LivedUSYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSYNAnswerIDComboBox_Label
-        Public Property LivedUSYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.LivedUSYNAnswerIDComboBox
+        Public Property LivedUSYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property LivedUSYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property NationalityCountry1IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry1IDComboBox_Label
-        Public Property NationalityCountry1IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry1IDComboBox
+        Public Property NationalityCountry1IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property NationalityCountry1IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property NationalityCountry2IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry2IDComboBox_Label
-        Public Property NationalityCountry2IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry2IDComboBox
+        Public Property NationalityCountry2IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property NationalityCountry2IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property NationalityCountry3IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry3IDComboBox_Label
-        Public Property NationalityCountry3IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.NationalityCountry3IDComboBox
+        Public Property NationalityCountry3IDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property NationalityCountry3IDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property NationalityTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.NationalityTypeIDComboBox_Label
-        Public Property NationalityTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.NationalityTypeIDComboBox
+        Public Property NationalityTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property NationalityTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property UserDependentYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.UserDependentYNAnswerIDComboBox_Label
-        Public Property UserDependentYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.UserDependentYNAnswerIDComboBox
+        Public Property UserDependentYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property UserDependentYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property USIncomeYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.USIncomeYNAnswerIDComboBox_Label
-        Public Property USIncomeYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.USIncomeYNAnswerIDComboBox
+        Public Property USIncomeYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property USIncomeYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property VisaTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.VisaTypeIDComboBox_Label
-        Public Property VisaTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.VisaTypeIDComboBox
+        Public Property VisaTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property VisaTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-        Public Property VisaTypeTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.VisaTypeTextTextBox_Label
-        Public Property VisaTypeTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.VisaTypeTextTextBox
+        Public Property VisaTypeTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+        Public Property VisaTypeTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
 
         Public Sub New(configuration As Configuration)

@@ -30,11 +30,9 @@ Namespace TaxReturn_NonUSCapitalGainNonProperty.Editor
 
         Public Property AppScreenID As Integer? = 4859
 
-        Public Property MainSaveButton As Buttons.Button _
-        Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As Buttons.Button
 
-        Public Property MainCancelButton As Buttons.Button _
-        Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As Buttons.Button
 
         Public Property Main_AddTaxCapitalGainButton As Buttons.Button
 

@@ -30,9 +30,9 @@ Namespace TaxReturn_NonUSCompany.Editor
         ''' Unlike the state properties below, this one has a fixed initial value. The initializer
         ''' runs before the constructor body, so the value is already in place there.
         ''' </summary>
-        Property AppScreenID As Integer? = 4875 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Property MainSaveButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Property MainCancelButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Property AppScreenID As Integer? = 4875
+        Property MainSaveButton As Buttons.Button
+        Property MainCancelButton As Buttons.Button
 #End Region
 
         Property Main_AddTaxCompanyButton As Buttons.Button

@@ -171,7 +171,7 @@ Public Class BusinessLogic
 
                 ' ValueChanged leaves the combo's own modal permission untouched. Only the add and
                 ' edit buttons change.
-                Me.Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+                Me.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ValueChanged)
 
 
                 RefreshState()
@@ -194,7 +194,7 @@ Public Class BusinessLogic
     ''' </summary>
     Private _isDirty As Boolean
 
-    Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
         With _cfg.Fields
             Dim pt As Security.PermissionType
@@ -216,13 +216,13 @@ Public Class BusinessLogic
                     ptNotDirty = Security.PermissionType.Enabled
                 End If
 
-                If userInteractionType = Constants.UserInteractionType.SelectedValueChanged Then
+                If userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.SelectedValueChanged Then
                     ' ModalPermissionType
                     .NonUSDividendYNAnswerIDComboBox.ControlPermissions.ModalPermissionType = pt
 
-                ElseIf userInteractionType = Constants.UserInteractionType.ValueChanged Then
+                ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ValueChanged Then
 
-                ElseIf userInteractionType = Constants.UserInteractionType.KeyPress Then
+                ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.KeyPress Then
                     ' ModalPermissionType
                     .NonUSDividendYNAnswerIDComboBox.ControlPermissions.ModalPermissionType = pt
 

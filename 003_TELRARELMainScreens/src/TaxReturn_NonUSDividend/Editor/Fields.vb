@@ -22,8 +22,8 @@ Public Class Fields
   Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
   Public Property AppScreenID As Integer? = 4855
-  Public Property MainSaveButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-  Public Property MainCancelButton As Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+  Public Property MainSaveButton As Buttons.Button
+  Public Property MainCancelButton As Buttons.Button
 
 #Region "TaxReturn"
 

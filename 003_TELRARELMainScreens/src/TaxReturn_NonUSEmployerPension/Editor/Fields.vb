@@ -63,14 +63,14 @@ Public Class Fields
     ''' <summary>
     ''' AppScreenID defaults to 4848, while the other identifiers start as Nothing until set.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4848 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-    Public Property IsNotValidNationality as Boolean? = nothing implements IFields.IsNotValidNationality
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-    Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+    Public Property AppScreenID As Integer? = 4848
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property ClientID As Integer? = Nothing
+    Public Property IsNotValidNationality as Boolean? = nothing
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+    Public Property VersionNo As Integer? = Nothing
     Public Property NonUSEmployerPensionContributionTypeIDComboBox_Label As Label
     Public Property NonUSEmployerPensionContributionTypeIDComboBox As ComboBox
     Public Property NonUSEmployerPensionNotesTextBox_Label As Label

@@ -29,9 +29,9 @@ Namespace TaxReturn_NonUSEmployment.Editor
 
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         ''' <summary>
         ''' Every new instance starts with this screen ID. Change it here only if the screen's
         ''' registration changes with it.

@@ -137,8 +137,8 @@ Namespace TaxReturn_NonUSEmploymentIncome.Editor
         ''' <summary>
         ''' This is the fixed screen identifier that IFields reports for this screen.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4831 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4831
+        Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
         Property Main_AddTaxEmploymentButton As RalnoRo.WinForms.Controls.Buttons.Button
         Property Main_TaxEmployerIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox

@@ -13,11 +13,11 @@ Namespace TaxReturn_NonUSFund.Editor
 
     Private ReadOnly _cfg As Configuration
 
-    Public Property HeaderPanelTitleLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-    Public Property HeaderPanelSubTitleLabel As Label
+    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID As Integer? = 4846
 

@@ -115,11 +115,11 @@ Namespace TaxReturn_NonUSInterest.Editor
 		''' This label is not assigned in the constructor, so it starts as Nothing.
 		''' </summary>
 		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 4857 Implements Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4857
 
 		'Main Panel Items
-		Public Property MainSaveButton As Controls.Buttons.Button Implements Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As Controls.Buttons.Button Implements Interfaces.IFields.MainCancelButton
+		Public Property MainSaveButton As Controls.Buttons.Button
+		Public Property MainCancelButton As Controls.Buttons.Button
 		Public Property Main_AddTaxInterest_NonUSButton As Controls.Buttons.Button
 
 		''' <summary>

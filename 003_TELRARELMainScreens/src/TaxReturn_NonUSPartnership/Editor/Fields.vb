@@ -49,11 +49,11 @@ Namespace TaxReturn_NonUSPartnership.Editor
 
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4874 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4874
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
 
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' These hold values, not controls. RefreshControls resets them on first load and fills

@@ -17,7 +17,7 @@ Namespace TaxReturn_NonUSPrivatePension.Editor
 
     Public Property HeaderPanelTitleLabel As CS.WinForms.Controls.Labels.Label Implements CS.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CS.WinForms.Controls.Labels.Label Implements CS.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As CS.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelUserInfoLabel As CS.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID As Integer? = 4847
     Public Property MainSaveButton As CS.WinForms.Controls.Buttons.Button

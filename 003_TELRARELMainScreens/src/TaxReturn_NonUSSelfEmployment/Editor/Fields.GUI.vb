@@ -31,8 +31,8 @@ Namespace TaxReturn_NonUSSelfEmployment.Editor
 
         Public Property AppScreenID As Integer? = 4929
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
 
         Public Property Main_AddTaxSelfEmployment_NonUSButton As Button

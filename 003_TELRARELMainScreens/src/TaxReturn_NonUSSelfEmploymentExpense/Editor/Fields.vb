@@ -39,8 +39,7 @@ Public Class Fields
     ''' Fixed screen ID reported through IFields. Leave it unchanged so the host keeps matching this
     ''' screen.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4930 _
-        Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4930
 
 #End Region
 
@@ -151,8 +150,7 @@ Public Class Fields
     ''' <summary>
     ''' Nullable, so Nothing stays distinct from False until a value is set.
     ''' </summary>
-    Public Property HasProformaData As Boolean? = Nothing _
-        Implements RalnoRo.WinForms.Interfaces.IFields.HasProformaData
+    Public Property HasProformaData As Boolean? = Nothing
 
     Public Property HasTaxSelfEmploymentExpense_NonUS As Boolean? = Nothing
 
@@ -166,8 +164,7 @@ Public Class Fields
 
 #Region "GridColumns"
 
-    Public Property MainCancelButton As Controls.Buttons.Button _
-         Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainCancelButton As Controls.Buttons.Button
 
     Public Property Main_AddTaxSelfEmploymentExpense_NonUSButton As Controls.Buttons.Button
 
@@ -176,8 +173,7 @@ Public Class Fields
 
 
 
-    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid _
-       Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid
 
     ''' <summary>
     ''' Holds the column definitions as Shared members, filled in by the Fields constructor. The

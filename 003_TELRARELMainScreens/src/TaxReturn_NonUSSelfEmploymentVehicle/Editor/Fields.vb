@@ -21,21 +21,21 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4931 Implements IFields.AppScreenID
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property Main_AddTaxSelfEmploymentVehicle_NonUSButton As Button Implements IFields.Main_AddTaxSelfEmploymentVehicle_NonUSButton
-    Public Property Main_TaxSelfEmploymentIDFilterComboBox As ComboBox Implements IFields.Main_TaxSelfEmploymentIDFilterComboBox
-    Public Property Main_TaxSelfEmploymentIDFilterComboBox_Label As Label Implements IFields.Main_TaxSelfEmploymentIDFilterComboBox_Label
+    Public Property AppScreenID As Integer? = 4931
+    Public Property MainCancelButton As Button
+    Public Property Main_AddTaxSelfEmploymentVehicle_NonUSButton As Button
+    Public Property Main_TaxSelfEmploymentIDFilterComboBox As ComboBox
+    Public Property Main_TaxSelfEmploymentIDFilterComboBox_Label As Label
 
     ''' <summary>
     ''' These four start as Nothing, which stays distinct from False and from zero, so code reading
     ''' them must handle the unset case separately.
     ''' </summary>
-    Public Property HasTaxSelfEmploymentVehicle_NonUS As Boolean? = Nothing Implements IFields.HasTaxSelfEmploymentVehicle_NonUS
-    Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property HasTaxSelfEmploymentVehicle_NonUS As Boolean? = Nothing
+    Public Property IsNotValidNationality As Boolean? = Nothing
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+    Public Property Grid As Grid
 
     Public Sub New(configuration As Configuration)
         _cfg = configuration

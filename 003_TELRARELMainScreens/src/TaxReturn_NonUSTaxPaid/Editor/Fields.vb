@@ -109,10 +109,10 @@ Namespace TaxReturn_NonUSTaxPaid.Editor
 		Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 4870 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 4870
 
-		Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+		Public Property MainSaveButton As Buttons.Button
+		Public Property MainCancelButton As Buttons.Button
 
 		Public Property Main_AddTaxPayment_NonUSButton As Buttons.Button
 

@@ -22,10 +22,10 @@ Namespace TaxReturn_NonUSTrust.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4876 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4876
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' These start as Nothing. DataBinder.RefreshControls resets them and fills them from the

@@ -15,7 +15,7 @@ Namespace TaxReturn_NonUSUnemploymentBenefit.Editor
 
     Public Class Fields
 
-        Inherits IFields
+        Implements IFields
 
         Private ReadOnly _cfg As Configuration
 

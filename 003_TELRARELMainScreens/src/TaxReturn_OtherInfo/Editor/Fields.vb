@@ -57,17 +57,17 @@ Public Class Fields
   ''' AppScreenID defaults to 4883 for this screen. The other context values stay Nothing until
   ''' assigned.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 4883 Implements WinForms.Interfaces.IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 4883
 
-  Public Property ClientID As Integer? = Nothing Implements WinForms.Interfaces.IFields.ClientID
+  Public Property ClientID As Integer? = Nothing
 
-  Public Property IsNotValidNationality As Boolean? = Nothing Implements WinForms.Interfaces.IFields.IsNotValidNationality
+  Public Property IsNotValidNationality As Boolean? = Nothing
 
-  Public Property TaxReturnID As Integer? = Nothing Implements WinForms.Interfaces.IFields.TaxReturnID
+  Public Property TaxReturnID As Integer? = Nothing
 
-  Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements WinForms.Interfaces.IFields.TaxReturnStatusID_IsFinal
+  Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-  Public Property VersionNo As Integer? = Nothing Implements WinForms.Interfaces.IFields.VersionNo
+  Public Property VersionNo As Integer? = Nothing
 
   Public Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
@@ -78,19 +78,19 @@ Public Class Fields
   ''' </summary>
   Public Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-  Public Property MainSaveButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainSaveButton
-  Public Property MainCancelButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainCancelButton
+  Public Property MainSaveButton As WinForms.Controls.Buttons.Button
+  Public Property MainCancelButton As WinForms.Controls.Buttons.Button
 
-  Public Property OtherFileYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.OtherFileYNAnswerIDComboBox_Label
+  Public Property OtherFileYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
-  Public Property OtherFileYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.OtherFileYNAnswerIDComboBox
+  Public Property OtherFileYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
-  Public Property OtherInfoTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.OtherInfoTextTextBox_Label
+  Public Property OtherInfoTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
-  Public Property OtherInfoTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.OtherInfoTextTextBox
+  Public Property OtherInfoTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-  Public Property OtherInfoYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.OtherInfoYNAnswerIDComboBox_Label
+  Public Property OtherInfoYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
-  Public Property OtherInfoYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.OtherInfoYNAnswerIDComboBox
+  Public Property OtherInfoYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 End Class
 End Namespace

@@ -101,7 +101,7 @@ Public Class Fields
     ''' </summary>
     Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Int32? = 4999 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Int32? = 4999
 
     Public Property MainSaveButton As Button
     Public Property MainCancelButton As Button

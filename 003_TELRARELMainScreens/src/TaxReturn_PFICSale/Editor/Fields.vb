@@ -15,7 +15,7 @@ Namespace TaxReturn_PFICSale.Editor
     ''' the constructor.
     ''' </summary>
     Public Class Fields
-        Inherits IFields
+        Implements IFields
         Private ReadOnly _cfg As Configuration
         Public Sub New(ByVal configuration As Configuration)
             Me._cfg = configuration

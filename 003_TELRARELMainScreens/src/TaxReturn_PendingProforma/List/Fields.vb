@@ -126,19 +126,19 @@ Public Class Fields
     Property HeaderPanelTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
     Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
     Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-    Property FilterPanelClearButton As Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelClearButton
-    Property FilterPanelFilterButton As Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelFilterButton
-    Property FilterPanelExpandedFilterLabel As Controls.Labels.Label Implements Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label Implements Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Property FilterPanelCollapseButton As Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelCollapseButton
-    Property FilterPanelExpandButton As Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelExpandButton
-    Property Filter_ValidationLabel As Controls.Labels.Label Implements Interfaces.IFields.Filter_ValidationLabel
+    Property FilterPanelClearButton As Controls.Buttons.Button
+    Property FilterPanelFilterButton As Controls.Buttons.Button
+    Property FilterPanelExpandedFilterLabel As Controls.Labels.Label
+    Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label
+    Property FilterPanelCollapseButton As Controls.Buttons.Button
+    Property FilterPanelExpandButton As Controls.Buttons.Button
+    Property Filter_ValidationLabel As Controls.Labels.Label
     ''' <summary>
     ''' The initializer runs before the constructor body, so the value is already set when the
     ''' controls are built.
     ''' </summary>
-    Property AppScreenID As Integer? = 5505 Implements Interfaces.IFields.AppScreenID
-    Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+    Property AppScreenID As Integer? = 5505
+    Property Tabs As TabStrip
     ''' <summary>
     ''' Members from here on are not part of IFields. Code that holds only the interface cannot
     ''' reach them.

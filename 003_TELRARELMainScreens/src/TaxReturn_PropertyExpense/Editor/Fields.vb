@@ -173,10 +173,10 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4862 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4862
 
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
     Public Property Main_AddTaxPropertyExpenseButton As Button
     Public Property Main_TaxPropertyIDFilterComboBox As ComboBox
     Public Property Main_TaxPropertyIDFilterComboBox_Label As Label
@@ -186,14 +186,14 @@ Public Class Fields
     ''' These flags start as Nothing rather than False, so "not yet set" stays distinct from a real
     ''' False.
     ''' </summary>
-    Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
-    Public Property HasTaxPropertyExpense As Boolean? = Nothing Implements IFields.HasTaxPropertyExpense
-    Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
+    Public Property HasProformaData As Boolean? = Nothing
+    Public Property HasTaxPropertyExpense As Boolean? = Nothing
+    Public Property IsNotValidNationality As Boolean? = Nothing
 
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 #End Region
 
     ''' <summary>

@@ -109,7 +109,7 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' </summary>
     Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 5497 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 5497
 
     Public Property MainCancelButton As Button
     Public Property Main_AddTaxPropertyImprovementButton As Button

@@ -37,13 +37,13 @@ Namespace TaxReturn_PropertyIncome.Editor
         Private ReadOnly _cfg As Configuration
 
         'The Main_Title_Label in the interface will reference this property
-        Public Property HeaderPanelTitleLabel As Labels.Label
+        Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
         'The Main_SubTitle_Label in the interface will reference this property
-        Public Property HeaderPanelSubTitleLabel As Labels.Label
+        Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
         'The Main_UserInfo_Label in the interface will reference this property
-        Public Property HeaderPanelUserInfoLabel As Labels.Label
+        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
         'The MainCancelButton in the interface will reference this property
         Public Property MainCancelButton As Buttons.Button

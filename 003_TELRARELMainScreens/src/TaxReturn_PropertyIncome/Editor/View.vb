@@ -28,7 +28,7 @@ Namespace TaxReturn_PropertyIncome.Editor
 
 			' Header height 88 holds two 32 rows plus 10 top and 10 bottom padding: 32 + 32 + 20 =
 			' 84.
-			newScreenPanel(0).AddViewColumn(New ViewColumn() With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor,
+			newScreenPanel(0).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor,
 				.ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 
 			newScreenPanel(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 32})
@@ -39,14 +39,14 @@ Namespace TaxReturn_PropertyIncome.Editor
 
 			' No height is set for this section, unlike the 88 header above it.
 			newScreenPanel.Add(New ViewSection())
-			newScreenPanel(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+			newScreenPanel(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 			newScreenPanel(1).ViewColumns(0).AddViewRow(New ViewRow() With {
 				.ViewCells = New List(Of ViewCell) From {
 					New ViewCell() With {.Control = GetMainPanel(), .Padding = New Padding(5, 0, 5, 0)}
 				}
 			})
 
-			Dim screenPanel As New LayoutPanel(newScreenPanel) With {.Id = Constants.View.SCREEN_PANEL}
+			Dim screenPanel As New LayoutPanel(newScreenPanel) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
 			Return screenPanel
 

@@ -3,8 +3,8 @@ Namespace TaxReturn_QualifiedHealthPlan.Editor
   Public Class SpawnParameters
     Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
 
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _TaxReturnID As Integer? = Nothing
     ''' <summary>

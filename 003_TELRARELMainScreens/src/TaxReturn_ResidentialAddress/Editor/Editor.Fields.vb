@@ -24,12 +24,12 @@ Namespace TaxReturn_ResidentialAddress.Editor
 
         ' Screen State Fields
         ' =================================================================
-        Public Property AppScreenID As Integer? = 4815 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4815
 
         ' Bottom Toolbar Fields
         ' =================================================================
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         ' Security and runtime properties for special field states
         ' =================================================================
@@ -45,22 +45,22 @@ Namespace TaxReturn_ResidentialAddress.Editor
 
         ' Screen Field's
         ' =================================================================
-        Public Property ResidenceTypeIDComboBox_Label As Label Implements IFields.ResidenceTypeIDComboBox_Label
-        Public Property ResidenceTypeIDComboBox As ComboBox Implements IFields.ResidenceTypeIDComboBox
-        Public Property ResidentialApartmentNoTextBox_Label As Label Implements IFields.ResidentialApartmentNoTextBox_Label
-        Public Property ResidentialApartmentNoTextBox As NonMaskedTextBox Implements IFields.ResidentialApartmentNoTextBox
-        Public Property ResidentialCountryIDComboBox_Label As Label Implements IFields.ResidentialCountryIDComboBox_Label
-        Public Property ResidentialCountryIDComboBox As ComboBox Implements IFields.ResidentialCountryIDComboBox
-        Public Property ResidentialCountyTextBox_Label As Label Implements IFields.ResidentialCountyTextBox_Label
-        Public Property ResidentialCountyTextBox As NonMaskedTextBox Implements IFields.ResidentialCountyTextBox
-        Public Property ResidentialPostCodeTextBox_Label As Label Implements IFields.ResidentialPostCodeTextBox_Label
-        Public Property ResidentialPostCodeTextBox As NonMaskedTextBox Implements IFields.ResidentialPostCodeTextBox
-        Public Property ResidentialStreetAddressTextBox_Label As Label Implements IFields.ResidentialStreetAddressTextBox_Label
-        Public Property ResidentialStreetAddressTextBox As NonMaskedTextBox Implements IFields.ResidentialStreetAddressTextBox
-        Public Property ResidentialTownTextBox_Label As Label Implements IFields.ResidentialTownTextBox_Label
-        Public Property ResidentialTownTextBox As NonMaskedTextBox Implements IFields.ResidentialTownTextBox
-        Public Property ResidentialUSStateIDComboBox_Label As Label Implements IFields.ResidentialUSStateIDComboBox_Label
-        Public Property ResidentialUSStateIDComboBox As ComboBox Implements IFields.ResidentialUSStateIDComboBox
+        Public Property ResidenceTypeIDComboBox_Label As Label
+        Public Property ResidenceTypeIDComboBox As ComboBox
+        Public Property ResidentialApartmentNoTextBox_Label As Label
+        Public Property ResidentialApartmentNoTextBox As NonMaskedTextBox
+        Public Property ResidentialCountryIDComboBox_Label As Label
+        Public Property ResidentialCountryIDComboBox As ComboBox
+        Public Property ResidentialCountyTextBox_Label As Label
+        Public Property ResidentialCountyTextBox As NonMaskedTextBox
+        Public Property ResidentialPostCodeTextBox_Label As Label
+        Public Property ResidentialPostCodeTextBox As NonMaskedTextBox
+        Public Property ResidentialStreetAddressTextBox_Label As Label
+        Public Property ResidentialStreetAddressTextBox As NonMaskedTextBox
+        Public Property ResidentialTownTextBox_Label As Label
+        Public Property ResidentialTownTextBox As NonMaskedTextBox
+        Public Property ResidentialUSStateIDComboBox_Label As Label
+        Public Property ResidentialUSStateIDComboBox As ComboBox
 
         ''' <summary>
         ''' The configuration is only stored here; all controls are created in this constructor, so

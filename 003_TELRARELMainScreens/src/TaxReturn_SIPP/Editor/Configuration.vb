@@ -172,7 +172,7 @@ Namespace TaxReturn_SIPP.Editor
 
                 Me.IsContentShowing = True
 
-                _businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.State)
+                _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.State)
 
                 ' State permissions run after the dirty-based ones, so the locks are applied last.
                 _businessLogic.RefreshState()

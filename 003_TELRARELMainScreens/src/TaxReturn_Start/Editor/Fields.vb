@@ -11,9 +11,9 @@ Public Class Fields
     Implements IFields
 
     Private ReadOnly _cfg As Configuration
-    Public Overloads Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Overloads Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-    Public Overloads Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Overloads Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Overloads Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     ''' <summary>
     ''' This default is set when the object is created. Callers that assign AppScreenID replace it.
     ''' </summary>
@@ -44,29 +44,29 @@ Public Class Fields
     ''' These members implement IFields. Renaming or removing one breaks the interface contract, not
     ''' just this class.
     ''' </summary>
-    Public Overloads Property ClientIDSelector_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ClientIDSelector_Label
-    Public Overloads Property ClientIDSelector As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ClientIDSelector
-    Public Overloads Property ClientIDSelector_Button As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.ClientIDSelector_Button
+    Public Overloads Property ClientIDSelector_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property ClientIDSelector As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Overloads Property ClientIDSelector_Button As RalnoRo.WinForms.Controls.Buttons.Button
     ''' <summary>
     ''' ClientID has no initializer, so it starts as Nothing until a client is chosen.
     ''' </summary>
-    Public Overloads Property ClientID As Integer? Implements IFields.ClientID
-    Public Overloads Property CompositeValidateSocialSecurityNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.CompositeValidateSocialSecurityNoTextBox_Label
-    Public Overloads Property CompositeValidateSocialSecurityNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.CompositeValidateSocialSecurityNoTextBox
-    Public Overloads Property ConsentYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ConsentYNAnswerIDComboBox_Label
-    Public Overloads Property ConsentYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ConsentYNAnswerIDComboBox
-    Public Overloads Property CopyFromYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.CopyFromYNAnswerIDComboBox_Label
-    Public Overloads Property CopyFromYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.CopyFromYNAnswerIDComboBox
-    Public Overloads Property CountryIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.CountryIDComboBox_Label
-    Public Overloads Property CountryIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.CountryIDComboBox
-    Public Overloads Property ProformaYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProformaYNAnswerIDComboBox_Label
-    Public Overloads Property ProformaYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProformaYNAnswerIDComboBox
-    Public Overloads Property ValidateBirthDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ValidateBirthDateDatePicker_Label
-    Public Overloads Property ValidateBirthDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.ValidateBirthDateDatePicker
-    Public Overloads Property FromTaxReturnIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FromTaxReturnIDComboBox_Label
-    Public Overloads Property FromTaxReturnIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.FromTaxReturnIDComboBox
-    Public Overloads Property TaxYearComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TaxYearComboBox_Label
-    Public Overloads Property TaxYearComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.TaxYearComboBox
+    Public Overloads Property ClientID As Integer?
+    Public Overloads Property CompositeValidateSocialSecurityNoTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property CompositeValidateSocialSecurityNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Overloads Property ConsentYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property ConsentYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Overloads Property CopyFromYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property CopyFromYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Overloads Property CountryIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property CountryIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Overloads Property ProformaYNAnswerIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property ProformaYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Overloads Property ValidateBirthDateDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property ValidateBirthDateDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
+    Public Overloads Property FromTaxReturnIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property FromTaxReturnIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Overloads Property TaxYearComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Overloads Property TaxYearComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
 
     ''' <summary>
     ''' Every control and label built here gets the same security group, "TDO Submissions". Any

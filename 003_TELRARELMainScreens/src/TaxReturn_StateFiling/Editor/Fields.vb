@@ -126,8 +126,8 @@ Public Class Fields
     ''' them.
     ''' </summary>
     Public Property AppScreenID As Integer? = 4828
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
     Public Property Main_AddTaxStateFilingButton As Button
     Public Property ClientID As Integer? = Nothing
     Public Property IsNotValidNationality As Boolean? = Nothing
@@ -138,7 +138,7 @@ Public Class Fields
     Public Property StateFilingYNAnswerIDComboBox_Label As Label
     Public Property StateFilingYNAnswerIDComboBox As ComboBox
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
 #End Region
 

@@ -82,7 +82,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -98,7 +98,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -114,7 +114,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -130,7 +130,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -167,7 +167,7 @@ Public Class BusinessLogic
                 ' The data is marked dirty after the clears, so a type change still enables Save
                 ' even if the fields were already empty.
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
                 ' RefreshState must run after the new type is selected, because GetState reads the
                 ' selected row's no-identification flag to hide the dependent fields.
@@ -187,7 +187,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -203,7 +203,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -219,7 +219,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -235,7 +235,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Try
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
             Catch ex As TELRAREL.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
@@ -267,7 +267,7 @@ Public Class BusinessLogic
                 If .SpouseIdentityTypeIDComboBox.SelectedValue.HasValue Then .SpouseIdentityNoTextBox.Value = Nothing
 
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
 
                 RefreshState()
 

@@ -116,8 +116,8 @@ SpouseIdentityTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "TDO Submi
 
         Public Property AppScreenID As Integer? = 5526
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' These start as Nothing rather than False or zero, so Nothing means no value has been set

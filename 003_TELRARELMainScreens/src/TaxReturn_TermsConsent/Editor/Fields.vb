@@ -24,10 +24,10 @@ Public Class Fields
     ''' <summary>
     ''' ID of AppScreen for screen.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 5355 Implements WFI.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 5355
 
-    Public Property MainSaveButton As Controls.Buttons.Button Implements WFI.IFields.MainSaveButton
-    Public Property MainCancelButton As Controls.Buttons.Button Implements WFI.IFields.MainCancelButton
+    Public Property MainSaveButton As Controls.Buttons.Button
+    Public Property MainCancelButton As Controls.Buttons.Button
 
     ''' <summary>
     ''' Plain values, not controls. RefreshControls fills them from the cached row and Main_Save

@@ -222,24 +222,24 @@ Namespace TaxReturn_USDividend.Editor
         ''' constructor replaces this one.
         ''' </summary>
         Public Property AppScreenID As Integer? = 4854
-        Public Property MainSaveButton As Button Implements IFields.SaveButton
-        Public Property MainCancelButton As Button Implements IFields.CancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
         Public Property Main_AddTaxDividend_USButton As Button
         ''' <summary>
         ''' These nullable values start as Nothing and are not set anywhere in this class, so code
         ''' that reads them must allow for Nothing.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property ClientID As Integer? = Nothing
         Public Property HasTaxDividend_US As Boolean? = Nothing
-        Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
-        Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-        Public Property VersionNo As Integer? = Nothing Implements IFields.VersionNo
+        Public Property IsNotValidNationality As Boolean? = Nothing
+        Public Property TaxReturnID As Integer? = Nothing
+        Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+        Public Property VersionNo As Integer? = Nothing
         Public Property USDividendForm1099AnswerTypeIDComboBox_Label As Label
         Public Property USDividendForm1099AnswerTypeIDComboBox As ComboBox
         Public Property USDividendYNAnswerIDComboBox_Label As Label
         Public Property USDividendYNAnswerIDComboBox As ComboBox
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
         ''' <summary>
         ''' Assigned only in the constructor and read-only afterwards.
         ''' </summary>

@@ -180,9 +180,9 @@ Namespace TaxReturn_USEmploymentIncome.Editor
 
 #Region " Interface Properties "
 
-        Public Property AppScreenID As Integer? = 4833 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 4833
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 
         Public Property [Main_AddTaxEmploymentStockOption_USButton] As RalnoRo.WinForms.Controls.Buttons.Button
 
@@ -218,7 +218,7 @@ Namespace TaxReturn_USEmploymentIncome.Editor
 
 #Region " Grids "
 
-        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid
 
         ''' <summary>
         ''' All column definitions are Shared, so they belong to the type rather than to a Fields

@@ -31,9 +31,9 @@ Namespace TaxReturn_USInterest.Editor
 
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         ''' <summary>
         ''' Unlike the other IDs here, this one starts with a fixed value rather than Nothing.
         ''' </summary>

@@ -103,7 +103,7 @@ Namespace TaxReturn_USPartnership.Editor
     Public Property MainSaveButton As Controls.Buttons.Button
     Public Property MainCancelButton As Controls.Buttons.Button
 
-    Public Property ClientID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
+    Public Property ClientID As Integer?
 
     ''' <summary>
     ''' Nothing until a record has been loaded. A loaded record always sets a Boolean value here.

@@ -34,25 +34,25 @@ Public Class Fields
   ''' Fixed identifier for this screen; the other ID and state properties start as Nothing until a
   ''' caller sets them.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 4872 Implements IFields.AppScreenID
-  Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-  Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-  Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-  Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
-  Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-  Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-  Public Property USPropertyEnergySavingTextTextBox_Label As Label Implements IFields.USPropertyEnergySavingTextTextBox_Label
-  Public Property USPropertyEnergySavingTextTextBox As NonMaskedTextBox Implements IFields.USPropertyEnergySavingTextTextBox
-  Public Property USPropertyEnergySavingYNAnswerIDComboBox_Label As Label Implements IFields.USPropertyEnergySavingYNAnswerIDComboBox_Label
-  Public Property USPropertyEnergySavingYNAnswerIDComboBox As ComboBox Implements IFields.USPropertyEnergySavingYNAnswerIDComboBox
-  Public Property USPropertyFTBYNAnswerIDComboBox_Label As Label Implements IFields.USPropertyFTBYNAnswerIDComboBox_Label
-  Public Property USPropertyFTBYNAnswerIDComboBox As ComboBox Implements IFields.USPropertyFTBYNAnswerIDComboBox
-  Public Property USPropertyPurchaseMonthComboBox_Label As Label Implements IFields.USPropertyPurchaseMonthComboBox_Label
-  Public Property USPropertyPurchaseMonthComboBox As ComboBox Implements IFields.USPropertyPurchaseMonthComboBox
-  Public Property USPropertyPurchaseYearComboBox_Label As Label Implements IFields.USPropertyPurchaseYearComboBox_Label
-  Public Property USPropertyPurchaseYearComboBox As ComboBox Implements IFields.USPropertyPurchaseYearComboBox
-  Public Property USPropertyYNAnswerIDComboBox_Label As Label Implements IFields.USPropertyYNAnswerIDComboBox_Label
-  Public Property USPropertyYNAnswerIDComboBox As ComboBox Implements IFields.USPropertyYNAnswerIDComboBox
+  Public Property AppScreenID As Integer? = 4872
+  Public Property MainSaveButton As Button
+  Public Property MainCancelButton As Button
+  Public Property ClientID As Integer? = Nothing
+  Public Property IsNotValidNationality As Boolean? = Nothing
+  Public Property TaxReturnID As Integer? = Nothing
+  Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+  Public Property USPropertyEnergySavingTextTextBox_Label As Label
+  Public Property USPropertyEnergySavingTextTextBox As NonMaskedTextBox
+  Public Property USPropertyEnergySavingYNAnswerIDComboBox_Label As Label
+  Public Property USPropertyEnergySavingYNAnswerIDComboBox As ComboBox
+  Public Property USPropertyFTBYNAnswerIDComboBox_Label As Label
+  Public Property USPropertyFTBYNAnswerIDComboBox As ComboBox
+  Public Property USPropertyPurchaseMonthComboBox_Label As Label
+  Public Property USPropertyPurchaseMonthComboBox As ComboBox
+  Public Property USPropertyPurchaseYearComboBox_Label As Label
+  Public Property USPropertyPurchaseYearComboBox As ComboBox
+  Public Property USPropertyYNAnswerIDComboBox_Label As Label
+  Public Property USPropertyYNAnswerIDComboBox As ComboBox
 
 #End Region
 

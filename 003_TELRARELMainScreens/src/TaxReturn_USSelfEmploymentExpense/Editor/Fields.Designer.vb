@@ -199,8 +199,8 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
         Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Int32? = 4951 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property AppScreenID As Int32? = 4951
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
         Public Property Main_AddTaxSelfEmploymentExpense_USButton As RalnoRo.WinForms.Controls.Buttons.Button
         Public Property Main_TaxSelfEmploymentIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
         Public Property Main_TaxSelfEmploymentIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label

@@ -5,9 +5,9 @@ Namespace TaxReturn_USSelfEmploymentVehicle.Editor
 		Implements RalnoRo.WinForms.Interfaces.IFields
 		Private ReadOnly _cfg As Configuration
 
-		Public Property HeaderPanelTitleLabel As Labels.Label
-		Public Property HeaderPanelSubTitleLabel As Labels.Label
-		Public Property HeaderPanelUserInfoLabel As Labels.Label
+		Public Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 		Public Property AppScreenID As Integer? = 4952
 		Public Property MainCancelButton As Buttons.Button
 		Public Property Main_AddTaxSelfEmploymentVehicle_USButton As Buttons.Button

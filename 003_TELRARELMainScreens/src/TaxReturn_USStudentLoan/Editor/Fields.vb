@@ -21,8 +21,8 @@ Namespace TaxReturn_USStudentLoan.Editor
         Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
         Property AppScreenID As Integer? = 4864
-        Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Property MainSaveButton As Button
+        Property MainCancelButton As Button
 
         ''' <summary>
         ''' These are nullable, so "not loaded yet" is distinct from False or zero.

@@ -162,38 +162,38 @@ Public Class Fields : Implements IFields
     ' =============================================================================================================
     ' Main Screen Fields
     ' =============================================================================================================
-    Public Property AppScreenID As Integer? = 4873 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4873
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property Main_AddTaxPayment_USStateButton As Button Implements IFields.Main_AddTaxPayment_USStateButton
-    Public Property Main_AddTaxPayment_IRSButton As Button Implements IFields.Main_AddTaxPayment_IRSButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property Main_AddTaxPayment_USStateButton As Button
+    Public Property Main_AddTaxPayment_IRSButton As Button
 
     ' =============================================================================================================
 
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+    Public Property ClientID As Integer? = Nothing
 
     ''' <summary>
     ''' These start as Nothing, a third state distinct from False. A plain If treats Nothing the
     ''' same as False, so code that must tell unset from False has to test HasValue.
     ''' </summary>
-    Public Property HasTaxPayment_IRS As Boolean? = Nothing Implements IFields.HasTaxPayment_IRS
-    Public Property HasTaxPayment_USState As Boolean? = Nothing Implements IFields.HasTaxPayment_USState
-    Public Property IsNotValidNationality As Boolean? = Nothing Implements IFields.IsNotValidNationality
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
-    Public Property IRSYNAnswerIDComboBox_Label As Label Implements IFields.IRSYNAnswerIDComboBox_Label
-    Public Property IRSYNAnswerIDComboBox As ComboBox Implements IFields.IRSYNAnswerIDComboBox
+    Public Property HasTaxPayment_IRS As Boolean? = Nothing
+    Public Property HasTaxPayment_USState As Boolean? = Nothing
+    Public Property IsNotValidNationality As Boolean? = Nothing
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
+    Public Property IRSYNAnswerIDComboBox_Label As Label
+    Public Property IRSYNAnswerIDComboBox As ComboBox
 
-    Public Property USStateTaxYNAnswerIDComboBox_Label As Label Implements IFields.USStateTaxYNAnswerIDComboBox_Label
-    Public Property USStateTaxYNAnswerIDComboBox As ComboBox Implements IFields.USStateTaxYNAnswerIDComboBox
-    Public Property USTaxPriorYearOverpaymentAmtTextBox_Label As Label Implements IFields.USTaxPriorYearOverpaymentAmtTextBox_Label
-    Public Property USTaxPriorYearOverpaymentAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.USTaxPriorYearOverpaymentAmtTextBox
-    Public Property USTaxYNAnswerIDComboBox_Label As Label Implements IFields.USTaxYNAnswerIDComboBox_Label
-    Public Property USTaxYNAnswerIDComboBox As ComboBox Implements IFields.USTaxYNAnswerIDComboBox
+    Public Property USStateTaxYNAnswerIDComboBox_Label As Label
+    Public Property USStateTaxYNAnswerIDComboBox As ComboBox
+    Public Property USTaxPriorYearOverpaymentAmtTextBox_Label As Label
+    Public Property USTaxPriorYearOverpaymentAmtTextBox As MaskedNumericTextBox(Of Decimal)
+    Public Property USTaxYNAnswerIDComboBox_Label As Label
+    Public Property USTaxYNAnswerIDComboBox As ComboBox
 
-    Public Property TaxPayment_IRSGrid As Grid Implements IFields.TaxPayment_IRSGrid
-    Public Property TaxPayment_USStateGrid As Grid Implements IFields.TaxPayment_USStateGrid
+    Public Property TaxPayment_IRSGrid As Grid
+    Public Property TaxPayment_USStateGrid As Grid
 
     ''' <summary>
     ''' These Friend structures only hold Shared column properties and are visible only inside this

@@ -23,13 +23,13 @@ Public Class Fields
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     <IFieldProperty(SpecialPurpose:=IFieldProperty.SPECIALPURPOSES.AppScreenID)>
-    Public Property AppScreenID As Integer? = 4869 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4869
 
     <IFieldProperty(SpecialPurpose:=IFieldProperty.SPECIALPURPOSES.SaveButton)>
-    Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Buttons.Button
 
     <IFieldProperty(SpecialPurpose:=IFieldProperty.SPECIALPURPOSES.CancelButton)>
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Buttons.Button
 
     Public Property Main_AddTaxTripButton As Buttons.Button
 
@@ -56,7 +56,7 @@ Public Class Fields
 
 
     <IFieldProperty(SpecialPurpose:=IFieldProperty.SPECIALPURPOSES.MainGrid)>
-    Public Property Grid As Grids.Grid Implements IFields.Grid
+    Public Property Grid As Grids.Grid
 
     ''' <summary>
     ''' The columns are Shared, so each new Fields instance replaces them for every screen that

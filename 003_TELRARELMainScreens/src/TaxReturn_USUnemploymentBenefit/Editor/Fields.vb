@@ -26,7 +26,7 @@ Namespace TaxReturn_USUnemploymentBenefit.Editor
         ''' Nothing until the first refresh loads a return.
         ''' </summary>
         Property IsNotValidNationality As Boolean? = Nothing
-        Property TaxReturnID As Integer? Implements IFields.TaxReturnID
+        Property TaxReturnID As Integer?
         Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
         Property USUnemploymentBenefitYNAnswerIDComboBox_Label As Label
         Property USUnemploymentBenefitYNAnswerIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox

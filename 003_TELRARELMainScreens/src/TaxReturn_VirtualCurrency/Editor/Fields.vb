@@ -24,9 +24,9 @@ Public Class Fields
     ''' <summary>
     ''' Preset to this screen's fixed identifier instead of being assigned at runtime.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4880 Implements IFields.AppScreenID                         ' 4880
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 4880 ' 4880
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
     Public Property ClientID As Integer?
     Public Property IsNotValidNationality As Boolean?
     Public Property TaxReturnID As Integer?

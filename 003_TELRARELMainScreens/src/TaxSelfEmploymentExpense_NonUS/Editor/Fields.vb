@@ -147,32 +147,32 @@ Public Class Fields : Implements IFields
     ''' This label is not assigned in the constructor, so it stays Nothing until a caller sets it.
     ''' </summary>
     Public Property HeaderPanelUserInfoLabel() As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4352 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4352
 
     'BUTTONS
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
     'UNIQUE PROPERTIES
-    Public Property HasProformaData As Boolean? = Nothing Implements IFields.HasProformaData
-    Public Property TaxReturnID As Integer? = Nothing Implements IFields.TaxReturnID
-    Public Property TaxSelfEmploymentExpenseID As Integer? = Nothing Implements IFields.TaxSelfEmploymentExpenseID
-    Public Property IsOther As Boolean? = Nothing Implements IFields.IsOther
-    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements IFields.TaxReturnStatusID_IsFinal
+    Public Property HasProformaData As Boolean? = Nothing
+    Public Property TaxReturnID As Integer? = Nothing
+    Public Property TaxSelfEmploymentExpenseID As Integer? = Nothing
+    Public Property IsOther As Boolean? = Nothing
+    Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 
     'FIELDS
-    Public Property ExpenseAmtTextBox_Label As Label Implements IFields.ExpenseAmtTextBox_Label
-    Public Property ExpenseAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.ExpenseAmtTextBox
-    Public Property ExpenseTypeIDComboBox_Label As Label Implements IFields.ExpenseTypeIDComboBox_Label
-    Public Property ExpenseTypeIDComboBox As ComboBox Implements IFields.ExpenseTypeIDComboBox
-    Public Property OtherExpenseTextTextBox_Label As Label Implements IFields.OtherExpenseTextTextBox_Label
-    Public Property OtherExpenseTextTextBox As NonMaskedTextBox Implements IFields.OtherExpenseTextTextBox
-    Public Property PriorYearExpenseAmtUSDTextBox_Label As Label Implements IFields.PriorYearExpenseAmtUSDTextBox_Label
-    Public Property PriorYearExpenseAmtUSDTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PriorYearExpenseAmtUSDTextBox
-    Public Property TaxSelfEmploymentIDComboBox_Label As Label Implements IFields.TaxSelfEmploymentIDComboBox_Label
-    Public Property TaxSelfEmploymentIDComboBox As ComboBox Implements IFields.TaxSelfEmploymentIDComboBox
-    Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
+    Public Property ExpenseAmtTextBox_Label As Label
+    Public Property ExpenseAmtTextBox As MaskedNumericTextBox(Of Decimal)
+    Public Property ExpenseTypeIDComboBox_Label As Label
+    Public Property ExpenseTypeIDComboBox As ComboBox
+    Public Property OtherExpenseTextTextBox_Label As Label
+    Public Property OtherExpenseTextTextBox As NonMaskedTextBox
+    Public Property PriorYearExpenseAmtUSDTextBox_Label As Label
+    Public Property PriorYearExpenseAmtUSDTextBox As MaskedNumericTextBox(Of Decimal)
+    Public Property TaxSelfEmploymentIDComboBox_Label As Label
+    Public Property TaxSelfEmploymentIDComboBox As ComboBox
+    Public Property CurrencyIDComboBox As ComboBox
 
 End Class
 End Namespace

@@ -23,7 +23,7 @@ Public Class SpawnParameters : Implements ISpawnParameters
     Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _TaxReturnID As Integer? = Nothing
-    Public Property TaxReturnID() As Integer? Implements ISpawnParameters.TaxReturnID
+    Public Property TaxReturnID() As Integer?
         Get
             Return _TaxReturnID
         End Get
@@ -36,7 +36,7 @@ Public Class SpawnParameters : Implements ISpawnParameters
     End Property
 
     Private _TaxSelfEmploymentExpenseID As Integer? = Nothing
-    Public Property TaxSelfEmploymentExpenseID() As Integer? Implements ISpawnParameters.TaxSelfEmploymentExpenseID
+    Public Property TaxSelfEmploymentExpenseID() As Integer?
         Get
             Return _TaxSelfEmploymentExpenseID
         End Get
@@ -49,7 +49,7 @@ Public Class SpawnParameters : Implements ISpawnParameters
     End Property
 
     Private _TaxSelfEmploymentID As Integer? = Nothing
-    Public Property TaxSelfEmploymentID() As Integer? Implements ISpawnParameters.TaxSelfEmploymentID
+    Public Property TaxSelfEmploymentID() As Integer?
         Get
             Return _TaxSelfEmploymentID
         End Get

@@ -179,16 +179,16 @@ Namespace TaxSelfEmploymentVehicle_US.Editor
         Public Const APPSCREEN_SecurityGroupName As String = "TDO Submissions"
         Public Const APPSCREEN_Description As String = "US Self-Employment Vehicle"
         Public Const APPSCREEN_MenuCaption As String = "US Self-Employment Vehicle"
-        Public Property AppScreenID As Int32? = 4954 Implements IFields.AppScreenID
+        Public Property AppScreenID As Int32? = 4954
 #End Region
 
 #Region "Screen Filter Fields"
 #End Region
 
 #Region "Screen Buttons"
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 #End Region
 
 #Region "Screen Parameters"

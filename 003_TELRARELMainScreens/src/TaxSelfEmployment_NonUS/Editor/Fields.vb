@@ -28,10 +28,10 @@ Namespace TaxSelfEmployment_NonUS.Editor
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
-        Public Property Main_EditAddressButton As Button Implements IFields.Main_EditAddressButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
+        Public Property Main_EditAddressButton As Button
         Public Property AddressID As Integer? = Nothing
         ''' <summary>
         ''' HasNoProformaData and HasProformaData are stored independently; this class does not keep
@@ -55,52 +55,52 @@ Namespace TaxSelfEmployment_NonUS.Editor
         Public Property UsedHome_IsYes As Boolean? = Nothing
         Public Property VersionNo As Integer? = Nothing
 
-        Public Property BusinessActivityAreaIDComboBox_Label As Label Implements IFields.BusinessActivityAreaIDComboBox_Label
-        Public Property BusinessActivityAreaIDComboBox As ComboBox Implements IFields.BusinessActivityAreaIDComboBox
-        Public Property BusinessNameTextBox_Label As Label Implements IFields.BusinessNameTextBox_Label
-        Public Property BusinessNameTextBox As NonMaskedTextBox Implements IFields.BusinessNameTextBox
-        Public Property BusinessSqFtTextBox_Label As Label Implements IFields.BusinessSqFtTextBox_Label
-        Public Property BusinessSqFtTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.BusinessSqFtTextBox
+        Public Property BusinessActivityAreaIDComboBox_Label As Label
+        Public Property BusinessActivityAreaIDComboBox As ComboBox
+        Public Property BusinessNameTextBox_Label As Label
+        Public Property BusinessNameTextBox As NonMaskedTextBox
+        Public Property BusinessSqFtTextBox_Label As Label
+        Public Property BusinessSqFtTextBox As MaskedNumericTextBox(Of Integer)
         ''' <summary>
         ''' Required, yet this class gives it no label property; CurrencyCodeTextBox likewise has
         ''' none.
         ''' </summary>
-        Public Property CurrencyIDComboBox As ComboBox Implements IFields.CurrencyIDComboBox
-        Public Property ExchangeRateTextBox_Label As Label Implements IFields.ExchangeRateTextBox_Label
-        Public Property ExchangeRateTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.ExchangeRateTextBox
-        Public Property ExchangeRate1TextBox_Label As Label Implements IFields.ExchangeRate1TextBox_Label
-        Public Property ExchangeRate1TextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.ExchangeRate1TextBox
-        Public Property ExpenseYNAnswerIDComboBox_Label As Label Implements IFields.ExpenseYNAnswerIDComboBox_Label
-        Public Property ExpenseYNAnswerIDComboBox As ComboBox Implements IFields.ExpenseYNAnswerIDComboBox
-        Public Property HomeSqFtTextBox_Label As Label Implements IFields.HomeSqFtTextBox_Label
-        Public Property HomeSqFtTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.HomeSqFtTextBox
-        Public Property IncomeTextBox_Label As Label Implements IFields.IncomeTextBox_Label
-        Public Property IncomeTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.IncomeTextBox
-        Public Property LocalTaxTextBox_Label As Label Implements IFields.LocalTaxTextBox_Label
-        Public Property LocalTaxTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.LocalTaxTextBox
-        Public Property LocalTaxYNAnswerIDComboBox_Label As Label Implements IFields.LocalTaxYNAnswerIDComboBox_Label
-        Public Property LocalTaxYNAnswerIDComboBox As ComboBox Implements IFields.LocalTaxYNAnswerIDComboBox
-        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
-        Public Property NotesTextBox As NonMaskedTextBox Implements IFields.NotesTextBox
-        Public Property OtherBusinessActivityNameTextBox_Label As Label Implements IFields.OtherBusinessActivityNameTextBox_Label
-        Public Property OtherBusinessActivityNameTextBox As NonMaskedTextBox Implements IFields.OtherBusinessActivityNameTextBox
-        Public Property PriorYearIncomeUSDTextBox_Label As Label Implements IFields.PriorYearIncomeUSDTextBox_Label
-        Public Property PriorYearIncomeUSDTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.PriorYearIncomeUSDTextBox
-        Public Property StartDateDatePicker_Label As Label Implements IFields.StartDateDatePicker_Label
-        Public Property StartDateDatePicker As DatePicker Implements IFields.StartDateDatePicker
-        Public Property TSJTypeIDComboBox_Label As Label Implements IFields.TSJTypeIDComboBox_Label
-        Public Property TSJTypeIDComboBox As ComboBox Implements IFields.TSJTypeIDComboBox
-        Public Property USDIncomeTextBox_Label As Label Implements IFields.USDIncomeTextBox_Label
-        Public Property USDIncomeTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.USDIncomeTextBox
-        Public Property USDLocalTaxTextBox_Label As Label Implements IFields.USDLocalTaxTextBox_Label
-        Public Property USDLocalTaxTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.USDLocalTaxTextBox
-        Public Property UsedHomeYNAnswerIDComboBox_Label As Label Implements IFields.UsedHomeYNAnswerIDComboBox_Label
-        Public Property UsedHomeYNAnswerIDComboBox As ComboBox Implements IFields.UsedHomeYNAnswerIDComboBox
-        Public Property BusinessActivityIDComboBox_Label As Label Implements IFields.BusinessActivityIDComboBox_Label
-        Public Property BusinessActivityIDComboBox As ComboBox Implements IFields.BusinessActivityIDComboBox
-        Public Property CurrencyCodeTextBox As NonMaskedTextBox Implements IFields.CurrencyCodeTextBox
-        Public Property FullAddressTextBox_Label As Label Implements IFields.FullAddressTextBox_Label
-        Public Property FullAddressTextBox As NonMaskedTextBox Implements IFields.FullAddressTextBox
+        Public Property CurrencyIDComboBox As ComboBox
+        Public Property ExchangeRateTextBox_Label As Label
+        Public Property ExchangeRateTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property ExchangeRate1TextBox_Label As Label
+        Public Property ExchangeRate1TextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property ExpenseYNAnswerIDComboBox_Label As Label
+        Public Property ExpenseYNAnswerIDComboBox As ComboBox
+        Public Property HomeSqFtTextBox_Label As Label
+        Public Property HomeSqFtTextBox As MaskedNumericTextBox(Of Integer)
+        Public Property IncomeTextBox_Label As Label
+        Public Property IncomeTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property LocalTaxTextBox_Label As Label
+        Public Property LocalTaxTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property LocalTaxYNAnswerIDComboBox_Label As Label
+        Public Property LocalTaxYNAnswerIDComboBox As ComboBox
+        Public Property NotesTextBox_Label As Label
+        Public Property NotesTextBox As NonMaskedTextBox
+        Public Property OtherBusinessActivityNameTextBox_Label As Label
+        Public Property OtherBusinessActivityNameTextBox As NonMaskedTextBox
+        Public Property PriorYearIncomeUSDTextBox_Label As Label
+        Public Property PriorYearIncomeUSDTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property StartDateDatePicker_Label As Label
+        Public Property StartDateDatePicker As DatePicker
+        Public Property TSJTypeIDComboBox_Label As Label
+        Public Property TSJTypeIDComboBox As ComboBox
+        Public Property USDIncomeTextBox_Label As Label
+        Public Property USDIncomeTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property USDLocalTaxTextBox_Label As Label
+        Public Property USDLocalTaxTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property UsedHomeYNAnswerIDComboBox_Label As Label
+        Public Property UsedHomeYNAnswerIDComboBox As ComboBox
+        Public Property BusinessActivityIDComboBox_Label As Label
+        Public Property BusinessActivityIDComboBox As ComboBox
+        Public Property CurrencyCodeTextBox As NonMaskedTextBox
+        Public Property FullAddressTextBox_Label As Label
+        Public Property FullAddressTextBox As NonMaskedTextBox
 
         ''' <summary>
         ''' Builds every control with its defaults and permissions; nothing is bound to data here.

@@ -32,10 +32,10 @@ Namespace TaxSelfEmployment_US.Editor
 #Region "General/Footer Zone controls"
 
         Public Property AppScreenID As Integer? = 4953
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
-        Public Property Main_EditAddressButton As Button Implements IFields.Main_EditAddressButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
+        Public Property Main_EditAddressButton As Button
 
 #End Region
 

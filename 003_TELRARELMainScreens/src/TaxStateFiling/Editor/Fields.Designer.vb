@@ -76,15 +76,15 @@ Public Class Fields : Implements IFields
 Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-Public Property AppScreenID As Integer? = 4830 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
-Public Property ClientID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ClientID
-Public Property TaxReturnID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnID
-Public Property TaxStateFilingID As Integer? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxStateFilingID
-Public Property InclSpouse_IsNo As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.InclSpouse_IsNo
-Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.TaxReturnStatusID_IsFinal
+Public Property AppScreenID As Integer? = 4830
+Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
+Public Property ClientID As Integer? = Nothing
+Public Property TaxReturnID As Integer? = Nothing
+Public Property TaxStateFilingID As Integer? = Nothing
+Public Property InclSpouse_IsNo As Boolean? = Nothing
+Public Property TaxReturnStatusID_IsFinal As Boolean? = Nothing
 #End Region
 #Region "General Fields"
 Public Property TSJTypeIDComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label

@@ -152,14 +152,14 @@ Public Class Fields : Implements IFields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property GridTab As Tab Implements IFields.GridTab
-    Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-    Public Property GridCancelButton As Button Implements IFields.GridCancelButton
+    Public Property Tabs As TabStrip
+    Public Property GridTab As Tab
+    Public Property GridSaveButton As Button
+    Public Property GridCancelButton As Button
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
 End Class
 End Namespace

@@ -30,24 +30,24 @@ Namespace TeamHoliday.List
 
       Public Overloads Property HeaderPanelUserInfoLabel As Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
 
-      Public Overloads Property FilterPanelClearButton As Button Implements Interfaces.IFields.FilterPanelClearButton
+      Public Overloads Property FilterPanelClearButton As Button
 
-      Public Overloads Property FilterPanelFilterButton As Button Implements Interfaces.IFields.FilterPanelFilterButton
+      Public Overloads Property FilterPanelFilterButton As Button
 
-      Public Overloads Property FilterPanelExpandedFilterLabel As Label Implements Interfaces.IFields.FilterPanelExpandedFilterLabel
+      Public Overloads Property FilterPanelExpandedFilterLabel As Label
 
-      Public Overloads Property FilterPanelCollapsedFilterLabel As Label Implements Interfaces.IFields.FilterPanelCollapsedFilterLabel
+      Public Overloads Property FilterPanelCollapsedFilterLabel As Label
 
-      Public Overloads Property FilterPanelCollapseButton As Button Implements Interfaces.IFields.FilterPanelCollapseButton
+      Public Overloads Property FilterPanelCollapseButton As Button
 
-      Public Overloads Property FilterPanelExpandButton As Button Implements Interfaces.IFields.FilterPanelExpandButton
+      Public Overloads Property FilterPanelExpandButton As Button
 
-      Public Overloads Property Filter_ValidationLabel As Label Implements Interfaces.IFields.Filter_ValidationLabel
+      Public Overloads Property Filter_ValidationLabel As Label
 
       ''' <summary>
       ''' Should be set to the AppScreen ID.
       ''' </summary>
-      Public Overloads Property AppScreenID As Integer? Implements Interfaces.IFields.AppScreenID
+      Public Overloads Property AppScreenID As Integer?
 
 #End Region
 
@@ -55,7 +55,7 @@ Namespace TeamHoliday.List
 
       Private _Tabs As TabStrip
 
-      Public Overloads Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+      Public Overloads Property Tabs As TabStrip
          Get
             Return _Tabs
          End Get
@@ -119,7 +119,7 @@ Namespace TeamHoliday.List
 
       End Structure
 
-      Public Overloads Property Grid As Grid Implements Interfaces.IFields.Grid
+      Public Overloads Property Grid As Grid
 
 #End Region
 

@@ -54,7 +54,7 @@ Namespace TeamLeave.Editor
         Public Property AppScreenID As Integer? = 4727
 
         Private _MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainSaveButton
             End Get
@@ -63,7 +63,7 @@ Namespace TeamLeave.Editor
             End Set
         End Property
         Private _MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainCancelButton
             End Get
@@ -72,7 +72,7 @@ Namespace TeamLeave.Editor
             End Set
         End Property
         Private _MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _MainDeleteButton
             End Get

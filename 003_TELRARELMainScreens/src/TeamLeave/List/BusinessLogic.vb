@@ -57,7 +57,7 @@ Namespace TeamLeave.List
 
           If e.KeyCode = Keys.F4 Then
             ' Expand / Collapse filter panel with F4
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -226,7 +226,7 @@ Namespace TeamLeave.List
     Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves to the first control of the content panel after the panel collapses.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
     End Sub
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
       App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)

@@ -32,7 +32,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen
         Get
-            Return Me.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing)
+            Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         End Get
     End Property
 
@@ -221,7 +221,7 @@ Public Class Configuration
                     If Me.IsAbortAndClose Then Exit Sub
             End Select
 
-            Me.ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL, Nothing).ResetScrollbars()
+            Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
             Me.SelectInitialControl()
 
             If RENNONOR.IsRefreshMenuCount Then
@@ -301,7 +301,7 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' The search starts from the collapse button and wraps, so focus lands on the first
         ' tab-stop control after it in the expanded filter panel.
-        CType(Me.ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+        CType(Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     ''' <summary>
@@ -310,7 +310,7 @@ Public Class Configuration
     ''' </summary>
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
         With Me.Fields
-            Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+            Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             If panel IsNot Nothing Then
                 CType(panel, Control).Visible = isVisible
                 If isVisible Then

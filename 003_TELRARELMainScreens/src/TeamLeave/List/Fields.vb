@@ -258,20 +258,20 @@ Namespace TeamLeave.List
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 
         ''' <summary>
         ''' Nullable, and set here by its initializer, not in the constructor.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 4701 Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property AppScreenID As Integer? = 4701
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
 
         ''' <summary>
         ''' These members are not part of IFields. Callers that hold only the interface cannot reach

@@ -166,13 +166,13 @@ Namespace TeamLeaveBlackout.List
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
         Public Property AppScreenID As Integer? = 4702
 
         ''' <summary>
@@ -180,7 +180,7 @@ Namespace TeamLeaveBlackout.List
         ''' button and the leave-year filter controls are extra public properties outside that
         ''' interface.
         ''' </summary>
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
         ' ReSharper disable once UnusedAutoPropertyAccessor.Global
         Public Property GridTab As Tab
 
@@ -211,7 +211,7 @@ Namespace TeamLeaveBlackout.List
             Public Shared Property EditTeamLeaveBlackoutButton As GridColumn
         End Structure
 
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
     End Class
 
 End Namespace

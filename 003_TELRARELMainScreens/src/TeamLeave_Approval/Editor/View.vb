@@ -32,7 +32,7 @@ Namespace TeamLeave_Approval.Editor
             ' Padding is left, top, right, bottom, applied around the header's two 32-pixel rows.
             ' The header section itself is 88 high.
             sections(0).AddViewColumn(New ViewColumn() With {
-                      .Id = Constants.View.HEADER_PANEL,
+                      .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                         .BackColor = MAINFORMSV.ApplicationColor,
                         .ForeColor = MAINFORMSV.ForeColor,
                         .Padding = New Padding(10, 10, 10, 10)})
@@ -54,7 +54,7 @@ Namespace TeamLeave_Approval.Editor
             ' The content section sets no height type, unlike the header, which is fixed at 88.
             sections.Add(New ViewSection())
             sections(1).AddViewColumn(New ViewColumn() With {
-                .Id = Constants.View.CONTENT_PANEL
+                .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
             })
             ' Only 5 pixels of side padding sit around the main panel. Its own columns add their
             ' own 10-pixel padding inside that.
@@ -67,7 +67,7 @@ Namespace TeamLeave_Approval.Editor
                 }
             })
             Dim screenPanel As LayoutPanel = New LayoutPanel(sections) With {
-                .Id = Constants.View.SCREEN_PANEL
+                .Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
             }
 
             Return screenPanel

@@ -76,7 +76,7 @@ Namespace TeamMemberPerformance.Details
           If e.KeyCode = Keys.F4 Then
             ' A filter panel column of width 0 means the panel is collapsed, so F4 targets Expand.
             ' Otherwise it targets Collapse.
-            If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -390,7 +390,7 @@ Namespace TeamMemberPerformance.Details
       RalnoRo.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus moves to the first control of the content panel so it does not
       ' stay on a hidden filter.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

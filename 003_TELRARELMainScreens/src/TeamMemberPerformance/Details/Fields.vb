@@ -30,80 +30,80 @@ Partial Public Class Fields
     Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     ' Filters panel 
-    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
     ' Filter panel : validation
-    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' Nothing means no screen ID is set. In VB, arithmetic or an = comparison with Nothing gives
     ''' Nothing rather than False, so check HasValue before using the value.
     ''' </summary>
-    Public Property AppScreenID As System.Nullable(Of Integer) Implements IFields.AppScreenID
+    Public Property AppScreenID As System.Nullable(Of Integer)
 
     ' Tabstrip / Tab
-    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
+    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
 
     ''' <summary>
     ''' These auto-properties have no initializer, so each one is Nothing until it is assigned. Any
     ''' member access before then throws a NullReferenceException.
     ''' </summary>
-    Public Property ProjectEfficiency_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.ProjectEfficiency_ByTeamMemberTab
-    Public Property ProjectEfficiencyTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.ProjectEfficiencyTab
-    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.Project_DIRKPIPerformanceByTeamMemberSummaryTab
-    Public Property ProjectQuality_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.ProjectQuality_ByTeamMemberTab
-    Public Property ProjectQuality_ReportTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.ProjectQuality_ReportTab
+    Public Property ProjectEfficiency_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab
+    Public Property ProjectEfficiencyTab As RalnoRo.WinForms.Layout.Tabs.Tab
+    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryTab As RalnoRo.WinForms.Layout.Tabs.Tab
+    Public Property ProjectQuality_ByTeamMemberTab As RalnoRo.WinForms.Layout.Tabs.Tab
+    Public Property ProjectQuality_ReportTab As RalnoRo.WinForms.Layout.Tabs.Tab
     '' Tab toolbars buttons
-    Public Property ProjectQuality_Report_ExportProjectQuality_BreakdownButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.ProjectQuality_Report_ExportProjectQuality_BreakdownButton
+    Public Property ProjectQuality_Report_ExportProjectQuality_BreakdownButton As RalnoRo.WinForms.Controls.Buttons.Button
 
     ' Filters panel
-    Public Property TeamMemberUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.TeamMemberUIDFilterComboBox
-    Public Property TeamMemberUIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TeamMemberUIDFilterComboBox_Label
-    Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DateFromFilterDatePicker
-    Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DateFromFilterDatePicker_Label
-    Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DateToFilterDatePicker
-    Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DateToFilterDatePicker_Label
+    Public Property TeamMemberUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Property TeamMemberUIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
+    Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
+    Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ' ProjectEfficiency_ByTeamMember
-    Public Property ProjectEfficiency_ByTeamMember_IsTeamMemberActiveFilter As Boolean Implements IFields.ProjectEfficiency_ByTeamMember_IsTeamMemberActiveFilter
+    Public Property ProjectEfficiency_ByTeamMember_IsTeamMemberActiveFilter As Boolean
     '' Filters panel
-    Public Property ProjectEfficiency_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProjectEfficiency_ClientIDFilterComboBox
-    Public Property ProjectEfficiency_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectEfficiency_ClientIDFilterComboBox_Label
-    Public Property ProjectEfficiency_ProjectIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProjectEfficiency_ProjectIDFilterComboBox
-    Public Property ProjectEfficiency_ProjectIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectEfficiency_ProjectIDFilterComboBox_Label
-    Public Property ProjectEfficiency_TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProjectEfficiency_TeamRoleIDFilterComboBox
-    Public Property ProjectEfficiency_TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectEfficiency_TeamRoleIDFilterComboBox_Label
+    Public Property ProjectEfficiency_ClientIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Property ProjectEfficiency_ClientIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectEfficiency_ProjectIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Property ProjectEfficiency_ProjectIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectEfficiency_TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
+    Public Property ProjectEfficiency_TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
     '' ProjectQuality_Report
     '' Filters components
-    Public Property ProjectQuality_Report_TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProjectQuality_Report_TeamRoleIDFilterComboBox
+    Public Property ProjectQuality_Report_TeamRoleIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
     ''' <summary>
     ''' This role filter and its label are separate from the
     ''' ProjectEfficiency_TeamRoleIDFilterComboBox pair. Nothing in this class keeps their
     ''' selections in step.
     ''' </summary>
-    Public Property ProjectQuality_Report_TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectQuality_Report_TeamRoleIDFilterComboBox_Label
+    Public Property ProjectQuality_Report_TeamRoleIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
 
     ' Controls
 
     ' Grids
-    Public Property ProjectEfficiency_ByTeamMemberGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.ProjectEfficiency_ByTeamMemberGrid
-    Public Property ProjectEfficiency_ByTeamMemberGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectEfficiency_ByTeamMemberGrid_Label
-    Public Property TimesheetKPI_SummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.TimesheetKPI_SummaryGrid
-    Public Property TimesheetKPI_SummaryGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.TimesheetKPI_SummaryGrid_Label
-    Public Property ProjectEfficiencyGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.ProjectEfficiencyGrid
-    Public Property ProjectEfficiencyGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectEfficiencyGrid_Label
-    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid
-    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Label
-    Public Property ProjectQuality_ByTeamMemberGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.ProjectQuality_ByTeamMemberGrid
-    Public Property ProjectQuality_ByTeamMemberGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectQuality_ByTeamMemberGrid_Label
-    Public Property ProjectQuality_ByTeamMemberRoleGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.ProjectQuality_ByTeamMemberRoleGrid
-    Public Property ProjectQuality_ByTeamMemberRoleGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectQuality_ByTeamMemberRoleGrid_Label
-    Public Property ProjectQuality_ReportGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.ProjectQuality_ReportGrid
-    Public Property ProjectQuality_ReportGrid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.ProjectQuality_ReportGrid_Label
+    Public Property ProjectEfficiency_ByTeamMemberGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property ProjectEfficiency_ByTeamMemberGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property TimesheetKPI_SummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property TimesheetKPI_SummaryGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectEfficiencyGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property ProjectEfficiencyGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectQuality_ByTeamMemberGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property ProjectQuality_ByTeamMemberGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectQuality_ByTeamMemberRoleGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property ProjectQuality_ByTeamMemberRoleGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property ProjectQuality_ReportGrid As RalnoRo.WinForms.Controls.Grids.Grid
+    Public Property ProjectQuality_ReportGrid_Label As RalnoRo.WinForms.Controls.Labels.Label
 
 #End Region
 

@@ -472,13 +472,13 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
 
 #Region " Filter Panel "
 
-    Public Property FilterPanelClearButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -487,13 +487,13 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
     ''' <summary>
     ''' The screen ID is fixed per screen and read through IFields.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 4703 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4703
 
 #End Region
 
 #Region " Tabs "
 
-    Public Property Tabs As TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+    Public Property Tabs As TabStrip
 
 #Region " Grid Tab Controls "
 

@@ -137,7 +137,7 @@ Namespace TimesheetKPI.Details
             ' A zero-width expanded filter column means the panel is collapsed. In that case
             ' Expand is highlighted, otherwise Collapse. F4 only highlights the button and never
             ' clicks it.
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -399,7 +399,7 @@ Namespace TimesheetKPI.Details
 
     Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls(0), Control), True)
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), Control), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -278,7 +278,7 @@ Namespace TimesheetKPI.Details
             End Set
         End Property
 
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelClearButton
             End Get
@@ -286,7 +286,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelClearButton = value
             End Set
         End Property
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelFilterButton
             End Get
@@ -294,7 +294,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelFilterButton = value
             End Set
         End Property
-        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _FilterPanelExpandedFilterLabel
             End Get
@@ -302,7 +302,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelExpandedFilterLabel = value
             End Set
         End Property
-        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _FilterPanelCollapsedFilterLabel
             End Get
@@ -310,7 +310,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelCollapsedFilterLabel = value
             End Set
         End Property
-        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelCollapseButton
             End Get
@@ -318,7 +318,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelCollapseButton = value
             End Set
         End Property
-        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _FilterPanelExpandButton
             End Get
@@ -326,7 +326,7 @@ Namespace TimesheetKPI.Details
                 _FilterPanelExpandButton = value
             End Set
         End Property
-        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _Filter_ValidationLabel
             End Get
@@ -338,7 +338,7 @@ Namespace TimesheetKPI.Details
         ''' <summary>
         ''' This is Nullable to match IFields, but it is never left empty after construction.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
             Get
                 Return _AppScreenID
             End Get
@@ -347,7 +347,7 @@ Namespace TimesheetKPI.Details
             End Set
         End Property
 
-        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
+        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
             Get
                 Return _Tabs
             End Get
@@ -375,7 +375,7 @@ Namespace TimesheetKPI.Details
                 _TimesheetKPITab = value
             End Set
         End Property
-        Public Property ExportTimesheetKPI_SummaryButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.ExportTimesheetKPI_SummaryButton
+        Public Property ExportTimesheetKPI_SummaryButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportTimesheetKPI_SummaryButton
             End Get
@@ -383,7 +383,7 @@ Namespace TimesheetKPI.Details
                 _ExportTimesheetKPI_SummaryButton = value
             End Set
         End Property
-        Public Property ExportTimesheetKPIButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.ExportTimesheetKPIButton
+        Public Property ExportTimesheetKPIButton As RalnoRo.WinForms.Controls.Buttons.Button
             Get
                 Return _ExportTimesheetKPIButton
             End Get
@@ -392,7 +392,7 @@ Namespace TimesheetKPI.Details
             End Set
         End Property
 
-        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DateFromFilterDatePicker
+        Public Property DateFromFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return _DateFromFilterDatePicker
             End Get
@@ -400,7 +400,7 @@ Namespace TimesheetKPI.Details
                 _DateFromFilterDatePicker = value
             End Set
         End Property
-        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DateFromFilterDatePicker_Label
+        Public Property DateFromFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _DateFromFilterDatePicker_Label
             End Get
@@ -408,7 +408,7 @@ Namespace TimesheetKPI.Details
                 _DateFromFilterDatePicker_Label = value
             End Set
         End Property
-        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DateToFilterDatePicker
+        Public Property DateToFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker
             Get
                 Return _DateToFilterDatePicker
             End Get
@@ -416,7 +416,7 @@ Namespace TimesheetKPI.Details
                 _DateToFilterDatePicker = value
             End Set
         End Property
-        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DateToFilterDatePicker_Label
+        Public Property DateToFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label
             Get
                 Return _DateToFilterDatePicker_Label
             End Get
@@ -510,7 +510,7 @@ Namespace TimesheetKPI.Details
         End Property
 
         'Grids
-        Public Property TimesheetKPI_SummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.TimesheetKPI_SummaryGrid
+        Public Property TimesheetKPI_SummaryGrid As RalnoRo.WinForms.Controls.Grids.Grid
             Get
                 Return _TimesheetKPI_SummaryGrid
             End Get
@@ -548,7 +548,7 @@ Namespace TimesheetKPI.Details
             Public Shared Property EditTimesheetKPIButton As RalnoRo.WinForms.Controls.Grids.GridColumn
         End Structure
 
-        Public Property TimesheetKPIGrid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.TimesheetKPIGrid
+        Public Property TimesheetKPIGrid As RalnoRo.WinForms.Controls.Grids.Grid
             Get
                 Return _TimesheetKPIGrid
             End Get

@@ -27,9 +27,9 @@ Namespace USState.List
 
 #Region " Properties "
 
-		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
-		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
 		Public Property AppScreenID As System.Nullable(Of Integer) = 4196
 

@@ -84,7 +84,7 @@ Public Class BusinessLogic
 
                     ' A zero-width filter column means the panel is collapsed, so the expand
                     ' button is highlighted.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -154,7 +154,7 @@ Public Class BusinessLogic
             row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
         End If
 
-        Grid_RefreshControlPermissions(Constants.UserInteractionType.DataSaved, _cfg.Fields.Grid.Name)
+        Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.DataSaved, _cfg.Fields.Grid.Name)
     End Sub
 
 #Region " Button Causes Columns Changes "
@@ -277,7 +277,7 @@ Public Class BusinessLogic
    Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus moves to the first control of the content panel.
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
    End Sub
 
    Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -333,7 +333,7 @@ Public Class BusinessLogic
 
    Dim throughKeyDown As Boolean
 
-   Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+   Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
       With _cfg.Fields
 

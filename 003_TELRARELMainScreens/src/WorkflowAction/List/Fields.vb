@@ -36,15 +36,15 @@ Namespace WorkflowAction.List
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 #End Region
 #Region "Filter Panel Fields"
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.FilterValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 #End Region
-        Public Property AppScreenID As Integer? = 4645 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4645
 
         ''' <summary>
         ''' The order matters: the column definitions precede the Grid, and the Grid and GridTab
@@ -288,18 +288,18 @@ Namespace WorkflowAction.List
             Tabs.UseCustomKeyHandlers(_cfg)
         End Sub
 #Region "Tab Pages"
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
 #End Region
 #Region "Save/Cancel Buttons"
-        Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-        Public Property GridCancelButton As Button Implements IFields.GridCancelButton
+        Public Property GridSaveButton As Button
+        Public Property GridCancelButton As Button
 #End Region
 #Region "Refresh Button"
-        Public Property WorkflowAction_RefreshButton As Button Implements IFields.RefreshButton
+        Public Property WorkflowAction_RefreshButton As Button
 #End Region
 #Region "Export Button"
-        Public Property ExportReportButton As Button Implements IFields.ExportReportButton
+        Public Property ExportReportButton As Button
 #End Region
 #Region "Filter Panel Fields - Name, Active Status"
         ''' <summary>
@@ -317,7 +317,7 @@ Namespace WorkflowAction.List
 #End Region
 
 #Region "Grid Field"
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
         ''' <summary>
         ''' These are Shared, so every Fields instance writes to the same column objects.
         ''' Constructing a second screen replaces the columns seen by the first.

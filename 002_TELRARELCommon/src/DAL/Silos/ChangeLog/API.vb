@@ -170,8 +170,8 @@ Namespace DAL.Silos.ChangeLog
                              ParentItemID As Integer?,
                              ParentItemName As String,
                              ProcRootID As Integer?,
-                             WebUID As Integer?,
-                             FileRefID As Integer?,
+                             Optional WebUID As Integer? = Nothing,
+                             Optional FileRefID As Integer? = Nothing,
                              Optional ClientID? As Integer = Nothing) As ProcResult
 
 

@@ -14,7 +14,7 @@ Public Class API
     Private ReadOnly _appDbCredentials As AppDBCredentials
     Private _infoMessage As StringBuilder
 
-    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheItemList As BlockingCollection(Of Framework.CacheItem) = New BlockingCollection(Of Framework.CacheItem)
     Friend Property CacheName As String = "Client_UpdateName"
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean

@@ -5,7 +5,7 @@ Imports TELRAREL.Common.Helpers.FileImportHelper.Model
 Imports Microsoft.Data.SqlClient
 
 Namespace Helpers.FileImportHelper.Base
-    Public MustInherit Class FileImportHelper
+    Partial Public MustInherit Class FileImportHelper
         Protected ReadOnly _importFileModel As ImportFileModel
         Protected _importData As DataTable
 

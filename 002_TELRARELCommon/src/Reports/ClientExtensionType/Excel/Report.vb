@@ -10,7 +10,7 @@ Namespace Reports.ClientExtensionType.Excel
 
     Private _report As RalnoRo.Reporting.Rendering.RalnoRoReport
 
-    Public ReadOnly Property DocumentFileName As String = "Client Extension Dates Report"
+    Public ReadOnly Property DocumentFileName As String = "Client Extension Dates Report" Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
 
     Private ReadOnly _clientID As Integer?
     Private ReadOnly _taxYear As Integer?

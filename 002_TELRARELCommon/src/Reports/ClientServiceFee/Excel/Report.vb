@@ -10,7 +10,7 @@ Namespace Reports.ClientServiceFee.Excel
 
     Private _report As RalnoRo.Reporting.Rendering.RalnoRoReport
 
-    Public ReadOnly Property DocumentFileName As String = "Client Service Fees Report"
+    Public ReadOnly Property DocumentFileName As String = "Client Service Fees Report" Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
 
     Private ReadOnly _calendarYear As Integer?
     Private ReadOnly _clientID As Integer?

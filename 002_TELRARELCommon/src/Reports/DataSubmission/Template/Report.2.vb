@@ -13,6 +13,7 @@ Namespace Reports.DataSubmission.Template
 	Partial Public Class Report
 		Implements RalnoRo.Reporting.Interfaces.IReport
 
+#If False Then ' declarations kept once, in Report.designer.vb
 		''' <summary>
 		''' Every section method writes into this report, so it must be assigned before any of them
 		''' run.
@@ -29,6 +30,7 @@ Namespace Reports.DataSubmission.Template
 		Private ReadOnly _taxReturnTypeID As Integer?
 		Private ReadOnly _workflowTypeID As Integer?
 		Private ReadOnly _taxYear As Integer?
+#End If
 
 
 #Region "Construction"

@@ -119,20 +119,20 @@ Namespace Reports.DataSubmission.Template
 
 						' Only Nothing is tested here, so an empty payer name still prints a
 						' caption with a blank value.
-						If taxdividend.Data.Rows(0).Field(Of String)(TaxDividend.Fields.PAYERNAME) Is Nothing = False _
+						If taxdividend.Data.Rows(0).Field(Of String)(DAL.Silos.TaxDividend.Fields.PAYERNAME) Is Nothing = False _
 						Then
 							Dim tSection As New NonBreakingTextSection(_report.PageType)
 							tSection.AddParagraph(CaptionHelper.GetScreenControlCaption(45764, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing))
-							tSection.AddParagraph(taxdividend.Data.Rows(0).Field(Of String)(TaxDividend.Fields.PAYERNAME), True)
+							tSection.AddParagraph(taxdividend.Data.Rows(0).Field(Of String)(DAL.Silos.TaxDividend.Fields.PAYERNAME), True)
 							_report.AddSection(tSection)
 						End If
 
-						If taxdividend.Data.Rows(0).Field(Of Int32?)(TaxDividend.Fields.TSJTYPEID) Is Nothing = False _
+						If taxdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxDividend.Fields.TSJTYPEID) Is Nothing = False _
 						Then
 							Dim tSection As New NonBreakingTextSection(_report.PageType)
 							tSection.AddParagraph(CaptionHelper.GetScreenControlCaption(45770, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing))
 							'get descrip..
-							Dim list_tsjtype As CacheItem = Helpers.RENNONOR.DataLayer.TSJType.Get(taxdividend.Data.Rows(0).Field(Of Int32?)(TaxDividend.Fields.TSJTYPEID), False, Nothing)
+							Dim list_tsjtype As CacheItem = Helpers.RENNONOR.DataLayer.TSJType.Get(taxdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxDividend.Fields.TSJTYPEID), False, Nothing)
 							If Not list_tsjtype.Success Then Throw New Structures.CacheItemException(list_tsjtype, False, False)
 							If Not list_tsjtype.IsSingleRow Then Throw New Structures.CacheItemException(list_tsjtype, True, False)
 							'finish
@@ -140,22 +140,22 @@ Namespace Reports.DataSubmission.Template
 							_report.AddSection(tSection)
 						End If
 
-						If taxdividend.Data.Rows(0).Field(Of Decimal?)(TaxDividend.Fields.DIVIDENDAMT) Is Nothing = False _
+						If taxdividend.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxDividend.Fields.DIVIDENDAMT) Is Nothing = False _
 						Then
 							Dim tSection As New NonBreakingTextSection(_report.PageType)
 							tSection.AddParagraph(CaptionHelper.GetScreenControlCaption(45763, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing))
 							' The amount is passed as text, and the pattern and currency flag
 							' control how it is shown. Applied to a number, "###,0.00" gives two
 							' decimals with grouping, so 1234.5 shows as 1,234.50.
-							tSection.AddParagraph(CStr(taxdividend.Data.Rows(0).Field(Of Decimal?)(TaxDividend.Fields.DIVIDENDAMT).Value), True, formatString:="{0:###,0.00}", isCurrency:=True)
+							tSection.AddParagraph(CStr(taxdividend.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxDividend.Fields.DIVIDENDAMT).Value), True, formatString:="{0:###,0.00}", isCurrency:=True)
 							_report.AddSection(tSection)
 						End If
 
-						If taxdividend.Data.Rows(0).Field(Of Decimal?)(TaxDividend.Fields.TAXAMT) Is Nothing = False _
+						If taxdividend.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxDividend.Fields.TAXAMT) Is Nothing = False _
 						Then
 							Dim tSection As New NonBreakingTextSection(_report.PageType)
 							tSection.AddParagraph(CaptionHelper.GetScreenControlCaption(45765, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing))
-							tSection.AddParagraph(CStr(taxdividend.Data.Rows(0).Field(Of Decimal?)(TaxDividend.Fields.TAXAMT).Value), True, formatString:="{0:###,0.00}", isCurrency:=True)
+							tSection.AddParagraph(CStr(taxdividend.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxDividend.Fields.TAXAMT).Value), True, formatString:="{0:###,0.00}", isCurrency:=True)
 							_report.AddSection(tSection)
 						End If
 

@@ -150,13 +150,13 @@ Partial Public Class Report
             If Not dtRxUsRetirement.Success Then Throw New CacheItemException(dtRxUsRetirement)
             If Not dtRxUsRetirement.IsSingleRow Then Throw New CacheItemException(dtRxUsRetirement, True)
 
-            If dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID).HasValue Then
+            If dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID).HasValue Then
                 Dim retirementStatusSection As New NonBreakingTextSection(_report.PageType)
                 sectionWrittenCounter = True
                 retirementStatusSection.AddParagraph(CaptionHelper.GetScreenControlCaption(CType(36784, Integer), _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID))
                 ' The answer is stored as an ID and shown by name. A missing or duplicated answer
                 ' row throws.
-                Dim YNAnswerRX = RENNONOR.DataLayer.YNAnswer.Get(False, dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID))
+                Dim YNAnswerRX = RENNONOR.DataLayer.YNAnswer.Get(False, dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID))
                 If Not YNAnswerRX.Success Then Throw New CacheItemException(YNAnswerRX)
                 If Not YNAnswerRX.IsSingleRow Then Throw New CacheItemException(YNAnswerRX, True)
                 retirementStatusSection.AddParagraph(YNAnswerRX.Data.Rows(0).Field(Of String)(YNAnswer.Fields.YNANSWERNAME), True)

@@ -15,6 +15,7 @@ Namespace Reports.DataSubmission.Template
     Partial Public Class Report
         Implements RalnoRo.Reporting.Interfaces.IReport
 
+#If False Then ' declarations kept once, in Report.designer.vb
 #Region "Declarations"
 
         Private _report As RalnoRoReport
@@ -30,6 +31,7 @@ Namespace Reports.DataSubmission.Template
         Private ReadOnly _taxYear As System.Nullable(Of Integer)
 
 #End Region
+#End If
 
 #Region "Methods"
 

@@ -57,7 +57,7 @@ Partial Public Class Report
 
             ' Field(Of Integer?) returns Nothing for a DBNull column, so a stored null reaches the
             ' IsNot Nothing test instead of throwing.
-            resultAlimonyPaid_yn = innerResult.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.TaxReturn_AlimonyPaid.Fields.ALIMONYPAIDYNANSWERID)
+            resultAlimonyPaid_yn = innerResult.Data.Rows(0).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyPaid.Fields.ALIMONYPAIDYNANSWERID)
 
             If resultAlimonyPaid_yn IsNot Nothing Then
 
@@ -68,12 +68,12 @@ Partial Public Class Report
                 textSection1.AddParagraph(Helpers.CaptionHelper.GetScreenControlCaption(46616, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID), False)
 
                 ' Alimony paid
-                result = Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, innerResult.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.TaxReturn_AlimonyPaid.Fields.ALIMONYPAIDYNANSWERID))
+                result = Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, innerResult.Data.Rows(0).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyPaid.Fields.ALIMONYPAIDYNANSWERID))
                 ' The variable result now holds the yes/no lookup. The screen-check result it
                 ' replaces is not read again.
                 If Not result.Success Then Throw New Structures.CacheItemException(result)
                 If Not result.IsSingleRow Then Throw New Structures.CacheItemException(result, True)
-                textSection1.AddParagraph(result.Data.Rows(0).Field(Of String)(Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME), True)
+                textSection1.AddParagraph(result.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME), True)
 
                 ' Add to the report
                 _report.AddSection(textSection1, SpacerType.Simple)

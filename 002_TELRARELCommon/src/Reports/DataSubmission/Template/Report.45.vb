@@ -176,7 +176,7 @@ Namespace Reports.DataSubmission.Template
                 ' The flag is set only when an answer is rendered. It decides whether the
                 ' placeholder text is added below, so the section never ends with no answer line.
                 Dim atLeastOneAnswer As Boolean = False
-                Dim yNAnswerID As Integer? = ciData.Data.Rows(0).Field(Of Integer?)(TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID)
+                Dim yNAnswerID As Integer? = ciData.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID)
                 If yNAnswerID.HasValue Then
                     Dim nontbox As New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.THIN, False, False, Nothing, Nothing, Nothing, False, False, 0)
                     atLeastOneAnswer = True
@@ -184,7 +184,7 @@ Namespace Reports.DataSubmission.Template
 
                     ' The stored Y/N answer ID is shown as its looked-up name. The lookup must
                     ' return exactly one row.
-                    Dim ciAnswerDefinition As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, ciData.Data.Rows(0).Field(Of Integer?)(TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID), False)
+                    Dim ciAnswerDefinition As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, ciData.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID), False)
                     If Not ciAnswerDefinition.Success Then Throw New CacheItemException(ciAnswerDefinition)
                     If Not ciAnswerDefinition.IsSingleRow Then Throw New CacheItemException(ciAnswerDefinition, True)
 

@@ -26,7 +26,7 @@ Namespace Reports.DataSubmission.Template
             Dim getQuestion_AnswersResult As CacheItem = RENNONOR.DataLayer.TaxReturn_QuestionSet.Get(60, _taxReturnID)
 
             If Not getQuestion_AnswersResult.Success Then
-                Throw New Common.Structures.CacheItemException(getQuestion_AnswersResult)
+                Throw New TELRAREL.Common.Structures.CacheItemException(getQuestion_AnswersResult)
             End If
 
             If Not getQuestion_AnswersResult.IsEmpty Then

@@ -166,14 +166,14 @@ Partial Public Class Report
         ' throws rather than falling through to the "No answers provided" note.
         If tli.IsSingleRow = False Then Throw New CacheItemException(tli, True, False)
 
-        If tli.Data.Rows(0).Field(Of Integer?)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCEYNANSWERID).HasValue Then
+        If tli.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCEYNANSWERID).HasValue Then
 
             Dim nbtsIsActive As New NonBreakingTextSection(_report.PageType)
 
             isAnswer = True
 
             nbtsIsActive.AddParagraph(CaptionHelper.GetScreenControlCaption(36878, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-            Dim ynCI As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, tli.Data.Rows(0).Field(Of Integer?)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCEYNANSWERID), False, Nothing)
+            Dim ynCI As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, tli.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCEYNANSWERID), False, Nothing)
             If ynCI.Success = False Then Throw New CacheItemException(ynCI, False, False)
             If ynCI.IsSingleRow = False Then Throw New CacheItemException(ynCI, True, False)
 
@@ -182,7 +182,7 @@ Partial Public Class Report
             _report.AddSection(nbtsIsActive)
         End If
 
-        If tli.Data.Rows(0).Field(Of Integer?)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCETYPEID).HasValue Then
+        If tli.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCETYPEID).HasValue Then
 
             Dim nbtsCasinoLoyaltyScheme As New NonBreakingTextSection(_report.PageType)
 
@@ -191,7 +191,7 @@ Partial Public Class Report
             nbtsCasinoLoyaltyScheme.AddParagraph(CaptionHelper.GetScreenControlCaption(36877, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
             ' The type ID is turned into its display name. It throws unless exactly one type row
             ' matches.
-            Dim ctCI As CacheItem = RENNONOR.DataLayer.LifeInsuranceType.Get(tli.Data.Rows(0).Field(Of Integer?)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCETYPEID), Nothing)
+            Dim ctCI As CacheItem = RENNONOR.DataLayer.LifeInsuranceType.Get(tli.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCETYPEID), Nothing)
             If ctCI.Success = False Then Throw New CacheItemException(ctCI, False, False)
             If ctCI.IsSingleRow = False Then Throw New CacheItemException(ctCI, True, False)
 
@@ -203,13 +203,13 @@ Partial Public Class Report
 
         ' Only Nothing skips the notes. An empty string still prints a caption and counts as an
         ' answer.
-        If tli.Data.Rows(0).Field(Of String)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCENOTES) IsNot Nothing Then
+        If tli.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCENOTES) IsNot Nothing Then
             Dim nbtsValueAtOriginDate As New NonBreakingTextSection(_report.PageType)
 
             isAnswer = True
 
             nbtsValueAtOriginDate.AddParagraph(CaptionHelper.GetScreenControlCaption(36876, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-            nbtsValueAtOriginDate.AddParagraph(tli.Data.Rows(0).Field(Of String)(TaxReturn_LifeInsurance.Fields.LIFEINSURANCENOTES), True, Nothing, Nothing, False, False)
+            nbtsValueAtOriginDate.AddParagraph(tli.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCENOTES), True, Nothing, Nothing, False, False)
 
             _report.AddSection(nbtsValueAtOriginDate)
         End If

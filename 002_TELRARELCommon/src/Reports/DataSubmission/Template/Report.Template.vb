@@ -227,7 +227,7 @@ Namespace Reports.DataSubmission.Template
       ' This caption is printed whether or not the yes/no answer exists, and always before any "No
       ' answers provided" line.
       _report.AddTextSection( _
-             Common.Helpers.CaptionHelper.GetViewCellCaption(GlobalTemplate_Column.HealthInsurance_AnyTypeOfCoverage, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID), , AlignmentH.Tabled, AbstractBorderType.HorizontalLines, False, , 10, , , True, , , 0, , SpacerType.BottomOnly)
+             TELRAREL.Common.Helpers.CaptionHelper.GetViewCellCaption(GlobalTemplate_Column.HealthInsurance_AnyTypeOfCoverage, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID), , AlignmentH.Tabled, AbstractBorderType.HorizontalLines, False, , 10, , , True, , , 0, , SpacerType.BottomOnly)
 
       If Not answered Then
         _report.AddTextSection("No answers provided", , AlignmentH.Tabled, AbstractBorderType.HorizontalLines, , , , , , , , , 0, , SpacerType.BottomOnly)

@@ -80,7 +80,7 @@ Namespace Reports.DataSubmission.Template
         ''' </summary>
         Public Function GenerateReport() As RalnoRoReport Implements RalnoRo.Reporting.Interfaces.IReport.GenerateReport
 
-            _report = New RalnoRoReport(Constants.PageTypes.A4_Portrait)
+            _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Portrait)
 
             HeaderFooterSection()
             CoverPageSection()

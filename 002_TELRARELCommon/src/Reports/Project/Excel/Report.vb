@@ -41,7 +41,7 @@ Public Class Report
     ''' <summary>
     ''' The same name is returned for every filter combination and has no extension.
     ''' </summary>
-    Public ReadOnly Property DocumentFileName As String = "Projects Report"
+    Public ReadOnly Property DocumentFileName As String = "Projects Report" Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
 
     Public Sub New(TaxContactUID As Integer?, AdminUID As Integer?, ClientID As Integer?, FilterWorkflowStatusID As Integer?, FilterTaxYear As Integer?, TaxAuthorityID As Integer?, ProjectTypeID As Integer?, HasNoParentProject As Boolean, OfficeID As Integer?, ProjectComplexityID As Integer?, AssignedToUID As Integer?, TeamMemberUID As Integer?, ProjectStatusID As Integer?, CompletedDateFrom As Date?, CompletedDateTo As Date?)
 

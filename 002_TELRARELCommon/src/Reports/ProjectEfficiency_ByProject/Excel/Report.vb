@@ -39,7 +39,7 @@ Namespace Reports.ProjectEfficiency_ByProject.Excel
         ''' <summary>
         ''' Carries no file extension; whoever saves the document supplies one.
         ''' </summary>
-        Public ReadOnly Property DocumentFileName As String = "Team Member Efficiency Hours by Project Report"
+        Public ReadOnly Property DocumentFileName As String = "Team Member Efficiency Hours by Project Report" Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
 
 
 #End Region
@@ -88,7 +88,7 @@ Namespace Reports.ProjectEfficiency_ByProject.Excel
         Public Function GenerateReport() As RalnoRo.Reporting.Rendering.RalnoRoReport Implements Interfaces.IReport.GenerateReport
             ' A new report is built on every call, so repeated calls do not stack up grid
             ' sections. The report and the grid below are bound to the same data object.
-            _report = New RalnoRo.Reporting.Rendering.RalnoRoReport(Constants.PageTypes.A4_Landscape, _projectEfficiency_ByProjectListCacheItem.Data)
+            _report = New RalnoRo.Reporting.Rendering.RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _projectEfficiency_ByProjectListCacheItem.Data)
 
             ' Must run after _report is assigned, because the grid takes its page type from it.
             ProjectEfficiency_ByProjectListGrid()
@@ -246,7 +246,7 @@ Namespace Reports.ProjectEfficiency_ByProject.Excel
                                  randomFormatString:="{0:###,0.00}")
 
             ' The NewLine spacer separates this section from anything added after it.
-            _report.AddSection(gridSection, Constants.SpacerType.NewLine)
+            _report.AddSection(gridSection, RalnoRo.Reporting.Constants.SpacerType.NewLine)
         End Sub
 
 #End Region

@@ -105,29 +105,29 @@ Namespace Reports.Project_DIRKPIPerformanceByTeamMember.Excel
                                            False, False,
                                            "Total")
 
-            With Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields
+            With _section
 
-                _section.AddColumn(.PROJECTFULLNAME, headerText:="Project", width:=200)
-                _section.AddColumn(.PROJECTCOMPLEXITYNAME, headerText:="Complexity", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.PROJECTFULLNAME, headerText:="Project", width:=200)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.PROJECTCOMPLEXITYNAME, headerText:="Complexity", width:=120)
                 ' vbCrLf splits the header over two lines so the column can stay narrow.
-                _section.AddColumn(.OFFICEID_SERVICELINENAME, headerText:="Line of" & vbCrLf & "Service", width:=120)
-                _section.AddColumn(.OFFICENAME, headerText:="Office", width:=120)
-                _section.AddColumn(.WORKFLOWTYPENAME, headerText:="Workflow" & vbCrLf & "Type", width:=120)
-                _section.AddColumn(.COMPLETEDDATE, alignmentH:=AlignmentH.Centre, headerText:="Completed" & vbCrLf & "Date", format:="{0:dd MMM yyyy}", width:=90)
-                _section.AddColumn(.HASPARENTPROJECT, columnType:=ColumnType.Boolean, alignmentH:=AlignmentH.Centre, headerText:="Child" & vbCrLf & "Project?", width:=60)
-                _section.AddColumn(.TEAMROLENAME, headerText:="Team Role", width:=120)
-                _section.AddColumn(.TEAMMEMBERUSERDIPLAYNAME, headerText:="Team Member", width:=140)
-                _section.AddColumn(.JOBTITLENAME, headerText:="Job" & vbCrLf & "Title", width:=90)
-                _section.AddColumn(.JOBTITLEGROUPNAME, headerText:="Job Title" & vbCrLf & "Peer Group", width:=120)
-                _section.AddColumn(.USERGROUPNAME, headerText:="Group", width:=90)
-                _section.AddColumn(.ISTEAMMEMBERACTIVE, columnType:=ColumnType.Boolean, alignmentH:=AlignmentH.Centre, headerText:="Active?", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.OFFICEID_SERVICELINENAME, headerText:="Line of" & vbCrLf & "Service", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.OFFICENAME, headerText:="Office", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.WORKFLOWTYPENAME, headerText:="Workflow" & vbCrLf & "Type", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.COMPLETEDDATE, alignmentH:=AlignmentH.Centre, headerText:="Completed" & vbCrLf & "Date", format:="{0:dd MMM yyyy}", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.HASPARENTPROJECT, columnType:=ColumnType.Boolean, alignmentH:=AlignmentH.Centre, headerText:="Child" & vbCrLf & "Project?", width:=60)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.TEAMROLENAME, headerText:="Team Role", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.TEAMMEMBERUSERDIPLAYNAME, headerText:="Team Member", width:=140)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.JOBTITLENAME, headerText:="Job" & vbCrLf & "Title", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.JOBTITLEGROUPNAME, headerText:="Job Title" & vbCrLf & "Peer Group", width:=120)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.USERGROUPNAME, headerText:="Group", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.ISTEAMMEMBERACTIVE, columnType:=ColumnType.Boolean, alignmentH:=AlignmentH.Centre, headerText:="Active?", width:=90)
                 ' Only this column has a summary type, so the "Total" row sums days in role and
                 ' leaves the target and rating columns without a total.
-                _section.AddColumn(.TEAMROLEDAYS, columnType:=ColumnType.Numeric, alignmentH:=AlignmentH.Right, headerText:="Days In Role", summaryType:=ColumnSummaryType.Sum, format:="{0:###,0.###}", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.TEAMROLEDAYS, columnType:=ColumnType.Numeric, alignmentH:=AlignmentH.Right, headerText:="Days In Role", summaryType:=ColumnSummaryType.Sum, format:="{0:###,0.###}", width:=90)
                 ' The target is shown as a whole number with group separators, so 12.6 shows as
                 ' "13".
-                _section.AddColumn(.ROLEKPIDAYS, columnType:=ColumnType.Numeric, alignmentH:=AlignmentH.Right, headerText:="Days In Role" & vbCrLf & "KPI Target", format:="{0:n0}", width:=90)
-                _section.AddColumn(.ROLEKPIREPORTSTATUSNAME, headerText:="Days In Role" & vbCrLf & "Performance", width:=140)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.ROLEKPIDAYS, columnType:=ColumnType.Numeric, alignmentH:=AlignmentH.Right, headerText:="Days In Role" & vbCrLf & "KPI Target", format:="{0:n0}", width:=90)
+                _section.AddColumn(Silos.Project_DIRKPIPerformanceByTeamMemberList.Fields.ROLEKPIREPORTSTATUSNAME, headerText:="Days In Role" & vbCrLf & "Performance", width:=140)
 
             End With
 

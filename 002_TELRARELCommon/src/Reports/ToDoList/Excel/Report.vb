@@ -28,7 +28,7 @@ Namespace Reports.ToDoList.Excel
 
 #Region " Properties "
 
-        Public ReadOnly Property DocumentFileName As String
+        Public ReadOnly Property DocumentFileName As String Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
             Get
                 Return _DocumentFileName
             End Get

@@ -38,7 +38,7 @@ Public Class Report
     ''' </summary>
     Public Function GenerateReport() As RalnoRoReport Implements IReport.GenerateReport
 
-        _report = New RalnoRoReport(Constants.PageTypes.A4_Landscape, _workflowActionCacheItem.Data)
+        _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _workflowActionCacheItem.Data)
 
         ' Must follow the assignment above, since WorkflowActionGrid reads _report.PageType.
         WorkflowActionGrid()
@@ -49,18 +49,18 @@ Public Class Report
 
     Private Sub WorkflowActionGrid()
 
-        Dim grid = New GridSection(_report.PageType, _workflowActionCacheItem.Data, Constants.AbstractBorderType.All, False, 8)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.WORKFLOWSTATUSNAME, Constants.ColumnType.Text, , , "Workflow Status", , , 150)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.WORKFLOWACTIONNAME, Constants.ColumnType.Text, , , "Workflow Action Name", , , 400)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ASSIGNTOWORKFLOWSTATUSNAME, Constants.ColumnType.Text, , , "New Status", , , 125)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ASSIGNTOTEAMROLENAME, Constants.ColumnType.Text, , , "New Team Role", , , 125)
+        Dim grid = New GridSection(_report.PageType, _workflowActionCacheItem.Data, RalnoRo.Reporting.Constants.AbstractBorderType.All, False, 8)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.WORKFLOWSTATUSNAME, RalnoRo.Reporting.Constants.ColumnType.Text, , , "Workflow Status", , , 150)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.WORKFLOWACTIONNAME, RalnoRo.Reporting.Constants.ColumnType.Text, , , "Workflow Action Name", , , 400)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ASSIGNTOWORKFLOWSTATUSNAME, RalnoRo.Reporting.Constants.ColumnType.Text, , , "New Status", , , 125)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ASSIGNTOTEAMROLENAME, RalnoRo.Reporting.Constants.ColumnType.Text, , , "New Team Role", , , 125)
         ' The line break splits the header over two lines to fit the 60-wide column. Widths total
         ' 980 (150+400+125+125+60×3).
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISREVIEWERQUALITYREQ, Constants.ColumnType.YesNo, , 1, "Reviewer" & ControlChars.CrLf & "Assessment Req?", , , 60)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISSIGNERQUALITYREQ, Constants.ColumnType.YesNo, , 1, "Signer" & ControlChars.CrLf & "Assessment Req?", , , 60)
-        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISACTIVE, Constants.ColumnType.YesNo, , 1, "Active?", , , 60)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISREVIEWERQUALITYREQ, RalnoRo.Reporting.Constants.ColumnType.YesNo, , 1, "Reviewer" & ControlChars.CrLf & "Assessment Req?", , , 60)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISSIGNERQUALITYREQ, RalnoRo.Reporting.Constants.ColumnType.YesNo, , 1, "Signer" & ControlChars.CrLf & "Assessment Req?", , , 60)
+        grid.AddColumn(DAL.Silos.WorkflowAction.Fields.ISACTIVE, RalnoRo.Reporting.Constants.ColumnType.YesNo, , 1, "Active?", , , 60)
 
-        _report.AddSection(grid, Constants.SpacerType.Small)
+        _report.AddSection(grid, RalnoRo.Reporting.Constants.SpacerType.Small)
 
     End Sub
 

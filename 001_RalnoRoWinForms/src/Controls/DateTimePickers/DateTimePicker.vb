@@ -1,0 +1,163 @@
+Namespace Controls.DateTimePickers
+	''' <summary>
+	''' Date and time picker with an optional value: Nothing shows an empty box, Delete or Backspace
+	''' clears it. Values are kept between MinValue and MaxValue; FormatString is a .NET date format.
+	''' ValueChanged is raised for every change while events are not suppressed.
+	''' </summary>
+	Public Class DateTimePicker
+		Inherits Base.BaseControl
+
+		Public Event ValueChanged(sender As Object, e As EventArgs)
+		Public Event EnterKeyPressed(sender As Object, e As KeyEventArgs)
+		Public Shadows Event Validated(sender As Object, e As EventArgs)
+
+		Private WithEvents _picker As New System.Windows.Forms.DateTimePicker With {.Dock = DockStyle.Fill, .Format = DateTimePickerFormat.Custom}
+		Private _value As Date?
+		Private _formatString As String = "dd MMM yyyy HH:mm"
+		Private _isShowing As Boolean
+
+#Region "Public Properties"
+
+		Public Property Value As Date?
+			Get
+				Return _value
+			End Get
+			Set(value As Date?)
+				If value.HasValue Then
+					value = Normalise(value.Value)
+					If value.Value < MinValue Then value = MinValue
+					If value.Value > MaxValue Then value = MaxValue
+				End If
+				If Nullable.Equals(_value, value) Then Return
+				_value = value
+				ShowValue()
+				If IsRaisingEvents() Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
+			End Set
+		End Property
+
+		Public Property MinValue As Date
+			Get
+				Return _picker.MinDate
+			End Get
+			Set(value As Date)
+				_picker.MinDate = value
+			End Set
+		End Property
+
+		Public Property MaxValue As Date
+			Get
+				Return _picker.MaxDate
+			End Get
+			Set(value As Date)
+				_picker.MaxDate = value
+			End Set
+		End Property
+
+		''' <summary>The value when the screen was loaded, for change detection.</summary>
+		Public Property InitialValue As Date?
+
+		Public Property FormatString As String
+			Get
+				Return _formatString
+			End Get
+			Set(value As String)
+				_formatString = value
+				ShowValue()
+			End Set
+		End Property
+
+		Public Overrides Property Text As String
+			Get
+				Return If(_value.HasValue, _value.Value.ToString(_formatString), "")
+			End Get
+			Set(value As String)
+				Dim parsed As Date
+				Me.Value = If(Date.TryParse(value, parsed), parsed, CType(Nothing, Date?))
+			End Set
+		End Property
+
+		Public ReadOnly Property HasTextChanged As Boolean
+			Get
+				Return Text <> _prevText
+			End Get
+		End Property
+
+#End Region
+
+#Region "Public Methods"
+
+		Public Sub New()
+			MyBase.New()
+			Controls.Add(_picker)
+			Height = 23
+			MinValue = New Date(1753, 1, 1)
+			ShowValue()
+		End Sub
+
+		Public Sub ResetPrevText()
+			_prevText = Text
+		End Sub
+
+		Public Overrides Sub ApplyReadOnly()
+			MyBase.ApplyReadOnly()
+			_picker.Enabled = False
+		End Sub
+
+		Public Overrides Sub ApplyFullAccess()
+			MyBase.ApplyFullAccess()
+			_picker.Enabled = True
+		End Sub
+
+#End Region
+
+#Region "Private Methods"
+
+		''' <summary>The value as kept: a date picker drops the time.</summary>
+		Protected Overridable Function Normalise(value As Date) As Date
+			Return value
+		End Function
+
+		Private Sub ShowValue()
+			_isShowing = True
+			' A blank custom format shows an empty box for no value.
+			_picker.CustomFormat = If(_value.HasValue, _formatString, " ")
+			If _value.HasValue Then _picker.Value = _value.Value
+			_isShowing = False
+		End Sub
+
+		Private Sub Picker_ValueChanged(sender As Object, e As EventArgs) Handles _picker.ValueChanged
+			If Not _isShowing AndAlso _value.HasValue Then Value = _picker.Value
+		End Sub
+
+		Private Sub Picker_CloseUp(sender As Object, e As EventArgs) Handles _picker.CloseUp
+			' Picking from the calendar gives an empty box its first value.
+			If Not _value.HasValue Then Value = _picker.Value
+		End Sub
+
+		Private Sub Picker_KeyDown(sender As Object, e As KeyEventArgs) Handles _picker.KeyDown
+			EditBox_GenericKeyDown(sender, e)
+			If e.Handled Then Return
+			If e.KeyCode = Keys.Delete OrElse e.KeyCode = Keys.Back Then
+				Value = Nothing
+				e.Handled = True
+			ElseIf e.KeyCode = Keys.Enter AndAlso IsRaisingEvents() Then
+				RaiseEvent EnterKeyPressed(Me, e)
+			ElseIf Not _value.HasValue AndAlso (e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down OrElse (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9)) Then
+				' Typing into an empty box starts from today.
+				Value = Date.Today
+			End If
+		End Sub
+
+		Private Sub Picker_Leave(sender As Object, e As EventArgs) Handles _picker.Leave
+			RaiseEvent Validated(Me, EventArgs.Empty)
+		End Sub
+
+		Protected Overrides Sub OnGotFocus(e As EventArgs)
+			MyBase.OnGotFocus(e)
+			_picker.Focus()
+		End Sub
+
+#End Region
+
+	End Class
+End Namespace

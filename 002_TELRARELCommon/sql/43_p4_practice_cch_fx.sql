@@ -1,0 +1,2557 @@
+-- Procedures of part P4-practice-cch-fx: plain Gets (a select with the filters as parameters), Saves
+-- (insert or update, handing the key back as the InputOutput column) and Deletes.
+
+-- usp_DeleteCCHTaxReturnField (delete)
+CREATE FUNCTION usp_deletecchtaxreturnfield(
+    p_taxreturnfieldid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM cchtaxreturnfield WHERE cchtaxreturnfield.taxreturnfieldid = p_taxreturnfieldid;
+$$;
+
+-- usp_DeleteCCHTaxReturnWorksheetSection (delete)
+CREATE FUNCTION usp_deletecchtaxreturnworksheetsection(
+    p_taxreturnworksheetsectionid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM cchtaxreturnworksheetsection WHERE cchtaxreturnworksheetsection.taxreturnworksheetsectionid = p_taxreturnworksheetsectionid;
+$$;
+
+-- usp_DeleteCurrencySeries (delete)
+CREATE FUNCTION usp_deletecurrencyseries(
+    p_currencyseriesid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM currencyseries WHERE currencyseries.currencyseriesid = p_currencyseriesid;
+$$;
+
+-- usp_DeleteExchangeRate (delete)
+CREATE FUNCTION usp_deleteexchangerate(
+    p_exchangerateid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM exchangerate WHERE exchangerate.exchangerateid = p_exchangerateid;
+$$;
+
+-- usp_DeleteExchangeRateDate (delete)
+CREATE FUNCTION usp_deleteexchangeratedate(
+    p_exchangeratedateid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM exchangeratedate WHERE exchangeratedate.exchangeratedateid = p_exchangeratedateid;
+$$;
+
+-- usp_DeleteExchangeRateSource (delete)
+CREATE FUNCTION usp_deleteexchangeratesource(
+    p_exchangeratesourceid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM exchangeratesource WHERE exchangeratesource.exchangeratesourceid = p_exchangeratesourceid;
+$$;
+
+-- usp_DeleteJobTitle (delete)
+CREATE FUNCTION usp_deletejobtitle(
+    p_jobtitleid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM jobtitle WHERE jobtitle.jobtitleid = p_jobtitleid;
+$$;
+
+-- usp_DeleteJobTitleGroup (delete)
+CREATE FUNCTION usp_deletejobtitlegroup(
+    p_jobtitlegroupid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM jobtitlegroup WHERE jobtitlegroup.jobtitlegroupid = p_jobtitlegroupid;
+$$;
+
+-- usp_DeleteLocation (delete)
+CREATE FUNCTION usp_deletelocation(
+    p_locationid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM location WHERE location.locationid = p_locationid;
+$$;
+
+-- usp_DeleteProject (delete)
+CREATE FUNCTION usp_deleteproject(
+    p_projectid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM project WHERE project.projectid = p_projectid;
+$$;
+
+-- usp_DeleteProjectAction (delete)
+CREATE FUNCTION usp_deleteprojectaction(
+    p_projectactionid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM projectaction WHERE projectaction.projectactionid = p_projectactionid;
+$$;
+
+-- usp_DeleteProjectComplexityValue (delete)
+CREATE FUNCTION usp_deleteprojectcomplexityvalue(
+    p_projectcomplexityvalueid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM projectcomplexityvalue WHERE projectcomplexityvalue.projectcomplexityvalueid = p_projectcomplexityvalueid;
+$$;
+
+-- usp_DeleteProjectPrice (delete)
+CREATE FUNCTION usp_deleteprojectprice(
+    p_projectpriceid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM projectprice WHERE projectprice.projectpriceid = p_projectpriceid;
+$$;
+
+-- usp_DeleteProjectType (delete)
+CREATE FUNCTION usp_deleteprojecttype(
+    p_projecttypeid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM projecttype WHERE projecttype.projecttypeid = p_projecttypeid;
+$$;
+
+-- usp_DeleteProjectTypeExtensionType (delete)
+CREATE FUNCTION usp_deleteprojecttypeextensiontype(
+    p_projecttypeextensiontypeid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM projecttypeextensiontype WHERE projecttypeextensiontype.projecttypeextensiontypeid = p_projecttypeextensiontypeid;
+$$;
+
+-- usp_DeleteQualityDesc (delete)
+CREATE FUNCTION usp_deletequalitydesc(
+    p_qualitydescid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM qualitydesc WHERE qualitydesc.qualitydescid = p_qualitydescid;
+$$;
+
+-- usp_DeleteTeamHoliday (delete)
+CREATE FUNCTION usp_deleteteamholiday(
+    p_teamholidayid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM teamholiday WHERE teamholiday.teamholidayid = p_teamholidayid;
+$$;
+
+-- usp_DeleteTeamLeave (delete)
+CREATE FUNCTION usp_deleteteamleave(
+    p_teamleaveid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM teamleave WHERE teamleave.teamleaveid = p_teamleaveid;
+$$;
+
+-- usp_DeleteTeamLeaveBlackout (delete)
+CREATE FUNCTION usp_deleteteamleaveblackout(
+    p_teamleaveblackoutid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM teamleaveblackout WHERE teamleaveblackout.teamleaveblackoutid = p_teamleaveblackoutid;
+$$;
+
+-- usp_DeleteTimesheet (delete)
+CREATE FUNCTION usp_deletetimesheet(
+    p_timesheetid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM timesheet WHERE timesheet.timesheetid = p_timesheetid;
+$$;
+
+-- usp_DeleteWorkflowAction (delete)
+CREATE FUNCTION usp_deleteworkflowaction(
+    p_workflowactionid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM workflowaction WHERE workflowaction.workflowactionid = p_workflowactionid;
+$$;
+
+-- usp_DeleteWorkflowStatus (delete)
+CREATE FUNCTION usp_deleteworkflowstatus(
+    p_workflowstatusid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM workflowstatus WHERE workflowstatus.workflowstatusid = p_workflowstatusid;
+$$;
+
+-- usp_GetCCHClientExportLog (get-report)
+CREATE FUNCTION usp_getcchclientexportlog(
+    p_clientexportstatusid int DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE (addeddatetime timestamp, clientexportlogid int, clientexportstatusid int, clientexportstatusname varchar, clientid int, clientname varchar, clientref varchar, readytosendtocchtext varchar, trafficlightid int, haserrormessage boolean, errormessage varchar, shorterrormessage varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::timestamp AS addeddatetime,
+           t.clientexportlogid::int AS clientexportlogid,
+           t.clientexportstatusid::int AS clientexportstatusid,
+           NULL::varchar AS clientexportstatusname,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           t.clientref::varchar AS clientref,
+           NULL::varchar AS readytosendtocchtext,
+           NULL::int AS trafficlightid,
+           COALESCE(NULL, false) AS haserrormessage,
+           NULL::varchar AS errormessage,
+           NULL::varchar AS shorterrormessage
+    FROM cchclientexportlog t
+    WHERE (p_clientexportstatusid IS NULL OR t.clientexportstatusid = p_clientexportstatusid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+    ORDER BY t.clientexportlogid
+$$;
+
+-- usp_GetCCHClientExportLog_EmailNotificationList (get-report)
+CREATE FUNCTION usp_getcchclientexportlog_emailnotificationlist()
+RETURNS TABLE (clientexportstatusid int, clientid int, clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, clientexportstatusname varchar, htmlerrormessage varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientexportstatusid::int AS clientexportstatusid,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           t.clientref::varchar AS clientref,
+           NULL::varchar AS exportrecipentemailaddress,
+           NULL::varchar AS exportrecipientname,
+           t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
+           NULL::varchar AS clientexportstatusname,
+           NULL::varchar AS htmlerrormessage
+    FROM cchclientexportlog t
+    ORDER BY t.clientexportlogid
+$$;
+
+-- usp_GetCCHTaxReturnExportLog (get-report)
+CREATE FUNCTION usp_getcchtaxreturnexportlog(
+    p_cchexportstatusid int DEFAULT NULL,
+    p_taxreturnexportlogid int DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE (addeddatetime timestamp, cchexportstatusid int, cchexportstatusname varchar, cchreturnid varchar, clientname varchar, readytosendtocchtext varchar, taxreturnexportlogid int, taxreturnid int, trafficlightid int, clientid int, haserrororwarningmessage boolean, errormessage varchar, warningmessage varchar, shorterrormessage varchar, shortwarningmessage varchar, haserrormessage boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::timestamp AS addeddatetime,
+           t.cchexportstatusid::int AS cchexportstatusid,
+           j1.cchexportstatusname::varchar AS cchexportstatusname,
+           t.cchreturnid::varchar AS cchreturnid,
+           NULL::varchar AS clientname,
+           NULL::varchar AS readytosendtocchtext,
+           t.taxreturnexportlogid::int AS taxreturnexportlogid,
+           t.taxreturnid::int AS taxreturnid,
+           NULL::int AS trafficlightid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS haserrororwarningmessage,
+           NULL::varchar AS errormessage,
+           NULL::varchar AS warningmessage,
+           NULL::varchar AS shorterrormessage,
+           NULL::varchar AS shortwarningmessage,
+           COALESCE(NULL, false) AS haserrormessage
+    FROM cchtaxreturnexportlog t
+    LEFT JOIN cchexportstatus j1 ON j1.cchexportstatusid = t.cchexportstatusid
+    WHERE (p_cchexportstatusid IS NULL OR t.cchexportstatusid = p_cchexportstatusid)
+      AND (p_taxreturnexportlogid IS NULL OR t.taxreturnexportlogid = p_taxreturnexportlogid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid) ILIKE '%' || p_dbsearchtext || '%')
+    ORDER BY t.taxreturnexportlogid
+$$;
+
+-- usp_GetCCHTaxReturnExportLog_EmailNotificationList (get-report)
+CREATE FUNCTION usp_getcchtaxreturnexportlog_emailnotificationlist()
+RETURNS TABLE (clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, cchreturnid varchar, cchexportstatusid int, cchexportstatusname varchar, htmlerrormessage varchar, htmlwarningmessage varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS clientname,
+           j1.clientref::varchar AS clientref,
+           NULL::varchar AS exportrecipentemailaddress,
+           NULL::varchar AS exportrecipientname,
+           t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
+           t.cchreturnid::varchar AS cchreturnid,
+           t.cchexportstatusid::int AS cchexportstatusid,
+           j2.cchexportstatusname::varchar AS cchexportstatusname,
+           NULL::varchar AS htmlerrormessage,
+           NULL::varchar AS htmlwarningmessage
+    FROM cchtaxreturnexportlog t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN cchexportstatus j2 ON j2.cchexportstatusid = t.cchexportstatusid
+    ORDER BY t.taxreturnexportlogid
+$$;
+
+-- usp_GetCCHTaxReturnField (get-entity)
+CREATE FUNCTION usp_getcchtaxreturnfield(
+    p_fragmentid int DEFAULT NULL)
+RETURNS TABLE (fieldname varchar, taxreturnfieldid int, taxreturnworksheetsectionid int, worksheetname varchar, worksheetsectionname varchar, fragmentid int, gridname varchar, worksheetsubsectionname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.fieldname::varchar AS fieldname,
+           t.taxreturnfieldid::int AS taxreturnfieldid,
+           t.taxreturnworksheetsectionid::int AS taxreturnworksheetsectionid,
+           j1.worksheetname::varchar AS worksheetname,
+           j2.worksheetsectionname::varchar AS worksheetsectionname,
+           t.fragmentid::int AS fragmentid,
+           j2.gridname::varchar AS gridname,
+           j2.worksheetsubsectionname::varchar AS worksheetsubsectionname
+    FROM cchtaxreturnfield t
+    LEFT JOIN fragment j1 ON j1.fragmentid = t.fragmentid
+    LEFT JOIN cchtaxreturnworksheetsection j2 ON j2.taxreturnworksheetsectionid = t.taxreturnworksheetsectionid
+    WHERE (p_fragmentid IS NULL OR t.fragmentid = p_fragmentid)
+    ORDER BY t.taxreturnfieldid
+$$;
+
+-- usp_GetCCHTaxReturnImportLog (get-entity)
+CREATE FUNCTION usp_getcchtaxreturnimportlog(
+    p_taxreturnimportlogid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL,
+    p_cchimportstatusid int DEFAULT NULL,
+    p_issuppressed boolean DEFAULT NULL)
+RETURNS TABLE (cchreturnid varchar, clientid int, clientref varchar, taxreturnimportlogid int, taxyear int, hasclientid boolean, haserrormessage boolean, trafficlightid int, cchimportstatusname varchar, addeddatetime timestamp, cchimportstatusid int, shortusererrormessage varchar, usererrormessage varchar, errormessage varchar, issuppressed boolean, canbesuppressed boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.cchreturnid::varchar AS cchreturnid,
+           t.clientid::int AS clientid,
+           t.clientref::varchar AS clientref,
+           t.taxreturnimportlogid::int AS taxreturnimportlogid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hasclientid,
+           COALESCE(NULL, false) AS haserrormessage,
+           NULL::int AS trafficlightid,
+           j1.cchimportstatusname::varchar AS cchimportstatusname,
+           NULL::timestamp AS addeddatetime,
+           t.cchimportstatusid::int AS cchimportstatusid,
+           NULL::varchar AS shortusererrormessage,
+           NULL::varchar AS usererrormessage,
+           NULL::varchar AS errormessage,
+           COALESCE(t.issuppressed, false) AS issuppressed,
+           COALESCE(NULL, false) AS canbesuppressed
+    FROM cchtaxreturnimportlog t
+    LEFT JOIN cchimportstatus j1 ON j1.cchimportstatusid = t.cchimportstatusid
+    WHERE (p_taxreturnimportlogid IS NULL OR t.taxreturnimportlogid = p_taxreturnimportlogid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid, t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_cchimportstatusid IS NULL OR t.cchimportstatusid = p_cchimportstatusid)
+      AND (p_issuppressed IS NOT TRUE OR t.issuppressed)
+    ORDER BY t.taxreturnimportlogid
+$$;
+
+-- usp_GetCCHTaxReturnImportLog_HasTaxReturn (get-special)
+CREATE FUNCTION usp_getcchtaxreturnimportlog_hastaxreturn(
+    p_taxyear int DEFAULT NULL)
+RETURNS TABLE (cchreturnid varchar, taxyear int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.cchreturnid::varchar AS cchreturnid,
+           t.taxyear::int AS taxyear
+    FROM cchtaxreturnimportlog t
+    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    ORDER BY t.taxreturnimportlogid
+$$;
+
+-- usp_GetCCHTaxReturnImportLog_IsSuppressed (get-special)
+CREATE FUNCTION usp_getcchtaxreturnimportlog_issuppressed(
+    p_taxyear int DEFAULT NULL)
+RETURNS TABLE (cchreturnid varchar, taxyear int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.cchreturnid::varchar AS cchreturnid,
+           t.taxyear::int AS taxyear
+    FROM cchtaxreturnimportlog t
+    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    ORDER BY t.taxreturnimportlogid
+$$;
+
+-- usp_GetClient_ProjectEfficienyList (get-list)
+CREATE FUNCTION usp_getclient_projectefficienylist(
+    p_isnotcomplete boolean DEFAULT NULL,
+    p_locationid int DEFAULT NULL,
+    p_officeid int DEFAULT NULL,
+    p_officeid_servicelineid int DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL)
+RETURNS TABLE (clientfullname varchar, clientid int, isnotcomplete boolean, locationid int, officeid int, officeid_servicelineid int, teammemberuid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS clientfullname,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS isnotcomplete,
+           j1.locationid::int AS locationid,
+           t.officeid::int AS officeid,
+           NULL::int AS officeid_servicelineid,
+           NULL::int AS teammemberuid
+    FROM client t
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.dbuserid
+    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
+    ORDER BY t.clientid
+$$;
+
+-- usp_GetCostCentre (get-entity)
+CREATE FUNCTION usp_getcostcentre(
+    p_costcentreid int DEFAULT NULL)
+RETURNS TABLE (costcentreid int, costcentrename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.costcentreid::int AS costcentreid,
+           t.costcentrename::varchar AS costcentrename
+    FROM costcentre t
+    WHERE (p_costcentreid IS NULL OR t.costcentreid = p_costcentreid)
+    ORDER BY t.costcentreid
+$$;
+
+-- usp_GetCurrencySeries (get-entity)
+CREATE FUNCTION usp_getcurrencyseries(
+    p_currencyid int DEFAULT NULL,
+    p_exchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (currencyid int, currencyseriesid int, currencyseriesname varchar, lastupdatedtext varchar, exchangeratesourceid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.currencyid::int AS currencyid,
+           t.currencyseriesid::int AS currencyseriesid,
+           t.currencyseriesname::varchar AS currencyseriesname,
+           NULL::varchar AS lastupdatedtext,
+           t.exchangeratesourceid::int AS exchangeratesourceid
+    FROM currencyseries t
+    WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_exchangeratesourceid IS NULL OR t.exchangeratesourceid = p_exchangeratesourceid)
+    ORDER BY t.currencyseriesid
+$$;
+
+-- usp_GetEngagementLetter (get-entity)
+CREATE FUNCTION usp_getengagementletter(
+    p_engagementletterid int DEFAULT NULL)
+RETURNS TABLE (calendaryear int, clientid int, clientname varchar, engagementletterid int, currencyid int, engagementlettername varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.calendaryear::int AS calendaryear,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           t.engagementletterid::int AS engagementletterid,
+           t.currencyid::int AS currencyid,
+           NULL::varchar AS engagementlettername
+    FROM engagementletter t
+    WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
+    ORDER BY t.engagementletterid
+$$;
+
+-- usp_GetEngagementLetter_IsTermsEmailRequired (get-special)
+CREATE FUNCTION usp_getengagementletter_istermsemailrequired()
+RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, engagementletterid int, firstname varchar, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar, officename varchar, officeid int, engagementlettertermsemailtext varchar, engagementlettertermsinfotext varchar, engagementlettertermstext varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS clientname,
+           NULL::varchar AS companyname,
+           j1.emailaddress::varchar AS emailaddress,
+           t.engagementletterid::int AS engagementletterid,
+           j1.firstname::varchar AS firstname,
+           NULL::varchar AS officephoneno,
+           NULL::varchar AS replytodisplayname,
+           NULL::varchar AS replytoemailaddress,
+           NULL::varchar AS workflowtypename,
+           NULL::varchar AS officename,
+           t.officeid::int AS officeid,
+           j2.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
+           j2.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
+           j2.engagementlettertermstext::varchar AS engagementlettertermstext
+    FROM engagementletter t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN office j2 ON j2.officeid = t.officeid
+    ORDER BY t.engagementletterid
+$$;
+
+-- usp_GetEngagementLetter_List (get-list)
+CREATE FUNCTION usp_getengagementletter_list(
+    p_adminuid int DEFAULT NULL,
+    p_calendaryear int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_filterengagementletterstatusid int DEFAULT NULL,
+    p_taxcontactuid int DEFAULT NULL)
+RETURNS TABLE (adminuid int, adminuserdisplayname varchar, calendaryear int, clientemailaddress varchar, clientid int, clientname varchar, clientref varchar, engagementletterid int, engagementletterstatusname varchar, filterengagementletterstatusid int, isnotreadytosend boolean, isnotrequired boolean, isreadytosend boolean, isrequired boolean, issendable boolean, officeid int, readytosendtext varchar, senttext varchar, taxcontactemailaddress varchar, taxcontactisactive varchar, taxcontactuid int, taxcontactuserdisplayname varchar, totalclientfullpricetext varchar, trafficlightid int, validclientpricetext varchar, currencycode varchar, issent boolean, isacceptable boolean, istermssent boolean, termssentdatetime timestamp)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.adminuid::int AS adminuid,
+           NULL::varchar AS adminuserdisplayname,
+           t.calendaryear::int AS calendaryear,
+           NULL::varchar AS clientemailaddress,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           j1.clientref::varchar AS clientref,
+           t.engagementletterid::int AS engagementletterid,
+           NULL::varchar AS engagementletterstatusname,
+           NULL::int AS filterengagementletterstatusid,
+           COALESCE(NULL, false) AS isnotreadytosend,
+           COALESCE(NULL, false) AS isnotrequired,
+           COALESCE(NULL, false) AS isreadytosend,
+           COALESCE(NULL, false) AS isrequired,
+           COALESCE(NULL, false) AS issendable,
+           t.officeid::int AS officeid,
+           NULL::varchar AS readytosendtext,
+           NULL::varchar AS senttext,
+           NULL::varchar AS taxcontactemailaddress,
+           NULL::varchar AS taxcontactisactive,
+           j1.taxcontactuid::int AS taxcontactuid,
+           NULL::varchar AS taxcontactuserdisplayname,
+           NULL::varchar AS totalclientfullpricetext,
+           NULL::int AS trafficlightid,
+           NULL::varchar AS validclientpricetext,
+           j2.currencycode::varchar AS currencycode,
+           COALESCE(NULL, false) AS issent,
+           COALESCE(NULL, false) AS isacceptable,
+           COALESCE(NULL, false) AS istermssent,
+           t.termssentdatetime::timestamp AS termssentdatetime
+    FROM engagementletter t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
+    WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.engagementletterid
+$$;
+
+-- usp_GetEngagementLetter_SimpleList (get-list)
+CREATE FUNCTION usp_getengagementletter_simplelist(
+    p_engagementletterid int DEFAULT NULL)
+RETURNS TABLE (engagementletterid int, engagementlettername varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.engagementletterid::int AS engagementletterid,
+           NULL::varchar AS engagementlettername
+    FROM engagementletter t
+    WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
+    ORDER BY t.engagementletterid
+$$;
+
+-- usp_GetExchangeRate (get-entity)
+CREATE FUNCTION usp_getexchangerate(
+    p_calendaryear int DEFAULT NULL,
+    p_currencyid int DEFAULT NULL,
+    p_lastupdateddatefrom date DEFAULT NULL,
+    p_filterexchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (calendaryear int, currencyid int, exchangerate numeric, exchangerateid int, isnotusd boolean, treasuryexchangerate numeric, exchangeratesourceid int, lastupdatedtext varchar, lastupdateddatefrom varchar, filterexchangeratesourceid int, treasuryexchangeratesourceid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.calendaryear::int AS calendaryear,
+           t.currencyid::int AS currencyid,
+           t.exchangerate::numeric AS exchangerate,
+           t.exchangerateid::int AS exchangerateid,
+           COALESCE(t.isnotusd, false) AS isnotusd,
+           t.treasuryexchangerate::numeric AS treasuryexchangerate,
+           t.exchangeratesourceid::int AS exchangeratesourceid,
+           NULL::varchar AS lastupdatedtext,
+           NULL::varchar AS lastupdateddatefrom,
+           NULL::int AS filterexchangeratesourceid,
+           t.treasuryexchangeratesourceid::int AS treasuryexchangeratesourceid
+    FROM exchangerate t
+    WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
+      AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+    ORDER BY t.exchangerateid
+$$;
+
+-- usp_GetExchangeRateDate (get-entity)
+CREATE FUNCTION usp_getexchangeratedate(
+    p_currencyid int DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL,
+    p_exchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (currencyid int, exchangerate numeric, exchangeratedate date, exchangeratedateid int, lastupdatedtext varchar, exchangeratesourceid int, isfileimport boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.currencyid::int AS currencyid,
+           t.exchangerate::numeric AS exchangerate,
+           t.exchangeratedate::date AS exchangeratedate,
+           t.exchangeratedateid::int AS exchangeratedateid,
+           NULL::varchar AS lastupdatedtext,
+           t.exchangeratesourceid::int AS exchangeratesourceid,
+           COALESCE(t.isfileimport, false) AS isfileimport
+    FROM exchangeratedate t
+    WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_exchangeratesourceid IS NULL OR t.exchangeratesourceid = p_exchangeratesourceid)
+    ORDER BY t.exchangeratedateid
+$$;
+
+-- usp_GetExchangeRateSource (get-entity)
+CREATE FUNCTION usp_getexchangeratesource(
+    p_isfileimport boolean DEFAULT NULL)
+RETURNS TABLE (exchangeratesourceid int, exchangeratesourcename varchar, lastupdatedtext varchar, isfileimport boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.exchangeratesourceid::int AS exchangeratesourceid,
+           t.exchangeratesourcename::varchar AS exchangeratesourcename,
+           NULL::varchar AS lastupdatedtext,
+           COALESCE(t.isfileimport, false) AS isfileimport
+    FROM exchangeratesource t
+    WHERE (p_isfileimport IS NOT TRUE OR t.isfileimport)
+    ORDER BY t.exchangeratesourceid
+$$;
+
+-- usp_GetLegacyProject (get-entity)
+CREATE FUNCTION usp_getlegacyproject(
+    p_legacyprojectid int DEFAULT NULL)
+RETURNS TABLE (actualfinishdate date, admincchreportname varchar, cchclientid varchar, cchclientsubid varchar, cchprojectcomplexity varchar, coordinatorcchreportname varchar, fileholdercchreportname varchar, frontloaddate date, frontloadercchreportname varchar, isnotcomplete boolean, legacyprojectid int, midays int, mireceiveddate date, misenttoclientdate date, misenttotcdate date, officename varchar, preparercchreportname varchar, projectid int, projectname varchar, projectoffice varchar, projectstatus varchar, reviewercchreportname varchar, signercchreportname varchar, taxcontactcchreportname varchar, clientid int, legacyprojectfullname varchar, salespersoncchreportname varchar, endpointtext varchar, adminuserdisplayname varchar, coordinatoruserdisplayname varchar, fileholderuserdisplayname varchar, prepareruserdisplayname varchar, projectcomplexityname varchar, revieweruserdisplayname varchar, salespersonuserdisplayname varchar, signeruserdisplayname varchar, taxcontactuserdisplayname varchar, taxyeartext varchar, frontloaderuserdisplayname varchar, clientname varchar, projecttypecode varchar, projectcomplexityid int, projecttypeid int, taxyearfrom int, taxyearto int, cannotbeconverted boolean, hasproject boolean, cchprojectid varchar, isconvertible boolean, isnotconvertible boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.actualfinishdate::date AS actualfinishdate,
+           t.admincchreportname::varchar AS admincchreportname,
+           t.cchclientid::varchar AS cchclientid,
+           t.cchclientsubid::varchar AS cchclientsubid,
+           t.cchprojectcomplexity::varchar AS cchprojectcomplexity,
+           t.coordinatorcchreportname::varchar AS coordinatorcchreportname,
+           t.fileholdercchreportname::varchar AS fileholdercchreportname,
+           t.frontloaddate::date AS frontloaddate,
+           t.frontloadercchreportname::varchar AS frontloadercchreportname,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           t.legacyprojectid::int AS legacyprojectid,
+           t.midays::int AS midays,
+           t.mireceiveddate::date AS mireceiveddate,
+           t.misenttoclientdate::date AS misenttoclientdate,
+           t.misenttotcdate::date AS misenttotcdate,
+           t.officename::varchar AS officename,
+           t.preparercchreportname::varchar AS preparercchreportname,
+           t.projectid::int AS projectid,
+           t.projectname::varchar AS projectname,
+           t.projectoffice::varchar AS projectoffice,
+           t.projectstatus::varchar AS projectstatus,
+           t.reviewercchreportname::varchar AS reviewercchreportname,
+           t.signercchreportname::varchar AS signercchreportname,
+           t.taxcontactcchreportname::varchar AS taxcontactcchreportname,
+           t.clientid::int AS clientid,
+           t.legacyprojectfullname::varchar AS legacyprojectfullname,
+           t.salespersoncchreportname::varchar AS salespersoncchreportname,
+           t.endpointtext::varchar AS endpointtext,
+           t.adminuserdisplayname::varchar AS adminuserdisplayname,
+           t.coordinatoruserdisplayname::varchar AS coordinatoruserdisplayname,
+           t.fileholderuserdisplayname::varchar AS fileholderuserdisplayname,
+           t.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           t.projectcomplexityname::varchar AS projectcomplexityname,
+           t.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           t.salespersonuserdisplayname::varchar AS salespersonuserdisplayname,
+           t.signeruserdisplayname::varchar AS signeruserdisplayname,
+           t.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
+           t.taxyeartext::varchar AS taxyeartext,
+           t.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           t.clientname::varchar AS clientname,
+           t.projecttypecode::varchar AS projecttypecode,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projecttypeid::int AS projecttypeid,
+           t.taxyearfrom::int AS taxyearfrom,
+           t.taxyearto::int AS taxyearto,
+           COALESCE(t.cannotbeconverted, false) AS cannotbeconverted,
+           COALESCE(t.hasproject, false) AS hasproject,
+           t.cchprojectid::varchar AS cchprojectid,
+           COALESCE(t.isconvertible, false) AS isconvertible,
+           COALESCE(t.isnotconvertible, false) AS isnotconvertible
+    FROM legacyproject t
+    WHERE (p_legacyprojectid IS NULL OR t.legacyprojectid = p_legacyprojectid)
+    ORDER BY t.legacyprojectid
+$$;
+
+-- usp_GetLegacyProject_List (get-list)
+CREATE FUNCTION usp_getlegacyproject_list(
+    p_adminuid int DEFAULT NULL,
+    p_fileholderuid int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxcontactuid int DEFAULT NULL,
+    p_filtertaxyear int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_officeid int DEFAULT NULL,
+    p_legacyprojectstatusid int DEFAULT NULL,
+    p_isconvertible boolean DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL)
+RETURNS TABLE (adminuid int, fileholderuid int, isnotcomplete boolean, legacyprojectid int, officename varchar, projectcomplexityid int, projectname varchar, projectstatus varchar, projecttypeid int, taxcontactuid int, filtertaxyear int, clientid int, officeid int, endpointtext varchar, adminuserdisplayname varchar, clientref varchar, fileholderuserdisplayname varchar, projectcomplexityname varchar, taxcontactuserdisplayname varchar, taxyeartext varchar, clientname varchar, projecttypecode varchar, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, legacyprojectstatusid int, hasproject boolean, projectid int, isconvertible boolean, teammemberuid int, taxauthorityname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.adminuid::int AS adminuid,
+           NULL::int AS fileholderuid,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           t.legacyprojectid::int AS legacyprojectid,
+           t.officename::varchar AS officename,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projectname::varchar AS projectname,
+           t.projectstatus::varchar AS projectstatus,
+           t.projecttypeid::int AS projecttypeid,
+           j1.taxcontactuid::int AS taxcontactuid,
+           NULL::int AS filtertaxyear,
+           t.clientid::int AS clientid,
+           j1.officeid::int AS officeid,
+           t.endpointtext::varchar AS endpointtext,
+           t.adminuserdisplayname::varchar AS adminuserdisplayname,
+           j1.clientref::varchar AS clientref,
+           t.fileholderuserdisplayname::varchar AS fileholderuserdisplayname,
+           t.projectcomplexityname::varchar AS projectcomplexityname,
+           t.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
+           t.taxyeartext::varchar AS taxyeartext,
+           t.clientname::varchar AS clientname,
+           t.projecttypecode::varchar AS projecttypecode,
+           t.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           t.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           t.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           t.signeruserdisplayname::varchar AS signeruserdisplayname,
+           NULL::int AS legacyprojectstatusid,
+           COALESCE(t.hasproject, false) AS hasproject,
+           t.projectid::int AS projectid,
+           COALESCE(t.isconvertible, false) AS isconvertible,
+           j2.teammemberuid::int AS teammemberuid,
+           NULL::varchar AS taxauthorityname
+    FROM legacyproject t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN project j2 ON j2.projectid = t.projectid
+    WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.legacyprojectid
+$$;
+
+-- usp_GetOffice_List (get-list)
+CREATE FUNCTION usp_getoffice_list(
+    p_iscchtaxreturnimport boolean DEFAULT NULL)
+RETURNS TABLE (cchofficename varchar, currencycode varchar, emailremoteserverusername varchar, iscchtaxreturnimport boolean, officeid int, officename varchar, servicelinename varchar, workflowtypename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS cchofficename,
+           j1.currencycode::varchar AS currencycode,
+           NULL::varchar AS emailremoteserverusername,
+           COALESCE(NULL, false) AS iscchtaxreturnimport,
+           t.officeid::int AS officeid,
+           NULL::varchar AS officename,
+           NULL::varchar AS servicelinename,
+           NULL::varchar AS workflowtypename
+    FROM office t
+    LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    ORDER BY t.officeid
+$$;
+
+-- usp_GetOffice_SimpleList (get-list)
+CREATE FUNCTION usp_getoffice_simplelist(
+    p_servicelineid int DEFAULT NULL)
+RETURNS TABLE (officeid int, officename varchar, servicelineid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.officeid::int AS officeid,
+           NULL::varchar AS officename,
+           NULL::int AS servicelineid
+    FROM office t
+    ORDER BY t.officeid
+$$;
+
+-- usp_GetProject (get-entity)
+CREATE FUNCTION usp_getproject(
+    p_projectid int DEFAULT NULL)
+RETURNS TABLE (cchformid int, filingmethodid int, formqty int, originalduedate date, parentprojectid int, projectcomplexityid int, projectid int, projectname varchar, projecttypeid int, taxyearfrom int, taxyearto int, clientid int, filingmethodname varchar, officename varchar, projectcomplexityname varchar, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, currentcountryname varchar, projectfullname varchar, clientname varchar, projecttypefullname varchar, assignedtoteamrolename varchar, assignedtoworkflowstatusname varchar, projectcomplexitynotes varchar, hasparentproject boolean, inhousedays numeric, inhousekpidays int, inhousekpistatusname varchar, rolekpidays int, rolekpistatusname varchar, teamroledays numeric, kpideliverydate date, clientextensiontypecount int, rolekpitrafficlightid int, trafficlightid int, hasrelatedproject boolean, relatedprojectcount int, inhousekpitrafficlightid int, projectstatusname varchar, projectactioncount int, assignedtouid int, assignedtoteamroleid int, compositeduedate date, isurgent boolean, notes varchar, compositetaxyearto int, hastaxreturn boolean, parentprojectshortname varchar, clientref varchar, legacyprojectid int, isnotcomplete boolean, iscomplete boolean, haslegacyproject boolean, childprojectcount int, haschildproject boolean, relatedlegacyprojectcount int, hasrelatedlegacyproject boolean, projectqualitycount int, projectandaffliationfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.cchformid::int AS cchformid,
+           t.filingmethodid::int AS filingmethodid,
+           t.formqty::int AS formqty,
+           t.originalduedate::date AS originalduedate,
+           t.parentprojectid::int AS parentprojectid,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projectid::int AS projectid,
+           t.projectname::varchar AS projectname,
+           t.projecttypeid::int AS projecttypeid,
+           t.taxyearfrom::int AS taxyearfrom,
+           t.taxyearto::int AS taxyearto,
+           t.clientid::int AS clientid,
+           j1.filingmethodname::varchar AS filingmethodname,
+           j2.officename::varchar AS officename,
+           j2.projectcomplexityname::varchar AS projectcomplexityname,
+           NULL::varchar AS taxauthorityname,
+           j2.taxyeartext::varchar AS taxyeartext,
+           j3.workflowtypename::varchar AS workflowtypename,
+           NULL::varchar AS currentcountryname,
+           NULL::varchar AS projectfullname,
+           j2.clientname::varchar AS clientname,
+           NULL::varchar AS projecttypefullname,
+           NULL::varchar AS assignedtoteamrolename,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           t.projectcomplexitynotes::varchar AS projectcomplexitynotes,
+           COALESCE(j4.hasparentproject, false) AS hasparentproject,
+           NULL::numeric AS inhousedays,
+           NULL::int AS inhousekpidays,
+           NULL::varchar AS inhousekpistatusname,
+           NULL::int AS rolekpidays,
+           NULL::varchar AS rolekpistatusname,
+           NULL::numeric AS teamroledays,
+           t.kpideliverydate::date AS kpideliverydate,
+           NULL::int AS clientextensiontypecount,
+           t.rolekpitrafficlightid::int AS rolekpitrafficlightid,
+           NULL::int AS trafficlightid,
+           COALESCE(NULL, false) AS hasrelatedproject,
+           NULL::int AS relatedprojectcount,
+           t.inhousekpitrafficlightid::int AS inhousekpitrafficlightid,
+           NULL::varchar AS projectstatusname,
+           NULL::int AS projectactioncount,
+           t.assignedtouid::int AS assignedtouid,
+           t.assignedtoteamroleid::int AS assignedtoteamroleid,
+           t.compositeduedate::date AS compositeduedate,
+           COALESCE(t.isurgent, false) AS isurgent,
+           t.notes::varchar AS notes,
+           NULL::int AS compositetaxyearto,
+           COALESCE(NULL, false) AS hastaxreturn,
+           NULL::varchar AS parentprojectshortname,
+           j5.clientref::varchar AS clientref,
+           t.legacyprojectid::int AS legacyprojectid,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           COALESCE(t.iscomplete, false) AS iscomplete,
+           COALESCE(NULL, false) AS haslegacyproject,
+           NULL::int AS childprojectcount,
+           COALESCE(NULL, false) AS haschildproject,
+           NULL::int AS relatedlegacyprojectcount,
+           COALESCE(NULL, false) AS hasrelatedlegacyproject,
+           NULL::int AS projectqualitycount,
+           NULL::varchar AS projectandaffliationfullname
+    FROM project t
+    LEFT JOIN filingmethod j1 ON j1.filingmethodid = t.filingmethodid
+    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
+    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
+    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
+    LEFT JOIN client j5 ON j5.clientid = t.clientid
+    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_AtRiskList (get-list)
+CREATE FUNCTION usp_getproject_atrisklist(
+    p_assignedtouid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxauthorityid int DEFAULT NULL)
+RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, atrisktext varchar, inhousedays numeric, inhousekpistatusname varchar, nextworkingdate date, projectname varchar, rolekpistatusname varchar, teamroledays numeric, projectid int, clientname varchar, projecttypecode varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, projectstatusname varchar, assignedtouid int, clientid int, projecttypeid int, taxauthorityid int, parentprojectshortname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS assignedtouserdisplayname,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           NULL::varchar AS atrisktext,
+           NULL::numeric AS inhousedays,
+           NULL::varchar AS inhousekpistatusname,
+           t.nextworkingdate::date AS nextworkingdate,
+           t.projectname::varchar AS projectname,
+           NULL::varchar AS rolekpistatusname,
+           NULL::numeric AS teamroledays,
+           t.projectid::int AS projectid,
+           j1.clientname::varchar AS clientname,
+           j2.projecttypecode::varchar AS projecttypecode,
+           NULL::varchar AS taxauthorityname,
+           j1.taxyeartext::varchar AS taxyeartext,
+           NULL::int AS trafficlightid,
+           NULL::varchar AS projectstatusname,
+           t.assignedtouid::int AS assignedtouid,
+           t.clientid::int AS clientid,
+           t.projecttypeid::int AS projecttypeid,
+           j2.taxauthorityid::int AS taxauthorityid,
+           NULL::varchar AS parentprojectshortname
+    FROM project t
+    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
+    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_ChildList (get-list)
+CREATE FUNCTION usp_getproject_childlist(
+    p_parentprojectid int DEFAULT NULL)
+RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, parentprojectid int, projectid int, projectname varchar, projectstatusname varchar, projecttypecode varchar, taxyeartext varchar, trafficlightid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS assignedtouserdisplayname,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           t.parentprojectid::int AS parentprojectid,
+           t.projectid::int AS projectid,
+           t.projectname::varchar AS projectname,
+           NULL::varchar AS projectstatusname,
+           j1.projecttypecode::varchar AS projecttypecode,
+           j2.taxyeartext::varchar AS taxyeartext,
+           NULL::int AS trafficlightid
+    FROM project t
+    LEFT JOIN projecttype j1 ON j1.projecttypeid = t.projecttypeid
+    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
+    WHERE (p_parentprojectid IS NULL OR t.parentprojectid = p_parentprojectid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_CurrentSimpleList (get-list)
+CREATE FUNCTION usp_getproject_currentsimplelist(
+    p_clientid int DEFAULT NULL)
+RETURNS TABLE (clientid int, projectfullname varchar, projectid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           NULL::varchar AS projectfullname,
+           t.projectid::int AS projectid
+    FROM project t
+    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_FileholderList (get-list)
+CREATE FUNCTION usp_getproject_fileholderlist(
+    p_assignedtouid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_filterworkflowstatusid int DEFAULT NULL,
+    p_projectstatusid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxauthorityid int DEFAULT NULL)
+RETURNS TABLE (assignedtouid int, assignedtoworkflowstatusname varchar, childprojectcount int, clientid int, clientname varchar, clientref varchar, compositeduedate date, filterworkflowstatusid int, formqty int, haslegacyproject boolean, isurgent boolean, legacyprojectid int, officename varchar, projectcomplexityname varchar, projectid int, projectstatusid int, projectstatusname varchar, projecttypecode varchar, projecttypeid int, taxauthorityid int, taxyeartext varchar, trafficlightid int, projectname varchar, teamroledays numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT t.assignedtouid::int AS assignedtouid,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           NULL::int AS childprojectcount,
+           t.clientid::int AS clientid,
+           j1.clientname::varchar AS clientname,
+           j2.clientref::varchar AS clientref,
+           t.compositeduedate::date AS compositeduedate,
+           NULL::int AS filterworkflowstatusid,
+           t.formqty::int AS formqty,
+           COALESCE(NULL, false) AS haslegacyproject,
+           COALESCE(t.isurgent, false) AS isurgent,
+           t.legacyprojectid::int AS legacyprojectid,
+           j1.officename::varchar AS officename,
+           j1.projectcomplexityname::varchar AS projectcomplexityname,
+           t.projectid::int AS projectid,
+           NULL::int AS projectstatusid,
+           NULL::varchar AS projectstatusname,
+           j3.projecttypecode::varchar AS projecttypecode,
+           t.projecttypeid::int AS projecttypeid,
+           j3.taxauthorityid::int AS taxauthorityid,
+           j1.taxyeartext::varchar AS taxyeartext,
+           NULL::int AS trafficlightid,
+           t.projectname::varchar AS projectname,
+           NULL::numeric AS teamroledays
+    FROM project t
+    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_List (get-list)
+CREATE FUNCTION usp_getproject_list(
+    p_assignedtouid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_filtertaxyear int DEFAULT NULL,
+    p_officeid int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxauthorityid int DEFAULT NULL,
+    p_adminuid int DEFAULT NULL,
+    p_taxcontactuid int DEFAULT NULL,
+    p_filterworkflowstatusid int DEFAULT NULL,
+    p_projectstatusid int DEFAULT NULL,
+    p_hasnoparentproject boolean DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL,
+    p_completeddatefrom date DEFAULT NULL,
+    p_completeddateto date DEFAULT NULL)
+RETURNS TABLE (assignedtouid int, clientid int, filtertaxyear int, formqty int, officeid int, officename varchar, projectcomplexityid int, projectcomplexityname varchar, projectid int, projectname varchar, projecttypeid int, taxauthorityid int, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, clientname varchar, assignedtoworkflowstatusname varchar, assignedtouserdisplayname varchar, inhousekpistatusname varchar, rolekpistatusname varchar, trafficlightid int, adminuid int, adminuserdisplayname varchar, taxcontactuid int, taxcontactuserdisplayname varchar, filterworkflowstatusid int, projectstatusid int, projectstatusname varchar, compositeduedate date, isurgent boolean, projecttypecode varchar, clientref varchar, hasnoparentproject boolean, inhousedays numeric, teamroledays numeric, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, haslegacyproject boolean, legacyprojectid int, childprojectcount int, parentprojectfullname varchar, teammemberuid int, completeddate date, clientemailaddress varchar, salespersonuserdisplayname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.assignedtouid::int AS assignedtouid,
+           t.clientid::int AS clientid,
+           NULL::int AS filtertaxyear,
+           t.formqty::int AS formqty,
+           t.officeid::int AS officeid,
+           j1.officename::varchar AS officename,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           j1.projectcomplexityname::varchar AS projectcomplexityname,
+           t.projectid::int AS projectid,
+           t.projectname::varchar AS projectname,
+           t.projecttypeid::int AS projecttypeid,
+           j2.taxauthorityid::int AS taxauthorityid,
+           NULL::varchar AS taxauthorityname,
+           j1.taxyeartext::varchar AS taxyeartext,
+           j3.workflowtypename::varchar AS workflowtypename,
+           j1.clientname::varchar AS clientname,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           NULL::varchar AS assignedtouserdisplayname,
+           NULL::varchar AS inhousekpistatusname,
+           NULL::varchar AS rolekpistatusname,
+           NULL::int AS trafficlightid,
+           j4.adminuid::int AS adminuid,
+           j1.adminuserdisplayname::varchar AS adminuserdisplayname,
+           j4.taxcontactuid::int AS taxcontactuid,
+           j1.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
+           NULL::int AS filterworkflowstatusid,
+           NULL::int AS projectstatusid,
+           NULL::varchar AS projectstatusname,
+           t.compositeduedate::date AS compositeduedate,
+           COALESCE(t.isurgent, false) AS isurgent,
+           j2.projecttypecode::varchar AS projecttypecode,
+           j4.clientref::varchar AS clientref,
+           COALESCE(NULL, false) AS hasnoparentproject,
+           NULL::numeric AS inhousedays,
+           NULL::numeric AS teamroledays,
+           j1.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           j1.signeruserdisplayname::varchar AS signeruserdisplayname,
+           COALESCE(NULL, false) AS haslegacyproject,
+           t.legacyprojectid::int AS legacyprojectid,
+           NULL::int AS childprojectcount,
+           NULL::varchar AS parentprojectfullname,
+           t.teammemberuid::int AS teammemberuid,
+           t.completeddate::date AS completeddate,
+           NULL::varchar AS clientemailaddress,
+           j1.salespersonuserdisplayname::varchar AS salespersonuserdisplayname
+    FROM project t
+    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
+    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
+    LEFT JOIN client j4 ON j4.clientid = t.clientid
+    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_officeid IS NULL OR t.officeid = p_officeid)
+      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_RelatedList (get-list)
+CREATE FUNCTION usp_getproject_relatedlist(
+    p_clientid int DEFAULT NULL,
+    p_filterprojectid int DEFAULT NULL)
+RETURNS TABLE (clientid int, projectid int, projectname varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, filterprojectid int, assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, projectstatusname varchar, childprojectcount int, projecttypecode varchar, parentprojectfullname varchar, completeddate date, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.projectid::int AS projectid,
+           t.projectname::varchar AS projectname,
+           NULL::varchar AS taxauthorityname,
+           j1.taxyeartext::varchar AS taxyeartext,
+           NULL::int AS trafficlightid,
+           NULL::int AS filterprojectid,
+           NULL::varchar AS assignedtouserdisplayname,
+           NULL::varchar AS assignedtoworkflowstatusname,
+           NULL::varchar AS projectstatusname,
+           NULL::int AS childprojectcount,
+           j2.projecttypecode::varchar AS projecttypecode,
+           NULL::varchar AS parentprojectfullname,
+           t.completeddate::date AS completeddate,
+           j1.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           j1.signeruserdisplayname::varchar AS signeruserdisplayname
+    FROM project t
+    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
+    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProject_SimpleList (get-list)
+CREATE FUNCTION usp_getproject_simplelist(
+    p_projectid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_hasnoparentproject boolean DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL)
+RETURNS TABLE (projectid int, projectfullname varchar, assignedtoworkflowstatusid int, workflowtypeid int, projectcomplexityid int, clientid int, hasnoparentproject boolean, isactive boolean, frontloaderuid int, projectcomplexityname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.projectid::int AS projectid,
+           NULL::varchar AS projectfullname,
+           t.assignedtoworkflowstatusid::int AS assignedtoworkflowstatusid,
+           t.workflowtypeid::int AS workflowtypeid,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hasnoparentproject,
+           COALESCE(j1.isactive, false) AS isactive,
+           t.frontloaderuid::int AS frontloaderuid,
+           j2.projectcomplexityname::varchar AS projectcomplexityname
+    FROM project t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
+    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.projectid
+$$;
+
+-- usp_GetProjectAction (get-entity)
+CREATE FUNCTION usp_getprojectaction(
+    p_projectactionid int DEFAULT NULL)
+RETURNS TABLE (projectactionid int, projectid int, workflowactionid int, workflowstatusid int, workflowstatusname varchar, workflowtypeid int, workflowtypename varchar, assigntoteamroleid int, assigntoteamrolename varchar, assigntouid int, assigntoworkflowstatusname varchar, isoverrideaddedby boolean, isnotcomplete boolean, overrideaddedbyuid int, overrideaddeddatetime timestamp, frontloaderuid int, projectcomplexityname varchar, projectandaffiliationfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.projectactionid::int AS projectactionid,
+           t.projectid::int AS projectid,
+           t.workflowactionid::int AS workflowactionid,
+           t.workflowstatusid::int AS workflowstatusid,
+           j1.workflowstatusname::varchar AS workflowstatusname,
+           t.workflowtypeid::int AS workflowtypeid,
+           j2.workflowtypename::varchar AS workflowtypename,
+           t.assigntoteamroleid::int AS assigntoteamroleid,
+           NULL::varchar AS assigntoteamrolename,
+           t.assigntouid::int AS assigntouid,
+           NULL::varchar AS assigntoworkflowstatusname,
+           COALESCE(t.isoverrideaddedby, false) AS isoverrideaddedby,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           t.overrideaddedbyuid::int AS overrideaddedbyuid,
+           t.overrideaddeddatetime::timestamp AS overrideaddeddatetime,
+           t.frontloaderuid::int AS frontloaderuid,
+           NULL::varchar AS projectcomplexityname,
+           NULL::varchar AS projectandaffiliationfullname
+    FROM projectaction t
+    LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
+    LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
+    WHERE (p_projectactionid IS NULL OR t.projectactionid = p_projectactionid)
+    ORDER BY t.projectactionid
+$$;
+
+-- usp_GetProjectAction_List (get-list)
+CREATE FUNCTION usp_getprojectaction_list(
+    p_projectid int DEFAULT NULL)
+RETURNS TABLE (addedtext varchar, assigntoteamrolename varchar, assigntouserdisplayname varchar, assigntoworkflowstatusname varchar, durationdays int, isinhouse boolean, projectactionid int, projectid int, workflowactionname varchar, workflowtypename varchar, assigntouid int, inhousedays numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS addedtext,
+           NULL::varchar AS assigntoteamrolename,
+           NULL::varchar AS assigntouserdisplayname,
+           NULL::varchar AS assigntoworkflowstatusname,
+           NULL::int AS durationdays,
+           COALESCE(j1.isinhouse, false) AS isinhouse,
+           t.projectactionid::int AS projectactionid,
+           t.projectid::int AS projectid,
+           j2.workflowactionname::varchar AS workflowactionname,
+           j3.workflowtypename::varchar AS workflowtypename,
+           t.assigntouid::int AS assigntouid,
+           NULL::numeric AS inhousedays
+    FROM projectaction t
+    LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
+    LEFT JOIN workflowaction j2 ON j2.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
+    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
+    ORDER BY t.projectactionid
+$$;
+
+-- usp_GetProjectComplexity (get-entity)
+CREATE FUNCTION usp_getprojectcomplexity(
+    p_projectcomplexityid int DEFAULT NULL)
+RETURNS TABLE (projectcomplexityid int, projectcomplexityname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.projectcomplexityid::int AS projectcomplexityid,
+           t.projectcomplexityname::varchar AS projectcomplexityname
+    FROM projectcomplexity t
+    WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+    ORDER BY t.projectcomplexityid
+$$;
+
+-- usp_GetProjectComplexityValue (get-entity)
+CREATE FUNCTION usp_getprojectcomplexityvalue(
+    p_projectcomplexitytypeid int DEFAULT NULL)
+RETURNS TABLE (maxvalue numeric, minvalue numeric, projectcomplexityid int, projectcomplexitytypeid int, projectcomplexityvalueid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.maxvalue::numeric AS maxvalue,
+           t.minvalue::numeric AS minvalue,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projectcomplexitytypeid::int AS projectcomplexitytypeid,
+           t.projectcomplexityvalueid::int AS projectcomplexityvalueid
+    FROM projectcomplexityvalue t
+    WHERE (p_projectcomplexitytypeid IS NULL OR t.projectcomplexitytypeid = p_projectcomplexitytypeid)
+    ORDER BY t.projectcomplexityvalueid
+$$;
+
+-- usp_GetProjectPrice (get-entity)
+CREATE FUNCTION usp_getprojectprice(
+    p_calendaryear int DEFAULT NULL,
+    p_currencyid int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_hasprice boolean DEFAULT NULL)
+RETURNS TABLE (calendaryear int, currencycode varchar, currencyid int, projectcomplexityid int, projectcomplexityname varchar, projectpriceid int, projecttypecode varchar, projecttypeid int, standardprice numeric, hasprice boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.calendaryear::int AS calendaryear,
+           j1.currencycode::varchar AS currencycode,
+           t.currencyid::int AS currencyid,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           j2.projectcomplexityname::varchar AS projectcomplexityname,
+           t.projectpriceid::int AS projectpriceid,
+           j3.projecttypecode::varchar AS projecttypecode,
+           t.projecttypeid::int AS projecttypeid,
+           t.standardprice::numeric AS standardprice,
+           COALESCE(NULL, false) AS hasprice
+    FROM projectprice t
+    LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    LEFT JOIN projectcomplexity j2 ON j2.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
+      AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+    ORDER BY t.projectpriceid
+$$;
+
+-- usp_GetProjectQuality (get-entity)
+CREATE FUNCTION usp_getprojectquality(
+    p_projectqualityid int DEFAULT NULL)
+RETURNS TABLE (assessmentnotes varchar, commsqualityratingid int, paperqualityratingid int, projectqualityid int, workqualityratingid int, teammemberuserdisplayname varchar, teamrolename varchar, qualityteamrolename varchar, projectfullname varchar, commsqualitydesc varchar, paperqualitydesc varchar, workqualitydesc varchar, isprojectcomplete boolean, cannoteditprojectquality boolean, completeddatetime timestamp, completeduserdisplayname varchar, projectcomplexityname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.assessmentnotes::varchar AS assessmentnotes,
+           t.commsqualityratingid::int AS commsqualityratingid,
+           t.paperqualityratingid::int AS paperqualityratingid,
+           t.projectqualityid::int AS projectqualityid,
+           t.workqualityratingid::int AS workqualityratingid,
+           NULL::varchar AS teammemberuserdisplayname,
+           j1.teamrolename::varchar AS teamrolename,
+           NULL::varchar AS qualityteamrolename,
+           NULL::varchar AS projectfullname,
+           NULL::varchar AS commsqualitydesc,
+           NULL::varchar AS paperqualitydesc,
+           NULL::varchar AS workqualitydesc,
+           COALESCE(t.isprojectcomplete, false) AS isprojectcomplete,
+           COALESCE(NULL, false) AS cannoteditprojectquality,
+           t.completeddatetime::timestamp AS completeddatetime,
+           NULL::varchar AS completeduserdisplayname,
+           NULL::varchar AS projectcomplexityname
+    FROM projectquality t
+    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    WHERE (p_projectqualityid IS NULL OR t.projectqualityid = p_projectqualityid)
+    ORDER BY t.projectqualityid
+$$;
+
+-- usp_GetProjectType_SimpleList (get-list)
+CREATE FUNCTION usp_getprojecttype_simplelist(
+    p_isactive boolean DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxauthorityid int DEFAULT NULL,
+    p_hasnoparentproject boolean DEFAULT NULL)
+RETURNS TABLE (isactive boolean, projecttypecode varchar, projecttypeid int, taxauthorityid int, hasparentproject boolean, defaultfilingmethodid int, ismultiyear boolean, hasnoparentproject boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT COALESCE(t.isactive, false) AS isactive,
+           t.projecttypecode::varchar AS projecttypecode,
+           t.projecttypeid::int AS projecttypeid,
+           t.taxauthorityid::int AS taxauthorityid,
+           COALESCE(t.hasparentproject, false) AS hasparentproject,
+           t.defaultfilingmethodid::int AS defaultfilingmethodid,
+           COALESCE(t.ismultiyear, false) AS ismultiyear,
+           COALESCE(NULL, false) AS hasnoparentproject
+    FROM projecttype t
+    WHERE (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
+    ORDER BY t.projecttypeid
+$$;
+
+-- usp_GetQualityDesc (get-entity)
+CREATE FUNCTION usp_getqualitydesc(
+    p_qualitydescid int DEFAULT NULL,
+    p_teamroleid int DEFAULT NULL,
+    p_jobtitlegroupid int DEFAULT NULL)
+RETURNS TABLE (qualitydescid int, teamroleid int, teamrolename varchar, jobtitlegroupid int, jobtitlegroupname varchar, commsqualitydesc varchar, paperqualitydesc varchar, shortcommsqualitydesc varchar, shortpaperqualitydesc varchar, shortworkqualitydesc varchar, workqualitydesc varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.qualitydescid::int AS qualitydescid,
+           t.teamroleid::int AS teamroleid,
+           j1.teamrolename::varchar AS teamrolename,
+           t.jobtitlegroupid::int AS jobtitlegroupid,
+           j2.jobtitlegroupname::varchar AS jobtitlegroupname,
+           t.commsqualitydesc::varchar AS commsqualitydesc,
+           t.paperqualitydesc::varchar AS paperqualitydesc,
+           NULL::varchar AS shortcommsqualitydesc,
+           NULL::varchar AS shortpaperqualitydesc,
+           NULL::varchar AS shortworkqualitydesc,
+           t.workqualitydesc::varchar AS workqualitydesc
+    FROM qualitydesc t
+    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    LEFT JOIN jobtitlegroup j2 ON j2.jobtitlegroupid = t.jobtitlegroupid
+    WHERE (p_qualitydescid IS NULL OR t.qualitydescid = p_qualitydescid)
+      AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
+      AND (p_jobtitlegroupid IS NULL OR t.jobtitlegroupid = p_jobtitlegroupid)
+    ORDER BY t.qualitydescid
+$$;
+
+-- usp_GetServiceLineRole (get-entity)
+CREATE FUNCTION usp_getservicelinerole(
+    p_servicelineid int DEFAULT NULL,
+    p_teamroleid int DEFAULT NULL)
+RETURNS TABLE (rolekpidays int, servicelineid int, servicelinename varchar, servicelineroleid int, teamroleid int, teamrolename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.rolekpidays::int AS rolekpidays,
+           t.servicelineid::int AS servicelineid,
+           NULL::varchar AS servicelinename,
+           t.servicelineroleid::int AS servicelineroleid,
+           t.teamroleid::int AS teamroleid,
+           j1.teamrolename::varchar AS teamrolename
+    FROM servicelinerole t
+    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    WHERE (p_servicelineid IS NULL OR t.servicelineid = p_servicelineid)
+      AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
+    ORDER BY t.servicelineroleid
+$$;
+
+-- usp_GetTeamHoliday (get-entity)
+CREATE FUNCTION usp_getteamholiday(
+    p_teamholidayid int DEFAULT NULL)
+RETURNS TABLE (holidaydate date, holidayname varchar, locationid int, teamholidayid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.holidaydate::date AS holidaydate,
+           t.holidayname::varchar AS holidayname,
+           t.locationid::int AS locationid,
+           t.teamholidayid::int AS teamholidayid
+    FROM teamholiday t
+    WHERE (p_teamholidayid IS NULL OR t.teamholidayid = p_teamholidayid)
+    ORDER BY t.teamholidayid
+$$;
+
+-- usp_GetTeamHoliday_List (get-list)
+CREATE FUNCTION usp_getteamholiday_list(
+    p_holidayyear int DEFAULT NULL,
+    p_locationid int DEFAULT NULL)
+RETURNS TABLE (holidaydate date, holidayname varchar, holidayyear int, isblackout boolean, locationid int, teamholidayid int, trafficlightid int, holidayfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.holidaydate::date AS holidaydate,
+           t.holidayname::varchar AS holidayname,
+           NULL::int AS holidayyear,
+           COALESCE(NULL, false) AS isblackout,
+           t.locationid::int AS locationid,
+           t.teamholidayid::int AS teamholidayid,
+           NULL::int AS trafficlightid,
+           NULL::varchar AS holidayfullname
+    FROM teamholiday t
+    WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
+    ORDER BY t.teamholidayid
+$$;
+
+-- usp_GetTeamLeave (get-entity)
+CREATE FUNCTION usp_getteamleave(
+    p_teamleaveid int DEFAULT NULL)
+RETURNS TABLE (approvedbyuid int, fromdate date, leavetypeid int, requestdate date, teamleaveid int, teammemberuid int, todate date, teamholidayid int, leaveyear int, locationid int, noofhours numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT t.approvedbyuid::int AS approvedbyuid,
+           t.fromdate::date AS fromdate,
+           t.leavetypeid::int AS leavetypeid,
+           t.requestdate::date AS requestdate,
+           t.teamleaveid::int AS teamleaveid,
+           t.teammemberuid::int AS teammemberuid,
+           t.todate::date AS todate,
+           t.teamholidayid::int AS teamholidayid,
+           t.leaveyear::int AS leaveyear,
+           t.locationid::int AS locationid,
+           t.noofhours::numeric AS noofhours
+    FROM teamleave t
+    WHERE (p_teamleaveid IS NULL OR t.teamleaveid = p_teamleaveid)
+    ORDER BY t.teamleaveid
+$$;
+
+-- usp_GetTeamLeave_List (get-list)
+CREATE FUNCTION usp_getteamleave_list(
+    p_leavetypeid int DEFAULT NULL,
+    p_locationid int DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL,
+    p_isapproved boolean DEFAULT NULL,
+    p_isnotapproved boolean DEFAULT NULL,
+    p_leaveyear int DEFAULT NULL,
+    p_jobtitleid int DEFAULT NULL,
+    p_filterfromdate date DEFAULT NULL,
+    p_filtertodate date DEFAULT NULL,
+    p_leaveapproveruid int DEFAULT NULL)
+RETURNS TABLE (approveddatetime timestamp, fromdate date, leavetypeid int, locationid int, requestdate date, teamleaveid int, teammemberuid int, todate date, leavetypename varchar, teammemberuserdisplayname varchar, approvedbyuserdisplayname varchar, isapproved boolean, isnotapproved boolean, trafficlightid int, holidayname varchar, workingdaycount int, leaveyear int, locationname varchar, jobtitleid int, jobtitlename varchar, isblackout boolean, filterfromdate date, filtertodate date, leaveapproveruserdisplayname varchar, leaveapproveruid int, alternativeleaveapproveruid int, noofhours numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT t.approveddatetime::timestamp AS approveddatetime,
+           t.fromdate::date AS fromdate,
+           t.leavetypeid::int AS leavetypeid,
+           t.locationid::int AS locationid,
+           t.requestdate::date AS requestdate,
+           t.teamleaveid::int AS teamleaveid,
+           t.teammemberuid::int AS teammemberuid,
+           t.todate::date AS todate,
+           NULL::varchar AS leavetypename,
+           NULL::varchar AS teammemberuserdisplayname,
+           NULL::varchar AS approvedbyuserdisplayname,
+           COALESCE(NULL, false) AS isapproved,
+           COALESCE(NULL, false) AS isnotapproved,
+           NULL::int AS trafficlightid,
+           j1.holidayname::varchar AS holidayname,
+           NULL::int AS workingdaycount,
+           t.leaveyear::int AS leaveyear,
+           j2.locationname::varchar AS locationname,
+           NULL::int AS jobtitleid,
+           NULL::varchar AS jobtitlename,
+           COALESCE(NULL, false) AS isblackout,
+           NULL::date AS filterfromdate,
+           NULL::date AS filtertodate,
+           NULL::varchar AS leaveapproveruserdisplayname,
+           NULL::int AS leaveapproveruid,
+           t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
+           t.noofhours::numeric AS noofhours
+    FROM teamleave t
+    LEFT JOIN teamholiday j1 ON j1.teamholidayid = t.teamholidayid
+    LEFT JOIN location j2 ON j2.locationid = t.locationid
+    WHERE (p_leavetypeid IS NULL OR t.leavetypeid = p_leavetypeid)
+      AND (p_locationid IS NULL OR t.locationid = p_locationid)
+      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+      AND (p_leaveyear IS NULL OR t.leaveyear = p_leaveyear)
+    ORDER BY t.teamleaveid
+$$;
+
+-- usp_GetTeamLeaveAllowance (get-entity)
+CREATE FUNCTION usp_getteamleaveallowance(
+    p_dbuserid int DEFAULT NULL,
+    p_teamleaveid int DEFAULT NULL)
+RETURNS TABLE (approvedleavedays int, approvedsickdays int, dbuserid int, leaveallowance int, leaveyear int, locationid int, remainingleaveallowance int, remainingsickleaveallowance int, sickleaveallowance int, teamholidayallowance int, totalleaveallowance int, approvedleavetodatedays int, remainingleavetodateallowance int, teamleaveid int, teamleaveallowanceid int, leavetypename varchar, teammemberuserdisplayname varchar, trafficlightid int, totalleavetodateallowance int, workingdaycount int, warningtext varchar, teamleavetext varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::int AS approvedleavedays,
+           NULL::int AS approvedsickdays,
+           t.dbuserid::int AS dbuserid,
+           t.leaveallowance::int AS leaveallowance,
+           t.leaveyear::int AS leaveyear,
+           t.locationid::int AS locationid,
+           NULL::int AS remainingleaveallowance,
+           NULL::int AS remainingsickleaveallowance,
+           t.sickleaveallowance::int AS sickleaveallowance,
+           NULL::int AS teamholidayallowance,
+           NULL::int AS totalleaveallowance,
+           NULL::int AS approvedleavetodatedays,
+           NULL::int AS remainingleavetodateallowance,
+           t.teamleaveid::int AS teamleaveid,
+           t.teamleaveallowanceid::int AS teamleaveallowanceid,
+           NULL::varchar AS leavetypename,
+           NULL::varchar AS teammemberuserdisplayname,
+           NULL::int AS trafficlightid,
+           NULL::int AS totalleavetodateallowance,
+           NULL::int AS workingdaycount,
+           NULL::varchar AS warningtext,
+           NULL::varchar AS teamleavetext
+    FROM teamleaveallowance t
+    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
+      AND (p_teamleaveid IS NULL OR t.teamleaveid = p_teamleaveid)
+    ORDER BY t.teamleaveallowanceid
+$$;
+
+-- usp_GetTeamLeaveBlackout (get-entity)
+CREATE FUNCTION usp_getteamleaveblackout(
+    p_teamleaveblackoutid int DEFAULT NULL,
+    p_filterfromdate date DEFAULT NULL,
+    p_filterleaveyear int DEFAULT NULL,
+    p_filtertodate date DEFAULT NULL)
+RETURNS TABLE (fromdate date, teamleaveblackoutid int, todate date, filterfromdate date, filterleaveyear int, filtertodate date)
+LANGUAGE sql STABLE AS $$
+    SELECT t.fromdate::date AS fromdate,
+           t.teamleaveblackoutid::int AS teamleaveblackoutid,
+           t.todate::date AS todate,
+           NULL::date AS filterfromdate,
+           NULL::int AS filterleaveyear,
+           NULL::date AS filtertodate
+    FROM teamleaveblackout t
+    WHERE (p_teamleaveblackoutid IS NULL OR t.teamleaveblackoutid = p_teamleaveblackoutid)
+    ORDER BY t.teamleaveblackoutid
+$$;
+
+-- usp_GetTeamRole (get-entity)
+CREATE FUNCTION usp_getteamrole(
+    p_teamroleid int DEFAULT NULL,
+    p_hasrolekpi boolean DEFAULT NULL,
+    p_hasqualityrating boolean DEFAULT NULL)
+RETURNS TABLE (teamroleid int, teamrolename varchar, hasrolekpi boolean, hasqualityrating boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.teamroleid::int AS teamroleid,
+           t.teamrolename::varchar AS teamrolename,
+           COALESCE(t.hasrolekpi, false) AS hasrolekpi,
+           COALESCE(t.hasqualityrating, false) AS hasqualityrating
+    FROM teamrole t
+    WHERE (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
+    ORDER BY t.teamroleid
+$$;
+
+-- usp_GetTimesheet (get-entity)
+CREATE FUNCTION usp_gettimesheet(
+    p_timesheetid int DEFAULT NULL)
+RETURNS TABLE (costcentreid int, projectid int, teammemberuid int, timesheetdate date, timesheethours numeric, timesheetid int, timesheettypeid int, timesheetsubtypeid int, clientid int, isinternal boolean, isproject boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.costcentreid::int AS costcentreid,
+           t.projectid::int AS projectid,
+           t.teammemberuid::int AS teammemberuid,
+           t.timesheetdate::date AS timesheetdate,
+           t.timesheethours::numeric AS timesheethours,
+           t.timesheetid::int AS timesheetid,
+           t.timesheettypeid::int AS timesheettypeid,
+           t.timesheetsubtypeid::int AS timesheetsubtypeid,
+           t.clientid::int AS clientid,
+           COALESCE(t.isinternal, false) AS isinternal,
+           COALESCE(t.isproject, false) AS isproject
+    FROM timesheet t
+    WHERE (p_timesheetid IS NULL OR t.timesheetid = p_timesheetid)
+    ORDER BY t.timesheetid
+$$;
+
+-- usp_GetTimesheet_List (get-list)
+CREATE FUNCTION usp_gettimesheet_list(
+    p_locationid int DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL,
+    p_costcentreid int DEFAULT NULL,
+    p_projectid int DEFAULT NULL,
+    p_timesheettypeid int DEFAULT NULL,
+    p_timesheetyear int DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL,
+    p_officeid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_timesheetsubtypeid int DEFAULT NULL)
+RETURNS TABLE (locationid int, locationname varchar, teammemberuid int, teammemberuserdisplayname varchar, timesheetdate date, timesheethours numeric, timesheetid int, timesheettypename varchar, costcentreid int, projectid int, timesheettypeid int, timesheetyear int, timesheetitemname varchar, officeid int, isnotmissing boolean, trafficlightid int, clientid int, clientname varchar, costcentrename varchar, officename varchar, timesheetsubtypeid int, timesheetsubtypename varchar, localaddedtext varchar, locallastupdatedtext varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::int AS locationid,
+           NULL::varchar AS locationname,
+           t.teammemberuid::int AS teammemberuid,
+           NULL::varchar AS teammemberuserdisplayname,
+           t.timesheetdate::date AS timesheetdate,
+           t.timesheethours::numeric AS timesheethours,
+           t.timesheetid::int AS timesheetid,
+           j1.timesheettypename::varchar AS timesheettypename,
+           t.costcentreid::int AS costcentreid,
+           t.projectid::int AS projectid,
+           t.timesheettypeid::int AS timesheettypeid,
+           NULL::int AS timesheetyear,
+           NULL::varchar AS timesheetitemname,
+           j2.officeid::int AS officeid,
+           COALESCE(NULL, false) AS isnotmissing,
+           NULL::int AS trafficlightid,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           j3.costcentrename::varchar AS costcentrename,
+           NULL::varchar AS officename,
+           t.timesheetsubtypeid::int AS timesheetsubtypeid,
+           j4.timesheetsubtypename::varchar AS timesheetsubtypename,
+           NULL::varchar AS localaddedtext,
+           NULL::varchar AS locallastupdatedtext
+    FROM timesheet t
+    LEFT JOIN timesheettype j1 ON j1.timesheettypeid = t.timesheettypeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN costcentre j3 ON j3.costcentreid = t.costcentreid
+    LEFT JOIN timesheetsubtype j4 ON j4.timesheetsubtypeid = t.timesheetsubtypeid
+    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+      AND (p_costcentreid IS NULL OR t.costcentreid = p_costcentreid)
+      AND (p_projectid IS NULL OR t.projectid = p_projectid)
+      AND (p_timesheettypeid IS NULL OR t.timesheettypeid = p_timesheettypeid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_timesheetsubtypeid IS NULL OR t.timesheetsubtypeid = p_timesheetsubtypeid)
+    ORDER BY t.timesheetid
+$$;
+
+-- usp_GetWorkflowAction (get-entity)
+CREATE FUNCTION usp_getworkflowaction(
+    p_workflowstatusid int DEFAULT NULL,
+    p_workflowtypeid int DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_isnotuniversal boolean DEFAULT NULL)
+RETURNS TABLE (assigntoteamroleid int, assigntoteamrolename varchar, assigntoworkflowstatusid int, assigntoworkflowstatusname varchar, isactive boolean, isnotuniversal boolean, isreviewerqualityreq boolean, issignerqualityreq boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowstatusname varchar, workflowtypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
+           NULL::varchar AS assigntoteamrolename,
+           t.assigntoworkflowstatusid::int AS assigntoworkflowstatusid,
+           NULL::varchar AS assigntoworkflowstatusname,
+           COALESCE(t.isactive, false) AS isactive,
+           COALESCE(t.isnotuniversal, false) AS isnotuniversal,
+           COALESCE(t.isreviewerqualityreq, false) AS isreviewerqualityreq,
+           COALESCE(t.issignerqualityreq, false) AS issignerqualityreq,
+           t.workflowactionid::int AS workflowactionid,
+           t.workflowactionname::varchar AS workflowactionname,
+           t.workflowstatusid::int AS workflowstatusid,
+           j1.workflowstatusname::varchar AS workflowstatusname,
+           t.workflowtypeid::int AS workflowtypeid
+    FROM workflowaction t
+    LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
+    WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
+      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
+      AND (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_isnotuniversal IS NOT TRUE OR t.isnotuniversal)
+    ORDER BY t.workflowactionid
+$$;
+
+-- usp_GetWorkflowAction_SimpleList (get-list)
+CREATE FUNCTION usp_getworkflowaction_simplelist(
+    p_isactive boolean DEFAULT NULL,
+    p_workflowactionid int DEFAULT NULL,
+    p_workflowstatusid int DEFAULT NULL,
+    p_workflowtypeid int DEFAULT NULL)
+RETURNS TABLE (assigntoteamroleid int, assigntoworkflowstatusname varchar, isactive boolean, isnotcomplete boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowtypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
+           NULL::varchar AS assigntoworkflowstatusname,
+           COALESCE(t.isactive, false) AS isactive,
+           COALESCE(NULL, false) AS isnotcomplete,
+           t.workflowactionid::int AS workflowactionid,
+           t.workflowactionname::varchar AS workflowactionname,
+           t.workflowstatusid::int AS workflowstatusid,
+           t.workflowtypeid::int AS workflowtypeid
+    FROM workflowaction t
+    WHERE (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_workflowactionid IS NULL OR t.workflowactionid = p_workflowactionid)
+      AND (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
+      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
+    ORDER BY t.workflowactionid
+$$;
+
+-- usp_GetWorkflowStatus_SimpleList (get-list)
+CREATE FUNCTION usp_getworkflowstatus_simplelist(
+    p_workflowstatusid int DEFAULT NULL)
+RETURNS TABLE (workflowstatusid int, workflowstatusname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.workflowstatusid::int AS workflowstatusid,
+           t.workflowstatusname::varchar AS workflowstatusname
+    FROM workflowstatus t
+    WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
+    ORDER BY t.workflowstatusid
+$$;
+
+-- usp_SaveCCHClientExportLog (save)
+CREATE FUNCTION usp_savecchclientexportlog(
+    p_clientexportlogid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_clientref varchar DEFAULT NULL)
+RETURNS TABLE (clientexportlogid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_clientexportlogid IS NULL THEN
+        INSERT INTO cchclientexportlog (clientid, clientref, addedbyuid)
+        VALUES (p_clientid, p_clientref, NULL)
+        RETURNING cchclientexportlog.clientexportlogid INTO p_clientexportlogid;
+    ELSE
+        UPDATE cchclientexportlog SET clientid = p_clientid,
+            clientref = p_clientref,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchclientexportlog.clientexportlogid = p_clientexportlogid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHClient Export Log';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_clientexportlogid;
+END $$;
+
+-- usp_SaveCCHTaxReturnExportLog (save)
+CREATE FUNCTION usp_savecchtaxreturnexportlog(
+    p_taxreturnexportlogid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_cchreturnid varchar DEFAULT NULL)
+RETURNS TABLE (taxreturnexportlogid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnexportlogid IS NULL THEN
+        INSERT INTO cchtaxreturnexportlog (taxreturnid, cchreturnid, addedbyuid)
+        VALUES (p_taxreturnid, p_cchreturnid, NULL)
+        RETURNING cchtaxreturnexportlog.taxreturnexportlogid INTO p_taxreturnexportlogid;
+    ELSE
+        UPDATE cchtaxreturnexportlog SET taxreturnid = p_taxreturnid,
+            cchreturnid = p_cchreturnid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchtaxreturnexportlog.taxreturnexportlogid = p_taxreturnexportlogid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHTax Return Export Log';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnexportlogid;
+END $$;
+
+-- usp_SaveCCHTaxReturnField (save)
+CREATE FUNCTION usp_savecchtaxreturnfield(
+    p_fieldname varchar DEFAULT NULL,
+    p_taxreturnfieldid int DEFAULT NULL,
+    p_taxreturnworksheetsectionid int DEFAULT NULL)
+RETURNS TABLE (taxreturnfieldid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnfieldid IS NULL THEN
+        INSERT INTO cchtaxreturnfield (fieldname, taxreturnworksheetsectionid, addedbyuid)
+        VALUES (p_fieldname, p_taxreturnworksheetsectionid, NULL)
+        RETURNING cchtaxreturnfield.taxreturnfieldid INTO p_taxreturnfieldid;
+    ELSE
+        UPDATE cchtaxreturnfield SET fieldname = p_fieldname,
+            taxreturnworksheetsectionid = p_taxreturnworksheetsectionid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchtaxreturnfield.taxreturnfieldid = p_taxreturnfieldid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHTax Return Field';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnfieldid;
+END $$;
+
+-- usp_SaveCCHTaxReturnImport (save)
+CREATE FUNCTION usp_savecchtaxreturnimport(
+    p_entityid int DEFAULT NULL,
+    p_itemno int DEFAULT NULL,
+    p_taxreturnimportid int DEFAULT NULL,
+    p_value varchar DEFAULT NULL,
+    p_taxreturnimportlogid int DEFAULT NULL,
+    p_fieldname varchar DEFAULT NULL,
+    p_worksheetname varchar DEFAULT NULL,
+    p_worksheetsectionname varchar DEFAULT NULL,
+    p_gridname varchar DEFAULT NULL,
+    p_rowno int DEFAULT NULL,
+    p_worksheetsubsectionname varchar DEFAULT NULL,
+    p_pageno int DEFAULT NULL)
+RETURNS TABLE (taxreturnimportid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnimportid IS NULL THEN
+        INSERT INTO cchtaxreturnimport (entityid, itemno, value, taxreturnimportlogid, fieldname, worksheetname, worksheetsectionname, gridname, rowno, worksheetsubsectionname, pageno, addedbyuid)
+        VALUES (p_entityid, p_itemno, p_value, p_taxreturnimportlogid, p_fieldname, p_worksheetname, p_worksheetsectionname, p_gridname, p_rowno, p_worksheetsubsectionname, p_pageno, NULL)
+        RETURNING cchtaxreturnimport.taxreturnimportid INTO p_taxreturnimportid;
+    ELSE
+        UPDATE cchtaxreturnimport SET entityid = p_entityid,
+            itemno = p_itemno,
+            value = p_value,
+            taxreturnimportlogid = p_taxreturnimportlogid,
+            fieldname = p_fieldname,
+            worksheetname = p_worksheetname,
+            worksheetsectionname = p_worksheetsectionname,
+            gridname = p_gridname,
+            rowno = p_rowno,
+            worksheetsubsectionname = p_worksheetsubsectionname,
+            pageno = p_pageno,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchtaxreturnimport.taxreturnimportid = p_taxreturnimportid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHTax Return Import';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnimportid;
+END $$;
+
+-- usp_SaveCCHTaxReturnImportLog (save)
+CREATE FUNCTION usp_savecchtaxreturnimportlog(
+    p_taxreturnimportlogid int DEFAULT NULL,
+    p_cchreturnid varchar DEFAULT NULL,
+    p_clientref varchar DEFAULT NULL,
+    p_taxyear int DEFAULT NULL)
+RETURNS TABLE (taxreturnimportlogid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnimportlogid IS NULL THEN
+        INSERT INTO cchtaxreturnimportlog (cchreturnid, clientref, taxyear, addedbyuid)
+        VALUES (p_cchreturnid, p_clientref, p_taxyear, NULL)
+        RETURNING cchtaxreturnimportlog.taxreturnimportlogid INTO p_taxreturnimportlogid;
+    ELSE
+        UPDATE cchtaxreturnimportlog SET cchreturnid = p_cchreturnid,
+            clientref = p_clientref,
+            taxyear = p_taxyear,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchtaxreturnimportlog.taxreturnimportlogid = p_taxreturnimportlogid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHTax Return Import Log';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnimportlogid;
+END $$;
+
+-- usp_SaveCCHTaxReturnWorksheetSection (save)
+CREATE FUNCTION usp_savecchtaxreturnworksheetsection(
+    p_fragmentid int DEFAULT NULL,
+    p_taxreturnworksheetsectionid int DEFAULT NULL,
+    p_worksheetsectionname varchar DEFAULT NULL,
+    p_sortorder int DEFAULT NULL,
+    p_gridname varchar DEFAULT NULL,
+    p_worksheetsubsectionname varchar DEFAULT NULL)
+RETURNS TABLE (taxreturnworksheetsectionid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnworksheetsectionid IS NULL THEN
+        INSERT INTO cchtaxreturnworksheetsection (fragmentid, worksheetsectionname, sortorder, gridname, worksheetsubsectionname, addedbyuid)
+        VALUES (p_fragmentid, p_worksheetsectionname, p_sortorder, p_gridname, p_worksheetsubsectionname, NULL)
+        RETURNING cchtaxreturnworksheetsection.taxreturnworksheetsectionid INTO p_taxreturnworksheetsectionid;
+    ELSE
+        UPDATE cchtaxreturnworksheetsection SET fragmentid = p_fragmentid,
+            worksheetsectionname = p_worksheetsectionname,
+            sortorder = p_sortorder,
+            gridname = p_gridname,
+            worksheetsubsectionname = p_worksheetsubsectionname,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE cchtaxreturnworksheetsection.taxreturnworksheetsectionid = p_taxreturnworksheetsectionid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'CCHTax Return Worksheet Section';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnworksheetsectionid;
+END $$;
+
+-- usp_SaveCurrencySeries (save)
+CREATE FUNCTION usp_savecurrencyseries(
+    p_currencyid int DEFAULT NULL,
+    p_currencyseriesid int DEFAULT NULL,
+    p_currencyseriesname varchar DEFAULT NULL,
+    p_exchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (currencyseriesid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_currencyseriesid IS NULL THEN
+        INSERT INTO currencyseries (currencyid, currencyseriesname, exchangeratesourceid, addedbyuid)
+        VALUES (p_currencyid, p_currencyseriesname, p_exchangeratesourceid, NULL)
+        RETURNING currencyseries.currencyseriesid INTO p_currencyseriesid;
+    ELSE
+        UPDATE currencyseries SET currencyid = p_currencyid,
+            currencyseriesname = p_currencyseriesname,
+            exchangeratesourceid = p_exchangeratesourceid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE currencyseries.currencyseriesid = p_currencyseriesid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Currency Series';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_currencyseriesid;
+END $$;
+
+-- usp_SaveEngagementLetter (save)
+CREATE FUNCTION usp_saveengagementletter(
+    p_currencyid int DEFAULT NULL,
+    p_engagementletterid int DEFAULT NULL)
+RETURNS TABLE (engagementletterid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_engagementletterid IS NULL THEN
+        INSERT INTO engagementletter (currencyid, addedbyuid)
+        VALUES (p_currencyid, NULL)
+        RETURNING engagementletter.engagementletterid INTO p_engagementletterid;
+    ELSE
+        UPDATE engagementletter SET currencyid = p_currencyid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE engagementletter.engagementletterid = p_engagementletterid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Engagement Letter';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_engagementletterid;
+END $$;
+
+-- usp_SaveExchangeRate (save)
+CREATE FUNCTION usp_saveexchangerate(
+    p_calendaryear int DEFAULT NULL,
+    p_currencyid int DEFAULT NULL,
+    p_exchangerate numeric DEFAULT NULL,
+    p_exchangerateid int DEFAULT NULL,
+    p_treasuryexchangerate numeric DEFAULT NULL,
+    p_exchangeratesourceid int DEFAULT NULL,
+    p_treasuryexchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (exchangerateid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_exchangerateid IS NULL THEN
+        INSERT INTO exchangerate (calendaryear, currencyid, exchangerate, treasuryexchangerate, exchangeratesourceid, treasuryexchangeratesourceid, addedbyuid)
+        VALUES (p_calendaryear, p_currencyid, p_exchangerate, p_treasuryexchangerate, p_exchangeratesourceid, p_treasuryexchangeratesourceid, NULL)
+        RETURNING exchangerate.exchangerateid INTO p_exchangerateid;
+    ELSE
+        UPDATE exchangerate SET calendaryear = p_calendaryear,
+            currencyid = p_currencyid,
+            exchangerate = p_exchangerate,
+            treasuryexchangerate = p_treasuryexchangerate,
+            exchangeratesourceid = p_exchangeratesourceid,
+            treasuryexchangeratesourceid = p_treasuryexchangeratesourceid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE exchangerate.exchangerateid = p_exchangerateid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Exchange Rate';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_exchangerateid;
+END $$;
+
+-- usp_SaveExchangeRateDate (save)
+CREATE FUNCTION usp_saveexchangeratedate(
+    p_currencyid int DEFAULT NULL,
+    p_exchangerate numeric DEFAULT NULL,
+    p_exchangeratedate date DEFAULT NULL,
+    p_exchangeratedateid int DEFAULT NULL,
+    p_exchangeratesourceid int DEFAULT NULL)
+RETURNS TABLE (exchangeratedateid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_exchangeratedateid IS NULL THEN
+        INSERT INTO exchangeratedate (currencyid, exchangerate, exchangeratedate, exchangeratesourceid, addedbyuid)
+        VALUES (p_currencyid, p_exchangerate, p_exchangeratedate, p_exchangeratesourceid, NULL)
+        RETURNING exchangeratedate.exchangeratedateid INTO p_exchangeratedateid;
+    ELSE
+        UPDATE exchangeratedate SET currencyid = p_currencyid,
+            exchangerate = p_exchangerate,
+            exchangeratedate = p_exchangeratedate,
+            exchangeratesourceid = p_exchangeratesourceid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE exchangeratedate.exchangeratedateid = p_exchangeratedateid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Exchange Rate Date';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_exchangeratedateid;
+END $$;
+
+-- usp_SaveExchangeRateSource (save)
+CREATE FUNCTION usp_saveexchangeratesource(
+    p_exchangeratesourceid int DEFAULT NULL,
+    p_exchangeratesourcename varchar DEFAULT NULL,
+    p_isfileimport boolean DEFAULT NULL)
+RETURNS TABLE (exchangeratesourceid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_exchangeratesourceid IS NULL THEN
+        INSERT INTO exchangeratesource (exchangeratesourcename, isfileimport, addedbyuid)
+        VALUES (p_exchangeratesourcename, p_isfileimport, NULL)
+        RETURNING exchangeratesource.exchangeratesourceid INTO p_exchangeratesourceid;
+    ELSE
+        UPDATE exchangeratesource SET exchangeratesourcename = p_exchangeratesourcename,
+            isfileimport = p_isfileimport,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE exchangeratesource.exchangeratesourceid = p_exchangeratesourceid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Exchange Rate Source';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_exchangeratesourceid;
+END $$;
+
+-- usp_SaveJobTitle (save)
+CREATE FUNCTION usp_savejobtitle(
+    p_isactive boolean DEFAULT NULL,
+    p_jobtitleid int DEFAULT NULL,
+    p_jobtitlename varchar DEFAULT NULL,
+    p_jobtitlegroupid int DEFAULT NULL,
+    p_targetefficiencyhours int DEFAULT NULL)
+RETURNS TABLE (jobtitleid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_jobtitleid IS NULL THEN
+        INSERT INTO jobtitle (isactive, jobtitlename, jobtitlegroupid, targetefficiencyhours, addedbyuid)
+        VALUES (p_isactive, p_jobtitlename, p_jobtitlegroupid, p_targetefficiencyhours, NULL)
+        RETURNING jobtitle.jobtitleid INTO p_jobtitleid;
+    ELSE
+        UPDATE jobtitle SET isactive = p_isactive,
+            jobtitlename = p_jobtitlename,
+            jobtitlegroupid = p_jobtitlegroupid,
+            targetefficiencyhours = p_targetefficiencyhours,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE jobtitle.jobtitleid = p_jobtitleid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Job Title';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_jobtitleid;
+END $$;
+
+-- usp_SaveJobTitleGroup (save)
+CREATE FUNCTION usp_savejobtitlegroup(
+    p_jobtitlegroupid int DEFAULT NULL,
+    p_jobtitlegroupname varchar DEFAULT NULL)
+RETURNS TABLE (jobtitlegroupid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_jobtitlegroupid IS NULL THEN
+        INSERT INTO jobtitlegroup (jobtitlegroupname, addedbyuid)
+        VALUES (p_jobtitlegroupname, NULL)
+        RETURNING jobtitlegroup.jobtitlegroupid INTO p_jobtitlegroupid;
+    ELSE
+        UPDATE jobtitlegroup SET jobtitlegroupname = p_jobtitlegroupname,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE jobtitlegroup.jobtitlegroupid = p_jobtitlegroupid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Job Title Group';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_jobtitlegroupid;
+END $$;
+
+-- usp_SaveLocation (save)
+CREATE FUNCTION usp_savelocation(
+    p_locationid int DEFAULT NULL,
+    p_locationname varchar DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_defaultleaveallowance int DEFAULT NULL,
+    p_defaultsickleaveallowance int DEFAULT NULL,
+    p_defaultworkpatternid int DEFAULT NULL,
+    p_timezoneid int DEFAULT NULL)
+RETURNS TABLE (locationid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_locationid IS NULL THEN
+        INSERT INTO location (locationname, isactive, defaultleaveallowance, defaultsickleaveallowance, defaultworkpatternid, timezoneid)
+        VALUES (p_locationname, p_isactive, p_defaultleaveallowance, p_defaultsickleaveallowance, p_defaultworkpatternid, p_timezoneid)
+        RETURNING location.locationid INTO p_locationid;
+    ELSE
+        UPDATE location SET locationname = p_locationname,
+            isactive = p_isactive,
+            defaultleaveallowance = p_defaultleaveallowance,
+            defaultsickleaveallowance = p_defaultsickleaveallowance,
+            defaultworkpatternid = p_defaultworkpatternid,
+            timezoneid = p_timezoneid
+        WHERE location.locationid = p_locationid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Location';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_locationid;
+END $$;
+
+-- usp_SaveOffice (save)
+CREATE FUNCTION usp_saveoffice(
+    p_emailsignature varchar DEFAULT NULL,
+    p_engagementletteracceptancetext varchar DEFAULT NULL,
+    p_engagementletteracceptanceurl varchar DEFAULT NULL,
+    p_engagementletterinformationtext varchar DEFAULT NULL,
+    p_engagementletterinformationurl varchar DEFAULT NULL,
+    p_engagementlettertermstext varchar DEFAULT NULL,
+    p_engagementlettertermsurl varchar DEFAULT NULL,
+    p_officeid int DEFAULT NULL,
+    p_phoneno varchar DEFAULT NULL,
+    p_currencyid int DEFAULT NULL,
+    p_emailremoteserverid int DEFAULT NULL,
+    p_engagementlettertermsinfotext varchar DEFAULT NULL,
+    p_engagementlettertermsemailtext varchar DEFAULT NULL)
+RETURNS TABLE (officeid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_officeid IS NULL THEN
+        INSERT INTO office (emailsignature, engagementletteracceptancetext, engagementletteracceptanceurl, engagementletterinformationtext, engagementletterinformationurl, engagementlettertermstext, engagementlettertermsurl, phoneno, currencyid, emailremoteserverid, engagementlettertermsinfotext, engagementlettertermsemailtext, addedbyuid)
+        VALUES (p_emailsignature, p_engagementletteracceptancetext, p_engagementletteracceptanceurl, p_engagementletterinformationtext, p_engagementletterinformationurl, p_engagementlettertermstext, p_engagementlettertermsurl, p_phoneno, p_currencyid, p_emailremoteserverid, p_engagementlettertermsinfotext, p_engagementlettertermsemailtext, NULL)
+        RETURNING office.officeid INTO p_officeid;
+    ELSE
+        UPDATE office SET emailsignature = p_emailsignature,
+            engagementletteracceptancetext = p_engagementletteracceptancetext,
+            engagementletteracceptanceurl = p_engagementletteracceptanceurl,
+            engagementletterinformationtext = p_engagementletterinformationtext,
+            engagementletterinformationurl = p_engagementletterinformationurl,
+            engagementlettertermstext = p_engagementlettertermstext,
+            engagementlettertermsurl = p_engagementlettertermsurl,
+            phoneno = p_phoneno,
+            currencyid = p_currencyid,
+            emailremoteserverid = p_emailremoteserverid,
+            engagementlettertermsinfotext = p_engagementlettertermsinfotext,
+            engagementlettertermsemailtext = p_engagementlettertermsemailtext,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE office.officeid = p_officeid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Office';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_officeid;
+END $$;
+
+-- usp_SaveProject (save)
+CREATE FUNCTION usp_saveproject(
+    p_cchformid int DEFAULT NULL,
+    p_filingmethodid int DEFAULT NULL,
+    p_formqty int DEFAULT NULL,
+    p_parentprojectid int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projectid int DEFAULT NULL,
+    p_projectname varchar DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_taxyearfrom int DEFAULT NULL,
+    p_taxyearto int DEFAULT NULL,
+    p_projectcomplexitynotes varchar DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_isurgent boolean DEFAULT NULL,
+    p_notes varchar DEFAULT NULL,
+    p_legacyprojectid int DEFAULT NULL)
+RETURNS TABLE (projectid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectid IS NULL THEN
+        INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid, addedbyuid)
+        VALUES (p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, p_isurgent, p_notes, p_legacyprojectid, NULL)
+        RETURNING project.projectid INTO p_projectid;
+    ELSE
+        UPDATE project SET cchformid = p_cchformid,
+            filingmethodid = p_filingmethodid,
+            formqty = p_formqty,
+            parentprojectid = p_parentprojectid,
+            projectcomplexityid = p_projectcomplexityid,
+            projectname = p_projectname,
+            projecttypeid = p_projecttypeid,
+            taxyearfrom = p_taxyearfrom,
+            taxyearto = p_taxyearto,
+            projectcomplexitynotes = p_projectcomplexitynotes,
+            clientid = p_clientid,
+            isurgent = p_isurgent,
+            notes = p_notes,
+            legacyprojectid = p_legacyprojectid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE project.projectid = p_projectid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectid;
+END $$;
+
+-- usp_SaveProject_AssignedToUID (save-variant)
+CREATE FUNCTION usp_saveproject_assignedtouid(
+    p_assignedtouid int DEFAULT NULL,
+    p_projectid int DEFAULT NULL)
+RETURNS TABLE (projectid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectid IS NULL THEN
+        INSERT INTO project (assignedtouid, addedbyuid)
+        VALUES (p_assignedtouid, NULL)
+        RETURNING project.projectid INTO p_projectid;
+    ELSE
+        UPDATE project SET assignedtouid = p_assignedtouid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE project.projectid = p_projectid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectid;
+END $$;
+
+-- usp_SaveProjectAction (save)
+CREATE FUNCTION usp_saveprojectaction(
+    p_projectactionid int DEFAULT NULL,
+    p_projectid int DEFAULT NULL,
+    p_workflowactionid int DEFAULT NULL,
+    p_assigntouid int DEFAULT NULL,
+    p_isoverrideaddedby boolean DEFAULT NULL,
+    p_overrideaddedbyuid int DEFAULT NULL,
+    p_overrideaddeddatetime timestamp DEFAULT NULL)
+RETURNS TABLE (projectactionid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectactionid IS NULL THEN
+        INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime, addedbyuid)
+        VALUES (p_projectid, p_workflowactionid, p_assigntouid, p_isoverrideaddedby, p_overrideaddedbyuid, p_overrideaddeddatetime, NULL)
+        RETURNING projectaction.projectactionid INTO p_projectactionid;
+    ELSE
+        UPDATE projectaction SET projectid = p_projectid,
+            workflowactionid = p_workflowactionid,
+            assigntouid = p_assigntouid,
+            isoverrideaddedby = p_isoverrideaddedby,
+            overrideaddedbyuid = p_overrideaddedbyuid,
+            overrideaddeddatetime = p_overrideaddeddatetime,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projectaction.projectactionid = p_projectactionid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Action';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectactionid;
+END $$;
+
+-- usp_SaveProjectComplexityValue (save)
+CREATE FUNCTION usp_saveprojectcomplexityvalue(
+    p_maxvalue int DEFAULT NULL,
+    p_minvalue int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projectcomplexitytypeid int DEFAULT NULL,
+    p_projectcomplexityvalueid int DEFAULT NULL)
+RETURNS TABLE (projectcomplexityvalueid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectcomplexityvalueid IS NULL THEN
+        INSERT INTO projectcomplexityvalue (maxvalue, minvalue, projectcomplexityid, projectcomplexitytypeid, addedbyuid)
+        VALUES (p_maxvalue, p_minvalue, p_projectcomplexityid, p_projectcomplexitytypeid, NULL)
+        RETURNING projectcomplexityvalue.projectcomplexityvalueid INTO p_projectcomplexityvalueid;
+    ELSE
+        UPDATE projectcomplexityvalue SET maxvalue = p_maxvalue,
+            minvalue = p_minvalue,
+            projectcomplexityid = p_projectcomplexityid,
+            projectcomplexitytypeid = p_projectcomplexitytypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projectcomplexityvalue.projectcomplexityvalueid = p_projectcomplexityvalueid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Complexity Value';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectcomplexityvalueid;
+END $$;
+
+-- usp_SaveProjectPrice (save)
+CREATE FUNCTION usp_saveprojectprice(
+    p_calendaryear int DEFAULT NULL,
+    p_currencyid int DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projectpriceid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_standardprice numeric DEFAULT NULL)
+RETURNS TABLE (projectpriceid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectpriceid IS NULL THEN
+        INSERT INTO projectprice (calendaryear, currencyid, projectcomplexityid, projecttypeid, standardprice, addedbyuid)
+        VALUES (p_calendaryear, p_currencyid, p_projectcomplexityid, p_projecttypeid, p_standardprice, NULL)
+        RETURNING projectprice.projectpriceid INTO p_projectpriceid;
+    ELSE
+        UPDATE projectprice SET calendaryear = p_calendaryear,
+            currencyid = p_currencyid,
+            projectcomplexityid = p_projectcomplexityid,
+            projecttypeid = p_projecttypeid,
+            standardprice = p_standardprice,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projectprice.projectpriceid = p_projectpriceid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Price';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectpriceid;
+END $$;
+
+-- usp_SaveProjectQuality (save)
+CREATE FUNCTION usp_saveprojectquality(
+    p_assessmentnotes varchar DEFAULT NULL,
+    p_commsqualityratingid int DEFAULT NULL,
+    p_paperqualityratingid int DEFAULT NULL,
+    p_projectqualityid int DEFAULT NULL,
+    p_workqualityratingid int DEFAULT NULL)
+RETURNS TABLE (projectqualityid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projectqualityid IS NULL THEN
+        INSERT INTO projectquality (assessmentnotes, commsqualityratingid, paperqualityratingid, workqualityratingid, addedbyuid)
+        VALUES (p_assessmentnotes, p_commsqualityratingid, p_paperqualityratingid, p_workqualityratingid, NULL)
+        RETURNING projectquality.projectqualityid INTO p_projectqualityid;
+    ELSE
+        UPDATE projectquality SET assessmentnotes = p_assessmentnotes,
+            commsqualityratingid = p_commsqualityratingid,
+            paperqualityratingid = p_paperqualityratingid,
+            workqualityratingid = p_workqualityratingid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projectquality.projectqualityid = p_projectqualityid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Quality';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projectqualityid;
+END $$;
+
+-- usp_SaveProjectType (save)
+CREATE FUNCTION usp_saveprojecttype(
+    p_defaultdueday int DEFAULT NULL,
+    p_defaultduemonthid int DEFAULT NULL,
+    p_defaultfilingmethodid int DEFAULT NULL,
+    p_hasparentproject boolean DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_ismultiyear boolean DEFAULT NULL,
+    p_projecttypecode varchar DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_projecttypename varchar DEFAULT NULL,
+    p_taxauthorityid int DEFAULT NULL,
+    p_defaultdueyearoffset int DEFAULT NULL)
+RETURNS TABLE (projecttypeid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projecttypeid IS NULL THEN
+        INSERT INTO projecttype (defaultdueday, defaultduemonthid, defaultfilingmethodid, hasparentproject, isactive, ismultiyear, projecttypecode, projecttypename, taxauthorityid, defaultdueyearoffset, addedbyuid)
+        VALUES (p_defaultdueday, p_defaultduemonthid, p_defaultfilingmethodid, p_hasparentproject, p_isactive, p_ismultiyear, p_projecttypecode, p_projecttypename, p_taxauthorityid, p_defaultdueyearoffset, NULL)
+        RETURNING projecttype.projecttypeid INTO p_projecttypeid;
+    ELSE
+        UPDATE projecttype SET defaultdueday = p_defaultdueday,
+            defaultduemonthid = p_defaultduemonthid,
+            defaultfilingmethodid = p_defaultfilingmethodid,
+            hasparentproject = p_hasparentproject,
+            isactive = p_isactive,
+            ismultiyear = p_ismultiyear,
+            projecttypecode = p_projecttypecode,
+            projecttypename = p_projecttypename,
+            taxauthorityid = p_taxauthorityid,
+            defaultdueyearoffset = p_defaultdueyearoffset,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projecttype.projecttypeid = p_projecttypeid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Type';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projecttypeid;
+END $$;
+
+-- usp_SaveProjectTypeExtensionType (save)
+CREATE FUNCTION usp_saveprojecttypeextensiontype(
+    p_extensiontypeid int DEFAULT NULL,
+    p_projecttypeextensiontypeid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL)
+RETURNS TABLE (projecttypeextensiontypeid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_projecttypeextensiontypeid IS NULL THEN
+        INSERT INTO projecttypeextensiontype (extensiontypeid, projecttypeid, addedbyuid)
+        VALUES (p_extensiontypeid, p_projecttypeid, NULL)
+        RETURNING projecttypeextensiontype.projecttypeextensiontypeid INTO p_projecttypeextensiontypeid;
+    ELSE
+        UPDATE projecttypeextensiontype SET extensiontypeid = p_extensiontypeid,
+            projecttypeid = p_projecttypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE projecttypeextensiontype.projecttypeextensiontypeid = p_projecttypeextensiontypeid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Type Extension Type';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_projecttypeextensiontypeid;
+END $$;
+
+-- usp_SaveQualityDesc (save)
+CREATE FUNCTION usp_savequalitydesc(
+    p_qualitydescid int DEFAULT NULL,
+    p_teamroleid int DEFAULT NULL,
+    p_jobtitlegroupid int DEFAULT NULL,
+    p_commsqualitydesc varchar DEFAULT NULL,
+    p_paperqualitydesc varchar DEFAULT NULL,
+    p_workqualitydesc varchar DEFAULT NULL)
+RETURNS TABLE (qualitydescid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_qualitydescid IS NULL THEN
+        INSERT INTO qualitydesc (teamroleid, jobtitlegroupid, commsqualitydesc, paperqualitydesc, workqualitydesc, addedbyuid)
+        VALUES (p_teamroleid, p_jobtitlegroupid, p_commsqualitydesc, p_paperqualitydesc, p_workqualitydesc, NULL)
+        RETURNING qualitydesc.qualitydescid INTO p_qualitydescid;
+    ELSE
+        UPDATE qualitydesc SET teamroleid = p_teamroleid,
+            jobtitlegroupid = p_jobtitlegroupid,
+            commsqualitydesc = p_commsqualitydesc,
+            paperqualitydesc = p_paperqualitydesc,
+            workqualitydesc = p_workqualitydesc,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE qualitydesc.qualitydescid = p_qualitydescid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Quality Desc';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_qualitydescid;
+END $$;
+
+-- usp_SaveServiceLine (save)
+CREATE FUNCTION usp_saveserviceline(
+    p_inhousekpidays int DEFAULT NULL,
+    p_servicelineid int DEFAULT NULL)
+RETURNS TABLE (servicelineid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_servicelineid IS NULL THEN
+        INSERT INTO serviceline (inhousekpidays, addedbyuid)
+        VALUES (p_inhousekpidays, NULL)
+        RETURNING serviceline.servicelineid INTO p_servicelineid;
+    ELSE
+        UPDATE serviceline SET inhousekpidays = p_inhousekpidays,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE serviceline.servicelineid = p_servicelineid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Service Line';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_servicelineid;
+END $$;
+
+-- usp_SaveServiceLineRole (save)
+CREATE FUNCTION usp_saveservicelinerole(
+    p_rolekpidays int DEFAULT NULL,
+    p_servicelineroleid int DEFAULT NULL)
+RETURNS TABLE (servicelineroleid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_servicelineroleid IS NULL THEN
+        INSERT INTO servicelinerole (rolekpidays, addedbyuid)
+        VALUES (p_rolekpidays, NULL)
+        RETURNING servicelinerole.servicelineroleid INTO p_servicelineroleid;
+    ELSE
+        UPDATE servicelinerole SET rolekpidays = p_rolekpidays,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE servicelinerole.servicelineroleid = p_servicelineroleid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Service Line Role';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_servicelineroleid;
+END $$;
+
+-- usp_SaveTeamHoliday (save)
+CREATE FUNCTION usp_saveteamholiday(
+    p_holidaydate date DEFAULT NULL,
+    p_holidayname varchar DEFAULT NULL,
+    p_locationid int DEFAULT NULL,
+    p_teamholidayid int DEFAULT NULL)
+RETURNS TABLE (teamholidayid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_teamholidayid IS NULL THEN
+        INSERT INTO teamholiday (holidaydate, holidayname, locationid, addedbyuid)
+        VALUES (p_holidaydate, p_holidayname, p_locationid, NULL)
+        RETURNING teamholiday.teamholidayid INTO p_teamholidayid;
+    ELSE
+        UPDATE teamholiday SET holidaydate = p_holidaydate,
+            holidayname = p_holidayname,
+            locationid = p_locationid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE teamholiday.teamholidayid = p_teamholidayid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Team Holiday';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_teamholidayid;
+END $$;
+
+-- usp_SaveTeamLeave (save)
+CREATE FUNCTION usp_saveteamleave(
+    p_fromdate date DEFAULT NULL,
+    p_leavetypeid int DEFAULT NULL,
+    p_requestdate date DEFAULT NULL,
+    p_teamleaveid int DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL,
+    p_todate date DEFAULT NULL,
+    p_leaveyear int DEFAULT NULL,
+    p_teamholidayid int DEFAULT NULL,
+    p_noofhours numeric DEFAULT NULL)
+RETURNS TABLE (teamleaveid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_teamleaveid IS NULL THEN
+        INSERT INTO teamleave (fromdate, leavetypeid, requestdate, teammemberuid, todate, leaveyear, teamholidayid, noofhours, addedbyuid)
+        VALUES (p_fromdate, p_leavetypeid, p_requestdate, p_teammemberuid, p_todate, p_leaveyear, p_teamholidayid, p_noofhours, NULL)
+        RETURNING teamleave.teamleaveid INTO p_teamleaveid;
+    ELSE
+        UPDATE teamleave SET fromdate = p_fromdate,
+            leavetypeid = p_leavetypeid,
+            requestdate = p_requestdate,
+            teammemberuid = p_teammemberuid,
+            todate = p_todate,
+            leaveyear = p_leaveyear,
+            teamholidayid = p_teamholidayid,
+            noofhours = p_noofhours,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE teamleave.teamleaveid = p_teamleaveid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Team Leave';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_teamleaveid;
+END $$;
+
+-- usp_SaveTeamLeaveAllowance (save)
+CREATE FUNCTION usp_saveteamleaveallowance(
+    p_leaveallowance int DEFAULT NULL,
+    p_sickleaveallowance int DEFAULT NULL,
+    p_teamleaveallowanceid int DEFAULT NULL)
+RETURNS TABLE (teamleaveallowanceid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_teamleaveallowanceid IS NULL THEN
+        INSERT INTO teamleaveallowance (leaveallowance, sickleaveallowance, addedbyuid)
+        VALUES (p_leaveallowance, p_sickleaveallowance, NULL)
+        RETURNING teamleaveallowance.teamleaveallowanceid INTO p_teamleaveallowanceid;
+    ELSE
+        UPDATE teamleaveallowance SET leaveallowance = p_leaveallowance,
+            sickleaveallowance = p_sickleaveallowance,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE teamleaveallowance.teamleaveallowanceid = p_teamleaveallowanceid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Team Leave Allowance';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_teamleaveallowanceid;
+END $$;
+
+-- usp_SaveTeamLeaveBlackout (save)
+CREATE FUNCTION usp_saveteamleaveblackout(
+    p_fromdate date DEFAULT NULL,
+    p_teamleaveblackoutid int DEFAULT NULL,
+    p_todate date DEFAULT NULL)
+RETURNS TABLE (teamleaveblackoutid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_teamleaveblackoutid IS NULL THEN
+        INSERT INTO teamleaveblackout (fromdate, todate, addedbyuid)
+        VALUES (p_fromdate, p_todate, NULL)
+        RETURNING teamleaveblackout.teamleaveblackoutid INTO p_teamleaveblackoutid;
+    ELSE
+        UPDATE teamleaveblackout SET fromdate = p_fromdate,
+            todate = p_todate,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE teamleaveblackout.teamleaveblackoutid = p_teamleaveblackoutid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Team Leave Blackout';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_teamleaveblackoutid;
+END $$;
+
+-- usp_SaveTimesheet (save)
+CREATE FUNCTION usp_savetimesheet(
+    p_costcentreid int DEFAULT NULL,
+    p_projectid int DEFAULT NULL,
+    p_teammemberuid int DEFAULT NULL,
+    p_timesheetdate date DEFAULT NULL,
+    p_timesheethours numeric DEFAULT NULL,
+    p_timesheetid int DEFAULT NULL,
+    p_timesheettypeid int DEFAULT NULL,
+    p_timesheetsubtypeid int DEFAULT NULL)
+RETURNS TABLE (timesheetid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_timesheetid IS NULL THEN
+        INSERT INTO timesheet (costcentreid, projectid, teammemberuid, timesheetdate, timesheethours, timesheettypeid, timesheetsubtypeid, addedbyuid)
+        VALUES (p_costcentreid, p_projectid, p_teammemberuid, p_timesheetdate, p_timesheethours, p_timesheettypeid, p_timesheetsubtypeid, NULL)
+        RETURNING timesheet.timesheetid INTO p_timesheetid;
+    ELSE
+        UPDATE timesheet SET costcentreid = p_costcentreid,
+            projectid = p_projectid,
+            teammemberuid = p_teammemberuid,
+            timesheetdate = p_timesheetdate,
+            timesheethours = p_timesheethours,
+            timesheettypeid = p_timesheettypeid,
+            timesheetsubtypeid = p_timesheetsubtypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE timesheet.timesheetid = p_timesheetid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Timesheet';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_timesheetid;
+END $$;
+
+-- usp_SaveWorkflowAction (save)
+CREATE FUNCTION usp_saveworkflowaction(
+    p_workflowactionid int DEFAULT NULL,
+    p_workflowactionname varchar DEFAULT NULL,
+    p_workflowstatusid int DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_assigntoteamroleid int DEFAULT NULL,
+    p_assigntoworkflowstatusid int DEFAULT NULL,
+    p_workflowtypeid int DEFAULT NULL,
+    p_isreviewerqualityreq boolean DEFAULT NULL,
+    p_issignerqualityreq boolean DEFAULT NULL)
+RETURNS TABLE (workflowactionid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_workflowactionid IS NULL THEN
+        INSERT INTO workflowaction (workflowactionname, workflowstatusid, isactive, assigntoteamroleid, assigntoworkflowstatusid, workflowtypeid, isreviewerqualityreq, issignerqualityreq, addedbyuid)
+        VALUES (p_workflowactionname, p_workflowstatusid, p_isactive, p_assigntoteamroleid, p_assigntoworkflowstatusid, p_workflowtypeid, p_isreviewerqualityreq, p_issignerqualityreq, NULL)
+        RETURNING workflowaction.workflowactionid INTO p_workflowactionid;
+    ELSE
+        UPDATE workflowaction SET workflowactionname = p_workflowactionname,
+            workflowstatusid = p_workflowstatusid,
+            isactive = p_isactive,
+            assigntoteamroleid = p_assigntoteamroleid,
+            assigntoworkflowstatusid = p_assigntoworkflowstatusid,
+            workflowtypeid = p_workflowtypeid,
+            isreviewerqualityreq = p_isreviewerqualityreq,
+            issignerqualityreq = p_issignerqualityreq,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE workflowaction.workflowactionid = p_workflowactionid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Workflow Action';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_workflowactionid;
+END $$;
+
+-- usp_SaveWorkflowStatus (save)
+CREATE FUNCTION usp_saveworkflowstatus(
+    p_iscomplete boolean DEFAULT NULL,
+    p_isinhouse boolean DEFAULT NULL,
+    p_workflowstatusid int DEFAULT NULL,
+    p_workflowstatusname varchar DEFAULT NULL,
+    p_sortorder int DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_isworkable boolean DEFAULT NULL)
+RETURNS TABLE (workflowstatusid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_workflowstatusid IS NULL THEN
+        INSERT INTO workflowstatus (iscomplete, isinhouse, workflowstatusname, sortorder, isactive, isworkable, addedbyuid)
+        VALUES (p_iscomplete, p_isinhouse, p_workflowstatusname, p_sortorder, p_isactive, p_isworkable, NULL)
+        RETURNING workflowstatus.workflowstatusid INTO p_workflowstatusid;
+    ELSE
+        UPDATE workflowstatus SET iscomplete = p_iscomplete,
+            isinhouse = p_isinhouse,
+            workflowstatusname = p_workflowstatusname,
+            sortorder = p_sortorder,
+            isactive = p_isactive,
+            isworkable = p_isworkable,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE workflowstatus.workflowstatusid = p_workflowstatusid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Workflow Status';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_workflowstatusid;
+END $$;

@@ -1,0 +1,5398 @@
+-- Procedures of part P6-taxreturn: plain Gets (a select with the filters as parameters), Saves
+-- (insert or update, handing the key back as the InputOutput column) and Deletes.
+
+-- usp_DeleteTaxReturn (delete)
+CREATE FUNCTION usp_deletetaxreturn(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM taxreturn WHERE taxreturn.taxreturnid = p_taxreturnid;
+$$;
+
+-- usp_DeleteTaxReturnFile (delete)
+CREATE FUNCTION usp_deletetaxreturnfile(
+    p_taxreturnfileid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM taxreturnfile WHERE taxreturnfile.taxreturnfileid = p_taxreturnfileid;
+$$;
+
+-- usp_DeleteTaxReturnType (delete)
+CREATE FUNCTION usp_deletetaxreturntype(
+    p_taxreturntypeid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM taxreturntype WHERE taxreturntype.taxreturntypeid = p_taxreturntypeid;
+$$;
+
+-- usp_DeleteTaxReturnTypeCaption (delete)
+CREATE FUNCTION usp_deletetaxreturntypecaption(
+    p_taxreturntypecaptionid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM taxreturntypecaption WHERE taxreturntypecaption.taxreturntypecaptionid = p_taxreturntypecaptionid;
+$$;
+
+-- usp_GetTaxReturn (get-entity)
+CREATE FUNCTION usp_gettaxreturn(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (feieyear int, taxreturnid int, taxyear int, usdeparturedate date, taxreturnfullname varchar, calcfilingstatusname varchar, calcforeigntaxstatusname varchar, calcresidencestatusname varchar, filingstatusid int, foreigntaxstatusid int, residencestatusid int, taxreturnstatusname varchar, trafficlightid int, childtaxcreditnotes varchar, filingnotes varchar, foreigntaxnotes varchar, residencenotes varchar, bfr_ynanswername varchar, compositemaritalstatustext varchar, greencard_ynanswername varchar, haschildtaxcreditqualifyingdependent_ynanswername varchar, inclspouse_ynanswername varchar, nationalityisbfrapproved_ynanswername varchar, nationalityfullname varchar, nonususdtaxamt numeric, iscomplete boolean, isconfirmed boolean, isnotcomplete boolean, isnotconfirmed boolean, hasheadofhouseholdqualifyingdependent_ynanswername varchar, clientid int, taxreturnfilecount int, taxreturnnotes varchar, iscancelled boolean, isnotcancelled boolean, frontloadreviewstatusid int, calcfrontloadreviewstatusname varchar, taxreturnstatusid_isopen boolean, usr_ynanswername varchar, nonusemployment_ynanswername varchar, nonusselfemployment_ynanswername varchar, usemployment_ynanswername varchar, usretirement_ynanswername varchar, usselfemployment_ynanswername varchar, isnotreadytosendtocch boolean, cchresponsetext varchar, cchreturnid varchar, cchreturnversion int, frontloaderuid int, isclientsenttocch boolean, calcffeligibilityreviewstatusname varchar, ffeligibilityreviewstatusid int, senttocchtext varchar, cchbusinessunitname varchar, cchconfigurationsetname varchar, cchofficename varchar, cchreturngroupname varchar, spouseamericanorgreencard_ynanswername varchar, taxreturntypefullname varchar, clientref varchar, taxreturnstatusid_iscancelled boolean, taxreturnstatusid_iscomplete boolean, taxreturnstatusid_isffeligibilityreview boolean, taxreturnstatusid_isfrontloadreviewpassed boolean, taxreturnstatusid_isfrontloadreviewrequired boolean, taxreturnstatusid_isinfrontloadreview boolean, taxreturnstatusid_isrejected boolean, istrainingoffice boolean, isnotvalidnationality boolean, countryname varchar, addeddatetime timestamp, capitalgainqty int, capitalgainynanswerid int, fbarqty int, fbarynanswerid int, form3520qty int, form3520ynanswerid int, form5471qty int, form5471ynanswerid int, form8621qty int, form8621ynanswerid int, form8858qty int, form8858ynanswerid int, form8865qty int, form8865ynanswerid int, form8938qty int, form8938ynanswerid int, ftcpaymenttypeid int, isstreamlineprocess boolean, istreatyresourcing boolean, missinginfonotes varchar, otherparticularsnotes varchar, projectcomplexityid int, projecttypeid int, rentalpropertyqty int, rentalpropertyynanswerid int, selfemploymentqty int, selfemploymentynanswerid int, adminuserdisplayname varchar, officename varchar, signeruserdisplayname varchar, taxcontactuserdisplayname varchar, projectcomplexityname varchar, calcchildtaxcreditstatusname varchar, childtaxcreditstatusid int, salespersonuserdisplayname varchar, cchexportstatusid_isexportfailed boolean, cchexportstatusid_isexportsuccess boolean, cchexportstatusid_isreadytosendtocch boolean, cchexportstatusname varchar, cchexporttrafficlightid int, taxreturnstatusid_isproformapending boolean, confirmeddatetime timestamp, cchexportstatusid_hasnoerror boolean, cchexportstatusid_isexportwithwarning boolean, calcspouseforeigntaxstatusname varchar, calcspouseresidencestatusname varchar, spouseforeigntaxstatusid int, spouseresidencestatusid int, nonusdaysfulltext varchar, spousenonusdaysfulltext varchar, sbfr_ynanswername varchar, spousefeieyear int, spousenonususdtaxamt numeric, spouseusdeparturedate date, susr_ynanswername varchar, spousenationalityisbfrapproved_ynanswername varchar, hasproformadata boolean, hasnotexportprojectlastyear boolean, clientfullname varchar, hasnomaritalstatus boolean, taxreturnshortname varchar, cchexportstatusid_isallexportsuccess boolean, irsconsent2_ynanswername varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.feieyear::int AS feieyear,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.usdeparturedate::date AS usdeparturedate,
+           NULL::varchar AS taxreturnfullname,
+           NULL::varchar AS calcfilingstatusname,
+           NULL::varchar AS calcforeigntaxstatusname,
+           NULL::varchar AS calcresidencestatusname,
+           t.filingstatusid::int AS filingstatusid,
+           t.foreigntaxstatusid::int AS foreigntaxstatusid,
+           t.residencestatusid::int AS residencestatusid,
+           j1.taxreturnstatusname::varchar AS taxreturnstatusname,
+           NULL::int AS trafficlightid,
+           t.childtaxcreditnotes::varchar AS childtaxcreditnotes,
+           t.filingnotes::varchar AS filingnotes,
+           t.foreigntaxnotes::varchar AS foreigntaxnotes,
+           t.residencenotes::varchar AS residencenotes,
+           NULL::varchar AS bfr_ynanswername,
+           NULL::varchar AS compositemaritalstatustext,
+           NULL::varchar AS greencard_ynanswername,
+           NULL::varchar AS haschildtaxcreditqualifyingdependent_ynanswername,
+           NULL::varchar AS inclspouse_ynanswername,
+           NULL::varchar AS nationalityisbfrapproved_ynanswername,
+           NULL::varchar AS nationalityfullname,
+           NULL::numeric AS nonususdtaxamt,
+           COALESCE(t.iscomplete, false) AS iscomplete,
+           COALESCE(t.isconfirmed, false) AS isconfirmed,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
+           NULL::varchar AS hasheadofhouseholdqualifyingdependent_ynanswername,
+           t.clientid::int AS clientid,
+           NULL::int AS taxreturnfilecount,
+           t.taxreturnnotes::varchar AS taxreturnnotes,
+           COALESCE(t.iscancelled, false) AS iscancelled,
+           COALESCE(t.isnotcancelled, false) AS isnotcancelled,
+           t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
+           NULL::varchar AS calcfrontloadreviewstatusname,
+           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
+           NULL::varchar AS usr_ynanswername,
+           NULL::varchar AS nonusemployment_ynanswername,
+           NULL::varchar AS nonusselfemployment_ynanswername,
+           NULL::varchar AS usemployment_ynanswername,
+           NULL::varchar AS usretirement_ynanswername,
+           NULL::varchar AS usselfemployment_ynanswername,
+           COALESCE(t.isnotreadytosendtocch, false) AS isnotreadytosendtocch,
+           NULL::varchar AS cchresponsetext,
+           NULL::varchar AS cchreturnid,
+           t.cchreturnversion::int AS cchreturnversion,
+           t.frontloaderuid::int AS frontloaderuid,
+           COALESCE(t.isclientsenttocch, false) AS isclientsenttocch,
+           NULL::varchar AS calcffeligibilityreviewstatusname,
+           t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
+           NULL::varchar AS senttocchtext,
+           NULL::varchar AS cchbusinessunitname,
+           NULL::varchar AS cchconfigurationsetname,
+           NULL::varchar AS cchofficename,
+           NULL::varchar AS cchreturngroupname,
+           NULL::varchar AS spouseamericanorgreencard_ynanswername,
+           NULL::varchar AS taxreturntypefullname,
+           j2.clientref::varchar AS clientref,
+           COALESCE(NULL, false) AS taxreturnstatusid_iscancelled,
+           COALESCE(NULL, false) AS taxreturnstatusid_iscomplete,
+           COALESCE(NULL, false) AS taxreturnstatusid_isffeligibilityreview,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfrontloadreviewpassed,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfrontloadreviewrequired,
+           COALESCE(NULL, false) AS taxreturnstatusid_isinfrontloadreview,
+           COALESCE(NULL, false) AS taxreturnstatusid_isrejected,
+           COALESCE(t.istrainingoffice, false) AS istrainingoffice,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           j3.countryname::varchar AS countryname,
+           NULL::timestamp AS addeddatetime,
+           t.capitalgainqty::int AS capitalgainqty,
+           t.capitalgainynanswerid::int AS capitalgainynanswerid,
+           t.fbarqty::int AS fbarqty,
+           t.fbarynanswerid::int AS fbarynanswerid,
+           t.form3520qty::int AS form3520qty,
+           t.form3520ynanswerid::int AS form3520ynanswerid,
+           t.form5471qty::int AS form5471qty,
+           t.form5471ynanswerid::int AS form5471ynanswerid,
+           t.form8621qty::int AS form8621qty,
+           t.form8621ynanswerid::int AS form8621ynanswerid,
+           t.form8858qty::int AS form8858qty,
+           t.form8858ynanswerid::int AS form8858ynanswerid,
+           t.form8865qty::int AS form8865qty,
+           t.form8865ynanswerid::int AS form8865ynanswerid,
+           t.form8938qty::int AS form8938qty,
+           t.form8938ynanswerid::int AS form8938ynanswerid,
+           t.ftcpaymenttypeid::int AS ftcpaymenttypeid,
+           COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
+           COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
+           t.missinginfonotes::varchar AS missinginfonotes,
+           t.otherparticularsnotes::varchar AS otherparticularsnotes,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projecttypeid::int AS projecttypeid,
+           t.rentalpropertyqty::int AS rentalpropertyqty,
+           t.rentalpropertyynanswerid::int AS rentalpropertyynanswerid,
+           t.selfemploymentqty::int AS selfemploymentqty,
+           t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
+           NULL::varchar AS adminuserdisplayname,
+           NULL::varchar AS officename,
+           NULL::varchar AS signeruserdisplayname,
+           NULL::varchar AS taxcontactuserdisplayname,
+           j4.projectcomplexityname::varchar AS projectcomplexityname,
+           NULL::varchar AS calcchildtaxcreditstatusname,
+           t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
+           NULL::varchar AS salespersonuserdisplayname,
+           COALESCE(NULL, false) AS cchexportstatusid_isexportfailed,
+           COALESCE(NULL, false) AS cchexportstatusid_isexportsuccess,
+           COALESCE(NULL, false) AS cchexportstatusid_isreadytosendtocch,
+           NULL::varchar AS cchexportstatusname,
+           t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isproformapending,
+           t.confirmeddatetime::timestamp AS confirmeddatetime,
+           COALESCE(NULL, false) AS cchexportstatusid_hasnoerror,
+           COALESCE(NULL, false) AS cchexportstatusid_isexportwithwarning,
+           NULL::varchar AS calcspouseforeigntaxstatusname,
+           NULL::varchar AS calcspouseresidencestatusname,
+           t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
+           t.spouseresidencestatusid::int AS spouseresidencestatusid,
+           NULL::varchar AS nonusdaysfulltext,
+           NULL::varchar AS spousenonusdaysfulltext,
+           NULL::varchar AS sbfr_ynanswername,
+           t.spousefeieyear::int AS spousefeieyear,
+           NULL::numeric AS spousenonususdtaxamt,
+           t.spouseusdeparturedate::date AS spouseusdeparturedate,
+           NULL::varchar AS susr_ynanswername,
+           NULL::varchar AS spousenationalityisbfrapproved_ynanswername,
+           COALESCE(NULL, false) AS hasproformadata,
+           COALESCE(NULL, false) AS hasnotexportprojectlastyear,
+           NULL::varchar AS clientfullname,
+           COALESCE(NULL, false) AS hasnomaritalstatus,
+           NULL::varchar AS taxreturnshortname,
+           COALESCE(NULL, false) AS cchexportstatusid_isallexportsuccess,
+           NULL::varchar AS irsconsent2_ynanswername
+    FROM taxreturn t
+    LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN country j3 ON j3.countryid = t.countryid
+    LEFT JOIN projectcomplexity j4 ON j4.projectcomplexityid = t.projectcomplexityid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_AdvanceChildTaxCredit (get-section)
+CREATE FUNCTION usp_gettaxreturn_advancechildtaxcredit(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (advancechildtaxcreditynanswerid int, clientid int, taxreturnid int, taxreturntypeid int, taxyear int, hastaxadvancechildtaxcredit boolean, hastaxreturnfile_advancechildtaxcredit boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.advancechildtaxcreditynanswerid::int AS advancechildtaxcreditynanswerid,
+           t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hastaxadvancechildtaxcredit,
+           COALESCE(NULL, false) AS hastaxreturnfile_advancechildtaxcredit,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_AlimonyPaid (get-section)
+CREATE FUNCTION usp_gettaxreturn_alimonypaid(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (alimonypaidynanswerid int, clientid int, hastaxalimony_paid boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxalimony_paid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_AlimonyReceived (get-section)
+CREATE FUNCTION usp_gettaxreturn_alimonyreceived(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (alimonyreceivedynanswerid int, clientid int, hastaxalimony_received boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxalimony_received,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_BankAccount (get-section)
+CREATE FUNCTION usp_gettaxreturn_bankaccount(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usbankaccountno varchar, usbankaccounttypeid int, usbankroutingno varchar, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, usbankynanswerid int, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usbankaccountno::varchar AS usbankaccountno,
+           t.usbankaccounttypeid::int AS usbankaccounttypeid,
+           t.usbankroutingno::varchar AS usbankroutingno,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.usbankynanswerid::int AS usbankynanswerid,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_BFR (get-section)
+CREATE FUNCTION usp_gettaxreturn_bfr(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (bfrynanswerid int, clientid int, taxreturnid int, feie_isyes boolean, taxyear int, taxreturntypeid int, spousebfrynanswerid int, inclspouse_isno boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hasproformadata boolean, spousefeie_isyes boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.bfrynanswerid::int AS bfrynanswerid,
+           t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS feie_isyes,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.spousebfrynanswerid::int AS spousebfrynanswerid,
+           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS hasproformadata,
+           COALESCE(NULL, false) AS spousefeie_isyes
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_CapitalGainProperty (get-section)
+CREATE FUNCTION usp_gettaxreturn_capitalgainproperty(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (capitalgainpropertyynanswerid int, clientid int, taxreturnid int, hastaxcapitalgainproperty boolean, hastaxreturnfile_capitalgainproperty boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.capitalgainpropertyynanswerid::int AS capitalgainpropertyynanswerid,
+           t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxcapitalgainproperty,
+           COALESCE(NULL, false) AS hastaxreturnfile_capitalgainproperty,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_CapitalGainPropertyImprovement (get-section)
+CREATE FUNCTION usp_gettaxreturn_capitalgainpropertyimprovement(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxcapitalgainpropertyimprovement boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxcapitalgainpropertyimprovement
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_CapitalGainPropertyRentalPeriod (get-section)
+CREATE FUNCTION usp_gettaxreturn_capitalgainpropertyrentalperiod(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxcapitalgainpropertyrental boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxcapitalgainpropertyrental,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Client (get-section)
+CREATE FUNCTION usp_gettaxreturn_client(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (birthdate date, clientid int, firstname varchar, lastname varchar, middlename varchar, occupation varchar, sexid int, taxreturnid int, taxyear int, taxreturntypeid int, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hasproformadata boolean, isplaceholdersocialsecurityno boolean, compositesocialsecurityno varchar, emailaddress varchar, phonecodecountryid int, phoneno varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.birthdate::date AS birthdate,
+           t.clientid::int AS clientid,
+           t.firstname::varchar AS firstname,
+           t.lastname::varchar AS lastname,
+           t.middlename::varchar AS middlename,
+           t.occupation::varchar AS occupation,
+           t.sexid::int AS sexid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS hasproformadata,
+           COALESCE(NULL, false) AS isplaceholdersocialsecurityno,
+           t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
+           j1.emailaddress::varchar AS emailaddress,
+           t.phonecodecountryid::int AS phonecodecountryid,
+           t.phoneno::varchar AS phoneno
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_CopyFromList (get-list)
+CREATE FUNCTION usp_gettaxreturn_copyfromlist(
+    p_clientid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, taxyearfullname varchar, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           NULL::varchar AS taxyearfullname,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_CorrespondenceAddress (get-section)
+CREATE FUNCTION usp_gettaxreturn_correspondenceaddress(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, correspondencecountryid int, correspondencecounty varchar, correspondencepostcode varchar, correspondencetown varchar, taxreturnid int, correspondenceusstateid int, taxyear int, taxreturntypeid int, correspondenceaddressynanswerid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, correspondencestreetaddress varchar, correspondenceapartmentno varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.correspondencecountryid::int AS correspondencecountryid,
+           t.correspondencecounty::varchar AS correspondencecounty,
+           t.correspondencepostcode::varchar AS correspondencepostcode,
+           t.correspondencetown::varchar AS correspondencetown,
+           t.taxreturnid::int AS taxreturnid,
+           t.correspondenceusstateid::int AS correspondenceusstateid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.correspondenceaddressynanswerid::int AS correspondenceaddressynanswerid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.correspondencestreetaddress::varchar AS correspondencestreetaddress,
+           t.correspondenceapartmentno::varchar AS correspondenceapartmentno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_DataSubmissionReport (get-report)
+CREATE FUNCTION usp_gettaxreturn_datasubmissionreport(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, clientname varchar, clientref varchar, taxreturnid int, taxreturntypeid int, taxyear int, workflowtypeid int, confirmeddatetime timestamp, taxreturntypefullname varchar, inclspouse_isyes boolean, emailaddress varchar, phonenotext varchar, clientsortname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           j1.clientref::varchar AS clientref,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.workflowtypeid::int AS workflowtypeid,
+           t.confirmeddatetime::timestamp AS confirmeddatetime,
+           NULL::varchar AS taxreturntypefullname,
+           COALESCE(NULL, false) AS inclspouse_isyes,
+           j1.emailaddress::varchar AS emailaddress,
+           NULL::varchar AS phonenotext,
+           NULL::varchar AS clientsortname
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_DataSubmissionReportRequired (get-report)
+CREATE FUNCTION usp_gettaxreturn_datasubmissionreportrequired()
+RETURNS TABLE (taxreturnfullname varchar, taxreturnid int, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_DateLeftUS (get-section)
+CREATE FUNCTION usp_gettaxreturn_dateleftus(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usdeparturedate date, usreturnynanswerid int, usdeparturetext varchar, usreturndate date, taxyear int, taxreturntypeid int, spouseusdeparturedate date, spouseusreturndate date, spouseusreturnynanswerid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, inclspouse_isno boolean, taxreturnfullname varchar, livedinusynanswerid int, spouselivedinusynanswerid int, isproformalivedinus boolean, isproformaspouselivedinus boolean, versionno int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usdeparturedate::date AS usdeparturedate,
+           t.usreturnynanswerid::int AS usreturnynanswerid,
+           t.usdeparturetext::varchar AS usdeparturetext,
+           t.usreturndate::date AS usreturndate,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.spouseusdeparturedate::date AS spouseusdeparturedate,
+           t.spouseusreturndate::date AS spouseusreturndate,
+           t.spouseusreturnynanswerid::int AS spouseusreturnynanswerid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS inclspouse_isno,
+           NULL::varchar AS taxreturnfullname,
+           t.livedinusynanswerid::int AS livedinusynanswerid,
+           t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
+           COALESCE(NULL, false) AS isproformalivedinus,
+           COALESCE(NULL, false) AS isproformaspouselivedinus,
+           NULL::int AS versionno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Dependent (get-section)
+CREATE FUNCTION usp_gettaxreturn_dependent(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, dependentynanswerid int, spousedependentynanswerid int, taxreturnid int, hastaxdependent boolean, hohcontributionynanswerid int, taxyear int, taxreturntypeid int, taxreturnstatusid_isfinal boolean, isnotvalidnationality boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, spousegreencardynanswerid_isno boolean, spousenationalitytypeid_isother boolean, inclspouse_isnotno boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.dependentynanswerid::int AS dependentynanswerid,
+           t.spousedependentynanswerid::int AS spousedependentynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxdependent,
+           t.hohcontributionynanswerid::int AS hohcontributionynanswerid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS spousegreencardynanswerid_isno,
+           COALESCE(NULL, false) AS spousenationalitytypeid_isother,
+           COALESCE(NULL, false) AS inclspouse_isnotno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_DependentExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_dependentexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, dependentexpenseynanswerid int, taxreturnid int, hastaxdependentexpense boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hastaxdependentprovider boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.dependentexpenseynanswerid::int AS dependentexpenseynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxdependentexpense,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS hastaxdependentprovider
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_EducationExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_educationexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, educationexpenseynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.educationexpenseynanswerid::int AS educationexpenseynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Expenses (get-section)
+CREATE FUNCTION usp_gettaxreturn_expenses(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, hastaxreturnfile_usmortgageinterest boolean, nonusexpenseynanswerid int, usexpenseynanswerid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxexpense_nonus boolean, hastaxexpense_us boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usmortgageinterest,
+           t.nonusexpenseynanswerid::int AS nonusexpenseynanswerid,
+           t.usexpenseynanswerid::int AS usexpenseynanswerid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxexpense_nonus,
+           COALESCE(NULL, false) AS hastaxexpense_us,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FATCAAsset (get-section)
+CREATE FUNCTION usp_gettaxreturn_fatcaasset(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, fatcaassetynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, fbarassetcountrytext varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.fatcaassetynanswerid::int AS fatcaassetynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.fbarassetcountrytext::varchar AS fbarassetcountrytext
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FBAR (get-section)
+CREATE FUNCTION usp_gettaxreturn_fbar(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxfbar boolean, isnotvalidnationality boolean, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxreturnfile_ffastatement boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxfbar,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxreturnfile_ffastatement
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FBARAsset (get-section)
+CREATE FUNCTION usp_gettaxreturn_fbarasset(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, fbarassetynanswerid int, taxreturnid int, foreignaccountynanswerid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, fbarfiledynanswerid int, fbarfilingreqynanswerid int, hastaxreturnfile_fincen114 boolean, versionno int, usdtotalhighestpeakbalance numeric, usdtotalyearendbalance numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.fbarassetynanswerid::int AS fbarassetynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.foreignaccountynanswerid::int AS foreignaccountynanswerid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
+           t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_fincen114,
+           NULL::int AS versionno,
+           NULL::numeric AS usdtotalhighestpeakbalance,
+           NULL::numeric AS usdtotalyearendbalance
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FEIE (get-section)
+CREATE FUNCTION usp_gettaxreturn_feie(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, feieyear int, feieynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, spousefeieyear int, spousefeieynanswerid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, inclspouse_isno boolean, versionno int, taxreturnfullname varchar, isproformafeie boolean, isproformaspousefeie boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.feieyear::int AS feieyear,
+           t.feieynanswerid::int AS feieynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.spousefeieyear::int AS spousefeieyear,
+           t.spousefeieynanswerid::int AS spousefeieynanswerid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS inclspouse_isno,
+           NULL::int AS versionno,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS isproformafeie,
+           COALESCE(NULL, false) AS isproformaspousefeie
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FEIEExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_feieexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, feieexpenseynanswerid int, hastaxexpense_feie boolean, isnotvalidnationality boolean, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
+           COALESCE(NULL, false) AS hastaxexpense_feie,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_FrontloadChecklistReport (get-report)
+CREATE FUNCTION usp_gettaxreturn_frontloadchecklistreport(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (childtaxcreditnotes varchar, clientid int, clientname varchar, clientref varchar, countryname varchar, filingnotes varchar, filingstatusname varchar, firstname varchar, foreigntaxnotes varchar, foreigntaxstatusname varchar, lastname varchar, residencenotes varchar, residencestatusname varchar, taxreturnid int, taxreturnnotes varchar, taxyear int, adminuserdisplayname varchar, capitalgainqty int, fbarqty int, form3520qty int, form5471qty int, form8621qty int, form8858qty int, form8865qty int, form8938qty int, ftcpaymenttypename varchar, isstreamlineprocess boolean, istreatyresourcing boolean, officename varchar, projectcomplexityname varchar, rentalpropertyqty int, selfemploymentqty int, signeruserdisplayname varchar, taxcontactuserdisplayname varchar, taxreturntypename varchar, missinginfonotes varchar, capitalgain_ynanswername varchar, fbar_ynanswername varchar, form3520_ynanswername varchar, form5471_ynanswername varchar, form8621_ynanswername varchar, form8858_ynanswername varchar, form8865_ynanswername varchar, form8938_ynanswername varchar, otherfile_ynanswername varchar, rentalpropert_ynanswername varchar, selfemployment_ynanswername varchar, statefiling_ynanswername varchar, childtaxcreditstatusname varchar, workflowtypeid int, irsconsent2_ynanswername varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.childtaxcreditnotes::varchar AS childtaxcreditnotes,
+           t.clientid::int AS clientid,
+           NULL::varchar AS clientname,
+           j1.clientref::varchar AS clientref,
+           j2.countryname::varchar AS countryname,
+           t.filingnotes::varchar AS filingnotes,
+           j3.filingstatusname::varchar AS filingstatusname,
+           t.firstname::varchar AS firstname,
+           t.foreigntaxnotes::varchar AS foreigntaxnotes,
+           j4.foreigntaxstatusname::varchar AS foreigntaxstatusname,
+           t.lastname::varchar AS lastname,
+           t.residencenotes::varchar AS residencenotes,
+           j5.residencestatusname::varchar AS residencestatusname,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturnnotes::varchar AS taxreturnnotes,
+           t.taxyear::int AS taxyear,
+           NULL::varchar AS adminuserdisplayname,
+           t.capitalgainqty::int AS capitalgainqty,
+           t.fbarqty::int AS fbarqty,
+           t.form3520qty::int AS form3520qty,
+           t.form5471qty::int AS form5471qty,
+           t.form8621qty::int AS form8621qty,
+           t.form8858qty::int AS form8858qty,
+           t.form8865qty::int AS form8865qty,
+           t.form8938qty::int AS form8938qty,
+           j6.ftcpaymenttypename::varchar AS ftcpaymenttypename,
+           COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
+           COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
+           NULL::varchar AS officename,
+           j7.projectcomplexityname::varchar AS projectcomplexityname,
+           t.rentalpropertyqty::int AS rentalpropertyqty,
+           t.selfemploymentqty::int AS selfemploymentqty,
+           NULL::varchar AS signeruserdisplayname,
+           NULL::varchar AS taxcontactuserdisplayname,
+           j8.taxreturntypename::varchar AS taxreturntypename,
+           t.missinginfonotes::varchar AS missinginfonotes,
+           NULL::varchar AS capitalgain_ynanswername,
+           NULL::varchar AS fbar_ynanswername,
+           NULL::varchar AS form3520_ynanswername,
+           NULL::varchar AS form5471_ynanswername,
+           NULL::varchar AS form8621_ynanswername,
+           NULL::varchar AS form8858_ynanswername,
+           NULL::varchar AS form8865_ynanswername,
+           NULL::varchar AS form8938_ynanswername,
+           NULL::varchar AS otherfile_ynanswername,
+           NULL::varchar AS rentalpropert_ynanswername,
+           NULL::varchar AS selfemployment_ynanswername,
+           NULL::varchar AS statefiling_ynanswername,
+           NULL::varchar AS childtaxcreditstatusname,
+           t.workflowtypeid::int AS workflowtypeid,
+           NULL::varchar AS irsconsent2_ynanswername
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN country j2 ON j2.countryid = t.countryid
+    LEFT JOIN filingstatus j3 ON j3.filingstatusid = t.filingstatusid
+    LEFT JOIN foreigntaxstatus j4 ON j4.foreigntaxstatusid = t.foreigntaxstatusid
+    LEFT JOIN residencestatus j5 ON j5.residencestatusid = t.residencestatusid
+    LEFT JOIN ftcpaymenttype j6 ON j6.ftcpaymenttypeid = t.ftcpaymenttypeid
+    LEFT JOIN projectcomplexity j7 ON j7.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN taxreturntype j8 ON j8.taxreturntypeid = t.taxreturntypeid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Gift (get-section)
+CREATE FUNCTION usp_gettaxreturn_gift(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, givengiftynanswerid int, receivedcorporategiftynanswerid int, receivedgiftynanswerid int, taxreturnid int, hastaxgift_fromcorp boolean, hastaxgift_fromperson boolean, hastaxgift_toperson boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.givengiftynanswerid::int AS givengiftynanswerid,
+           t.receivedcorporategiftynanswerid::int AS receivedcorporategiftynanswerid,
+           t.receivedgiftynanswerid::int AS receivedgiftynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxgift_fromcorp,
+           COALESCE(NULL, false) AS hastaxgift_fromperson,
+           COALESCE(NULL, false) AS hastaxgift_toperson,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Health (get-section)
+CREATE FUNCTION usp_gettaxreturn_health(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (healthynanswerid int, taxreturnid int, clientid int, hastaxreturnfile_health boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.healthynanswerid::int AS healthynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxreturnfile_health,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_HomeHistory (get-section)
+CREATE FUNCTION usp_gettaxreturn_homehistory(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxhomehistory boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxhomehistory,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Household (get-section)
+CREATE FUNCTION usp_gettaxreturn_household(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, householdynanswerid int, taxreturnid int, hastaxhousehold boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.householdynanswerid::int AS householdynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxhousehold,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_HSAContribution (get-section)
+CREATE FUNCTION usp_gettaxreturn_hsacontribution(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hsacontributionamt numeric, hsacontributionynanswerid int, hsacoveragetypeid int, taxreturnid int, taxreturntypeid int, taxyear int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.hsacontributionamt::numeric AS hsacontributionamt,
+           t.hsacontributionynanswerid::int AS hsacontributionynanswerid,
+           t.hsacoveragetypeid::int AS hsacoveragetypeid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_HSADistribution (get-section)
+CREATE FUNCTION usp_gettaxreturn_hsadistribution(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hsadistributionexpenseamt numeric, hsadistributionynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, hastaxreturnfile_hsadistribution boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hsadistributionprioryearexpenseamt numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.hsadistributionexpenseamt::numeric AS hsadistributionexpenseamt,
+           t.hsadistributionynanswerid::int AS hsadistributionynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hastaxreturnfile_hsadistribution,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           NULL::numeric AS hsadistributionprioryearexpenseamt
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IPPIN (get-section)
+CREATE FUNCTION usp_gettaxreturn_ippin(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, inclspouse_isno boolean, ippin varchar, ippinynanswerid int, isnotvalidnationality boolean, spouseippin varchar, spouseippinynanswerid int, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturntypefullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS inclspouse_isno,
+           t.ippin::varchar AS ippin,
+           t.ippinynanswerid::int AS ippinynanswerid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.spouseippin::varchar AS spouseippin,
+           t.spouseippinynanswerid::int AS spouseippinynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           NULL::varchar AS taxreturntypefullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IRAAccount (get-section)
+CREATE FUNCTION usp_gettaxreturn_iraaccount(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, iraaccountynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, iradataynanswerid int, hastaxiracontribution boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.iraaccountynanswerid::int AS iraaccountynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.iradataynanswerid::int AS iradataynanswerid,
+           COALESCE(NULL, false) AS hastaxiracontribution,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IRSConsent1 (get-section)
+CREATE FUNCTION usp_gettaxreturn_irsconsent1(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, irsconsent1datetime timestamp, irsconsent1firstname varchar, irsconsent1lastname varchar, irsconsent1ynanswerid int, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, winscreenid int, versionno int, hasconsent boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.irsconsent1datetime::timestamp AS irsconsent1datetime,
+           t.irsconsent1firstname::varchar AS irsconsent1firstname,
+           t.irsconsent1lastname::varchar AS irsconsent1lastname,
+           t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.winscreenid::int AS winscreenid,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS hasconsent
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IRSConsent2 (get-section)
+CREATE FUNCTION usp_gettaxreturn_irsconsent2(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, irsconsent2firstname varchar, irsconsent2lastname varchar, irsconsent2ynanswerid int, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, winscreenid int, versionno int, hasconsent boolean, irsconsent2datetime timestamp)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.irsconsent2firstname::varchar AS irsconsent2firstname,
+           t.irsconsent2lastname::varchar AS irsconsent2lastname,
+           t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.winscreenid::int AS winscreenid,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS hasconsent,
+           t.irsconsent2datetime::timestamp AS irsconsent2datetime
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IRSStimulusPayment (get-section)
+CREATE FUNCTION usp_gettaxreturn_irsstimuluspayment(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, irsnotice1444ynanswerid int, irsstimulus2ndpaymentynanswerid int, irsstimuluspaymentynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, hastaxreturnfile_irsnotice1444 boolean, irsstimulus2ndpaymentamt numeric, irsstimuluspaymentamt numeric, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, irsstimulus3rdpaymentamt numeric, irsstimulus3rdpaymentynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.irsnotice1444ynanswerid::int AS irsnotice1444ynanswerid,
+           t.irsstimulus2ndpaymentynanswerid::int AS irsstimulus2ndpaymentynanswerid,
+           t.irsstimuluspaymentynanswerid::int AS irsstimuluspaymentynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hastaxreturnfile_irsnotice1444,
+           t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
+           t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.irsstimulus3rdpaymentamt::numeric AS irsstimulus3rdpaymentamt,
+           t.irsstimulus3rdpaymentynanswerid::int AS irsstimulus3rdpaymentynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_ISA (get-section)
+CREATE FUNCTION usp_gettaxreturn_isa(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isanotes varchar, isatypeid int, isaynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.isanotes::varchar AS isanotes,
+           t.isatypeid::int AS isatypeid,
+           t.isaynanswerid::int AS isaynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IsConfirmNotification (get-report)
+CREATE FUNCTION usp_gettaxreturn_isconfirmnotification()
+RETURNS TABLE (clientname varchar, compositeemailremoteserverid int, emailaddress varchar, officename varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxreturntypename varchar, taxyear int, workflowtypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS clientname,
+           t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
+           j1.emailaddress::varchar AS emailaddress,
+           NULL::varchar AS officename,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           j2.taxreturnstatusname::varchar AS taxreturnstatusname,
+           j3.taxreturntypename::varchar AS taxreturntypename,
+           t.taxyear::int AS taxyear,
+           t.workflowtypeid::int AS workflowtypeid
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
+    LEFT JOIN taxreturntype j3 ON j3.taxreturntypeid = t.taxreturntypeid
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_IsConsentEmailRequired (get-section)
+CREATE FUNCTION usp_gettaxreturn_isconsentemailrequired(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, taxreturnid int, taxyear int, workflowtypename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS clientname,
+           j1.companyname::varchar AS companyname,
+           j2.emailaddress::varchar AS emailaddress,
+           t.emailremoteserverid::int AS emailremoteserverid,
+           t.firstname::varchar AS firstname,
+           COALESCE(NULL, false) AS iseustserviceline,
+           NULL::varchar AS officephoneno,
+           NULL::varchar AS replytodisplayname,
+           NULL::varchar AS replytoemailaddress,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           j1.workflowtypename::varchar AS workflowtypename
+    FROM taxreturn t
+    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_LastTaxFileYear (get-section)
+CREATE FUNCTION usp_gettaxreturn_lasttaxfileyear(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, lasttaxfileyeartext varchar, lasttaxfileyeartypeid int, taxfilebyid int, taxreturnid int, hastaxreturnfile_lasttaxfileyear boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, workflowtypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.lasttaxfileyeartext::varchar AS lasttaxfileyeartext,
+           t.lasttaxfileyeartypeid::int AS lasttaxfileyeartypeid,
+           t.taxfilebyid::int AS taxfilebyid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxreturnfile_lasttaxfileyear,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.workflowtypeid::int AS workflowtypeid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_LifeInsurance (get-section)
+CREATE FUNCTION usp_gettaxreturn_lifeinsurance(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, lifeinsurancenotes varchar, lifeinsurancetypeid int, lifeinsuranceynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.lifeinsurancenotes::varchar AS lifeinsurancenotes,
+           t.lifeinsurancetypeid::int AS lifeinsurancetypeid,
+           t.lifeinsuranceynanswerid::int AS lifeinsuranceynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_List (get-list)
+CREATE FUNCTION usp_gettaxreturn_list(
+    p_taxyear int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_frontloaderuid int DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL,
+    p_filtertaxreturnstatusid int DEFAULT NULL,
+    p_salespersonuid int DEFAULT NULL,
+    p_officeid int DEFAULT NULL)
+RETURNS TABLE (emailaddress varchar, taxreturnid int, displayname varchar, taxyear int, taxreturnstatusname varchar, trafficlightid int, clientid int, taxreturnfilecount int, clientref varchar, frontloaderuid int, taxreturntypeid int, filtertaxreturnstatusid int, frontloaderuserdisplayname varchar, taxreturntypefullname varchar, salespersonuid int, confirmeddatetime timestamp, starteddate date, hasproformadata boolean, officeid int, officename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.emailaddress::varchar AS emailaddress,
+           t.taxreturnid::int AS taxreturnid,
+           NULL::varchar AS displayname,
+           t.taxyear::int AS taxyear,
+           j2.taxreturnstatusname::varchar AS taxreturnstatusname,
+           NULL::int AS trafficlightid,
+           t.clientid::int AS clientid,
+           NULL::int AS taxreturnfilecount,
+           j1.clientref::varchar AS clientref,
+           t.frontloaderuid::int AS frontloaderuid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           NULL::int AS filtertaxreturnstatusid,
+           NULL::varchar AS frontloaderuserdisplayname,
+           NULL::varchar AS taxreturntypefullname,
+           j1.salespersonuid::int AS salespersonuid,
+           t.confirmeddatetime::timestamp AS confirmeddatetime,
+           t.starteddate::date AS starteddate,
+           COALESCE(NULL, false) AS hasproformadata,
+           j1.officeid::int AS officeid,
+           NULL::varchar AS officename
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
+    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_frontloaderuid IS NULL OR t.frontloaderuid = p_frontloaderuid)
+      AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_MaritalStatus (get-section)
+CREATE FUNCTION usp_gettaxreturn_maritalstatus(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (inclspouseynanswerid int, maritalstatusid int, maritalstatustext varchar, spousedeductionid int, spousegreencardynanswerid int, taxreturnid int, clientid int, spousebirthdate date, spousefirstname varchar, spouselastname varchar, taxyear int, taxreturntypeid int, spouseamericanorgreencardynanswerid int, spouseemailaddress varchar, spouseforeignincomeynanswerid int, spouselivedusenddate date, spouselivedusstartdate date, spouselivedusynanswerid int, spousemiddlename varchar, spousenationalitycountry1id int, spousenationalitycountry2id int, spousenationalitycountry3id int, spousenationalitytypeid int, spouseoccupation varchar, spousevisatypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, spouselivedwithenddate date, spouselivedwithid int, spouselivedwithstartdate date, isproformamaritalstatus boolean, hasproformadata boolean, spousevisatypetext varchar, isplaceholderspousesocialsecurityno boolean, compositespousesocialsecurityno varchar, hasprevyearmaritalstatusdata boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.inclspouseynanswerid::int AS inclspouseynanswerid,
+           t.maritalstatusid::int AS maritalstatusid,
+           t.maritalstatustext::varchar AS maritalstatustext,
+           t.spousedeductionid::int AS spousedeductionid,
+           t.spousegreencardynanswerid::int AS spousegreencardynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid,
+           t.spousebirthdate::date AS spousebirthdate,
+           t.spousefirstname::varchar AS spousefirstname,
+           t.spouselastname::varchar AS spouselastname,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.spouseamericanorgreencardynanswerid::int AS spouseamericanorgreencardynanswerid,
+           t.spouseemailaddress::varchar AS spouseemailaddress,
+           t.spouseforeignincomeynanswerid::int AS spouseforeignincomeynanswerid,
+           t.spouselivedusenddate::date AS spouselivedusenddate,
+           t.spouselivedusstartdate::date AS spouselivedusstartdate,
+           t.spouselivedusynanswerid::int AS spouselivedusynanswerid,
+           t.spousemiddlename::varchar AS spousemiddlename,
+           t.spousenationalitycountry1id::int AS spousenationalitycountry1id,
+           t.spousenationalitycountry2id::int AS spousenationalitycountry2id,
+           t.spousenationalitycountry3id::int AS spousenationalitycountry3id,
+           t.spousenationalitytypeid::int AS spousenationalitytypeid,
+           t.spouseoccupation::varchar AS spouseoccupation,
+           t.spousevisatypeid::int AS spousevisatypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.spouselivedwithenddate::date AS spouselivedwithenddate,
+           t.spouselivedwithid::int AS spouselivedwithid,
+           t.spouselivedwithstartdate::date AS spouselivedwithstartdate,
+           COALESCE(t.isproformamaritalstatus, false) AS isproformamaritalstatus,
+           COALESCE(NULL, false) AS hasproformadata,
+           t.spousevisatypetext::varchar AS spousevisatypetext,
+           COALESCE(NULL, false) AS isplaceholderspousesocialsecurityno,
+           t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
+           COALESCE(NULL, false) AS hasprevyearmaritalstatusdata
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Nationality (get-section)
+CREATE FUNCTION usp_gettaxreturn_nationality(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (greencardynanswerid int, nationalitycountry1id int, nationalitycountry2id int, nationalitycountry3id int, nationalitytypeid int, taxreturnid int, usincomeynanswerid int, clientid int, visatypeid int, taxyear int, taxreturntypeid int, expatriatedynanswerid int, livedusenddate date, livedusstartdate date, livedusynanswerid int, versionno int, taxreturnstatusid_isfinal boolean, winscreenid int, userdependentynanswerid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, isproformanationality boolean, visatypetext varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.greencardynanswerid::int AS greencardynanswerid,
+           t.nationalitycountry1id::int AS nationalitycountry1id,
+           t.nationalitycountry2id::int AS nationalitycountry2id,
+           t.nationalitycountry3id::int AS nationalitycountry3id,
+           t.nationalitytypeid::int AS nationalitytypeid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usincomeynanswerid::int AS usincomeynanswerid,
+           t.clientid::int AS clientid,
+           t.visatypeid::int AS visatypeid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.expatriatedynanswerid::int AS expatriatedynanswerid,
+           t.livedusenddate::date AS livedusenddate,
+           t.livedusstartdate::date AS livedusstartdate,
+           t.livedusynanswerid::int AS livedusynanswerid,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           t.userdependentynanswerid::int AS userdependentynanswerid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(t.isproformanationality, false) AS isproformanationality,
+           t.visatypetext::varchar AS visatypetext
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSCapitalGainNonProperty (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonuscapitalgainnonproperty(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonuscapitalgainnonpropertyynanswerid int, taxreturnid int, hastaxcapitalgain boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonuscapitalgainnonpropertyynanswerid::int AS nonuscapitalgainnonpropertyynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxcapitalgain,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSCompany (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonuscompany(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonuscompanynotes varchar, nonuscompanyynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, nonuscompany10percentynanswerid int, nonuscompany50percentynanswerid int, nonuscompanyacquiredthisyearynanswerid int, nonuscompanyfamilyacquiredthisyearynanswerid int, nonuscompanyfamilypercentid int, nonuscompanyfamilyynanswerid int, hastaxcompany boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, versionno int, taxreturnfullname varchar, nonuscompanyquestionnaireynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonuscompanynotes::varchar AS nonuscompanynotes,
+           t.nonuscompanyynanswerid::int AS nonuscompanyynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.nonuscompany10percentynanswerid::int AS nonuscompany10percentynanswerid,
+           t.nonuscompany50percentynanswerid::int AS nonuscompany50percentynanswerid,
+           t.nonuscompanyacquiredthisyearynanswerid::int AS nonuscompanyacquiredthisyearynanswerid,
+           t.nonuscompanyfamilyacquiredthisyearynanswerid::int AS nonuscompanyfamilyacquiredthisyearynanswerid,
+           t.nonuscompanyfamilypercentid::int AS nonuscompanyfamilypercentid,
+           t.nonuscompanyfamilyynanswerid::int AS nonuscompanyfamilyynanswerid,
+           COALESCE(NULL, false) AS hastaxcompany,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::int AS versionno,
+           NULL::varchar AS taxreturnfullname,
+           t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSDividend (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusdividend(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusdividendynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxdividend_nonus boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusdividendynanswerid::int AS nonusdividendynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxdividend_nonus,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSEmployerPension (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusemployerpension(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusemployerpensionnotes varchar, nonusemployerpensionynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, nonusemployerpensioncontributiontypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusemployerpensionnotes::varchar AS nonusemployerpensionnotes,
+           t.nonusemployerpensionynanswerid::int AS nonusemployerpensionynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.nonusemployerpensioncontributiontypeid::int AS nonusemployerpensioncontributiontypeid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSEmployment (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusemployment(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusemploymentynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, hastaxemployer boolean, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, usdtotalincomeamt numeric, usdtotaltaxamt numeric, nonusemploymentstockoptionfileynanswerid int, nonusemploymentstockoptionynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusemploymentynanswerid::int AS nonusemploymentynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxemployer,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           NULL::numeric AS usdtotalincomeamt,
+           NULL::numeric AS usdtotaltaxamt,
+           t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
+           t.nonusemploymentstockoptionynanswerid::int AS nonusemploymentstockoptionynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSEmploymentIncome (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusemploymentincome(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxemployment boolean, hastaxreturnfile_nonusemployment boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturnstatusid_isnotopen boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxemployment,
+           COALESCE(NULL, false) AS hastaxreturnfile_nonusemployment,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSEmploymentStockOption (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusemploymentstockoption(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, versionno int, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxemploymentstockoption_nonus boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxemploymentstockoption_nonus
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSFund (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusfund(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusfundnotes varchar, nonusfundynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusfundnotes::varchar AS nonusfundnotes,
+           t.nonusfundynanswerid::int AS nonusfundynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSInterest (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusinterest(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusinterestynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxinterest_nonus boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusinterestynanswerid::int AS nonusinterestynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxinterest_nonus,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSPartnership (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonuspartnership(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonuspartnershipnotes varchar, nonuspartnershipynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonuspartnershipnotes::varchar AS nonuspartnershipnotes,
+           t.nonuspartnershipynanswerid::int AS nonuspartnershipynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSPrivatePension (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusprivatepension(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusprivatepensionnotes varchar, nonusprivatepensionynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusprivatepensionnotes::varchar AS nonusprivatepensionnotes,
+           t.nonusprivatepensionynanswerid::int AS nonusprivatepensionynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSSelfEmployment (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusselfemployment(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusselfemploymentynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, hastaxselfemployment_nonus boolean, winscreenid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusselfemploymentynanswerid::int AS nonusselfemploymentynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS hastaxselfemployment_nonus,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSSelfEmploymentExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusselfemploymentexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxselfemploymentexpense_nonus boolean, hasproformadata boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxselfemploymentexpense_nonus,
+           COALESCE(NULL, false) AS hasproformadata
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSSelfEmploymentVehicle (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusselfemploymentvehicle(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxselfemploymentvehicle_nonus boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_nonus
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSTaxPaid (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonustaxpaid(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, nonustaxynanswerid int, hastaxpayment_nonus boolean, taxyear int, taxreturntypeid int, nonustaxreturnynanswerid int, hastaxreturnfile_nonustaxpaiddocument boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, nonustaxreturnfileynanswerid int, versionno int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.nonustaxynanswerid::int AS nonustaxynanswerid,
+           COALESCE(NULL, false) AS hastaxpayment_nonus,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_nonustaxpaiddocument,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
+           NULL::int AS versionno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSTrust (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonustrust(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonustrustynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, nonustrustquestionnaireynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonustrustynanswerid::int AS nonustrustynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.nonustrustquestionnaireynanswerid::int AS nonustrustquestionnaireynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_NonUSUnemploymentBenefit (get-section)
+CREATE FUNCTION usp_gettaxreturn_nonusunemploymentbenefit(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, nonusunemploymentbenefitynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, hastaxunemploymentbenefit boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.nonusunemploymentbenefitynanswerid::int AS nonusunemploymentbenefitynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hastaxunemploymentbenefit,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_OtherInfo (get-section)
+CREATE FUNCTION usp_gettaxreturn_otherinfo(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, otherinfotext varchar, otherinfoynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, otherfileynanswerid int, hastaxreturnfile_otherinfo boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.otherinfotext::varchar AS otherinfotext,
+           t.otherinfoynanswerid::int AS otherinfoynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.otherfileynanswerid::int AS otherfileynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_otherinfo,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_PFIC (get-section)
+CREATE FUNCTION usp_gettaxreturn_pfic(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, pficynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hastaxpfic boolean, pficcriteriaynanswerid int, pficstatementynanswerid int, versionno int, hastaxreturnfile_pficstatement boolean, hastaxreturnfile_qefstatement boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.pficynanswerid::int AS pficynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS hastaxpfic,
+           t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
+           t.pficstatementynanswerid::int AS pficstatementynanswerid,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS hastaxreturnfile_pficstatement,
+           COALESCE(NULL, false) AS hastaxreturnfile_qefstatement
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_PFICSale (get-section)
+CREATE FUNCTION usp_gettaxreturn_pficsale(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxpficsale boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxpficsale,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_ProformaPendingList (get-report)
+CREATE FUNCTION usp_gettaxreturn_proformapendinglist(
+    p_taxyear int DEFAULT NULL,
+    p_clientstatusid int DEFAULT NULL,
+    p_taxcontactuid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL,
+    p_officeid int DEFAULT NULL)
+RETURNS TABLE (clientid int, clientref varchar, clientstatusname varchar, displayname varchar, taxreturnid int, taxyear int, trafficlightid int, addeddatetime timestamp, clientstatusid int, taxcontactuid int, emailaddress varchar, officeid int, officename varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           j1.clientref::varchar AS clientref,
+           NULL::varchar AS clientstatusname,
+           NULL::varchar AS displayname,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           NULL::int AS trafficlightid,
+           NULL::timestamp AS addeddatetime,
+           NULL::int AS clientstatusid,
+           j1.taxcontactuid::int AS taxcontactuid,
+           j1.emailaddress::varchar AS emailaddress,
+           j1.officeid::int AS officeid,
+           NULL::varchar AS officename
+    FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.usbankaccountno, t.usbankroutingno, t.firstname, t.middlename, t.lastname, t.compositesocialsecurityno) ILIKE '%' || p_dbsearchtext || '%')
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_PropertyExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_propertyexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxpropertyexpense boolean, taxreturnid int, hastaxreturnfile_uspropertymortgageinterest boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hasproformadata boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxpropertyexpense,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS hastaxreturnfile_uspropertymortgageinterest,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS hasproformadata
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_PropertyImprovement (get-section)
+CREATE FUNCTION usp_gettaxreturn_propertyimprovement(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (hastaxpropertyimprovement boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, winscreenid int, taxyear int, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT COALESCE(NULL, false) AS hastaxpropertyimprovement,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.winscreenid::int AS winscreenid,
+           t.taxyear::int AS taxyear,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_PropertyIncome (get-section)
+CREATE FUNCTION usp_gettaxreturn_propertyincome(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxproperty boolean, propertyincomeynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, hastaxreturnfile_propertyincome boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxproperty,
+           t.propertyincomeynanswerid::int AS propertyincomeynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS hastaxreturnfile_propertyincome,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_QualifiedHealthPlan (get-section)
+CREATE FUNCTION usp_gettaxreturn_qualifiedhealthplan(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (qualifiedhealthplanynanswerid int, qualifiedhealthplanadvancepaymentynanswerid int, taxreturnid int, clientid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxreturnfile_qualifiedhealthplan boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.qualifiedhealthplanynanswerid::int AS qualifiedhealthplanynanswerid,
+           t.qualifiedhealthplanadvancepaymentynanswerid::int AS qualifiedhealthplanadvancepaymentynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxreturnfile_qualifiedhealthplan,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_QuestionScreen (get-section)
+CREATE FUNCTION usp_gettaxreturn_questionscreen(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (screenfullname varchar, taxreturnid int, questionscreenid int, clientid int, trafficlightid int, caption varchar, questionstatusid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS screenfullname,
+           t.taxreturnid::int AS taxreturnid,
+           t.questionscreenid::int AS questionscreenid,
+           t.clientid::int AS clientid,
+           NULL::int AS trafficlightid,
+           j1.caption::varchar AS caption,
+           t.questionstatusid::int AS questionstatusid
+    FROM taxreturn t
+    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_QuestionScreenCount (get-report)
+CREATE FUNCTION usp_gettaxreturn_questionscreencount(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, iscancelled boolean, isnotvalidnationality boolean, nationalitytypeid int, taxreturncount int, taxreturnid int, taxreturntypeid int, taxyear int, isquestionscreencomplete boolean, questionscreencompletepercent numeric, taxreturnstatusid_isopen boolean, isdatasubmissionreportrequired boolean, datasubmissionreportfilerefid int, hasconsent boolean, taxreturnopencount int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.iscancelled, false) AS iscancelled,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.nationalitytypeid::int AS nationalitytypeid,
+           NULL::int AS taxreturncount,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS isquestionscreencomplete,
+           NULL::numeric AS questionscreencompletepercent,
+           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
+           COALESCE(NULL, false) AS isdatasubmissionreportrequired,
+           t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
+           COALESCE(NULL, false) AS hasconsent,
+           NULL::int AS taxreturnopencount
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_QuestionSet (get-section)
+CREATE FUNCTION usp_gettaxreturn_questionset(
+    p_questionid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_isflagged boolean DEFAULT NULL,
+    p_isvalid boolean DEFAULT NULL,
+    p_reportsectionid int DEFAULT NULL)
+RETURNS TABLE (questionid int, questiontext varchar, taxreturnid int, trafficlightid int, sortorder int, isflagged boolean, clientid int, menuitemscreenfullname varchar, isvalid boolean, reportsectionid int)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.questionid::int AS questionid,
+           NULL::varchar AS questiontext,
+           t.taxreturnid::int AS taxreturnid,
+           NULL::int AS trafficlightid,
+           j1.sortorder::int AS sortorder,
+           COALESCE(NULL, false) AS isflagged,
+           t.clientid::int AS clientid,
+           NULL::varchar AS menuitemscreenfullname,
+           COALESCE(NULL, false) AS isvalid,
+           NULL::int AS reportsectionid
+    FROM taxreturn t
+    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_ReadyToSendToCCH (get-report)
+CREATE FUNCTION usp_gettaxreturn_readytosendtocch()
+RETURNS TABLE (cchreturnid varchar, taxreturnid int, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS cchreturnid,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_ResidentialAddress (get-section)
+CREATE FUNCTION usp_gettaxreturn_residentialaddress(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, residentialcountryid int, residentialcounty varchar, residentialpostcode varchar, residentialtown varchar, taxreturnid int, residentialusstateid int, taxyear int, taxreturntypeid int, residencetypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, residentialapartmentno varchar, residentialstreetaddress varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.residentialcountryid::int AS residentialcountryid,
+           t.residentialcounty::varchar AS residentialcounty,
+           t.residentialpostcode::varchar AS residentialpostcode,
+           t.residentialtown::varchar AS residentialtown,
+           t.taxreturnid::int AS taxreturnid,
+           t.residentialusstateid::int AS residentialusstateid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.residencetypeid::int AS residencetypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.residentialapartmentno::varchar AS residentialapartmentno,
+           t.residentialstreetaddress::varchar AS residentialstreetaddress
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Search (get-list)
+CREATE FUNCTION usp_gettaxreturn_search(
+    p_taxreturnid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE (displayname varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxyear int, trafficlightid int, emailaddress varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS displayname,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           j1.taxreturnstatusname::varchar AS taxreturnstatusname,
+           t.taxyear::int AS taxyear,
+           NULL::int AS trafficlightid,
+           j2.emailaddress::varchar AS emailaddress
+    FROM taxreturn t
+    LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.usbankaccountno, t.usbankroutingno, t.firstname, t.middlename, t.lastname, t.compositesocialsecurityno) ILIKE '%' || p_dbsearchtext || '%')
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Simple (get-section)
+CREATE FUNCTION usp_gettaxreturn_simple(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, taxreturnfullname varchar, clientid int, taxreturnfilecount int, taxreturntypeid int, inclspouse_isno boolean, taxreturnstatusid_isfinal boolean, versionno int, taxreturnstatusid_isnotopen boolean, isversion2orgreater boolean, isversion1 boolean, taxreturnstatusid_iscancelled boolean, hastaxreturnfile boolean, inclspouse_isyes boolean, taxreturntypename varchar, taxyear int, isversion3orless boolean, isversion4orgreater boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           NULL::varchar AS taxreturnfullname,
+           t.clientid::int AS clientid,
+           NULL::int AS taxreturnfilecount,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS isversion2orgreater,
+           COALESCE(NULL, false) AS isversion1,
+           COALESCE(NULL, false) AS taxreturnstatusid_iscancelled,
+           COALESCE(NULL, false) AS hastaxreturnfile,
+           COALESCE(NULL, false) AS inclspouse_isyes,
+           j1.taxreturntypename::varchar AS taxreturntypename,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS isversion3orless,
+           COALESCE(NULL, false) AS isversion4orgreater
+    FROM taxreturn t
+    LEFT JOIN taxreturntype j1 ON j1.taxreturntypeid = t.taxreturntypeid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_SIPP (get-section)
+CREATE FUNCTION usp_gettaxreturn_sipp(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, sippnotes varchar, sippynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.sippnotes::varchar AS sippnotes,
+           t.sippynanswerid::int AS sippynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_Start (get-section)
+CREATE FUNCTION usp_gettaxreturn_start(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, clientid int, consentynanswerid int, copyfrom_isyes boolean, copyfromynanswerid int, countryid int, fromtaxreturnid int, taxreturnfullname varchar, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, versionno int, winscreenid int, proformaynanswerid int, proforma_isyes boolean, validatebirthdate date, compositevalidatesocialsecurityno varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid,
+           t.consentynanswerid::int AS consentynanswerid,
+           COALESCE(NULL, false) AS copyfrom_isyes,
+           t.copyfromynanswerid::int AS copyfromynanswerid,
+           t.countryid::int AS countryid,
+           t.fromtaxreturnid::int AS fromtaxreturnid,
+           NULL::varchar AS taxreturnfullname,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           t.proformaynanswerid::int AS proformaynanswerid,
+           COALESCE(NULL, false) AS proforma_isyes,
+           t.validatebirthdate::date AS validatebirthdate,
+           t.compositevalidatesocialsecurityno::varchar AS compositevalidatesocialsecurityno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_StateFiling (get-section)
+CREATE FUNCTION usp_gettaxreturn_statefiling(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, statefilingynanswerid int, taxreturnid int, taxreturntypeid int, taxyear int, hastaxstatefiling boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.statefilingynanswerid::int AS statefilingynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           COALESCE(NULL, false) AS hastaxstatefiling,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_StateFilingIdentity (get-section)
+CREATE FUNCTION usp_gettaxreturn_statefilingidentity(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, identityexpirydate date, identityissuedate date, identityissuingusstateid int, identityno varchar, identitytypeid int, isnotvalidnationality boolean, spouseidentityexpirydate date, spouseidentityissuedate date, spouseidentityissuingusstateid int, spouseidentityno varchar, spouseidentitytypeid int, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, versionno int, winscreenid int, hasstatefilingidentity_isallspouse boolean, hasstatefilingidentity_isalltaxpayer boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.identityexpirydate::date AS identityexpirydate,
+           t.identityissuedate::date AS identityissuedate,
+           t.identityissuingusstateid::int AS identityissuingusstateid,
+           t.identityno::varchar AS identityno,
+           t.identitytypeid::int AS identitytypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.spouseidentityexpirydate::date AS spouseidentityexpirydate,
+           t.spouseidentityissuedate::date AS spouseidentityissuedate,
+           t.spouseidentityissuingusstateid::int AS spouseidentityissuingusstateid,
+           t.spouseidentityno::varchar AS spouseidentityno,
+           t.spouseidentitytypeid::int AS spouseidentitytypeid,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hasstatefilingidentity_isallspouse,
+           COALESCE(NULL, false) AS hasstatefilingidentity_isalltaxpayer
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_SubTitleList (get-list)
+CREATE FUNCTION usp_gettaxreturn_subtitlelist(
+    p_taxreturnid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, taxyear int, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           t.taxyear::int AS taxyear,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_TermsConsent (get-section)
+CREATE FUNCTION usp_gettaxreturn_termsconsent(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, termsconsentynanswerid int, winscreenid int, versionno int, hasconsent boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.termsconsentynanswerid::int AS termsconsentynanswerid,
+           t.winscreenid::int AS winscreenid,
+           NULL::int AS versionno,
+           COALESCE(NULL, false) AS hasconsent
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USCapitalGainNonProperty (get-section)
+CREATE FUNCTION usp_gettaxreturn_uscapitalgainnonproperty(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, uscapitalgainnonpropertyynanswerid int, hastaxreturnfile_uscapitalgainnonproperty boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_uscapitalgainnonproperty,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USCharityContribution (get-section)
+CREATE FUNCTION usp_gettaxreturn_uscharitycontribution(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxcharitycontribution boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, versionno int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxcharitycontribution,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           NULL::int AS versionno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USDividend (get-section)
+CREATE FUNCTION usp_gettaxreturn_usdividend(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usdividendynanswerid int, hastaxreturnfile_usdividend boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, versionno int, winscreenid int, usdividendform1099answertypeid int, taxreturnstatusid_isnotopen boolean, hastaxdividend_us boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usdividendynanswerid::int AS usdividendynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usdividend,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxdividend_us,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USEmploymentIncome (get-section)
+CREATE FUNCTION usp_gettaxreturn_usemploymentincome(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, hastaxreturnfile_usemployment boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturntypeid int, taxyear int, usemploymentstockoptionynanswerid int, usemploymentynanswerid int, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxemploymentstockoption_us boolean, taxreturnfullname varchar, usemploymentstockoptionfileynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usemployment,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
+           t.usemploymentynanswerid::int AS usemploymentynanswerid,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxemploymentstockoption_us,
+           NULL::varchar AS taxreturnfullname,
+           t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USEmploymentStockOption (get-section)
+CREATE FUNCTION usp_gettaxreturn_usemploymentstockoption(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnid int, taxreturntypeid int, taxyear int, versionno int, winscreenid int, hastaxreturnfile_employmentstockoption boolean, taxreturnstatusid_isnotopen boolean, hastaxemploymentstockoption_us boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           NULL::int AS versionno,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxreturnfile_employmentstockoption,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxemploymentstockoption_us
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USGovtPayment (get-section)
+CREATE FUNCTION usp_gettaxreturn_usgovtpayment(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, taxreturntypeid int, taxyear int, usgovtpaymentynanswerid int, hastaxreturnfile_usgovtpayment boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.usgovtpaymentynanswerid::int AS usgovtpaymentynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usgovtpayment,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USInterest (get-section)
+CREATE FUNCTION usp_gettaxreturn_usinterest(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usinterestynanswerid int, hastaxreturnfile_usinterest boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, versionno int, usinterestform1099answertypeid int, taxreturnstatusid_isnotopen boolean, hastaxinterest_us boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usinterestynanswerid::int AS usinterestynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usinterest,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           NULL::int AS versionno,
+           t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(NULL, false) AS hastaxinterest_us,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USPartnership (get-section)
+CREATE FUNCTION usp_gettaxreturn_uspartnership(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, uspartnershipynanswerid int, hastaxreturnfile_uspartnership boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, uspartnershipschedulek1availabilitytypeid int, versionno int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.uspartnershipynanswerid::int AS uspartnershipynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_uspartnership,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
+           NULL::int AS versionno
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USProperty (get-section)
+CREATE FUNCTION usp_gettaxreturn_usproperty(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, uspropertyenergysavingtext varchar, uspropertyenergysavingynanswerid int, uspropertyftbynanswerid int, uspropertypurchasemonth int, uspropertypurchaseyear int, uspropertyynanswerid int, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.uspropertyenergysavingtext::varchar AS uspropertyenergysavingtext,
+           t.uspropertyenergysavingynanswerid::int AS uspropertyenergysavingynanswerid,
+           t.uspropertyftbynanswerid::int AS uspropertyftbynanswerid,
+           t.uspropertypurchasemonth::int AS uspropertypurchasemonth,
+           t.uspropertypurchaseyear::int AS uspropertypurchaseyear,
+           t.uspropertyynanswerid::int AS uspropertyynanswerid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USRetirement (get-section)
+CREATE FUNCTION usp_gettaxreturn_usretirement(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, usretirementynanswerid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           NULL::varchar AS taxreturnfullname,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.usretirementynanswerid::int AS usretirementynanswerid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USSelfEmployment (get-section)
+CREATE FUNCTION usp_gettaxreturn_usselfemployment(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usselfemploymentynanswerid int, hastaxreturnfile_usselfemployment boolean, taxyear int, taxreturntypeid int, hastaxselfemployment_us boolean, winscreenid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usselfemploymentynanswerid::int AS usselfemploymentynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usselfemployment,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS hastaxselfemployment_us,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USSelfEmploymentExpense (get-section)
+CREATE FUNCTION usp_gettaxreturn_usselfemploymentexpense(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, advancechildtaxcreditynanswerid int, alimonypaidynanswerid int, alimonyreceivedynanswerid int, usbankynanswerid int, usbankaccountno varchar, usbankroutingno varchar, usbankaccounttypeid int, bfrynanswerid int, spousebfrynanswerid int, capitalgainpropertyynanswerid int, firstname varchar, middlename varchar, lastname varchar, sexid int, birthdate date, compositesocialsecurityno varchar, occupation varchar, phonecodecountryid int, phoneno varchar, correspondenceaddressynanswerid int, correspondencetown varchar, correspondencecountryid int, correspondencecounty varchar, correspondenceusstateid int, correspondencepostcode varchar, correspondenceapartmentno varchar, correspondencestreetaddress varchar, livedinusynanswerid int, usdeparturedate date, usreturnynanswerid int, usdeparturetext text, usreturndate date, spouselivedinusynanswerid int, spouseusdeparturedate date, spouseusreturndate date, spouseusreturnynanswerid int, dependentynanswerid int, hohcontributionynanswerid int, spousedependentynanswerid int, dependentexpenseynanswerid int, educationexpenseynanswerid int, nonusexpenseynanswerid int, usexpenseynanswerid int, fatcaassetynanswerid int, fbarassetcountrytext text, foreignaccountynanswerid int, fbarassetynanswerid int, fbarfiledynanswerid int, fbarfilingreqynanswerid int, feieynanswerid int, feieyear int, spousefeieynanswerid int, spousefeieyear int, feieexpenseynanswerid int, capitalgainynanswerid int, capitalgainqty int, childtaxcreditnotes text, fbarynanswerid int, fbarqty int, filingstatusid int, filingnotes text, foreigntaxstatusid int, spouseforeigntaxstatusid int, foreigntaxnotes text, form3520ynanswerid int, form3520qty int, form5471ynanswerid int, form5471qty int, form8621ynanswerid int, form8621qty int, form8858ynanswerid int, form8858qty int, form8865ynanswerid int, form8865qty int, form8938ynanswerid int, form8938qty int, ftcpaymenttypeid int, isstreamlineprocess boolean, istreatyresourcing boolean, otherparticularsnotes text, projectcomplexityid int, projecttypeid int, rentalpropertyynanswerid int, rentalpropertyqty int, residencestatusid int, spouseresidencestatusid int, childtaxcreditstatusid int, residencenotes text, selfemploymentynanswerid int, selfemploymentqty int, receivedgiftynanswerid int, receivedcorporategiftynanswerid int, givengiftynanswerid int, healthynanswerid int, householdynanswerid int, hsacontributionynanswerid int, hsacontributionamt numeric, hsacoveragetypeid int, hsadistributionynanswerid int, hsadistributionexpenseamt numeric, ippinynanswerid int, ippin varchar, spouseippinynanswerid int, spouseippin varchar, iraaccountynanswerid int, iradataynanswerid int, irsconsent1firstname varchar, irsconsent1lastname varchar, irsconsent1ynanswerid int, irsconsent2firstname varchar, irsconsent2lastname varchar, irsconsent2ynanswerid int, irsstimuluspaymentynanswerid int, irsstimuluspaymentamt numeric, irsstimulus2ndpaymentynanswerid int, irsstimulus2ndpaymentamt numeric, irsstimulus3rdpaymentynanswerid int, irsstimulus3rdpaymentamt numeric, irsnotice1444ynanswerid int, isaynanswerid int, isatypeid int, isanotes text, isconfirmnotification boolean, lasttaxfileyeartypeid int, taxfilebyid int, lasttaxfileyeartext text, lifeinsuranceynanswerid int, lifeinsurancetypeid int, lifeinsurancenotes text, ffeligibilityreviewstatusid int, frontloadreviewstatusid int, cchreturnversion int, frontloaderuid int, taxreturnnotes text, missinginfonotes text, maritalstatusid int, maritalstatustext text, spousefirstname varchar, spousemiddlename varchar, spouselastname varchar, spouseamericanorgreencardynanswerid int, spousenationalitytypeid int, spousenationalitycountry1id int, spousenationalitycountry2id int, spousenationalitycountry3id int, spousegreencardynanswerid int, spouselivedusynanswerid int, spouselivedusstartdate date, spouselivedusenddate date, spousevisatypeid int, spousevisatypetext text, spousebirthdate date, compositespousesocialsecurityno varchar, spouseoccupation varchar, spouseemailaddress varchar, inclspouseynanswerid int, spousedeductionid int, spouseforeignincomeynanswerid int, spouselivedwithenddate date, spouselivedwithid int, spouselivedwithstartdate date, isproformamaritalstatus boolean, nationalitytypeid int, nationalitycountry1id int, nationalitycountry2id int, nationalitycountry3id int, greencardynanswerid int, livedusynanswerid int, livedusstartdate date, livedusenddate date, usincomeynanswerid int, visatypeid int, visatypetext text, expatriatedynanswerid int, userdependentynanswerid int, isproformanationality boolean, nonuscapitalgainnonpropertyynanswerid int, nonuscompanyynanswerid int, nonuscompany10percentynanswerid int, nonuscompany50percentynanswerid int, nonuscompanyacquiredthisyearynanswerid int, nonuscompanyfamilyynanswerid int, nonuscompanyfamilypercentid int, nonuscompanyfamilyacquiredthisyearynanswerid int, nonuscompanyquestionnaireynanswerid int, nonuscompanynotes text, nonusdividendynanswerid int, nonusemployerpensionynanswerid int, nonusemployerpensioncontributiontypeid int, nonusemployerpensionnotes text, nonusemploymentynanswerid int, nonusemploymentstockoptionfileynanswerid int, nonusemploymentstockoptionynanswerid int, nonusfundynanswerid int, nonusfundnotes text, nonusinterestynanswerid int, nonuspartnershipynanswerid int, nonuspartnershipnotes text, nonusprivatepensionynanswerid int, nonusprivatepensionnotes text, nonusselfemploymentynanswerid int, nonustaxynanswerid int, nonustaxreturnynanswerid int, nonustaxreturnfileynanswerid int, nonustrustynanswerid int, nonustrustquestionnaireynanswerid int, nonusunemploymentbenefitynanswerid int, otherinfoynanswerid int, otherinfotext text, otherfileynanswerid int, pficynanswerid int, pficcriteriaynanswerid int, pficstatementynanswerid int, propertyincomeynanswerid int, qualifiedhealthplanynanswerid int, qualifiedhealthplanadvancepaymentynanswerid int, residentialtown varchar, residentialcountryid int, residentialcounty varchar, residentialusstateid int, residentialpostcode varchar, residencetypeid int, residentialapartmentno varchar, residentialstreetaddress varchar, sippynanswerid int, sippnotes text, clientid int, taxyear int, proformaynanswerid int, validatebirthdate date, compositevalidatesocialsecurityno varchar, copyfromynanswerid int, fromtaxreturnid int, countryid int, consentynanswerid int, statefilingynanswerid int, identityissuingusstateid int, identitytypeid int, identityno varchar, identityissuedate date, identityexpirydate date, spouseidentityissuingusstateid int, spouseidentitytypeid int, spouseidentityno varchar, spouseidentityissuedate date, spouseidentityexpirydate date, termsconsentynanswerid int, usdividendynanswerid int, usdividendform1099answertypeid int, usemploymentstockoptionynanswerid int, usemploymentynanswerid int, usemploymentstockoptionfileynanswerid int, usgovtpaymentynanswerid int, usinterestynanswerid int, usinterestform1099answertypeid int, uspartnershipynanswerid int, uspartnershipschedulek1availabilitytypeid int, uspropertyenergysavingtext text, uspropertyenergysavingynanswerid int, uspropertyftbynanswerid int, uspropertypurchasemonth int, uspropertypurchaseyear int, uspropertyynanswerid int, usretirementynanswerid int, usselfemploymentynanswerid int, usstudentloanynanswerid int, ustaxynanswerid int, irsynanswerid int, usstatetaxynanswerid int, ustravelynanswerid int, usunemploymentbenefitynanswerid int, virtualcurrencynotes text, virtualcurrencyynanswerid int, iscomplete boolean, isconfirmed boolean, isnotcomplete boolean, isnotconfirmed boolean, iscancelled boolean, isnotcancelled boolean, isnotreadytosendtocch boolean, isclientsenttocch boolean, istrainingoffice boolean, isnotvalidnationality boolean, cchexporttrafficlightid int, confirmeddatetime timestamp, taxreturntypeid int, winscreenid int, workflowtypeid int, irsconsent1datetime timestamp, irsconsent2datetime timestamp, compositeemailremoteserverid int, emailremoteserverid int, starteddate date, questionscreenid int, questionstatusid int, datasubmissionreportfilerefid int, uscapitalgainnonpropertyynanswerid int, taxreturnstatusid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           t.advancechildtaxcreditynanswerid::int AS advancechildtaxcreditynanswerid,
+           t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
+           t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
+           t.usbankynanswerid::int AS usbankynanswerid,
+           t.usbankaccountno::varchar AS usbankaccountno,
+           t.usbankroutingno::varchar AS usbankroutingno,
+           t.usbankaccounttypeid::int AS usbankaccounttypeid,
+           t.bfrynanswerid::int AS bfrynanswerid,
+           t.spousebfrynanswerid::int AS spousebfrynanswerid,
+           t.capitalgainpropertyynanswerid::int AS capitalgainpropertyynanswerid,
+           t.firstname::varchar AS firstname,
+           t.middlename::varchar AS middlename,
+           t.lastname::varchar AS lastname,
+           t.sexid::int AS sexid,
+           t.birthdate::date AS birthdate,
+           t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
+           t.occupation::varchar AS occupation,
+           t.phonecodecountryid::int AS phonecodecountryid,
+           t.phoneno::varchar AS phoneno,
+           t.correspondenceaddressynanswerid::int AS correspondenceaddressynanswerid,
+           t.correspondencetown::varchar AS correspondencetown,
+           t.correspondencecountryid::int AS correspondencecountryid,
+           t.correspondencecounty::varchar AS correspondencecounty,
+           t.correspondenceusstateid::int AS correspondenceusstateid,
+           t.correspondencepostcode::varchar AS correspondencepostcode,
+           t.correspondenceapartmentno::varchar AS correspondenceapartmentno,
+           t.correspondencestreetaddress::varchar AS correspondencestreetaddress,
+           t.livedinusynanswerid::int AS livedinusynanswerid,
+           t.usdeparturedate::date AS usdeparturedate,
+           t.usreturnynanswerid::int AS usreturnynanswerid,
+           t.usdeparturetext::text AS usdeparturetext,
+           t.usreturndate::date AS usreturndate,
+           t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
+           t.spouseusdeparturedate::date AS spouseusdeparturedate,
+           t.spouseusreturndate::date AS spouseusreturndate,
+           t.spouseusreturnynanswerid::int AS spouseusreturnynanswerid,
+           t.dependentynanswerid::int AS dependentynanswerid,
+           t.hohcontributionynanswerid::int AS hohcontributionynanswerid,
+           t.spousedependentynanswerid::int AS spousedependentynanswerid,
+           t.dependentexpenseynanswerid::int AS dependentexpenseynanswerid,
+           t.educationexpenseynanswerid::int AS educationexpenseynanswerid,
+           t.nonusexpenseynanswerid::int AS nonusexpenseynanswerid,
+           t.usexpenseynanswerid::int AS usexpenseynanswerid,
+           t.fatcaassetynanswerid::int AS fatcaassetynanswerid,
+           t.fbarassetcountrytext::text AS fbarassetcountrytext,
+           t.foreignaccountynanswerid::int AS foreignaccountynanswerid,
+           t.fbarassetynanswerid::int AS fbarassetynanswerid,
+           t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
+           t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
+           t.feieynanswerid::int AS feieynanswerid,
+           t.feieyear::int AS feieyear,
+           t.spousefeieynanswerid::int AS spousefeieynanswerid,
+           t.spousefeieyear::int AS spousefeieyear,
+           t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
+           t.capitalgainynanswerid::int AS capitalgainynanswerid,
+           t.capitalgainqty::int AS capitalgainqty,
+           t.childtaxcreditnotes::text AS childtaxcreditnotes,
+           t.fbarynanswerid::int AS fbarynanswerid,
+           t.fbarqty::int AS fbarqty,
+           t.filingstatusid::int AS filingstatusid,
+           t.filingnotes::text AS filingnotes,
+           t.foreigntaxstatusid::int AS foreigntaxstatusid,
+           t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
+           t.foreigntaxnotes::text AS foreigntaxnotes,
+           t.form3520ynanswerid::int AS form3520ynanswerid,
+           t.form3520qty::int AS form3520qty,
+           t.form5471ynanswerid::int AS form5471ynanswerid,
+           t.form5471qty::int AS form5471qty,
+           t.form8621ynanswerid::int AS form8621ynanswerid,
+           t.form8621qty::int AS form8621qty,
+           t.form8858ynanswerid::int AS form8858ynanswerid,
+           t.form8858qty::int AS form8858qty,
+           t.form8865ynanswerid::int AS form8865ynanswerid,
+           t.form8865qty::int AS form8865qty,
+           t.form8938ynanswerid::int AS form8938ynanswerid,
+           t.form8938qty::int AS form8938qty,
+           t.ftcpaymenttypeid::int AS ftcpaymenttypeid,
+           COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
+           COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
+           t.otherparticularsnotes::text AS otherparticularsnotes,
+           t.projectcomplexityid::int AS projectcomplexityid,
+           t.projecttypeid::int AS projecttypeid,
+           t.rentalpropertyynanswerid::int AS rentalpropertyynanswerid,
+           t.rentalpropertyqty::int AS rentalpropertyqty,
+           t.residencestatusid::int AS residencestatusid,
+           t.spouseresidencestatusid::int AS spouseresidencestatusid,
+           t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
+           t.residencenotes::text AS residencenotes,
+           t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
+           t.selfemploymentqty::int AS selfemploymentqty,
+           t.receivedgiftynanswerid::int AS receivedgiftynanswerid,
+           t.receivedcorporategiftynanswerid::int AS receivedcorporategiftynanswerid,
+           t.givengiftynanswerid::int AS givengiftynanswerid,
+           t.healthynanswerid::int AS healthynanswerid,
+           t.householdynanswerid::int AS householdynanswerid,
+           t.hsacontributionynanswerid::int AS hsacontributionynanswerid,
+           t.hsacontributionamt::numeric AS hsacontributionamt,
+           t.hsacoveragetypeid::int AS hsacoveragetypeid,
+           t.hsadistributionynanswerid::int AS hsadistributionynanswerid,
+           t.hsadistributionexpenseamt::numeric AS hsadistributionexpenseamt,
+           t.ippinynanswerid::int AS ippinynanswerid,
+           t.ippin::varchar AS ippin,
+           t.spouseippinynanswerid::int AS spouseippinynanswerid,
+           t.spouseippin::varchar AS spouseippin,
+           t.iraaccountynanswerid::int AS iraaccountynanswerid,
+           t.iradataynanswerid::int AS iradataynanswerid,
+           t.irsconsent1firstname::varchar AS irsconsent1firstname,
+           t.irsconsent1lastname::varchar AS irsconsent1lastname,
+           t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
+           t.irsconsent2firstname::varchar AS irsconsent2firstname,
+           t.irsconsent2lastname::varchar AS irsconsent2lastname,
+           t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
+           t.irsstimuluspaymentynanswerid::int AS irsstimuluspaymentynanswerid,
+           t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,
+           t.irsstimulus2ndpaymentynanswerid::int AS irsstimulus2ndpaymentynanswerid,
+           t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
+           t.irsstimulus3rdpaymentynanswerid::int AS irsstimulus3rdpaymentynanswerid,
+           t.irsstimulus3rdpaymentamt::numeric AS irsstimulus3rdpaymentamt,
+           t.irsnotice1444ynanswerid::int AS irsnotice1444ynanswerid,
+           t.isaynanswerid::int AS isaynanswerid,
+           t.isatypeid::int AS isatypeid,
+           t.isanotes::text AS isanotes,
+           COALESCE(t.isconfirmnotification, false) AS isconfirmnotification,
+           t.lasttaxfileyeartypeid::int AS lasttaxfileyeartypeid,
+           t.taxfilebyid::int AS taxfilebyid,
+           t.lasttaxfileyeartext::text AS lasttaxfileyeartext,
+           t.lifeinsuranceynanswerid::int AS lifeinsuranceynanswerid,
+           t.lifeinsurancetypeid::int AS lifeinsurancetypeid,
+           t.lifeinsurancenotes::text AS lifeinsurancenotes,
+           t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
+           t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
+           t.cchreturnversion::int AS cchreturnversion,
+           t.frontloaderuid::int AS frontloaderuid,
+           t.taxreturnnotes::text AS taxreturnnotes,
+           t.missinginfonotes::text AS missinginfonotes,
+           t.maritalstatusid::int AS maritalstatusid,
+           t.maritalstatustext::text AS maritalstatustext,
+           t.spousefirstname::varchar AS spousefirstname,
+           t.spousemiddlename::varchar AS spousemiddlename,
+           t.spouselastname::varchar AS spouselastname,
+           t.spouseamericanorgreencardynanswerid::int AS spouseamericanorgreencardynanswerid,
+           t.spousenationalitytypeid::int AS spousenationalitytypeid,
+           t.spousenationalitycountry1id::int AS spousenationalitycountry1id,
+           t.spousenationalitycountry2id::int AS spousenationalitycountry2id,
+           t.spousenationalitycountry3id::int AS spousenationalitycountry3id,
+           t.spousegreencardynanswerid::int AS spousegreencardynanswerid,
+           t.spouselivedusynanswerid::int AS spouselivedusynanswerid,
+           t.spouselivedusstartdate::date AS spouselivedusstartdate,
+           t.spouselivedusenddate::date AS spouselivedusenddate,
+           t.spousevisatypeid::int AS spousevisatypeid,
+           t.spousevisatypetext::text AS spousevisatypetext,
+           t.spousebirthdate::date AS spousebirthdate,
+           t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
+           t.spouseoccupation::varchar AS spouseoccupation,
+           t.spouseemailaddress::varchar AS spouseemailaddress,
+           t.inclspouseynanswerid::int AS inclspouseynanswerid,
+           t.spousedeductionid::int AS spousedeductionid,
+           t.spouseforeignincomeynanswerid::int AS spouseforeignincomeynanswerid,
+           t.spouselivedwithenddate::date AS spouselivedwithenddate,
+           t.spouselivedwithid::int AS spouselivedwithid,
+           t.spouselivedwithstartdate::date AS spouselivedwithstartdate,
+           COALESCE(t.isproformamaritalstatus, false) AS isproformamaritalstatus,
+           t.nationalitytypeid::int AS nationalitytypeid,
+           t.nationalitycountry1id::int AS nationalitycountry1id,
+           t.nationalitycountry2id::int AS nationalitycountry2id,
+           t.nationalitycountry3id::int AS nationalitycountry3id,
+           t.greencardynanswerid::int AS greencardynanswerid,
+           t.livedusynanswerid::int AS livedusynanswerid,
+           t.livedusstartdate::date AS livedusstartdate,
+           t.livedusenddate::date AS livedusenddate,
+           t.usincomeynanswerid::int AS usincomeynanswerid,
+           t.visatypeid::int AS visatypeid,
+           t.visatypetext::text AS visatypetext,
+           t.expatriatedynanswerid::int AS expatriatedynanswerid,
+           t.userdependentynanswerid::int AS userdependentynanswerid,
+           COALESCE(t.isproformanationality, false) AS isproformanationality,
+           t.nonuscapitalgainnonpropertyynanswerid::int AS nonuscapitalgainnonpropertyynanswerid,
+           t.nonuscompanyynanswerid::int AS nonuscompanyynanswerid,
+           t.nonuscompany10percentynanswerid::int AS nonuscompany10percentynanswerid,
+           t.nonuscompany50percentynanswerid::int AS nonuscompany50percentynanswerid,
+           t.nonuscompanyacquiredthisyearynanswerid::int AS nonuscompanyacquiredthisyearynanswerid,
+           t.nonuscompanyfamilyynanswerid::int AS nonuscompanyfamilyynanswerid,
+           t.nonuscompanyfamilypercentid::int AS nonuscompanyfamilypercentid,
+           t.nonuscompanyfamilyacquiredthisyearynanswerid::int AS nonuscompanyfamilyacquiredthisyearynanswerid,
+           t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid,
+           t.nonuscompanynotes::text AS nonuscompanynotes,
+           t.nonusdividendynanswerid::int AS nonusdividendynanswerid,
+           t.nonusemployerpensionynanswerid::int AS nonusemployerpensionynanswerid,
+           t.nonusemployerpensioncontributiontypeid::int AS nonusemployerpensioncontributiontypeid,
+           t.nonusemployerpensionnotes::text AS nonusemployerpensionnotes,
+           t.nonusemploymentynanswerid::int AS nonusemploymentynanswerid,
+           t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
+           t.nonusemploymentstockoptionynanswerid::int AS nonusemploymentstockoptionynanswerid,
+           t.nonusfundynanswerid::int AS nonusfundynanswerid,
+           t.nonusfundnotes::text AS nonusfundnotes,
+           t.nonusinterestynanswerid::int AS nonusinterestynanswerid,
+           t.nonuspartnershipynanswerid::int AS nonuspartnershipynanswerid,
+           t.nonuspartnershipnotes::text AS nonuspartnershipnotes,
+           t.nonusprivatepensionynanswerid::int AS nonusprivatepensionynanswerid,
+           t.nonusprivatepensionnotes::text AS nonusprivatepensionnotes,
+           t.nonusselfemploymentynanswerid::int AS nonusselfemploymentynanswerid,
+           t.nonustaxynanswerid::int AS nonustaxynanswerid,
+           t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
+           t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
+           t.nonustrustynanswerid::int AS nonustrustynanswerid,
+           t.nonustrustquestionnaireynanswerid::int AS nonustrustquestionnaireynanswerid,
+           t.nonusunemploymentbenefitynanswerid::int AS nonusunemploymentbenefitynanswerid,
+           t.otherinfoynanswerid::int AS otherinfoynanswerid,
+           t.otherinfotext::text AS otherinfotext,
+           t.otherfileynanswerid::int AS otherfileynanswerid,
+           t.pficynanswerid::int AS pficynanswerid,
+           t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
+           t.pficstatementynanswerid::int AS pficstatementynanswerid,
+           t.propertyincomeynanswerid::int AS propertyincomeynanswerid,
+           t.qualifiedhealthplanynanswerid::int AS qualifiedhealthplanynanswerid,
+           t.qualifiedhealthplanadvancepaymentynanswerid::int AS qualifiedhealthplanadvancepaymentynanswerid,
+           t.residentialtown::varchar AS residentialtown,
+           t.residentialcountryid::int AS residentialcountryid,
+           t.residentialcounty::varchar AS residentialcounty,
+           t.residentialusstateid::int AS residentialusstateid,
+           t.residentialpostcode::varchar AS residentialpostcode,
+           t.residencetypeid::int AS residencetypeid,
+           t.residentialapartmentno::varchar AS residentialapartmentno,
+           t.residentialstreetaddress::varchar AS residentialstreetaddress,
+           t.sippynanswerid::int AS sippynanswerid,
+           t.sippnotes::text AS sippnotes,
+           t.clientid::int AS clientid,
+           t.taxyear::int AS taxyear,
+           t.proformaynanswerid::int AS proformaynanswerid,
+           t.validatebirthdate::date AS validatebirthdate,
+           t.compositevalidatesocialsecurityno::varchar AS compositevalidatesocialsecurityno,
+           t.copyfromynanswerid::int AS copyfromynanswerid,
+           t.fromtaxreturnid::int AS fromtaxreturnid,
+           t.countryid::int AS countryid,
+           t.consentynanswerid::int AS consentynanswerid,
+           t.statefilingynanswerid::int AS statefilingynanswerid,
+           t.identityissuingusstateid::int AS identityissuingusstateid,
+           t.identitytypeid::int AS identitytypeid,
+           t.identityno::varchar AS identityno,
+           t.identityissuedate::date AS identityissuedate,
+           t.identityexpirydate::date AS identityexpirydate,
+           t.spouseidentityissuingusstateid::int AS spouseidentityissuingusstateid,
+           t.spouseidentitytypeid::int AS spouseidentitytypeid,
+           t.spouseidentityno::varchar AS spouseidentityno,
+           t.spouseidentityissuedate::date AS spouseidentityissuedate,
+           t.spouseidentityexpirydate::date AS spouseidentityexpirydate,
+           t.termsconsentynanswerid::int AS termsconsentynanswerid,
+           t.usdividendynanswerid::int AS usdividendynanswerid,
+           t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
+           t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
+           t.usemploymentynanswerid::int AS usemploymentynanswerid,
+           t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid,
+           t.usgovtpaymentynanswerid::int AS usgovtpaymentynanswerid,
+           t.usinterestynanswerid::int AS usinterestynanswerid,
+           t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
+           t.uspartnershipynanswerid::int AS uspartnershipynanswerid,
+           t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
+           t.uspropertyenergysavingtext::text AS uspropertyenergysavingtext,
+           t.uspropertyenergysavingynanswerid::int AS uspropertyenergysavingynanswerid,
+           t.uspropertyftbynanswerid::int AS uspropertyftbynanswerid,
+           t.uspropertypurchasemonth::int AS uspropertypurchasemonth,
+           t.uspropertypurchaseyear::int AS uspropertypurchaseyear,
+           t.uspropertyynanswerid::int AS uspropertyynanswerid,
+           t.usretirementynanswerid::int AS usretirementynanswerid,
+           t.usselfemploymentynanswerid::int AS usselfemploymentynanswerid,
+           t.usstudentloanynanswerid::int AS usstudentloanynanswerid,
+           t.ustaxynanswerid::int AS ustaxynanswerid,
+           t.irsynanswerid::int AS irsynanswerid,
+           t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
+           t.ustravelynanswerid::int AS ustravelynanswerid,
+           t.usunemploymentbenefitynanswerid::int AS usunemploymentbenefitynanswerid,
+           t.virtualcurrencynotes::text AS virtualcurrencynotes,
+           t.virtualcurrencyynanswerid::int AS virtualcurrencyynanswerid,
+           COALESCE(t.iscomplete, false) AS iscomplete,
+           COALESCE(t.isconfirmed, false) AS isconfirmed,
+           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
+           COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
+           COALESCE(t.iscancelled, false) AS iscancelled,
+           COALESCE(t.isnotcancelled, false) AS isnotcancelled,
+           COALESCE(t.isnotreadytosendtocch, false) AS isnotreadytosendtocch,
+           COALESCE(t.isclientsenttocch, false) AS isclientsenttocch,
+           COALESCE(t.istrainingoffice, false) AS istrainingoffice,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
+           t.confirmeddatetime::timestamp AS confirmeddatetime,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.winscreenid::int AS winscreenid,
+           t.workflowtypeid::int AS workflowtypeid,
+           t.irsconsent1datetime::timestamp AS irsconsent1datetime,
+           t.irsconsent2datetime::timestamp AS irsconsent2datetime,
+           t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
+           t.emailremoteserverid::int AS emailremoteserverid,
+           t.starteddate::date AS starteddate,
+           t.questionscreenid::int AS questionscreenid,
+           t.questionstatusid::int AS questionstatusid,
+           t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
+           t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
+           t.taxreturnstatusid::int AS taxreturnstatusid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USSelfEmploymentVehicle (get-section)
+CREATE FUNCTION usp_gettaxreturn_usselfemploymentvehicle(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxselfemploymentvehicle_us boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           t.taxreturnid::int AS taxreturnid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_us
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USStudentLoan (get-section)
+CREATE FUNCTION usp_gettaxreturn_usstudentloan(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, usstudentloanynanswerid int, hastaxreturnfile_usstudentloan boolean, taxyear int, taxreturntypeid int, hastaxreturnfile_usstudentloanexpense boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usstudentloanynanswerid::int AS usstudentloanynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usstudentloan,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usstudentloanexpense,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USTaxPaid (get-section)
+CREATE FUNCTION usp_gettaxreturn_ustaxpaid(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, irsynanswerid int, taxreturnid int, usstatetaxynanswerid int, ustaxynanswerid int, hastaxpayment_irs boolean, hastaxpayment_usstate boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, ustaxprioryearoverpaymentamt numeric, hasproformadata boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.irsynanswerid::int AS irsynanswerid,
+           t.taxreturnid::int AS taxreturnid,
+           t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
+           t.ustaxynanswerid::int AS ustaxynanswerid,
+           COALESCE(NULL, false) AS hastaxpayment_irs,
+           COALESCE(NULL, false) AS hastaxpayment_usstate,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname,
+           NULL::numeric AS ustaxprioryearoverpaymentamt,
+           COALESCE(NULL, false) AS hasproformadata
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USTravel (get-section)
+CREATE FUNCTION usp_gettaxreturn_ustravel(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, ustravelynanswerid int, hastaxtrip boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.ustravelynanswerid::int AS ustravelynanswerid,
+           COALESCE(NULL, false) AS hastaxtrip,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_USUnemploymentBenefit (get-section)
+CREATE FUNCTION usp_gettaxreturn_usunemploymentbenefit(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, taxreturntypeid int, taxyear int, usunemploymentbenefitynanswerid int, hastaxreturnfile_usunemploymentbenefit boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxyear::int AS taxyear,
+           t.usunemploymentbenefitynanswerid::int AS usunemploymentbenefitynanswerid,
+           COALESCE(NULL, false) AS hastaxreturnfile_usunemploymentbenefit,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_ValidQuestionSet (get-section)
+CREATE FUNCTION usp_gettaxreturn_validquestionset(
+    p_taxreturnid int DEFAULT NULL,
+    p_winscreenid int DEFAULT NULL)
+RETURNS TABLE (menuitemscreenfullname varchar, taxreturnid int, winscreenid int, clientid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS menuitemscreenfullname,
+           t.taxreturnid::int AS taxreturnid,
+           t.winscreenid::int AS winscreenid,
+           t.clientid::int AS clientid
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND (p_winscreenid IS NULL OR t.winscreenid = p_winscreenid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_VirtualCurrency (get-section)
+CREATE FUNCTION usp_gettaxreturn_virtualcurrency(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (clientid int, taxreturnid int, virtualcurrencynotes varchar, virtualcurrencyynanswerid int, taxyear int, taxreturntypeid int, hastaxreturnfile_virtualcurrency boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.clientid::int AS clientid,
+           t.taxreturnid::int AS taxreturnid,
+           t.virtualcurrencynotes::varchar AS virtualcurrencynotes,
+           t.virtualcurrencyynanswerid::int AS virtualcurrencyynanswerid,
+           t.taxyear::int AS taxyear,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           COALESCE(NULL, false) AS hastaxreturnfile_virtualcurrency,
+           COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
+           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           t.winscreenid::int AS winscreenid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           NULL::varchar AS taxreturnfullname
+    FROM taxreturn t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_WebList (get-list)
+CREATE FUNCTION usp_gettaxreturn_weblist(
+    p_clientid int DEFAULT NULL,
+    p_taxreturnstatusid_isopen boolean DEFAULT NULL)
+RETURNS TABLE (taxreturnid int, taxreturnstatusid int, taxreturntypename varchar, taxyear int, trafficlightid int, consentynanswerid int, clientid int, taxreturnstatusid_isopen boolean, firstname varchar, lastname varchar, middlename varchar, irsconsent1ynanswerid int, irsconsent2ynanswerid int, termsconsentynanswerid int, webtaxreturnstatusname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT t.taxreturnid::int AS taxreturnid,
+           t.taxreturnstatusid::int AS taxreturnstatusid,
+           j1.taxreturntypename::varchar AS taxreturntypename,
+           t.taxyear::int AS taxyear,
+           NULL::int AS trafficlightid,
+           t.consentynanswerid::int AS consentynanswerid,
+           t.clientid::int AS clientid,
+           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
+           t.firstname::varchar AS firstname,
+           t.lastname::varchar AS lastname,
+           t.middlename::varchar AS middlename,
+           t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
+           t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
+           t.termsconsentynanswerid::int AS termsconsentynanswerid,
+           NULL::varchar AS webtaxreturnstatusname
+    FROM taxreturn t
+    LEFT JOIN taxreturntype j1 ON j1.taxreturntypeid = t.taxreturntypeid
+    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturn_WinScreenList (get-list)
+CREATE FUNCTION usp_gettaxreturn_winscreenlist(
+    p_taxreturnid int DEFAULT NULL,
+    p_questionid int DEFAULT NULL)
+RETURNS TABLE (caption varchar, isbankaccount boolean, isbfr boolean, iscapitalgainproperty boolean, isclient boolean, iscorrespondenceaddress boolean, isdateleftus boolean, isdependent boolean, isexpenses boolean, isfeie boolean, isflagged boolean, isgift boolean, ishealth boolean, ishousehold boolean, isiraaccount boolean, isirsstimuluspayment boolean, isisa boolean, islasttaxfileyear boolean, islifeinsurance boolean, ismaritalstatus boolean, isnationality boolean, isnonuscapitalgainnonproperty boolean, isnonusdividend boolean, isnonusemployerpension boolean, isnonusemployment boolean, isnonusfund boolean, isnonusinterest boolean, isnonuspartnership boolean, isnonusprivatepension boolean, isnonusselfemploymentexpense boolean, isnonustaxpaid boolean, isnonustrust boolean, isotherinfo boolean, ispropertyexpense boolean, ispropertyincome boolean, isresidentialaddress boolean, issipp boolean, isstatefiling boolean, isuscapitalgainnonproperty boolean, isusdividend boolean, isusinterest boolean, isuspartnership boolean, isusproperty boolean, isusretirement boolean, isusselfemployment boolean, isusselfemploymentexpense boolean, isusstudentloan boolean, isustaxpaid boolean, isustravel boolean, isvirtualcurrency boolean, questionstatusname varchar, taxreturnid int, trafficlightid int, winscreenid int, questiontext varchar, questionid int, isadvancechildtaxcredit boolean, isdependentexpense boolean, iseducationexpense boolean, ishsacontribution boolean, ishsadistribution boolean, isnonuscompany boolean, isnonusselfemployment boolean, isnonusunemploymentbenefit boolean, ispfic boolean, isusgovtpayment boolean, isusunemploymentbenefit boolean, isfbar boolean, isnonusemploymentincome boolean, isusemploymentincome boolean, isnonusemploymentstockoption boolean, isfatcaasset boolean, isfbarasset boolean, isnonusselfemploymentvehicle boolean, isusselfemploymentvehicle boolean, isalimonypaid boolean, isalimonyreceived boolean, isuscharitycontribution boolean, isfeieexpense boolean, ispficsale boolean, isirsconsent1 boolean, isirsconsent2 boolean, istermsconsent boolean, isstart boolean, ispropertyimprovement boolean, iscapitalgainpropertyimprovement boolean, iscapitalgainpropertyrentalperiod boolean, isstatefilingidentity boolean, ishomehistory boolean, isippin boolean, isqualifiedhealthplan boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.caption::varchar AS caption,
+           COALESCE(NULL, false) AS isbankaccount,
+           COALESCE(NULL, false) AS isbfr,
+           COALESCE(NULL, false) AS iscapitalgainproperty,
+           COALESCE(NULL, false) AS isclient,
+           COALESCE(NULL, false) AS iscorrespondenceaddress,
+           COALESCE(NULL, false) AS isdateleftus,
+           COALESCE(NULL, false) AS isdependent,
+           COALESCE(NULL, false) AS isexpenses,
+           COALESCE(NULL, false) AS isfeie,
+           COALESCE(NULL, false) AS isflagged,
+           COALESCE(NULL, false) AS isgift,
+           COALESCE(NULL, false) AS ishealth,
+           COALESCE(NULL, false) AS ishousehold,
+           COALESCE(NULL, false) AS isiraaccount,
+           COALESCE(NULL, false) AS isirsstimuluspayment,
+           COALESCE(NULL, false) AS isisa,
+           COALESCE(NULL, false) AS islasttaxfileyear,
+           COALESCE(NULL, false) AS islifeinsurance,
+           COALESCE(NULL, false) AS ismaritalstatus,
+           COALESCE(NULL, false) AS isnationality,
+           COALESCE(NULL, false) AS isnonuscapitalgainnonproperty,
+           COALESCE(NULL, false) AS isnonusdividend,
+           COALESCE(NULL, false) AS isnonusemployerpension,
+           COALESCE(NULL, false) AS isnonusemployment,
+           COALESCE(NULL, false) AS isnonusfund,
+           COALESCE(NULL, false) AS isnonusinterest,
+           COALESCE(NULL, false) AS isnonuspartnership,
+           COALESCE(NULL, false) AS isnonusprivatepension,
+           COALESCE(NULL, false) AS isnonusselfemploymentexpense,
+           COALESCE(NULL, false) AS isnonustaxpaid,
+           COALESCE(NULL, false) AS isnonustrust,
+           COALESCE(NULL, false) AS isotherinfo,
+           COALESCE(NULL, false) AS ispropertyexpense,
+           COALESCE(NULL, false) AS ispropertyincome,
+           COALESCE(NULL, false) AS isresidentialaddress,
+           COALESCE(NULL, false) AS issipp,
+           COALESCE(NULL, false) AS isstatefiling,
+           COALESCE(NULL, false) AS isuscapitalgainnonproperty,
+           COALESCE(NULL, false) AS isusdividend,
+           COALESCE(NULL, false) AS isusinterest,
+           COALESCE(NULL, false) AS isuspartnership,
+           COALESCE(NULL, false) AS isusproperty,
+           COALESCE(NULL, false) AS isusretirement,
+           COALESCE(NULL, false) AS isusselfemployment,
+           COALESCE(NULL, false) AS isusselfemploymentexpense,
+           COALESCE(NULL, false) AS isusstudentloan,
+           COALESCE(NULL, false) AS isustaxpaid,
+           COALESCE(NULL, false) AS isustravel,
+           COALESCE(NULL, false) AS isvirtualcurrency,
+           NULL::varchar AS questionstatusname,
+           t.taxreturnid::int AS taxreturnid,
+           NULL::int AS trafficlightid,
+           t.winscreenid::int AS winscreenid,
+           NULL::varchar AS questiontext,
+           j1.questionid::int AS questionid,
+           COALESCE(NULL, false) AS isadvancechildtaxcredit,
+           COALESCE(NULL, false) AS isdependentexpense,
+           COALESCE(NULL, false) AS iseducationexpense,
+           COALESCE(NULL, false) AS ishsacontribution,
+           COALESCE(NULL, false) AS ishsadistribution,
+           COALESCE(NULL, false) AS isnonuscompany,
+           COALESCE(NULL, false) AS isnonusselfemployment,
+           COALESCE(NULL, false) AS isnonusunemploymentbenefit,
+           COALESCE(NULL, false) AS ispfic,
+           COALESCE(NULL, false) AS isusgovtpayment,
+           COALESCE(NULL, false) AS isusunemploymentbenefit,
+           COALESCE(NULL, false) AS isfbar,
+           COALESCE(NULL, false) AS isnonusemploymentincome,
+           COALESCE(NULL, false) AS isusemploymentincome,
+           COALESCE(NULL, false) AS isnonusemploymentstockoption,
+           COALESCE(NULL, false) AS isfatcaasset,
+           COALESCE(NULL, false) AS isfbarasset,
+           COALESCE(NULL, false) AS isnonusselfemploymentvehicle,
+           COALESCE(NULL, false) AS isusselfemploymentvehicle,
+           COALESCE(NULL, false) AS isalimonypaid,
+           COALESCE(NULL, false) AS isalimonyreceived,
+           COALESCE(NULL, false) AS isuscharitycontribution,
+           COALESCE(NULL, false) AS isfeieexpense,
+           COALESCE(NULL, false) AS ispficsale,
+           COALESCE(NULL, false) AS isirsconsent1,
+           COALESCE(NULL, false) AS isirsconsent2,
+           COALESCE(NULL, false) AS istermsconsent,
+           COALESCE(NULL, false) AS isstart,
+           COALESCE(NULL, false) AS ispropertyimprovement,
+           COALESCE(NULL, false) AS iscapitalgainpropertyimprovement,
+           COALESCE(NULL, false) AS iscapitalgainpropertyrentalperiod,
+           COALESCE(NULL, false) AS isstatefilingidentity,
+           COALESCE(NULL, false) AS ishomehistory,
+           COALESCE(NULL, false) AS isippin,
+           COALESCE(NULL, false) AS isqualifiedhealthplan
+    FROM taxreturn t
+    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturnid
+$$;
+
+-- usp_GetTaxReturnComplexity (get-entity)
+CREATE FUNCTION usp_gettaxreturncomplexity(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (calcprojectcomplexityname varchar, complexityvalue numeric, overrideprojectcomplexityid int, projectcomplexitytypename varchar, taxreturncomplexityid int, taxreturnid int)
+LANGUAGE sql STABLE AS $$
+    SELECT NULL::varchar AS calcprojectcomplexityname,
+           NULL::numeric AS complexityvalue,
+           t.overrideprojectcomplexityid::int AS overrideprojectcomplexityid,
+           NULL::varchar AS projectcomplexitytypename,
+           t.taxreturncomplexityid::int AS taxreturncomplexityid,
+           t.taxreturnid::int AS taxreturnid
+    FROM taxreturncomplexity t
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+    ORDER BY t.taxreturncomplexityid
+$$;
+
+-- usp_GetTaxReturnFile (get-entity)
+CREATE FUNCTION usp_gettaxreturnfile(
+    p_taxreturnfileid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_filesubtypeid int DEFAULT NULL)
+RETURNS TABLE (filesubtypename varchar, taxreturnfileid int, taxreturnid int, clientid int, filesubtypeid int, isnotdatasubmission boolean, filerefid int, filesizemb varchar, lastupdatedtext varchar, filenameandextension varchar, filereffullname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT j1.filesubtypename::varchar AS filesubtypename,
+           t.taxreturnfileid::int AS taxreturnfileid,
+           t.taxreturnid::int AS taxreturnid,
+           t.clientid::int AS clientid,
+           t.filesubtypeid::int AS filesubtypeid,
+           COALESCE(t.isnotdatasubmission, false) AS isnotdatasubmission,
+           t.filerefid::int AS filerefid,
+           NULL::varchar AS filesizemb,
+           NULL::varchar AS lastupdatedtext,
+           NULL::varchar AS filenameandextension,
+           j2.filereffullname::varchar AS filereffullname
+    FROM taxreturnfile t
+    LEFT JOIN filesubtype j1 ON j1.filesubtypeid = t.filesubtypeid
+    LEFT JOIN fileref j2 ON j2.filerefid = t.filerefid
+    WHERE (p_taxreturnfileid IS NULL OR t.taxreturnfileid = p_taxreturnfileid)
+      AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND (p_filesubtypeid IS NULL OR t.filesubtypeid = p_filesubtypeid)
+    ORDER BY t.taxreturnfileid
+$$;
+
+-- usp_GetTaxReturnTypeCaption_All (get-special)
+CREATE FUNCTION usp_gettaxreturntypecaption_all(
+    p_taxreturntypecaptionid int DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL,
+    p_screenid int DEFAULT NULL,
+    p_isnotextralabel boolean DEFAULT NULL,
+    p_questionid int DEFAULT NULL,
+    p_cchexportquestioninfostatusid int DEFAULT NULL,
+    p_cchimportquestioninfostatusid int DEFAULT NULL,
+    p_copyquestioninfostatusid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL,
+    p_isnotmastercaption boolean DEFAULT NULL)
+RETURNS TABLE (captionid int, taxreturntypecaptionid int, taxreturntypeid int, columnname varchar, screenid int, trafficlightid int, screenfullcaption varchar, shortcaption varchar, isnotextralabel boolean, caption varchar, taxreturntypefullname varchar, mastercaption varchar, questionid int, questiontext varchar, cchexportquestioninfostatusid int, cchimportquestioninfostatusid int, copyquestioninfostatusid int, internalnotes varchar, cchexportquestioninfostatusname varchar, cchimportquestioninfostatusname varchar, copyquestioninfostatusname varchar, shortinternalnotes varchar, isnotmastercaption boolean, helptextid int, hasscreencontrolid boolean, hashelptextid boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT t.captionid::int AS captionid,
+           t.taxreturntypecaptionid::int AS taxreturntypecaptionid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           NULL::varchar AS columnname,
+           NULL::int AS screenid,
+           NULL::int AS trafficlightid,
+           NULL::varchar AS screenfullcaption,
+           NULL::varchar AS shortcaption,
+           COALESCE(NULL, false) AS isnotextralabel,
+           t.caption::varchar AS caption,
+           NULL::varchar AS taxreturntypefullname,
+           NULL::varchar AS mastercaption,
+           NULL::int AS questionid,
+           NULL::varchar AS questiontext,
+           t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
+           t.cchimportquestioninfostatusid::int AS cchimportquestioninfostatusid,
+           t.copyquestioninfostatusid::int AS copyquestioninfostatusid,
+           t.internalnotes::varchar AS internalnotes,
+           NULL::varchar AS cchexportquestioninfostatusname,
+           NULL::varchar AS cchimportquestioninfostatusname,
+           NULL::varchar AS copyquestioninfostatusname,
+           NULL::varchar AS shortinternalnotes,
+           COALESCE(NULL, false) AS isnotmastercaption,
+           t.helptextid::int AS helptextid,
+           COALESCE(NULL, false) AS hasscreencontrolid,
+           COALESCE(NULL, false) AS hashelptextid
+    FROM taxreturntypecaption t
+    WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
+      AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+      AND (p_cchexportquestioninfostatusid IS NULL OR t.cchexportquestioninfostatusid = p_cchexportquestioninfostatusid)
+      AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
+      AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.caption, t.internalnotes) ILIKE '%' || p_dbsearchtext || '%')
+    ORDER BY t.taxreturntypecaptionid
+$$;
+
+-- usp_GetTaxReturnTypeCaption_List (get-list)
+CREATE FUNCTION usp_gettaxreturntypecaption_list()
+RETURNS TABLE (caption varchar, screencontrolid int, cellid int, taxreturntypeid int)
+LANGUAGE sql STABLE AS $$
+    SELECT t.caption::varchar AS caption,
+           t.screencontrolid::int AS screencontrolid,
+           t.cellid::int AS cellid,
+           t.taxreturntypeid::int AS taxreturntypeid
+    FROM taxreturntypecaption t
+    ORDER BY t.taxreturntypecaptionid
+$$;
+
+-- usp_GetTaxReturnTypeTaxPeriod (get-entity)
+CREATE FUNCTION usp_gettaxreturntypetaxperiod(
+    p_isactive boolean DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL)
+RETURNS TABLE (isactive boolean, taxperiodid int, taxreturntypeid int, taxreturntypetaxperiodid int, taxperiodname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT COALESCE(t.isactive, false) AS isactive,
+           t.taxperiodid::int AS taxperiodid,
+           t.taxreturntypeid::int AS taxreturntypeid,
+           t.taxreturntypetaxperiodid::int AS taxreturntypetaxperiodid,
+           j1.taxperiodname::varchar AS taxperiodname
+    FROM taxreturntypetaxperiod t
+    LEFT JOIN taxperiod j1 ON j1.taxperiodid = t.taxperiodid
+    WHERE (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+    ORDER BY t.taxreturntypetaxperiodid
+$$;
+
+-- usp_SaveTaxReturn_AdvanceChildTaxCredit (save-section)
+CREATE FUNCTION usp_savetaxreturn_advancechildtaxcredit(
+    p_taxreturnid int DEFAULT NULL,
+    p_advancechildtaxcreditynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (advancechildtaxcreditynanswerid, addedbyuid)
+        VALUES (p_advancechildtaxcreditynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET advancechildtaxcreditynanswerid = p_advancechildtaxcreditynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_AlimonyPaid (save-section)
+CREATE FUNCTION usp_savetaxreturn_alimonypaid(
+    p_taxreturnid int DEFAULT NULL,
+    p_alimonypaidynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (alimonypaidynanswerid, addedbyuid)
+        VALUES (p_alimonypaidynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET alimonypaidynanswerid = p_alimonypaidynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_AlimonyReceived (save-section)
+CREATE FUNCTION usp_savetaxreturn_alimonyreceived(
+    p_taxreturnid int DEFAULT NULL,
+    p_alimonyreceivedynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (alimonyreceivedynanswerid, addedbyuid)
+        VALUES (p_alimonyreceivedynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET alimonyreceivedynanswerid = p_alimonyreceivedynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_BankAccount (save-section)
+CREATE FUNCTION usp_savetaxreturn_bankaccount(
+    p_taxreturnid int DEFAULT NULL,
+    p_usbankynanswerid int DEFAULT NULL,
+    p_usbankaccountno varchar DEFAULT NULL,
+    p_usbankroutingno varchar DEFAULT NULL,
+    p_usbankaccounttypeid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usbankynanswerid, usbankaccountno, usbankroutingno, usbankaccounttypeid, addedbyuid)
+        VALUES (p_usbankynanswerid, p_usbankaccountno, p_usbankroutingno, p_usbankaccounttypeid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usbankynanswerid = p_usbankynanswerid,
+            usbankaccountno = p_usbankaccountno,
+            usbankroutingno = p_usbankroutingno,
+            usbankaccounttypeid = p_usbankaccounttypeid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_BFR (save-section)
+CREATE FUNCTION usp_savetaxreturn_bfr(
+    p_taxreturnid int DEFAULT NULL,
+    p_bfrynanswerid int DEFAULT NULL,
+    p_spousebfrynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (bfrynanswerid, spousebfrynanswerid, addedbyuid)
+        VALUES (p_bfrynanswerid, p_spousebfrynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET bfrynanswerid = p_bfrynanswerid,
+            spousebfrynanswerid = p_spousebfrynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_CapitalGainProperty (save-section)
+CREATE FUNCTION usp_savetaxreturn_capitalgainproperty(
+    p_taxreturnid int DEFAULT NULL,
+    p_capitalgainpropertyynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (capitalgainpropertyynanswerid, addedbyuid)
+        VALUES (p_capitalgainpropertyynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET capitalgainpropertyynanswerid = p_capitalgainpropertyynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Client (save-section)
+CREATE FUNCTION usp_savetaxreturn_client(
+    p_taxreturnid int DEFAULT NULL,
+    p_firstname varchar DEFAULT NULL,
+    p_middlename varchar DEFAULT NULL,
+    p_lastname varchar DEFAULT NULL,
+    p_sexid int DEFAULT NULL,
+    p_birthdate date DEFAULT NULL,
+    p_compositesocialsecurityno varchar DEFAULT NULL,
+    p_occupation varchar DEFAULT NULL,
+    p_phonecodecountryid int DEFAULT NULL,
+    p_phoneno varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (firstname, middlename, lastname, sexid, birthdate, compositesocialsecurityno, occupation, phonecodecountryid, phoneno, addedbyuid)
+        VALUES (p_firstname, p_middlename, p_lastname, p_sexid, p_birthdate, p_compositesocialsecurityno, p_occupation, p_phonecodecountryid, p_phoneno, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET firstname = p_firstname,
+            middlename = p_middlename,
+            lastname = p_lastname,
+            sexid = p_sexid,
+            birthdate = p_birthdate,
+            compositesocialsecurityno = p_compositesocialsecurityno,
+            occupation = p_occupation,
+            phonecodecountryid = p_phonecodecountryid,
+            phoneno = p_phoneno,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_ConsentEmailSentDateTime (save-section)
+CREATE FUNCTION usp_savetaxreturn_consentemailsentdatetime(
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (addedbyuid)
+        VALUES (NULL)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_CorrespondenceAddress (save-section)
+CREATE FUNCTION usp_savetaxreturn_correspondenceaddress(
+    p_taxreturnid int DEFAULT NULL,
+    p_correspondenceaddressynanswerid int DEFAULT NULL,
+    p_correspondencetown varchar DEFAULT NULL,
+    p_correspondencecountryid int DEFAULT NULL,
+    p_correspondencecounty varchar DEFAULT NULL,
+    p_correspondenceusstateid int DEFAULT NULL,
+    p_correspondencepostcode varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_correspondenceapartmentno varchar DEFAULT NULL,
+    p_correspondencestreetaddress varchar DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (correspondenceaddressynanswerid, correspondencetown, correspondencecountryid, correspondencecounty, correspondenceusstateid, correspondencepostcode, correspondenceapartmentno, correspondencestreetaddress, addedbyuid)
+        VALUES (p_correspondenceaddressynanswerid, p_correspondencetown, p_correspondencecountryid, p_correspondencecounty, p_correspondenceusstateid, p_correspondencepostcode, p_correspondenceapartmentno, p_correspondencestreetaddress, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET correspondenceaddressynanswerid = p_correspondenceaddressynanswerid,
+            correspondencetown = p_correspondencetown,
+            correspondencecountryid = p_correspondencecountryid,
+            correspondencecounty = p_correspondencecounty,
+            correspondenceusstateid = p_correspondenceusstateid,
+            correspondencepostcode = p_correspondencepostcode,
+            correspondenceapartmentno = p_correspondenceapartmentno,
+            correspondencestreetaddress = p_correspondencestreetaddress,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_DateLeftUS (save-section)
+CREATE FUNCTION usp_savetaxreturn_dateleftus(
+    p_taxreturnid int DEFAULT NULL,
+    p_livedinusynanswerid int DEFAULT NULL,
+    p_usdeparturedate date DEFAULT NULL,
+    p_usreturnynanswerid int DEFAULT NULL,
+    p_usdeparturetext varchar DEFAULT NULL,
+    p_usreturndate date DEFAULT NULL,
+    p_spouselivedinusynanswerid int DEFAULT NULL,
+    p_spouseusdeparturedate date DEFAULT NULL,
+    p_spouseusreturndate date DEFAULT NULL,
+    p_spouseusreturnynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (livedinusynanswerid, usdeparturedate, usreturnynanswerid, usdeparturetext, usreturndate, spouselivedinusynanswerid, spouseusdeparturedate, spouseusreturndate, spouseusreturnynanswerid, addedbyuid)
+        VALUES (p_livedinusynanswerid, p_usdeparturedate, p_usreturnynanswerid, p_usdeparturetext, p_usreturndate, p_spouselivedinusynanswerid, p_spouseusdeparturedate, p_spouseusreturndate, p_spouseusreturnynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET livedinusynanswerid = p_livedinusynanswerid,
+            usdeparturedate = p_usdeparturedate,
+            usreturnynanswerid = p_usreturnynanswerid,
+            usdeparturetext = p_usdeparturetext,
+            usreturndate = p_usreturndate,
+            spouselivedinusynanswerid = p_spouselivedinusynanswerid,
+            spouseusdeparturedate = p_spouseusdeparturedate,
+            spouseusreturndate = p_spouseusreturndate,
+            spouseusreturnynanswerid = p_spouseusreturnynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Dependent (save-section)
+CREATE FUNCTION usp_savetaxreturn_dependent(
+    p_taxreturnid int DEFAULT NULL,
+    p_dependentynanswerid int DEFAULT NULL,
+    p_hohcontributionynanswerid int DEFAULT NULL,
+    p_spousedependentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (dependentynanswerid, hohcontributionynanswerid, spousedependentynanswerid, addedbyuid)
+        VALUES (p_dependentynanswerid, p_hohcontributionynanswerid, p_spousedependentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET dependentynanswerid = p_dependentynanswerid,
+            hohcontributionynanswerid = p_hohcontributionynanswerid,
+            spousedependentynanswerid = p_spousedependentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_DependentExpense (save-section)
+CREATE FUNCTION usp_savetaxreturn_dependentexpense(
+    p_taxreturnid int DEFAULT NULL,
+    p_dependentexpenseynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (dependentexpenseynanswerid, addedbyuid)
+        VALUES (p_dependentexpenseynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET dependentexpenseynanswerid = p_dependentexpenseynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_EducationExpense (save-section)
+CREATE FUNCTION usp_savetaxreturn_educationexpense(
+    p_taxreturnid int DEFAULT NULL,
+    p_educationexpenseynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (educationexpenseynanswerid, addedbyuid)
+        VALUES (p_educationexpenseynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET educationexpenseynanswerid = p_educationexpenseynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Expenses (save-section)
+CREATE FUNCTION usp_savetaxreturn_expenses(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusexpenseynanswerid int DEFAULT NULL,
+    p_usexpenseynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusexpenseynanswerid, usexpenseynanswerid, addedbyuid)
+        VALUES (p_nonusexpenseynanswerid, p_usexpenseynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusexpenseynanswerid = p_nonusexpenseynanswerid,
+            usexpenseynanswerid = p_usexpenseynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_FATCAAsset (save-section)
+CREATE FUNCTION usp_savetaxreturn_fatcaasset(
+    p_taxreturnid int DEFAULT NULL,
+    p_fatcaassetynanswerid int DEFAULT NULL,
+    p_fbarassetcountrytext varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (fatcaassetynanswerid, fbarassetcountrytext, addedbyuid)
+        VALUES (p_fatcaassetynanswerid, p_fbarassetcountrytext, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET fatcaassetynanswerid = p_fatcaassetynanswerid,
+            fbarassetcountrytext = p_fbarassetcountrytext,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_FBARAsset (save-section)
+CREATE FUNCTION usp_savetaxreturn_fbarasset(
+    p_taxreturnid int DEFAULT NULL,
+    p_foreignaccountynanswerid int DEFAULT NULL,
+    p_fbarassetynanswerid int DEFAULT NULL,
+    p_fbarfiledynanswerid int DEFAULT NULL,
+    p_fbarfilingreqynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (foreignaccountynanswerid, fbarassetynanswerid, fbarfiledynanswerid, fbarfilingreqynanswerid, addedbyuid)
+        VALUES (p_foreignaccountynanswerid, p_fbarassetynanswerid, p_fbarfiledynanswerid, p_fbarfilingreqynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET foreignaccountynanswerid = p_foreignaccountynanswerid,
+            fbarassetynanswerid = p_fbarassetynanswerid,
+            fbarfiledynanswerid = p_fbarfiledynanswerid,
+            fbarfilingreqynanswerid = p_fbarfilingreqynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_FEIE (save-section)
+CREATE FUNCTION usp_savetaxreturn_feie(
+    p_taxreturnid int DEFAULT NULL,
+    p_feieynanswerid int DEFAULT NULL,
+    p_feieyear int DEFAULT NULL,
+    p_spousefeieynanswerid int DEFAULT NULL,
+    p_spousefeieyear int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (feieynanswerid, feieyear, spousefeieynanswerid, spousefeieyear, addedbyuid)
+        VALUES (p_feieynanswerid, p_feieyear, p_spousefeieynanswerid, p_spousefeieyear, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET feieynanswerid = p_feieynanswerid,
+            feieyear = p_feieyear,
+            spousefeieynanswerid = p_spousefeieynanswerid,
+            spousefeieyear = p_spousefeieyear,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_FEIEExpense (save-section)
+CREATE FUNCTION usp_savetaxreturn_feieexpense(
+    p_taxreturnid int DEFAULT NULL,
+    p_feieexpenseynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (feieexpenseynanswerid, addedbyuid)
+        VALUES (p_feieexpenseynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET feieexpenseynanswerid = p_feieexpenseynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Filing (save-section)
+CREATE FUNCTION usp_savetaxreturn_filing(
+    p_taxreturnid int DEFAULT NULL,
+    p_capitalgainynanswerid int DEFAULT NULL,
+    p_capitalgainqty int DEFAULT NULL,
+    p_childtaxcreditnotes varchar DEFAULT NULL,
+    p_fbarynanswerid int DEFAULT NULL,
+    p_fbarqty int DEFAULT NULL,
+    p_filingstatusid int DEFAULT NULL,
+    p_filingnotes varchar DEFAULT NULL,
+    p_foreigntaxstatusid int DEFAULT NULL,
+    p_spouseforeigntaxstatusid int DEFAULT NULL,
+    p_foreigntaxnotes varchar DEFAULT NULL,
+    p_form3520ynanswerid int DEFAULT NULL,
+    p_form3520qty int DEFAULT NULL,
+    p_form5471ynanswerid int DEFAULT NULL,
+    p_form5471qty int DEFAULT NULL,
+    p_form8621ynanswerid int DEFAULT NULL,
+    p_form8621qty int DEFAULT NULL,
+    p_form8858ynanswerid int DEFAULT NULL,
+    p_form8858qty int DEFAULT NULL,
+    p_form8865ynanswerid int DEFAULT NULL,
+    p_form8865qty int DEFAULT NULL,
+    p_form8938ynanswerid int DEFAULT NULL,
+    p_form8938qty int DEFAULT NULL,
+    p_ftcpaymenttypeid int DEFAULT NULL,
+    p_isstreamlineprocess boolean DEFAULT NULL,
+    p_istreatyresourcing boolean DEFAULT NULL,
+    p_otherparticularsnotes varchar DEFAULT NULL,
+    p_projectcomplexityid int DEFAULT NULL,
+    p_projecttypeid int DEFAULT NULL,
+    p_rentalpropertyynanswerid int DEFAULT NULL,
+    p_rentalpropertyqty int DEFAULT NULL,
+    p_residencestatusid int DEFAULT NULL,
+    p_spouseresidencestatusid int DEFAULT NULL,
+    p_childtaxcreditstatusid int DEFAULT NULL,
+    p_residencenotes varchar DEFAULT NULL,
+    p_selfemploymentynanswerid int DEFAULT NULL,
+    p_selfemploymentqty int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (capitalgainynanswerid, capitalgainqty, childtaxcreditnotes, fbarynanswerid, fbarqty, filingstatusid, filingnotes, foreigntaxstatusid, spouseforeigntaxstatusid, foreigntaxnotes, form3520ynanswerid, form3520qty, form5471ynanswerid, form5471qty, form8621ynanswerid, form8621qty, form8858ynanswerid, form8858qty, form8865ynanswerid, form8865qty, form8938ynanswerid, form8938qty, ftcpaymenttypeid, isstreamlineprocess, istreatyresourcing, otherparticularsnotes, projectcomplexityid, projecttypeid, rentalpropertyynanswerid, rentalpropertyqty, residencestatusid, spouseresidencestatusid, childtaxcreditstatusid, residencenotes, selfemploymentynanswerid, selfemploymentqty, addedbyuid)
+        VALUES (p_capitalgainynanswerid, p_capitalgainqty, p_childtaxcreditnotes, p_fbarynanswerid, p_fbarqty, p_filingstatusid, p_filingnotes, p_foreigntaxstatusid, p_spouseforeigntaxstatusid, p_foreigntaxnotes, p_form3520ynanswerid, p_form3520qty, p_form5471ynanswerid, p_form5471qty, p_form8621ynanswerid, p_form8621qty, p_form8858ynanswerid, p_form8858qty, p_form8865ynanswerid, p_form8865qty, p_form8938ynanswerid, p_form8938qty, p_ftcpaymenttypeid, p_isstreamlineprocess, p_istreatyresourcing, p_otherparticularsnotes, p_projectcomplexityid, p_projecttypeid, p_rentalpropertyynanswerid, p_rentalpropertyqty, p_residencestatusid, p_spouseresidencestatusid, p_childtaxcreditstatusid, p_residencenotes, p_selfemploymentynanswerid, p_selfemploymentqty, NULL)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET capitalgainynanswerid = p_capitalgainynanswerid,
+            capitalgainqty = p_capitalgainqty,
+            childtaxcreditnotes = p_childtaxcreditnotes,
+            fbarynanswerid = p_fbarynanswerid,
+            fbarqty = p_fbarqty,
+            filingstatusid = p_filingstatusid,
+            filingnotes = p_filingnotes,
+            foreigntaxstatusid = p_foreigntaxstatusid,
+            spouseforeigntaxstatusid = p_spouseforeigntaxstatusid,
+            foreigntaxnotes = p_foreigntaxnotes,
+            form3520ynanswerid = p_form3520ynanswerid,
+            form3520qty = p_form3520qty,
+            form5471ynanswerid = p_form5471ynanswerid,
+            form5471qty = p_form5471qty,
+            form8621ynanswerid = p_form8621ynanswerid,
+            form8621qty = p_form8621qty,
+            form8858ynanswerid = p_form8858ynanswerid,
+            form8858qty = p_form8858qty,
+            form8865ynanswerid = p_form8865ynanswerid,
+            form8865qty = p_form8865qty,
+            form8938ynanswerid = p_form8938ynanswerid,
+            form8938qty = p_form8938qty,
+            ftcpaymenttypeid = p_ftcpaymenttypeid,
+            isstreamlineprocess = p_isstreamlineprocess,
+            istreatyresourcing = p_istreatyresourcing,
+            otherparticularsnotes = p_otherparticularsnotes,
+            projectcomplexityid = p_projectcomplexityid,
+            projecttypeid = p_projecttypeid,
+            rentalpropertyynanswerid = p_rentalpropertyynanswerid,
+            rentalpropertyqty = p_rentalpropertyqty,
+            residencestatusid = p_residencestatusid,
+            spouseresidencestatusid = p_spouseresidencestatusid,
+            childtaxcreditstatusid = p_childtaxcreditstatusid,
+            residencenotes = p_residencenotes,
+            selfemploymentynanswerid = p_selfemploymentynanswerid,
+            selfemploymentqty = p_selfemploymentqty,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Gift (save-section)
+CREATE FUNCTION usp_savetaxreturn_gift(
+    p_taxreturnid int DEFAULT NULL,
+    p_receivedgiftynanswerid int DEFAULT NULL,
+    p_receivedcorporategiftynanswerid int DEFAULT NULL,
+    p_givengiftynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (receivedgiftynanswerid, receivedcorporategiftynanswerid, givengiftynanswerid, addedbyuid)
+        VALUES (p_receivedgiftynanswerid, p_receivedcorporategiftynanswerid, p_givengiftynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET receivedgiftynanswerid = p_receivedgiftynanswerid,
+            receivedcorporategiftynanswerid = p_receivedcorporategiftynanswerid,
+            givengiftynanswerid = p_givengiftynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Health (save-section)
+CREATE FUNCTION usp_savetaxreturn_health(
+    p_taxreturnid int DEFAULT NULL,
+    p_healthynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (healthynanswerid, addedbyuid)
+        VALUES (p_healthynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET healthynanswerid = p_healthynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Household (save-section)
+CREATE FUNCTION usp_savetaxreturn_household(
+    p_taxreturnid int DEFAULT NULL,
+    p_householdynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (householdynanswerid, addedbyuid)
+        VALUES (p_householdynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET householdynanswerid = p_householdynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_HSAContribution (save-section)
+CREATE FUNCTION usp_savetaxreturn_hsacontribution(
+    p_taxreturnid int DEFAULT NULL,
+    p_hsacontributionynanswerid int DEFAULT NULL,
+    p_hsacontributionamt numeric DEFAULT NULL,
+    p_hsacoveragetypeid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (hsacontributionynanswerid, hsacontributionamt, hsacoveragetypeid, addedbyuid)
+        VALUES (p_hsacontributionynanswerid, p_hsacontributionamt, p_hsacoveragetypeid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET hsacontributionynanswerid = p_hsacontributionynanswerid,
+            hsacontributionamt = p_hsacontributionamt,
+            hsacoveragetypeid = p_hsacoveragetypeid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_HSADistribution (save-section)
+CREATE FUNCTION usp_savetaxreturn_hsadistribution(
+    p_taxreturnid int DEFAULT NULL,
+    p_hsadistributionynanswerid int DEFAULT NULL,
+    p_hsadistributionexpenseamt numeric DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (hsadistributionynanswerid, hsadistributionexpenseamt, addedbyuid)
+        VALUES (p_hsadistributionynanswerid, p_hsadistributionexpenseamt, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET hsadistributionynanswerid = p_hsadistributionynanswerid,
+            hsadistributionexpenseamt = p_hsadistributionexpenseamt,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IPPIN (save-section)
+CREATE FUNCTION usp_savetaxreturn_ippin(
+    p_taxreturnid int DEFAULT NULL,
+    p_ippinynanswerid int DEFAULT NULL,
+    p_ippin varchar DEFAULT NULL,
+    p_spouseippinynanswerid int DEFAULT NULL,
+    p_spouseippin varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (ippinynanswerid, ippin, spouseippinynanswerid, spouseippin, addedbyuid)
+        VALUES (p_ippinynanswerid, p_ippin, p_spouseippinynanswerid, p_spouseippin, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET ippinynanswerid = p_ippinynanswerid,
+            ippin = p_ippin,
+            spouseippinynanswerid = p_spouseippinynanswerid,
+            spouseippin = p_spouseippin,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IRAAccount (save-section)
+CREATE FUNCTION usp_savetaxreturn_iraaccount(
+    p_taxreturnid int DEFAULT NULL,
+    p_iraaccountynanswerid int DEFAULT NULL,
+    p_iradataynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (iraaccountynanswerid, iradataynanswerid, addedbyuid)
+        VALUES (p_iraaccountynanswerid, p_iradataynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET iraaccountynanswerid = p_iraaccountynanswerid,
+            iradataynanswerid = p_iradataynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IRSConsent1 (save-section)
+CREATE FUNCTION usp_savetaxreturn_irsconsent1(
+    p_taxreturnid int DEFAULT NULL,
+    p_irsconsent1firstname varchar DEFAULT NULL,
+    p_irsconsent1lastname varchar DEFAULT NULL,
+    p_irsconsent1ynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (irsconsent1firstname, irsconsent1lastname, irsconsent1ynanswerid, addedbyuid)
+        VALUES (p_irsconsent1firstname, p_irsconsent1lastname, p_irsconsent1ynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET irsconsent1firstname = p_irsconsent1firstname,
+            irsconsent1lastname = p_irsconsent1lastname,
+            irsconsent1ynanswerid = p_irsconsent1ynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IRSConsent2 (save-section)
+CREATE FUNCTION usp_savetaxreturn_irsconsent2(
+    p_taxreturnid int DEFAULT NULL,
+    p_irsconsent2firstname varchar DEFAULT NULL,
+    p_irsconsent2lastname varchar DEFAULT NULL,
+    p_irsconsent2ynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (irsconsent2firstname, irsconsent2lastname, irsconsent2ynanswerid, addedbyuid)
+        VALUES (p_irsconsent2firstname, p_irsconsent2lastname, p_irsconsent2ynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET irsconsent2firstname = p_irsconsent2firstname,
+            irsconsent2lastname = p_irsconsent2lastname,
+            irsconsent2ynanswerid = p_irsconsent2ynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IRSStimulusPayment (save-section)
+CREATE FUNCTION usp_savetaxreturn_irsstimuluspayment(
+    p_taxreturnid int DEFAULT NULL,
+    p_irsstimuluspaymentynanswerid int DEFAULT NULL,
+    p_irsstimuluspaymentamt numeric DEFAULT NULL,
+    p_irsstimulus2ndpaymentynanswerid int DEFAULT NULL,
+    p_irsstimulus2ndpaymentamt numeric DEFAULT NULL,
+    p_irsstimulus3rdpaymentynanswerid int DEFAULT NULL,
+    p_irsstimulus3rdpaymentamt numeric DEFAULT NULL,
+    p_irsnotice1444ynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (irsstimuluspaymentynanswerid, irsstimuluspaymentamt, irsstimulus2ndpaymentynanswerid, irsstimulus2ndpaymentamt, irsstimulus3rdpaymentynanswerid, irsstimulus3rdpaymentamt, irsnotice1444ynanswerid, addedbyuid)
+        VALUES (p_irsstimuluspaymentynanswerid, p_irsstimuluspaymentamt, p_irsstimulus2ndpaymentynanswerid, p_irsstimulus2ndpaymentamt, p_irsstimulus3rdpaymentynanswerid, p_irsstimulus3rdpaymentamt, p_irsnotice1444ynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET irsstimuluspaymentynanswerid = p_irsstimuluspaymentynanswerid,
+            irsstimuluspaymentamt = p_irsstimuluspaymentamt,
+            irsstimulus2ndpaymentynanswerid = p_irsstimulus2ndpaymentynanswerid,
+            irsstimulus2ndpaymentamt = p_irsstimulus2ndpaymentamt,
+            irsstimulus3rdpaymentynanswerid = p_irsstimulus3rdpaymentynanswerid,
+            irsstimulus3rdpaymentamt = p_irsstimulus3rdpaymentamt,
+            irsnotice1444ynanswerid = p_irsnotice1444ynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_ISA (save-section)
+CREATE FUNCTION usp_savetaxreturn_isa(
+    p_taxreturnid int DEFAULT NULL,
+    p_isaynanswerid int DEFAULT NULL,
+    p_isatypeid int DEFAULT NULL,
+    p_isanotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (isaynanswerid, isatypeid, isanotes, addedbyuid)
+        VALUES (p_isaynanswerid, p_isatypeid, p_isanotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET isaynanswerid = p_isaynanswerid,
+            isatypeid = p_isatypeid,
+            isanotes = p_isanotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_IsConfirmNotification (save-section)
+CREATE FUNCTION usp_savetaxreturn_isconfirmnotification(
+    p_isconfirmnotification boolean DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (isconfirmnotification, addedbyuid)
+        VALUES (p_isconfirmnotification, NULL)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET isconfirmnotification = p_isconfirmnotification,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_LastTaxFileYear (save-section)
+CREATE FUNCTION usp_savetaxreturn_lasttaxfileyear(
+    p_taxreturnid int DEFAULT NULL,
+    p_lasttaxfileyeartypeid int DEFAULT NULL,
+    p_taxfilebyid int DEFAULT NULL,
+    p_lasttaxfileyeartext varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (lasttaxfileyeartypeid, taxfilebyid, lasttaxfileyeartext, addedbyuid)
+        VALUES (p_lasttaxfileyeartypeid, p_taxfilebyid, p_lasttaxfileyeartext, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET lasttaxfileyeartypeid = p_lasttaxfileyeartypeid,
+            taxfilebyid = p_taxfilebyid,
+            lasttaxfileyeartext = p_lasttaxfileyeartext,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_LifeInsurance (save-section)
+CREATE FUNCTION usp_savetaxreturn_lifeinsurance(
+    p_taxreturnid int DEFAULT NULL,
+    p_lifeinsuranceynanswerid int DEFAULT NULL,
+    p_lifeinsurancetypeid int DEFAULT NULL,
+    p_lifeinsurancenotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (lifeinsuranceynanswerid, lifeinsurancetypeid, lifeinsurancenotes, addedbyuid)
+        VALUES (p_lifeinsuranceynanswerid, p_lifeinsurancetypeid, p_lifeinsurancenotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET lifeinsuranceynanswerid = p_lifeinsuranceynanswerid,
+            lifeinsurancetypeid = p_lifeinsurancetypeid,
+            lifeinsurancenotes = p_lifeinsurancenotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Main (save-section)
+CREATE FUNCTION usp_savetaxreturn_main(
+    p_taxreturnid int DEFAULT NULL,
+    p_ffeligibilityreviewstatusid int DEFAULT NULL,
+    p_frontloadreviewstatusid int DEFAULT NULL,
+    p_cchreturnversion int DEFAULT NULL,
+    p_frontloaderuid int DEFAULT NULL,
+    p_taxreturnnotes varchar DEFAULT NULL,
+    p_missinginfonotes varchar DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (ffeligibilityreviewstatusid, frontloadreviewstatusid, cchreturnversion, frontloaderuid, taxreturnnotes, missinginfonotes, addedbyuid)
+        VALUES (p_ffeligibilityreviewstatusid, p_frontloadreviewstatusid, p_cchreturnversion, p_frontloaderuid, p_taxreturnnotes, p_missinginfonotes, NULL)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET ffeligibilityreviewstatusid = p_ffeligibilityreviewstatusid,
+            frontloadreviewstatusid = p_frontloadreviewstatusid,
+            cchreturnversion = p_cchreturnversion,
+            frontloaderuid = p_frontloaderuid,
+            taxreturnnotes = p_taxreturnnotes,
+            missinginfonotes = p_missinginfonotes,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_MaritalStatus (save-section)
+CREATE FUNCTION usp_savetaxreturn_maritalstatus(
+    p_taxreturnid int DEFAULT NULL,
+    p_maritalstatusid int DEFAULT NULL,
+    p_maritalstatustext varchar DEFAULT NULL,
+    p_spousefirstname varchar DEFAULT NULL,
+    p_spousemiddlename varchar DEFAULT NULL,
+    p_spouselastname varchar DEFAULT NULL,
+    p_spouseamericanorgreencardynanswerid int DEFAULT NULL,
+    p_spousenationalitytypeid int DEFAULT NULL,
+    p_spousenationalitycountry1id int DEFAULT NULL,
+    p_spousenationalitycountry2id int DEFAULT NULL,
+    p_spousenationalitycountry3id int DEFAULT NULL,
+    p_spousegreencardynanswerid int DEFAULT NULL,
+    p_spouselivedusynanswerid int DEFAULT NULL,
+    p_spouselivedusstartdate date DEFAULT NULL,
+    p_spouselivedusenddate date DEFAULT NULL,
+    p_spousevisatypeid int DEFAULT NULL,
+    p_spousevisatypetext varchar DEFAULT NULL,
+    p_spousebirthdate date DEFAULT NULL,
+    p_compositespousesocialsecurityno varchar DEFAULT NULL,
+    p_spouseoccupation varchar DEFAULT NULL,
+    p_spouseemailaddress varchar DEFAULT NULL,
+    p_inclspouseynanswerid int DEFAULT NULL,
+    p_spousedeductionid int DEFAULT NULL,
+    p_spouseforeignincomeynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_spouselivedwithenddate date DEFAULT NULL,
+    p_spouselivedwithid int DEFAULT NULL,
+    p_spouselivedwithstartdate date DEFAULT NULL,
+    p_isproformamaritalstatus boolean DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (maritalstatusid, maritalstatustext, spousefirstname, spousemiddlename, spouselastname, spouseamericanorgreencardynanswerid, spousenationalitytypeid, spousenationalitycountry1id, spousenationalitycountry2id, spousenationalitycountry3id, spousegreencardynanswerid, spouselivedusynanswerid, spouselivedusstartdate, spouselivedusenddate, spousevisatypeid, spousevisatypetext, spousebirthdate, compositespousesocialsecurityno, spouseoccupation, spouseemailaddress, inclspouseynanswerid, spousedeductionid, spouseforeignincomeynanswerid, spouselivedwithenddate, spouselivedwithid, spouselivedwithstartdate, isproformamaritalstatus, addedbyuid)
+        VALUES (p_maritalstatusid, p_maritalstatustext, p_spousefirstname, p_spousemiddlename, p_spouselastname, p_spouseamericanorgreencardynanswerid, p_spousenationalitytypeid, p_spousenationalitycountry1id, p_spousenationalitycountry2id, p_spousenationalitycountry3id, p_spousegreencardynanswerid, p_spouselivedusynanswerid, p_spouselivedusstartdate, p_spouselivedusenddate, p_spousevisatypeid, p_spousevisatypetext, p_spousebirthdate, p_compositespousesocialsecurityno, p_spouseoccupation, p_spouseemailaddress, p_inclspouseynanswerid, p_spousedeductionid, p_spouseforeignincomeynanswerid, p_spouselivedwithenddate, p_spouselivedwithid, p_spouselivedwithstartdate, p_isproformamaritalstatus, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET maritalstatusid = p_maritalstatusid,
+            maritalstatustext = p_maritalstatustext,
+            spousefirstname = p_spousefirstname,
+            spousemiddlename = p_spousemiddlename,
+            spouselastname = p_spouselastname,
+            spouseamericanorgreencardynanswerid = p_spouseamericanorgreencardynanswerid,
+            spousenationalitytypeid = p_spousenationalitytypeid,
+            spousenationalitycountry1id = p_spousenationalitycountry1id,
+            spousenationalitycountry2id = p_spousenationalitycountry2id,
+            spousenationalitycountry3id = p_spousenationalitycountry3id,
+            spousegreencardynanswerid = p_spousegreencardynanswerid,
+            spouselivedusynanswerid = p_spouselivedusynanswerid,
+            spouselivedusstartdate = p_spouselivedusstartdate,
+            spouselivedusenddate = p_spouselivedusenddate,
+            spousevisatypeid = p_spousevisatypeid,
+            spousevisatypetext = p_spousevisatypetext,
+            spousebirthdate = p_spousebirthdate,
+            compositespousesocialsecurityno = p_compositespousesocialsecurityno,
+            spouseoccupation = p_spouseoccupation,
+            spouseemailaddress = p_spouseemailaddress,
+            inclspouseynanswerid = p_inclspouseynanswerid,
+            spousedeductionid = p_spousedeductionid,
+            spouseforeignincomeynanswerid = p_spouseforeignincomeynanswerid,
+            spouselivedwithenddate = p_spouselivedwithenddate,
+            spouselivedwithid = p_spouselivedwithid,
+            spouselivedwithstartdate = p_spouselivedwithstartdate,
+            isproformamaritalstatus = p_isproformamaritalstatus,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Nationality (save-section)
+CREATE FUNCTION usp_savetaxreturn_nationality(
+    p_taxreturnid int DEFAULT NULL,
+    p_nationalitytypeid int DEFAULT NULL,
+    p_nationalitycountry1id int DEFAULT NULL,
+    p_nationalitycountry2id int DEFAULT NULL,
+    p_nationalitycountry3id int DEFAULT NULL,
+    p_greencardynanswerid int DEFAULT NULL,
+    p_livedusynanswerid int DEFAULT NULL,
+    p_livedusstartdate date DEFAULT NULL,
+    p_livedusenddate date DEFAULT NULL,
+    p_usincomeynanswerid int DEFAULT NULL,
+    p_visatypeid int DEFAULT NULL,
+    p_visatypetext varchar DEFAULT NULL,
+    p_expatriatedynanswerid int DEFAULT NULL,
+    p_userdependentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_isproformanationality boolean DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nationalitytypeid, nationalitycountry1id, nationalitycountry2id, nationalitycountry3id, greencardynanswerid, livedusynanswerid, livedusstartdate, livedusenddate, usincomeynanswerid, visatypeid, visatypetext, expatriatedynanswerid, userdependentynanswerid, isproformanationality, addedbyuid)
+        VALUES (p_nationalitytypeid, p_nationalitycountry1id, p_nationalitycountry2id, p_nationalitycountry3id, p_greencardynanswerid, p_livedusynanswerid, p_livedusstartdate, p_livedusenddate, p_usincomeynanswerid, p_visatypeid, p_visatypetext, p_expatriatedynanswerid, p_userdependentynanswerid, p_isproformanationality, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nationalitytypeid = p_nationalitytypeid,
+            nationalitycountry1id = p_nationalitycountry1id,
+            nationalitycountry2id = p_nationalitycountry2id,
+            nationalitycountry3id = p_nationalitycountry3id,
+            greencardynanswerid = p_greencardynanswerid,
+            livedusynanswerid = p_livedusynanswerid,
+            livedusstartdate = p_livedusstartdate,
+            livedusenddate = p_livedusenddate,
+            usincomeynanswerid = p_usincomeynanswerid,
+            visatypeid = p_visatypeid,
+            visatypetext = p_visatypetext,
+            expatriatedynanswerid = p_expatriatedynanswerid,
+            userdependentynanswerid = p_userdependentynanswerid,
+            isproformanationality = p_isproformanationality,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSCapitalGainNonProperty (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonuscapitalgainnonproperty(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonuscapitalgainnonpropertyynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonuscapitalgainnonpropertyynanswerid, addedbyuid)
+        VALUES (p_nonuscapitalgainnonpropertyynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonuscapitalgainnonpropertyynanswerid = p_nonuscapitalgainnonpropertyynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSCompany (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonuscompany(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonuscompanyynanswerid int DEFAULT NULL,
+    p_nonuscompany10percentynanswerid int DEFAULT NULL,
+    p_nonuscompany50percentynanswerid int DEFAULT NULL,
+    p_nonuscompanyacquiredthisyearynanswerid int DEFAULT NULL,
+    p_nonuscompanyfamilyynanswerid int DEFAULT NULL,
+    p_nonuscompanyfamilypercentid int DEFAULT NULL,
+    p_nonuscompanyfamilyacquiredthisyearynanswerid int DEFAULT NULL,
+    p_nonuscompanyquestionnaireynanswerid int DEFAULT NULL,
+    p_nonuscompanynotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonuscompanyynanswerid, nonuscompany10percentynanswerid, nonuscompany50percentynanswerid, nonuscompanyacquiredthisyearynanswerid, nonuscompanyfamilyynanswerid, nonuscompanyfamilypercentid, nonuscompanyfamilyacquiredthisyearynanswerid, nonuscompanyquestionnaireynanswerid, nonuscompanynotes, addedbyuid)
+        VALUES (p_nonuscompanyynanswerid, p_nonuscompany10percentynanswerid, p_nonuscompany50percentynanswerid, p_nonuscompanyacquiredthisyearynanswerid, p_nonuscompanyfamilyynanswerid, p_nonuscompanyfamilypercentid, p_nonuscompanyfamilyacquiredthisyearynanswerid, p_nonuscompanyquestionnaireynanswerid, p_nonuscompanynotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonuscompanyynanswerid = p_nonuscompanyynanswerid,
+            nonuscompany10percentynanswerid = p_nonuscompany10percentynanswerid,
+            nonuscompany50percentynanswerid = p_nonuscompany50percentynanswerid,
+            nonuscompanyacquiredthisyearynanswerid = p_nonuscompanyacquiredthisyearynanswerid,
+            nonuscompanyfamilyynanswerid = p_nonuscompanyfamilyynanswerid,
+            nonuscompanyfamilypercentid = p_nonuscompanyfamilypercentid,
+            nonuscompanyfamilyacquiredthisyearynanswerid = p_nonuscompanyfamilyacquiredthisyearynanswerid,
+            nonuscompanyquestionnaireynanswerid = p_nonuscompanyquestionnaireynanswerid,
+            nonuscompanynotes = p_nonuscompanynotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSDividend (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusdividend(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusdividendynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusdividendynanswerid, addedbyuid)
+        VALUES (p_nonusdividendynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusdividendynanswerid = p_nonusdividendynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSEmployerPension (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusemployerpension(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusemployerpensionynanswerid int DEFAULT NULL,
+    p_nonusemployerpensioncontributiontypeid int DEFAULT NULL,
+    p_nonusemployerpensionnotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusemployerpensionynanswerid, nonusemployerpensioncontributiontypeid, nonusemployerpensionnotes, addedbyuid)
+        VALUES (p_nonusemployerpensionynanswerid, p_nonusemployerpensioncontributiontypeid, p_nonusemployerpensionnotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusemployerpensionynanswerid = p_nonusemployerpensionynanswerid,
+            nonusemployerpensioncontributiontypeid = p_nonusemployerpensioncontributiontypeid,
+            nonusemployerpensionnotes = p_nonusemployerpensionnotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSEmployment (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusemployment(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusemploymentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_nonusemploymentstockoptionfileynanswerid int DEFAULT NULL,
+    p_nonusemploymentstockoptionynanswerid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusemploymentynanswerid, nonusemploymentstockoptionfileynanswerid, nonusemploymentstockoptionynanswerid, addedbyuid)
+        VALUES (p_nonusemploymentynanswerid, p_nonusemploymentstockoptionfileynanswerid, p_nonusemploymentstockoptionynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusemploymentynanswerid = p_nonusemploymentynanswerid,
+            nonusemploymentstockoptionfileynanswerid = p_nonusemploymentstockoptionfileynanswerid,
+            nonusemploymentstockoptionynanswerid = p_nonusemploymentstockoptionynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSFund (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusfund(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusfundynanswerid int DEFAULT NULL,
+    p_nonusfundnotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusfundynanswerid, nonusfundnotes, addedbyuid)
+        VALUES (p_nonusfundynanswerid, p_nonusfundnotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusfundynanswerid = p_nonusfundynanswerid,
+            nonusfundnotes = p_nonusfundnotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSInterest (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusinterest(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusinterestynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusinterestynanswerid, addedbyuid)
+        VALUES (p_nonusinterestynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusinterestynanswerid = p_nonusinterestynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSPartnership (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonuspartnership(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonuspartnershipynanswerid int DEFAULT NULL,
+    p_nonuspartnershipnotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonuspartnershipynanswerid, nonuspartnershipnotes, addedbyuid)
+        VALUES (p_nonuspartnershipynanswerid, p_nonuspartnershipnotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonuspartnershipynanswerid = p_nonuspartnershipynanswerid,
+            nonuspartnershipnotes = p_nonuspartnershipnotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSPrivatePension (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusprivatepension(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusprivatepensionynanswerid int DEFAULT NULL,
+    p_nonusprivatepensionnotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusprivatepensionynanswerid, nonusprivatepensionnotes, addedbyuid)
+        VALUES (p_nonusprivatepensionynanswerid, p_nonusprivatepensionnotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusprivatepensionynanswerid = p_nonusprivatepensionynanswerid,
+            nonusprivatepensionnotes = p_nonusprivatepensionnotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSSelfEmployment (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusselfemployment(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusselfemploymentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusselfemploymentynanswerid, addedbyuid)
+        VALUES (p_nonusselfemploymentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusselfemploymentynanswerid = p_nonusselfemploymentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSTaxPaid (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonustaxpaid(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonustaxynanswerid int DEFAULT NULL,
+    p_nonustaxreturnynanswerid int DEFAULT NULL,
+    p_nonustaxreturnfileynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonustaxynanswerid, nonustaxreturnynanswerid, nonustaxreturnfileynanswerid, addedbyuid)
+        VALUES (p_nonustaxynanswerid, p_nonustaxreturnynanswerid, p_nonustaxreturnfileynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonustaxynanswerid = p_nonustaxynanswerid,
+            nonustaxreturnynanswerid = p_nonustaxreturnynanswerid,
+            nonustaxreturnfileynanswerid = p_nonustaxreturnfileynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSTrust (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonustrust(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonustrustynanswerid int DEFAULT NULL,
+    p_nonustrustquestionnaireynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonustrustynanswerid, nonustrustquestionnaireynanswerid, addedbyuid)
+        VALUES (p_nonustrustynanswerid, p_nonustrustquestionnaireynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonustrustynanswerid = p_nonustrustynanswerid,
+            nonustrustquestionnaireynanswerid = p_nonustrustquestionnaireynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_NonUSUnemploymentBenefit (save-section)
+CREATE FUNCTION usp_savetaxreturn_nonusunemploymentbenefit(
+    p_taxreturnid int DEFAULT NULL,
+    p_nonusunemploymentbenefitynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (nonusunemploymentbenefitynanswerid, addedbyuid)
+        VALUES (p_nonusunemploymentbenefitynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET nonusunemploymentbenefitynanswerid = p_nonusunemploymentbenefitynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_OtherInfo (save-section)
+CREATE FUNCTION usp_savetaxreturn_otherinfo(
+    p_taxreturnid int DEFAULT NULL,
+    p_otherinfoynanswerid int DEFAULT NULL,
+    p_otherinfotext varchar DEFAULT NULL,
+    p_otherfileynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (otherinfoynanswerid, otherinfotext, otherfileynanswerid, addedbyuid)
+        VALUES (p_otherinfoynanswerid, p_otherinfotext, p_otherfileynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET otherinfoynanswerid = p_otherinfoynanswerid,
+            otherinfotext = p_otherinfotext,
+            otherfileynanswerid = p_otherfileynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_PFIC (save-section)
+CREATE FUNCTION usp_savetaxreturn_pfic(
+    p_pficynanswerid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_pficcriteriaynanswerid int DEFAULT NULL,
+    p_pficstatementynanswerid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (pficynanswerid, pficcriteriaynanswerid, pficstatementynanswerid, addedbyuid)
+        VALUES (p_pficynanswerid, p_pficcriteriaynanswerid, p_pficstatementynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET pficynanswerid = p_pficynanswerid,
+            pficcriteriaynanswerid = p_pficcriteriaynanswerid,
+            pficstatementynanswerid = p_pficstatementynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_PropertyIncome (save-section)
+CREATE FUNCTION usp_savetaxreturn_propertyincome(
+    p_taxreturnid int DEFAULT NULL,
+    p_propertyincomeynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (propertyincomeynanswerid, addedbyuid)
+        VALUES (p_propertyincomeynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET propertyincomeynanswerid = p_propertyincomeynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_QualifiedHealthPlan (save-section)
+CREATE FUNCTION usp_savetaxreturn_qualifiedhealthplan(
+    p_qualifiedhealthplanynanswerid int DEFAULT NULL,
+    p_qualifiedhealthplanadvancepaymentynanswerid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (qualifiedhealthplanynanswerid, qualifiedhealthplanadvancepaymentynanswerid, addedbyuid)
+        VALUES (p_qualifiedhealthplanynanswerid, p_qualifiedhealthplanadvancepaymentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET qualifiedhealthplanynanswerid = p_qualifiedhealthplanynanswerid,
+            qualifiedhealthplanadvancepaymentynanswerid = p_qualifiedhealthplanadvancepaymentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_ResidentialAddress (save-section)
+CREATE FUNCTION usp_savetaxreturn_residentialaddress(
+    p_taxreturnid int DEFAULT NULL,
+    p_residentialtown varchar DEFAULT NULL,
+    p_residentialcountryid int DEFAULT NULL,
+    p_residentialcounty varchar DEFAULT NULL,
+    p_residentialusstateid int DEFAULT NULL,
+    p_residentialpostcode varchar DEFAULT NULL,
+    p_residencetypeid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_residentialapartmentno varchar DEFAULT NULL,
+    p_residentialstreetaddress varchar DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (residentialtown, residentialcountryid, residentialcounty, residentialusstateid, residentialpostcode, residencetypeid, residentialapartmentno, residentialstreetaddress, addedbyuid)
+        VALUES (p_residentialtown, p_residentialcountryid, p_residentialcounty, p_residentialusstateid, p_residentialpostcode, p_residencetypeid, p_residentialapartmentno, p_residentialstreetaddress, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET residentialtown = p_residentialtown,
+            residentialcountryid = p_residentialcountryid,
+            residentialcounty = p_residentialcounty,
+            residentialusstateid = p_residentialusstateid,
+            residentialpostcode = p_residentialpostcode,
+            residencetypeid = p_residencetypeid,
+            residentialapartmentno = p_residentialapartmentno,
+            residentialstreetaddress = p_residentialstreetaddress,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_SIPP (save-section)
+CREATE FUNCTION usp_savetaxreturn_sipp(
+    p_taxreturnid int DEFAULT NULL,
+    p_sippynanswerid int DEFAULT NULL,
+    p_sippnotes varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (sippynanswerid, sippnotes, addedbyuid)
+        VALUES (p_sippynanswerid, p_sippnotes, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET sippynanswerid = p_sippynanswerid,
+            sippnotes = p_sippnotes,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_Start (save-section)
+CREATE FUNCTION usp_savetaxreturn_start(
+    p_taxreturnid int DEFAULT NULL,
+    p_clientid int DEFAULT NULL,
+    p_taxyear int DEFAULT NULL,
+    p_proformaynanswerid int DEFAULT NULL,
+    p_validatebirthdate date DEFAULT NULL,
+    p_compositevalidatesocialsecurityno varchar DEFAULT NULL,
+    p_copyfromynanswerid int DEFAULT NULL,
+    p_fromtaxreturnid int DEFAULT NULL,
+    p_countryid int DEFAULT NULL,
+    p_consentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid)
+        VALUES (p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET clientid = p_clientid,
+            taxyear = p_taxyear,
+            proformaynanswerid = p_proformaynanswerid,
+            validatebirthdate = p_validatebirthdate,
+            compositevalidatesocialsecurityno = p_compositevalidatesocialsecurityno,
+            copyfromynanswerid = p_copyfromynanswerid,
+            fromtaxreturnid = p_fromtaxreturnid,
+            countryid = p_countryid,
+            consentynanswerid = p_consentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_StateFiling (save-section)
+CREATE FUNCTION usp_savetaxreturn_statefiling(
+    p_taxreturnid int DEFAULT NULL,
+    p_statefilingynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (statefilingynanswerid, addedbyuid)
+        VALUES (p_statefilingynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET statefilingynanswerid = p_statefilingynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_StateFilingIdentity (save-section)
+CREATE FUNCTION usp_savetaxreturn_statefilingidentity(
+    p_taxreturnid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_identityissuingusstateid int DEFAULT NULL,
+    p_identitytypeid int DEFAULT NULL,
+    p_identityno varchar DEFAULT NULL,
+    p_identityissuedate date DEFAULT NULL,
+    p_identityexpirydate date DEFAULT NULL,
+    p_spouseidentityissuingusstateid int DEFAULT NULL,
+    p_spouseidentitytypeid int DEFAULT NULL,
+    p_spouseidentityno varchar DEFAULT NULL,
+    p_spouseidentityissuedate date DEFAULT NULL,
+    p_spouseidentityexpirydate date DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (identityissuingusstateid, identitytypeid, identityno, identityissuedate, identityexpirydate, spouseidentityissuingusstateid, spouseidentitytypeid, spouseidentityno, spouseidentityissuedate, spouseidentityexpirydate, addedbyuid)
+        VALUES (p_identityissuingusstateid, p_identitytypeid, p_identityno, p_identityissuedate, p_identityexpirydate, p_spouseidentityissuingusstateid, p_spouseidentitytypeid, p_spouseidentityno, p_spouseidentityissuedate, p_spouseidentityexpirydate, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET identityissuingusstateid = p_identityissuingusstateid,
+            identitytypeid = p_identitytypeid,
+            identityno = p_identityno,
+            identityissuedate = p_identityissuedate,
+            identityexpirydate = p_identityexpirydate,
+            spouseidentityissuingusstateid = p_spouseidentityissuingusstateid,
+            spouseidentitytypeid = p_spouseidentitytypeid,
+            spouseidentityno = p_spouseidentityno,
+            spouseidentityissuedate = p_spouseidentityissuedate,
+            spouseidentityexpirydate = p_spouseidentityexpirydate,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_TermsConsent (save-section)
+CREATE FUNCTION usp_savetaxreturn_termsconsent(
+    p_taxreturnid int DEFAULT NULL,
+    p_termsconsentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (termsconsentynanswerid, addedbyuid)
+        VALUES (p_termsconsentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET termsconsentynanswerid = p_termsconsentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USCapitalGainNonProperty (save-section)
+CREATE FUNCTION usp_savetaxreturn_uscapitalgainnonproperty(
+    p_taxreturnid int DEFAULT NULL,
+    p_uscapitalgainnonpropertyynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (uscapitalgainnonpropertyynanswerid, addedbyuid)
+        VALUES (p_uscapitalgainnonpropertyynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET uscapitalgainnonpropertyynanswerid = p_uscapitalgainnonpropertyynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USDividend (save-section)
+CREATE FUNCTION usp_savetaxreturn_usdividend(
+    p_taxreturnid int DEFAULT NULL,
+    p_usdividendynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_usdividendform1099answertypeid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usdividendynanswerid, usdividendform1099answertypeid, addedbyuid)
+        VALUES (p_usdividendynanswerid, p_usdividendform1099answertypeid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usdividendynanswerid = p_usdividendynanswerid,
+            usdividendform1099answertypeid = p_usdividendform1099answertypeid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USEmploymentIncome (save-section)
+CREATE FUNCTION usp_savetaxreturn_usemploymentincome(
+    p_taxreturnid int DEFAULT NULL,
+    p_usemploymentstockoptionynanswerid int DEFAULT NULL,
+    p_usemploymentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL,
+    p_usemploymentstockoptionfileynanswerid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usemploymentstockoptionynanswerid, usemploymentynanswerid, usemploymentstockoptionfileynanswerid, addedbyuid)
+        VALUES (p_usemploymentstockoptionynanswerid, p_usemploymentynanswerid, p_usemploymentstockoptionfileynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usemploymentstockoptionynanswerid = p_usemploymentstockoptionynanswerid,
+            usemploymentynanswerid = p_usemploymentynanswerid,
+            usemploymentstockoptionfileynanswerid = p_usemploymentstockoptionfileynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USGovtPayment (save-section)
+CREATE FUNCTION usp_savetaxreturn_usgovtpayment(
+    p_taxreturnid int DEFAULT NULL,
+    p_usgovtpaymentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usgovtpaymentynanswerid, addedbyuid)
+        VALUES (p_usgovtpaymentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usgovtpaymentynanswerid = p_usgovtpaymentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USInterest (save-section)
+CREATE FUNCTION usp_savetaxreturn_usinterest(
+    p_taxreturnid int DEFAULT NULL,
+    p_usinterestynanswerid int DEFAULT NULL,
+    p_usinterestform1099answertypeid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usinterestynanswerid, usinterestform1099answertypeid, addedbyuid)
+        VALUES (p_usinterestynanswerid, p_usinterestform1099answertypeid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usinterestynanswerid = p_usinterestynanswerid,
+            usinterestform1099answertypeid = p_usinterestform1099answertypeid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USPartnership (save-section)
+CREATE FUNCTION usp_savetaxreturn_uspartnership(
+    p_taxreturnid int DEFAULT NULL,
+    p_uspartnershipynanswerid int DEFAULT NULL,
+    p_uspartnershipschedulek1availabilitytypeid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (uspartnershipynanswerid, uspartnershipschedulek1availabilitytypeid, addedbyuid)
+        VALUES (p_uspartnershipynanswerid, p_uspartnershipschedulek1availabilitytypeid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET uspartnershipynanswerid = p_uspartnershipynanswerid,
+            uspartnershipschedulek1availabilitytypeid = p_uspartnershipschedulek1availabilitytypeid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USProperty (save-section)
+CREATE FUNCTION usp_savetaxreturn_usproperty(
+    p_taxreturnid int DEFAULT NULL,
+    p_uspropertyenergysavingtext varchar DEFAULT NULL,
+    p_uspropertyenergysavingynanswerid int DEFAULT NULL,
+    p_uspropertyftbynanswerid int DEFAULT NULL,
+    p_uspropertypurchasemonth int DEFAULT NULL,
+    p_uspropertypurchaseyear int DEFAULT NULL,
+    p_uspropertyynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (uspropertyenergysavingtext, uspropertyenergysavingynanswerid, uspropertyftbynanswerid, uspropertypurchasemonth, uspropertypurchaseyear, uspropertyynanswerid, addedbyuid)
+        VALUES (p_uspropertyenergysavingtext, p_uspropertyenergysavingynanswerid, p_uspropertyftbynanswerid, p_uspropertypurchasemonth, p_uspropertypurchaseyear, p_uspropertyynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET uspropertyenergysavingtext = p_uspropertyenergysavingtext,
+            uspropertyenergysavingynanswerid = p_uspropertyenergysavingynanswerid,
+            uspropertyftbynanswerid = p_uspropertyftbynanswerid,
+            uspropertypurchasemonth = p_uspropertypurchasemonth,
+            uspropertypurchaseyear = p_uspropertypurchaseyear,
+            uspropertyynanswerid = p_uspropertyynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USRetirement (save-section)
+CREATE FUNCTION usp_savetaxreturn_usretirement(
+    p_taxreturnid int DEFAULT NULL,
+    p_usretirementynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usretirementynanswerid, addedbyuid)
+        VALUES (p_usretirementynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usretirementynanswerid = p_usretirementynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USSelfEmployment (save-section)
+CREATE FUNCTION usp_savetaxreturn_usselfemployment(
+    p_taxreturnid int DEFAULT NULL,
+    p_usselfemploymentynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usselfemploymentynanswerid, addedbyuid)
+        VALUES (p_usselfemploymentynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usselfemploymentynanswerid = p_usselfemploymentynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USStudentLoan (save-section)
+CREATE FUNCTION usp_savetaxreturn_usstudentloan(
+    p_taxreturnid int DEFAULT NULL,
+    p_usstudentloanynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usstudentloanynanswerid, addedbyuid)
+        VALUES (p_usstudentloanynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usstudentloanynanswerid = p_usstudentloanynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USTaxPaid (save-section)
+CREATE FUNCTION usp_savetaxreturn_ustaxpaid(
+    p_taxreturnid int DEFAULT NULL,
+    p_ustaxynanswerid int DEFAULT NULL,
+    p_irsynanswerid int DEFAULT NULL,
+    p_usstatetaxynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (ustaxynanswerid, irsynanswerid, usstatetaxynanswerid, addedbyuid)
+        VALUES (p_ustaxynanswerid, p_irsynanswerid, p_usstatetaxynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET ustaxynanswerid = p_ustaxynanswerid,
+            irsynanswerid = p_irsynanswerid,
+            usstatetaxynanswerid = p_usstatetaxynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USTravel (save-section)
+CREATE FUNCTION usp_savetaxreturn_ustravel(
+    p_taxreturnid int DEFAULT NULL,
+    p_ustravelynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (ustravelynanswerid, addedbyuid)
+        VALUES (p_ustravelynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET ustravelynanswerid = p_ustravelynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_USUnemploymentBenefit (save-section)
+CREATE FUNCTION usp_savetaxreturn_usunemploymentbenefit(
+    p_taxreturnid int DEFAULT NULL,
+    p_usunemploymentbenefitynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (usunemploymentbenefitynanswerid, addedbyuid)
+        VALUES (p_usunemploymentbenefitynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET usunemploymentbenefitynanswerid = p_usunemploymentbenefitynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturn_VirtualCurrency (save-section)
+CREATE FUNCTION usp_savetaxreturn_virtualcurrency(
+    p_taxreturnid int DEFAULT NULL,
+    p_virtualcurrencynotes varchar DEFAULT NULL,
+    p_virtualcurrencyynanswerid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnid IS NULL THEN
+        INSERT INTO taxreturn (virtualcurrencynotes, virtualcurrencyynanswerid, addedbyuid)
+        VALUES (p_virtualcurrencynotes, p_virtualcurrencyynanswerid, p_webuid)
+        RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
+    ELSE
+        UPDATE taxreturn SET virtualcurrencynotes = p_virtualcurrencynotes,
+            virtualcurrencyynanswerid = p_virtualcurrencyynanswerid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturn.taxreturnid = p_taxreturnid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnid;
+END $$;
+
+-- usp_SaveTaxReturnComplexity (save)
+CREATE FUNCTION usp_savetaxreturncomplexity(
+    p_overrideprojectcomplexityid int DEFAULT NULL,
+    p_taxreturncomplexityid int DEFAULT NULL)
+RETURNS TABLE (taxreturncomplexityid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturncomplexityid IS NULL THEN
+        INSERT INTO taxreturncomplexity (overrideprojectcomplexityid, addedbyuid)
+        VALUES (p_overrideprojectcomplexityid, NULL)
+        RETURNING taxreturncomplexity.taxreturncomplexityid INTO p_taxreturncomplexityid;
+    ELSE
+        UPDATE taxreturncomplexity SET overrideprojectcomplexityid = p_overrideprojectcomplexityid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturncomplexity.taxreturncomplexityid = p_taxreturncomplexityid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Complexity';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturncomplexityid;
+END $$;
+
+-- usp_SaveTaxReturnFile (save)
+CREATE FUNCTION usp_savetaxreturnfile(
+    p_taxreturnfileid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL,
+    p_filerefid int DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (taxreturnfileid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturnfileid IS NULL THEN
+        INSERT INTO taxreturnfile (taxreturnid, filerefid, addedbyuid)
+        VALUES (p_taxreturnid, p_filerefid, p_webuid)
+        RETURNING taxreturnfile.taxreturnfileid INTO p_taxreturnfileid;
+    ELSE
+        UPDATE taxreturnfile SET taxreturnid = p_taxreturnid,
+            filerefid = p_filerefid,
+            updatedbyuid = p_webuid,
+            updateddatetime = localtimestamp
+        WHERE taxreturnfile.taxreturnfileid = p_taxreturnfileid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return File';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturnfileid;
+END $$;
+
+-- usp_SaveTaxReturnType (save)
+CREATE FUNCTION usp_savetaxreturntype(
+    p_taxreturntypeid int DEFAULT NULL,
+    p_taxreturntypename varchar DEFAULT NULL)
+RETURNS TABLE (taxreturntypeid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturntypeid IS NULL THEN
+        INSERT INTO taxreturntype (taxreturntypename, addedbyuid)
+        VALUES (p_taxreturntypename, NULL)
+        RETURNING taxreturntype.taxreturntypeid INTO p_taxreturntypeid;
+    ELSE
+        UPDATE taxreturntype SET taxreturntypename = p_taxreturntypename,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturntype.taxreturntypeid = p_taxreturntypeid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Type';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturntypeid;
+END $$;
+
+-- usp_SaveTaxReturnTypeCaption (save)
+CREATE FUNCTION usp_savetaxreturntypecaption(
+    p_caption varchar DEFAULT NULL,
+    p_captionid int DEFAULT NULL,
+    p_taxreturntypecaptionid int DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL,
+    p_cchexportquestioninfostatusid int DEFAULT NULL,
+    p_cchimportquestioninfostatusid int DEFAULT NULL,
+    p_copyquestioninfostatusid int DEFAULT NULL,
+    p_internalnotes varchar DEFAULT NULL)
+RETURNS TABLE (taxreturntypecaptionid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturntypecaptionid IS NULL THEN
+        INSERT INTO taxreturntypecaption (caption, captionid, taxreturntypeid, cchexportquestioninfostatusid, cchimportquestioninfostatusid, copyquestioninfostatusid, internalnotes, addedbyuid)
+        VALUES (p_caption, p_captionid, p_taxreturntypeid, p_cchexportquestioninfostatusid, p_cchimportquestioninfostatusid, p_copyquestioninfostatusid, p_internalnotes, NULL)
+        RETURNING taxreturntypecaption.taxreturntypecaptionid INTO p_taxreturntypecaptionid;
+    ELSE
+        UPDATE taxreturntypecaption SET caption = p_caption,
+            captionid = p_captionid,
+            taxreturntypeid = p_taxreturntypeid,
+            cchexportquestioninfostatusid = p_cchexportquestioninfostatusid,
+            cchimportquestioninfostatusid = p_cchimportquestioninfostatusid,
+            copyquestioninfostatusid = p_copyquestioninfostatusid,
+            internalnotes = p_internalnotes,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturntypecaption.taxreturntypecaptionid = p_taxreturntypecaptionid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Type Caption';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturntypecaptionid;
+END $$;
+
+-- usp_SaveTaxReturnTypeCountry (save)
+CREATE FUNCTION usp_savetaxreturntypecountry(
+    p_countryid int DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL)
+RETURNS TABLE (countryid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_countryid IS NULL THEN
+        INSERT INTO taxreturntypecountry (taxreturntypeid, addedbyuid)
+        VALUES (p_taxreturntypeid, NULL)
+        RETURNING taxreturntypecountry.countryid INTO p_countryid;
+    ELSE
+        UPDATE taxreturntypecountry SET taxreturntypeid = p_taxreturntypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturntypecountry.countryid = p_countryid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Type Country';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_countryid;
+END $$;
+
+-- usp_SaveTaxReturnTypeIncomeType (save)
+CREATE FUNCTION usp_savetaxreturntypeincometype(
+    p_incometypeid int DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL,
+    p_taxreturntypeincometypeid int DEFAULT NULL)
+RETURNS TABLE (taxreturntypeincometypeid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturntypeincometypeid IS NULL THEN
+        INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid, addedbyuid)
+        VALUES (p_incometypeid, p_isactive, p_taxreturntypeid, NULL)
+        RETURNING taxreturntypeincometype.taxreturntypeincometypeid INTO p_taxreturntypeincometypeid;
+    ELSE
+        UPDATE taxreturntypeincometype SET incometypeid = p_incometypeid,
+            isactive = p_isactive,
+            taxreturntypeid = p_taxreturntypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturntypeincometype.taxreturntypeincometypeid = p_taxreturntypeincometypeid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Type Income Type';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturntypeincometypeid;
+END $$;
+
+-- usp_SaveTaxReturnTypeTaxPeriod (save)
+CREATE FUNCTION usp_savetaxreturntypetaxperiod(
+    p_isactive boolean DEFAULT NULL,
+    p_taxperiodid int DEFAULT NULL,
+    p_taxreturntypeid int DEFAULT NULL,
+    p_taxreturntypetaxperiodid int DEFAULT NULL)
+RETURNS TABLE (taxreturntypetaxperiodid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_taxreturntypetaxperiodid IS NULL THEN
+        INSERT INTO taxreturntypetaxperiod (isactive, taxperiodid, taxreturntypeid, addedbyuid)
+        VALUES (p_isactive, p_taxperiodid, p_taxreturntypeid, NULL)
+        RETURNING taxreturntypetaxperiod.taxreturntypetaxperiodid INTO p_taxreturntypetaxperiodid;
+    ELSE
+        UPDATE taxreturntypetaxperiod SET isactive = p_isactive,
+            taxperiodid = p_taxperiodid,
+            taxreturntypeid = p_taxreturntypeid,
+            updatedbyuid = NULL,
+            updateddatetime = localtimestamp
+        WHERE taxreturntypetaxperiod.taxreturntypetaxperiodid = p_taxreturntypetaxperiodid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Return Type Tax Period';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_taxreturntypetaxperiodid;
+END $$;

@@ -1,0 +1,53 @@
+-- First data: the one Config row the connect requires (every host on this machine), the roles, and
+-- two users: admin (role Admin: full access on every security group) and user (role Staff: the
+-- day-to-day groups only). Both passwords are "telrarel1".
+
+INSERT INTO config (configid, appid, databaseid, appnamespace, appinstanceid, isliveserver,
+    isliveDatabase, isdeploymentinprogress, issecurityrefresh, alertemailaddress, testemailaddress,
+    smsalertemailaddress, passwordminlength, passwordmaxlength, passwordmaxchangesperday,
+    passwordresetrequestexpirymins, verifyrequestexpirymins, twofactorexpirydays,
+    twofactoraccesscodeexpirymins, sessionlogouthours, sessionlogoutinactivitymins,
+    timersleepinactivitymins, maxtimerintervalmins, sqltimeoutalertcount, sqltimeoutelevatecount,
+    httpretryattemptlimit, httpgatewaytimeoutretrywaittime, httpinternalservererrorretrywaittime,
+    httprequesttimeoutretrywaittime, httptoomanyrequestsretrywaittime, httpunauthorizedretrywaittime,
+    securitywebserviceurl, webserviceurl, weburl, downloadurl, cchcountry, cchofficename,
+    defaulttaxreturntypeid, lastupdateddatetime)
+VALUES (1, 1, 1, 'TELRAREL', 1, false,
+    false, false, false, 'alerts@127.0.0.1', 'test@127.0.0.1',
+    'sms@127.0.0.1', 8, 128, 5,
+    60, 1440, 30,
+    10, 12, 60,
+    30, 5, 10, 20,
+    3, 5, 5,
+    5, 5, 5,
+    'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/download', 'US', 'Main Office',
+    1, localtimestamp);
+
+INSERT INTO dbuserrole (userroleid, userrolename, userroletypeid, isclient) VALUES
+    (1, 'Admin', 1, false),
+    (3, 'System', 1, false),
+    (4, 'Client', 2, true),
+    (5, 'Staff', 1, false);
+SELECT setval(pg_get_serial_sequence('dbuserrole', 'userroleid'), 100);
+
+-- Admin and System: full access on every group.
+INSERT INTO dbuserrolesecurity (userroleid, securitygroupid, permissiontypeid)
+SELECT r.userroleid, g.securitygroupid, 1
+FROM dbuserrole r CROSS JOIN dbsecuritygroup g
+WHERE r.userroleid IN (1, 3);
+
+-- Staff: the day-to-day groups, a few of them read only; every other group is denied.
+INSERT INTO dbuserrolesecurity (userroleid, securitygroupid, permissiontypeid)
+SELECT 5, g.securitygroupid, CASE WHEN g.securitygroupname IN ('Clients Basic Info', 'My Performance') THEN 2 ELSE 1 END
+FROM dbsecuritygroup g
+WHERE g.securitygroupname IN ('TDO Submissions', 'Projects', 'Clients Basic Info', 'Timesheets',
+    'Team Leave', 'My Performance');
+
+INSERT INTO dbuser (dbuserid, username, displayname, userinitials, emailaddress, userroleid, isactive,
+    dbuserstatusid, isnotsystem, startdate) VALUES
+    (1, 'admin', 'Administrator', 'ADM', 'admin@127.0.0.1', 1, true, 7, false, DATE '2020-01-01'),
+    (2, 'user', 'Plain User', 'USR', 'user@127.0.0.1', 5, true, 7, true, DATE '2020-01-01');
+SELECT setval(pg_get_serial_sequence('dbuser', 'dbuserid'), 100);
+
+SELECT FROM usp_permissions_savedbuserpassword(1, 'telrarel1', 1);
+SELECT FROM usp_permissions_savedbuserpassword(2, 'telrarel1', 1);

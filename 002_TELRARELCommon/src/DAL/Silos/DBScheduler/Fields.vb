@@ -1,0 +1,9 @@
+Namespace DAL.Silos.DBScheduler
+''' <summary>
+''' Column names read from usp_System_GetDBScheduler rows.
+''' </summary>
+Public Module Fields
+    Public DBSCHEDULERID As String = "DBSCHEDULERID"
+    Public DBSCHEDULERNAME As String = "DBSCHEDULERNAME"
+End Module
+End Namespace

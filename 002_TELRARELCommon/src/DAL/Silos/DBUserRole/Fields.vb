@@ -1,0 +1,10 @@
+Namespace DAL.Silos.DBUserRole
+''' <summary>
+''' Column names read from usp_Permissions_GetDBUserRole rows.
+''' </summary>
+Public Module Fields
+    Public ISCLIENT As String = "ISCLIENT"
+    Public USERROLEID As String = "USERROLEID"
+    Public USERROLENAME As String = "USERROLENAME"
+End Module
+End Namespace

@@ -1,0 +1,20 @@
+Namespace DAL.Silos.DBUser_WebEmailVerify
+''' <summary>
+''' Column names read from usp_GetDBUser_WebEmailVerify rows.
+''' </summary>
+Public Module Fields
+    Public COMPANYNAME As String = "COMPANYNAME"
+    Public COMPOSITEUSERNAME As String = "COMPOSITEUSERNAME"
+    Public DISPLAYNAME As String = "DISPLAYNAME"
+    Public EMAILADDRESS As String = "EMAILADDRESS"
+    Public EMAILREMOTESERVERID As String = "EMAILREMOTESERVERID"
+    Public ISADMINSIGNUP As String = "ISADMINSIGNUP"
+    Public ISEMAILADDRESSCHANGED As String = "ISEMAILADDRESSCHANGED"
+    Public ISEUSTSERVICELINE As String = "ISEUSTSERVICELINE"
+    Public OFFICEPHONENO As String = "OFFICEPHONENO"
+    Public REPLYTODISPLAYNAME As String = "REPLYTODISPLAYNAME"
+    Public REPLYTOEMAILADDRESS As String = "REPLYTOEMAILADDRESS"
+    Public VALIDATIONCODE As String = "VALIDATIONCODE"
+    Public WORKFLOWTYPENAME As String = "WORKFLOWTYPENAME"
+End Module
+End Namespace

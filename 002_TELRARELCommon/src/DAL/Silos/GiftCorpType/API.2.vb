@@ -1,0 +1,153 @@
+Imports System.Collections.Concurrent
+Imports Microsoft.Data.SqlClient
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.DAL.Helpers
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.DAL.Constants
+
+Namespace DAL.Silos.GiftCorpType
+''' <summary>
+''' Serves GiftCorpType from an in-memory cache and runs its stored procedure only when no cached item can answer the request.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "GiftCorpType"
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this ID. IDs are the tick counts taken when each
+    ''' item was loaded.
+    ''' </summary>
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (From item In CacheItemList
+                Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+
+        _appDbCredentials = appDbCredentials
+
+    End Sub
+
+    Public Function [Get](Optional GiftCorpTypeID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As CacheItem
+
+        Dim result As New CacheItem(GiftCorpTypeID)
+        result.ProcName = "usp_GetGiftCorpType"
+        result.RootName = "GiftCorpType"
+        result.RootDisplayName = "GiftCorpType"
+
+        Dim securityUserName As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            ' With row security on, a call without WebUID returns at once and reads neither the
+            ' cache nor the database.
+            If RENNONOR.IsRowSecurity AndAlso (Not WebUID.HasValue) Then
+                result.Finalise(Nothing, Nothing, Nothing, Nothing, Nothing, True)
+                Return result
+            End If
+
+            If WebUID.HasValue Then
+                Dim securityReturn = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                If Not securityReturn.Success Then
+                    result.Finalise(securityUserName, Nothing, securityReturn.ExtendedErrorMessage, Nothing, Nothing, False)
+                    Return result
+                End If
+                securityUserName = securityReturn.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+            End If
+
+            ' Expired items are removed before the lookup.
+            For Each item In (From ci In CacheItemList
+                                Where ci.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(item)
+            Next
+
+            ' Items with the latest expiry are tried first, so the most recently loaded match
+            ' wins. A truncated item serves only identical parameters.
+            For Each item In (From ci In CacheItemList
+                                Order By ci.ExpiryDateTime Descending)
+                If item.IsMaxRows Then
+                    If (Not GeneralHelpers.ExactMatch(item.GiftCorpTypeID, GiftCorpTypeID)) Then
+                        Continue For
+                    End If
+                Else
+                    If item.GiftCorpTypeID.HasValue AndAlso (Not GeneralHelpers.ExactMatch(item.GiftCorpTypeID, GiftCorpTypeID)) Then
+                        Continue For
+                    End If
+                End If
+                result = item
+                Exit For
+            Next
+
+            If result.MasterData Is Nothing Then
+
+                result.CacheItemID = Date.Now.Ticks
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19858)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19858)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19858)
+                Dim cn As New Connection()
+                Dim cmd As SqlCommand
+                Dim da As New SqlDataAdapter
+                Dim dt As New DataTable
+                Dim enterDateTime = Date.Now.Ticks
+                result.Parameters = result.SQLParameters
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+                    If Not cn.OpenConn(_appDbCredentials.Server,
+                                        _appDbCredentials.Database,
+                                        _appDbCredentials.UserName,
+                                        _appDbCredentials.Password) Then
+                        Throw New Exception(cn.ConnectionError)
+                    End If
+                    cmd = New SqlCommand
+                    cmd.Connection = cn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = result.QueryTimeout
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                    da.SelectCommand = cmd
+                    dt.BeginLoadData()
+                    da.Fill(dt)
+                    dt.EndLoadData()
+
+                    If (dt.Rows.Count > result.MaxRows) Then
+                        result.IsMaxRows = True
+                        dt = (From row In dt).Take(result.MaxRows).CopyToDataTable
+                    End If
+                    result.MasterData = dt
+
+                    ' The item is cached only after the fill succeeds.
+                    CacheItemList.Add(result)
+                    result.Finalise(securityUserName, enterDateTime, Nothing, Nothing, Nothing, False)
+                Catch sqlException As SqlException
+                    result.Finalise(securityUserName, enterDateTime, Nothing, Nothing, sqlException, False)
+                Catch ex As Exception
+                    result.Finalise(securityUserName, enterDateTime, Nothing, ex, Nothing, False)
+                Finally
+                    If cn IsNot Nothing Then cn.CloseConn()
+                    cn.Dispose()
+                    da.Dispose()
+
+                End Try
+                If Not result.Success Then
+                    Return result
+                End If
+            End If
+
+            If result.IsMaxRows Then
+                RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+            End If
+            ' The caller receives a new CacheItem with its own table, filtered to the requested
+            ' values.
+            Return result.ApplyLinq(GiftCorpTypeID)
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,13 @@
+Namespace DAL.Silos.RemoteServer
+''' <summary>
+''' Column names read from usp_System_GetRemoteServer rows.
+''' </summary>
+Public Module Fields
+    Public ISAUTODELETE As String = "ISAUTODELETE"
+    Public LOGINPASSWORD As String = "LOGINPASSWORD"
+    Public PORT As String = "PORT"
+    Public REMOTESERVERID As String = "REMOTESERVERID"
+    Public SERVERNAME As String = "SERVERNAME"
+    Public USERNAME As String = "USERNAME"
+End Module
+End Namespace

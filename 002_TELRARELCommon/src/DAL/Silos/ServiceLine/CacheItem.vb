@@ -1,0 +1,64 @@
+Imports Microsoft.Data.SqlClient
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.DAL.Helpers
+Imports TELRAREL.Common.Helpers
+
+Namespace DAL.Silos.ServiceLine
+''' <summary>
+''' Cache entry for ServiceLine. Its values drive both the stored procedure parameters and the
+''' in-memory filter.
+''' </summary>
+Public Class CacheItem
+    Inherits Framework.CacheItem
+
+    Public Property HasOffice As Boolean
+
+    ''' <summary>
+    ''' A new list is built on every read. A SqlParameter can belong to only one command's parameter
+    ''' collection at a time.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+        Get
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("HasOffice", SqlDbType.Bit, ParameterDirection.Input, HasOffice)}
+        End Get
+    End Property
+
+    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+        Get
+            Dim paramList As New List(Of SqlParameter)
+            paramList.AddRange(SQLParameters)
+            Return paramList
+        End Get
+    End Property
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(HasOffice As Boolean)
+        Me.HasOffice = HasOffice
+    End Sub
+
+    ''' <summary>
+    ''' Copies this item's metadata but takes the caller's filter values and builds a separate
+    ''' table.
+    ''' </summary>
+    Public Function ApplyLinq(HasOffice As Boolean) As CacheItem
+
+        Dim result As New CacheItem(Me.HasOffice)
+        result.HasOffice = HasOffice
+        result.CacheItemID = CacheItemID
+        result.CacheExpiryMins = CacheExpiryMins
+        result.ExpiryDateTime = ExpiryDateTime
+        result.ProcName = ProcName
+        result.RootName = RootName
+        result.RootDisplayName = RootDisplayName
+        result.IsMaxRows = IsMaxRows
+        ' The procedure has already filtered the rows; the caller gets its own copy.
+        result.MasterData = MasterData.Copy
+
+        Return result
+
+    End Function
+
+End Class
+End Namespace

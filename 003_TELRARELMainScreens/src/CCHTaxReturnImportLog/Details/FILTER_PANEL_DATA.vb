@@ -1,0 +1,28 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace CCHTaxReturnImportLog.Details
+
+  ''' <summary>
+  ''' Cached data of the screen, kept between refreshes so that unchanged data is not fetched again.
+  ''' IsValid tells the screen when an item is gone from the data layer cache or expired.
+  ''' </summary>
+  Module FILTER_PANEL_DATA
+
+    Public Property CCHImportStatusID_CACHEITEM As CacheItem
+
+    ''' <summary>
+    ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
+    ''' </summary>
+    Public Function IsValid(fields As Fields) As Boolean
+      If CCHImportStatusID_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.CCHImportStatus.CacheExists(CCHImportStatusID_CACHEITEM.CacheItemID) OrElse
+        CCHImportStatusID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        CCHImportStatusID_CACHEITEM = Nothing
+        Return False
+      End If
+      Return True
+    End Function
+
+  End Module
+
+End Namespace

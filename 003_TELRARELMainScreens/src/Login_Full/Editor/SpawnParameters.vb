@@ -1,0 +1,57 @@
+Imports RalnoRo.WinForms.Interfaces
+
+Namespace Login_Full.Editor
+Public Class SpawnParameters
+    Implements ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    Private _Server As String = Nothing
+    ''' <summary>
+    ''' The database server to offer (My.Settings.DBServer).
+    ''' </summary>
+    Public Property Server As String
+        Get
+            Return _Server
+        End Get
+        Set
+            _Server = Value
+            If Value IsNot Nothing Then
+                HasSpawnCallValue = True
+            End If
+        End Set
+    End Property
+
+    Private _Database As String = Nothing
+    Public Property Database As String
+        Get
+            Return _Database
+        End Get
+        Set
+            _Database = Value
+            If Value IsNot Nothing Then
+                HasSpawnCallValue = True
+            End If
+        End Set
+    End Property
+
+    Private _UserName As String = Nothing
+    ''' <summary>
+    ''' The user name to offer, e.g. the last one signed in with.
+    ''' </summary>
+    Public Property UserName As String
+        Get
+            Return _UserName
+        End Get
+        Set
+            _UserName = Value
+            If Value IsNot Nothing Then
+                HasSpawnCallValue = True
+            End If
+        End Set
+    End Property
+
+End Class
+End Namespace

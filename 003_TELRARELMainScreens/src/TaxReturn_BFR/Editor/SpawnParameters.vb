@@ -1,0 +1,30 @@
+Namespace TaxReturn_BFR.Editor
+
+  ''' <summary>
+  ''' Values the calling screen passes in. Setting any of them raises HasSpawnCallValue, which
+  ''' tells the screen it was opened for a given record.
+  ''' </summary>
+  Public Class SpawnParameters
+    Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+#Region "Properties from calling screen"
+
+    Private _TaxReturnID As Integer?
+    Public Property TaxReturnID As Integer?
+      Get
+        Return _TaxReturnID
+      End Get
+      Set(value As Integer?)
+        _TaxReturnID = value
+        If value.HasValue Then HasSpawnCallValue = True
+      End Set
+    End Property
+
+#End Region
+
+  End Class
+
+End Namespace

@@ -1,0 +1,33 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace TaxReturn_DependentExpense.Editor
+
+  ''' <summary>
+  ''' Cached data of the screen, kept between refreshes so that unchanged data is not fetched again.
+  ''' IsValid tells the screen when an item is gone from the data layer cache or expired.
+  ''' </summary>
+  Module TaxDependentProviderGrid_DATA
+
+    Public Property CacheItem As CacheItem
+    Public Property CACHEITEM As CacheItem
+
+    ''' <summary>
+    ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
+    ''' </summary>
+    Public Function IsValid() As Boolean
+      If CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.TaxDependentProvider_List.CacheExists(CACHEITEM.CacheItemID) OrElse
+        CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        CACHEITEM = Nothing
+        Return False
+      End If
+      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+        CacheItem = Nothing
+        Return False
+      End If
+      Return True
+    End Function
+
+  End Module
+
+End Namespace

@@ -1,0 +1,33 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace TaxReturn_NonUSSelfEmployment.Editor
+
+  ''' <summary>
+  ''' Cached data of the screen, kept between refreshes so that unchanged data is not fetched again.
+  ''' IsValid tells the screen when an item is gone from the data layer cache or expired.
+  ''' </summary>
+  Module SCREENDATA
+
+    Public Property CacheItem As CacheItem
+    Public Property NonUSSelfEmploymentYNAnswerIDComboBox_CACHEITEM As CacheItem
+
+    ''' <summary>
+    ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
+    ''' </summary>
+    Public Function IsValid() As Boolean
+      If NonUSSelfEmploymentYNAnswerIDComboBox_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSSelfEmploymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) OrElse
+        NonUSSelfEmploymentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        NonUSSelfEmploymentYNAnswerIDComboBox_CACHEITEM = Nothing
+        Return False
+      End If
+      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+        CacheItem = Nothing
+        Return False
+      End If
+      Return True
+    End Function
+
+  End Module
+
+End Namespace

@@ -1,0 +1,22 @@
+Namespace TaxUnemploymentBenefit.Editor
+
+  ''' <summary>
+  ''' Routes control events to BusinessLogic. Configuration creates this only once, after Fields and
+  ''' BusinessLogic, so each handler is attached once.
+  ''' </summary>
+  Public Class Controller
+    Public Sub New(config As Configuration)
+      With config
+        AddHandler .Fields.BenefitAmtTextBox.TextChanged, AddressOf .BusinessLogic.BenefitAmtTextBox_TextChanged
+        AddHandler .Fields.BenefitTypeIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.BenefitTypeIDComboBox_SelectedValueChanged
+        AddHandler .Fields.CountryIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.CountryIDComboBox_SelectedValueChanged
+        AddHandler .Fields.CurrencyIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.CurrencyIDComboBox_SelectedValueChanged
+        AddHandler .Fields.OtherBenefitTypeNameTextBox.TextChanged, AddressOf .BusinessLogic.OtherBenefitTypeNameTextBox_TextChanged
+        AddHandler .Fields.TSJTypeIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.TSJTypeIDComboBox_SelectedValueChanged
+        AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+      End With
+    End Sub
+  End Class
+
+End Namespace

@@ -1,0 +1,29 @@
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Security
+Imports Xunit
+
+Public Class PermissionTests
+    <Fact>
+    Public Sub ApplyPermissionType_HidesDisablesAndMakesReadOnly()
+        Using box As New NonMaskedTextBox, button As New Button
+            box.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            box.ControlPermissions.ApplyPermissionType()
+            Assert.False(box.Visible)
+
+            box.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+            box.ControlPermissions.ApplyPermissionType()
+            Assert.True(box.Visible)
+            Assert.True(TextBoxTests.Editor(box).ReadOnly)
+            Assert.Equal(box.ReadOnlyBackColor, box.BackColor)
+
+            box.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            box.ControlPermissions.ApplyPermissionType()
+            Assert.False(TextBoxTests.Editor(box).ReadOnly)
+
+            button.ControlPermissions.DesignPermissionType = PermissionType.Disabled
+            button.ControlPermissions.ApplyPermissionType()
+            Assert.False(button.Enabled)
+        End Using
+    End Sub
+End Class

@@ -1,0 +1,23 @@
+Imports RalnoRo.WinForms.Layout.Panels
+Imports RalnoRo.WinForms.Layout.Views
+Imports Xunit
+
+Namespace Framework
+    Public Class LayoutTests
+        <Fact>
+        Public Sub FindPanelByIdFindsNestedPanels()
+            Dim section As New ViewSection
+            section.AddViewColumn(New ViewColumn With {.Id = "FILTER"})
+            section.AddViewColumn(New ViewColumn With {.Id = "CONTENT"})
+            section.ViewColumns(1).AddViewRow(New ViewRow With {.Id = "ROW", .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = New TextBox With {.Name = "Box"}}}})
+            Dim panel As New LayoutPanel(New List(Of ViewSection) From {section})
+
+            Dim row = panel.FindPanelById("ROW")
+            Assert.NotNull(row)
+            Assert.Equal("Box", row.Controls(0).Name)
+            Assert.Same(panel.FindPanelById("CONTENT"), row.Parent)
+            Assert.Null(panel.FindPanelById("MISSING"))
+            Assert.Null(panel.FindPanelById(""))
+        End Sub
+    End Class
+End Namespace
