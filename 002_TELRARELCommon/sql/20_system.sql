@@ -490,8 +490,12 @@ END $$;
 
 CREATE FUNCTION usp_admin_processrefreshindexes(p_overridequerytimeout int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
+DECLARE
+    v_table text;
 BEGIN
-    ANALYZE;
+    FOR v_table IN SELECT t.tablename FROM pg_tables t WHERE t.schemaname = current_schema() LOOP
+        EXECUTE format('ANALYZE %I', v_table);
+    END LOOP;
     RAISE NOTICE 'Statistics refreshed';
 END $$;
 

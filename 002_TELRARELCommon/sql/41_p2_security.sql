@@ -30,15 +30,15 @@ LANGUAGE sql STABLE AS $$
            t.userroleid::int AS userroleid,
            t.workinghours::numeric AS workinghours,
            t.workpatternid::int AS workpatternid,
-           NULL::int AS assignedprojectcount,
-           COALESCE(NULL, false) AS isworkingtodayortomorrow,
+           0::int AS assignedprojectcount,
+           false AS isworkingtodayortomorrow,
            t.nextworkingdate::date AS nextworkingdate,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
            t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
-           COALESCE(NULL, false) AS isleaveapprover,
+           false AS isleaveapprover,
            COALESCE(t.hastwofactor, false) AS hastwofactor,
-           NULL::int AS userteamrolecount,
+           0::int AS userteamrolecount,
            t.cafno::varchar AS cafno,
            t.cpano::varchar AS cpano,
            t.ptinno::varchar AS ptinno
@@ -64,11 +64,11 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS maxprojectcomplexityname,
            NULL::varchar AS dbuserrankname,
            NULL::varchar AS assigntoteamrolename,
-           NULL::int AS assignedatriskprojectcount,
+           0::int AS assignedatriskprojectcount,
            NULL::numeric AS assignedefficiencyhours,
            NULL::numeric AS assignedefficiencyhourspercent,
-           NULL::int AS assignedprojectcount,
-           COALESCE(NULL, false) AS isworkingtomorrowandnotassigned,
+           0::int AS assignedprojectcount,
+           false AS isworkingtomorrowandnotassigned,
            NULL::numeric AS targetworkloadpercent,
            t.nextworkingdate::date AS nextworkingdate,
            NULL::numeric AS teamroleworkloadpercent,
@@ -110,19 +110,22 @@ CREATE FUNCTION usp_getdbuser_teammemberlist(
     p_teammemberuid int DEFAULT NULL)
 RETURNS TABLE (alternativeleaveapproverdisplayname varchar, alternativeleaveapproveruid int, coachdisplayname varchar, dbuserid int, displayname varchar, isselected boolean, leaveapproverdisplayname varchar, leaveapproveruid int, newalternativeleaveapproveruid int, newcoachuid int, newleaveapproveruid int, teammemberuid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS alternativeleaveapproverdisplayname,
+    SELECT j1.displayname::varchar AS alternativeleaveapproverdisplayname,
            t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
-           NULL::varchar AS coachdisplayname,
+           j2.displayname::varchar AS coachdisplayname,
            t.dbuserid::int AS dbuserid,
            t.displayname::varchar AS displayname,
-           COALESCE(NULL, false) AS isselected,
-           NULL::varchar AS leaveapproverdisplayname,
+           false AS isselected,
+           j3.displayname::varchar AS leaveapproverdisplayname,
            t.leaveapproveruid::int AS leaveapproveruid,
            NULL::int AS newalternativeleaveapproveruid,
            NULL::int AS newcoachuid,
            NULL::int AS newleaveapproveruid,
            NULL::int AS teammemberuid
     FROM dbuser t
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.alternativeleaveapproveruid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.coachuid
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.leaveapproveruid
     ORDER BY t.dbuserid
 $$;
 
@@ -135,9 +138,9 @@ RETURNS TABLE (dbuserid int, displayname varchar, isadmin boolean, issalesperson
 LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,
            t.displayname::varchar AS displayname,
-           COALESCE(NULL, false) AS isadmin,
-           COALESCE(NULL, false) AS issalesperson,
-           COALESCE(NULL, false) AS istaxcontact
+           false AS isadmin,
+           false AS issalesperson,
+           false AS istaxcontact
     FROM dbuser t
     ORDER BY t.dbuserid
 $$;
@@ -152,9 +155,9 @@ LANGUAGE sql STABLE AS $$
            t.displayname::varchar AS displayname,
            t.emailaddress::varchar AS emailaddress,
            t.emailremoteserverid::int AS emailremoteserverid,
-           COALESCE(NULL, false) AS isadminsignup,
-           COALESCE(NULL, false) AS isemailaddresschanged,
-           COALESCE(NULL, false) AS iseustserviceline,
+           false AS isadminsignup,
+           false AS isemailaddresschanged,
+           false AS iseustserviceline,
            NULL::varchar AS officephoneno,
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
@@ -199,7 +202,7 @@ LANGUAGE sql STABLE AS $$
            t.displayname::varchar AS displayname,
            t.emailaddress::varchar AS emailaddress,
            t.emailremoteserverid::int AS emailremoteserverid,
-           COALESCE(NULL, false) AS iswebpasswordresetrequest,
+           false AS iswebpasswordresetrequest,
            COALESCE(t.iswebuser, false) AS iswebuser,
            NULL::varchar AS temporarypassword,
            NULL::varchar AS validationcode
@@ -251,15 +254,15 @@ LANGUAGE sql STABLE AS $$
            t.username::varchar AS username,
            t.userroleid::int AS userroleid,
            NULL::varchar AS userrolename,
-           COALESCE(NULL, false) AS isnotsystem,
+           false AS isnotsystem,
            COALESCE(t.iswebuser, false) AS iswebuser,
            NULL::int AS filtertaxauthorityid,
            NULL::int AS filterteamroleid,
            j1.jobtitlename::varchar AS jobtitlename,
            j2.locationname::varchar AS locationname,
            j3.usergroupname::varchar AS usergroupname,
-           NULL::int AS assignedprojectcount,
-           COALESCE(NULL, false) AS isworkingtodayortomorrow,
+           0::int AS assignedprojectcount,
+           false AS isworkingtodayortomorrow,
            t.nextworkingdate::date AS nextworkingdate,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
@@ -268,14 +271,14 @@ LANGUAGE sql STABLE AS $$
            t.cafno::varchar AS cafno,
            t.cpano::varchar AS cpano,
            t.ptinno::varchar AS ptinno,
-           COALESCE(NULL, false) AS istestsystemuser,
-           COALESCE(NULL, false) AS hasdropdown,
-           COALESCE(NULL, false) AS canhaveadminpasswordreset,
-           COALESCE(NULL, false) AS isalllocked,
-           COALESCE(NULL, false) AS iscompositeactive,
-           COALESCE(NULL, false) AS isnotverified,
+           false AS istestsystemuser,
+           false AS hasdropdown,
+           false AS canhaveadminpasswordreset,
+           false AS isalllocked,
+           false AS iscompositeactive,
+           false AS isnotverified,
            NULL::varchar AS userstatusname,
-           COALESCE(NULL, false) AS canhavetwofactorauthenticatoremail,
+           false AS canhavetwofactorauthenticatoremail,
            t.lastlogindatetime::timestamp AS lastlogindatetime
     FROM dbuser t
     LEFT JOIN jobtitle j1 ON j1.jobtitleid = t.jobtitleid
@@ -330,9 +333,9 @@ CREATE FUNCTION usp_permissions_getdbuser_sqlserverlist(
 RETURNS TABLE (dbuserid int, isnotsystem boolean, username varchar, isallpasswordresetemailpending boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,
-           COALESCE(NULL, false) AS isnotsystem,
+           false AS isnotsystem,
            t.username::varchar AS username,
-           COALESCE(NULL, false) AS isallpasswordresetemailpending
+           false AS isallpasswordresetemailpending
     FROM dbuser t
     ORDER BY t.dbuserid
 $$;

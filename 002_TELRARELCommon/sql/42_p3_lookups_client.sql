@@ -105,14 +105,14 @@ $$;
 
 -- usp_GetAffiliation (get-entity)
 CREATE FUNCTION usp_getaffiliation(
-    p_affiliationid int DEFAULT NULL)
+    p_isactive boolean DEFAULT NULL)
 RETURNS TABLE (affiliationid int, affiliationname varchar, isactive boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.affiliationid::int AS affiliationid,
            t.affiliationname::varchar AS affiliationname,
            COALESCE(t.isactive, false) AS isactive
     FROM affiliation t
-    WHERE (p_affiliationid IS NULL OR t.affiliationid = p_affiliationid)
+    WHERE (p_isactive IS NOT TRUE OR t.isactive)
     ORDER BY t.affiliationid
 $$;
 
@@ -143,7 +143,8 @@ $$;
 
 -- usp_GetBusinessActivity (get-entity)
 CREATE FUNCTION usp_getbusinessactivity(
-    p_businessactivityid int DEFAULT NULL)
+    p_businessactivityid int DEFAULT NULL,
+    p_businessactivityareaid int DEFAULT NULL)
 RETURNS TABLE (businessactivityid int, businessactivityname varchar, businessactivityareaid int, businessactivityfullname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.businessactivityid::int AS businessactivityid,
@@ -152,6 +153,7 @@ LANGUAGE sql STABLE AS $$
            t.businessactivityfullname::varchar AS businessactivityfullname
     FROM businessactivity t
     WHERE (p_businessactivityid IS NULL OR t.businessactivityid = p_businessactivityid)
+      AND (p_businessactivityareaid IS NULL OR t.businessactivityareaid = p_businessactivityareaid)
     ORDER BY t.businessactivityid
 $$;
 
@@ -276,7 +278,7 @@ LANGUAGE sql STABLE AS $$
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
            t.filerefid::int AS filerefid,
-           COALESCE(NULL, false) AS hasfileref
+           false AS hasfileref
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
     WHERE (p_changelogtypeid IS NULL OR t.changelogtypeid = p_changelogtypeid)
@@ -319,15 +321,15 @@ LANGUAGE sql STABLE AS $$
            t.affiliationid::int AS affiliationid,
            t.birthdate::date AS birthdate,
            NULL::varchar AS cchresponsetext,
-           COALESCE(NULL, false) AS clientexportstatusid_isduplicatessn,
-           COALESCE(NULL, false) AS clientexportstatusid_isnotverified,
+           false AS clientexportstatusid_isduplicatessn,
+           false AS clientexportstatusid_isnotverified,
            NULL::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            NULL::varchar AS correspondencefulladdress,
            t.currentcountryid::int AS currentcountryid,
            t.firstname::varchar AS firstname,
-           COALESCE(NULL, false) AS hasnamemismatch,
+           false AS hasnamemismatch,
            COALESCE(t.isactive, false) AS isactive,
            COALESCE(t.isnotcchfailure, false) AS isnotcchfailure,
            COALESCE(t.isreadytosendtocch, false) AS isreadytosendtocch,
@@ -345,7 +347,7 @@ LANGUAGE sql STABLE AS $$
            t.salespersonuid::int AS salespersonuid,
            NULL::varchar AS senttocchtext,
            t.taxcontactuid::int AS taxcontactuid,
-           NULL::int AS taxreturnopencount,
+           0::int AS taxreturnopencount,
            NULL::int AS trafficlightid,
            COALESCE(t.hasuser, false) AS hasuser,
            NULL::varchar AS clientname,
@@ -384,8 +386,8 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS correspondenceusstatecode,
            t.emailaddress::varchar AS emailaddress,
            t.firstname::varchar AS firstname,
-           COALESCE(NULL, false) AS hascorrespondenceaddress,
-           COALESCE(NULL, false) AS hasresidentialaddress,
+           false AS hascorrespondenceaddress,
+           false AS hasresidentialaddress,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
            NULL::varchar AS occupation,
@@ -415,35 +417,38 @@ CREATE FUNCTION usp_getclient_list(
 RETURNS TABLE (adminuid int, adminuserdisplayname varchar, affiliationid int, affiliationname varchar, clientid int, clientref varchar, emailaddress varchar, isnotverified boolean, officeid int, officename varchar, projectcount int, salespersonuid int, salespersonuserdisplayname varchar, taxcontactuid int, taxcontactuserdisplayname varchar, taxreturncount int, dbuserid int, hasuser boolean, clientname varchar, legacyprojectcount int, displayname varchar, hastwofactor boolean, canhaveadminpasswordreset boolean, trafficlightid int, userstatusname varchar, isactive boolean, canhavetwofactorauthenticatoremail boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.adminuid::int AS adminuid,
-           NULL::varchar AS adminuserdisplayname,
+           j1.displayname::varchar AS adminuserdisplayname,
            t.affiliationid::int AS affiliationid,
-           j1.affiliationname::varchar AS affiliationname,
+           j2.affiliationname::varchar AS affiliationname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            t.emailaddress::varchar AS emailaddress,
-           COALESCE(NULL, false) AS isnotverified,
+           false AS isnotverified,
            t.officeid::int AS officeid,
            NULL::varchar AS officename,
-           NULL::int AS projectcount,
+           (SELECT count(*) FROM project c WHERE c.clientid = t.clientid)::int AS projectcount,
            t.salespersonuid::int AS salespersonuid,
-           NULL::varchar AS salespersonuserdisplayname,
+           j3.displayname::varchar AS salespersonuserdisplayname,
            t.taxcontactuid::int AS taxcontactuid,
-           NULL::varchar AS taxcontactuserdisplayname,
-           NULL::int AS taxreturncount,
+           j4.displayname::varchar AS taxcontactuserdisplayname,
+           (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid)::int AS taxreturncount,
            t.dbuserid::int AS dbuserid,
            COALESCE(t.hasuser, false) AS hasuser,
            NULL::varchar AS clientname,
-           NULL::int AS legacyprojectcount,
-           j2.displayname::varchar AS displayname,
+           (SELECT count(*) FROM legacyproject c WHERE c.clientid = t.clientid)::int AS legacyprojectcount,
+           j5.displayname::varchar AS displayname,
            COALESCE(t.hastwofactor, false) AS hastwofactor,
-           COALESCE(NULL, false) AS canhaveadminpasswordreset,
+           false AS canhaveadminpasswordreset,
            NULL::int AS trafficlightid,
            NULL::varchar AS userstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS canhavetwofactorauthenticatoremail
+           false AS canhavetwofactorauthenticatoremail
     FROM client t
-    LEFT JOIN affiliation j1 ON j1.affiliationid = t.affiliationid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.dbuserid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
+    LEFT JOIN affiliation j2 ON j2.affiliationid = t.affiliationid
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.salespersonuid
+    LEFT JOIN dbuser j4 ON j4.dbuserid = t.taxcontactuid
+    LEFT JOIN dbuser j5 ON j5.dbuserid = t.dbuserid
     WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.phoneno, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
       AND (p_adminuid IS NULL OR t.adminuid = p_adminuid)
       AND (p_affiliationid IS NULL OR t.affiliationid = p_affiliationid)
@@ -476,8 +481,9 @@ LANGUAGE sql STABLE AS $$
            t.emailaddress::varchar AS emailaddress,
            COALESCE(t.isactive, false) AS isactive,
            NULL::varchar AS officename,
-           NULL::varchar AS taxcontactuserdisplayname
+           j1.displayname::varchar AS taxcontactuserdisplayname
     FROM client t
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.taxcontactuid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
@@ -493,7 +499,7 @@ LANGUAGE sql STABLE AS $$
            t.emailaddress::varchar AS emailaddress,
            t.emailremoteserverid::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
-           COALESCE(NULL, false) AS iseustserviceline,
+           false AS iseustserviceline,
            NULL::varchar AS officephoneno,
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
@@ -512,17 +518,20 @@ CREATE FUNCTION usp_getclient_teammemberlist(
     p_newtaxcontactuid int DEFAULT NULL)
 RETURNS TABLE (adminuserdisplayname varchar, clientid int, clientname varchar, salespersonuserdisplayname varchar, taxcontactuserdisplayname varchar, teammemberuid int, isselected boolean, newadminuid int, newsalespersonuid int, newtaxcontactuid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS adminuserdisplayname,
+    SELECT j1.displayname::varchar AS adminuserdisplayname,
            t.clientid::int AS clientid,
            NULL::varchar AS clientname,
-           NULL::varchar AS salespersonuserdisplayname,
-           NULL::varchar AS taxcontactuserdisplayname,
+           j2.displayname::varchar AS salespersonuserdisplayname,
+           j3.displayname::varchar AS taxcontactuserdisplayname,
            NULL::int AS teammemberuid,
-           COALESCE(NULL, false) AS isselected,
+           false AS isselected,
            NULL::int AS newadminuid,
            NULL::int AS newsalespersonuid,
            NULL::int AS newtaxcontactuid
     FROM client t
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.salespersonuid
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.taxcontactuid
     ORDER BY t.clientid
 $$;
 
@@ -539,10 +548,11 @@ LANGUAGE sql STABLE AS $$
            j1.taxauthorityname::varchar AS taxauthorityname,
            t.taxyear::int AS taxyear,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            COALESCE(t.isfiled, false) AS isfiled
     FROM clientextensiontype t
     LEFT JOIN taxauthority j1 ON j1.taxauthorityid = t.taxauthorityid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_clientextensiontypeid IS NULL OR t.clientextensiontypeid = p_clientextensiontypeid)
     ORDER BY t.clientextensiontypeid
 $$;
@@ -561,11 +571,12 @@ LANGUAGE sql STABLE AS $$
            NULL::int AS trafficlightid,
            NULL::int AS filterprojectid,
            NULL::varchar AS projecttypecode,
-           NULL::varchar AS clientname
+           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname
     FROM clientextensiontype t
     LEFT JOIN extensionstatus j1 ON j1.extensionstatusid = t.extensionstatusid
     LEFT JOIN extensiontype j2 ON j2.extensiontypeid = t.extensiontypeid
     LEFT JOIN taxauthority j3 ON j3.taxauthorityid = t.taxauthorityid
+    LEFT JOIN client j4 ON j4.clientid = t.clientid
     ORDER BY t.clientextensiontypeid
 $$;
 
@@ -593,7 +604,7 @@ LANGUAGE sql STABLE AS $$
            j2.taxcontactuid::int AS taxcontactuid,
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientname,
            NULL::varchar AS addedtext,
            NULL::varchar AS lastupdatedtext,
            j2.clientref::varchar AS clientref
@@ -602,6 +613,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN client j2 ON j2.clientid = t.clientid
     LEFT JOIN extensionstatus j3 ON j3.extensionstatusid = t.extensionstatusid
     LEFT JOIN extensiontype j4 ON j4.extensiontypeid = t.extensiontypeid
+    LEFT JOIN client j5 ON j5.clientid = t.clientid
     WHERE (p_extensionstatusid IS NULL OR t.extensionstatusid = p_extensionstatusid)
       AND (p_extensiontypeid IS NULL OR t.extensiontypeid = p_extensiontypeid)
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
@@ -656,37 +668,38 @@ LANGUAGE sql STABLE AS $$
     SELECT t.calendaryear::int AS calendaryear,
            NULL::varchar AS clientfullpricetext,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientpriceid::int AS clientpriceid,
            NULL::numeric AS clientpricepercent,
            NULL::varchar AS clientpricetext,
-           j1.clientref::varchar AS clientref,
+           j2.clientref::varchar AS clientref,
            t.formqty::int AS formqty,
-           COALESCE(NULL, false) AS hasprice,
-           j1.officeid::int AS officeid,
+           false AS hasprice,
+           j2.officeid::int AS officeid,
            NULL::varchar AS officename,
            NULL::varchar AS prevyearclientfullpricetext,
            NULL::varchar AS prevyearclientpricetext,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           j3.projecttypecode::varchar AS projecttypecode,
+           j3.projectcomplexityname::varchar AS projectcomplexityname,
+           j4.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
            NULL::varchar AS standardfullpricetext,
            NULL::varchar AS standardpricetext,
-           j1.taxcontactuid::int AS taxcontactuid,
+           j2.taxcontactuid::int AS taxcontactuid,
            NULL::varchar AS taxcontactuserdisplayname,
            NULL::int AS trafficlightid,
            t.clientprice::numeric AS clientprice,
-           j3.projecttypename::varchar AS projecttypename,
+           j4.projecttypename::varchar AS projecttypename,
            NULL::varchar AS taxyeartext,
-           NULL::int AS itemqty,
+           0::int AS itemqty,
            NULL::varchar AS engagementletterstatusname,
            t.engagementletterid::int AS engagementletterid,
            NULL::varchar AS prevtaxyearfrom,
            t.taxyearfrom::int AS taxyearfrom
     FROM clientprice t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN projectcomplexity j2 ON j2.projectcomplexityid = t.projectcomplexityid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN projectcomplexity j3 ON j3.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
@@ -919,7 +932,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isactive, false) AS isactive,
            NULL::int AS filterprojecttypeid,
            t.extensiondueyearoffset::int AS extensiondueyearoffset,
-           COALESCE(NULL, false) AS hasextensiondueday
+           false AS hasextensiondueday
     FROM extensiontype t
     WHERE (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
       AND (p_isactive IS NOT TRUE OR t.isactive)
@@ -1151,7 +1164,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.captionid::int AS captionid,
            NULL::varchar AS columnname,
            t.filerefid::int AS filerefid,
-           COALESCE(NULL, false) AS hasfilerefid,
+           false AS hasfilerefid,
            t.helptext::varchar AS helptext,
            t.helptextid::int AS helptextid,
            COALESCE(t.isactive, false) AS isactive,
@@ -1160,7 +1173,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS shorthelptext,
            t.videourl::varchar AS videourl,
            NULL::varchar AS columnfullname,
-           COALESCE(NULL, false) AS hashelptext,
+           false AS hashelptext,
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
@@ -1651,13 +1664,13 @@ $$;
 
 -- usp_GetScheduleK1AvailabilityType (get-lookup)
 CREATE FUNCTION usp_getschedulek1availabilitytype(
-    p_schedulek1availabilitytypeid int DEFAULT NULL)
+    p_availabilitytypeid int DEFAULT NULL)
 RETURNS TABLE (availabilitytypeid int, availabilitytypename varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.availabilitytypeid::int AS availabilitytypeid,
            t.availabilitytypename::varchar AS availabilitytypename
     FROM schedulek1availabilitytype t
-    WHERE (p_schedulek1availabilitytypeid IS NULL OR t.schedulek1availabilitytypeid = p_schedulek1availabilitytypeid)
+    WHERE (p_availabilitytypeid IS NULL OR t.availabilitytypeid = p_availabilitytypeid)
     ORDER BY t.schedulek1availabilitytypeid
 $$;
 
@@ -1947,7 +1960,7 @@ CREATE FUNCTION usp_gettsjtype_usage(
 RETURNS TABLE (taxreturnid int, isnottaxpayer boolean, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::int AS taxreturnid,
-           COALESCE(NULL, false) AS isnottaxpayer,
+           false AS isnottaxpayer,
            NULL::int AS clientid
     FROM tsjtype t
     ORDER BY t.tsjtypeid
@@ -2019,11 +2032,11 @@ LANGUAGE sql STABLE AS $$
            t.workflowstatusid::int AS workflowstatusid,
            t.workflowstatusname::varchar AS workflowstatusname,
            t.sortorder::int AS sortorder,
-           NULL::int AS workflowactionstatuscount,
+           0::int AS workflowactionstatuscount,
            COALESCE(t.isinitial, false) AS isinitial,
            NULL::int AS trafficlightid,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::int AS workflowactionassigntostatuscount,
+           0::int AS workflowactionassigntostatuscount,
            COALESCE(t.isworkable, false) AS isworkable
     FROM workflowstatus t
     WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
@@ -2183,7 +2196,7 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_clientid IS NULL THEN
         INSERT INTO client (adminuid, affiliationid, clientref, currentcountryid, firstname, isactive, lastname, middlename, officeid, phoneno, salespersonuid, taxcontactuid, hasuser, phonecodecountryid, hastaxreturnreminder, compositeemailaddress, compositesocialsecurityno, hastwofactor, addedbyuid)
-        VALUES (p_adminuid, p_affiliationid, p_clientref, p_currentcountryid, p_firstname, p_isactive, p_lastname, p_middlename, p_officeid, p_phoneno, p_salespersonuid, p_taxcontactuid, p_hasuser, p_phonecodecountryid, p_hastaxreturnreminder, p_compositeemailaddress, p_compositesocialsecurityno, p_hastwofactor, p_webuid)
+        VALUES (p_adminuid, p_affiliationid, p_clientref, p_currentcountryid, p_firstname, COALESCE(p_isactive, false), p_lastname, p_middlename, p_officeid, p_phoneno, p_salespersonuid, p_taxcontactuid, COALESCE(p_hasuser, false), p_phonecodecountryid, COALESCE(p_hastaxreturnreminder, false), p_compositeemailaddress, p_compositesocialsecurityno, COALESCE(p_hastwofactor, false), p_webuid)
         RETURNING client.clientid INTO p_clientid;
     ELSE
         UPDATE client SET adminuid = p_adminuid,
@@ -2191,19 +2204,19 @@ BEGIN
             clientref = p_clientref,
             currentcountryid = p_currentcountryid,
             firstname = p_firstname,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             lastname = p_lastname,
             middlename = p_middlename,
             officeid = p_officeid,
             phoneno = p_phoneno,
             salespersonuid = p_salespersonuid,
             taxcontactuid = p_taxcontactuid,
-            hasuser = p_hasuser,
+            hasuser = COALESCE(p_hasuser, false),
             phonecodecountryid = p_phonecodecountryid,
-            hastaxreturnreminder = p_hastaxreturnreminder,
+            hastaxreturnreminder = COALESCE(p_hastaxreturnreminder, false),
             compositeemailaddress = p_compositeemailaddress,
             compositesocialsecurityno = p_compositesocialsecurityno,
-            hastwofactor = p_hastwofactor,
+            hastwofactor = COALESCE(p_hastwofactor, false),
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE client.clientid = p_clientid;
@@ -2334,11 +2347,11 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_fragmentfieldid IS NULL THEN
         INSERT INTO dbfragmentfield (businesslogictext, iscomplete, screencontrolid, sortorder, addedbyuid)
-        VALUES (p_businesslogictext, p_iscomplete, p_screencontrolid, p_sortorder, NULL)
+        VALUES (p_businesslogictext, COALESCE(p_iscomplete, false), p_screencontrolid, p_sortorder, NULL)
         RETURNING dbfragmentfield.fragmentfieldid INTO p_fragmentfieldid;
     ELSE
         UPDATE dbfragmentfield SET businesslogictext = p_businesslogictext,
-            iscomplete = p_iscomplete,
+            iscomplete = COALESCE(p_iscomplete, false),
             screencontrolid = p_screencontrolid,
             sortorder = p_sortorder,
             updatedbyuid = NULL,
@@ -2363,15 +2376,22 @@ CREATE FUNCTION usp_saveextensiontype(
 RETURNS TABLE (extensiontypeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_extensiontypename), '') = '' THEN
+        RAISE EXCEPTION '* The Extension Type name is required';
+    END IF;
+    IF EXISTS (SELECT FROM extensiontype x WHERE lower(x.extensiontypename) = lower(trim(p_extensiontypename))
+               AND x.extensiontypeid IS DISTINCT FROM p_extensiontypeid) THEN
+        RAISE EXCEPTION '* A Extension Type named ''%'' already exists', trim(p_extensiontypename);
+    END IF;
     IF p_extensiontypeid IS NULL THEN
         INSERT INTO extensiontype (extensiondueday, extensionduemonthid, extensiontypename, isactive, taxauthorityid, extensiondueyearoffset, addedbyuid)
-        VALUES (p_extensiondueday, p_extensionduemonthid, p_extensiontypename, p_isactive, p_taxauthorityid, p_extensiondueyearoffset, NULL)
+        VALUES (p_extensiondueday, p_extensionduemonthid, p_extensiontypename, COALESCE(p_isactive, false), p_taxauthorityid, p_extensiondueyearoffset, NULL)
         RETURNING extensiontype.extensiontypeid INTO p_extensiontypeid;
     ELSE
         UPDATE extensiontype SET extensiondueday = p_extensiondueday,
             extensionduemonthid = p_extensionduemonthid,
             extensiontypename = p_extensiontypename,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             taxauthorityid = p_taxauthorityid,
             extensiondueyearoffset = p_extensiondueyearoffset,
             updatedbyuid = NULL,
@@ -2397,13 +2417,13 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_helptextid IS NULL THEN
         INSERT INTO helptext (captionid, filerefid, helptext, isactive, videourl, addedbyuid)
-        VALUES (p_captionid, p_filerefid, p_helptext, p_isactive, p_videourl, NULL)
+        VALUES (p_captionid, p_filerefid, p_helptext, COALESCE(p_isactive, false), p_videourl, NULL)
         RETURNING helptext.helptextid INTO p_helptextid;
     ELSE
         UPDATE helptext SET captionid = p_captionid,
             filerefid = p_filerefid,
             helptext = p_helptext,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             videourl = p_videourl,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
@@ -2429,15 +2449,15 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_questionscreenid IS NULL THEN
         INSERT INTO questionscreen (ismenuitem, screenname, sortorder, winscreenid, caption, iseditor, addedbyuid)
-        VALUES (p_ismenuitem, p_screenname, p_sortorder, p_winscreenid, p_caption, p_iseditor, NULL)
+        VALUES (COALESCE(p_ismenuitem, false), p_screenname, p_sortorder, p_winscreenid, p_caption, COALESCE(p_iseditor, false), NULL)
         RETURNING questionscreen.questionscreenid INTO p_questionscreenid;
     ELSE
-        UPDATE questionscreen SET ismenuitem = p_ismenuitem,
+        UPDATE questionscreen SET ismenuitem = COALESCE(p_ismenuitem, false),
             screenname = p_screenname,
             sortorder = p_sortorder,
             winscreenid = p_winscreenid,
             caption = p_caption,
-            iseditor = p_iseditor,
+            iseditor = COALESCE(p_iseditor, false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE questionscreen.questionscreenid = p_questionscreenid;

@@ -190,14 +190,15 @@ LANGUAGE sql STABLE AS $$
            t.clientexportstatusid::int AS clientexportstatusid,
            NULL::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
            NULL::varchar AS readytosendtocchtext,
            NULL::int AS trafficlightid,
-           COALESCE(NULL, false) AS haserrormessage,
+           false AS haserrormessage,
            NULL::varchar AS errormessage,
            NULL::varchar AS shorterrormessage
     FROM cchclientexportlog t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_clientexportstatusid IS NULL OR t.clientexportstatusid = p_clientexportstatusid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientexportlogid
@@ -209,7 +210,7 @@ RETURNS TABLE (clientexportstatusid int, clientid int, clientname varchar, clien
 LANGUAGE sql STABLE AS $$
     SELECT t.clientexportstatusid::int AS clientexportstatusid,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
            NULL::varchar AS exportrecipentemailaddress,
            NULL::varchar AS exportrecipientname,
@@ -217,6 +218,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS clientexportstatusname,
            NULL::varchar AS htmlerrormessage
     FROM cchclientexportlog t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
     ORDER BY t.clientexportlogid
 $$;
 
@@ -233,20 +235,21 @@ LANGUAGE sql STABLE AS $$
            t.cchexportstatusid::int AS cchexportstatusid,
            j1.cchexportstatusname::varchar AS cchexportstatusname,
            t.cchreturnid::varchar AS cchreturnid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            NULL::varchar AS readytosendtocchtext,
            t.taxreturnexportlogid::int AS taxreturnexportlogid,
            t.taxreturnid::int AS taxreturnid,
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS haserrororwarningmessage,
+           false AS haserrororwarningmessage,
            NULL::varchar AS errormessage,
            NULL::varchar AS warningmessage,
            NULL::varchar AS shorterrormessage,
            NULL::varchar AS shortwarningmessage,
-           COALESCE(NULL, false) AS haserrormessage
+           false AS haserrormessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN cchexportstatus j1 ON j1.cchexportstatusid = t.cchexportstatusid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_cchexportstatusid IS NULL OR t.cchexportstatusid = p_cchexportstatusid)
       AND (p_taxreturnexportlogid IS NULL OR t.taxreturnexportlogid = p_taxreturnexportlogid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid) ILIKE '%' || p_dbsearchtext || '%')
@@ -257,19 +260,20 @@ $$;
 CREATE FUNCTION usp_getcchtaxreturnexportlog_emailnotificationlist()
 RETURNS TABLE (clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, cchreturnid varchar, cchexportstatusid int, cchexportstatusname varchar, htmlerrormessage varchar, htmlwarningmessage varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientname,
-           j1.clientref::varchar AS clientref,
+    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           j2.clientref::varchar AS clientref,
            NULL::varchar AS exportrecipentemailaddress,
            NULL::varchar AS exportrecipientname,
            t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
            t.cchreturnid::varchar AS cchreturnid,
            t.cchexportstatusid::int AS cchexportstatusid,
-           j2.cchexportstatusname::varchar AS cchexportstatusname,
+           j3.cchexportstatusname::varchar AS cchexportstatusname,
            NULL::varchar AS htmlerrormessage,
            NULL::varchar AS htmlwarningmessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN cchexportstatus j2 ON j2.cchexportstatusid = t.cchexportstatusid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN cchexportstatus j3 ON j3.cchexportstatusid = t.cchexportstatusid
     ORDER BY t.taxreturnexportlogid
 $$;
 
@@ -308,8 +312,8 @@ LANGUAGE sql STABLE AS $$
            t.clientref::varchar AS clientref,
            t.taxreturnimportlogid::int AS taxreturnimportlogid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hasclientid,
-           COALESCE(NULL, false) AS haserrormessage,
+           false AS hasclientid,
+           false AS haserrormessage,
            NULL::int AS trafficlightid,
            j1.cchimportstatusname::varchar AS cchimportstatusname,
            NULL::timestamp AS addeddatetime,
@@ -318,7 +322,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS usererrormessage,
            NULL::varchar AS errormessage,
            COALESCE(t.issuppressed, false) AS issuppressed,
-           COALESCE(NULL, false) AS canbesuppressed
+           false AS canbesuppressed
     FROM cchtaxreturnimportlog t
     LEFT JOIN cchimportstatus j1 ON j1.cchimportstatusid = t.cchimportstatusid
     WHERE (p_taxreturnimportlogid IS NULL OR t.taxreturnimportlogid = p_taxreturnimportlogid)
@@ -363,7 +367,7 @@ RETURNS TABLE (clientfullname varchar, clientid int, isnotcomplete boolean, loca
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS clientfullname,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS isnotcomplete,
+           false AS isnotcomplete,
            j1.locationid::int AS locationid,
            t.officeid::int AS officeid,
            NULL::int AS officeid_servicelineid,
@@ -410,11 +414,12 @@ RETURNS TABLE (calendaryear int, clientid int, clientname varchar, engagementlet
 LANGUAGE sql STABLE AS $$
     SELECT t.calendaryear::int AS calendaryear,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.engagementletterid::int AS engagementletterid,
            t.currencyid::int AS currencyid,
            NULL::varchar AS engagementlettername
     FROM engagementletter t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
     ORDER BY t.engagementletterid
 $$;
@@ -423,23 +428,24 @@ $$;
 CREATE FUNCTION usp_getengagementletter_istermsemailrequired()
 RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, engagementletterid int, firstname varchar, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar, officename varchar, officeid int, engagementlettertermsemailtext varchar, engagementlettertermsinfotext varchar, engagementlettertermstext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientname,
+    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            NULL::varchar AS companyname,
-           j1.emailaddress::varchar AS emailaddress,
+           j2.emailaddress::varchar AS emailaddress,
            t.engagementletterid::int AS engagementletterid,
-           j1.firstname::varchar AS firstname,
+           j2.firstname::varchar AS firstname,
            NULL::varchar AS officephoneno,
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
            NULL::varchar AS workflowtypename,
            NULL::varchar AS officename,
            t.officeid::int AS officeid,
-           j2.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
-           j2.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
-           j2.engagementlettertermstext::varchar AS engagementlettertermstext
+           j3.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
+           j3.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
+           j3.engagementlettertermstext::varchar AS engagementlettertermstext
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN office j2 ON j2.officeid = t.officeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN office j3 ON j3.officeid = t.officeid
     ORDER BY t.engagementletterid
 $$;
 
@@ -457,16 +463,16 @@ LANGUAGE sql STABLE AS $$
            t.calendaryear::int AS calendaryear,
            NULL::varchar AS clientemailaddress,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            j1.clientref::varchar AS clientref,
            t.engagementletterid::int AS engagementletterid,
            NULL::varchar AS engagementletterstatusname,
            NULL::int AS filterengagementletterstatusid,
-           COALESCE(NULL, false) AS isnotreadytosend,
-           COALESCE(NULL, false) AS isnotrequired,
-           COALESCE(NULL, false) AS isreadytosend,
-           COALESCE(NULL, false) AS isrequired,
-           COALESCE(NULL, false) AS issendable,
+           false AS isnotreadytosend,
+           false AS isnotrequired,
+           false AS isreadytosend,
+           false AS isrequired,
+           false AS issendable,
            t.officeid::int AS officeid,
            NULL::varchar AS readytosendtext,
            NULL::varchar AS senttext,
@@ -477,14 +483,15 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS totalclientfullpricetext,
            NULL::int AS trafficlightid,
            NULL::varchar AS validclientpricetext,
-           j2.currencycode::varchar AS currencycode,
-           COALESCE(NULL, false) AS issent,
-           COALESCE(NULL, false) AS isacceptable,
-           COALESCE(NULL, false) AS istermssent,
+           j3.currencycode::varchar AS currencycode,
+           false AS issent,
+           false AS isacceptable,
+           false AS istermssent,
            t.termssentdatetime::timestamp AS termssentdatetime
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN currency j3 ON j3.currencyid = t.currencyid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.engagementletterid
@@ -686,7 +693,7 @@ LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS cchofficename,
            j1.currencycode::varchar AS currencycode,
            NULL::varchar AS emailremoteserverusername,
-           COALESCE(NULL, false) AS iscchtaxreturnimport,
+           false AS iscchtaxreturnimport,
            t.officeid::int AS officeid,
            NULL::varchar AS officename,
            NULL::varchar AS servicelinename,
@@ -733,12 +740,12 @@ LANGUAGE sql STABLE AS $$
            j3.workflowtypename::varchar AS workflowtypename,
            NULL::varchar AS currentcountryname,
            NULL::varchar AS projectfullname,
-           j2.clientname::varchar AS clientname,
+           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
            NULL::varchar AS projecttypefullname,
            NULL::varchar AS assignedtoteamrolename,
            NULL::varchar AS assignedtoworkflowstatusname,
            t.projectcomplexitynotes::varchar AS projectcomplexitynotes,
-           COALESCE(j4.hasparentproject, false) AS hasparentproject,
+           COALESCE(j5.hasparentproject, false) AS hasparentproject,
            NULL::numeric AS inhousedays,
            NULL::int AS inhousekpidays,
            NULL::varchar AS inhousekpistatusname,
@@ -746,39 +753,40 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS rolekpistatusname,
            NULL::numeric AS teamroledays,
            t.kpideliverydate::date AS kpideliverydate,
-           NULL::int AS clientextensiontypecount,
+           0::int AS clientextensiontypecount,
            t.rolekpitrafficlightid::int AS rolekpitrafficlightid,
            NULL::int AS trafficlightid,
-           COALESCE(NULL, false) AS hasrelatedproject,
-           NULL::int AS relatedprojectcount,
+           false AS hasrelatedproject,
+           0::int AS relatedprojectcount,
            t.inhousekpitrafficlightid::int AS inhousekpitrafficlightid,
            NULL::varchar AS projectstatusname,
-           NULL::int AS projectactioncount,
+           (SELECT count(*) FROM projectaction c WHERE c.projectid = t.projectid)::int AS projectactioncount,
            t.assignedtouid::int AS assignedtouid,
            t.assignedtoteamroleid::int AS assignedtoteamroleid,
            t.compositeduedate::date AS compositeduedate,
            COALESCE(t.isurgent, false) AS isurgent,
            t.notes::varchar AS notes,
            NULL::int AS compositetaxyearto,
-           COALESCE(NULL, false) AS hastaxreturn,
+           false AS hastaxreturn,
            NULL::varchar AS parentprojectshortname,
-           j5.clientref::varchar AS clientref,
+           j6.clientref::varchar AS clientref,
            t.legacyprojectid::int AS legacyprojectid,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            COALESCE(t.iscomplete, false) AS iscomplete,
-           COALESCE(NULL, false) AS haslegacyproject,
-           NULL::int AS childprojectcount,
-           COALESCE(NULL, false) AS haschildproject,
-           NULL::int AS relatedlegacyprojectcount,
-           COALESCE(NULL, false) AS hasrelatedlegacyproject,
-           NULL::int AS projectqualitycount,
+           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
+           0::int AS childprojectcount,
+           false AS haschildproject,
+           0::int AS relatedlegacyprojectcount,
+           false AS hasrelatedlegacyproject,
+           (SELECT count(*) FROM projectquality c WHERE c.projectid = t.projectid)::int AS projectqualitycount,
            NULL::varchar AS projectandaffliationfullname
     FROM project t
     LEFT JOIN filingmethod j1 ON j1.filingmethodid = t.filingmethodid
     LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
     LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
-    LEFT JOIN client j5 ON j5.clientid = t.clientid
+    LEFT JOIN client j4 ON j4.clientid = t.clientid
+    LEFT JOIN projecttype j5 ON j5.projecttypeid = t.projecttypeid
+    LEFT JOIN client j6 ON j6.clientid = t.clientid
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
     ORDER BY t.projectid
 $$;
@@ -791,7 +799,7 @@ CREATE FUNCTION usp_getproject_atrisklist(
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, atrisktext varchar, inhousedays numeric, inhousekpistatusname varchar, nextworkingdate date, projectname varchar, rolekpistatusname varchar, teamroledays numeric, projectid int, clientname varchar, projecttypecode varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, projectstatusname varchar, assignedtouid int, clientid int, projecttypeid int, taxauthorityid int, parentprojectshortname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS assignedtouserdisplayname,
+    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
            NULL::varchar AS assignedtoworkflowstatusname,
            NULL::varchar AS atrisktext,
            NULL::numeric AS inhousedays,
@@ -801,20 +809,22 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS rolekpistatusname,
            NULL::numeric AS teamroledays,
            t.projectid::int AS projectid,
-           j1.clientname::varchar AS clientname,
-           j2.projecttypecode::varchar AS projecttypecode,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
+           j3.projecttypecode::varchar AS projecttypecode,
            NULL::varchar AS taxauthorityname,
-           j1.taxyeartext::varchar AS taxyeartext,
+           j4.taxyeartext::varchar AS taxyeartext,
            NULL::int AS trafficlightid,
            NULL::varchar AS projectstatusname,
            t.assignedtouid::int AS assignedtouid,
            t.clientid::int AS clientid,
            t.projecttypeid::int AS projecttypeid,
-           j2.taxauthorityid::int AS taxauthorityid,
+           j3.taxauthorityid::int AS taxauthorityid,
            NULL::varchar AS parentprojectshortname
     FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    LEFT JOIN legacyproject j4 ON j4.legacyprojectid = t.legacyprojectid
     WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
@@ -826,18 +836,19 @@ CREATE FUNCTION usp_getproject_childlist(
     p_parentprojectid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, parentprojectid int, projectid int, projectname varchar, projectstatusname varchar, projecttypecode varchar, taxyeartext varchar, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS assignedtouserdisplayname,
+    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
            NULL::varchar AS assignedtoworkflowstatusname,
            t.parentprojectid::int AS parentprojectid,
            t.projectid::int AS projectid,
            t.projectname::varchar AS projectname,
            NULL::varchar AS projectstatusname,
-           j1.projecttypecode::varchar AS projecttypecode,
-           j2.taxyeartext::varchar AS taxyeartext,
+           j2.projecttypecode::varchar AS projecttypecode,
+           j3.taxyeartext::varchar AS taxyeartext,
            NULL::int AS trafficlightid
     FROM project t
-    LEFT JOIN projecttype j1 ON j1.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
+    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
     WHERE (p_parentprojectid IS NULL OR t.parentprojectid = p_parentprojectid)
     ORDER BY t.projectid
 $$;
@@ -867,32 +878,33 @@ RETURNS TABLE (assignedtouid int, assignedtoworkflowstatusname varchar, childpro
 LANGUAGE sql STABLE AS $$
     SELECT t.assignedtouid::int AS assignedtouid,
            NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::int AS childprojectcount,
+           0::int AS childprojectcount,
            t.clientid::int AS clientid,
-           j1.clientname::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            j2.clientref::varchar AS clientref,
            t.compositeduedate::date AS compositeduedate,
            NULL::int AS filterworkflowstatusid,
            t.formqty::int AS formqty,
-           COALESCE(NULL, false) AS haslegacyproject,
+           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
            COALESCE(t.isurgent, false) AS isurgent,
            t.legacyprojectid::int AS legacyprojectid,
-           j1.officename::varchar AS officename,
-           j1.projectcomplexityname::varchar AS projectcomplexityname,
+           j3.officename::varchar AS officename,
+           j3.projectcomplexityname::varchar AS projectcomplexityname,
            t.projectid::int AS projectid,
            NULL::int AS projectstatusid,
            NULL::varchar AS projectstatusname,
-           j3.projecttypecode::varchar AS projecttypecode,
+           j4.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
-           j3.taxauthorityid::int AS taxauthorityid,
-           j1.taxyeartext::varchar AS taxyeartext,
+           j4.taxauthorityid::int AS taxauthorityid,
+           j3.taxyeartext::varchar AS taxyeartext,
            NULL::int AS trafficlightid,
            t.projectname::varchar AS projectname,
            NULL::numeric AS teamroledays
     FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
+    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
     WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
@@ -933,15 +945,15 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxauthorityname,
            j1.taxyeartext::varchar AS taxyeartext,
            j3.workflowtypename::varchar AS workflowtypename,
-           j1.clientname::varchar AS clientname,
+           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
            NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS assignedtouserdisplayname,
+           j5.displayname::varchar AS assignedtouserdisplayname,
            NULL::varchar AS inhousekpistatusname,
            NULL::varchar AS rolekpistatusname,
            NULL::int AS trafficlightid,
-           j4.adminuid::int AS adminuid,
+           j6.adminuid::int AS adminuid,
            j1.adminuserdisplayname::varchar AS adminuserdisplayname,
-           j4.taxcontactuid::int AS taxcontactuid,
+           j6.taxcontactuid::int AS taxcontactuid,
            j1.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
            NULL::int AS filterworkflowstatusid,
            NULL::int AS projectstatusid,
@@ -949,17 +961,17 @@ LANGUAGE sql STABLE AS $$
            t.compositeduedate::date AS compositeduedate,
            COALESCE(t.isurgent, false) AS isurgent,
            j2.projecttypecode::varchar AS projecttypecode,
-           j4.clientref::varchar AS clientref,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           j6.clientref::varchar AS clientref,
+           false AS hasnoparentproject,
            NULL::numeric AS inhousedays,
            NULL::numeric AS teamroledays,
-           j1.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           j7.displayname::varchar AS frontloaderuserdisplayname,
            j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
            j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
            j1.signeruserdisplayname::varchar AS signeruserdisplayname,
-           COALESCE(NULL, false) AS haslegacyproject,
+           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
            t.legacyprojectid::int AS legacyprojectid,
-           NULL::int AS childprojectcount,
+           0::int AS childprojectcount,
            NULL::varchar AS parentprojectfullname,
            t.teammemberuid::int AS teammemberuid,
            t.completeddate::date AS completeddate,
@@ -970,6 +982,9 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
     LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
     LEFT JOIN client j4 ON j4.clientid = t.clientid
+    LEFT JOIN dbuser j5 ON j5.dbuserid = t.assignedtouid
+    LEFT JOIN client j6 ON j6.clientid = t.clientid
+    LEFT JOIN dbuser j7 ON j7.dbuserid = t.frontloaderuid
     WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -992,20 +1007,22 @@ LANGUAGE sql STABLE AS $$
            j1.taxyeartext::varchar AS taxyeartext,
            NULL::int AS trafficlightid,
            NULL::int AS filterprojectid,
-           NULL::varchar AS assignedtouserdisplayname,
+           j2.displayname::varchar AS assignedtouserdisplayname,
            NULL::varchar AS assignedtoworkflowstatusname,
            NULL::varchar AS projectstatusname,
-           NULL::int AS childprojectcount,
-           j2.projecttypecode::varchar AS projecttypecode,
+           0::int AS childprojectcount,
+           j3.projecttypecode::varchar AS projecttypecode,
            NULL::varchar AS parentprojectfullname,
            t.completeddate::date AS completeddate,
-           j1.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           j4.displayname::varchar AS frontloaderuserdisplayname,
            j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
            j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
            j1.signeruserdisplayname::varchar AS signeruserdisplayname
     FROM project t
     LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.assignedtouid
+    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
+    LEFT JOIN dbuser j4 ON j4.dbuserid = t.frontloaderuid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.projectid
 $$;
@@ -1024,7 +1041,7 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid,
            t.projectcomplexityid::int AS projectcomplexityid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            COALESCE(j1.isactive, false) AS isactive,
            t.frontloaderuid::int AS frontloaderuid,
            j2.projectcomplexityname::varchar AS projectcomplexityname
@@ -1073,20 +1090,21 @@ RETURNS TABLE (addedtext varchar, assigntoteamrolename varchar, assigntouserdisp
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS addedtext,
            NULL::varchar AS assigntoteamrolename,
-           NULL::varchar AS assigntouserdisplayname,
+           j1.displayname::varchar AS assigntouserdisplayname,
            NULL::varchar AS assigntoworkflowstatusname,
            NULL::int AS durationdays,
-           COALESCE(j1.isinhouse, false) AS isinhouse,
+           COALESCE(j2.isinhouse, false) AS isinhouse,
            t.projectactionid::int AS projectactionid,
            t.projectid::int AS projectid,
-           j2.workflowactionname::varchar AS workflowactionname,
-           j3.workflowtypename::varchar AS workflowtypename,
+           j3.workflowactionname::varchar AS workflowactionname,
+           j4.workflowtypename::varchar AS workflowtypename,
            t.assigntouid::int AS assigntouid,
            NULL::numeric AS inhousedays
     FROM projectaction t
-    LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
-    LEFT JOIN workflowaction j2 ON j2.workflowactionid = t.workflowactionid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assigntouid
+    LEFT JOIN workflowstatus j2 ON j2.workflowstatusid = t.workflowstatusid
+    LEFT JOIN workflowaction j3 ON j3.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowtype j4 ON j4.workflowtypeid = t.workflowtypeid
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
     ORDER BY t.projectactionid
 $$;
@@ -1136,7 +1154,7 @@ LANGUAGE sql STABLE AS $$
            j3.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
            t.standardprice::numeric AS standardprice,
-           COALESCE(NULL, false) AS hasprice
+           false AS hasprice
     FROM projectprice t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN projectcomplexity j2 ON j2.projectcomplexityid = t.projectcomplexityid
@@ -1158,20 +1176,21 @@ LANGUAGE sql STABLE AS $$
            t.paperqualityratingid::int AS paperqualityratingid,
            t.projectqualityid::int AS projectqualityid,
            t.workqualityratingid::int AS workqualityratingid,
-           NULL::varchar AS teammemberuserdisplayname,
-           j1.teamrolename::varchar AS teamrolename,
+           j1.displayname::varchar AS teammemberuserdisplayname,
+           j2.teamrolename::varchar AS teamrolename,
            NULL::varchar AS qualityteamrolename,
            NULL::varchar AS projectfullname,
            NULL::varchar AS commsqualitydesc,
            NULL::varchar AS paperqualitydesc,
            NULL::varchar AS workqualitydesc,
            COALESCE(t.isprojectcomplete, false) AS isprojectcomplete,
-           COALESCE(NULL, false) AS cannoteditprojectquality,
+           false AS cannoteditprojectquality,
            t.completeddatetime::timestamp AS completeddatetime,
            NULL::varchar AS completeduserdisplayname,
            NULL::varchar AS projectcomplexityname
     FROM projectquality t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
     WHERE (p_projectqualityid IS NULL OR t.projectqualityid = p_projectqualityid)
     ORDER BY t.projectqualityid
 $$;
@@ -1191,7 +1210,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasparentproject, false) AS hasparentproject,
            t.defaultfilingmethodid::int AS defaultfilingmethodid,
            COALESCE(t.ismultiyear, false) AS ismultiyear,
-           COALESCE(NULL, false) AS hasnoparentproject
+           false AS hasnoparentproject
     FROM projecttype t
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
@@ -1268,7 +1287,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.holidaydate::date AS holidaydate,
            t.holidayname::varchar AS holidayname,
            NULL::int AS holidayyear,
-           COALESCE(NULL, false) AS isblackout,
+           false AS isblackout,
            t.locationid::int AS locationid,
            t.teamholidayid::int AS teamholidayid,
            NULL::int AS trafficlightid,
@@ -1322,18 +1341,18 @@ LANGUAGE sql STABLE AS $$
            t.teammemberuid::int AS teammemberuid,
            t.todate::date AS todate,
            NULL::varchar AS leavetypename,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::varchar AS approvedbyuserdisplayname,
-           COALESCE(NULL, false) AS isapproved,
-           COALESCE(NULL, false) AS isnotapproved,
+           j1.displayname::varchar AS teammemberuserdisplayname,
+           j2.displayname::varchar AS approvedbyuserdisplayname,
+           false AS isapproved,
+           false AS isnotapproved,
            NULL::int AS trafficlightid,
-           j1.holidayname::varchar AS holidayname,
-           NULL::int AS workingdaycount,
+           j3.holidayname::varchar AS holidayname,
+           0::int AS workingdaycount,
            t.leaveyear::int AS leaveyear,
-           j2.locationname::varchar AS locationname,
+           j4.locationname::varchar AS locationname,
            NULL::int AS jobtitleid,
            NULL::varchar AS jobtitlename,
-           COALESCE(NULL, false) AS isblackout,
+           false AS isblackout,
            NULL::date AS filterfromdate,
            NULL::date AS filtertodate,
            NULL::varchar AS leaveapproveruserdisplayname,
@@ -1341,8 +1360,10 @@ LANGUAGE sql STABLE AS $$
            t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
            t.noofhours::numeric AS noofhours
     FROM teamleave t
-    LEFT JOIN teamholiday j1 ON j1.teamholidayid = t.teamholidayid
-    LEFT JOIN location j2 ON j2.locationid = t.locationid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.approvedbyuid
+    LEFT JOIN teamholiday j3 ON j3.teamholidayid = t.teamholidayid
+    LEFT JOIN location j4 ON j4.locationid = t.locationid
     WHERE (p_leavetypeid IS NULL OR t.leavetypeid = p_leavetypeid)
       AND (p_locationid IS NULL OR t.locationid = p_locationid)
       AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
@@ -1375,7 +1396,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS teammemberuserdisplayname,
            NULL::int AS trafficlightid,
            NULL::int AS totalleavetodateallowance,
-           NULL::int AS workingdaycount,
+           0::int AS workingdaycount,
            NULL::varchar AS warningtext,
            NULL::varchar AS teamleavetext
     FROM teamleaveallowance t
@@ -1458,32 +1479,34 @@ LANGUAGE sql STABLE AS $$
     SELECT NULL::int AS locationid,
            NULL::varchar AS locationname,
            t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
+           j1.displayname::varchar AS teammemberuserdisplayname,
            t.timesheetdate::date AS timesheetdate,
            t.timesheethours::numeric AS timesheethours,
            t.timesheetid::int AS timesheetid,
-           j1.timesheettypename::varchar AS timesheettypename,
+           j2.timesheettypename::varchar AS timesheettypename,
            t.costcentreid::int AS costcentreid,
            t.projectid::int AS projectid,
            t.timesheettypeid::int AS timesheettypeid,
            NULL::int AS timesheetyear,
            NULL::varchar AS timesheetitemname,
-           j2.officeid::int AS officeid,
-           COALESCE(NULL, false) AS isnotmissing,
+           j3.officeid::int AS officeid,
+           false AS isnotmissing,
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
-           j3.costcentrename::varchar AS costcentrename,
+           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
+           j5.costcentrename::varchar AS costcentrename,
            NULL::varchar AS officename,
            t.timesheetsubtypeid::int AS timesheetsubtypeid,
-           j4.timesheetsubtypename::varchar AS timesheetsubtypename,
+           j6.timesheetsubtypename::varchar AS timesheetsubtypename,
            NULL::varchar AS localaddedtext,
            NULL::varchar AS locallastupdatedtext
     FROM timesheet t
-    LEFT JOIN timesheettype j1 ON j1.timesheettypeid = t.timesheettypeid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN costcentre j3 ON j3.costcentreid = t.costcentreid
-    LEFT JOIN timesheetsubtype j4 ON j4.timesheetsubtypeid = t.timesheetsubtypeid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN timesheettype j2 ON j2.timesheettypeid = t.timesheettypeid
+    LEFT JOIN client j3 ON j3.clientid = t.clientid
+    LEFT JOIN client j4 ON j4.clientid = t.clientid
+    LEFT JOIN costcentre j5 ON j5.costcentreid = t.costcentreid
+    LEFT JOIN timesheetsubtype j6 ON j6.timesheetsubtypeid = t.timesheetsubtypeid
     WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_costcentreid IS NULL OR t.costcentreid = p_costcentreid)
       AND (p_projectid IS NULL OR t.projectid = p_projectid)
@@ -1534,7 +1557,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
            NULL::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotcomplete,
+           false AS isnotcomplete,
            t.workflowactionid::int AS workflowactionid,
            t.workflowactionname::varchar AS workflowactionname,
            t.workflowstatusid::int AS workflowstatusid,
@@ -1744,6 +1767,13 @@ CREATE FUNCTION usp_savecurrencyseries(
 RETURNS TABLE (currencyseriesid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_currencyseriesname), '') = '' THEN
+        RAISE EXCEPTION '* The Currency Series name is required';
+    END IF;
+    IF EXISTS (SELECT FROM currencyseries x WHERE lower(x.currencyseriesname) = lower(trim(p_currencyseriesname))
+               AND x.currencyseriesid IS DISTINCT FROM p_currencyseriesid AND x.currencyid IS NOT DISTINCT FROM p_currencyid) THEN
+        RAISE EXCEPTION '* A Currency Series named ''%'' already exists', trim(p_currencyseriesname);
+    END IF;
     IF p_currencyseriesid IS NULL THEN
         INSERT INTO currencyseries (currencyid, currencyseriesname, exchangeratesourceid, addedbyuid)
         VALUES (p_currencyid, p_currencyseriesname, p_exchangeratesourceid, NULL)
@@ -1855,13 +1885,20 @@ CREATE FUNCTION usp_saveexchangeratesource(
 RETURNS TABLE (exchangeratesourceid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_exchangeratesourcename), '') = '' THEN
+        RAISE EXCEPTION '* The Exchange Rate Source name is required';
+    END IF;
+    IF EXISTS (SELECT FROM exchangeratesource x WHERE lower(x.exchangeratesourcename) = lower(trim(p_exchangeratesourcename))
+               AND x.exchangeratesourceid IS DISTINCT FROM p_exchangeratesourceid) THEN
+        RAISE EXCEPTION '* A Exchange Rate Source named ''%'' already exists', trim(p_exchangeratesourcename);
+    END IF;
     IF p_exchangeratesourceid IS NULL THEN
         INSERT INTO exchangeratesource (exchangeratesourcename, isfileimport, addedbyuid)
-        VALUES (p_exchangeratesourcename, p_isfileimport, NULL)
+        VALUES (p_exchangeratesourcename, COALESCE(p_isfileimport, false), NULL)
         RETURNING exchangeratesource.exchangeratesourceid INTO p_exchangeratesourceid;
     ELSE
         UPDATE exchangeratesource SET exchangeratesourcename = p_exchangeratesourcename,
-            isfileimport = p_isfileimport,
+            isfileimport = COALESCE(p_isfileimport, false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE exchangeratesource.exchangeratesourceid = p_exchangeratesourceid;
@@ -1882,12 +1919,19 @@ CREATE FUNCTION usp_savejobtitle(
 RETURNS TABLE (jobtitleid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_jobtitlename), '') = '' THEN
+        RAISE EXCEPTION '* The Job Title name is required';
+    END IF;
+    IF EXISTS (SELECT FROM jobtitle x WHERE lower(x.jobtitlename) = lower(trim(p_jobtitlename))
+               AND x.jobtitleid IS DISTINCT FROM p_jobtitleid) THEN
+        RAISE EXCEPTION '* A Job Title named ''%'' already exists', trim(p_jobtitlename);
+    END IF;
     IF p_jobtitleid IS NULL THEN
         INSERT INTO jobtitle (isactive, jobtitlename, jobtitlegroupid, targetefficiencyhours, addedbyuid)
-        VALUES (p_isactive, p_jobtitlename, p_jobtitlegroupid, p_targetefficiencyhours, NULL)
+        VALUES (COALESCE(p_isactive, false), p_jobtitlename, p_jobtitlegroupid, p_targetefficiencyhours, NULL)
         RETURNING jobtitle.jobtitleid INTO p_jobtitleid;
     ELSE
-        UPDATE jobtitle SET isactive = p_isactive,
+        UPDATE jobtitle SET isactive = COALESCE(p_isactive, false),
             jobtitlename = p_jobtitlename,
             jobtitlegroupid = p_jobtitlegroupid,
             targetefficiencyhours = p_targetefficiencyhours,
@@ -1908,6 +1952,13 @@ CREATE FUNCTION usp_savejobtitlegroup(
 RETURNS TABLE (jobtitlegroupid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_jobtitlegroupname), '') = '' THEN
+        RAISE EXCEPTION '* The Job Title Group name is required';
+    END IF;
+    IF EXISTS (SELECT FROM jobtitlegroup x WHERE lower(x.jobtitlegroupname) = lower(trim(p_jobtitlegroupname))
+               AND x.jobtitlegroupid IS DISTINCT FROM p_jobtitlegroupid) THEN
+        RAISE EXCEPTION '* A Job Title Group named ''%'' already exists', trim(p_jobtitlegroupname);
+    END IF;
     IF p_jobtitlegroupid IS NULL THEN
         INSERT INTO jobtitlegroup (jobtitlegroupname, addedbyuid)
         VALUES (p_jobtitlegroupname, NULL)
@@ -1936,13 +1987,20 @@ CREATE FUNCTION usp_savelocation(
 RETURNS TABLE (locationid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_locationname), '') = '' THEN
+        RAISE EXCEPTION '* The Location name is required';
+    END IF;
+    IF EXISTS (SELECT FROM location x WHERE lower(x.locationname) = lower(trim(p_locationname))
+               AND x.locationid IS DISTINCT FROM p_locationid) THEN
+        RAISE EXCEPTION '* A Location named ''%'' already exists', trim(p_locationname);
+    END IF;
     IF p_locationid IS NULL THEN
         INSERT INTO location (locationname, isactive, defaultleaveallowance, defaultsickleaveallowance, defaultworkpatternid, timezoneid)
-        VALUES (p_locationname, p_isactive, p_defaultleaveallowance, p_defaultsickleaveallowance, p_defaultworkpatternid, p_timezoneid)
+        VALUES (p_locationname, COALESCE(p_isactive, false), p_defaultleaveallowance, p_defaultsickleaveallowance, p_defaultworkpatternid, p_timezoneid)
         RETURNING location.locationid INTO p_locationid;
     ELSE
         UPDATE location SET locationname = p_locationname,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             defaultleaveallowance = p_defaultleaveallowance,
             defaultsickleaveallowance = p_defaultsickleaveallowance,
             defaultworkpatternid = p_defaultworkpatternid,
@@ -2020,9 +2078,16 @@ CREATE FUNCTION usp_saveproject(
 RETURNS TABLE (projectid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_projectname), '') = '' THEN
+        RAISE EXCEPTION '* The Project name is required';
+    END IF;
+    IF EXISTS (SELECT FROM project x WHERE lower(x.projectname) = lower(trim(p_projectname))
+               AND x.projectid IS DISTINCT FROM p_projectid AND x.clientid IS NOT DISTINCT FROM p_clientid) THEN
+        RAISE EXCEPTION '* A Project named ''%'' already exists', trim(p_projectname);
+    END IF;
     IF p_projectid IS NULL THEN
         INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid, addedbyuid)
-        VALUES (p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, p_isurgent, p_notes, p_legacyprojectid, NULL)
+        VALUES (p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, COALESCE(p_isurgent, false), p_notes, p_legacyprojectid, NULL)
         RETURNING project.projectid INTO p_projectid;
     ELSE
         UPDATE project SET cchformid = p_cchformid,
@@ -2036,7 +2101,7 @@ BEGIN
             taxyearto = p_taxyearto,
             projectcomplexitynotes = p_projectcomplexitynotes,
             clientid = p_clientid,
-            isurgent = p_isurgent,
+            isurgent = COALESCE(p_isurgent, false),
             notes = p_notes,
             legacyprojectid = p_legacyprojectid,
             updatedbyuid = NULL,
@@ -2086,13 +2151,13 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_projectactionid IS NULL THEN
         INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime, addedbyuid)
-        VALUES (p_projectid, p_workflowactionid, p_assigntouid, p_isoverrideaddedby, p_overrideaddedbyuid, p_overrideaddeddatetime, NULL)
+        VALUES (p_projectid, p_workflowactionid, p_assigntouid, COALESCE(p_isoverrideaddedby, false), p_overrideaddedbyuid, p_overrideaddeddatetime, NULL)
         RETURNING projectaction.projectactionid INTO p_projectactionid;
     ELSE
         UPDATE projectaction SET projectid = p_projectid,
             workflowactionid = p_workflowactionid,
             assigntouid = p_assigntouid,
-            isoverrideaddedby = p_isoverrideaddedby,
+            isoverrideaddedby = COALESCE(p_isoverrideaddedby, false),
             overrideaddedbyuid = p_overrideaddedbyuid,
             overrideaddeddatetime = p_overrideaddeddatetime,
             updatedbyuid = NULL,
@@ -2210,17 +2275,24 @@ CREATE FUNCTION usp_saveprojecttype(
 RETURNS TABLE (projecttypeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_projecttypename), '') = '' THEN
+        RAISE EXCEPTION '* The Project Type name is required';
+    END IF;
+    IF EXISTS (SELECT FROM projecttype x WHERE lower(x.projecttypename) = lower(trim(p_projecttypename))
+               AND x.projecttypeid IS DISTINCT FROM p_projecttypeid) THEN
+        RAISE EXCEPTION '* A Project Type named ''%'' already exists', trim(p_projecttypename);
+    END IF;
     IF p_projecttypeid IS NULL THEN
         INSERT INTO projecttype (defaultdueday, defaultduemonthid, defaultfilingmethodid, hasparentproject, isactive, ismultiyear, projecttypecode, projecttypename, taxauthorityid, defaultdueyearoffset, addedbyuid)
-        VALUES (p_defaultdueday, p_defaultduemonthid, p_defaultfilingmethodid, p_hasparentproject, p_isactive, p_ismultiyear, p_projecttypecode, p_projecttypename, p_taxauthorityid, p_defaultdueyearoffset, NULL)
+        VALUES (p_defaultdueday, p_defaultduemonthid, p_defaultfilingmethodid, COALESCE(p_hasparentproject, false), COALESCE(p_isactive, false), COALESCE(p_ismultiyear, false), p_projecttypecode, p_projecttypename, p_taxauthorityid, p_defaultdueyearoffset, NULL)
         RETURNING projecttype.projecttypeid INTO p_projecttypeid;
     ELSE
         UPDATE projecttype SET defaultdueday = p_defaultdueday,
             defaultduemonthid = p_defaultduemonthid,
             defaultfilingmethodid = p_defaultfilingmethodid,
-            hasparentproject = p_hasparentproject,
-            isactive = p_isactive,
-            ismultiyear = p_ismultiyear,
+            hasparentproject = COALESCE(p_hasparentproject, false),
+            isactive = COALESCE(p_isactive, false),
+            ismultiyear = COALESCE(p_ismultiyear, false),
             projecttypecode = p_projecttypecode,
             projecttypename = p_projecttypename,
             taxauthorityid = p_taxauthorityid,
@@ -2500,19 +2572,26 @@ CREATE FUNCTION usp_saveworkflowaction(
 RETURNS TABLE (workflowactionid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_workflowactionname), '') = '' THEN
+        RAISE EXCEPTION '* The Workflow Action name is required';
+    END IF;
+    IF EXISTS (SELECT FROM workflowaction x WHERE lower(x.workflowactionname) = lower(trim(p_workflowactionname))
+               AND x.workflowactionid IS DISTINCT FROM p_workflowactionid AND x.workflowtypeid IS NOT DISTINCT FROM p_workflowtypeid) THEN
+        RAISE EXCEPTION '* A Workflow Action named ''%'' already exists', trim(p_workflowactionname);
+    END IF;
     IF p_workflowactionid IS NULL THEN
         INSERT INTO workflowaction (workflowactionname, workflowstatusid, isactive, assigntoteamroleid, assigntoworkflowstatusid, workflowtypeid, isreviewerqualityreq, issignerqualityreq, addedbyuid)
-        VALUES (p_workflowactionname, p_workflowstatusid, p_isactive, p_assigntoteamroleid, p_assigntoworkflowstatusid, p_workflowtypeid, p_isreviewerqualityreq, p_issignerqualityreq, NULL)
+        VALUES (p_workflowactionname, p_workflowstatusid, COALESCE(p_isactive, false), p_assigntoteamroleid, p_assigntoworkflowstatusid, p_workflowtypeid, COALESCE(p_isreviewerqualityreq, false), COALESCE(p_issignerqualityreq, false), NULL)
         RETURNING workflowaction.workflowactionid INTO p_workflowactionid;
     ELSE
         UPDATE workflowaction SET workflowactionname = p_workflowactionname,
             workflowstatusid = p_workflowstatusid,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             assigntoteamroleid = p_assigntoteamroleid,
             assigntoworkflowstatusid = p_assigntoworkflowstatusid,
             workflowtypeid = p_workflowtypeid,
-            isreviewerqualityreq = p_isreviewerqualityreq,
-            issignerqualityreq = p_issignerqualityreq,
+            isreviewerqualityreq = COALESCE(p_isreviewerqualityreq, false),
+            issignerqualityreq = COALESCE(p_issignerqualityreq, false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE workflowaction.workflowactionid = p_workflowactionid;
@@ -2535,17 +2614,24 @@ CREATE FUNCTION usp_saveworkflowstatus(
 RETURNS TABLE (workflowstatusid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_workflowstatusname), '') = '' THEN
+        RAISE EXCEPTION '* The Workflow Status name is required';
+    END IF;
+    IF EXISTS (SELECT FROM workflowstatus x WHERE lower(x.workflowstatusname) = lower(trim(p_workflowstatusname))
+               AND x.workflowstatusid IS DISTINCT FROM p_workflowstatusid) THEN
+        RAISE EXCEPTION '* A Workflow Status named ''%'' already exists', trim(p_workflowstatusname);
+    END IF;
     IF p_workflowstatusid IS NULL THEN
         INSERT INTO workflowstatus (iscomplete, isinhouse, workflowstatusname, sortorder, isactive, isworkable, addedbyuid)
-        VALUES (p_iscomplete, p_isinhouse, p_workflowstatusname, p_sortorder, p_isactive, p_isworkable, NULL)
+        VALUES (COALESCE(p_iscomplete, false), COALESCE(p_isinhouse, false), p_workflowstatusname, p_sortorder, COALESCE(p_isactive, false), COALESCE(p_isworkable, false), NULL)
         RETURNING workflowstatus.workflowstatusid INTO p_workflowstatusid;
     ELSE
-        UPDATE workflowstatus SET iscomplete = p_iscomplete,
-            isinhouse = p_isinhouse,
+        UPDATE workflowstatus SET iscomplete = COALESCE(p_iscomplete, false),
+            isinhouse = COALESCE(p_isinhouse, false),
             workflowstatusname = p_workflowstatusname,
             sortorder = p_sortorder,
-            isactive = p_isactive,
-            isworkable = p_isworkable,
+            isactive = COALESCE(p_isactive, false),
+            isworkable = COALESCE(p_isworkable, false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE workflowstatus.workflowstatusid = p_workflowstatusid;

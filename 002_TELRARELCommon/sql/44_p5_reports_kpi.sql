@@ -24,14 +24,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.officeid::int AS officeid,
            t.projectcomplexityid::int AS projectcomplexityid,
            j1.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::int AS projectcount,
+           0::int AS projectcount,
            NULL::numeric AS projectpercent,
            t.workflowtypeid::int AS workflowtypeid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
            NULL::varchar AS inhousekpireportstatusname,
            NULL::int AS officeid_servicelineid,
-           NULL::int AS projecttaxyearcount,
+           0::int AS projecttaxyearcount,
            NULL::numeric AS projecttaxyearpercent
     FROM project t
     LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
@@ -66,12 +66,12 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS inhousekpireportstatusname,
            t.projectcomplexityid::int AS projectcomplexityid,
            j1.projectcomplexityname::varchar AS projectcomplexityname,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            COALESCE(j3.hasparentproject, false) AS hasparentproject,
            t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
            NULL::int AS officeid_servicelineid,
            NULL::varchar AS officeid_servicelinename,
-           NULL::int AS taxyearcount
+           0::int AS taxyearcount
     FROM project t
     LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
     LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
@@ -94,16 +94,16 @@ CREATE FUNCTION usp_getproject_dihkpiperformancesummarylist(
     p_officeid_servicelineid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, officeid int, workflowtypeid int, projectcomplexityid int, hasnoparentproject boolean, inhousekpireportstatusid int, inhousekpireportstatusname varchar, officeid_servicelineid int, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS projectcount,
+    SELECT 0::int AS projectcount,
            NULL::numeric AS projectpercent,
            t.officeid::int AS officeid,
            t.workflowtypeid::int AS workflowtypeid,
            t.projectcomplexityid::int AS projectcomplexityid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
            NULL::varchar AS inhousekpireportstatusname,
            NULL::int AS officeid_servicelineid,
-           NULL::int AS projecttaxyearcount,
+           0::int AS projecttaxyearcount,
            NULL::numeric AS projecttaxyearpercent
     FROM project t
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -135,7 +135,7 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS teamroledays,
            j1.teamrolename::varchar AS teamrolename,
            t.teamroleid::int AS teamroleid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            t.officeid::int AS officeid,
            j2.officename::varchar AS officename,
            t.workflowtypeid::int AS workflowtypeid,
@@ -151,7 +151,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS usergroupname,
            t.parentusergroupid::int AS parentusergroupid,
            NULL::varchar AS officeid_servicelinename,
-           COALESCE(NULL, false) AS isteammemberactive
+           false AS isteammemberactive
     FROM project t
     LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
     LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
@@ -173,18 +173,18 @@ CREATE FUNCTION usp_getproject_dirkpiperformancebyteammembersummarylist(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (exceededkpibylargemargincount int, exceededkpibylargemarginpeergrouppercent numeric, exceededkpibylargemarginpercent numeric, exceededkpibysmallmargincount int, exceededkpibysmallmarginpeergrouppercent numeric, exceededkpibysmallmarginpercent numeric, hasnoparentproject boolean, isteammemberactive boolean, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, metkpicount int, metkpipeergrouppercent numeric, metkpipercent numeric, officeid int, parentusergroupid int, teammemberuid int, teammemberuserdiplayname varchar, teamroleid int, teamrolename varchar, usergroupname varchar, withinkpibylargemargincount int, withinkpibylargemarginpeergrouppercent numeric, withinkpibylargemarginpercent numeric, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS exceededkpibylargemargincount,
+    SELECT 0::int AS exceededkpibylargemargincount,
            NULL::numeric AS exceededkpibylargemarginpeergrouppercent,
            NULL::numeric AS exceededkpibylargemarginpercent,
-           NULL::int AS exceededkpibysmallmargincount,
+           0::int AS exceededkpibysmallmargincount,
            NULL::numeric AS exceededkpibysmallmarginpeergrouppercent,
            NULL::numeric AS exceededkpibysmallmarginpercent,
-           COALESCE(NULL, false) AS hasnoparentproject,
-           COALESCE(NULL, false) AS isteammemberactive,
+           false AS hasnoparentproject,
+           false AS isteammemberactive,
            t.jobtitlegroupid::int AS jobtitlegroupid,
            j1.jobtitlegroupname::varchar AS jobtitlegroupname,
            NULL::varchar AS jobtitlename,
-           NULL::int AS metkpicount,
+           0::int AS metkpicount,
            NULL::numeric AS metkpipeergrouppercent,
            NULL::numeric AS metkpipercent,
            t.officeid::int AS officeid,
@@ -194,7 +194,7 @@ LANGUAGE sql STABLE AS $$
            t.teamroleid::int AS teamroleid,
            j2.teamrolename::varchar AS teamrolename,
            NULL::varchar AS usergroupname,
-           NULL::int AS withinkpibylargemargincount,
+           0::int AS withinkpibylargemargincount,
            NULL::numeric AS withinkpibylargemarginpeergrouppercent,
            NULL::numeric AS withinkpibylargemarginpercent,
            t.workflowtypeid::int AS workflowtypeid
@@ -227,7 +227,7 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid,
            j3.workflowtypename::varchar AS workflowtypename,
            NULL::varchar AS rolekpireportstatusname,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            t.teamroleid::int AS teamroleid,
            COALESCE(j4.hasparentproject, false) AS hasparentproject,
            j2.projectcomplexityname::varchar AS projectcomplexityname,
@@ -255,12 +255,12 @@ CREATE FUNCTION usp_getproject_dirkpiperformancesummarylist(
     p_teamroleid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, teamrolename varchar, officeid int, workflowtypeid int, hasnoparentproject boolean, teamroleid int, rolekpireportstatusid int, rolekpireportstatusname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS projectcount,
+    SELECT 0::int AS projectcount,
            NULL::numeric AS projectpercent,
            j1.teamrolename::varchar AS teamrolename,
            t.officeid::int AS officeid,
            t.workflowtypeid::int AS workflowtypeid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            t.teamroleid::int AS teamroleid,
            t.rolekpireportstatusid::int AS rolekpireportstatusid,
            NULL::varchar AS rolekpireportstatusname
@@ -278,7 +278,7 @@ CREATE FUNCTION usp_getproject_hasworkflowtypechangedcount(
     p_newofficeid int DEFAULT NULL)
 RETURNS TABLE (workflowtypechangedcount int, clientid int, newofficeid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS workflowtypechangedcount,
+    SELECT 0::int AS workflowtypechangedcount,
            t.clientid::int AS clientid,
            NULL::int AS newofficeid
     FROM project t
@@ -304,7 +304,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS rolekpistatusname,
            NULL::numeric AS teamroledays,
            j1.teamrolename::varchar AS teamrolename,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            COALESCE(j2.hasparentproject, false) AS hasparentproject,
            j3.officename::varchar AS officename,
            j3.projectcomplexityname::varchar AS projectcomplexityname,
@@ -316,7 +316,7 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS projectefficiencyhours,
            NULL::numeric AS efficiencyhours,
            t.formqty::int AS formqty,
-           NULL::int AS taxyearcount
+           0::int AS taxyearcount
     FROM project t
     LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
     LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
@@ -332,16 +332,16 @@ CREATE FUNCTION usp_getproject_pipelineperformancebyteamrolesummarylist(
     p_reportdate date DEFAULT NULL)
 RETURNS TABLE (inhouseatriskcount int, inhouseexceededcount int, inhousewithincount int, roleexceededcount int, rolewithincount int, teamroleid int, teamrolename varchar, teamrolecount int, notyetinhousecount int, hasnoparentproject boolean, efficiencyhours numeric, efficiencyhourspercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS inhouseatriskcount,
-           NULL::int AS inhouseexceededcount,
-           NULL::int AS inhousewithincount,
-           NULL::int AS roleexceededcount,
-           NULL::int AS rolewithincount,
+    SELECT 0::int AS inhouseatriskcount,
+           0::int AS inhouseexceededcount,
+           0::int AS inhousewithincount,
+           0::int AS roleexceededcount,
+           0::int AS rolewithincount,
            t.teamroleid::int AS teamroleid,
            j1.teamrolename::varchar AS teamrolename,
-           NULL::int AS teamrolecount,
-           NULL::int AS notyetinhousecount,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           0::int AS teamrolecount,
+           0::int AS notyetinhousecount,
+           false AS hasnoparentproject,
            NULL::numeric AS efficiencyhours,
            NULL::numeric AS efficiencyhourspercent
     FROM project t
@@ -359,7 +359,7 @@ LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS projectfullname,
            t.projectid::int AS projectid,
            NULL::int AS trafficlightid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            COALESCE(j1.hasparentproject, false) AS hasparentproject,
            j2.officename::varchar AS officename,
            j2.projectcomplexityname::varchar AS projectcomplexityname,
@@ -367,7 +367,7 @@ LANGUAGE sql STABLE AS $$
            j3.workflowtypename::varchar AS workflowtypename,
            NULL::int AS inhousekpistatusid,
            NULL::varchar AS inhousekpistatusname,
-           NULL::int AS taxyearcount,
+           0::int AS taxyearcount,
            NULL::numeric AS inhousedays,
            NULL::int AS inhousekpidays
     FROM project t
@@ -385,11 +385,11 @@ RETURNS TABLE (kpistatusid int, kpistatusname varchar, projectcount int, traffic
 LANGUAGE sql STABLE AS $$
     SELECT t.kpistatusid::int AS kpistatusid,
            j1.kpistatusname::varchar AS kpistatusname,
-           NULL::int AS projectcount,
+           0::int AS projectcount,
            NULL::int AS trafficlightid,
-           COALESCE(NULL, false) AS hasnoparentproject,
+           false AS hasnoparentproject,
            NULL::numeric AS projectpercent,
-           NULL::int AS projecttaxyearcount,
+           0::int AS projecttaxyearcount,
            NULL::numeric AS projecttaxyearpercent
     FROM project t
     LEFT JOIN kpistatus j1 ON j1.kpistatusid = t.kpistatusid
@@ -432,7 +432,7 @@ CREATE FUNCTION usp_getprojectefficiency_byclientlist(
 RETURNS TABLE (clientid int, clientname varchar, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, parentusergroupid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, locationid int, locationname varchar, officeid int, officeid_servicelineid int, isnotcomplete boolean, totalpendingefficiencyhours numeric, iscomplete boolean, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            NULL::int AS jobtitlegroupid,
            NULL::varchar AS jobtitlegroupname,
            NULL::varchar AS jobtitlename,
@@ -444,17 +444,18 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS usergroupname,
            NULL::int AS locationid,
            NULL::varchar AS locationname,
-           j1.officeid::int AS officeid,
+           j2.officeid::int AS officeid,
            NULL::int AS officeid_servicelineid,
-           COALESCE(NULL, false) AS isnotcomplete,
+           false AS isnotcomplete,
            NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(NULL, false) AS iscomplete,
-           COALESCE(NULL, false) AS isteammemberactive,
+           false AS iscomplete,
+           false AS isteammemberactive,
            NULL::numeric AS totalpendingnotworkableefficiencyhours,
            NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
            NULL::numeric AS totalpendingworkableurgentefficiencyhours
     FROM projectefficiency t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.projectefficiencyid
 $$;
@@ -475,14 +476,14 @@ CREATE FUNCTION usp_getprojectefficiency_byprojectlist(
 RETURNS TABLE (clientid int, clientname varchar, completeddate date, isnotcomplete boolean, jobtitlegroupname varchar, jobtitlename varchar, locationid int, locationname varchar, officeid int, officeid_servicelineid int, officeid_servicelinename varchar, officename varchar, projectcomplexityname varchar, projectfullname varchar, projectid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, workflowtypename varchar, totalpendingefficiencyhours numeric, iscomplete boolean, assignedtoworkflowstatusname varchar, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.completeddate::date AS completeddate,
-           COALESCE(NULL, false) AS isnotcomplete,
+           false AS isnotcomplete,
            NULL::varchar AS jobtitlegroupname,
            NULL::varchar AS jobtitlename,
            NULL::int AS locationid,
            NULL::varchar AS locationname,
-           j1.officeid::int AS officeid,
+           j2.officeid::int AS officeid,
            NULL::int AS officeid_servicelineid,
            NULL::varchar AS officeid_servicelinename,
            NULL::varchar AS officename,
@@ -496,14 +497,15 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS usergroupname,
            NULL::varchar AS workflowtypename,
            NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(NULL, false) AS iscomplete,
+           false AS iscomplete,
            NULL::varchar AS assignedtoworkflowstatusname,
-           COALESCE(NULL, false) AS isteammemberactive,
+           false AS isteammemberactive,
            NULL::numeric AS totalpendingnotworkableefficiencyhours,
            NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
            NULL::numeric AS totalpendingworkableurgentefficiencyhours
     FROM projectefficiency t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.projectefficiencyid
 $$;
@@ -524,7 +526,7 @@ CREATE FUNCTION usp_getprojectefficiency_byteammemberlist(
 RETURNS TABLE (averagepeergroupefficiencyhours numeric, isnotcomplete boolean, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, locationid int, officeid int, officeid_servicelineid int, parentusergroupid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, locationname varchar, totalpendingefficiencyhours numeric, iscomplete boolean, targetefficiencyhours numeric, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::numeric AS averagepeergroupefficiencyhours,
-           COALESCE(NULL, false) AS isnotcomplete,
+           false AS isnotcomplete,
            NULL::int AS jobtitlegroupid,
            NULL::varchar AS jobtitlegroupname,
            NULL::varchar AS jobtitlename,
@@ -539,9 +541,9 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS usergroupname,
            NULL::varchar AS locationname,
            NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(NULL, false) AS iscomplete,
+           false AS iscomplete,
            NULL::numeric AS targetefficiencyhours,
-           COALESCE(NULL, false) AS isteammemberactive,
+           false AS isteammemberactive,
            NULL::numeric AS totalpendingnotworkableefficiencyhours,
            NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
            NULL::numeric AS totalpendingworkableurgentefficiencyhours
@@ -569,16 +571,16 @@ LANGUAGE sql STABLE AS $$
     SELECT t.completeddate::date AS completeddate,
            NULL::numeric AS compositeefficiencyhours,
            NULL::numeric AS efficiencyhours,
-           NULL::int AS formqty,
-           COALESCE(NULL, false) AS isnotcomplete,
+           0::int AS formqty,
+           false AS isnotcomplete,
            t.overrideefficiencyhours::numeric AS overrideefficiencyhours,
            NULL::int AS projectid,
-           NULL::int AS taxyearcount,
+           0::int AS taxyearcount,
            NULL::int AS teammemberuid,
            NULL::int AS teamroleid,
            t.clientid::int AS clientid,
            t.projectefficiencyid::int AS projectefficiencyid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            NULL::varchar AS jobtitlegroupname,
            NULL::varchar AS jobtitlename,
            NULL::varchar AS officeid_servicelinename,
@@ -592,18 +594,19 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS completedefficiencyhours,
            NULL::int AS locationid,
            NULL::varchar AS locationname,
-           j1.officeid::int AS officeid,
+           j2.officeid::int AS officeid,
            NULL::int AS officeid_servicelineid,
-           COALESCE(NULL, false) AS iscomplete,
+           false AS iscomplete,
            NULL::varchar AS assignedtoworkflowstatusname,
            NULL::varchar AS shortnotes,
            t.notes::varchar AS notes,
-           COALESCE(NULL, false) AS isteammemberactive,
+           false AS isteammemberactive,
            NULL::numeric AS pendingnotworkableefficiencyhours,
            NULL::numeric AS pendingworkablenonurgentefficiencyhours,
            NULL::numeric AS pendingworkableurgentefficiencyhours
     FROM projectefficiency t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.projectefficiencyid
 $$;
@@ -620,12 +623,12 @@ RETURNS TABLE (assignedtoworkflowstatusname varchar, clientid int, clientname va
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS assignedtoworkflowstatusname,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.completeddate::date AS completeddate,
            NULL::numeric AS completedefficiencyhours,
            NULL::numeric AS compositeefficiencyhours,
            NULL::numeric AS efficiencyhours,
-           NULL::int AS formqty,
+           0::int AS formqty,
            NULL::varchar AS officeid_servicelinename,
            NULL::varchar AS officename,
            t.overrideefficiencyhours::numeric AS overrideefficiencyhours,
@@ -636,12 +639,13 @@ LANGUAGE sql STABLE AS $$
            t.projectefficiencyid::int AS projectefficiencyid,
            NULL::varchar AS projectfullname,
            NULL::int AS projectid,
-           NULL::int AS taxyearcount,
+           0::int AS taxyearcount,
            NULL::int AS teammemberuid,
            NULL::int AS teamroleid,
            NULL::varchar AS teamrolename,
            NULL::varchar AS workflowtypename
     FROM projectefficiency t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.projectefficiencyid
 $$;
@@ -662,7 +666,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS completeduserdisplayname,
            NULL::varchar AS averagepeergroupqualityrating,
            NULL::varchar AS averagequalityrating,
-           NULL::int AS totalratingcount
+           0::int AS totalratingcount
     FROM projectquality t
     ORDER BY t.projectqualityid
 $$;
@@ -688,15 +692,16 @@ LANGUAGE sql STABLE AS $$
            j1.parentusergroupid::int AS parentusergroupid,
            NULL::varchar AS parentusergroupname,
            t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
+           j2.displayname::varchar AS teammemberuserdisplayname,
            NULL::int AS locationid,
            NULL::varchar AS locationname,
            NULL::varchar AS jobtitlename,
            NULL::varchar AS averagepeergroupqualityrating,
            NULL::varchar AS averagequalityrating,
-           NULL::int AS totalratingcount
+           0::int AS totalratingcount
     FROM projectquality t
     LEFT JOIN project j1 ON j1.projectid = t.projectid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
     WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
     ORDER BY t.projectqualityid
 $$;
@@ -723,18 +728,19 @@ LANGUAGE sql STABLE AS $$
            j1.parentusergroupid::int AS parentusergroupid,
            NULL::varchar AS parentusergroupname,
            t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
+           j2.displayname::varchar AS teammemberuserdisplayname,
            t.teamroleid::int AS teamroleid,
-           j2.teamrolename::varchar AS teamrolename,
+           j3.teamrolename::varchar AS teamrolename,
            NULL::int AS locationid,
            NULL::varchar AS locationname,
            NULL::varchar AS jobtitlename,
            NULL::varchar AS averagepeergroupqualityrating,
            NULL::varchar AS averagequalityrating,
-           NULL::int AS totalratingcount
+           0::int AS totalratingcount
     FROM projectquality t
     LEFT JOIN project j1 ON j1.projectid = t.projectid
-    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
+    LEFT JOIN teamrole j3 ON j3.teamroleid = t.teamroleid
     WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
     ORDER BY t.projectqualityid
@@ -744,7 +750,7 @@ $$;
 CREATE FUNCTION usp_getprojectquality_count()
 RETURNS TABLE (todocount int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS todocount
+    SELECT 0::int AS todocount
     FROM projectquality t
     ORDER BY t.projectqualityid
 $$;
@@ -758,8 +764,8 @@ LANGUAGE sql STABLE AS $$
            t.projectqualityid::int AS projectqualityid,
            NULL::varchar AS projectqualitystatusname,
            NULL::varchar AS qualityteamrolename,
-           NULL::varchar AS teammemberuserdisplayname,
-           j1.teamrolename::varchar AS teamrolename,
+           j1.displayname::varchar AS teammemberuserdisplayname,
+           j2.teamrolename::varchar AS teamrolename,
            NULL::int AS trafficlightid,
            NULL::varchar AS jobtitlegroupname,
            NULL::varchar AS compositecommsqualityratingtext,
@@ -768,15 +774,16 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS compositeworkqualityratingtext,
            t.completeddatetime::timestamp AS completeddatetime,
            NULL::varchar AS completeduserdisplayname,
-           COALESCE(NULL, false) AS caneditprojectquality,
+           false AS caneditprojectquality,
            NULL::numeric AS compositeefficiencyhours,
            t.teammemberuid::int AS teammemberuid,
            t.clientid::int AS clientid,
            t.teamroleid::int AS teamroleid,
-           COALESCE(NULL, false) AS isnotrequired,
-           COALESCE(NULL, false) AS istodo
+           false AS isnotrequired,
+           false AS istodo
     FROM projectquality t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
     ORDER BY t.projectqualityid
 $$;
@@ -813,13 +820,14 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS completeduserdisplayname,
            NULL::varchar AS qualityteamrolename,
            t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
+           j2.displayname::varchar AS teammemberuserdisplayname,
            t.teamroleid::int AS teamroleid,
-           j2.teamrolename::varchar AS teamrolename,
+           j3.teamrolename::varchar AS teamrolename,
            NULL::varchar AS workqualityrating
     FROM projectquality t
     LEFT JOIN project j1 ON j1.projectid = t.projectid
-    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
+    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
+    LEFT JOIN teamrole j3 ON j3.teamroleid = t.teamroleid
     WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
       AND (p_completedbyuid IS NULL OR t.completedbyuid = p_completedbyuid)
@@ -837,15 +845,16 @@ LANGUAGE sql STABLE AS $$
            t.projectqualityid::int AS projectqualityid,
            NULL::int AS qualityteammemberuid,
            NULL::varchar AS qualityteamrolename,
-           NULL::varchar AS teammemberuserdisplayname,
-           j1.teamrolename::varchar AS teamrolename,
+           j1.displayname::varchar AS teammemberuserdisplayname,
+           j2.teamrolename::varchar AS teamrolename,
            NULL::int AS trafficlightid,
            NULL::varchar AS parentusergroupname,
            NULL::varchar AS qualityusertext,
-           COALESCE(NULL, false) AS isnotrequired,
-           COALESCE(NULL, false) AS istodo
+           false AS isnotrequired,
+           false AS istodo
     FROM projectquality t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
+    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
     ORDER BY t.projectqualityid
 $$;
 

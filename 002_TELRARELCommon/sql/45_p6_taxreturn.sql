@@ -43,7 +43,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.usdeparturedate::date AS usdeparturedate,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            NULL::varchar AS calcfilingstatusname,
            NULL::varchar AS calcforeigntaxstatusname,
            NULL::varchar AS calcresidencestatusname,
@@ -70,13 +70,13 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
            NULL::varchar AS hasheadofhouseholdqualifyingdependent_ynanswername,
            t.clientid::int AS clientid,
-           NULL::int AS taxreturnfilecount,
+           (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotcancelled, false) AS isnotcancelled,
            t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
            NULL::varchar AS calcfrontloadreviewstatusname,
-           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
+           COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
            NULL::varchar AS usr_ynanswername,
            NULL::varchar AS nonusemployment_ynanswername,
            NULL::varchar AS nonusselfemployment_ynanswername,
@@ -99,13 +99,13 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS spouseamericanorgreencard_ynanswername,
            NULL::varchar AS taxreturntypefullname,
            j2.clientref::varchar AS clientref,
-           COALESCE(NULL, false) AS taxreturnstatusid_iscancelled,
-           COALESCE(NULL, false) AS taxreturnstatusid_iscomplete,
-           COALESCE(NULL, false) AS taxreturnstatusid_isffeligibilityreview,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfrontloadreviewpassed,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfrontloadreviewrequired,
-           COALESCE(NULL, false) AS taxreturnstatusid_isinfrontloadreview,
-           COALESCE(NULL, false) AS taxreturnstatusid_isrejected,
+           COALESCE(t.taxreturnstatusid = 2, false) AS taxreturnstatusid_iscancelled,
+           COALESCE(t.taxreturnstatusid = 3, false) AS taxreturnstatusid_iscomplete,
+           COALESCE(t.taxreturnstatusid = 5, false) AS taxreturnstatusid_isffeligibilityreview,
+           COALESCE(t.taxreturnstatusid = 7, false) AS taxreturnstatusid_isfrontloadreviewpassed,
+           COALESCE(t.taxreturnstatusid = 6, false) AS taxreturnstatusid_isfrontloadreviewrequired,
+           COALESCE(t.taxreturnstatusid = 8, false) AS taxreturnstatusid_isinfrontloadreview,
+           COALESCE(t.taxreturnstatusid = 4, false) AS taxreturnstatusid_isrejected,
            COALESCE(t.istrainingoffice, false) AS istrainingoffice,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            j3.countryname::varchar AS countryname,
@@ -145,15 +145,15 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS calcchildtaxcreditstatusname,
            t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
            NULL::varchar AS salespersonuserdisplayname,
-           COALESCE(NULL, false) AS cchexportstatusid_isexportfailed,
-           COALESCE(NULL, false) AS cchexportstatusid_isexportsuccess,
-           COALESCE(NULL, false) AS cchexportstatusid_isreadytosendtocch,
+           false AS cchexportstatusid_isexportfailed,
+           false AS cchexportstatusid_isexportsuccess,
+           false AS cchexportstatusid_isreadytosendtocch,
            NULL::varchar AS cchexportstatusname,
            t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isproformapending,
+           COALESCE(t.taxreturnstatusid = 9, false) AS taxreturnstatusid_isproformapending,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
-           COALESCE(NULL, false) AS cchexportstatusid_hasnoerror,
-           COALESCE(NULL, false) AS cchexportstatusid_isexportwithwarning,
+           false AS cchexportstatusid_hasnoerror,
+           false AS cchexportstatusid_isexportwithwarning,
            NULL::varchar AS calcspouseforeigntaxstatusname,
            NULL::varchar AS calcspouseresidencestatusname,
            t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
@@ -166,18 +166,19 @@ LANGUAGE sql STABLE AS $$
            t.spouseusdeparturedate::date AS spouseusdeparturedate,
            NULL::varchar AS susr_ynanswername,
            NULL::varchar AS spousenationalityisbfrapproved_ynanswername,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS hasnotexportprojectlastyear,
-           NULL::varchar AS clientfullname,
-           COALESCE(NULL, false) AS hasnomaritalstatus,
+           false AS hasproformadata,
+           false AS hasnotexportprojectlastyear,
+           concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientfullname,
+           false AS hasnomaritalstatus,
            NULL::varchar AS taxreturnshortname,
-           COALESCE(NULL, false) AS cchexportstatusid_isallexportsuccess,
+           false AS cchexportstatusid_isallexportsuccess,
            NULL::varchar AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
     LEFT JOIN country j3 ON j3.countryid = t.countryid
     LEFT JOIN projectcomplexity j4 ON j4.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN client j5 ON j5.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -192,14 +193,14 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hastaxadvancechildtaxcredit,
-           COALESCE(NULL, false) AS hastaxreturnfile_advancechildtaxcredit,
+           COALESCE(EXISTS (SELECT FROM taxadvancechildtaxcredit c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxadvancechildtaxcredit,
+           false AS hastaxreturnfile_advancechildtaxcredit,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -212,15 +213,15 @@ RETURNS TABLE (alimonypaidynanswerid int, clientid int, hastaxalimony_paid boole
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxalimony_paid,
+           false AS hastaxalimony_paid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::varchar AS taxreturnfullname
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -233,15 +234,15 @@ RETURNS TABLE (alimonyreceivedynanswerid int, clientid int, hastaxalimony_receiv
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxalimony_received,
+           false AS hastaxalimony_received,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::varchar AS taxreturnfullname
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -260,11 +261,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.usbankynanswerid::int AS usbankynanswerid,
-           NULL::varchar AS taxreturnfullname
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -278,19 +279,19 @@ LANGUAGE sql STABLE AS $$
     SELECT t.bfrynanswerid::int AS bfrynanswerid,
            t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS feie_isyes,
+           COALESCE(t.feieynanswerid = 1, false) AS feie_isyes,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.spousebfrynanswerid::int AS spousebfrynanswerid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS spousefeie_isyes
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           false AS hasproformadata,
+           COALESCE(t.spousefeieynanswerid = 1, false) AS spousefeie_isyes
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -304,15 +305,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.capitalgainpropertyynanswerid::int AS capitalgainpropertyynanswerid,
            t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxcapitalgainproperty,
-           COALESCE(NULL, false) AS hastaxreturnfile_capitalgainproperty,
+           COALESCE(EXISTS (SELECT FROM taxcapitalgainproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgainproperty,
+           false AS hastaxreturnfile_capitalgainproperty,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -326,12 +327,12 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxcapitalgainpropertyimprovement
+           COALESCE(EXISTS (SELECT FROM taxcapitalgainpropertyimprovement c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgainpropertyimprovement
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -343,11 +344,11 @@ CREATE FUNCTION usp_gettaxreturn_capitalgainpropertyrentalperiod(
 RETURNS TABLE (clientid int, hastaxcapitalgainpropertyrental boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxcapitalgainpropertyrental,
+           false AS hastaxcapitalgainpropertyrental,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid
@@ -371,12 +372,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS isplaceholdersocialsecurityno,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           false AS hasproformadata,
+           false AS isplaceholdersocialsecurityno,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
            j1.emailaddress::varchar AS emailaddress,
            t.phonecodecountryid::int AS phonecodecountryid,
@@ -416,10 +417,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.correspondenceaddressynanswerid::int AS correspondenceaddressynanswerid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.correspondencestreetaddress::varchar AS correspondencestreetaddress,
            t.correspondenceapartmentno::varchar AS correspondenceapartmentno
     FROM taxreturn t
@@ -433,20 +434,21 @@ CREATE FUNCTION usp_gettaxreturn_datasubmissionreport(
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar, taxreturnid int, taxreturntypeid int, taxyear int, workflowtypeid int, confirmeddatetime timestamp, taxreturntypefullname varchar, inclspouse_isyes boolean, emailaddress varchar, phonenotext varchar, clientsortname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
-           j1.clientref::varchar AS clientref,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           j2.clientref::varchar AS clientref,
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.workflowtypeid::int AS workflowtypeid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
            NULL::varchar AS taxreturntypefullname,
-           COALESCE(NULL, false) AS inclspouse_isyes,
-           j1.emailaddress::varchar AS emailaddress,
+           COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
+           j2.emailaddress::varchar AS emailaddress,
            NULL::varchar AS phonenotext,
            NULL::varchar AS clientsortname
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -455,7 +457,7 @@ $$;
 CREATE FUNCTION usp_gettaxreturn_datasubmissionreportrequired()
 RETURNS TABLE (taxreturnfullname varchar, taxreturnid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS taxreturnfullname,
+    SELECT concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
     FROM taxreturn t
@@ -479,15 +481,15 @@ LANGUAGE sql STABLE AS $$
            t.spouseusreturndate::date AS spouseusreturndate,
            t.spouseusreturnynanswerid::int AS spouseusreturnynanswerid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.livedinusynanswerid::int AS livedinusynanswerid,
            t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
-           COALESCE(NULL, false) AS isproformalivedinus,
-           COALESCE(NULL, false) AS isproformaspouselivedinus,
+           false AS isproformalivedinus,
+           false AS isproformaspouselivedinus,
            NULL::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -503,18 +505,18 @@ LANGUAGE sql STABLE AS $$
            t.dependentynanswerid::int AS dependentynanswerid,
            t.spousedependentynanswerid::int AS spousedependentynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxdependent,
+           COALESCE(EXISTS (SELECT FROM taxdependent c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxdependent,
            t.hohcontributionynanswerid::int AS hohcontributionynanswerid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS spousegreencardynanswerid_isno,
-           COALESCE(NULL, false) AS spousenationalitytypeid_isother,
-           COALESCE(NULL, false) AS inclspouse_isnotno
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           COALESCE(t.spousegreencardynanswerid = 2, false) AS spousegreencardynanswerid_isno,
+           COALESCE(t.spousenationalitytypeid = 3, false) AS spousenationalitytypeid_isother,
+           COALESCE(t.inclspouseynanswerid IS DISTINCT FROM 2, false) AS inclspouse_isnotno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -528,15 +530,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.dependentexpenseynanswerid::int AS dependentexpenseynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxdependentexpense,
+           COALESCE(EXISTS (SELECT FROM taxdependentexpense c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxdependentexpense,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS hastaxdependentprovider
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           COALESCE(EXISTS (SELECT FROM taxdependentprovider c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxdependentprovider
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -553,10 +555,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -569,18 +571,18 @@ RETURNS TABLE (clientid int, taxreturnid int, hastaxreturnfile_usmortgageinteres
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usmortgageinterest,
+           false AS hastaxreturnfile_usmortgageinterest,
            t.nonusexpenseynanswerid::int AS nonusexpenseynanswerid,
            t.usexpenseynanswerid::int AS usexpenseynanswerid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxexpense_nonus,
-           COALESCE(NULL, false) AS hastaxexpense_us,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxexpense_nonus,
+           false AS hastaxexpense_us,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -597,10 +599,10 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.fbarassetcountrytext::varchar AS fbarassetcountrytext
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -613,16 +615,16 @@ CREATE FUNCTION usp_gettaxreturn_fbar(
 RETURNS TABLE (clientid int, hastaxfbar boolean, isnotvalidnationality boolean, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, hastaxreturnfile_ffastatement boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxfbar,
+           COALESCE(EXISTS (SELECT FROM taxfbar c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxfbar,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxreturnfile_ffastatement
+           false AS hastaxreturnfile_ffastatement
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -640,13 +642,13 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
            t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_fincen114,
+           false AS hastaxreturnfile_fincen114,
            NULL::int AS versionno,
            NULL::numeric AS usdtotalhighestpeakbalance,
            NULL::numeric AS usdtotalyearendbalance
@@ -669,14 +671,14 @@ LANGUAGE sql STABLE AS $$
            t.spousefeieyear::int AS spousefeieyear,
            t.spousefeieynanswerid::int AS spousefeieynanswerid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            NULL::int AS versionno,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS isproformafeie,
-           COALESCE(NULL, false) AS isproformaspousefeie
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           false AS isproformafeie,
+           false AS isproformaspousefeie
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -689,12 +691,12 @@ RETURNS TABLE (clientid int, feieexpenseynanswerid int, hastaxexpense_feie boole
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
-           COALESCE(NULL, false) AS hastaxexpense_feie,
+           false AS hastaxexpense_feie,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid
@@ -710,17 +712,17 @@ RETURNS TABLE (childtaxcreditnotes varchar, clientid int, clientname varchar, cl
 LANGUAGE sql STABLE AS $$
     SELECT t.childtaxcreditnotes::varchar AS childtaxcreditnotes,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
-           j1.clientref::varchar AS clientref,
-           j2.countryname::varchar AS countryname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           j2.clientref::varchar AS clientref,
+           j3.countryname::varchar AS countryname,
            t.filingnotes::varchar AS filingnotes,
-           j3.filingstatusname::varchar AS filingstatusname,
+           j4.filingstatusname::varchar AS filingstatusname,
            t.firstname::varchar AS firstname,
            t.foreigntaxnotes::varchar AS foreigntaxnotes,
-           j4.foreigntaxstatusname::varchar AS foreigntaxstatusname,
+           j5.foreigntaxstatusname::varchar AS foreigntaxstatusname,
            t.lastname::varchar AS lastname,
            t.residencenotes::varchar AS residencenotes,
-           j5.residencestatusname::varchar AS residencestatusname,
+           j6.residencestatusname::varchar AS residencestatusname,
            t.taxreturnid::int AS taxreturnid,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            t.taxyear::int AS taxyear,
@@ -733,16 +735,16 @@ LANGUAGE sql STABLE AS $$
            t.form8858qty::int AS form8858qty,
            t.form8865qty::int AS form8865qty,
            t.form8938qty::int AS form8938qty,
-           j6.ftcpaymenttypename::varchar AS ftcpaymenttypename,
+           j7.ftcpaymenttypename::varchar AS ftcpaymenttypename,
            COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
            COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
            NULL::varchar AS officename,
-           j7.projectcomplexityname::varchar AS projectcomplexityname,
+           j8.projectcomplexityname::varchar AS projectcomplexityname,
            t.rentalpropertyqty::int AS rentalpropertyqty,
            t.selfemploymentqty::int AS selfemploymentqty,
            NULL::varchar AS signeruserdisplayname,
            NULL::varchar AS taxcontactuserdisplayname,
-           j8.taxreturntypename::varchar AS taxreturntypename,
+           j9.taxreturntypename::varchar AS taxreturntypename,
            t.missinginfonotes::varchar AS missinginfonotes,
            NULL::varchar AS capitalgain_ynanswername,
            NULL::varchar AS fbar_ynanswername,
@@ -761,13 +763,14 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN country j2 ON j2.countryid = t.countryid
-    LEFT JOIN filingstatus j3 ON j3.filingstatusid = t.filingstatusid
-    LEFT JOIN foreigntaxstatus j4 ON j4.foreigntaxstatusid = t.foreigntaxstatusid
-    LEFT JOIN residencestatus j5 ON j5.residencestatusid = t.residencestatusid
-    LEFT JOIN ftcpaymenttype j6 ON j6.ftcpaymenttypeid = t.ftcpaymenttypeid
-    LEFT JOIN projectcomplexity j7 ON j7.projectcomplexityid = t.projectcomplexityid
-    LEFT JOIN taxreturntype j8 ON j8.taxreturntypeid = t.taxreturntypeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN country j3 ON j3.countryid = t.countryid
+    LEFT JOIN filingstatus j4 ON j4.filingstatusid = t.filingstatusid
+    LEFT JOIN foreigntaxstatus j5 ON j5.foreigntaxstatusid = t.foreigntaxstatusid
+    LEFT JOIN residencestatus j6 ON j6.residencestatusid = t.residencestatusid
+    LEFT JOIN ftcpaymenttype j7 ON j7.ftcpaymenttypeid = t.ftcpaymenttypeid
+    LEFT JOIN projectcomplexity j8 ON j8.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN taxreturntype j9 ON j9.taxreturntypeid = t.taxreturntypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -782,16 +785,16 @@ LANGUAGE sql STABLE AS $$
            t.receivedcorporategiftynanswerid::int AS receivedcorporategiftynanswerid,
            t.receivedgiftynanswerid::int AS receivedgiftynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxgift_fromcorp,
-           COALESCE(NULL, false) AS hastaxgift_fromperson,
-           COALESCE(NULL, false) AS hastaxgift_toperson,
+           false AS hastaxgift_fromcorp,
+           false AS hastaxgift_fromperson,
+           false AS hastaxgift_toperson,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -805,14 +808,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.healthynanswerid::int AS healthynanswerid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxreturnfile_health,
+           false AS hastaxreturnfile_health,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -824,11 +827,11 @@ CREATE FUNCTION usp_gettaxreturn_homehistory(
 RETURNS TABLE (clientid int, hastaxhomehistory boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxhomehistory,
+           COALESCE(EXISTS (SELECT FROM taxhomehistory c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxhomehistory,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid
@@ -845,14 +848,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.householdynanswerid::int AS householdynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxhousehold,
+           COALESCE(EXISTS (SELECT FROM taxhousehold c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxhousehold,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -871,10 +874,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -891,12 +894,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hastaxreturnfile_hsadistribution,
+           false AS hastaxreturnfile_hsadistribution,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            NULL::numeric AS hsadistributionprioryearexpenseamt
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -909,15 +912,15 @@ CREATE FUNCTION usp_gettaxreturn_ippin(
 RETURNS TABLE (clientid int, inclspouse_isno boolean, ippin varchar, ippinynanswerid int, isnotvalidnationality boolean, spouseippin varchar, spouseippinynanswerid int, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturntypefullname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            t.ippin::varchar AS ippin,
            t.ippinynanswerid::int AS ippinynanswerid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.spouseippin::varchar AS spouseippin,
            t.spouseippinynanswerid::int AS spouseippinynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
@@ -938,12 +941,12 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.iradataynanswerid::int AS iradataynanswerid,
-           COALESCE(NULL, false) AS hastaxiracontribution,
+           COALESCE(EXISTS (SELECT FROM taxiracontribution c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxiracontribution,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -959,14 +962,14 @@ LANGUAGE sql STABLE AS $$
            t.irsconsent1firstname::varchar AS irsconsent1firstname,
            t.irsconsent1lastname::varchar AS irsconsent1lastname,
            t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS hasconsent
+           false AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -981,14 +984,14 @@ LANGUAGE sql STABLE AS $$
            t.irsconsent2firstname::varchar AS irsconsent2firstname,
            t.irsconsent2lastname::varchar AS irsconsent2lastname,
            t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS hasconsent,
+           false AS hasconsent,
            t.irsconsent2datetime::timestamp AS irsconsent2datetime
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1007,14 +1010,14 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hastaxreturnfile_irsnotice1444,
+           false AS hastaxreturnfile_irsnotice1444,
            t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
            t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.irsstimulus3rdpaymentamt::numeric AS irsstimulus3rdpaymentamt,
            t.irsstimulus3rdpaymentynanswerid::int AS irsstimulus3rdpaymentynanswerid
     FROM taxreturn t
@@ -1035,11 +1038,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1049,20 +1052,21 @@ $$;
 CREATE FUNCTION usp_gettaxreturn_isconfirmnotification()
 RETURNS TABLE (clientname varchar, compositeemailremoteserverid int, emailaddress varchar, officename varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxreturntypename varchar, taxyear int, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientname,
+    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
-           j1.emailaddress::varchar AS emailaddress,
+           j2.emailaddress::varchar AS emailaddress,
            NULL::varchar AS officename,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           j2.taxreturnstatusname::varchar AS taxreturnstatusname,
-           j3.taxreturntypename::varchar AS taxreturntypename,
+           j3.taxreturnstatusname::varchar AS taxreturnstatusname,
+           j4.taxreturntypename::varchar AS taxreturntypename,
            t.taxyear::int AS taxyear,
            t.workflowtypeid::int AS workflowtypeid
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
-    LEFT JOIN taxreturntype j3 ON j3.taxreturntypeid = t.taxreturntypeid
+    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN taxreturnstatus j3 ON j3.taxreturnstatusid = t.taxreturnstatusid
+    LEFT JOIN taxreturntype j4 ON j4.taxreturntypeid = t.taxreturntypeid
     ORDER BY t.taxreturnid
 $$;
 
@@ -1071,21 +1075,22 @@ CREATE FUNCTION usp_gettaxreturn_isconsentemailrequired(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, taxreturnid int, taxyear int, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientname,
-           j1.companyname::varchar AS companyname,
-           j2.emailaddress::varchar AS emailaddress,
+    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           j2.companyname::varchar AS companyname,
+           j3.emailaddress::varchar AS emailaddress,
            t.emailremoteserverid::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
-           COALESCE(NULL, false) AS iseustserviceline,
+           false AS iseustserviceline,
            NULL::varchar AS officephoneno,
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
-           j1.workflowtypename::varchar AS workflowtypename
+           j2.workflowtypename::varchar AS workflowtypename
     FROM taxreturn t
-    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
+    LEFT JOIN client j3 ON j3.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -1100,14 +1105,14 @@ LANGUAGE sql STABLE AS $$
            t.lasttaxfileyeartypeid::int AS lasttaxfileyeartypeid,
            t.taxfilebyid::int AS taxfilebyid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxreturnfile_lasttaxfileyear,
+           false AS hastaxreturnfile_lasttaxfileyear,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.workflowtypeid::int AS workflowtypeid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1127,11 +1132,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1155,22 +1160,23 @@ LANGUAGE sql STABLE AS $$
            j2.taxreturnstatusname::varchar AS taxreturnstatusname,
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
-           NULL::int AS taxreturnfilecount,
+           (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            j1.clientref::varchar AS clientref,
            t.frontloaderuid::int AS frontloaderuid,
            t.taxreturntypeid::int AS taxreturntypeid,
            NULL::int AS filtertaxreturnstatusid,
-           NULL::varchar AS frontloaderuserdisplayname,
+           j3.displayname::varchar AS frontloaderuserdisplayname,
            NULL::varchar AS taxreturntypefullname,
            j1.salespersonuid::int AS salespersonuid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
            t.starteddate::date AS starteddate,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            j1.officeid::int AS officeid,
            NULL::varchar AS officename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.frontloaderuid
     WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_frontloaderuid IS NULL OR t.frontloaderuid = p_frontloaderuid)
@@ -1209,20 +1215,20 @@ LANGUAGE sql STABLE AS $$
            t.spouseoccupation::varchar AS spouseoccupation,
            t.spousevisatypeid::int AS spousevisatypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.spouselivedwithenddate::date AS spouselivedwithenddate,
            t.spouselivedwithid::int AS spouselivedwithid,
            t.spouselivedwithstartdate::date AS spouselivedwithstartdate,
            COALESCE(t.isproformamaritalstatus, false) AS isproformamaritalstatus,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            t.spousevisatypetext::varchar AS spousevisatypetext,
-           COALESCE(NULL, false) AS isplaceholderspousesocialsecurityno,
+           false AS isplaceholderspousesocialsecurityno,
            t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
-           COALESCE(NULL, false) AS hasprevyearmaritalstatusdata
+           false AS hasprevyearmaritalstatusdata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1249,11 +1255,11 @@ LANGUAGE sql STABLE AS $$
            t.livedusstartdate::date AS livedusstartdate,
            t.livedusynanswerid::int AS livedusynanswerid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            t.userdependentynanswerid::int AS userdependentynanswerid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            COALESCE(t.isproformanationality, false) AS isproformanationality,
            t.visatypetext::varchar AS visatypetext
     FROM taxreturn t
@@ -1269,14 +1275,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.nonuscapitalgainnonpropertyynanswerid::int AS nonuscapitalgainnonpropertyynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxcapitalgain,
+           COALESCE(EXISTS (SELECT FROM taxcapitalgain c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgain,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1299,13 +1305,13 @@ LANGUAGE sql STABLE AS $$
            t.nonuscompanyfamilyacquiredthisyearynanswerid::int AS nonuscompanyfamilyacquiredthisyearynanswerid,
            t.nonuscompanyfamilypercentid::int AS nonuscompanyfamilypercentid,
            t.nonuscompanyfamilyynanswerid::int AS nonuscompanyfamilyynanswerid,
-           COALESCE(NULL, false) AS hastaxcompany,
+           COALESCE(EXISTS (SELECT FROM taxcompany c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcompany,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::int AS versionno,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1323,11 +1329,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxdividend_nonus,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxdividend_nonus,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1345,11 +1351,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonusemployerpensioncontributiontypeid::int AS nonusemployerpensioncontributiontypeid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1367,11 +1373,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxemployer,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(EXISTS (SELECT FROM taxemployer c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxemployer,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            NULL::numeric AS usdtotalincomeamt,
            NULL::numeric AS usdtotaltaxamt,
            t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
@@ -1387,15 +1393,15 @@ CREATE FUNCTION usp_gettaxreturn_nonusemploymentincome(
 RETURNS TABLE (clientid int, hastaxemployment boolean, hastaxreturnfile_nonusemployment boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturntypeid int, taxyear int, winscreenid int, taxreturnstatusid_isnotopen boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxemployment,
-           COALESCE(NULL, false) AS hastaxreturnfile_nonusemployment,
+           COALESCE(EXISTS (SELECT FROM taxemployment c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxemployment,
+           false AS hastaxreturnfile_nonusemployment,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1409,13 +1415,13 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxemploymentstockoption_nonus
+           false AS hastaxemploymentstockoption_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1433,11 +1439,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1454,11 +1460,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxinterest_nonus,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxinterest_nonus,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1476,10 +1482,10 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1497,11 +1503,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1517,12 +1523,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS hastaxselfemployment_nonus,
+           false AS hastaxselfemployment_nonus,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1538,11 +1544,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxselfemploymentexpense_nonus,
-           COALESCE(NULL, false) AS hasproformadata
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxselfemploymentexpense_nonus,
+           false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1556,12 +1562,12 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_nonus
+           false AS hastaxselfemploymentvehicle_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1575,16 +1581,16 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.nonustaxynanswerid::int AS nonustaxynanswerid,
-           COALESCE(NULL, false) AS hastaxpayment_nonus,
+           false AS hastaxpayment_nonus,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_nonustaxpaiddocument,
+           false AS hastaxreturnfile_nonustaxpaiddocument,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
            NULL::int AS versionno
     FROM taxreturn t
@@ -1603,10 +1609,10 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonustrustquestionnaireynanswerid::int AS nonustrustquestionnaireynanswerid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1623,12 +1629,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hastaxunemploymentbenefit,
+           COALESCE(EXISTS (SELECT FROM taxunemploymentbenefit c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxunemploymentbenefit,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1646,13 +1652,13 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.otherfileynanswerid::int AS otherfileynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_otherinfo,
+           false AS hastaxreturnfile_otherinfo,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1669,16 +1675,16 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS hastaxpfic,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           COALESCE(EXISTS (SELECT FROM taxpfic c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpfic,
            t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
            t.pficstatementynanswerid::int AS pficstatementynanswerid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS hastaxreturnfile_pficstatement,
-           COALESCE(NULL, false) AS hastaxreturnfile_qefstatement
+           false AS hastaxreturnfile_pficstatement,
+           false AS hastaxreturnfile_qefstatement
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1690,11 +1696,11 @@ CREATE FUNCTION usp_gettaxreturn_pficsale(
 RETURNS TABLE (clientid int, hastaxpficsale boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxpficsale,
+           COALESCE(EXISTS (SELECT FROM taxpficsale c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpficsale,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid
@@ -1738,17 +1744,17 @@ CREATE FUNCTION usp_gettaxreturn_propertyexpense(
 RETURNS TABLE (clientid int, hastaxpropertyexpense boolean, taxreturnid int, hastaxreturnfile_uspropertymortgageinterest boolean, taxyear int, taxreturntypeid int, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, hasproformadata boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxpropertyexpense,
+           COALESCE(EXISTS (SELECT FROM taxpropertyexpense c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpropertyexpense,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS hastaxreturnfile_uspropertymortgageinterest,
+           false AS hastaxreturnfile_uspropertymortgageinterest,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS hasproformadata
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1759,11 +1765,11 @@ CREATE FUNCTION usp_gettaxreturn_propertyimprovement(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (hastaxpropertyimprovement boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, winscreenid int, taxyear int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT COALESCE(NULL, false) AS hastaxpropertyimprovement,
+    SELECT COALESCE(EXISTS (SELECT FROM taxpropertyimprovement c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpropertyimprovement,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
            t.taxyear::int AS taxyear,
@@ -1779,17 +1785,17 @@ CREATE FUNCTION usp_gettaxreturn_propertyincome(
 RETURNS TABLE (clientid int, hastaxproperty boolean, propertyincomeynanswerid int, taxreturnid int, taxyear int, taxreturntypeid int, hastaxreturnfile_propertyincome boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxproperty,
+           COALESCE(EXISTS (SELECT FROM taxproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxproperty,
            t.propertyincomeynanswerid::int AS propertyincomeynanswerid,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS hastaxreturnfile_propertyincome,
+           false AS hastaxreturnfile_propertyincome,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1805,13 +1811,13 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxreturnfile_qualifiedhealthplan,
-           NULL::varchar AS taxreturnfullname
+           false AS hastaxreturnfile_qualifiedhealthplan,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1844,17 +1850,17 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.nationalitytypeid::int AS nationalitytypeid,
-           NULL::int AS taxreturncount,
+           0::int AS taxreturncount,
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS isquestionscreencomplete,
+           false AS isquestionscreencomplete,
            NULL::numeric AS questionscreencompletepercent,
-           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
-           COALESCE(NULL, false) AS isdatasubmissionreportrequired,
+           COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
+           false AS isdatasubmissionreportrequired,
            t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
-           COALESCE(NULL, false) AS hasconsent,
-           NULL::int AS taxreturnopencount
+           false AS hasconsent,
+           0::int AS taxreturnopencount
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1874,10 +1880,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::int AS trafficlightid,
            j1.sortorder::int AS sortorder,
-           COALESCE(NULL, false) AS isflagged,
+           false AS isflagged,
            t.clientid::int AS clientid,
            NULL::varchar AS menuitemscreenfullname,
-           COALESCE(NULL, false) AS isvalid,
+           false AS isvalid,
            NULL::int AS reportsectionid
     FROM taxreturn t
     LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
@@ -1912,11 +1918,11 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.residencetypeid::int AS residencetypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.residentialapartmentno::varchar AS residentialapartmentno,
            t.residentialstreetaddress::varchar AS residentialstreetaddress
     FROM taxreturn t
@@ -1931,7 +1937,7 @@ CREATE FUNCTION usp_gettaxreturn_search(
 RETURNS TABLE (displayname varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxyear int, trafficlightid int, emailaddress varchar)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS displayname,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j1.taxreturnstatusname::varchar AS taxreturnstatusname,
            t.taxyear::int AS taxyear,
@@ -1951,23 +1957,23 @@ CREATE FUNCTION usp_gettaxreturn_simple(
 RETURNS TABLE (taxreturnid int, taxreturnfullname varchar, clientid int, taxreturnfilecount int, taxreturntypeid int, inclspouse_isno boolean, taxreturnstatusid_isfinal boolean, versionno int, taxreturnstatusid_isnotopen boolean, isversion2orgreater boolean, isversion1 boolean, taxreturnstatusid_iscancelled boolean, hastaxreturnfile boolean, inclspouse_isyes boolean, taxreturntypename varchar, taxyear int, isversion3orless boolean, isversion4orgreater boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.clientid::int AS clientid,
-           NULL::int AS taxreturnfilecount,
+           (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS isversion2orgreater,
-           COALESCE(NULL, false) AS isversion1,
-           COALESCE(NULL, false) AS taxreturnstatusid_iscancelled,
-           COALESCE(NULL, false) AS hastaxreturnfile,
-           COALESCE(NULL, false) AS inclspouse_isyes,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS isversion2orgreater,
+           false AS isversion1,
+           COALESCE(t.taxreturnstatusid = 2, false) AS taxreturnstatusid_iscancelled,
+           COALESCE(EXISTS (SELECT FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxreturnfile,
+           COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
            j1.taxreturntypename::varchar AS taxreturntypename,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS isversion3orless,
-           COALESCE(NULL, false) AS isversion4orgreater
+           false AS isversion3orless,
+           false AS isversion4orgreater
     FROM taxreturn t
     LEFT JOIN taxreturntype j1 ON j1.taxreturntypeid = t.taxreturntypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1986,11 +1992,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2004,19 +2010,19 @@ LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
            t.consentynanswerid::int AS consentynanswerid,
-           COALESCE(NULL, false) AS copyfrom_isyes,
+           COALESCE(t.copyfromynanswerid = 1, false) AS copyfrom_isyes,
            t.copyfromynanswerid::int AS copyfromynanswerid,
            t.countryid::int AS countryid,
            t.fromtaxreturnid::int AS fromtaxreturnid,
-           NULL::varchar AS taxreturnfullname,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.proformaynanswerid::int AS proformaynanswerid,
-           COALESCE(NULL, false) AS proforma_isyes,
+           COALESCE(t.proformaynanswerid = 1, false) AS proforma_isyes,
            t.validatebirthdate::date AS validatebirthdate,
            t.compositevalidatesocialsecurityno::varchar AS compositevalidatesocialsecurityno
     FROM taxreturn t
@@ -2034,13 +2040,13 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           COALESCE(NULL, false) AS hastaxstatefiling,
+           COALESCE(EXISTS (SELECT FROM taxstatefiling c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxstatefiling,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2063,16 +2069,16 @@ LANGUAGE sql STABLE AS $$
            t.spouseidentityissuingusstateid::int AS spouseidentityissuingusstateid,
            t.spouseidentityno::varchar AS spouseidentityno,
            t.spouseidentitytypeid::int AS spouseidentitytypeid,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hasstatefilingidentity_isallspouse,
-           COALESCE(NULL, false) AS hasstatefilingidentity_isalltaxpayer
+           false AS hasstatefilingidentity_isallspouse,
+           false AS hasstatefilingidentity_isalltaxpayer
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2099,15 +2105,15 @@ CREATE FUNCTION usp_gettaxreturn_termsconsent(
 RETURNS TABLE (clientid int, taxreturnfullname varchar, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, termsconsentynanswerid int, winscreenid int, versionno int, hasconsent boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS hasconsent
+           false AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2121,14 +2127,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_uscapitalgainnonproperty,
+           false AS hastaxreturnfile_uscapitalgainnonproperty,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2140,11 +2146,11 @@ CREATE FUNCTION usp_gettaxreturn_uscharitycontribution(
 RETURNS TABLE (clientid int, hastaxcharitycontribution boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int, versionno int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxcharitycontribution,
+           COALESCE(EXISTS (SELECT FROM taxcharitycontribution c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcharitycontribution,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
@@ -2162,17 +2168,17 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.usdividendynanswerid::int AS usdividendynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usdividend,
+           false AS hastaxreturnfile_usdividend,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxdividend_us,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxdividend_us,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2184,19 +2190,19 @@ CREATE FUNCTION usp_gettaxreturn_usemploymentincome(
 RETURNS TABLE (clientid int, hastaxreturnfile_usemployment boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturntypeid int, taxyear int, usemploymentstockoptionynanswerid int, usemploymentynanswerid int, versionno int, winscreenid int, taxreturnstatusid_isnotopen boolean, hastaxemploymentstockoption_us boolean, taxreturnfullname varchar, usemploymentstockoptionfileynanswerid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usemployment,
+           false AS hastaxreturnfile_usemployment,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
            t.usemploymentynanswerid::int AS usemploymentynanswerid,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxemploymentstockoption_us,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxemploymentstockoption_us,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2215,9 +2221,9 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            NULL::int AS versionno,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxreturnfile_employmentstockoption,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxemploymentstockoption_us
+           false AS hastaxreturnfile_employmentstockoption,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxemploymentstockoption_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2233,12 +2239,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.usgovtpaymentynanswerid::int AS usgovtpaymentynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usgovtpayment,
+           false AS hastaxreturnfile_usgovtpayment,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2252,17 +2258,17 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.usinterestynanswerid::int AS usinterestynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usinterest,
+           false AS hastaxreturnfile_usinterest,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
            t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hastaxinterest_us,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hastaxinterest_us,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2276,14 +2282,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.uspartnershipynanswerid::int AS uspartnershipynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_uspartnership,
+           false AS hastaxreturnfile_uspartnership,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
            NULL::int AS versionno
     FROM taxreturn t
@@ -2307,10 +2313,10 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2323,9 +2329,9 @@ RETURNS TABLE (clientid int, isnotvalidnationality boolean, taxreturnfullname va
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           NULL::varchar AS taxreturnfullname,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.usretirementynanswerid::int AS usretirementynanswerid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2340,15 +2346,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.usselfemploymentynanswerid::int AS usselfemploymentynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usselfemployment,
+           false AS hastaxreturnfile_usselfemployment,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS hastaxselfemployment_us,
+           false AS hastaxselfemployment_us,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2357,307 +2363,13 @@ $$;
 -- usp_GetTaxReturn_USSelfEmploymentExpense (get-section)
 CREATE FUNCTION usp_gettaxreturn_usselfemploymentexpense(
     p_taxreturnid int DEFAULT NULL)
-RETURNS TABLE (taxreturnid int, advancechildtaxcreditynanswerid int, alimonypaidynanswerid int, alimonyreceivedynanswerid int, usbankynanswerid int, usbankaccountno varchar, usbankroutingno varchar, usbankaccounttypeid int, bfrynanswerid int, spousebfrynanswerid int, capitalgainpropertyynanswerid int, firstname varchar, middlename varchar, lastname varchar, sexid int, birthdate date, compositesocialsecurityno varchar, occupation varchar, phonecodecountryid int, phoneno varchar, correspondenceaddressynanswerid int, correspondencetown varchar, correspondencecountryid int, correspondencecounty varchar, correspondenceusstateid int, correspondencepostcode varchar, correspondenceapartmentno varchar, correspondencestreetaddress varchar, livedinusynanswerid int, usdeparturedate date, usreturnynanswerid int, usdeparturetext text, usreturndate date, spouselivedinusynanswerid int, spouseusdeparturedate date, spouseusreturndate date, spouseusreturnynanswerid int, dependentynanswerid int, hohcontributionynanswerid int, spousedependentynanswerid int, dependentexpenseynanswerid int, educationexpenseynanswerid int, nonusexpenseynanswerid int, usexpenseynanswerid int, fatcaassetynanswerid int, fbarassetcountrytext text, foreignaccountynanswerid int, fbarassetynanswerid int, fbarfiledynanswerid int, fbarfilingreqynanswerid int, feieynanswerid int, feieyear int, spousefeieynanswerid int, spousefeieyear int, feieexpenseynanswerid int, capitalgainynanswerid int, capitalgainqty int, childtaxcreditnotes text, fbarynanswerid int, fbarqty int, filingstatusid int, filingnotes text, foreigntaxstatusid int, spouseforeigntaxstatusid int, foreigntaxnotes text, form3520ynanswerid int, form3520qty int, form5471ynanswerid int, form5471qty int, form8621ynanswerid int, form8621qty int, form8858ynanswerid int, form8858qty int, form8865ynanswerid int, form8865qty int, form8938ynanswerid int, form8938qty int, ftcpaymenttypeid int, isstreamlineprocess boolean, istreatyresourcing boolean, otherparticularsnotes text, projectcomplexityid int, projecttypeid int, rentalpropertyynanswerid int, rentalpropertyqty int, residencestatusid int, spouseresidencestatusid int, childtaxcreditstatusid int, residencenotes text, selfemploymentynanswerid int, selfemploymentqty int, receivedgiftynanswerid int, receivedcorporategiftynanswerid int, givengiftynanswerid int, healthynanswerid int, householdynanswerid int, hsacontributionynanswerid int, hsacontributionamt numeric, hsacoveragetypeid int, hsadistributionynanswerid int, hsadistributionexpenseamt numeric, ippinynanswerid int, ippin varchar, spouseippinynanswerid int, spouseippin varchar, iraaccountynanswerid int, iradataynanswerid int, irsconsent1firstname varchar, irsconsent1lastname varchar, irsconsent1ynanswerid int, irsconsent2firstname varchar, irsconsent2lastname varchar, irsconsent2ynanswerid int, irsstimuluspaymentynanswerid int, irsstimuluspaymentamt numeric, irsstimulus2ndpaymentynanswerid int, irsstimulus2ndpaymentamt numeric, irsstimulus3rdpaymentynanswerid int, irsstimulus3rdpaymentamt numeric, irsnotice1444ynanswerid int, isaynanswerid int, isatypeid int, isanotes text, isconfirmnotification boolean, lasttaxfileyeartypeid int, taxfilebyid int, lasttaxfileyeartext text, lifeinsuranceynanswerid int, lifeinsurancetypeid int, lifeinsurancenotes text, ffeligibilityreviewstatusid int, frontloadreviewstatusid int, cchreturnversion int, frontloaderuid int, taxreturnnotes text, missinginfonotes text, maritalstatusid int, maritalstatustext text, spousefirstname varchar, spousemiddlename varchar, spouselastname varchar, spouseamericanorgreencardynanswerid int, spousenationalitytypeid int, spousenationalitycountry1id int, spousenationalitycountry2id int, spousenationalitycountry3id int, spousegreencardynanswerid int, spouselivedusynanswerid int, spouselivedusstartdate date, spouselivedusenddate date, spousevisatypeid int, spousevisatypetext text, spousebirthdate date, compositespousesocialsecurityno varchar, spouseoccupation varchar, spouseemailaddress varchar, inclspouseynanswerid int, spousedeductionid int, spouseforeignincomeynanswerid int, spouselivedwithenddate date, spouselivedwithid int, spouselivedwithstartdate date, isproformamaritalstatus boolean, nationalitytypeid int, nationalitycountry1id int, nationalitycountry2id int, nationalitycountry3id int, greencardynanswerid int, livedusynanswerid int, livedusstartdate date, livedusenddate date, usincomeynanswerid int, visatypeid int, visatypetext text, expatriatedynanswerid int, userdependentynanswerid int, isproformanationality boolean, nonuscapitalgainnonpropertyynanswerid int, nonuscompanyynanswerid int, nonuscompany10percentynanswerid int, nonuscompany50percentynanswerid int, nonuscompanyacquiredthisyearynanswerid int, nonuscompanyfamilyynanswerid int, nonuscompanyfamilypercentid int, nonuscompanyfamilyacquiredthisyearynanswerid int, nonuscompanyquestionnaireynanswerid int, nonuscompanynotes text, nonusdividendynanswerid int, nonusemployerpensionynanswerid int, nonusemployerpensioncontributiontypeid int, nonusemployerpensionnotes text, nonusemploymentynanswerid int, nonusemploymentstockoptionfileynanswerid int, nonusemploymentstockoptionynanswerid int, nonusfundynanswerid int, nonusfundnotes text, nonusinterestynanswerid int, nonuspartnershipynanswerid int, nonuspartnershipnotes text, nonusprivatepensionynanswerid int, nonusprivatepensionnotes text, nonusselfemploymentynanswerid int, nonustaxynanswerid int, nonustaxreturnynanswerid int, nonustaxreturnfileynanswerid int, nonustrustynanswerid int, nonustrustquestionnaireynanswerid int, nonusunemploymentbenefitynanswerid int, otherinfoynanswerid int, otherinfotext text, otherfileynanswerid int, pficynanswerid int, pficcriteriaynanswerid int, pficstatementynanswerid int, propertyincomeynanswerid int, qualifiedhealthplanynanswerid int, qualifiedhealthplanadvancepaymentynanswerid int, residentialtown varchar, residentialcountryid int, residentialcounty varchar, residentialusstateid int, residentialpostcode varchar, residencetypeid int, residentialapartmentno varchar, residentialstreetaddress varchar, sippynanswerid int, sippnotes text, clientid int, taxyear int, proformaynanswerid int, validatebirthdate date, compositevalidatesocialsecurityno varchar, copyfromynanswerid int, fromtaxreturnid int, countryid int, consentynanswerid int, statefilingynanswerid int, identityissuingusstateid int, identitytypeid int, identityno varchar, identityissuedate date, identityexpirydate date, spouseidentityissuingusstateid int, spouseidentitytypeid int, spouseidentityno varchar, spouseidentityissuedate date, spouseidentityexpirydate date, termsconsentynanswerid int, usdividendynanswerid int, usdividendform1099answertypeid int, usemploymentstockoptionynanswerid int, usemploymentynanswerid int, usemploymentstockoptionfileynanswerid int, usgovtpaymentynanswerid int, usinterestynanswerid int, usinterestform1099answertypeid int, uspartnershipynanswerid int, uspartnershipschedulek1availabilitytypeid int, uspropertyenergysavingtext text, uspropertyenergysavingynanswerid int, uspropertyftbynanswerid int, uspropertypurchasemonth int, uspropertypurchaseyear int, uspropertyynanswerid int, usretirementynanswerid int, usselfemploymentynanswerid int, usstudentloanynanswerid int, ustaxynanswerid int, irsynanswerid int, usstatetaxynanswerid int, ustravelynanswerid int, usunemploymentbenefitynanswerid int, virtualcurrencynotes text, virtualcurrencyynanswerid int, iscomplete boolean, isconfirmed boolean, isnotcomplete boolean, isnotconfirmed boolean, iscancelled boolean, isnotcancelled boolean, isnotreadytosendtocch boolean, isclientsenttocch boolean, istrainingoffice boolean, isnotvalidnationality boolean, cchexporttrafficlightid int, confirmeddatetime timestamp, taxreturntypeid int, winscreenid int, workflowtypeid int, irsconsent1datetime timestamp, irsconsent2datetime timestamp, compositeemailremoteserverid int, emailremoteserverid int, starteddate date, questionscreenid int, questionstatusid int, datasubmissionreportfilerefid int, uscapitalgainnonpropertyynanswerid int, taxreturnstatusid int)
+RETURNS TABLE (taxreturnid int, hasproformadata boolean, hastaxselfemploymentexpense_us boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           t.advancechildtaxcreditynanswerid::int AS advancechildtaxcreditynanswerid,
-           t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
-           t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
-           t.usbankynanswerid::int AS usbankynanswerid,
-           t.usbankaccountno::varchar AS usbankaccountno,
-           t.usbankroutingno::varchar AS usbankroutingno,
-           t.usbankaccounttypeid::int AS usbankaccounttypeid,
-           t.bfrynanswerid::int AS bfrynanswerid,
-           t.spousebfrynanswerid::int AS spousebfrynanswerid,
-           t.capitalgainpropertyynanswerid::int AS capitalgainpropertyynanswerid,
-           t.firstname::varchar AS firstname,
-           t.middlename::varchar AS middlename,
-           t.lastname::varchar AS lastname,
-           t.sexid::int AS sexid,
-           t.birthdate::date AS birthdate,
-           t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
-           t.occupation::varchar AS occupation,
-           t.phonecodecountryid::int AS phonecodecountryid,
-           t.phoneno::varchar AS phoneno,
-           t.correspondenceaddressynanswerid::int AS correspondenceaddressynanswerid,
-           t.correspondencetown::varchar AS correspondencetown,
-           t.correspondencecountryid::int AS correspondencecountryid,
-           t.correspondencecounty::varchar AS correspondencecounty,
-           t.correspondenceusstateid::int AS correspondenceusstateid,
-           t.correspondencepostcode::varchar AS correspondencepostcode,
-           t.correspondenceapartmentno::varchar AS correspondenceapartmentno,
-           t.correspondencestreetaddress::varchar AS correspondencestreetaddress,
-           t.livedinusynanswerid::int AS livedinusynanswerid,
-           t.usdeparturedate::date AS usdeparturedate,
-           t.usreturnynanswerid::int AS usreturnynanswerid,
-           t.usdeparturetext::text AS usdeparturetext,
-           t.usreturndate::date AS usreturndate,
-           t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
-           t.spouseusdeparturedate::date AS spouseusdeparturedate,
-           t.spouseusreturndate::date AS spouseusreturndate,
-           t.spouseusreturnynanswerid::int AS spouseusreturnynanswerid,
-           t.dependentynanswerid::int AS dependentynanswerid,
-           t.hohcontributionynanswerid::int AS hohcontributionynanswerid,
-           t.spousedependentynanswerid::int AS spousedependentynanswerid,
-           t.dependentexpenseynanswerid::int AS dependentexpenseynanswerid,
-           t.educationexpenseynanswerid::int AS educationexpenseynanswerid,
-           t.nonusexpenseynanswerid::int AS nonusexpenseynanswerid,
-           t.usexpenseynanswerid::int AS usexpenseynanswerid,
-           t.fatcaassetynanswerid::int AS fatcaassetynanswerid,
-           t.fbarassetcountrytext::text AS fbarassetcountrytext,
-           t.foreignaccountynanswerid::int AS foreignaccountynanswerid,
-           t.fbarassetynanswerid::int AS fbarassetynanswerid,
-           t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
-           t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
-           t.feieynanswerid::int AS feieynanswerid,
-           t.feieyear::int AS feieyear,
-           t.spousefeieynanswerid::int AS spousefeieynanswerid,
-           t.spousefeieyear::int AS spousefeieyear,
-           t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
-           t.capitalgainynanswerid::int AS capitalgainynanswerid,
-           t.capitalgainqty::int AS capitalgainqty,
-           t.childtaxcreditnotes::text AS childtaxcreditnotes,
-           t.fbarynanswerid::int AS fbarynanswerid,
-           t.fbarqty::int AS fbarqty,
-           t.filingstatusid::int AS filingstatusid,
-           t.filingnotes::text AS filingnotes,
-           t.foreigntaxstatusid::int AS foreigntaxstatusid,
-           t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
-           t.foreigntaxnotes::text AS foreigntaxnotes,
-           t.form3520ynanswerid::int AS form3520ynanswerid,
-           t.form3520qty::int AS form3520qty,
-           t.form5471ynanswerid::int AS form5471ynanswerid,
-           t.form5471qty::int AS form5471qty,
-           t.form8621ynanswerid::int AS form8621ynanswerid,
-           t.form8621qty::int AS form8621qty,
-           t.form8858ynanswerid::int AS form8858ynanswerid,
-           t.form8858qty::int AS form8858qty,
-           t.form8865ynanswerid::int AS form8865ynanswerid,
-           t.form8865qty::int AS form8865qty,
-           t.form8938ynanswerid::int AS form8938ynanswerid,
-           t.form8938qty::int AS form8938qty,
-           t.ftcpaymenttypeid::int AS ftcpaymenttypeid,
-           COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
-           COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
-           t.otherparticularsnotes::text AS otherparticularsnotes,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           t.projecttypeid::int AS projecttypeid,
-           t.rentalpropertyynanswerid::int AS rentalpropertyynanswerid,
-           t.rentalpropertyqty::int AS rentalpropertyqty,
-           t.residencestatusid::int AS residencestatusid,
-           t.spouseresidencestatusid::int AS spouseresidencestatusid,
-           t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
-           t.residencenotes::text AS residencenotes,
-           t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
-           t.selfemploymentqty::int AS selfemploymentqty,
-           t.receivedgiftynanswerid::int AS receivedgiftynanswerid,
-           t.receivedcorporategiftynanswerid::int AS receivedcorporategiftynanswerid,
-           t.givengiftynanswerid::int AS givengiftynanswerid,
-           t.healthynanswerid::int AS healthynanswerid,
-           t.householdynanswerid::int AS householdynanswerid,
-           t.hsacontributionynanswerid::int AS hsacontributionynanswerid,
-           t.hsacontributionamt::numeric AS hsacontributionamt,
-           t.hsacoveragetypeid::int AS hsacoveragetypeid,
-           t.hsadistributionynanswerid::int AS hsadistributionynanswerid,
-           t.hsadistributionexpenseamt::numeric AS hsadistributionexpenseamt,
-           t.ippinynanswerid::int AS ippinynanswerid,
-           t.ippin::varchar AS ippin,
-           t.spouseippinynanswerid::int AS spouseippinynanswerid,
-           t.spouseippin::varchar AS spouseippin,
-           t.iraaccountynanswerid::int AS iraaccountynanswerid,
-           t.iradataynanswerid::int AS iradataynanswerid,
-           t.irsconsent1firstname::varchar AS irsconsent1firstname,
-           t.irsconsent1lastname::varchar AS irsconsent1lastname,
-           t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
-           t.irsconsent2firstname::varchar AS irsconsent2firstname,
-           t.irsconsent2lastname::varchar AS irsconsent2lastname,
-           t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
-           t.irsstimuluspaymentynanswerid::int AS irsstimuluspaymentynanswerid,
-           t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,
-           t.irsstimulus2ndpaymentynanswerid::int AS irsstimulus2ndpaymentynanswerid,
-           t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
-           t.irsstimulus3rdpaymentynanswerid::int AS irsstimulus3rdpaymentynanswerid,
-           t.irsstimulus3rdpaymentamt::numeric AS irsstimulus3rdpaymentamt,
-           t.irsnotice1444ynanswerid::int AS irsnotice1444ynanswerid,
-           t.isaynanswerid::int AS isaynanswerid,
-           t.isatypeid::int AS isatypeid,
-           t.isanotes::text AS isanotes,
-           COALESCE(t.isconfirmnotification, false) AS isconfirmnotification,
-           t.lasttaxfileyeartypeid::int AS lasttaxfileyeartypeid,
-           t.taxfilebyid::int AS taxfilebyid,
-           t.lasttaxfileyeartext::text AS lasttaxfileyeartext,
-           t.lifeinsuranceynanswerid::int AS lifeinsuranceynanswerid,
-           t.lifeinsurancetypeid::int AS lifeinsurancetypeid,
-           t.lifeinsurancenotes::text AS lifeinsurancenotes,
-           t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
-           t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
-           t.cchreturnversion::int AS cchreturnversion,
-           t.frontloaderuid::int AS frontloaderuid,
-           t.taxreturnnotes::text AS taxreturnnotes,
-           t.missinginfonotes::text AS missinginfonotes,
-           t.maritalstatusid::int AS maritalstatusid,
-           t.maritalstatustext::text AS maritalstatustext,
-           t.spousefirstname::varchar AS spousefirstname,
-           t.spousemiddlename::varchar AS spousemiddlename,
-           t.spouselastname::varchar AS spouselastname,
-           t.spouseamericanorgreencardynanswerid::int AS spouseamericanorgreencardynanswerid,
-           t.spousenationalitytypeid::int AS spousenationalitytypeid,
-           t.spousenationalitycountry1id::int AS spousenationalitycountry1id,
-           t.spousenationalitycountry2id::int AS spousenationalitycountry2id,
-           t.spousenationalitycountry3id::int AS spousenationalitycountry3id,
-           t.spousegreencardynanswerid::int AS spousegreencardynanswerid,
-           t.spouselivedusynanswerid::int AS spouselivedusynanswerid,
-           t.spouselivedusstartdate::date AS spouselivedusstartdate,
-           t.spouselivedusenddate::date AS spouselivedusenddate,
-           t.spousevisatypeid::int AS spousevisatypeid,
-           t.spousevisatypetext::text AS spousevisatypetext,
-           t.spousebirthdate::date AS spousebirthdate,
-           t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
-           t.spouseoccupation::varchar AS spouseoccupation,
-           t.spouseemailaddress::varchar AS spouseemailaddress,
-           t.inclspouseynanswerid::int AS inclspouseynanswerid,
-           t.spousedeductionid::int AS spousedeductionid,
-           t.spouseforeignincomeynanswerid::int AS spouseforeignincomeynanswerid,
-           t.spouselivedwithenddate::date AS spouselivedwithenddate,
-           t.spouselivedwithid::int AS spouselivedwithid,
-           t.spouselivedwithstartdate::date AS spouselivedwithstartdate,
-           COALESCE(t.isproformamaritalstatus, false) AS isproformamaritalstatus,
-           t.nationalitytypeid::int AS nationalitytypeid,
-           t.nationalitycountry1id::int AS nationalitycountry1id,
-           t.nationalitycountry2id::int AS nationalitycountry2id,
-           t.nationalitycountry3id::int AS nationalitycountry3id,
-           t.greencardynanswerid::int AS greencardynanswerid,
-           t.livedusynanswerid::int AS livedusynanswerid,
-           t.livedusstartdate::date AS livedusstartdate,
-           t.livedusenddate::date AS livedusenddate,
-           t.usincomeynanswerid::int AS usincomeynanswerid,
-           t.visatypeid::int AS visatypeid,
-           t.visatypetext::text AS visatypetext,
-           t.expatriatedynanswerid::int AS expatriatedynanswerid,
-           t.userdependentynanswerid::int AS userdependentynanswerid,
-           COALESCE(t.isproformanationality, false) AS isproformanationality,
-           t.nonuscapitalgainnonpropertyynanswerid::int AS nonuscapitalgainnonpropertyynanswerid,
-           t.nonuscompanyynanswerid::int AS nonuscompanyynanswerid,
-           t.nonuscompany10percentynanswerid::int AS nonuscompany10percentynanswerid,
-           t.nonuscompany50percentynanswerid::int AS nonuscompany50percentynanswerid,
-           t.nonuscompanyacquiredthisyearynanswerid::int AS nonuscompanyacquiredthisyearynanswerid,
-           t.nonuscompanyfamilyynanswerid::int AS nonuscompanyfamilyynanswerid,
-           t.nonuscompanyfamilypercentid::int AS nonuscompanyfamilypercentid,
-           t.nonuscompanyfamilyacquiredthisyearynanswerid::int AS nonuscompanyfamilyacquiredthisyearynanswerid,
-           t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid,
-           t.nonuscompanynotes::text AS nonuscompanynotes,
-           t.nonusdividendynanswerid::int AS nonusdividendynanswerid,
-           t.nonusemployerpensionynanswerid::int AS nonusemployerpensionynanswerid,
-           t.nonusemployerpensioncontributiontypeid::int AS nonusemployerpensioncontributiontypeid,
-           t.nonusemployerpensionnotes::text AS nonusemployerpensionnotes,
-           t.nonusemploymentynanswerid::int AS nonusemploymentynanswerid,
-           t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
-           t.nonusemploymentstockoptionynanswerid::int AS nonusemploymentstockoptionynanswerid,
-           t.nonusfundynanswerid::int AS nonusfundynanswerid,
-           t.nonusfundnotes::text AS nonusfundnotes,
-           t.nonusinterestynanswerid::int AS nonusinterestynanswerid,
-           t.nonuspartnershipynanswerid::int AS nonuspartnershipynanswerid,
-           t.nonuspartnershipnotes::text AS nonuspartnershipnotes,
-           t.nonusprivatepensionynanswerid::int AS nonusprivatepensionynanswerid,
-           t.nonusprivatepensionnotes::text AS nonusprivatepensionnotes,
-           t.nonusselfemploymentynanswerid::int AS nonusselfemploymentynanswerid,
-           t.nonustaxynanswerid::int AS nonustaxynanswerid,
-           t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
-           t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
-           t.nonustrustynanswerid::int AS nonustrustynanswerid,
-           t.nonustrustquestionnaireynanswerid::int AS nonustrustquestionnaireynanswerid,
-           t.nonusunemploymentbenefitynanswerid::int AS nonusunemploymentbenefitynanswerid,
-           t.otherinfoynanswerid::int AS otherinfoynanswerid,
-           t.otherinfotext::text AS otherinfotext,
-           t.otherfileynanswerid::int AS otherfileynanswerid,
-           t.pficynanswerid::int AS pficynanswerid,
-           t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
-           t.pficstatementynanswerid::int AS pficstatementynanswerid,
-           t.propertyincomeynanswerid::int AS propertyincomeynanswerid,
-           t.qualifiedhealthplanynanswerid::int AS qualifiedhealthplanynanswerid,
-           t.qualifiedhealthplanadvancepaymentynanswerid::int AS qualifiedhealthplanadvancepaymentynanswerid,
-           t.residentialtown::varchar AS residentialtown,
-           t.residentialcountryid::int AS residentialcountryid,
-           t.residentialcounty::varchar AS residentialcounty,
-           t.residentialusstateid::int AS residentialusstateid,
-           t.residentialpostcode::varchar AS residentialpostcode,
-           t.residencetypeid::int AS residencetypeid,
-           t.residentialapartmentno::varchar AS residentialapartmentno,
-           t.residentialstreetaddress::varchar AS residentialstreetaddress,
-           t.sippynanswerid::int AS sippynanswerid,
-           t.sippnotes::text AS sippnotes,
-           t.clientid::int AS clientid,
-           t.taxyear::int AS taxyear,
-           t.proformaynanswerid::int AS proformaynanswerid,
-           t.validatebirthdate::date AS validatebirthdate,
-           t.compositevalidatesocialsecurityno::varchar AS compositevalidatesocialsecurityno,
-           t.copyfromynanswerid::int AS copyfromynanswerid,
-           t.fromtaxreturnid::int AS fromtaxreturnid,
-           t.countryid::int AS countryid,
-           t.consentynanswerid::int AS consentynanswerid,
-           t.statefilingynanswerid::int AS statefilingynanswerid,
-           t.identityissuingusstateid::int AS identityissuingusstateid,
-           t.identitytypeid::int AS identitytypeid,
-           t.identityno::varchar AS identityno,
-           t.identityissuedate::date AS identityissuedate,
-           t.identityexpirydate::date AS identityexpirydate,
-           t.spouseidentityissuingusstateid::int AS spouseidentityissuingusstateid,
-           t.spouseidentitytypeid::int AS spouseidentitytypeid,
-           t.spouseidentityno::varchar AS spouseidentityno,
-           t.spouseidentityissuedate::date AS spouseidentityissuedate,
-           t.spouseidentityexpirydate::date AS spouseidentityexpirydate,
-           t.termsconsentynanswerid::int AS termsconsentynanswerid,
-           t.usdividendynanswerid::int AS usdividendynanswerid,
-           t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
-           t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
-           t.usemploymentynanswerid::int AS usemploymentynanswerid,
-           t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid,
-           t.usgovtpaymentynanswerid::int AS usgovtpaymentynanswerid,
-           t.usinterestynanswerid::int AS usinterestynanswerid,
-           t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
-           t.uspartnershipynanswerid::int AS uspartnershipynanswerid,
-           t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
-           t.uspropertyenergysavingtext::text AS uspropertyenergysavingtext,
-           t.uspropertyenergysavingynanswerid::int AS uspropertyenergysavingynanswerid,
-           t.uspropertyftbynanswerid::int AS uspropertyftbynanswerid,
-           t.uspropertypurchasemonth::int AS uspropertypurchasemonth,
-           t.uspropertypurchaseyear::int AS uspropertypurchaseyear,
-           t.uspropertyynanswerid::int AS uspropertyynanswerid,
-           t.usretirementynanswerid::int AS usretirementynanswerid,
-           t.usselfemploymentynanswerid::int AS usselfemploymentynanswerid,
-           t.usstudentloanynanswerid::int AS usstudentloanynanswerid,
-           t.ustaxynanswerid::int AS ustaxynanswerid,
-           t.irsynanswerid::int AS irsynanswerid,
-           t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
-           t.ustravelynanswerid::int AS ustravelynanswerid,
-           t.usunemploymentbenefitynanswerid::int AS usunemploymentbenefitynanswerid,
-           t.virtualcurrencynotes::text AS virtualcurrencynotes,
-           t.virtualcurrencyynanswerid::int AS virtualcurrencyynanswerid,
-           COALESCE(t.iscomplete, false) AS iscomplete,
-           COALESCE(t.isconfirmed, false) AS isconfirmed,
-           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
-           COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
-           COALESCE(t.iscancelled, false) AS iscancelled,
-           COALESCE(t.isnotcancelled, false) AS isnotcancelled,
-           COALESCE(t.isnotreadytosendtocch, false) AS isnotreadytosendtocch,
-           COALESCE(t.isclientsenttocch, false) AS isclientsenttocch,
-           COALESCE(t.istrainingoffice, false) AS istrainingoffice,
+           false AS hasproformadata,
+           false AS hastaxselfemploymentexpense_us,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
-           t.confirmeddatetime::timestamp AS confirmeddatetime,
-           t.taxreturntypeid::int AS taxreturntypeid,
-           t.winscreenid::int AS winscreenid,
-           t.workflowtypeid::int AS workflowtypeid,
-           t.irsconsent1datetime::timestamp AS irsconsent1datetime,
-           t.irsconsent2datetime::timestamp AS irsconsent2datetime,
-           t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
-           t.emailremoteserverid::int AS emailremoteserverid,
-           t.starteddate::date AS starteddate,
-           t.questionscreenid::int AS questionscreenid,
-           t.questionstatusid::int AS questionstatusid,
-           t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
-           t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
-           t.taxreturnstatusid::int AS taxreturnstatusid
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2671,12 +2383,12 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_us
+           false AS hastaxselfemploymentvehicle_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2690,15 +2402,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.usstudentloanynanswerid::int AS usstudentloanynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usstudentloan,
+           false AS hastaxreturnfile_usstudentloan,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usstudentloanexpense,
+           false AS hastaxreturnfile_usstudentloanexpense,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2714,17 +2426,17 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
            t.ustaxynanswerid::int AS ustaxynanswerid,
-           COALESCE(NULL, false) AS hastaxpayment_irs,
-           COALESCE(NULL, false) AS hastaxpayment_usstate,
+           false AS hastaxpayment_irs,
+           false AS hastaxpayment_usstate,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname,
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            NULL::numeric AS ustaxprioryearoverpaymentamt,
-           COALESCE(NULL, false) AS hasproformadata
+           false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2738,14 +2450,14 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.ustravelynanswerid::int AS ustravelynanswerid,
-           COALESCE(NULL, false) AS hastaxtrip,
+           COALESCE(EXISTS (SELECT FROM taxtrip c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxtrip,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2761,12 +2473,12 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.usunemploymentbenefitynanswerid::int AS usunemploymentbenefitynanswerid,
-           COALESCE(NULL, false) AS hastaxreturnfile_usunemploymentbenefit,
+           false AS hastaxreturnfile_usunemploymentbenefit,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2799,12 +2511,12 @@ LANGUAGE sql STABLE AS $$
            t.virtualcurrencyynanswerid::int AS virtualcurrencyynanswerid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           COALESCE(NULL, false) AS hastaxreturnfile_virtualcurrency,
+           false AS hastaxreturnfile_virtualcurrency,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxreturnfullname
+           COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2823,7 +2535,7 @@ LANGUAGE sql STABLE AS $$
            NULL::int AS trafficlightid,
            t.consentynanswerid::int AS consentynanswerid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isopen,
+           COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
            t.firstname::varchar AS firstname,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
@@ -2844,96 +2556,96 @@ CREATE FUNCTION usp_gettaxreturn_winscreenlist(
 RETURNS TABLE (caption varchar, isbankaccount boolean, isbfr boolean, iscapitalgainproperty boolean, isclient boolean, iscorrespondenceaddress boolean, isdateleftus boolean, isdependent boolean, isexpenses boolean, isfeie boolean, isflagged boolean, isgift boolean, ishealth boolean, ishousehold boolean, isiraaccount boolean, isirsstimuluspayment boolean, isisa boolean, islasttaxfileyear boolean, islifeinsurance boolean, ismaritalstatus boolean, isnationality boolean, isnonuscapitalgainnonproperty boolean, isnonusdividend boolean, isnonusemployerpension boolean, isnonusemployment boolean, isnonusfund boolean, isnonusinterest boolean, isnonuspartnership boolean, isnonusprivatepension boolean, isnonusselfemploymentexpense boolean, isnonustaxpaid boolean, isnonustrust boolean, isotherinfo boolean, ispropertyexpense boolean, ispropertyincome boolean, isresidentialaddress boolean, issipp boolean, isstatefiling boolean, isuscapitalgainnonproperty boolean, isusdividend boolean, isusinterest boolean, isuspartnership boolean, isusproperty boolean, isusretirement boolean, isusselfemployment boolean, isusselfemploymentexpense boolean, isusstudentloan boolean, isustaxpaid boolean, isustravel boolean, isvirtualcurrency boolean, questionstatusname varchar, taxreturnid int, trafficlightid int, winscreenid int, questiontext varchar, questionid int, isadvancechildtaxcredit boolean, isdependentexpense boolean, iseducationexpense boolean, ishsacontribution boolean, ishsadistribution boolean, isnonuscompany boolean, isnonusselfemployment boolean, isnonusunemploymentbenefit boolean, ispfic boolean, isusgovtpayment boolean, isusunemploymentbenefit boolean, isfbar boolean, isnonusemploymentincome boolean, isusemploymentincome boolean, isnonusemploymentstockoption boolean, isfatcaasset boolean, isfbarasset boolean, isnonusselfemploymentvehicle boolean, isusselfemploymentvehicle boolean, isalimonypaid boolean, isalimonyreceived boolean, isuscharitycontribution boolean, isfeieexpense boolean, ispficsale boolean, isirsconsent1 boolean, isirsconsent2 boolean, istermsconsent boolean, isstart boolean, ispropertyimprovement boolean, iscapitalgainpropertyimprovement boolean, iscapitalgainpropertyrentalperiod boolean, isstatefilingidentity boolean, ishomehistory boolean, isippin boolean, isqualifiedhealthplan boolean)
 LANGUAGE sql STABLE AS $$
     SELECT j1.caption::varchar AS caption,
-           COALESCE(NULL, false) AS isbankaccount,
-           COALESCE(NULL, false) AS isbfr,
-           COALESCE(NULL, false) AS iscapitalgainproperty,
-           COALESCE(NULL, false) AS isclient,
-           COALESCE(NULL, false) AS iscorrespondenceaddress,
-           COALESCE(NULL, false) AS isdateleftus,
-           COALESCE(NULL, false) AS isdependent,
-           COALESCE(NULL, false) AS isexpenses,
-           COALESCE(NULL, false) AS isfeie,
-           COALESCE(NULL, false) AS isflagged,
-           COALESCE(NULL, false) AS isgift,
-           COALESCE(NULL, false) AS ishealth,
-           COALESCE(NULL, false) AS ishousehold,
-           COALESCE(NULL, false) AS isiraaccount,
-           COALESCE(NULL, false) AS isirsstimuluspayment,
-           COALESCE(NULL, false) AS isisa,
-           COALESCE(NULL, false) AS islasttaxfileyear,
-           COALESCE(NULL, false) AS islifeinsurance,
-           COALESCE(NULL, false) AS ismaritalstatus,
-           COALESCE(NULL, false) AS isnationality,
-           COALESCE(NULL, false) AS isnonuscapitalgainnonproperty,
-           COALESCE(NULL, false) AS isnonusdividend,
-           COALESCE(NULL, false) AS isnonusemployerpension,
-           COALESCE(NULL, false) AS isnonusemployment,
-           COALESCE(NULL, false) AS isnonusfund,
-           COALESCE(NULL, false) AS isnonusinterest,
-           COALESCE(NULL, false) AS isnonuspartnership,
-           COALESCE(NULL, false) AS isnonusprivatepension,
-           COALESCE(NULL, false) AS isnonusselfemploymentexpense,
-           COALESCE(NULL, false) AS isnonustaxpaid,
-           COALESCE(NULL, false) AS isnonustrust,
-           COALESCE(NULL, false) AS isotherinfo,
-           COALESCE(NULL, false) AS ispropertyexpense,
-           COALESCE(NULL, false) AS ispropertyincome,
-           COALESCE(NULL, false) AS isresidentialaddress,
-           COALESCE(NULL, false) AS issipp,
-           COALESCE(NULL, false) AS isstatefiling,
-           COALESCE(NULL, false) AS isuscapitalgainnonproperty,
-           COALESCE(NULL, false) AS isusdividend,
-           COALESCE(NULL, false) AS isusinterest,
-           COALESCE(NULL, false) AS isuspartnership,
-           COALESCE(NULL, false) AS isusproperty,
-           COALESCE(NULL, false) AS isusretirement,
-           COALESCE(NULL, false) AS isusselfemployment,
-           COALESCE(NULL, false) AS isusselfemploymentexpense,
-           COALESCE(NULL, false) AS isusstudentloan,
-           COALESCE(NULL, false) AS isustaxpaid,
-           COALESCE(NULL, false) AS isustravel,
-           COALESCE(NULL, false) AS isvirtualcurrency,
+           false AS isbankaccount,
+           false AS isbfr,
+           false AS iscapitalgainproperty,
+           false AS isclient,
+           false AS iscorrespondenceaddress,
+           false AS isdateleftus,
+           false AS isdependent,
+           false AS isexpenses,
+           false AS isfeie,
+           false AS isflagged,
+           false AS isgift,
+           false AS ishealth,
+           false AS ishousehold,
+           false AS isiraaccount,
+           false AS isirsstimuluspayment,
+           false AS isisa,
+           false AS islasttaxfileyear,
+           false AS islifeinsurance,
+           false AS ismaritalstatus,
+           false AS isnationality,
+           false AS isnonuscapitalgainnonproperty,
+           false AS isnonusdividend,
+           false AS isnonusemployerpension,
+           false AS isnonusemployment,
+           false AS isnonusfund,
+           false AS isnonusinterest,
+           false AS isnonuspartnership,
+           false AS isnonusprivatepension,
+           false AS isnonusselfemploymentexpense,
+           false AS isnonustaxpaid,
+           false AS isnonustrust,
+           false AS isotherinfo,
+           false AS ispropertyexpense,
+           false AS ispropertyincome,
+           false AS isresidentialaddress,
+           false AS issipp,
+           false AS isstatefiling,
+           false AS isuscapitalgainnonproperty,
+           false AS isusdividend,
+           false AS isusinterest,
+           false AS isuspartnership,
+           false AS isusproperty,
+           false AS isusretirement,
+           false AS isusselfemployment,
+           false AS isusselfemploymentexpense,
+           false AS isusstudentloan,
+           false AS isustaxpaid,
+           false AS isustravel,
+           false AS isvirtualcurrency,
            NULL::varchar AS questionstatusname,
            t.taxreturnid::int AS taxreturnid,
            NULL::int AS trafficlightid,
            t.winscreenid::int AS winscreenid,
            NULL::varchar AS questiontext,
            j1.questionid::int AS questionid,
-           COALESCE(NULL, false) AS isadvancechildtaxcredit,
-           COALESCE(NULL, false) AS isdependentexpense,
-           COALESCE(NULL, false) AS iseducationexpense,
-           COALESCE(NULL, false) AS ishsacontribution,
-           COALESCE(NULL, false) AS ishsadistribution,
-           COALESCE(NULL, false) AS isnonuscompany,
-           COALESCE(NULL, false) AS isnonusselfemployment,
-           COALESCE(NULL, false) AS isnonusunemploymentbenefit,
-           COALESCE(NULL, false) AS ispfic,
-           COALESCE(NULL, false) AS isusgovtpayment,
-           COALESCE(NULL, false) AS isusunemploymentbenefit,
-           COALESCE(NULL, false) AS isfbar,
-           COALESCE(NULL, false) AS isnonusemploymentincome,
-           COALESCE(NULL, false) AS isusemploymentincome,
-           COALESCE(NULL, false) AS isnonusemploymentstockoption,
-           COALESCE(NULL, false) AS isfatcaasset,
-           COALESCE(NULL, false) AS isfbarasset,
-           COALESCE(NULL, false) AS isnonusselfemploymentvehicle,
-           COALESCE(NULL, false) AS isusselfemploymentvehicle,
-           COALESCE(NULL, false) AS isalimonypaid,
-           COALESCE(NULL, false) AS isalimonyreceived,
-           COALESCE(NULL, false) AS isuscharitycontribution,
-           COALESCE(NULL, false) AS isfeieexpense,
-           COALESCE(NULL, false) AS ispficsale,
-           COALESCE(NULL, false) AS isirsconsent1,
-           COALESCE(NULL, false) AS isirsconsent2,
-           COALESCE(NULL, false) AS istermsconsent,
-           COALESCE(NULL, false) AS isstart,
-           COALESCE(NULL, false) AS ispropertyimprovement,
-           COALESCE(NULL, false) AS iscapitalgainpropertyimprovement,
-           COALESCE(NULL, false) AS iscapitalgainpropertyrentalperiod,
-           COALESCE(NULL, false) AS isstatefilingidentity,
-           COALESCE(NULL, false) AS ishomehistory,
-           COALESCE(NULL, false) AS isippin,
-           COALESCE(NULL, false) AS isqualifiedhealthplan
+           false AS isadvancechildtaxcredit,
+           false AS isdependentexpense,
+           false AS iseducationexpense,
+           false AS ishsacontribution,
+           false AS ishsadistribution,
+           false AS isnonuscompany,
+           false AS isnonusselfemployment,
+           false AS isnonusunemploymentbenefit,
+           false AS ispfic,
+           false AS isusgovtpayment,
+           false AS isusunemploymentbenefit,
+           false AS isfbar,
+           false AS isnonusemploymentincome,
+           false AS isusemploymentincome,
+           false AS isnonusemploymentstockoption,
+           false AS isfatcaasset,
+           false AS isfbarasset,
+           false AS isnonusselfemploymentvehicle,
+           false AS isusselfemploymentvehicle,
+           false AS isalimonypaid,
+           false AS isalimonyreceived,
+           false AS isuscharitycontribution,
+           false AS isfeieexpense,
+           false AS ispficsale,
+           false AS isirsconsent1,
+           false AS isirsconsent2,
+           false AS istermsconsent,
+           false AS isstart,
+           false AS ispropertyimprovement,
+           false AS iscapitalgainpropertyimprovement,
+           false AS iscapitalgainpropertyrentalperiod,
+           false AS isstatefilingidentity,
+           false AS ishomehistory,
+           false AS isippin,
+           false AS isqualifiedhealthplan
     FROM taxreturn t
     LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3005,7 +2717,7 @@ LANGUAGE sql STABLE AS $$
            NULL::int AS trafficlightid,
            NULL::varchar AS screenfullcaption,
            NULL::varchar AS shortcaption,
-           COALESCE(NULL, false) AS isnotextralabel,
+           false AS isnotextralabel,
            t.caption::varchar AS caption,
            NULL::varchar AS taxreturntypefullname,
            NULL::varchar AS mastercaption,
@@ -3019,10 +2731,10 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS cchimportquestioninfostatusname,
            NULL::varchar AS copyquestioninfostatusname,
            NULL::varchar AS shortinternalnotes,
-           COALESCE(NULL, false) AS isnotmastercaption,
+           false AS isnotmastercaption,
            t.helptextid::int AS helptextid,
-           COALESCE(NULL, false) AS hasscreencontrolid,
-           COALESCE(NULL, false) AS hashelptextid
+           false AS hasscreencontrolid,
+           false AS hashelptextid
     FROM taxreturntypecaption t
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
@@ -3610,7 +3322,7 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
         INSERT INTO taxreturn (capitalgainynanswerid, capitalgainqty, childtaxcreditnotes, fbarynanswerid, fbarqty, filingstatusid, filingnotes, foreigntaxstatusid, spouseforeigntaxstatusid, foreigntaxnotes, form3520ynanswerid, form3520qty, form5471ynanswerid, form5471qty, form8621ynanswerid, form8621qty, form8858ynanswerid, form8858qty, form8865ynanswerid, form8865qty, form8938ynanswerid, form8938qty, ftcpaymenttypeid, isstreamlineprocess, istreatyresourcing, otherparticularsnotes, projectcomplexityid, projecttypeid, rentalpropertyynanswerid, rentalpropertyqty, residencestatusid, spouseresidencestatusid, childtaxcreditstatusid, residencenotes, selfemploymentynanswerid, selfemploymentqty, addedbyuid)
-        VALUES (p_capitalgainynanswerid, p_capitalgainqty, p_childtaxcreditnotes, p_fbarynanswerid, p_fbarqty, p_filingstatusid, p_filingnotes, p_foreigntaxstatusid, p_spouseforeigntaxstatusid, p_foreigntaxnotes, p_form3520ynanswerid, p_form3520qty, p_form5471ynanswerid, p_form5471qty, p_form8621ynanswerid, p_form8621qty, p_form8858ynanswerid, p_form8858qty, p_form8865ynanswerid, p_form8865qty, p_form8938ynanswerid, p_form8938qty, p_ftcpaymenttypeid, p_isstreamlineprocess, p_istreatyresourcing, p_otherparticularsnotes, p_projectcomplexityid, p_projecttypeid, p_rentalpropertyynanswerid, p_rentalpropertyqty, p_residencestatusid, p_spouseresidencestatusid, p_childtaxcreditstatusid, p_residencenotes, p_selfemploymentynanswerid, p_selfemploymentqty, NULL)
+        VALUES (p_capitalgainynanswerid, p_capitalgainqty, p_childtaxcreditnotes, p_fbarynanswerid, p_fbarqty, p_filingstatusid, p_filingnotes, p_foreigntaxstatusid, p_spouseforeigntaxstatusid, p_foreigntaxnotes, p_form3520ynanswerid, p_form3520qty, p_form5471ynanswerid, p_form5471qty, p_form8621ynanswerid, p_form8621qty, p_form8858ynanswerid, p_form8858qty, p_form8865ynanswerid, p_form8865qty, p_form8938ynanswerid, p_form8938qty, p_ftcpaymenttypeid, COALESCE(p_isstreamlineprocess, false), COALESCE(p_istreatyresourcing, false), p_otherparticularsnotes, p_projectcomplexityid, p_projecttypeid, p_rentalpropertyynanswerid, p_rentalpropertyqty, p_residencestatusid, p_spouseresidencestatusid, p_childtaxcreditstatusid, p_residencenotes, p_selfemploymentynanswerid, p_selfemploymentqty, NULL)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
         UPDATE taxreturn SET capitalgainynanswerid = p_capitalgainynanswerid,
@@ -3636,8 +3348,8 @@ BEGIN
             form8938ynanswerid = p_form8938ynanswerid,
             form8938qty = p_form8938qty,
             ftcpaymenttypeid = p_ftcpaymenttypeid,
-            isstreamlineprocess = p_isstreamlineprocess,
-            istreatyresourcing = p_istreatyresourcing,
+            isstreamlineprocess = COALESCE(p_isstreamlineprocess, false),
+            istreatyresourcing = COALESCE(p_istreatyresourcing, false),
             otherparticularsnotes = p_otherparticularsnotes,
             projectcomplexityid = p_projectcomplexityid,
             projecttypeid = p_projecttypeid,
@@ -3974,10 +3686,10 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
         INSERT INTO taxreturn (isconfirmnotification, addedbyuid)
-        VALUES (p_isconfirmnotification, NULL)
+        VALUES (COALESCE(p_isconfirmnotification, false), NULL)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
-        UPDATE taxreturn SET isconfirmnotification = p_isconfirmnotification,
+        UPDATE taxreturn SET isconfirmnotification = COALESCE(p_isconfirmnotification, false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
@@ -4113,7 +3825,7 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
         INSERT INTO taxreturn (maritalstatusid, maritalstatustext, spousefirstname, spousemiddlename, spouselastname, spouseamericanorgreencardynanswerid, spousenationalitytypeid, spousenationalitycountry1id, spousenationalitycountry2id, spousenationalitycountry3id, spousegreencardynanswerid, spouselivedusynanswerid, spouselivedusstartdate, spouselivedusenddate, spousevisatypeid, spousevisatypetext, spousebirthdate, compositespousesocialsecurityno, spouseoccupation, spouseemailaddress, inclspouseynanswerid, spousedeductionid, spouseforeignincomeynanswerid, spouselivedwithenddate, spouselivedwithid, spouselivedwithstartdate, isproformamaritalstatus, addedbyuid)
-        VALUES (p_maritalstatusid, p_maritalstatustext, p_spousefirstname, p_spousemiddlename, p_spouselastname, p_spouseamericanorgreencardynanswerid, p_spousenationalitytypeid, p_spousenationalitycountry1id, p_spousenationalitycountry2id, p_spousenationalitycountry3id, p_spousegreencardynanswerid, p_spouselivedusynanswerid, p_spouselivedusstartdate, p_spouselivedusenddate, p_spousevisatypeid, p_spousevisatypetext, p_spousebirthdate, p_compositespousesocialsecurityno, p_spouseoccupation, p_spouseemailaddress, p_inclspouseynanswerid, p_spousedeductionid, p_spouseforeignincomeynanswerid, p_spouselivedwithenddate, p_spouselivedwithid, p_spouselivedwithstartdate, p_isproformamaritalstatus, p_webuid)
+        VALUES (p_maritalstatusid, p_maritalstatustext, p_spousefirstname, p_spousemiddlename, p_spouselastname, p_spouseamericanorgreencardynanswerid, p_spousenationalitytypeid, p_spousenationalitycountry1id, p_spousenationalitycountry2id, p_spousenationalitycountry3id, p_spousegreencardynanswerid, p_spouselivedusynanswerid, p_spouselivedusstartdate, p_spouselivedusenddate, p_spousevisatypeid, p_spousevisatypetext, p_spousebirthdate, p_compositespousesocialsecurityno, p_spouseoccupation, p_spouseemailaddress, p_inclspouseynanswerid, p_spousedeductionid, p_spouseforeignincomeynanswerid, p_spouselivedwithenddate, p_spouselivedwithid, p_spouselivedwithstartdate, COALESCE(p_isproformamaritalstatus, false), p_webuid)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
         UPDATE taxreturn SET maritalstatusid = p_maritalstatusid,
@@ -4142,7 +3854,7 @@ BEGIN
             spouselivedwithenddate = p_spouselivedwithenddate,
             spouselivedwithid = p_spouselivedwithid,
             spouselivedwithstartdate = p_spouselivedwithstartdate,
-            isproformamaritalstatus = p_isproformamaritalstatus,
+            isproformamaritalstatus = COALESCE(p_isproformamaritalstatus, false),
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
@@ -4176,7 +3888,7 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
         INSERT INTO taxreturn (nationalitytypeid, nationalitycountry1id, nationalitycountry2id, nationalitycountry3id, greencardynanswerid, livedusynanswerid, livedusstartdate, livedusenddate, usincomeynanswerid, visatypeid, visatypetext, expatriatedynanswerid, userdependentynanswerid, isproformanationality, addedbyuid)
-        VALUES (p_nationalitytypeid, p_nationalitycountry1id, p_nationalitycountry2id, p_nationalitycountry3id, p_greencardynanswerid, p_livedusynanswerid, p_livedusstartdate, p_livedusenddate, p_usincomeynanswerid, p_visatypeid, p_visatypetext, p_expatriatedynanswerid, p_userdependentynanswerid, p_isproformanationality, p_webuid)
+        VALUES (p_nationalitytypeid, p_nationalitycountry1id, p_nationalitycountry2id, p_nationalitycountry3id, p_greencardynanswerid, p_livedusynanswerid, p_livedusstartdate, p_livedusenddate, p_usincomeynanswerid, p_visatypeid, p_visatypetext, p_expatriatedynanswerid, p_userdependentynanswerid, COALESCE(p_isproformanationality, false), p_webuid)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
         UPDATE taxreturn SET nationalitytypeid = p_nationalitytypeid,
@@ -4192,7 +3904,7 @@ BEGIN
             visatypetext = p_visatypetext,
             expatriatedynanswerid = p_expatriatedynanswerid,
             userdependentynanswerid = p_userdependentynanswerid,
-            isproformanationality = p_isproformanationality,
+            isproformanationality = COALESCE(p_isproformanationality, false),
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
@@ -5269,6 +4981,13 @@ CREATE FUNCTION usp_savetaxreturntype(
 RETURNS TABLE (taxreturntypeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_taxreturntypename), '') = '' THEN
+        RAISE EXCEPTION '* The Tax Return Type name is required';
+    END IF;
+    IF EXISTS (SELECT FROM taxreturntype x WHERE lower(x.taxreturntypename) = lower(trim(p_taxreturntypename))
+               AND x.taxreturntypeid IS DISTINCT FROM p_taxreturntypeid AND x.taxreturntypeid IS NOT DISTINCT FROM p_taxreturntypeid) THEN
+        RAISE EXCEPTION '* A Tax Return Type named ''%'' already exists', trim(p_taxreturntypename);
+    END IF;
     IF p_taxreturntypeid IS NULL THEN
         INSERT INTO taxreturntype (taxreturntypename, addedbyuid)
         VALUES (p_taxreturntypename, NULL)
@@ -5354,11 +5073,11 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturntypeincometypeid IS NULL THEN
         INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid, addedbyuid)
-        VALUES (p_incometypeid, p_isactive, p_taxreturntypeid, NULL)
+        VALUES (p_incometypeid, COALESCE(p_isactive, false), p_taxreturntypeid, NULL)
         RETURNING taxreturntypeincometype.taxreturntypeincometypeid INTO p_taxreturntypeincometypeid;
     ELSE
         UPDATE taxreturntypeincometype SET incometypeid = p_incometypeid,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             taxreturntypeid = p_taxreturntypeid,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
@@ -5381,10 +5100,10 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturntypetaxperiodid IS NULL THEN
         INSERT INTO taxreturntypetaxperiod (isactive, taxperiodid, taxreturntypeid, addedbyuid)
-        VALUES (p_isactive, p_taxperiodid, p_taxreturntypeid, NULL)
+        VALUES (COALESCE(p_isactive, false), p_taxperiodid, p_taxreturntypeid, NULL)
         RETURNING taxreturntypetaxperiod.taxreturntypetaxperiodid INTO p_taxreturntypetaxperiodid;
     ELSE
-        UPDATE taxreturntypetaxperiod SET isactive = p_isactive,
+        UPDATE taxreturntypetaxperiod SET isactive = COALESCE(p_isactive, false),
             taxperiodid = p_taxperiodid,
             taxreturntypeid = p_taxreturntypeid,
             updatedbyuid = NULL,

@@ -334,9 +334,10 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxadvancechildtaxcreditfullname,
            t.taxadvancechildtaxcreditid::int AS taxadvancechildtaxcreditid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen
     FROM taxadvancechildtaxcredit t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxadvancechildtaxcreditid IS NULL OR t.taxadvancechildtaxcreditid = p_taxadvancechildtaxcreditid)
     ORDER BY t.taxadvancechildtaxcreditid
 $$;
@@ -382,17 +383,18 @@ LANGUAGE sql STABLE AS $$
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           false AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS alimonyfullname,
            NULL::int AS versionno,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdalimonyamt,
            NULL::numeric AS prioryearalimonyamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::varchar AS exchangeratetext
     FROM taxalimony t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxalimonyid IS NULL OR t.taxalimonyid = p_taxalimonyid)
     ORDER BY t.taxalimonyid
 $$;
@@ -403,15 +405,15 @@ CREATE FUNCTION usp_gettaxalimony_codegen(
 RETURNS TABLE (agreementdateustext varchar, ispaid boolean, isreceived boolean, pageno varchar, socialsecurityno varchar, taxreturnid int, usdalimonyamt numeric, cchtsjtypename varchar, isactive boolean, isnotactive boolean)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS agreementdateustext,
-           COALESCE(NULL, false) AS ispaid,
-           COALESCE(NULL, false) AS isreceived,
+           false AS ispaid,
+           false AS isreceived,
            NULL::varchar AS pageno,
            t.socialsecurityno::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
            NULL::numeric AS usdalimonyamt,
            NULL::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive
+           false AS isnotactive
     FROM taxalimony t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -511,15 +513,16 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxcapitalgainfullname,
            t.countryid::int AS countryid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
            NULL::numeric AS usdpurchaseprice,
            NULL::numeric AS usdsaleprice,
            NULL::varchar AS compositepurchaseexchangeratedatetext,
            NULL::varchar AS compositesaleexchangeratedatetext
     FROM taxcapitalgain t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxcapitalgainid IS NULL OR t.taxcapitalgainid = p_taxcapitalgainid)
     ORDER BY t.taxcapitalgainid
 $$;
@@ -612,21 +615,21 @@ LANGUAGE sql STABLE AS $$
            t.propertyimprovementynanswerid::int AS propertyimprovementynanswerid,
            t.noofrentaldays::int AS noofrentaldays,
            t.saleexpensetext::varchar AS saleexpensetext,
-           COALESCE(NULL, false) AS hassaleexpenseamt,
+           false AS hassaleexpenseamt,
            t.saleexpenseamt::numeric AS saleexpenseamt,
            t.settlementamt::numeric AS settlementamt,
            t.settlementcurrencyid::int AS settlementcurrencyid,
            t.settlementdate::date AS settlementdate,
            t.settlementynanswerid::int AS settlementynanswerid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
-           COALESCE(NULL, false) AS settlement_isyes,
+           COALESCE(t.settlementynanswerid = 1, false) AS settlement_isyes,
            t.mortgageoriginationdate::date AS mortgageoriginationdate,
            COALESCE(t.isus, false) AS isus,
            NULL::numeric AS usdpurchaseprice,
@@ -641,6 +644,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS compositesettlementexchangeratedatetext,
            NULL::numeric AS usdsaleexpenseamt
     FROM taxcapitalgainproperty t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
     ORDER BY t.taxcapitalgainpropertyid
 $$;
@@ -651,15 +655,15 @@ CREATE FUNCTION usp_gettaxcapitalgainproperty_codegen(
 RETURNS TABLE (cchtsjtypename varchar, isspouse boolean, saleexpenseamt numeric, taxreturnid int, totalusdimprovementamt numeric, usdpurchaseprice numeric, usdsaleprice numeric, homeexclusion_isyes boolean, pageno varchar, primaryresidence_isno boolean, purchasedateustext varchar, saledateustext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS cchtsjtypename,
-           COALESCE(NULL, false) AS isspouse,
+           false AS isspouse,
            t.saleexpenseamt::numeric AS saleexpenseamt,
            t.taxreturnid::int AS taxreturnid,
            NULL::numeric AS totalusdimprovementamt,
            NULL::numeric AS usdpurchaseprice,
            NULL::numeric AS usdsaleprice,
-           COALESCE(NULL, false) AS homeexclusion_isyes,
+           COALESCE(t.homeexclusionynanswerid = 1, false) AS homeexclusion_isyes,
            NULL::varchar AS pageno,
-           COALESCE(NULL, false) AS primaryresidence_isno,
+           COALESCE(t.primaryresidenceynanswerid = 2, false) AS primaryresidence_isno,
            NULL::varchar AS purchasedateustext,
            NULL::varchar AS saledateustext
     FROM taxcapitalgainproperty t
@@ -707,7 +711,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS compositesettlementexchangeratedatetext,
            NULL::numeric AS usdsaleexpenseamt,
            NULL::varchar AS cchtsjtypename,
-           COALESCE(NULL, false) AS isspouse,
+           false AS isspouse,
            NULL::numeric AS totalusdimprovementamt
     FROM taxcapitalgainproperty t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
@@ -728,8 +732,8 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxcapitalgainpropertyfullname,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS haspropertyimprovement,
-           COALESCE(NULL, false) AS hasrented,
+           false AS haspropertyimprovement,
+           false AS hasrented,
            NULL::varchar AS propertyshortaddress
     FROM taxcapitalgainproperty t
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
@@ -860,8 +864,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS charityfulladdress,
            NULL::varchar AS contributionfullname,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
            t.fairmarketvalue::numeric AS fairmarketvalue
     FROM taxcharitycontribution t
     WHERE (p_taxcharitycontributionid IS NULL OR t.taxcharitycontributionid = p_taxcharitycontributionid)
@@ -873,7 +877,7 @@ CREATE FUNCTION usp_gettaxcharitycontribution_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (charity_isus boolean, charitycchtaxcountrycode varchar, charitycounty varchar, charityname varchar, charitypostcode varchar, charitystreetaddress varchar, charitytown varchar, charityusstatecode varchar, costamt numeric, donationdateustext varchar, fairmarketvalue numeric, isfairmarketvalue5000orless boolean, isfairmarketvaluegreatthan5000 boolean, notes varchar, propertyacquireddateustext varchar, taxreturnid int, pageno varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT COALESCE(NULL, false) AS charity_isus,
+    SELECT false AS charity_isus,
            NULL::varchar AS charitycchtaxcountrycode,
            NULL::varchar AS charitycounty,
            t.charityname::varchar AS charityname,
@@ -884,8 +888,8 @@ LANGUAGE sql STABLE AS $$
            t.costamt::numeric AS costamt,
            NULL::varchar AS donationdateustext,
            t.fairmarketvalue::numeric AS fairmarketvalue,
-           COALESCE(NULL, false) AS isfairmarketvalue5000orless,
-           COALESCE(NULL, false) AS isfairmarketvaluegreatthan5000,
+           false AS isfairmarketvalue5000orless,
+           false AS isfairmarketvaluegreatthan5000,
            t.notes::varchar AS notes,
            NULL::varchar AS propertyacquireddateustext,
            t.taxreturnid::int AS taxreturnid,
@@ -943,10 +947,10 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxcompanyfullname,
            t.completebeforeapril15ynanswerid::int AS completebeforeapril15ynanswerid,
            COALESCE(j1.hastaxcompanysocialsecurityagreement, false) AS hastaxcompanysocialsecurityagreement,
-           COALESCE(NULL, false) AS completebeforeapril15_isno,
-           COALESCE(NULL, false) AS continuetofile_isno,
-           COALESCE(NULL, false) AS form5471filedtype_isyes,
-           COALESCE(NULL, false) AS ownership100percent_isyes,
+           COALESCE(t.completebeforeapril15ynanswerid = 2, false) AS completebeforeapril15_isno,
+           COALESCE(t.continuetofileynanswerid = 2, false) AS continuetofile_isno,
+           COALESCE(t.form5471filedtypeid = 1, false) AS form5471filedtype_isyes,
+           COALESCE(t.ownership100percentynanswerid = 1, false) AS ownership100percent_isyes,
            t.companyquestionnaireynanswerid::int AS companyquestionnaireynanswerid
     FROM taxcompany t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
@@ -1019,15 +1023,16 @@ LANGUAGE sql STABLE AS $$
            t.householddays::int AS householddays,
            t.householdynanswerid::int AS householdynanswerid,
            t.middlename::varchar AS middlename,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
-           COALESCE(NULL, false) AS hasprevyeardata,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasprevyeardata,
+           false AS hasproformadata,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
            COALESCE(t.isplaceholdersocialsecurityno, false) AS isplaceholdersocialsecurityno
     FROM taxdependent t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdependentid IS NULL OR t.taxdependentid = p_taxdependentid)
     ORDER BY t.taxdependentid
 $$;
@@ -1045,7 +1050,7 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            NULL::varchar AS middleinitial,
            COALESCE(j1.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive
+           false AS isnotactive
     FROM taxdependent t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1113,13 +1118,14 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS taxdependentexpensefullname,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdexpenseamt,
            t.taxdependentproviderid::int AS taxdependentproviderid,
            NULL::varchar AS exchangeratetext
     FROM taxdependentexpense t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdependentexpenseid IS NULL OR t.taxdependentexpenseid = p_taxdependentexpenseid)
     ORDER BY t.taxdependentexpenseid
 $$;
@@ -1177,9 +1183,9 @@ CREATE FUNCTION usp_gettaxdependentprovider(
 RETURNS TABLE (clientid int, hasaddressid boolean, hasnoaddressid boolean, hasproformadata boolean, provideraddressid int, providerfulladdress varchar, providername varchar, providerref varchar, providertypeid int, taxdependentproviderfullname varchar, taxdependentproviderid int, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, tsjtypeid int, defaultcurrencyid int, inclspouse_isno boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
+           false AS hasproformadata,
            t.provideraddressid::int AS provideraddressid,
            NULL::varchar AS providerfulladdress,
            t.providername::varchar AS providername,
@@ -1188,12 +1194,13 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxdependentproviderfullname,
            t.taxdependentproviderid::int AS taxdependentproviderid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.tsjtypeid::int AS tsjtypeid,
            t.defaultcurrencyid::int AS defaultcurrencyid,
-           COALESCE(NULL, false) AS inclspouse_isno
+           false AS inclspouse_isno
     FROM taxdependentprovider t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdependentproviderid IS NULL OR t.taxdependentproviderid = p_taxdependentproviderid)
     ORDER BY t.taxdependentproviderid
 $$;
@@ -1205,8 +1212,8 @@ RETURNS TABLE (cchtaxcountrycode varchar, isnotus boolean, isuscorporation boole
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS cchtaxcountrycode,
            COALESCE(j1.isnotus, false) AS isnotus,
-           COALESCE(NULL, false) AS isuscorporation,
-           COALESCE(NULL, false) AS isusindividual,
+           false AS isuscorporation,
+           false AS isusindividual,
            NULL::varchar AS pageno,
            NULL::varchar AS postcode,
            t.providername::varchar AS providername,
@@ -1217,10 +1224,10 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS town,
            NULL::varchar AS usstatecode,
            COALESCE(j2.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
+           false AS isnotactive,
            t.tsjtypeid::int AS tsjtypeid,
            t.taxdependentproviderid::int AS taxdependentproviderid,
-           COALESCE(NULL, false) AS isus
+           false AS isus
     FROM taxdependentprovider t
     LEFT JOIN providertype j1 ON j1.providertypeid = t.providertypeid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -1285,23 +1292,24 @@ LANGUAGE sql STABLE AS $$
            t.countryid::int AS countryid,
            t.currencyid::int AS currencyid,
            t.dividendamt::numeric AS dividendamt,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            t.payername::varchar AS payername,
            t.taxamt::numeric AS taxamt,
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxdividendfullname,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usddividendamt,
            NULL::numeric AS usdtaxamt,
            NULL::numeric AS prioryeardividendamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::varchar AS exchangeratetext
     FROM taxdividend t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdividendid IS NULL OR t.taxdividendid = p_taxdividendid)
     ORDER BY t.taxdividendid
 $$;
@@ -1415,21 +1423,22 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS employerfulladdress,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
            NULL::numeric AS usdincomeamt,
            NULL::numeric AS usdtaxamt,
            NULL::int AS workingdays,
            t.defaultcurrencyid::int AS defaultcurrencyid,
            t.employertypeid::int AS employertypeid,
            t.otheremployertypename::varchar AS otheremployertypename,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS hasnoproformadata
+           false AS hasproformadata,
+           false AS hasnoproformadata
     FROM taxemployer t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxemployerid IS NULL OR t.taxemployerid = p_taxemployerid)
     ORDER BY t.taxemployerid
 $$;
@@ -1448,8 +1457,8 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS cchtaxcountrycode,
            NULL::varchar AS postcode,
            NULL::varchar AS usstatecode,
-           COALESCE(NULL, false) AS isus,
-           COALESCE(NULL, false) AS hasworkingdays,
+           false AS isus,
+           false AS hasworkingdays,
            NULL::numeric AS totalbonus_usdincomeamt,
            NULL::numeric AS totalemployerhousingvalue_usdincomeamt,
            NULL::numeric AS totalendofservicebenefit_usdincomeamt,
@@ -1457,15 +1466,15 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS totalhomeleaveflight_usdincomeamt,
            NULL::numeric AS totalhousingallowance_usdincomeamt,
            NULL::numeric AS totalmisc_usdincomeamt,
-           COALESCE(NULL, false) AS hasotherallowancesandreimbursements,
-           COALESCE(NULL, false) AS hasendofservicebenefit,
+           false AS hasotherallowancesandreimbursements,
+           false AS hasendofservicebenefit,
            NULL::varchar AS cchtsjtypename,
            NULL::numeric AS totaltravelallowance_usdincomeamt,
-           COALESCE(NULL, false) AS hasendofservicebenefitorstockoption,
-           COALESCE(NULL, false) AS hasstockoption,
+           false AS hasendofservicebenefitorstockoption,
+           false AS hasstockoption,
            NULL::numeric AS totalstockoption_usdincomeamt,
            COALESCE(j1.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
+           false AS isnotactive,
            t.taxemployerid::int AS taxemployerid
     FROM taxemployer t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
@@ -1534,8 +1543,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isother, false) AS isother,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.otherincometypename::varchar AS otherincometypename,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j2.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdincomeamt,
            NULL::numeric AS usdtaxamt,
@@ -1543,6 +1552,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS exchangeratetext
     FROM taxemployment t
     LEFT JOIN taxperiod j1 ON j1.taxperiodid = t.taxperiodid
+    LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
     WHERE (p_taxemploymentid IS NULL OR t.taxemploymentid = p_taxemploymentid)
     ORDER BY t.taxemploymentid
 $$;
@@ -1624,8 +1634,8 @@ LANGUAGE sql STABLE AS $$
            t.taxemployerid::int AS taxemployerid,
            t.taxemploymentstockoptionid::int AS taxemploymentstockoptionid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxemploymentstockoptionfullname,
            COALESCE(t.isother, false) AS isother,
            t.noofshares::numeric AS noofshares,
@@ -1636,6 +1646,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS compositeexerciseexchangeratedatetext,
            NULL::varchar AS compositegrantexchangeratedatetext
     FROM taxemploymentstockoption t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxemploymentstockoptionid IS NULL OR t.taxemploymentstockoptionid = p_taxemploymentstockoptionid)
     ORDER BY t.taxemploymentstockoptionid
 $$;
@@ -1732,18 +1743,19 @@ LANGUAGE sql STABLE AS $$
            j1.expensetypename::varchar AS expensetypename,
            t.expensecategoryid::int AS expensecategoryid,
            t.otherexpensetext::varchar AS otherexpensetext,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j2.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(t.isother, false) AS isother,
-           j2.currencycode::varchar AS currencycode,
+           j3.currencycode::varchar AS currencycode,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdexpenseamt,
            NULL::numeric AS prioryearexpenseamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
-    LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
+    LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
+    LEFT JOIN currency j3 ON j3.currencyid = t.currencyid
     WHERE (p_taxexpenseid IS NULL OR t.taxexpenseid = p_taxexpenseid)
     ORDER BY t.taxexpenseid
 $$;
@@ -1901,15 +1913,15 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            NULL::varchar AS fbarfullname,
            t.otheraccountmedicalynanswerid::int AS otheraccountmedicalynanswerid,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
            NULL::numeric AS usdhighestpeakbalance,
            NULL::numeric AS usdyearendbalance,
            t.tsjtypeid::int AS tsjtypeid,
            t.signatureauthorityfirstname::varchar AS signatureauthorityfirstname,
            t.signatureauthorityreftypeid::int AS signatureauthorityreftypeid,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS hasproformadata,
+           false AS inclspouse_isno,
            NULL::numeric AS treasuryexchangerate,
            NULL::varchar AS treasuryexchangeratetext
     FROM taxfbar t
@@ -1931,10 +1943,10 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS cchaccountownershiptypename,
            NULL::varchar AS cchsignatureauthorityreftypename,
            NULL::varchar AS cchtsjtypename,
-           COALESCE(NULL, false) AS closedthisyear_isyes,
+           COALESCE(t.closedthisyearynanswerid = 1, false) AS closedthisyear_isyes,
            NULL::varchar AS compositenametext,
            NULL::varchar AS compositerelationshiptext,
-           COALESCE(NULL, false) AS openedthisyear_isyes,
+           COALESCE(t.openedthisyearynanswerid = 1, false) AS openedthisyear_isyes,
            t.signatureauthorityfirstname::varchar AS signatureauthorityfirstname,
            t.signatureauthorityref::varchar AS signatureauthorityref,
            t.taxreturnid::int AS taxreturnid,
@@ -2021,14 +2033,15 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS usdgiftamt,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS taxrelationshipid_isother,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.taxrelationshipid = 16, false) AS taxrelationshipid_isother,
            t.giftcorptypeid::int AS giftcorptypeid,
            NULL::varchar AS compositeexchangeratedatetext
     FROM taxgift t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxgiftid IS NULL OR t.taxgiftid = p_taxgiftid)
     ORDER BY t.taxgiftid
 $$;
@@ -2040,8 +2053,8 @@ RETURNS TABLE (giftdesc varchar, gifttofromtext varchar, isfromcorp boolean, isf
 LANGUAGE sql STABLE AS $$
     SELECT t.giftdesc::varchar AS giftdesc,
            t.gifttofromtext::varchar AS gifttofromtext,
-           COALESCE(NULL, false) AS isfromcorp,
-           COALESCE(NULL, false) AS isfromperson,
+           false AS isfromcorp,
+           false AS isfromperson,
            t.taxreturnid::int AS taxreturnid,
            NULL::numeric AS usdgiftamt,
            t.tsjtypeid::int AS tsjtypeid,
@@ -2173,11 +2186,11 @@ LANGUAGE sql STABLE AS $$
            t.entityid::int AS entityid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS hasreceivedgiftfromcorp,
-           COALESCE(NULL, false) AS hasreceivedgiftfromcorpabovethresholdtext,
-           COALESCE(NULL, false) AS hasreceivedgiftfromperson,
-           COALESCE(NULL, false) AS hasreceivedgiftfrompersonabovethresholdtext,
-           COALESCE(NULL, false) AS hasreceivedgiftsgreaterthan100000usdtext
+           false AS hasreceivedgiftfromcorp,
+           false AS hasreceivedgiftfromcorpabovethresholdtext,
+           false AS hasreceivedgiftfromperson,
+           false AS hasreceivedgiftfrompersonabovethresholdtext,
+           false AS hasreceivedgiftsgreaterthan100000usdtext
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxgiftid
@@ -2191,16 +2204,17 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.countryid::int AS countryid,
            t.enddate::date AS enddate,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            t.startdate::date AS startdate,
            NULL::varchar AS taxhomehistoryfullname,
            t.taxhomehistoryid::int AS taxhomehistoryid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno
+           false AS inclspouse_isno
     FROM taxhomehistory t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxhomehistoryid IS NULL OR t.taxhomehistoryid = p_taxhomehistoryid)
     ORDER BY t.taxhomehistoryid
 $$;
@@ -2212,8 +2226,8 @@ RETURNS TABLE (cchtaxcountrycode varchar, taxreturnid int, isspouse boolean, ist
 LANGUAGE sql STABLE AS $$
     SELECT j1.cchtaxcountrycode::varchar AS cchtaxcountrycode,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS isspouse,
-           COALESCE(NULL, false) AS istaxpayer,
+           false AS isspouse,
+           false AS istaxpayer,
            NULL::varchar AS enddateustext,
            NULL::varchar AS startdateustext
     FROM taxhomehistory t
@@ -2271,13 +2285,14 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            t.tsjtypeid::int AS tsjtypeid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           false AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
-           COALESCE(NULL, false) AS hasproformadata
+           false AS hasproformadata
     FROM taxhousehold t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxhouseholdid IS NULL OR t.taxhouseholdid = p_taxhouseholdid)
     ORDER BY t.taxhouseholdid
 $$;
@@ -2291,10 +2306,10 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS cchtaxrelationshipname,
-           COALESCE(NULL, false) AS ishouseholdfullyear,
+           false AS ishouseholdfullyear,
            NULL::varchar AS enddateustext,
-           COALESCE(NULL, false) AS isallspouse,
-           COALESCE(NULL, false) AS isalltaxpayer,
+           false AS isallspouse,
+           false AS isalltaxpayer,
            NULL::varchar AS startdateustext
     FROM taxhousehold t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2346,25 +2361,26 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            t.countryid::int AS countryid,
            t.currencyid::int AS currencyid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            t.interestamt::numeric AS interestamt,
            t.taxamt::numeric AS taxamt,
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxinterestfullname,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdinterestamt,
            NULL::numeric AS usdtaxamt,
            t.form1099ynanswerid::int AS form1099ynanswerid,
            NULL::numeric AS prioryearinterestamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS form1099ynanswerid_isnotyes,
+           false AS hasproformadata,
+           COALESCE(t.form1099ynanswerid IS DISTINCT FROM 1, false) AS form1099ynanswerid_isnotyes,
            NULL::varchar AS exchangeratetext
     FROM taxinterest t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxinterestid IS NULL OR t.taxinterestid = p_taxinterestid)
     ORDER BY t.taxinterestid
 $$;
@@ -2482,9 +2498,9 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
            NULL::varchar AS contributionfullname,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            NULL::numeric AS prioryearcontributionamt,
-           COALESCE(NULL, false) AS hasproformadata
+           false AS hasproformadata
     FROM taxiracontribution t
     WHERE (p_taxiracontributionid IS NULL OR t.taxiracontributionid = p_taxiracontributionid)
     ORDER BY t.taxiracontributionid
@@ -2497,7 +2513,7 @@ RETURNS TABLE (cchtsjtypename varchar, isactive boolean, isnotactive boolean, pa
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
+           false AS isnotactive,
            NULL::varchar AS pageno,
            t.taxreturnid::int AS taxreturnid,
            NULL::numeric AS rothcontributionamt,
@@ -2562,14 +2578,15 @@ LANGUAGE sql STABLE AS $$
            t.paymentbasistypeid::int AS paymentbasistypeid,
            t.taxpaymenttypeid::int AS taxpaymenttypeid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
-           COALESCE(NULL, false) AS taxpaymenttypeid_ispayment,
+           COALESCE(t.taxpaymenttypeid = 1, false) AS taxpaymenttypeid_ispayment,
            NULL::varchar AS exchangeratetext
     FROM taxpayment t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpaymentid IS NULL OR t.taxpaymentid = p_taxpaymentid)
     ORDER BY t.taxpaymentid
 $$;
@@ -2656,11 +2673,11 @@ CREATE FUNCTION usp_gettaxpayment_usestimatecodegen(
 RETURNS TABLE (cchtsjtypename varchar, isirs boolean, isjoint boolean, isspouse boolean, istaxpayer boolean, isusstate boolean, pageno varchar, taxdate1ustext varchar, taxdate2ustext varchar, taxdate3ustext varchar, taxdate4ustext varchar, taxreturnid int, usdtaxamt1 varchar, usdtaxamt2 varchar, usdtaxamt3 varchar, usdtaxamt4 varchar, usstatecode varchar)
 LANGUAGE sql STABLE AS $$
     SELECT NULL::varchar AS cchtsjtypename,
-           COALESCE(NULL, false) AS isirs,
-           COALESCE(NULL, false) AS isjoint,
-           COALESCE(NULL, false) AS isspouse,
-           COALESCE(NULL, false) AS istaxpayer,
-           COALESCE(NULL, false) AS isusstate,
+           false AS isirs,
+           false AS isjoint,
+           false AS isspouse,
+           false AS istaxpayer,
+           false AS isusstate,
            NULL::varchar AS pageno,
            NULL::varchar AS taxdate1ustext,
            NULL::varchar AS taxdate2ustext,
@@ -2683,9 +2700,9 @@ CREATE FUNCTION usp_gettaxpayment_usextensioncodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (isirs boolean, isspouse boolean, isusstate boolean, taxreturnid int, usstatecode varchar, taxdateustext varchar, usdtaxamt numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT COALESCE(NULL, false) AS isirs,
-           COALESCE(NULL, false) AS isspouse,
-           COALESCE(NULL, false) AS isusstate,
+    SELECT false AS isirs,
+           false AS isspouse,
+           false AS isusstate,
            t.taxreturnid::int AS taxreturnid,
            j1.usstatecode::varchar AS usstatecode,
            NULL::varchar AS taxdateustext,
@@ -2812,19 +2829,20 @@ LANGUAGE sql STABLE AS $$
            t.tsjtypeid::int AS tsjtypeid,
            t.unreversediinclusionynanswerid::int AS unreversediinclusionynanswerid,
            NULL::varchar AS fulladdress,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxpficfullname,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
            t.clientid::int AS clientid,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
            t.pastdistributionyear1amt::numeric AS pastdistributionyear1amt,
            t.pastdistributionyear2amt::numeric AS pastdistributionyear2amt,
            t.pastdistributionyear3amt::numeric AS pastdistributionyear3amt,
-           COALESCE(NULL, false) AS inclspouse_isno
+           false AS inclspouse_isno
     FROM taxpfic t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
     ORDER BY t.taxpficid
 $$;
@@ -2861,14 +2879,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxpficid::int AS taxpficid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            NULL::varchar AS taxpficfullname,
-           COALESCE(NULL, false) AS marktomarket_isnotno,
-           COALESCE(NULL, false) AS marktomarket_isno,
-           COALESCE(NULL, false) AS saleincapitalgain_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(t.marktomarketynanswerid IS DISTINCT FROM 2, false) AS marktomarket_isnotno,
+           COALESCE(t.marktomarketynanswerid = 2, false) AS marktomarket_isno,
+           COALESCE(t.saleincapitalgainynanswerid = 2, false) AS saleincapitalgain_isno,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::int AS trafficlightid
     FROM taxpfic t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
       AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxpficid
@@ -2888,13 +2907,14 @@ LANGUAGE sql STABLE AS $$
            t.taxpficid::int AS taxpficid,
            t.taxpficsaleid::int AS taxpficsaleid,
            t.taxreturnid::int AS taxreturnid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxpficsalefullname,
-           COALESCE(NULL, false) AS marktomarket_isnotno,
-           COALESCE(NULL, false) AS marktomarket_isno,
+           false AS marktomarket_isnotno,
+           false AS marktomarket_isno,
            NULL::varchar AS taxpficfullname
     FROM taxpficsale t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficsaleid IS NULL OR t.taxpficsaleid = p_taxpficsaleid)
     ORDER BY t.taxpficsaleid
 $$;
@@ -2961,19 +2981,19 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS propertyfulladdress,
            t.clientid::int AS clientid,
            t.everrentedynanswerid::int AS everrentedynanswerid,
-           COALESCE(NULL, false) AS countryid_isuk,
+           false AS countryid_isuk,
            t.propertyimprovementynanswerid::int AS propertyimprovementynanswerid,
            t.tsjtypeid::int AS tsjtypeid,
            t.propertyexpensedocynanswerid::int AS propertyexpensedocynanswerid,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS hasbeenrented,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           false AS hasbeenrented,
+           false AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.propertyexpenseynanswerid::int AS propertyexpenseynanswerid,
            COALESCE(t.isversion1, false) AS isversion1,
-           COALESCE(NULL, false) AS hasnopropertyaddressid,
-           COALESCE(NULL, false) AS haspropertyaddressid,
+           false AS hasnopropertyaddressid,
+           false AS haspropertyaddressid,
            NULL::numeric AS usdcurrentvalue,
            NULL::numeric AS usdlandvalue,
            NULL::numeric AS usdotherincomeamt,
@@ -2981,14 +3001,15 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS usdrentamt,
            NULL::numeric AS prioryearotherincomeamtusd,
            NULL::numeric AS prioryearrentamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS hasbeenrentedandnoproformadata,
+           false AS hasproformadata,
+           false AS hasbeenrentedandnoproformadata,
            NULL::numeric AS exchangerate,
            t.purchasedate::date AS purchasedate,
            NULL::varchar AS compositeconverttorentexchangeratedatetext,
            NULL::varchar AS compositepurchaseexchangeratedatetext,
            NULL::varchar AS exchangeratetext
     FROM taxproperty t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
     ORDER BY t.taxpropertyid
 $$;
@@ -3004,9 +3025,9 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS cleaningandmaintenanceusdexpenseamt,
            NULL::varchar AS converttorentdateustext,
            NULL::varchar AS county,
-           COALESCE(NULL, false) AS haslandvalue,
-           COALESCE(NULL, false) AS hasotherincome,
-           COALESCE(NULL, false) AS hastaxpropertyexpenseother,
+           false AS haslandvalue,
+           false AS hasotherincome,
+           false AS hastaxpropertyexpenseother,
            NULL::numeric AS insuranceusdexpenseamt,
            NULL::numeric AS legalandprofessionalfeesusdexpenseamt,
            NULL::numeric AS managementfeesusdexpenseamt,
@@ -3023,7 +3044,7 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS utilitiesusdexpenseamt,
            t.entityid::int AS entityid,
            NULL::varchar AS cchtaxcountrycode,
-           COALESCE(NULL, false) AS isus,
+           false AS isus,
            NULL::varchar AS streetaddress,
            NULL::varchar AS usstatecode,
            NULL::numeric AS liferate,
@@ -3031,7 +3052,7 @@ LANGUAGE sql STABLE AS $$
            t.ownershippercent::numeric AS ownershippercent,
            j1.currencycode::varchar AS currencycode,
            NULL::varchar AS entityid_8858,
-           COALESCE(NULL, false) AS isnonus,
+           false AS isnonus,
            NULL::numeric AS functionalcurrencyincomeamt,
            NULL::numeric AS functionalcurrencynetincomeamt,
            NULL::numeric AS totalfunctionalcurrencyexpenseamt,
@@ -3041,9 +3062,9 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS otherinterestusdexpenseamt,
            NULL::numeric AS usmortgageinterestusdexpenseamt,
            COALESCE(j2.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS haspropertyimprovementornoproformadata,
+           false AS isnotactive,
+           false AS hasproformadata,
+           false AS haspropertyimprovementornoproformadata,
            NULL::varchar AS cchtsjtypename,
            NULL::numeric AS commissionsusdexpenseamt,
            NULL::numeric AS repairsusdexpenseamt,
@@ -3102,8 +3123,8 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS haspropertyexpense,
-           COALESCE(NULL, false) AS haspropertyimprovement,
+           false AS haspropertyexpense,
+           false AS haspropertyimprovement,
            NULL::int AS trafficlightid,
            NULL::varchar AS taxpropertyfullname,
            t.currencyid::int AS currencyid
@@ -3127,18 +3148,19 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS propertyexpensefullname,
            t.currencyid::int AS currencyid,
            t.otherexpensetext::varchar AS otherexpensetext,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           j1.expensetypename::varchar AS expensetypename,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           j2.expensetypename::varchar AS expensetypename,
            NULL::varchar AS propertyshortaddress,
            COALESCE(t.isother, false) AS isother,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdexpenseamt,
            NULL::numeric AS prioryearexpenseamtusd,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::varchar AS exchangeratetext
     FROM taxpropertyexpense t
-    LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
+    LEFT JOIN expensetype j2 ON j2.expensetypeid = t.expensetypeid
     WHERE (p_taxpropertyexpenseid IS NULL OR t.taxpropertyexpenseid = p_taxpropertyexpenseid)
     ORDER BY t.taxpropertyexpenseid
 $$;
@@ -3217,7 +3239,7 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyimprovementid::int AS taxpropertyimprovementid,
            NULL::numeric AS usdimprovementamt,
            t.clientid::int AS clientid,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::varchar AS propertyimprovementfullname,
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS propertyshortaddress,
@@ -3237,7 +3259,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::numeric AS usdimprovementamt,
            NULL::varchar AS compositecchimprovementtypename,
-           COALESCE(NULL, false) AS isapplianceorfurnitures
+           false AS isapplianceorfurnitures
     FROM taxpropertyimprovement t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxpropertyimprovementid
@@ -3310,13 +3332,13 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS exchangerate,
            j1.currencycode::varchar AS currencycode,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS localtax_isyes,
-           COALESCE(NULL, false) AS usedhome_isyes,
+           COALESCE(t.localtaxynanswerid = 1, false) AS localtax_isyes,
+           COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            t.expenseynanswerid::int AS expenseynanswerid,
-           COALESCE(NULL, false) AS hasaddressid,
-           COALESCE(NULL, false) AS hasnoaddressid,
+           false AS hasaddressid,
+           false AS hasnoaddressid,
            NULL::varchar AS taxselfemploymentfullname,
            NULL::numeric AS usdincome,
            NULL::numeric AS usdlocaltax,
@@ -3326,8 +3348,8 @@ LANGUAGE sql STABLE AS $$
            t.businessactivityareaid::int AS businessactivityareaid,
            COALESCE(t.isversion3orless, false) AS isversion3orless,
            COALESCE(t.isversion4orgreater, false) AS isversion4orgreater,
-           COALESCE(NULL, false) AS hasnoproformadata,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasnoproformadata,
+           false AS hasproformadata,
            NULL::varchar AS businessactivitycode,
            NULL::varchar AS exchangeratetext
     FROM taxselfemployment t
@@ -3354,11 +3376,11 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS depletion_usdamt,
            NULL::numeric AS employeebenefitprograms_usdamt,
            t.entityid::int AS entityid,
-           COALESCE(NULL, false) AS hasotherexpense,
+           false AS hasotherexpense,
            t.income::numeric AS income,
            NULL::numeric AS insurance_usdamt,
-           COALESCE(NULL, false) AS isaddressus,
-           COALESCE(NULL, false) AS isnotselfemploymentus,
+           false AS isaddressus,
+           false AS isnotselfemploymentus,
            NULL::numeric AS legalandprofessionalfees_usdamt,
            NULL::numeric AS mealsandentertainment_usdamt,
            NULL::numeric AS pensionandprofitsharing_usdamt,
@@ -3384,20 +3406,20 @@ LANGUAGE sql STABLE AS $$
            NULL::numeric AS otherinterest_usdamt,
            NULL::varchar AS cchtsjtypename,
            COALESCE(j3.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
+           false AS isnotactive,
            t.businesssqft::int AS businesssqft,
            t.homesqft::int AS homesqft,
-           COALESCE(NULL, false) AS isstartedthisyeartext,
-           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_matchanddelete,
-           COALESCE(NULL, false) AS hastaxselfemploymentvehicle_matchandupdate,
+           false AS isstartedthisyeartext,
+           false AS hastaxselfemploymentvehicle_matchanddelete,
+           false AS hastaxselfemploymentvehicle_matchandupdate,
            NULL::varchar AS businesstext_8858,
            t.compositeentityid::int AS compositeentityid,
            NULL::numeric AS office_usdamt,
            NULL::varchar AS businessactivitycode,
            t.localtax::numeric AS localtax,
            NULL::varchar AS businesstext_schc,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS usedhome_isyes,
+           false AS hasproformadata,
+           COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
            NULL::numeric AS exchangerate,
            NULL::varchar AS startdateustext,
            NULL::numeric AS compositetotalusdnetincomeamt
@@ -3449,8 +3471,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           COALESCE(NULL, false) AS expense_isyes,
-           COALESCE(NULL, false) AS hasexpense_iscarandtruck,
+           COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
+           false AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
            NULL::varchar AS businessfullname,
            NULL::int AS trafficlightid
@@ -3500,8 +3522,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           COALESCE(NULL, false) AS expense_isyes,
-           COALESCE(NULL, false) AS hasexpense_iscarandtruck,
+           COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
+           false AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
            NULL::varchar AS businessfullname,
            NULL::int AS trafficlightid
@@ -3525,21 +3547,22 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::varchar AS taxselfemploymentexpensefullname,
            t.taxselfemploymentexpenseid::int AS taxselfemploymentexpenseid,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j2.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           j2.expensetypename::varchar AS expensetypename,
-           j3.businessname::varchar AS businessname,
+           j3.expensetypename::varchar AS expensetypename,
+           j4.businessname::varchar AS businessname,
            COALESCE(t.isother, false) AS isother,
            NULL::numeric AS exchangerate,
            NULL::numeric AS usdexpenseamt,
-           COALESCE(NULL, false) AS hasproformadata,
+           false AS hasproformadata,
            NULL::numeric AS prioryearexpenseamtusd,
            NULL::varchar AS exchangeratetext
     FROM taxselfemploymentexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
-    LEFT JOIN expensetype j2 ON j2.expensetypeid = t.expensetypeid
-    LEFT JOIN taxselfemployment j3 ON j3.taxselfemploymentid = t.taxselfemploymentid
+    LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
+    LEFT JOIN expensetype j3 ON j3.expensetypeid = t.expensetypeid
+    LEFT JOIN taxselfemployment j4 ON j4.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxselfemploymentexpenseid IS NULL OR t.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid)
     ORDER BY t.taxselfemploymentexpenseid
 $$;
@@ -3662,8 +3685,8 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
            t.vehiclename::varchar AS vehiclename,
            NULL::varchar AS selfemploymentvehiclefullname,
-           COALESCE(NULL, false) AS hasproformadata,
-           COALESCE(NULL, false) AS hasnoproformadata
+           false AS hasproformadata,
+           false AS hasnoproformadata
     FROM taxselfemploymentvehicle t
     WHERE (p_taxselfemploymentvehicleid IS NULL OR t.taxselfemploymentvehicleid = p_taxselfemploymentvehicleid)
     ORDER BY t.taxselfemploymentvehicleid
@@ -3677,7 +3700,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.businessmileagecount::int AS businessmileagecount,
            t.commutingmileagecount::int AS commutingmileagecount,
            COALESCE(j1.isactive, false) AS isactive,
-           COALESCE(NULL, false) AS isnotactive,
+           false AS isnotactive,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.vehiclename::varchar AS vehiclename,
@@ -3776,11 +3799,12 @@ LANGUAGE sql STABLE AS $$
            t.taxstatefilingid::int AS taxstatefilingid,
            t.usstateid::int AS usstateid,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           false AS inclspouse_isno,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::varchar AS taxstatefilingfullname
     FROM taxstatefiling t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxstatefilingid IS NULL OR t.taxstatefilingid = p_taxstatefilingid)
     ORDER BY t.taxstatefilingid
 $$;
@@ -3892,13 +3916,14 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            NULL::varchar AS taxtripfullname,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
+           false AS inclspouse_isno,
            NULL::int AS versionno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULL::int AS usdays,
-           COALESCE(NULL, false) AS hasproformadata
+           false AS hasproformadata
     FROM taxtrip t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxtripid IS NULL OR t.taxtripid = p_taxtripid)
     ORDER BY t.taxtripid
 $$;
@@ -3913,8 +3938,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.workingdays::int AS workingdays,
            NULL::varchar AS cchtaxcountrycode,
-           COALESCE(NULL, false) AS isspouse,
-           COALESCE(NULL, false) AS istaxpayer
+           false AS isspouse,
+           false AS istaxpayer
     FROM taxtrip t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxtripid
@@ -3952,13 +3977,14 @@ LANGUAGE sql STABLE AS $$
            t.otherbenefittypename::varchar AS otherbenefittypename,
            NULL::varchar AS unemploymentbenefitfullname,
            t.tsjtypeid::int AS tsjtypeid,
-           COALESCE(NULL, false) AS inclspouse_isno,
-           COALESCE(NULL, false) AS taxreturnstatusid_isnotopen,
-           COALESCE(NULL, false) AS taxreturnstatusid_isfinal,
+           false AS inclspouse_isno,
+           COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
+           COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.countryid::int AS countryid,
            t.benefitamt::numeric AS benefitamt,
            t.currencyid::int AS currencyid
     FROM taxunemploymentbenefit t
+    LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxunemploymentbenefitid IS NULL OR t.taxunemploymentbenefitid = p_taxunemploymentbenefitid)
     ORDER BY t.taxunemploymentbenefitid
 $$;
@@ -4099,12 +4125,19 @@ CREATE FUNCTION usp_savetaxauthority(
 RETURNS TABLE (taxauthorityid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    IF COALESCE(trim(p_taxauthorityname), '') = '' THEN
+        RAISE EXCEPTION '* The Tax Authority name is required';
+    END IF;
+    IF EXISTS (SELECT FROM taxauthority x WHERE lower(x.taxauthorityname) = lower(trim(p_taxauthorityname))
+               AND x.taxauthorityid IS DISTINCT FROM p_taxauthorityid) THEN
+        RAISE EXCEPTION '* A Tax Authority named ''%'' already exists', trim(p_taxauthorityname);
+    END IF;
     IF p_taxauthorityid IS NULL THEN
         INSERT INTO taxauthority (isactive, taxauthorityname, addedbyuid)
-        VALUES (p_isactive, p_taxauthorityname, NULL)
+        VALUES (COALESCE(p_isactive, false), p_taxauthorityname, NULL)
         RETURNING taxauthority.taxauthorityid INTO p_taxauthorityid;
     ELSE
-        UPDATE taxauthority SET isactive = p_isactive,
+        UPDATE taxauthority SET isactive = COALESCE(p_isactive, false),
             taxauthorityname = p_taxauthorityname,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
@@ -5607,7 +5640,7 @@ LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxpropertyimprovementid IS NULL THEN
         INSERT INTO taxpropertyimprovement (taxpropertyid, improvementtypeid, otherimprovementtext, currencyid, improvementdate, improvementamt, isactive, addedbyuid)
-        VALUES (p_taxpropertyid, p_improvementtypeid, p_otherimprovementtext, p_currencyid, p_improvementdate, p_improvementamt, p_isactive, p_webuid)
+        VALUES (p_taxpropertyid, p_improvementtypeid, p_otherimprovementtext, p_currencyid, p_improvementdate, p_improvementamt, COALESCE(p_isactive, false), p_webuid)
         RETURNING taxpropertyimprovement.taxpropertyimprovementid INTO p_taxpropertyimprovementid;
     ELSE
         UPDATE taxpropertyimprovement SET taxpropertyid = p_taxpropertyid,
@@ -5616,7 +5649,7 @@ BEGIN
             currencyid = p_currencyid,
             improvementdate = p_improvementdate,
             improvementamt = p_improvementamt,
-            isactive = p_isactive,
+            isactive = COALESCE(p_isactive, false),
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxpropertyimprovement.taxpropertyimprovementid = p_taxpropertyimprovementid;

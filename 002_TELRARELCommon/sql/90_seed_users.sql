@@ -51,3 +51,21 @@ SELECT setval(pg_get_serial_sequence('dbuser', 'dbuserid'), 100);
 
 SELECT FROM usp_permissions_savedbuserpassword(1, 'telrarel1', 1);
 SELECT FROM usp_permissions_savedbuserpassword(2, 'telrarel1', 1);
+
+-- The remote servers of Enums.RemoteServer, all on this machine: mail to the local SMTP server
+-- (port 8025), CCH Axcess to its local stand-in (port 5082), blobs to the Azure Storage emulator
+-- with its documented development account.
+INSERT INTO remoteserver (remoteserverid, remoteservername, remoteservertypeid, servername, port, username, loginpassword) VALUES
+    (1, 'Main Email', 3, '127.0.0.1', 8025, 'telrarel@127.0.0.1', NULL),
+    (4, 'CCH Axcess', 5, 'http://127.0.0.1:5082/', 5082, 'telrarel', 'telrarel'),
+    (6, 'Engagement Letter Email', 3, '127.0.0.1', 8025, 'letters@127.0.0.1', NULL),
+    (7, 'Blob Storage', 2, 'http://127.0.0.1:10000/devstoreaccount1', 10000, 'devstoreaccount1',
+        'Eby8vdM02xNOcqFlqUwJPLlmEtlCDXJ1OUzFT50uSRZ6IFsuFq2UVErCz4I6tq/K1SZFPTOtr/KBHBeksoGMGw=='),
+    (8, 'ETO Email', 3, '127.0.0.1', 8025, 'eto@127.0.0.1', NULL),
+    (9, 'EUST Email', 3, '127.0.0.1', 8025, 'eust@127.0.0.1', NULL);
+SELECT setval(pg_get_serial_sequence('remoteserver', 'remoteserverid'), 100);
+UPDATE config SET cchremoteserverid = 4;
+
+INSERT INTO dbscheduler (schedulerid, schedulername) VALUES (1, 'Main');
+SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);
+INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 614, '02:00');

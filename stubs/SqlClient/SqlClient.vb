@@ -151,13 +151,13 @@ Namespace Microsoft.Data.SqlClient
         ''' <summary>
         ''' Data Source=host[,port] (tcp: prefix and \instance dropped), Initial Catalog (master is
         ''' PostgreSQL's postgres database), User ID, Password, Connect Timeout, Command Timeout,
-        ''' Application Name and the pool sizes carry over; the SQL Server-only keys (Integrated
-        ''' Security, Encrypt, TrustServerCertificate, MultipleActiveResultSets, ...) have no
-        ''' counterpart here.
+        ''' Application Name, the pool sizes, Encrypt (TLS only when asked for, the server being
+        ''' this machine) and TrustServerCertificate carry over; the SQL Server-only keys
+        ''' (Integrated Security, MultipleActiveResultSets, ...) have no counterpart here.
         ''' </summary>
         Friend Shared Function ToNpgsql(connectionString As String, ByRef dataSource As String) As String
             Dim source As New DbConnectionStringBuilder With {.ConnectionString = connectionString}
-            Dim target As New NpgsqlConnectionStringBuilder
+            Dim target As New NpgsqlConnectionStringBuilder With {.SslMode = SslMode.Disable}
             For Each key As String In source.Keys
                 Dim value As String = Convert.ToString(source(key)).Trim
                 Select Case key.Replace(" ", "").ToLowerInvariant
@@ -190,6 +190,10 @@ Namespace Microsoft.Data.SqlClient
                         target.MaxPoolSize = CInt(value)
                     Case "minpoolsize"
                         target.MinPoolSize = CInt(value)
+                    Case "encrypt"
+                        If {"true", "yes", "mandatory", "strict"}.Contains(value.ToLowerInvariant) Then target.SslMode = SslMode.Require
+                    Case "trustservercertificate"
+                        target.TrustServerCertificate = CBool(value)
                 End Select
             Next
             Return target.ConnectionString
@@ -1204,8 +1208,12 @@ Namespace Microsoft.Data.SqlClient
             Return _reader.GetInt64(ordinal)
         End Function
 
+        ''' <summary>
+        ''' PostgreSQL folds unquoted names to lower case; columns come back in upper case, the way
+        ''' the data layer's Fields modules name them.
+        ''' </summary>
         Public Overrides Function GetName(ordinal As Integer) As String
-            Return _reader.GetName(ordinal)
+            Return _reader.GetName(ordinal).ToUpperInvariant
         End Function
 
         Public Overrides Function GetOrdinal(name As String) As Integer

@@ -14,26 +14,32 @@ Public Module GeneralHelpers
     ''' True when both are Nothing, or both have a value and the values are equal. This is the
     ''' cache-key comparison of every silo API.
     ''' </summary>
+    <Extension>
     Public Function ExactMatch(a As Integer?, b As Integer?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    <Extension>
     Public Function ExactMatch(a As Long?, b As Long?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    <Extension>
     Public Function ExactMatch(a As Decimal?, b As Decimal?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    <Extension>
     Public Function ExactMatch(a As Double?, b As Double?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    <Extension>
     Public Function ExactMatch(a As Boolean?, b As Boolean?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    <Extension>
     Public Function ExactMatch(a As Date?, b As Date?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
@@ -41,15 +47,21 @@ Public Module GeneralHelpers
     ''' <summary>
     ''' Strings match case-sensitively, and Nothing does not match "".
     ''' </summary>
+    <Extension>
     Public Function ExactMatch(a As String, b As String) As Boolean
         If (a Is Nothing) <> (b Is Nothing) Then Return False
         Return a Is Nothing OrElse String.Equals(a, b, StringComparison.Ordinal)
     End Function
+    ' Not an extension: on Object it would also bind a bare ExactMatch(a, b) inside a class to Me.
     Public Function ExactMatch(a As Object, b As Object) As Boolean
         If a Is DBNull.Value Then a = Nothing
         If b Is DBNull.Value Then b = Nothing
         If (a Is Nothing) <> (b Is Nothing) Then Return False
         Return a Is Nothing OrElse a.Equals(b) OrElse (IsNumeric(a) AndAlso IsNumeric(b) AndAlso CDec(a) = CDec(b))
+    End Function
+
+    Public Function ExactMatch(Of T)(a As T, b As T) As Boolean
+        Return ExactMatch(CObj(a), CObj(b))
     End Function
 
     ''' <summary>
@@ -134,10 +146,12 @@ Public Module GeneralHelpers
     ''' <summary>
     ''' The distinct non-null values of one column, in first-seen order; empty for a missing table.
     ''' </summary>
+    <Extension>
     Public Function DistinctValues(Of T)(tbl As DataTable, columnName As String) As List(Of T)
         If tbl Is Nothing Then Return New List(Of T)
         Return tbl.AsEnumerable.Where(Function(r) Not r.IsNull(columnName)).Select(Function(r) r.Field(Of T)(columnName)).Distinct.ToList
     End Function
+    <Extension>
     Public Function DistinctValues(tbl As DataTable, columnName As String) As List(Of Integer?)
         Return DistinctValues(Of Integer?)(tbl, columnName)
     End Function
@@ -176,6 +190,14 @@ Public Module GeneralHelpers
     <Extension>
     Public Function EndOfYear(value As Date) As Date
         Return New Date(value.Year, 12, 31)
+    End Function
+
+    ''' <summary>
+    ''' True when text contains value in any letter case; False when either is Nothing.
+    ''' </summary>
+    <Extension>
+    Public Function ContainsIgnoringCase(text As String, value As String) As Boolean
+        Return text IsNot Nothing AndAlso value IsNot Nothing AndAlso text.IndexOf(value, StringComparison.OrdinalIgnoreCase) >= 0
     End Function
 
     ''' <summary>

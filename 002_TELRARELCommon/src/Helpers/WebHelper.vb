@@ -36,7 +36,7 @@ Namespace Helpers
                     If Not response.IsSuccessStatusCode Then
                         Return New JobHelperResult($"{"An error occurred while"} calling '{url}': {CInt(response.StatusCode)} {response.ReasonPhrase}{If(String.IsNullOrEmpty(content), "", $"{vbCrLf}{content}")}")
                     End If
-                    Return New JobHelperResult(Nothing, content)
+                    Return New JobHelperResult(criticalErrorMessage:=Nothing, information:=content)
                 End Using
             Catch ex As Exception
                 Return New JobHelperResult(ex, $"{"An error occurred while"} calling '{url}'")

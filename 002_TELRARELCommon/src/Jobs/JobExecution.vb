@@ -119,19 +119,20 @@ Public Class JobExecution
 
     ''' <summary>
     ''' usp_System_SaveEventLog: inserts the record when EventLogID is Nothing (and returns the new
-    ''' ID), otherwise updates its status and error message.
+    ''' ID), otherwise updates its status (and notes, when a message is given).
     ''' </summary>
     Private Function SaveEventLogRecord(status As Enums.EventStatus, errorMessage As String) As ProcResult
         Dim params As New List(Of SqlParameter) From {
             ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID),
+            ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, JobName),
             ParameterHelper.CreateParameter("EventTypeID", SqlDbType.Int, ParameterDirection.Input, If(EventType.HasValue, CType(EventType.Value, Integer?), Nothing)),
-            ParameterHelper.CreateParameter("DBScheduleJobID", SqlDbType.Int, ParameterDirection.Input, JobID),
-            ParameterHelper.CreateParameter("DBScheduleID", SqlDbType.Int, ParameterDirection.Input, ScheduleID),
-            ParameterHelper.CreateParameter("DBSchedulerID", SqlDbType.Int, ParameterDirection.Input, SchedulerID),
-            ParameterHelper.CreateParameter("ScheduleDateTime", SqlDbType.DateTime, ParameterDirection.Input, ScheduleDateTime),
-            ParameterHelper.CreateParameter("RequestedByUID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobDataRow?.Field(Of Integer?)(DBScheduleJob.Fields.REQUESTEDBYUID)),
             ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, CInt(status)),
-            ParameterHelper.CreateParameter("ErrorMessage", SqlDbType.VarChar, ParameterDirection.Input, errorMessage)
+            ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID),
+            ParameterHelper.CreateParameter("ScheduleID", SqlDbType.Int, ParameterDirection.Input, ScheduleID),
+            ParameterHelper.CreateParameter("OperationSubTypeID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobDataRow?.Field(Of Integer?)(DBScheduleJob.Fields.OPERATIONSUBTYPEID)),
+            ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, DBScheduleJobDataRow?.Field(Of String)(DBScheduleJob.Fields.PARAMETERTEXT)),
+            ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, errorMessage),
+            ParameterHelper.CreateParameter("RequestedByUID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobDataRow?.Field(Of Integer?)(DBScheduleJob.Fields.REQUESTEDBYUID))
         }
         Dim result As New ProcResult With {.ProcName = "usp_System_SaveEventLog", .RootName = "EventLog", .Parameters = params, .ProcType = Enums.ProcType.SAVE}
         Dim credentials = Common.Helpers.RENNONOR.DataLayer.DBConnection.AppDbCredentials

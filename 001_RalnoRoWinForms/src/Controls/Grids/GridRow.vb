@@ -20,7 +20,7 @@ Namespace Controls.Grids
 		End Property
 
 		''' <summary>The column's value in this row; Nothing for DBNull or a column the data lacks.</summary>
-		Public Property Value(column As GridColumn) As Object
+		Default Public Property Value(column As GridColumn) As Object
 			Get
 				Dim row = DataRow
 				If row IsNot Nothing AndAlso row.Table.Columns.Contains(column.ColumnName) Then

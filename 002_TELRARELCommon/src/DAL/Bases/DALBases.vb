@@ -5,12 +5,42 @@ Namespace DAL
 ''' lists.
 ''' </summary>
 Public MustInherit Class DALBaseStaticList(Of T)
+    Protected Sub New()
+    End Sub
+    Protected Sub New(connection As DBConnection)
+    End Sub
 End Class
 
 Public MustInherit Class DALBaseNoGet(Of T)
+    Protected Sub New()
+    End Sub
+    Protected Sub New(connection As DBConnection)
+    End Sub
 End Class
 
 Public MustInherit Class DALBaseFactoryGet(Of T)
+    Protected Sub New()
+    End Sub
+    Protected Sub New(connection As DBConnection)
+    End Sub
+End Class
+
+''' <summary>
+''' The factory form that also names the silo's data-access class (TDAO).
+''' </summary>
+Public MustInherit Class DALBaseFactoryGet(Of TDAO, T)
+    Protected Sub New()
+    End Sub
+    Protected Sub New(connection As DBConnection)
+    End Sub
+End Class
+
+''' <summary>
+''' The connection type that some list silo headers take in a second constructor
+''' (New(cred As DBConnection)); AppDBService builds every silo with its AppDBCredentials instead.
+''' </summary>
+Public Class DBConnection
+    Inherits Framework.Connection
 End Class
 
 Public Interface IDAL(Of T)

@@ -8,7 +8,7 @@ Namespace DAL.Constants
   ''' does not check the value: an id with no member converts without error and shows up as a bare
   ''' number from ToString.
   ''' </summary>
-  Public Module Enums
+  Partial Public Module Enums
 
     Public Enum AccountOwnershipType
       SoleAccount = 1
@@ -85,6 +85,14 @@ Namespace DAL.Constants
       A = 1 'Added
       M = 2 'Modified
       D = 3 'Deleted
+      ' The same actions under the names some silos use
+      Add = A
+      Added = A
+      Insert = A
+      Edit = M
+      Edited = M
+      Update = M
+      Delete = D
 
       'Process Refresh
       P = 4
@@ -2315,6 +2323,9 @@ Namespace DAL.Constants
       SAVE = 2
       PROCESS = 3
       DELETE = 4
+      ' The change log actions some silos pass as a ProcType
+      INSERT = 1
+      UPDATE = 2
     End Enum
 
     Public Enum ProjectComplexityType

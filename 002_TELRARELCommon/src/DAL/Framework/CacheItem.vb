@@ -22,6 +22,20 @@ Public Class CacheItem
 
     Friend Property Parameters As List(Of SqlParameter)
 
+    ''' <summary>
+    ''' A silo's CacheItem gives its filter parameters here (the ones that override them).
+    ''' </summary>
+    Public Overridable ReadOnly Property SQLParameters As List(Of SqlParameter)
+        Get
+            Return Nothing
+        End Get
+    End Property
+    Public Overridable ReadOnly Property LinqParameters As List(Of SqlParameter)
+        Get
+            Return Nothing
+        End Get
+    End Property
+
     Friend Property QueryTimeout As Integer
 
     Friend Property MasterData As DataTable

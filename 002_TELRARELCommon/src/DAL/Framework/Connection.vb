@@ -63,6 +63,13 @@ Public Class Connection
         ConnectionError = Nothing
         Try
             _connectionString = BuildConnectionString(server, database, userName, password)
+            ' The data layer builds its silos with these credentials, so they are recorded (in the
+            ' same object, which the silos already hold) before the connection opens.
+            If AppDbCredentials Is Nothing Then AppDbCredentials = New AppDBCredentials
+            AppDbCredentials.Server = server
+            AppDbCredentials.Database = database
+            AppDbCredentials.UserName = userName
+            AppDbCredentials.Password = password
             _conn = New SqlConnection(_connectionString)
             _conn.Open()
             Return True

@@ -18,23 +18,25 @@ Friend Module CommonHelpers
             End Get
         End Property
 
-        Public Shared ReadOnly Property ShowDALHourGlass As Common.Helpers.RENNONOR.ShowDALHourGlassDelegate
-            Get
-                Return Common.Helpers.RENNONOR.ShowDALHourGlass
-            End Get
-        End Property
+        ' The hourglass and max-rows callbacks are written both as calls (ShowDALHourGlass(),
+        ' HandleDALIsMaxRows(item)) and as delegates (ShowDALHourGlass?.Invoke()): a call runs the
+        ' callback and leaves nothing to invoke, while HandleDALIsMaxRows without an item hands the
+        ' delegate itself back.
+        Public Shared Function ShowDALHourGlass() As Common.Helpers.RENNONOR.ShowDALHourGlassDelegate
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Return Nothing
+        End Function
 
-        Public Shared ReadOnly Property HideDALHourGlass As Common.Helpers.RENNONOR.HideDALHourGlassDelegate
-            Get
-                Return Common.Helpers.RENNONOR.HideDALHourGlass
-            End Get
-        End Property
+        Public Shared Function HideDALHourGlass() As Common.Helpers.RENNONOR.HideDALHourGlassDelegate
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Return Nothing
+        End Function
 
-        Public Shared ReadOnly Property HandleDALIsMaxRows As Common.Helpers.RENNONOR.HandleDALIsMaxRowsDelegate
-            Get
-                Return Common.Helpers.RENNONOR.HandleDALIsMaxRows
-            End Get
-        End Property
+        Public Shared Function HandleDALIsMaxRows(Optional item As Framework.CacheItem = Nothing) As Common.Helpers.RENNONOR.HandleDALIsMaxRowsDelegate
+            If item Is Nothing Then Return Common.Helpers.RENNONOR.HandleDALIsMaxRows
+            Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+            Return Nothing
+        End Function
 
         Public Shared Property LastActivityDateTime As Date
             Get
@@ -121,6 +123,23 @@ Friend Module CommonHelpers
         End Function
 
     End Class
+
+    ' Helpers.ExactMatch(a, b), as some silos write it.
+    Public Function ExactMatch(a As Integer?, b As Integer?) As Boolean
+        Return Common.Helpers.GeneralHelpers.ExactMatch(a, b)
+    End Function
+    Public Function ExactMatch(a As Boolean?, b As Boolean?) As Boolean
+        Return Common.Helpers.GeneralHelpers.ExactMatch(a, b)
+    End Function
+    Public Function ExactMatch(a As Date?, b As Date?) As Boolean
+        Return Common.Helpers.GeneralHelpers.ExactMatch(a, b)
+    End Function
+    Public Function ExactMatch(a As String, b As String) As Boolean
+        Return Common.Helpers.GeneralHelpers.ExactMatch(a, b)
+    End Function
+    Public Function ExactMatch(a As Object, b As Object) As Boolean
+        Return Common.Helpers.GeneralHelpers.ExactMatch(a, b)
+    End Function
 
 End Module
 End Namespace

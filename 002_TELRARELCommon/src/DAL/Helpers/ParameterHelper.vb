@@ -23,6 +23,13 @@ Public Module ParameterHelper
         End If
         Return param
     End Function
+    ''' <summary>
+    ''' The same, under the argument names some silos use (ParameterName:=, ParameterSQLDbType:=,
+    ''' ParameterDirection:=, ParameterValue:=).
+    ''' </summary>
+    Public Function CreateParameter(ParameterName As String, ParameterSQLDbType As SqlDbType, ParameterDirection As ParameterDirection?, Optional ParameterValue As Object = Nothing) As SqlParameter
+        Return CreateParameter(ParameterName, ParameterSQLDbType, ParameterDirection.GetValueOrDefault(Data.ParameterDirection.Input), ParameterValue)
+    End Function
 
     Friend Function ParameterText(procName As String, sqlParameters As List(Of SqlParameter)) As String
         Dim builder As New StringBuilder

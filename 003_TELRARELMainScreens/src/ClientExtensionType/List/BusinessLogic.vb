@@ -613,7 +613,7 @@ Public Class BusinessLogic
     ''' counts as modal while either the data binder or the grid is dirty. While modal, the user
     ''' must save or cancel before using menus, other windows or the filters.
     ''' </summary>
-    Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Grid_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
         With _cfg.Fields
             ' Get the current modal state with regards to any being made to the grid.
             Dim bIsModal As Boolean = _cfg.DataBinder.IsDirty

@@ -254,7 +254,7 @@ Public Class Configuration
         End If
     End Function
 
-    Friend Sub SelectNextControl(currentControl As Control, isForward As Boolean)
+    Friend Sub SelectNextControl(currentControl As Control, Optional isForward As Boolean = True)
         Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
     End Sub
 

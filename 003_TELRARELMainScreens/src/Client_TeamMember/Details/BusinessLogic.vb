@@ -185,7 +185,7 @@ Public Class BusinessLogic
 
   End Sub
 
-  Public Sub RefreshGrids_GridTab(sender As Object, e As EventArgs)
+  Public Sub RefreshGrids_GridTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
     'Only re-initialise the grid if it hasn't been done before.
     If Not _cfg.Fields.Grid.IsInitialised Then
@@ -496,7 +496,7 @@ Public Class BusinessLogic
 
   End Sub
 
-  Public Sub Grid_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+  Public Sub Grid_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
 
     'Set modal flag(s)
     '*************************************

@@ -103,7 +103,7 @@ Namespace DBFragmentField.Details
         ''' Reloads only on first load, when the grid is dirty, or when its cached data is no longer
         ''' valid. Otherwise switching back to the tab keeps the rows already shown.
         ''' </summary>
-        Public Sub RefreshGrids_FragmentTab(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub RefreshGrids_FragmentTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
             If _cfg.Fields.FragmentGrid.IsInitialised = False Then _cfg.Fields.FragmentGrid.Initialise()
             If Not _cfg.IsInitialised OrElse _cfg.Fields.FragmentGrid.IsDirty OrElse Not FragmentGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_FragmentGrid()
@@ -116,7 +116,7 @@ Namespace DBFragmentField.Details
         ''' an event returns at once, so the change handler's own explicit call is what reloads the
         ''' grid.
         ''' </summary>
-        Public Sub RefreshGrids_DBFragmentFieldTab(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub RefreshGrids_DBFragmentFieldTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
             If Not _cfg.IsScreenTabFilterRefreshInProgress AndAlso Not _cfg.TabFilterEventTally.HasEvents Then
                 If _cfg.DataBinder.DBFragmentFieldTabFilters_IsValid Then
                     If _cfg.Fields.DBFragmentFieldGrid.IsInitialised = False Then _cfg.Fields.DBFragmentFieldGrid.Initialise()
@@ -134,7 +134,7 @@ Namespace DBFragmentField.Details
             End If
         End Sub
 
-        Public Sub RefreshGrids_CCHTaxReturnWorksheetSectionTab(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub RefreshGrids_CCHTaxReturnWorksheetSectionTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
             If _cfg.Fields.CCHTaxReturnWorksheetSectionGrid.IsInitialised = False Then _cfg.Fields.CCHTaxReturnWorksheetSectionGrid.Initialise()
             If Not _cfg.IsInitialised OrElse _cfg.Fields.CCHTaxReturnWorksheetSectionGrid.IsDirty OrElse Not CCHTaxReturnWorksheetSectionGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_CCHTaxReturnWorksheetSectionGrid()
@@ -142,7 +142,7 @@ Namespace DBFragmentField.Details
             End If
         End Sub
 
-        Public Sub RefreshGrids_CCHTaxReturnFieldTab(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub RefreshGrids_CCHTaxReturnFieldTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
             If _cfg.Fields.CCHTaxReturnFieldGrid.IsInitialised = False Then _cfg.Fields.CCHTaxReturnFieldGrid.Initialise()
             If Not _cfg.IsInitialised OrElse _cfg.Fields.CCHTaxReturnFieldGrid.IsDirty OrElse Not CCHTaxReturnFieldGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_CCHTaxReturnFieldGrid()
@@ -467,7 +467,7 @@ Namespace DBFragmentField.Details
         ''' Works out whether this tab is dirty and valid, then sets the screen-wide locks and this
         ''' tab's Save and Cancel buttons.
         ''' </summary>
-        Public Sub DBFragmentField_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+        Public Sub DBFragmentField_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
             With _cfg.Fields
                 Dim isDirty = _cfg.DataBinder.IsDirty
                 If _cfg.Fields.DBFragmentFieldGrid.IsDirty Then isDirty = True
@@ -521,7 +521,7 @@ Namespace DBFragmentField.Details
             End With
         End Sub
         Private _isDirty_CCHTaxReturnWorksheetSection As Boolean
-        Public Sub CCHTaxReturnWorksheetSection_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+        Public Sub CCHTaxReturnWorksheetSection_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
             With _cfg.Fields
                 Dim isDirty = _cfg.DataBinder.IsDirty
                 If _cfg.Fields.CCHTaxReturnWorksheetSectionGrid.IsDirty Then isDirty = True
@@ -562,7 +562,7 @@ Namespace DBFragmentField.Details
             End With
         End Sub
         Private _isDirty_CCHTaxReturnField As Boolean
-        Public Sub CCHTaxReturnField_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+        Public Sub CCHTaxReturnField_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
             With _cfg.Fields
                 Dim isDirty = _cfg.DataBinder.IsDirty
                 If _cfg.Fields.CCHTaxReturnFieldGrid.IsDirty Then isDirty = True

@@ -110,7 +110,7 @@ Namespace DBFragmentField.Details
             ScreenTitle = "CCH Export / Import Info"
 
             ' Denied users leave before any component is built, so Fields stays Nothing.
-            If SECV.CurrentUser.SecurityContext.GetPermissionType("CCH Export Import Info") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
+            If WFSV.CurrentUser.SecurityContext.GetPermissionType("CCH Export Import Info") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
                 AccessDenied($"User has Access Denied permission for {ScreenName} Security Group", "You do not have permission to access to this screen")
                 Exit Sub
             End If
@@ -185,7 +185,7 @@ Namespace DBFragmentField.Details
             ' Events are suppressed so that clearing the filter combo below does not fire
             ' selection handlers while the caches are half reset.
             Fields.Tabs.SuspendDrawing()
-            SECV.IsSuppressEvents = True
+            WFSV.IsSuppressEvents = True
 
             ' reset filters and tabs collections
             FILTER_PANEL_DATA.FragmentID_CACHEITEM = Nothing
@@ -207,7 +207,7 @@ Namespace DBFragmentField.Details
             CCHTaxReturnFieldGrid_DATA.TaxReturnWorksheetSectionID_CACHEITEM = Nothing
             Fields.CCHTaxReturnFieldGrid.Clear()
 
-            SECV.IsSuppressEvents = False
+            WFSV.IsSuppressEvents = False
             ' Refresh runs while IsInitialised is still False, so it reloads the main filters and
             ' applies spawn filter values. IsInitialised is set only afterwards.
             Refresh()
@@ -333,7 +333,7 @@ Namespace DBFragmentField.Details
                 End If
 
                 If IsContentShowing AndAlso
-                    SECV.IsAutoCollapseFilterPanel Then
+                    WFSV.IsAutoCollapseFilterPanel Then
                     ' Collapses only when content is showing and the user setting allows it;
                     ' otherwise the panel expands.
                     App.MainForm.CollapseFilterPanel(IsContentShowing)

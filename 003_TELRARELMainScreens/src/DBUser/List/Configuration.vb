@@ -107,7 +107,6 @@ Namespace DBUser.List
       Me.Fields.Tabs.SuspendDrawing()
       ' Events are suppressed while the cached items of an earlier showing are dropped.
       WFSV.IsSuppressEvents = True
-      FILTER_PANEL_DATA.CacheItem = Nothing
       FILTER_PANEL_DATA.UserRoleID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.FilterTeamRoleID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.FilterTaxAuthorityID_CACHEITEM = Nothing

@@ -54,7 +54,7 @@ Namespace DBUserPassword.Editor
 
       'screen settings
       MyBase.DialogWidth = 520
-      MyBase.DialogHeight = 320
+      MyBase.DialogHeight = 295
       MyBase.ScreenName = "DBUserPassword.Editor"
       MyBase.ScreenTitle = "Change Password"
 
@@ -130,12 +130,15 @@ Namespace DBUserPassword.Editor
       _businessLogic.KeyDown(key)
     End Sub
 
+    ''' <summary>
+    ''' The current password box.
+    ''' </summary>
     Public Overrides Sub SelectInitialControl()
       If InitialControl IsNot Nothing Then
         InitialControl.Focus()
         InitialControl.Select()
       Else
-        SelectFirstControl()
+        Fields.OldPasswordTextBox.Select()
       End If
     End Sub
 

@@ -11,6 +11,10 @@ Namespace DBUserPassword.Editor
         AddHandler .Fields.OldPasswordTextBox.TextChanged, AddressOf .BusinessLogic.PasswordTextBox_TextChanged
         AddHandler .Fields.NewPasswordTextBox.TextChanged, AddressOf .BusinessLogic.PasswordTextBox_TextChanged
         AddHandler .Fields.ConfirmPasswordTextBox.TextChanged, AddressOf .BusinessLogic.PasswordTextBox_TextChanged
+        ' A text box keeps Enter for itself, so Enter in a box presses the save button here.
+        AddHandler .Fields.OldPasswordTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.NewPasswordTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.ConfirmPasswordTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
       End With
     End Sub
   End Class

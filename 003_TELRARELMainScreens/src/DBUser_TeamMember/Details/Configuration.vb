@@ -106,7 +106,6 @@ Namespace DBUser_TeamMember.Details
       Me.Fields.Tabs.SuspendDrawing()
       ' Events are suppressed while the cached items of an earlier showing are dropped.
       WFSV.IsSuppressEvents = True
-      FILTER_PANEL_DATA.CacheItem = Nothing
       FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM = Nothing

@@ -40,7 +40,7 @@ Namespace DBUser_TeamMember.Details
 
                 ' A failed load is thrown so the catch below aborts and closes the screen.
                 If Not Grid_DATA.CacheItem.Success Then
-                    Throw New Structures.ScreenDataException(Grid_DATA.CacheItem)
+                    Throw New TELRAREL.Common.Structures.ScreenDataException(Grid_DATA.CacheItem)
                 End If
 
                 f.Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
@@ -152,7 +152,7 @@ Namespace DBUser_TeamMember.Details
                 f.Grid.RefreshGrid(gridData, Nothing)
                 f.Grid.ControlPermissions.ApplyPermissionType()
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As TELRAREL.Common.Structures.ScreenDataException
 
                 _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
@@ -188,7 +188,7 @@ Namespace DBUser_TeamMember.Details
             FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM =
                         RENNONOR.DataLayer.DBUser_SimpleList.Get(Nothing, Nothing, False)
             If Not FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM.Success Then _
-                Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM)
+                Throw New TELRAREL.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM)
             f.TeamMemberUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM.Data,
                                                      Common.DAL.Silos.DBUser_SimpleList.Fields.DBUSERID,
                                                      Common.DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)
@@ -196,7 +196,7 @@ Namespace DBUser_TeamMember.Details
             FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM =
                         RENNONOR.DataLayer.DBUser_SimpleList.Get(Nothing, Nothing, True)
             If Not FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM.Success Then _
-                Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM)
+                Throw New TELRAREL.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM)
             f.NewLeaveApproverUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.NewLeaveApproverUID_CACHEITEM.Data,
                                                            Common.DAL.Silos.DBUser_SimpleList.Fields.DBUSERID,
                                                            Common.DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)
@@ -204,7 +204,7 @@ Namespace DBUser_TeamMember.Details
             FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM =
                         RENNONOR.DataLayer.DBUser_SimpleList.Get(Nothing, Nothing, True)
             If Not FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM.Success Then _
-                Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM)
+                Throw New TELRAREL.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM)
             f.NewAlternativeLeaveApproverUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.NewAlternativeLeaveApproverUID_CACHEITEM.Data,
                                                            Common.DAL.Silos.DBUser_SimpleList.Fields.DBUSERID,
                                                            Common.DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)
@@ -212,7 +212,7 @@ Namespace DBUser_TeamMember.Details
             FILTER_PANEL_DATA.NewCoachUID_CACHEITEM =
                         RENNONOR.DataLayer.DBUser_SimpleList.Get(Nothing, Nothing, True)
             If Not FILTER_PANEL_DATA.NewCoachUID_CACHEITEM.Success Then _
-                Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.NewCoachUID_CACHEITEM)
+                Throw New TELRAREL.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.NewCoachUID_CACHEITEM)
             f.NewCoachUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.NewCoachUID_CACHEITEM.Data,
                                                    Common.DAL.Silos.DBUser_SimpleList.Fields.DBUSERID,
                                                    Common.DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)

@@ -83,7 +83,7 @@ Namespace EngagementLetter.List
       End Try
     End Sub
 
-    Public Sub RefreshGrids_GridTab(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub RefreshGrids_GridTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
       If Not _cfg.Fields.Grid.IsInitialised Then
         _cfg.Fields.Grid.Initialise()
       End If

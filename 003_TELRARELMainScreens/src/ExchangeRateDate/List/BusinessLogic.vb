@@ -136,7 +136,7 @@ Namespace ExchangeRateDate.List
         End Sub
 
 
-        Public Sub RefreshGrids_GridTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_GridTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
             Dim f = Me._cfg.Fields
 
             ' The grid is initialised on first display of the tab only.
@@ -447,7 +447,7 @@ Namespace ExchangeRateDate.List
         ''' The window-wide switches run only when the dirty state changes from the last call. Save
         ''' and Cancel permissions are recomputed on every call.
         ''' </summary>
-        Public Sub Grid_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Grid_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
             Dim modalPermission As PermissionType
             Dim nonModalPermission As PermissionType
 

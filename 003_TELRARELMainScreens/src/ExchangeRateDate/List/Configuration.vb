@@ -462,7 +462,7 @@ Namespace ExchangeRateDate.List
         End Function
 
         ' ----- Select the next control
-        Friend Sub SelectNextControl(currentControl As Control, isForward As Boolean)
+        Friend Sub SelectNextControl(currentControl As Control, Optional isForward As Boolean = True)
             ' Wraps past the last control and includes nested children, visiting tab stops only.
             Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
         End Sub

@@ -115,7 +115,7 @@ Namespace ExchangeRateDate.List
                                     ' This may have been updated or deleted by another user.
                                     Dim errorData As String = row.Field(Of String)(Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                     ' Only the error text from the first "*" onward is listed.
-                                    errorDataDisplayBreaks.Add($"{Grid_Columns.ExchangeRateDateID.ColumnName}: {PrimaryKeyValue}{BR}{errorData.Substring(errorData.IndexOf("*"c))}{BR}" & "")
+                                    errorDataDisplayBreaks.Add($"{Grid_Columns.ExchangeRateDateID.ColumnName}: {PrimaryKeyValue}{vbCrLf}{errorData.Substring(errorData.IndexOf("*"c))}{vbCrLf}" & "")
                                 Else
                                     ' Overwrites the refreshed row with the failed row's values,
                                     ' including its error text and flag, so the user's unsaved
@@ -140,7 +140,7 @@ Namespace ExchangeRateDate.List
 
                         ' Display any errored rows that could not be re-applied to the refreshed grid
                         If errorDataDisplayBreaks.Count > 0 Then
-                            MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{BR}{BR}Rows affected:{BR}{BR}{String.Join(BR, errorDataDisplayBreaks.ToArray)}")
+                            MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbCrLf}{vbCrLf}Rows affected:{vbCrLf}{vbCrLf}{String.Join(BR, errorDataDisplayBreaks.ToArray)}")
                         End If
 
                         ' Show the error button if errors can still be viewed. (Errors hidden related to deleted grid rows that no longer exist).

@@ -251,7 +251,7 @@ Public Class BusinessLogic
 
 #Region "Control Permissions"
 
-  Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+  Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
     ' Static locals are kept per instance between calls and start as False, so the view-file
     ' permission is only written when the dirty state actually changes. A first refresh on a clean
     ' record leaves it untouched.

@@ -2,7 +2,7 @@ Namespace JobTitleGroup.List
 	Public Class Fields
 		Implements RalnoRo.WinForms.Interfaces.IFields
 
-		Public Sub New(configuration As Base.Configuration)
+		Public Sub New(configuration As RalnoRo.WinForms.Base.Configuration)
 			' Must be set first, because Tabs.UseCustomKeyHandlers at the end of the constructor
 			' is passed this configuration.
 			_cfg = configuration
@@ -54,7 +54,7 @@ Namespace JobTitleGroup.List
 
 		Public Property AppScreenID As Integer? = 4783
 
-		Private ReadOnly _cfg As Base.Configuration
+		Private ReadOnly _cfg As RalnoRo.WinForms.Base.Configuration
 
 		Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip
 		Public Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab

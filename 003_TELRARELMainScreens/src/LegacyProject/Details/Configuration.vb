@@ -225,7 +225,7 @@ Namespace LegacyProject.Details
         Fields.Tabs.SuspendDrawing()
 
         ' Load all selectors' items
-        If Not Me.IsInitialised OrElse Me._dataBinder.IsDirty OrElse Not Me.SCREENDATA.IsValid Then
+        If Not Me.IsInitialised OrElse Me._dataBinder.IsDirty OrElse Not SCREENDATA.IsValid Then
           Me._dataBinder.RefreshControls()
         End If
         Me.IsContentShowing = True

@@ -118,7 +118,7 @@ Namespace Location.List
         Grid_DATA.CacheItem = Nothing
         ' Drops the parameters the screen was opened with, so they cannot reapply the old filter.
         _cfg.SpawnParameters = New SpawnParameters
-        .IsActiveFilterCheckBox.Checked = False
+        .IsActiveFilterCheckBox.IsChecked = False
         ' Reset so that the content does not show again on the next refresh until Filter is clicked.
         _cfg.IsFilterButtonClicked = False
         _cfg.Refresh()

@@ -28,7 +28,7 @@ Public Class Fields
     ''' The order here matters. All Grid_Columns entries must be assigned before the Grid is
     ''' created, and GridTab must exist before the TabStrip is built.
     ''' </summary>
-    Public Sub New(configuration As Base.Configuration)
+    Public Sub New(configuration As RalnoRo.WinForms.Base.Configuration)
         _cfg = configuration
 
         HeaderPanelTitleLabel = New Label With {

@@ -55,7 +55,7 @@ Namespace Login_Full.Editor
 
       'screen settings
       MyBase.DialogWidth = 520
-      MyBase.DialogHeight = 360
+      MyBase.DialogHeight = 325
       MyBase.ScreenName = "Login_Full.Editor"
       MyBase.ScreenTitle = "Log In"
 

@@ -12,6 +12,11 @@ Namespace Login_Full.Editor
         AddHandler .Fields.DatabaseTextBox.TextChanged, AddressOf .BusinessLogic.DatabaseTextBox_TextChanged
         AddHandler .Fields.UserNameTextBox.TextChanged, AddressOf .BusinessLogic.UserNameTextBox_TextChanged
         AddHandler .Fields.PasswordTextBox.TextChanged, AddressOf .BusinessLogic.PasswordTextBox_TextChanged
+        ' A text box keeps Enter for itself, so Enter in a box presses the save button here.
+        AddHandler .Fields.ServerTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.DatabaseTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.UserNameTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.PasswordTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
       End With
     End Sub
   End Class

@@ -54,7 +54,7 @@ Namespace Login_Instance.Editor
 
       'screen settings
       MyBase.DialogWidth = 520
-      MyBase.DialogHeight = 300
+      MyBase.DialogHeight = 265
       MyBase.ScreenName = "Login_Instance.Editor"
       MyBase.ScreenTitle = "Log In"
 

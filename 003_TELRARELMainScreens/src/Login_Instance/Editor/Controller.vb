@@ -11,6 +11,9 @@ Namespace Login_Instance.Editor
         AddHandler .Fields.PasswordResetButton.Click, AddressOf .BusinessLogic.PasswordResetButton_Click
         AddHandler .Fields.UserNameTextBox.TextChanged, AddressOf .BusinessLogic.UserNameTextBox_TextChanged
         AddHandler .Fields.PasswordTextBox.TextChanged, AddressOf .BusinessLogic.PasswordTextBox_TextChanged
+        ' A text box keeps Enter for itself, so Enter in a box presses the save button here.
+        AddHandler .Fields.UserNameTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
+        AddHandler .Fields.PasswordTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
       End With
     End Sub
   End Class

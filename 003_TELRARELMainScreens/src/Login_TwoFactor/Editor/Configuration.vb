@@ -54,7 +54,7 @@ Namespace Login_TwoFactor.Editor
 
       'screen settings
       MyBase.DialogWidth = 520
-      MyBase.DialogHeight = 290
+      MyBase.DialogHeight = 265
       MyBase.ScreenName = "Login_TwoFactor.Editor"
       MyBase.ScreenTitle = "Two Factor Authentication"
 

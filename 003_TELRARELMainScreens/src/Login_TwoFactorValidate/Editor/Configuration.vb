@@ -54,7 +54,7 @@ Namespace Login_TwoFactorValidate.Editor
 
       'screen settings
       MyBase.DialogWidth = 520
-      MyBase.DialogHeight = 320
+      MyBase.DialogHeight = 295
       MyBase.ScreenName = "Login_TwoFactorValidate.Editor"
       MyBase.ScreenTitle = "Access Code"
 
@@ -128,12 +128,15 @@ Namespace Login_TwoFactorValidate.Editor
       _businessLogic.KeyDown(key)
     End Sub
 
+    ''' <summary>
+    ''' The access code box.
+    ''' </summary>
     Public Overrides Sub SelectInitialControl()
       If InitialControl IsNot Nothing Then
         InitialControl.Focus()
         InitialControl.Select()
       Else
-        SelectFirstControl()
+        Fields.AccessCodeTextBox.Select()
       End If
     End Sub
 

@@ -9,6 +9,8 @@ Namespace Login_TwoFactorValidate.Editor
         AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
         AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
         AddHandler .Fields.AccessCodeTextBox.TextChanged, AddressOf .BusinessLogic.AccessCodeTextBox_TextChanged
+        ' A text box keeps Enter for itself, so Enter in a box presses the save button here.
+        AddHandler .Fields.AccessCodeTextBox.EnterKeyPressed, AddressOf .BusinessLogic.MainSaveButton_Click
       End With
     End Sub
   End Class

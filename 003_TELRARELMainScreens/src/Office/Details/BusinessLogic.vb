@@ -270,7 +270,7 @@ Public Class BusinessLogic
         End Try
     End Sub
 
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 
         With _cfg.Fields
             ' Static keeps wasDirty between calls on this instance and it starts False, so the

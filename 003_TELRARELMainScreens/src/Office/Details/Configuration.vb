@@ -113,9 +113,9 @@ Namespace Office.Details
       Catch e As ScreenDataException
         ' ScreenDataException carries its own parameter text and user message; any other exception
         ' is passed on with default arguments.
-        SetAbortAndClose(e, e.Message, e.ParameterText, e.UserErrorMessage, , GetCurrentClassLastMethod)
+        SetAbortAndClose(e, e.Message, e.ParameterText, e.UserErrorMessage, , "Office.Details.Configuration")
       Catch ex As Exception
-        SetAbortAndClose(ex, , , , , GetCurrentClassLastMethod)
+        SetAbortAndClose(ex, , , , , "Office.Details.Configuration")
       Finally
         ' Runs after either catch has set the abort flag, and hands the failure to the main form.
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -236,9 +236,9 @@ Namespace Office.Details
         Fields.Tabs.ResumeDrawing()
 
       Catch e As ScreenDataException
-        SetAbortAndClose(e, e.Message, e.ParameterText, e.UserErrorMessage, , GetCurrentClassLastMethod)
+        SetAbortAndClose(e, e.Message, e.ParameterText, e.UserErrorMessage, , "Office.Details.Configuration")
       Catch ex As Exception
-        SetAbortAndClose(ex, , , , , GetCurrentClassLastMethod)
+        SetAbortAndClose(ex, , , , , "Office.Details.Configuration")
       Finally
         ' Dirty is cleared first so the critical-error close does not prompt to save.
         If IsAbortAndClose AndAlso IsNotValidation Then

@@ -250,7 +250,7 @@ Public Class BusinessLogic
   
   End Sub
   
-  Public Sub RefreshGrids_ProjectActionTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_ProjectActionTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     ' Each grid is initialised the first time its tab is shown. It is reloaded when the screen is
     ' still loading, the grid has edits, or its cached data is no longer valid.
@@ -263,7 +263,7 @@ Public Class BusinessLogic
     
   End Sub
   
-  Public Sub RefreshGrids_ClientExtensionTypeTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_ClientExtensionTypeTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     If Not _cfg.Fields.ClientExtensionTypeGrid.IsInitialised Then _cfg.Fields.ClientExtensionTypeGrid.Initialise()
     If (Not _cfg.IsInitialised) OrElse _cfg.Fields.ClientExtensionTypeGrid.IsDirty OrElse (Not ClientExtensionTypeGrid_DATA.IsValid()) Then 
@@ -273,7 +273,7 @@ Public Class BusinessLogic
     
   End Sub
   
-  Public Sub RefreshGrids_Project_RelatedTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_Project_RelatedTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     If Not _cfg.Fields.Project_RelatedGrid.IsInitialised Then _cfg.Fields.Project_RelatedGrid.Initialise()
     If (Not _cfg.IsInitialised) OrElse _cfg.Fields.Project_RelatedGrid.IsDirty OrElse (Not Project_RelatedGrid_DATA.IsValid()) Then 
@@ -283,7 +283,7 @@ Public Class BusinessLogic
     
   End Sub
   
-  Public Sub RefreshGrids_Project_ChildTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_Project_ChildTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     If Not _cfg.Fields.Project_ChildGrid.IsInitialised Then _cfg.Fields.Project_ChildGrid.Initialise()
     If (Not _cfg.IsInitialised) OrElse _cfg.Fields.Project_ChildGrid.IsDirty OrElse (Not Project_ChildGrid_DATA.IsValid()) Then 
@@ -293,7 +293,7 @@ Public Class BusinessLogic
     
   End Sub
   
-  Public Sub RefreshGrids_ProjectQualityTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_ProjectQualityTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     If Not _cfg.Fields.ProjectQualityGrid.IsInitialised Then _cfg.Fields.ProjectQualityGrid.Initialise()
     If (Not _cfg.IsInitialised) OrElse _cfg.Fields.ProjectQualityGrid.IsDirty OrElse (Not ProjectQualityGrid_DATA.IsValid()) Then 
@@ -303,7 +303,7 @@ Public Class BusinessLogic
     
   End Sub
   
-  Public Sub RefreshGrids_LegacyProjectTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Public Sub RefreshGrids_LegacyProjectTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
   
     If Not _cfg.Fields.LegacyProjectGrid.IsInitialised Then _cfg.Fields.LegacyProjectGrid.Initialise()
     If (Not _cfg.IsInitialised) OrElse _cfg.Fields.LegacyProjectGrid.IsDirty OrElse (Not LegacyProjectGrid_DATA.IsValid()) Then 

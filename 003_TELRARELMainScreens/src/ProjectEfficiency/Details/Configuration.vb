@@ -123,7 +123,7 @@ Namespace ProjectEfficiency.Details
         Fields.Tabs.SelectDefaultTab(True)
         _view.Initialise()
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As TELRAREL.Common.Structures.ScreenDataException
         ' A ScreenDataException carries its own message, parameter text and user message. Any
         ' other exception is reported without them.
         SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -383,7 +383,7 @@ Namespace ProjectEfficiency.Details
 
           Fields.Tabs.ResumeDrawing()
 
-        Catch ex As Structures.ScreenDataException
+        Catch ex As TELRAREL.Common.Structures.ScreenDataException
           SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
           SetAbortAndClose(ex, Nothing, Nothing, Nothing, Nothing)

@@ -144,7 +144,7 @@ Namespace ProjectPrice.List
 
 #Region " Refresh Grids "
 
-		Public Sub RefreshGrids_GridTab(sender As Object, e As EventArgs)
+		Public Sub RefreshGrids_GridTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 			If Not _cfg.Fields.Grid.IsInitialised Then _cfg.Fields.Grid.Initialise()
 			' The grid reloads only before initialisation, while it has unsaved edits, or when the
 			' cached grid data is not valid.
@@ -406,7 +406,7 @@ Namespace ProjectPrice.List
 
 #Region " Formatting and Validation "
 
-		Public Sub Grid_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Grid_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
 			Dim f As Fields = _cfg.Fields
 			Dim dataIsDirty As Boolean = _cfg.DataBinder.IsDirty
 			If _cfg.Fields.Grid.IsDirty Then dataIsDirty = True

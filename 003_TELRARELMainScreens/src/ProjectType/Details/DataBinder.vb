@@ -245,8 +245,8 @@ Namespace ProjectType.Details
                                     rowErrors.Add(String.Format("{0}: {1}{2}{3}",
                                                                 Fields.ProjectTypeEfficiencyGrid_Columns.ProjectTypeEfficiencyID.ColumnName,
                                                                 rowIdColumnValue,
-                                                                Constants.vbNewLine,
-                                                                errText.Substring(errText.IndexOf("*"c)) & Constants.vbNewLine))
+                                                                vbNewLine,
+                                                                errText.Substring(errText.IndexOf("*"c)) & vbNewLine))
                                 End If
                             Else
                                 Dim newRow As DataRow = table.NewRow()
@@ -262,9 +262,9 @@ Namespace ProjectType.Details
                             MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." +
                                                                   "{0}Rows affected:" +
                                                                   "{1}{2}",
-                                                                  Constants.vbNewLine + Constants.vbNewLine,
-                                                                  Constants.vbNewLine + Constants.vbNewLine,
-                                                                  String.Join(Constants.vbNewLine, rowErrors.ToArray)), False)
+                                                                  vbNewLine + vbNewLine,
+                                                                  vbNewLine + vbNewLine,
+                                                                  String.Join(vbNewLine, rowErrors.ToArray)), False)
                         End If
 
                         ' The error button column stays visible only if at least one error row
@@ -367,8 +367,8 @@ Namespace ProjectType.Details
                                     rowErrors.Add(String.Format("{0}: {1}{2}{3}",
                                                                 Fields.ProjectTypeExtensionTypeGrid_Columns.ProjectTypeExtensionTypeID.ColumnName,
                                                                 rowIdColumnValue,
-                                                                Constants.vbNewLine,
-                                                                errText.Substring(errText.IndexOf("*"c)) & Constants.vbNewLine))
+                                                                vbNewLine,
+                                                                errText.Substring(errText.IndexOf("*"c)) & vbNewLine))
                                 End If
                             Else
                                 Dim newRow As DataRow = table.NewRow()
@@ -381,9 +381,9 @@ Namespace ProjectType.Details
                             MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." +
                                                                   "{0}Rows affected:" +
                                                                   "{1}{2}",
-                                                                  Constants.vbNewLine + Constants.vbNewLine,
-                                                                  Constants.vbNewLine + Constants.vbNewLine,
-                                                                  String.Join(Constants.vbNewLine, rowErrors.ToArray)), False)
+                                                                  vbNewLine + vbNewLine,
+                                                                  vbNewLine + vbNewLine,
+                                                                  String.Join(vbNewLine, rowErrors.ToArray)), False)
                         End If
 
                         If .ProjectTypeExtensionTypeGrid.ErrorData.Rows.Count > rowErrors.Count Then

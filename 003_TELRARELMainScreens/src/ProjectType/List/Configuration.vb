@@ -347,7 +347,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
         End If
     End Function
 
-    Friend Sub SelectNextControl(currentControl As Control, isForward As Boolean)
+    Friend Sub SelectNextControl(currentControl As Control, Optional isForward As Boolean = True)
         ' wrap is True, so moving past the last tab stop cycles back to the first.
         Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
     End Sub

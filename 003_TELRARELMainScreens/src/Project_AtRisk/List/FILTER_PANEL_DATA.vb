@@ -17,6 +17,24 @@ Namespace Project_AtRisk.List
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
     ''' </summary>
     Public Function IsValid(fields As Fields) As Boolean
+      If AssignedToUID_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(AssignedToUID_CACHEITEM.CacheItemID) OrElse
+        AssignedToUID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        AssignedToUID_CACHEITEM = Nothing
+        Return False
+      End If
+      If TaxAuthorityID_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.TaxAuthority.CacheExists(TaxAuthorityID_CACHEITEM.CacheItemID) OrElse
+        TaxAuthorityID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        TaxAuthorityID_CACHEITEM = Nothing
+        Return False
+      End If
+      If ProjectTypeID_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.ProjectType_SimpleList.CacheExists(ProjectTypeID_CACHEITEM.CacheItemID) OrElse
+        ProjectTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        ProjectTypeID_CACHEITEM = Nothing
+        Return False
+      End If
       Return True
     End Function
 

@@ -170,7 +170,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Sub
 
 
-        Public Sub RefreshGrids_Project_DIRKPIPerformanceSummaryTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_Project_DIRKPIPerformanceSummaryTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
             If Not Me._cfg.Fields.Project_DIRKPIPerformanceSummaryGrid.IsInitialised Then Me._cfg.Fields.Project_DIRKPIPerformanceSummaryGrid.Initialise()
             ' The grid is initialised before this check, so the refresh always binds into an
             ' initialised grid. The conditions match the detail tab: first load, dirty, or an
@@ -183,7 +183,7 @@ Namespace Project_DIRKPIPerformance.Details
         End Sub
 
 
-        Public Sub RefreshGrids_Project_DIRKPIPerformanceTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_Project_DIRKPIPerformanceTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
             ' Returns at once while a screen-wide tab filter refresh or a tab filter change is in
             ' progress. This stops the detail grid loading in the middle of a change.
             If Me._cfg.IsScreenTabFilterRefreshInProgress OrElse Me._cfg.TabFilterEventTally.HasEvents Then Exit Sub

@@ -96,9 +96,6 @@ Namespace QuestionScreen.List
         .QuestionIDFilterComboBox.ControlPermissions.ApplyPermissionType()
         .WinScreenIDFilterComboBox.ControlPermissions.ApplyPermissionType()
         .Grid.ControlPermissions.ApplyPermissionType()
-        .tmpButton.ControlPermissions.ApplyPermissionType()
-        .tmpCombo.ControlPermissions.ApplyPermissionType()
-        .tmpLabel.ControlPermissions.ApplyPermissionType()
       End With
     End Sub
 

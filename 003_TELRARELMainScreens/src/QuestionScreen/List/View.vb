@@ -24,19 +24,14 @@ Namespace QuestionScreen.List
     Public Function CreateScreen() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
 
       Dim sections As New List(Of ViewSection) From {
-          New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 118}
+          New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 88}
       }
-      ' The header holds the title and subtitle rows (32 each) and the button row (29), plus 10
-      ' padding above and below.
+      ' The header holds the title and subtitle rows (32 each) plus 10 padding above and below.
       sections(0).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
       sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 32})
       sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
-      sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelUserInfoLabel, .WidthSizeType = SizeType.Absolute, .Width = 300})
       sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 32})
       sections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
-      sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-      sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.tmpButton, .WidthSizeType = SizeType.Absolute, .Width = 200, .Padding = New Padding(0, 0, 10, 0)})
-      sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell())
 
       sections.Add(New ViewSection())
       ' The body columns are, in this order: expanded filters, collapsed filters and content.
@@ -58,24 +53,17 @@ Namespace QuestionScreen.List
 
     Private Function GetGridPanel() As RalnoRo.WinForms.Layout.Panels.Panel
       Dim sections As New List(Of ViewSection)
-      sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 78})
-      sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 550, .Padding = New Padding(10, 10, 10, 0)})
-      sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-      sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.tmpCombo, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
-      sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-      sections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.tmpLabel, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
-      sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100})
       sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100})
-      sections(1).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
-      sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100})
-      sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+      sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
+      sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100})
+      sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
       ' A 35 high section holds the 30 high button bar under the grid, Save last.
       sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 35})
-      sections(2).AddViewColumn(New ViewColumn())
-      sections(2).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 30})
-      sections(2).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell())
-      sections(2).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
-      sections(2).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+      sections(1).AddViewColumn(New ViewColumn())
+      sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 30})
+      sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell())
+      sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+      sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
       ' Below this size the panel scrolls instead of squeezing its contents.
       Return New RalnoRo.WinForms.Layout.Panels.Panel(sections, Nothing, Nothing) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
     End Function

@@ -174,7 +174,7 @@ Namespace ServiceLineRole.List
 
     Private _lastIsModal As Boolean
 
-    Public Sub Grid_RefreshControlPermissions(userInteractionType As WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Grid_RefreshControlPermissions(Optional userInteractionType As WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
       With _cfg.Fields
         Dim modalPermissionType As WinForms.Security.PermissionType
         Dim modalPermissionType_FilterPanel As WinForms.Security.PermissionType

@@ -38,6 +38,9 @@ Namespace Global.TELRAREL.Main
         Public Sub New()
             MyBase.New()
             Text = RENNONOR.AppDisplayName
+            ' The whole screen, also where no window manager maximises it.
+            StartPosition = FormStartPosition.Manual
+            Bounds = Screen.PrimaryScreen.WorkingArea
             WindowState = FormWindowState.Maximized
             MinimumSize = New Size(800, 600)
             AddHandler MenuOptionClicked, Sub(sender, e) OpenMenuOption(e.Name)
@@ -132,6 +135,18 @@ Namespace Global.TELRAREL.Main
             WFSV.LogUserActivity.Invoke("Cache Refreshed")
             ScreenDock.CurrentScreen?.Configuration?.Refresh()
         End Sub
+
+        ''' <summary>
+        ''' F5 is Refresh Cache's shortcut wherever the focus is in the main window, also where the
+        ''' menu strip does not pass shortcuts of its closed submenus on.
+        ''' </summary>
+        Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
+            If keyData = Keys.F5 Then
+                OpenMenuOption("RefreshCache")
+                Return True
+            End If
+            Return MyBase.ProcessCmdKey(msg, keyData)
+        End Function
 
         ''' <summary>
         ''' Builds the menus again, e.g. after a save that changes what the user may see.

@@ -638,8 +638,7 @@ Public Class BusinessLogic
     ''' Save is enabled only when the record is dirty and Main_IsValid passes. Delete is enabled
     ''' only once TaxCompanyID is set. Cancel is always enabled.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType,
-                                              Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 
         Static previousIsDirty As Boolean
 

@@ -15,9 +15,9 @@ Public Class Fields
 #Region "PANEL HOLDER MAIN 1 -- HEADER BAR"
 
     Private ReadOnly _cfg As Configuration
-    Public Property HeaderPanelTitleLabel As Label
-    Public Property HeaderPanelSubTitleLabel As Label
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     Public Property AppScreenID As Integer? = 5520
 
     Public Property MainSaveButton As Button

@@ -223,7 +223,7 @@ Public Class BusinessLogic
 
 #Region "--- Display Logic ---"
 
-    Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
 
         Dim fields As Fields = Me._cfg.Fields
         Dim dataIsChanged As Boolean = Me._cfg.DataBinder.IsDirty

@@ -11,9 +11,9 @@ Namespace TaxEmploymentStockOption_US.Editor
     Public Class Fields
         Implements RalnoRo.WinForms.Interfaces.IFields
 
-        Private ReadOnly _cfg As TELRAREL.Main.Configuration
+        Private ReadOnly _cfg As Configuration
 
-        Public Sub New(configuration As TELRAREL.Main.Configuration)
+        Public Sub New(configuration As Configuration)
 
             _cfg = configuration
 

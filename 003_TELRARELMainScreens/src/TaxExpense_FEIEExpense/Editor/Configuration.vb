@@ -197,7 +197,7 @@ Public Class Configuration
       End If
    End Function
 
-   Friend Sub SelectNextControl(ByVal currentControl As Control, ByVal isForward As Boolean)
+   Friend Sub SelectNextControl(ByVal currentControl As Control, Optional ByVal isForward As Boolean = True)
       Me.Screen.SelectNextControl(currentControl, isForward, True, True, True)
    End Sub
 

@@ -359,7 +359,7 @@ Namespace TaxFBAR.Editor
         ''' This sets the Save, Cancel and Delete states from the dirty flag, the validity check and
         ''' whether a record ID exists. Every handler that marks the record dirty calls it.
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
             Static lastIsDirty As Boolean
             With _cfg.Fields
                 Dim isDirty As Boolean = _cfg.DataBinder.IsDirty

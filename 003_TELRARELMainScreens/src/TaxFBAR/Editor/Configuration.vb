@@ -30,7 +30,7 @@ Public Class Configuration
   ''' Resets the initialised and abort flags so a reused Configuration starts fresh with the new
   ''' spawn parameters.
   ''' </summary>
-  Public Overrides Sub Initialise(ByVal spawnParameters As Interfaces.ISpawnParameters)
+  Public Overrides Sub Initialise(ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
     Me.SpawnParameters = spawnParameters
     Me.IsInitialised = False
     Me.ClearAbortAndClose()
@@ -249,7 +249,7 @@ Public Class Configuration
             ValidateAndClose()
             Return
           Else
-            Throw New Structures.ScreenDataException(CustomMethodResult)
+            Throw New TELRAREL.Common.Structures.ScreenDataException(CustomMethodResult)
           End If
         End If
       End If
@@ -341,11 +341,11 @@ Public Class Configuration
     End Set
   End Property
 
-  Friend Property CustomMethodResult As Structures.ICustomMethodResult
+  Friend Property CustomMethodResult As TELRAREL.Common.Structures.ICustomMethodResult
     Get
       Return _CustomMethodResult
     End Get
-    Set(value As Structures.ICustomMethodResult)
+    Set(value As TELRAREL.Common.Structures.ICustomMethodResult)
       _CustomMethodResult = value
     End Set
   End Property

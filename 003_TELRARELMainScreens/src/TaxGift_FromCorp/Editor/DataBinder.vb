@@ -268,7 +268,7 @@ Namespace TaxGift_FromCorp.Editor
                 If (.GiftAmtTextBox.Value IsNot Nothing) AndAlso (.GiftAmtTextBox.Value < .GiftAmtTextBox.MinValue) Then retMsgs.Add($"* Gift Amt is less than the minimum value ({.GiftAmtTextBox.MinValue})")
 
                 ' All messages are shown together in one box, one per line.
-                If retMsgs.Count > 0 Then MessageBoxHelper.ShowOK(String.Join(Constants.vbCrLf, retMsgs))
+                If retMsgs.Count > 0 Then MessageBoxHelper.ShowOK(String.Join(vbCrLf, retMsgs))
 
             End With
             ' True only when no message was collected, so the caller should not go on to save on

@@ -209,7 +209,7 @@ Namespace TaxHomeHistory.Editor
         ''' <summary>
         ''' Called by either the state possibly changing or something being done by the user.
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 
             Static _isDirty As Boolean
 

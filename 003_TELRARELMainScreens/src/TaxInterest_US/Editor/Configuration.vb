@@ -267,8 +267,8 @@ Namespace TaxInterest_US.Editor
 			End If
 		End Function
 
-		Friend Sub SelectNextControl(currentControl As Control, isForward As Boolean)
-			Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
+		Friend Sub SelectNextControl(currentControl As Control, forward As Boolean)
+			Screen.SelectNextControl(ctl:=currentControl, forward:=forward, tabStopOnly:=True, nested:=True, wrap:=True)
 		End Sub
 
 		Friend Sub SelectFirstControl()

@@ -217,7 +217,7 @@ Namespace TaxPFICSale.Editor
 
 #Region " Main Form Validation"
 
-		Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(Optional userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
 			With _cfg.Fields
 				Dim isDirty = _cfg.DataBinder.IsDirty
 				Dim isValid = True

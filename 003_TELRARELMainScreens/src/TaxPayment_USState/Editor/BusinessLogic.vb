@@ -339,7 +339,7 @@ Namespace TaxPayment_USState.Editor
     Private _dirtyFlag As Boolean  'This is used to support the buttons being disabled and resets when pages are refreshed.
 
     'Refresh control permissions for the screen and any subscreens.
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       With _cfg.Fields
 
         'Get the current states of the Dirty Flag and Validity Flag.

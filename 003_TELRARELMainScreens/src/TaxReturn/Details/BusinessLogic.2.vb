@@ -3,7 +3,7 @@ Imports RalnoRo.WinForms.Controls.Grids
 Imports RalnoRo.WinForms.Layout.Screens
 Imports TELRAREL.Common
 Imports TELRAREL.Common.Extensions
-Imports TELRAREL.Main.Screens.TaxReturn.Fields
+Imports TELRAREL.Main.Screens.TaxReturn.Details.Fields
 Imports TELRAREL.Main.Screens.TaxReturn_Client.Editor
 Imports TELRAREL.Main.Screens.TaxReturn_USPartnership
 Imports TELRAREL.Main.Screens.TaxReturn_WinScreenGrid.Editor

@@ -13,7 +13,7 @@ Partial Public Class BusinessLogic
 	''' Refreshes the Main tab while it is being edited. Outside controls are switched only when the
 	''' dirty state changes, but Save and Cancel are set on every call.
 	''' </summary>
-	Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As s.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+	Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As s.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		Static isModalModeStarted As Boolean
 		Dim flds As Fields = _cfg.Fields
 
@@ -88,7 +88,7 @@ Partial Public Class BusinessLogic
 	''' <summary>
 	''' Same flow as Main_RefreshControlPermissions for the Filing tab, with no validation step.
 	''' </summary>
-	Public Sub Filing_RefreshControlPermissions(ByVal userInteractionType As s.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+	Public Sub Filing_RefreshControlPermissions(Optional ByVal userInteractionType As s.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		Static isModalModeStarted As Boolean
 		Dim flds As Fields = _cfg.Fields
 
@@ -148,7 +148,7 @@ Partial Public Class BusinessLogic
 	''' Same flow for the complexity tab. Here edits to the grid also count as dirty, and validity
 	''' comes from the grid.
 	''' </summary>
-	Public Sub TaxReturnComplexity_RefreshControlPermissions(ByVal userInteractionType As s.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+	Public Sub TaxReturnComplexity_RefreshControlPermissions(Optional ByVal userInteractionType As s.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		Static isModalModeStarted As Boolean
 		Dim flds As Fields = _cfg.Fields
 

@@ -304,7 +304,7 @@ Partial Public Class BusinessLogic
 
 #Region " Tabs: Refresh Grids "
 
-    Public Sub RefreshGrids_TaxReturnComplexityTab(sender As Object, e As EventArgs)
+    Public Sub RefreshGrids_TaxReturnComplexityTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
         If Not _cfg.Fields.TaxReturnComplexityGrid.IsInitialised Then _cfg.Fields.TaxReturnComplexityGrid.Initialise()
 
@@ -323,7 +323,7 @@ Partial Public Class BusinessLogic
     End Sub
 
 
-    Public Sub RefreshGrids_TaxReturn_WinScreenTab(sender As Object, e As EventArgs)
+    Public Sub RefreshGrids_TaxReturn_WinScreenTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
         ' Refresh the grid unless it is already initialised and still current
         If Not _cfg.IsScreenTabFilterRefreshInProgress AndAlso Not _cfg.TabFilterEventTally.HasEvents Then
 

@@ -572,10 +572,10 @@ Inherits RalnoRo.WinForms.Base.Configuration
         Return newControl
     End Function
 
-    Friend Sub SelectNextControl(ByVal currentControl As Control, ByVal isForward As Boolean)
+    Friend Sub SelectNextControl(ByVal currentControl As Control, ByVal forward As Boolean)
         ' Wrapping is on, so moving past the last tab stop goes back to the first, and moving
         ' before the first goes to the last.
-        Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
+        Screen.SelectNextControl(ctl:=currentControl, forward:=forward, tabStopOnly:=True, nested:=True, wrap:=True)
     End Sub
 
 

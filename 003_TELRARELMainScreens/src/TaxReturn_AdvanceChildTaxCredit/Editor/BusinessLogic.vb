@@ -123,7 +123,7 @@ Namespace TaxReturn_AdvanceChildTaxCredit.Editor
         ''' The grid is initialised once. State is refreshed before the data so visibility is
         ''' settled before any rebind.
         ''' </summary>
-        Public Sub RefreshGrids_MainTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_MainTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
             If Not _cfg.Fields.Grid.IsInitialised Then
                 _cfg.Fields.Grid.Initialise()

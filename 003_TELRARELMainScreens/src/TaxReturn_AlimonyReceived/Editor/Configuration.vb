@@ -80,9 +80,9 @@ Inherits RalnoRo.WinForms.Base.Configuration
         ' Events stay off only while caches and the grid are cleared, so change handlers never see
         ' half-cleared data.
         WFSV.IsSuppressEvents = True
-        Me.SCREENDATA.CacheItem = Nothing
-        Me.SCREENDATA.AlimonyReceivedYNAnswerIDComboBox_CACHEITEM = Nothing
-        Me.Grid_DATA.CacheItem = Nothing
+        SCREENDATA.CacheItem = Nothing
+        SCREENDATA.AlimonyReceivedYNAnswerIDComboBox_CACHEITEM = Nothing
+        Grid_DATA.CacheItem = Nothing
 
         Me.Fields.Grid.Clear()
         WFSV.IsSuppressEvents = False

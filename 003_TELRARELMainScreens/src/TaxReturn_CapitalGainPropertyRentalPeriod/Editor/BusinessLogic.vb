@@ -52,7 +52,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
             End If
           End If
         End With
-      Catch ex As Structures.ScreenDataException
+      Catch ex As TELRAREL.Common.Structures.ScreenDataException
         ' Any failure marks the screen for abort and close, and the Finally block then reports it
         ' as a critical error.
         _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, , , "KeyDown")
@@ -113,7 +113,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
 
         End With
-      Catch ex As Structures.ScreenDataException
+      Catch ex As TELRAREL.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, , , "RefreshState_Grid")
       Catch ex As Exception
         _cfg.SetAbortAndClose(ex, , , , , , "RefreshState_Grid")
@@ -162,7 +162,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
           _cfg.BusinessLogic.RefreshGrids_MainTab(sender, e)
         End With
-      Catch ex As Structures.ScreenDataException
+      Catch ex As TELRAREL.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, , , "Main_TaxCapitalGainPropertyIDFilterComboBox_SelectedValueChanged")
       Catch ex As Exception
         _cfg.SetAbortAndClose(ex, , , , , , "Main_TaxCapitalGainPropertyIDFilterComboBox_SelectedValueChanged")
@@ -197,7 +197,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
 
         End With
-      Catch ex As Structures.ScreenDataException
+      Catch ex As TELRAREL.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, , , "RefreshState")
       Catch ex As Exception
         _cfg.SetAbortAndClose(ex, , , , , , "RefreshState")

@@ -14,7 +14,7 @@ Imports RalnoRo.WinForms.Layout.Panels
 Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
   Public Class Configuration
-    Inherits Base.Configuration
+    Inherits RalnoRo.WinForms.Base.Configuration
 
     Private _view As View
     Private _dataBinder As DataBinder
@@ -68,7 +68,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
     ''' <summary>
     ''' A user denied the TDO Submissions group stops here, before any screen part is built.
     ''' </summary>
-    Public Overloads Overrides Sub Initialise(ByVal spawnParameters As Interfaces.ISpawnParameters)
+    Public Overloads Overrides Sub Initialise(ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
 
       Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
       IsInitialised = False

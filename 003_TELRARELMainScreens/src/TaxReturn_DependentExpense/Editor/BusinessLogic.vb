@@ -97,7 +97,7 @@ Public Class BusinessLogic
 #End Region
 
 #Region "RefreshGrids"
-    Public Sub RefreshGrids_MainTab(sender As Object, e As System.EventArgs)
+    Public Sub RefreshGrids_MainTab(Optional sender As Object = Nothing, Optional e As System.EventArgs = Nothing)
         ' The grid must be initialised before its state or data is refreshed.
         If Not _cfg.Fields.TaxDependentExpenseGrid.IsInitialised Then
             _cfg.Fields.TaxDependentExpenseGrid.Initialise()

@@ -10,7 +10,6 @@ Namespace TaxReturn_DependentExpense.Editor
 
     Public Property CacheItem As CacheItem
     Public Property DependentExpenseYNAnswerIDComboBox_CACHEITEM As CacheItem
-    Public Property CACHEITEM As CacheItem
 
     ''' <summary>
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
@@ -20,12 +19,6 @@ Namespace TaxReturn_DependentExpense.Editor
         Not RENNONOR.DataLayer.YNAnswer.CacheExists(DependentExpenseYNAnswerIDComboBox_CACHEITEM.CacheItemID) OrElse
         DependentExpenseYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
         DependentExpenseYNAnswerIDComboBox_CACHEITEM = Nothing
-        Return False
-      End If
-      If CACHEITEM IsNot Nothing AndAlso (
-        Not RENNONOR.DataLayer.TaxReturn_DependentExpense.CacheExists(CACHEITEM.CacheItemID) OrElse
-        CACHEITEM.ExpiryDateTime <= Date.Now) Then
-        CACHEITEM = Nothing
         Return False
       End If
       If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then

@@ -256,7 +256,7 @@ Public Class Configuration
 
     End Sub
 
-    Public Overrides Function GetScreenView() As LayoutPanel
+    Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
         Return _view.CreateScreen
     End Function
 

@@ -2,7 +2,8 @@ Imports TELRAREL.Common.Structures
 
 Namespace TaxReturn_Gift.Editor
   ''' <summary>
-  ''' No screen-specific hooks; Initialise comes from the base class.
+  ''' Save hook of the section editor: while the answer is Yes the dialog stays open after saving,
+  ''' so that the records of the grid can be added; any other answer closes it.
   ''' </summary>
   Public Class CustomMethods
     Inherits RalnoRo.WinForms.Base.CustomMethods
@@ -12,6 +13,17 @@ Namespace TaxReturn_Gift.Editor
     Friend Sub New(config As Configuration)
       _cfg = config
     End Sub
+
+    Friend Function Main_PreSave(sender As Object, e As EventArgs) As ICustomMethodResult
+      With _cfg.Fields
+        If .GivenGiftYNAnswerIDComboBox.SelectedValue = 1 OrElse .ReceivedCorporateGiftYNAnswerIDComboBox.SelectedValue = 1 OrElse .ReceivedGiftYNAnswerIDComboBox.SelectedValue = 1 Then
+          _cfg.IsCloseOnSave = False
+        Else
+          _cfg.IsCloseOnSave = True
+        End If
+      End With
+      Return New CustomMethodSuccess()
+    End Function
 
   End Class
 End Namespace

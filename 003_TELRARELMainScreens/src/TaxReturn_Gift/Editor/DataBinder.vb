@@ -113,29 +113,29 @@ Partial Public Class DataBinder
             SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(Nothing, Nothing, True, Nothing)
             ' The answer list is loaded even without a tax return, so a new return still has
             ' choices. Only the selection depends on TaxReturnID.
-            If Not Me.SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM.Success Then
-                Throw New ScreenDataException(Me.SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM, False, False)
+            If Not SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM.Success Then
+                Throw New ScreenDataException(SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
             ' The list must be initialised before SelectedValue is set, or the stored ID has no
             ' item to match.
-            .GivenGiftYNAnswerIDComboBox.Initialize(Me.SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
+            .GivenGiftYNAnswerIDComboBox.Initialize(SCREENDATA.GivenGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID.HasValue Then .GivenGiftYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxReturn_Gift.Fields.GIVENGIFTYNANSWERID, True)
 
             'ReceivedCorporateGiftYNAnswerIDComboBox
             SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(Nothing, Nothing, True, Nothing)
             ' Each combo has its own answer list fetch and its own failure check.
-            If Not Me.SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM.Success Then
-                Throw New ScreenDataException(Me.SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM, False, False)
+            If Not SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM.Success Then
+                Throw New ScreenDataException(SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .ReceivedCorporateGiftYNAnswerIDComboBox.Initialize(Me.SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
+            .ReceivedCorporateGiftYNAnswerIDComboBox.Initialize(SCREENDATA.ReceivedCorporateGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID.HasValue Then .ReceivedCorporateGiftYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxReturn_Gift.Fields.RECEIVEDCORPORATEGIFTYNANSWERID, True)
 
             'ReceivedGiftYNAnswerIDComboBox
             SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(Nothing, Nothing, True, Nothing)
-            If Not Me.SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM.Success Then
-                Throw New ScreenDataException(Me.SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM, False, False)
+            If Not SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM.Success Then
+                Throw New ScreenDataException(SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .ReceivedGiftYNAnswerIDComboBox.Initialize(Me.SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
+            .ReceivedGiftYNAnswerIDComboBox.Initialize(SCREENDATA.ReceivedGiftYNAnswerIDComboBox_CACHEITEM.Data, Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID.HasValue Then .ReceivedGiftYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxReturn_Gift.Fields.RECEIVEDGIFTYNANSWERID, True)
 
             WFSV.IsSuppressEvents = False

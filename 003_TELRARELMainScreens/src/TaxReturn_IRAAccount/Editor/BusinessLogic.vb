@@ -101,7 +101,7 @@ Namespace TaxReturn_IRAAccount.Editor
         ''' The grid is initialised lazily on first refresh. It is rebound only before screen
         ''' initialisation, after grid edits, or when Grid_DATA is invalid.
         ''' </summary>
-        Public Sub RefreshGrids_MainTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_MainTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
             If (Not _cfg.Fields.Grid.IsInitialised) Then
                 _cfg.Fields.Grid.Initialise()
             End If
@@ -199,7 +199,7 @@ Namespace TaxReturn_IRAAccount.Editor
             End Try
         End Sub
 
-        Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
             With _cfg.Fields
                 Dim optionEnabledPermission As Security.PermissionType
                 Dim optionDisabledPermission As Security.PermissionType

@@ -206,8 +206,7 @@ Public Class BusinessLogic
 	''' <summary>
 	'''  Refreshes the state of controls
 	''' </summary>
-	Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType _
-										  , Optional ByVal gridName As String = Nothing)
+	Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		With _cfg.Fields
 
 			Static isDirty As Boolean

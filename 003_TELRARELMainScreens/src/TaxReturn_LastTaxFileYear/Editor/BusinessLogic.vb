@@ -123,7 +123,7 @@ Public Class BusinessLogic
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
     End Sub
-    Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
         With _cfg.Fields
             Dim hasDirty As Boolean = _cfg.DataBinder.IsDirty
             Static lastDirtyState As Boolean

@@ -633,7 +633,7 @@ Namespace TaxReturn_MaritalStatus.Editor
     ''' based on the dirty flag. RefreshState sets the state permission, so Save can still be locked
     ''' here while dirty, for example on a final return.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
       With _cfg.Fields
         ' only set Save control permissions no states allowed and no higher base permission than allow update (typical for Save button)
         Static wasDirty As Boolean

@@ -153,7 +153,7 @@ Namespace TaxReturn_NonUSCapitalGainNonProperty.Editor
         ''' <summary>
         ''' Refreshes the data for the specified grid
         ''' </summary>
-        Public Sub RefreshGrids_MainTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_MainTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
             ' The grid is initialised only once; later calls skip straight to the state refresh.
             If Not _cfg.Fields.Grid.IsInitialised Then

@@ -83,7 +83,7 @@ Public Class BusinessLogic
 
     ' Tab Click
 
-    Public Sub RefreshGrids_MainTab(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub RefreshGrids_MainTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         ' The grid is initialised on first use of the tab, before its state is set.
         If Not Me._cfg.Fields.Grid.IsInitialised Then Me._cfg.Fields.Grid.Initialise()
         Me._cfg.BusinessLogic.RefreshState_Grid()

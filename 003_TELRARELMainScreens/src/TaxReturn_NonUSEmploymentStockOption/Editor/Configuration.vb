@@ -14,7 +14,7 @@ Namespace TaxReturn_NonUSEmploymentStockOption.Editor
     ''' Creates and wires the screen's parts and decides when controls and grids are reloaded.
     ''' </summary>
     Public Class Configuration
-        Inherits BaseConfiguration
+        Inherits RalnoRo.WinForms.Base.Configuration
 
 #Region " Standard Methods "
 

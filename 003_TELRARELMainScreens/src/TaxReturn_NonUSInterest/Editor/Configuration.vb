@@ -16,6 +16,7 @@ Namespace TaxReturn_NonUSInterest.Editor
     Private _dataBinder As DataBinder
     Private _businessLogic As BusinessLogic
     Private _controller As Controller
+    Private _customMethods As CustomMethods
 
     Property SpawnParameters As SpawnParameters
     Friend Property CustomMethodResult As ICustomMethodResult
@@ -49,6 +50,12 @@ Namespace TaxReturn_NonUSInterest.Editor
       End Get
     End Property
 
+    Friend ReadOnly Property CustomMethods As CustomMethods
+      Get
+        Return _customMethods
+      End Get
+    End Property
+
     Friend ReadOnly Property IsCancelButtonActive As Boolean
       Get
         Return Screen.ActiveControl.Name = "CancelButton"
@@ -74,10 +81,12 @@ Namespace TaxReturn_NonUSInterest.Editor
       Try
         ' The Controller wires handlers to Fields and BusinessLogic, so both exist before it.
         If _fields Is Nothing Then _fields = New Fields(Me)
+        If _customMethods Is Nothing Then _customMethods = New CustomMethods(Me)
         If _dataBinder Is Nothing Then _dataBinder = New DataBinder(Me)
         If _businessLogic Is Nothing Then _businessLogic = New BusinessLogic(Me)
         If _controller Is Nothing Then _controller = New Controller(Me)
         If _view Is Nothing Then _view = New View(Me)
+        _customMethods.Initialise()
       Catch ex As ScreenDataException
         SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception

@@ -9,19 +9,14 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
   Module Grid_DATA
 
     Public Property CacheItem As CacheItem
-    Public Property CACHEITEM As CacheItem
 
     ''' <summary>
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
     ''' </summary>
     Public Function IsValid() As Boolean
-      If CACHEITEM IsNot Nothing AndAlso (
-        Not RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSList.CacheExists(CACHEITEM.CacheItemID) OrElse
-        CACHEITEM.ExpiryDateTime <= Date.Now) Then
-        CACHEITEM = Nothing
-        Return False
-      End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse
+        Not RENNONOR.DataLayer.TaxSelfEmploymentVehicle_NonUSList.CacheExists(CacheItem.CacheItemID) OrElse
+        CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

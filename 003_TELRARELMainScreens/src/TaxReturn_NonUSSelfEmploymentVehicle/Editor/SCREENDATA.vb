@@ -9,7 +9,6 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
   Module SCREENDATA
 
     Public Property CacheItem As CacheItem
-    Public Property CACHEITEM As CacheItem
 
     ''' <summary>
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.

@@ -135,13 +135,13 @@ Namespace TaxReturn_NonUSUnemploymentBenefit.Editor
         ''' Overloads hides the IFields members of the same name and signature. Code holding an
         ''' IFields reference still reaches the base members, not these.
         ''' </summary>
-        Public Overloads Property HeaderPanelTitleLabel As Labels.Label
-        Public Overloads Property HeaderPanelSubTitleLabel As Labels.Label
+        Public Overloads Property HeaderPanelTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Overloads Property HeaderPanelSubTitleLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         ''' <summary>
         ''' This label is not created in the constructor, so it stays Nothing unless assigned
         ''' elsewhere.
         ''' </summary>
-        Public Overloads Property HeaderPanelUserInfoLabel As Labels.Label
+        Public Overloads Property HeaderPanelUserInfoLabel As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
         Public Overloads Property AppScreenID As Integer? = 4917
 

@@ -227,7 +227,7 @@ Public Class DataBinder
                   ' Only the text from the first '*' onward is kept. The stored error text must
                   ' contain a '*', because IndexOf returns -1 and Substring(-1) throws, which
                   ' aborts the screen.
-                  ignoredMergeText.Add($"{Fields.Grid_Columns.TaxPFICSaleID.ColumnName}: {id}{Constants.vbCrLf}{errorText.Substring(errorText.IndexOf("*"c))}{Constants.vbCrLf}" & "")
+                  ignoredMergeText.Add($"{Fields.Grid_Columns.TaxPFICSaleID.ColumnName}: {id}{vbCrLf}{errorText.Substring(errorText.IndexOf("*"c))}{vbCrLf}" & "")
 
                 Else
 
@@ -247,7 +247,7 @@ Public Class DataBinder
 
             If ignoredMergeText.Count > 0 Then
 
-              MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{Constants.vbCrLf & Constants.vbCrLf}Rows affected:{Constants.vbCrLf & Constants.vbCrLf}{String.Join(Constants.vbCrLf, ignoredMergeText.ToArray)}")
+              MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbCrLf & vbCrLf}Rows affected:{vbCrLf & vbCrLf}{String.Join(vbCrLf, ignoredMergeText.ToArray)}")
 
             End If
 

@@ -87,14 +87,14 @@ Namespace TaxReturn_PFICSale.Editor
 
 #Region " *** Header Panel Fields"
 
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
 #End Region
 
 #Region " *** Main Screen Fields"
 
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         Public Property AppScreenID As Integer? = 5006
         Public Property MainCancelButton As Button
         Public Property Main_AddTaxPFICSaleButton As Button

@@ -127,7 +127,7 @@ Namespace TaxReturn_PendingProforma.List
             End Try
         End Sub
 
-        Public Sub RefreshGrids_GridTab(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub RefreshGrids_GridTab(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
 
             ' The grid is initialised only once.
             If Not _cfg.Fields.Grid.IsInitialised Then

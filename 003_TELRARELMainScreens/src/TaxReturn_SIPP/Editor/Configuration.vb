@@ -140,8 +140,8 @@ Namespace TaxReturn_SIPP.Editor
             ' Events are suppressed while the caches are cleared, so no handler runs during the
             ' reset.
             WFSV.IsSuppressEvents = True
-            Me.SCREENDATA.CacheItem = Nothing
-            Me.SCREENDATA.SIPPYNAnswerIDComboBox_CACHEITEM = Nothing
+            SCREENDATA.CacheItem = Nothing
+            SCREENDATA.SIPPYNAnswerIDComboBox_CACHEITEM = Nothing
             WFSV.IsSuppressEvents = False
 
             ' IsInitialised is still False here, which makes Refresh reload the controls. It

@@ -147,7 +147,7 @@ Namespace TaxReturn_StateFiling.Editor
 
 
     ' Screen Refresh Methods (on this tab) '
-    Public Sub RefreshGrids_MainTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Public Sub RefreshGrids_MainTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
       ' The grid is set up on first use only; rows are reloaded on the first pass, when the grid
       ' is dirty or when its data is no longer valid.
       If _cfg.Fields.Grid.IsInitialised = False Then _cfg.Fields.Grid.Initialise()
@@ -192,7 +192,7 @@ Namespace TaxReturn_StateFiling.Editor
 
 #Region "Control Dependent"
 
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       ' This keeps its value between calls and starts False, so the modal block runs only when the
       ' dirty flag changes; until the first change the modal permissions keep their defaults.
       Static priorIsDirty As Boolean

@@ -285,7 +285,7 @@ Public Class BusinessLogic
     ''' This sets the modal permission layer for Save and Cancel from IsDirty. RefreshState sets the
     ''' state layer separately, and this method does not touch it.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
         With _cfg.Fields
             Dim isDirty As Boolean = _cfg.DataBinder.IsDirty
 

@@ -19,12 +19,12 @@ Public Class Configuration
   Private _dataBinder As DataBinder
   Private _businessLogic As BusinessLogic
   Private _controller As Controller
-  Private _SpawnParameters As Main.Screens.TaxReturn_USCharityContribution.SpawnParameters
-  Public Property SpawnParameters As Main.Screens.TaxReturn_USCharityContribution.SpawnParameters
+  Private _SpawnParameters As SpawnParameters
+  Public Property SpawnParameters As SpawnParameters
     Get
       Return _SpawnParameters
     End Get
-    Set(value As Main.Screens.TaxReturn_USCharityContribution.SpawnParameters)
+    Set(value As SpawnParameters)
       _SpawnParameters = value
     End Set
   End Property
@@ -64,7 +64,7 @@ Public Class Configuration
   End Property
 
   Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
-    Me.SpawnParameters = CType(spawnParameters, Main.Screens.TaxReturn_USCharityContribution.SpawnParameters)
+    Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
     IsInitialised = False
     ClearAbortAndClose()
     DialogWidth = 820

@@ -27,7 +27,7 @@ Partial Public Class BusinessLogic
         End If
 
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)
@@ -61,7 +61,7 @@ Partial Public Class BusinessLogic
         .Grid.ControlPermissions.ResetState()
         If gridState.HasNoTaxEmploymentStockOption_US Then .Grid.ControlPermissions.StatePermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)
@@ -114,7 +114,7 @@ Partial Public Class BusinessLogic
         Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Data)
         RefreshState()
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)
@@ -134,7 +134,7 @@ Partial Public Class BusinessLogic
         Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Data)
         RefreshState()
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)
@@ -155,7 +155,7 @@ Partial Public Class BusinessLogic
         Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Data)
         RefreshState()
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)
@@ -298,7 +298,7 @@ Partial Public Class BusinessLogic
         .MainSaveButton.ControlPermissions.ApplyPermissionType()
 
       End With
-    Catch ex As Structures.ScreenDataException
+    Catch ex As TELRAREL.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ex)

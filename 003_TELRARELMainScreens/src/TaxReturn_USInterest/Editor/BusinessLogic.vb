@@ -93,7 +93,7 @@ Namespace TaxReturn_USInterest.Editor
 			End Try
 		End Sub
 
-		Public Sub RefreshGrids_MainTab(sender As Object, e As EventArgs)
+		Public Sub RefreshGrids_MainTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 			' The grid is initialised once. Its rows are reloaded only on first load, after grid
 			' edits, or when the cached data is no longer valid. Otherwise the current rows stay.
 			If Not _cfg.Fields.Grid.IsInitialised Then _cfg.Fields.Grid.Initialise()
@@ -190,7 +190,7 @@ Namespace TaxReturn_USInterest.Editor
 			End Try
 		End Sub
 
-		Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
 			Dim modalEditingDirtyPermissionType As PermissionType
 			Dim modalAddTaxInterest_USPermissionType As PermissionType
 			Dim cfg As Fields = _cfg.Fields

@@ -89,21 +89,21 @@ Namespace TaxSelfEmploymentVehicle_NonUS.Editor
 
 #Region "Implements ISourceAuthoriser"
 
-        Public Property AppScreenID As Integer? = 4933 Implements ISourceAuthoriser.AppScreenID
+        Public Property AppScreenID As Integer? = 4933
 
 #End Region
 
 #Region "Implements ISourceTaskSecurity"
 
-        Public Property MainSaveButton As Button Implements ISourceTaskSecurity.MainSaveButton
-        Public Property MainCancelButton As Button Implements ISourceTaskSecurity.MainCancelButton
-        Public Property MainDeleteButton As Button Implements ISourceTaskSecurity.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
         ''' <summary>
         ''' Both start as Nothing, meaning neither state has been set yet. A Boolean? keeps that
         ''' apart from an explicit False.
         ''' </summary>
-        Public Property HasNoProformaData As Boolean? = Nothing Implements ISourceTaskSecurity.HasNoProformaData
-        Public Property HasProformaData As Boolean? = Nothing Implements ISourceTaskSecurity.HasProformaData
+        Public Property HasNoProformaData As Boolean? = Nothing
+        Public Property HasProformaData As Boolean? = Nothing
 
 #End Region
 

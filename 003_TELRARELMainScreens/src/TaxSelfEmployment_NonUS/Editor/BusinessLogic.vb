@@ -628,7 +628,7 @@ Namespace TaxSelfEmployment_NonUS.Editor
         ''' <summary>
         ''' Refreshes control permissions on _cfg screen
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
             ' Main_IsValid runs on every call, and almost every field change calls this method.
             ' Save is enabled only when the record is both dirty and valid. For example, a dirty
             ' record with no business name leaves Save at None.

@@ -659,7 +659,7 @@ Public Class BusinessLogic
 	''' Save is shown only when the screen is dirty and every required entry is present. Otherwise
 	''' it is hidden rather than disabled.
 	''' </summary>
-	Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+	Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		With _cfg.Fields
 			Dim screenIsDirty As Boolean = _cfg.DataBinder.IsDirty
 			Dim screenIsValid As Boolean = True

@@ -137,7 +137,7 @@ Public Class BusinessLogic
 #End Region
 #Region "Main | Button Save | Permission"
   '****************************************************************
-  Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+  Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
     Static _WasIsDirty As Boolean
     With _cfg.Fields
       Dim mIsDirty As Boolean = _cfg.DataBinder.IsDirty

@@ -243,7 +243,7 @@ Public Class BusinessLogic
 
 #Region "Standard Data-driven screen functions"
 
-    Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional gridName As String = Nothing)
         Static LastDataBound As Boolean
 
 #Disable Warning IDE0059 ' Unnecessary assignment of a value

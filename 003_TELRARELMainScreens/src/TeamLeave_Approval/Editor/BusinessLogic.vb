@@ -81,7 +81,7 @@ Public Class BusinessLogic
     ''' Save gets Edit only when both inDataPermission and newKeyValue are True. Both are fixed True
     ''' here, so Save always gets Edit and Cancel always gets Edit.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 
         With _cfg.Fields
 

@@ -267,7 +267,7 @@ Namespace TeamMemberPerformance.Details
 
     End Sub
 
-    Public Sub ProjectQuality_ByTeamMemberRoleGrid_ButtonClick(sender As Object, buttonName As String, row As GridRow)
+    Public Sub ProjectQuality_ByTeamMemberRoleGrid_ButtonClick(sender As Object, buttonName As String, row As RalnoRo.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
         Select Case buttonName
           Case .ProjectQuality_ByTeamMemberRoleGrid_Columns.EditTeamMemberPerformanceButton.Name
@@ -291,7 +291,7 @@ Namespace TeamMemberPerformance.Details
 
     End Sub
 
-    Friend Sub ProjectQuality_ByTeamMemberRoleGrid_RowDoubleClick(sender As Object, row As GridRow)
+    Friend Sub ProjectQuality_ByTeamMemberRoleGrid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
 
       With _cfg.Fields
         ' A double-click acts when the edit button is granted. It also acts when the button is

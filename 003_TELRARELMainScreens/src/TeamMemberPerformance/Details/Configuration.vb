@@ -380,7 +380,7 @@ Namespace TeamMemberPerformance.Details
 
         End Select
 
-        MyBase.ScreenWindow.ScreenPanel.FindPanelById(constPanelId:=RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
+        MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
         _businessLogic.RefreshState()
 
@@ -471,7 +471,7 @@ Namespace TeamMemberPerformance.Details
     Friend Sub SelectFirstFilter()
       ' The search starts at the collapse button, so focus goes to the first tab-stop control
       ' after it in the expanded filter panel.
-      CType(MyBase.ScreenWindow.ScreenPanel.FindPanelById(constPanelId:=RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(ctl:=Fields.FilterPanelCollapseButton, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
+      CType(MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(ctl:=Fields.FilterPanelCollapseButton, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
     End Sub
 
     ' replace Try/Catch statement on Screen.Visible with boolean check
@@ -502,7 +502,7 @@ Namespace TeamMemberPerformance.Details
     ''' </summary>
     Friend ReadOnly Property Screen
       Get
-        Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(constPanelId:=RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
+        Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
       End Get
     End Property
 

@@ -3,24 +3,6 @@ Partial Public Class Fields
   Implements RalnoRo.WinForms.Interfaces.IFields
 
 
-  Partial Friend Structure ProjectEfficiencyGrid_Columns
-    ''' <summary>
-    ''' Every member is Shared, so each column exists once per type and every instance of this
-    ''' structure sees the same GridColumn objects. Each property holds Nothing until something
-    ''' assigns it.
-    ''' </summary>
-    Public Shared Property TaxYearCount() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property FormQty() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property EfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property PostSeparator120668() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property PendingWorkableUrgentEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property PendingWorkableNonUrgentEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property PendingNotWorkableEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property CompletedEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property OverrideEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-    Public Shared Property CompositeEfficiencyHours() As RalnoRo.WinForms.Controls.Grids.GridColumn
-
-  End Structure
 
 
   ''' <summary>

@@ -102,7 +102,6 @@ Namespace WinScreen.List
       Me.Fields.Tabs.SuspendDrawing()
       ' Events are suppressed while the cached items of an earlier showing are dropped.
       WFSV.IsSuppressEvents = True
-      FILTER_PANEL_DATA.CacheItem = Nothing
       FILTER_PANEL_DATA.QuestionID_CACHEITEM = Nothing
       Grid_DATA.CacheItem = Nothing
       Grid_DATA.QuestionID_CACHEITEM = Nothing

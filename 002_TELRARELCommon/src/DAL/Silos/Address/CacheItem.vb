@@ -42,10 +42,10 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq(AddressID As Integer?, WebUID As Integer?) As CacheItem
+    Public Function ApplyLinq(WebUID As Integer?) As CacheItem
 
         Dim result As New CacheItem(Me.AddressID)
-        result.AddressID = AddressID
+
         result.CacheItemID = CacheItemID
         result.CacheExpiryMins = CacheExpiryMins
         result.ExpiryDateTime = ExpiryDateTime
@@ -61,7 +61,7 @@ Public Class CacheItem
             Dim rows As IEnumerable(Of DataRow)
             Try
                 rows = From row In MasterData
-                      Where (If(result.AddressID Is Nothing, True, row.Field(Of Integer?)(Fields.ADDRESSID) = result.AddressID)) AndAlso (If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
+                      Where (If(WebUID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
                       Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Address", ex)

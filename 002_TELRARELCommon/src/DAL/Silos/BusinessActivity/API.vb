@@ -33,8 +33,11 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional BusinessActivityID As Integer? = Nothing, Optional BusinessActivityAreaID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional BusinessActivityID As Integer? = Nothing, Optional BusinessActivityAreaID As Integer? = Nothing, Optional WebUID As Integer? = Nothing, Optional bid As Integer? = Nothing, Optional ctid As Integer? = Nothing) As CacheItem
 
+        ' Some callers name the filter differently or pass flags that change nothing here.
+        If BusinessActivityID Is Nothing Then BusinessActivityID = bid
+        If BusinessActivityAreaID Is Nothing Then BusinessActivityAreaID = ctid
         Dim result As New CacheItem(BusinessActivityID, BusinessActivityAreaID)
         result.ProcName = "usp_GetBusinessActivity"
         result.RootName = "BusinessActivity"

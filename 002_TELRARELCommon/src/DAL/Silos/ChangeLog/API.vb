@@ -162,14 +162,14 @@ Namespace DAL.Silos.ChangeLog
 
         End Function
 
-        Public Function Save(ChangeLogID As Integer?,
-                             ChangeLogTypeID As Integer?,
-                             ChangeText As String,
-                             ItemID As Integer?,
-                             ItemName As String,
-                             ParentItemID As Integer?,
-                             ParentItemName As String,
-                             ProcRootID As Integer?,
+        Public Function Save(Optional ChangeLogID As Integer? = Nothing,
+                             Optional ChangeLogTypeID As Integer? = Nothing,
+                             Optional ChangeText As String = Nothing,
+                             Optional ItemID As Integer? = Nothing,
+                             Optional ItemName As String = Nothing,
+                             Optional ParentItemID As Integer? = Nothing,
+                             Optional ParentItemName As String = Nothing,
+                             Optional ProcRootID As Integer? = Nothing,
                              Optional WebUID As Integer? = Nothing,
                              Optional FileRefID As Integer? = Nothing,
                              Optional ClientID? As Integer = Nothing) As ProcResult

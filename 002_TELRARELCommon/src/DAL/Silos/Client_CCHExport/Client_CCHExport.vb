@@ -90,9 +90,9 @@ Public Class API
             If lCacheItem.MasterData Is Nothing Then
 
                 lCacheItem.CacheItemID = DateTime.Now.Ticks
-                lCacheItem.QueryTimeout = GetQueryTimeout(19969)
-                lCacheItem.CacheExpiryMins = GetCacheExpiryMins(19969)
-                lCacheItem.MaxRows = GetMaxRows(19969)
+                lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19969)
+                lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19969)
+                lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19969)
 
                 '-------------------------------------------------------------
                 '-- Go get the data...

@@ -57,7 +57,7 @@ Public Class CacheItem
             Dim rows As IEnumerable(Of DataRow)
             Try
                 rows = From row In MasterData
-                      Where (If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
+                      Where (If(WebUID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
                       Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Client_ReadyToSendToCCH", ex)

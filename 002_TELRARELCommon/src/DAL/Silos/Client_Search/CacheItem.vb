@@ -67,7 +67,7 @@ Public Class CacheItem
             Dim rows As IEnumerable(Of DataRow)
             Try
                 rows = From row In MasterData
-                      Where (If(result.ClientID Is Nothing, True, row.Field(Of Integer?)(Fields.CLIENTID) = result.ClientID)) AndAlso (If(result.IsActive, row.Field(Of Boolean?)(Fields.ISACTIVE) = True, True)) AndAlso (If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
+                      Where (If(result.ClientID Is Nothing, True, row.Field(Of Integer?)(Fields.CLIENTID) = result.ClientID)) AndAlso (If(result.IsActive, row.Field(Of Boolean?)(Fields.ISACTIVE) = True, True)) AndAlso (If(WebUID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
                       Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Client_Search", ex)

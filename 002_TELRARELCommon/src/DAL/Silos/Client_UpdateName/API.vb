@@ -124,7 +124,7 @@ Public Class API
 
                 ' Related cache is expired even when the procedure fails or the connection never
                 ' opened.
-                ExpireProcessRelatedCache()
+                CacheExpiry.ExpireProcessRelatedCache()
 
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()

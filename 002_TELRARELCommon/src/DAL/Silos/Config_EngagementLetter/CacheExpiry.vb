@@ -20,7 +20,7 @@ Namespace DAL.Silos.Config_EngagementLetter
         Public Shared Sub ExpireSaveRelatedCache()
             ' Every member is reached through RENNONOR, so the clears act on whatever DataLayer
             ' instance RENNONOR holds at the moment of the call. No lock is taken in this routine.
-            With TELRAREL.Common.Helpers.RENNONOR
+            With New DAL.Helpers.RENNONOR
 
                 ' This block, through WorkflowAction_SimpleList, follows name order. Adding new
                 ' entries in that order keeps a missing or repeated cache easy to spot against the

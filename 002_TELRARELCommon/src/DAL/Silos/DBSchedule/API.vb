@@ -53,8 +53,18 @@ Public Class API
             ' wins. A truncated item serves only identical parameters.
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
-                ' The procedure takes no parameters, so every cached item holds all rows and
-                ' ApplyLinq filters them.
+                If item.IsMaxRows Then
+                    If (Not GeneralHelpers.ExactMatch(item.DBScheduleID, DBScheduleID)) OrElse (Not GeneralHelpers.ExactMatch(item.DBSchedulerID, DBSchedulerID)) Then
+                        Continue For
+                    End If
+                Else
+                    If Not GeneralHelpers.ExactMatch(item.DBScheduleID, DBScheduleID) Then
+                        Continue For
+                    End If
+                    If Not GeneralHelpers.ExactMatch(item.DBSchedulerID, DBSchedulerID) Then
+                        Continue For
+                    End If
+                End If
                 result = item
                 Exit For
             Next

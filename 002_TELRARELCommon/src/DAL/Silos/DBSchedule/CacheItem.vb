@@ -20,7 +20,8 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("DBScheduleID", SqlDbType.Int, ParameterDirection.Input, DBScheduleID),
+                     ParameterHelper.CreateParameter("DBSchedulerID", SqlDbType.Int, ParameterDirection.Input, DBSchedulerID)}
         End Get
     End Property
 

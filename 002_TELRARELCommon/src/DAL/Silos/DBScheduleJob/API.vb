@@ -54,11 +54,20 @@ Public Class API
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
                 If item.IsMaxRows Then
-                    If (Not GeneralHelpers.ExactMatch(item.DBScheduleJobID, DBScheduleJobID)) Then
+                    If (Not GeneralHelpers.ExactMatch(item.IsActive, IsActive)) OrElse (Not GeneralHelpers.ExactMatch(item.DBScheduleJobDefID, DBScheduleJobDefID)) OrElse (Not GeneralHelpers.ExactMatch(item.DBScheduleJobID, DBScheduleJobID)) OrElse (Not GeneralHelpers.ExactMatch(item.DBSchedulerID, DBSchedulerID)) Then
                         Continue For
                     End If
                 Else
+                    If Not GeneralHelpers.ExactMatch(item.IsActive, IsActive) Then
+                        Continue For
+                    End If
+                    If Not GeneralHelpers.ExactMatch(item.DBScheduleJobDefID, DBScheduleJobDefID) Then
+                        Continue For
+                    End If
                     If Not GeneralHelpers.ExactMatch(item.DBScheduleJobID, DBScheduleJobID) Then
+                        Continue For
+                    End If
+                    If Not GeneralHelpers.ExactMatch(item.DBSchedulerID, DBSchedulerID) Then
                         Continue For
                     End If
                 End If

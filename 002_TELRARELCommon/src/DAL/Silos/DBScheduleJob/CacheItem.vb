@@ -22,7 +22,10 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("DBScheduleJobID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobID)}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive),
+                     ParameterHelper.CreateParameter("DBScheduleJobDefID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobDefID),
+                     ParameterHelper.CreateParameter("DBScheduleJobID", SqlDbType.Int, ParameterDirection.Input, DBScheduleJobID),
+                     ParameterHelper.CreateParameter("DBSchedulerID", SqlDbType.Int, ParameterDirection.Input, DBSchedulerID)}
         End Get
     End Property
 

@@ -42,10 +42,10 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq([DBUserID] As Integer?) As CacheItem
+    Public Function ApplyLinq() As CacheItem
 
         Dim result As New CacheItem(Me.[DBUserID])
-        result.[DBUserID] = [DBUserID]
+
         result.CacheItemID = CacheItemID
         result.CacheExpiryMins = CacheExpiryMins
         result.ExpiryDateTime = ExpiryDateTime

@@ -34,14 +34,14 @@ Public Class API
 
     End Sub
 
-    Public Function Execute() As ProcResult
+    Public Function Execute(Optional DBUserID As Integer? = Nothing) As ProcResult
         Dim paramList As New List(Of SqlParameter)
         Dim procResult As ProcResult
 
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-
+                paramList.Add(ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
             procResult = New ProcResult() With {.ProcName = "usp_Permissions_ProcessDBUser_VerifyEmailSent",
                                                 .RootName = "DBUser_VerifyEmailSent",
                                                 .Parameters = paramList,

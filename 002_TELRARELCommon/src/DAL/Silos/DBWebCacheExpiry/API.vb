@@ -36,13 +36,14 @@ Public Class API
     End Sub
 
     ''' <summary>
-    ''' Saves the expiry entry for one procedure ID. The callers run this inside their own Try or
-    ''' Finally blocks, so a failure is only recorded in the result and never thrown. It neither
-    ''' expires caches nor saves another expiry entry itself.
+    ''' Saves the expiry entry for one procedure ID, which callers pass first or name id or
+    ''' ProcLogID. The callers run this inside their own Try or Finally blocks, so a failure is only
+    ''' recorded in the result and never thrown. It neither expires caches nor saves another expiry
+    ''' entry itself.
     ''' </summary>
-    Public Function Save(ProcID As Integer?) As ProcResult
+    Public Function Save(Optional id As Integer? = Nothing, Optional ProcLogID As Integer? = Nothing) As ProcResult
         Dim paramList As New List(Of SqlParameter)
-        paramList.Add(ParameterHelper.CreateParameter("ProcID", SqlDbType.Int, ParameterDirection.Input, ProcID))
+        paramList.Add(ParameterHelper.CreateParameter("ProcID", SqlDbType.Int, ParameterDirection.Input, If(id, ProcLogID)))
 
         Dim procResult As New ProcResult() With {.ProcName = "usp_System_SaveDBWebCacheExpiry",
                                                  .RootName = "DBWebCacheExpiry",

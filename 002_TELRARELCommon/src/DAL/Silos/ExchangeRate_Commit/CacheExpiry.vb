@@ -1,5 +1,5 @@
 Imports TELRAREL.Common.DAL.Helpers.Extensions
-Imports DataLayer = TELRAREL.Common.Helpers.RENNONOR.DataLayer
+Imports TELRAREL.Common.Helpers.RENNONOR
 
 Namespace DAL.Silos.ExchangeRate_Commit
 	''' <summary>

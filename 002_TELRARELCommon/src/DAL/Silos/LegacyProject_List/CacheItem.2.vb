@@ -12,7 +12,7 @@ Partial Public Class CacheItem
       Public Property ClientID As Integer?
       Public Property OfficeID As Integer?
       Public Property LegacyProjectStatusID As Integer?
-      Public Property IsConvertible As Boolean
+      Public Property IsConvertible As Boolean?
       Public Property TeamMemberUID As Integer?
 End Class
 

@@ -107,9 +107,9 @@ Namespace DAL.Silos.ProjectEfficiency_ByProjectList
                 If thisItem.MasterData Is Nothing Then
 
                     thisItem.CacheItemID = DateTime.Now.Ticks
-                    thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.CacheID.ProjectEfficiency_ByProjectList)
-                    thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.CacheID.ProjectEfficiency_ByProjectList)
-                    thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(RENNONOR.CacheID.ProjectEfficiency_ByProjectList)
+                    thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByProjectList)
+                    thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByProjectList)
+                    thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByProjectList)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -54,12 +54,12 @@ Public Class API
         Try
 
             'remove expired items from cache
-            For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
+            For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Date.Now)
                 CacheItemList.TryTake(item)
             Next
 
             'return valid cache item from cache
-            For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
+            For Each item In (From cachedItem In CacheItemList Order By cachedItem.ExpiryDateTime Descending)
                 CI = item
                 Exit For
             Next

@@ -147,7 +147,7 @@ Namespace DAL.Silos.Project_PipelinePerformanceSummaryList
                 End If
 
                 ' Fires on cache hits as well, every time a truncated item is returned.
-                If newItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(CacheItem:=newItem)
+                If newItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
                 Return newItem
 
             Finally

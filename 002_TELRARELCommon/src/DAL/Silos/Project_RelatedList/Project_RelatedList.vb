@@ -146,7 +146,7 @@ Namespace DAL.Silos.Project_RelatedList
 
                 ' Runs for cached and fresh items alike, whenever the returned rows were
                 ' truncated.
-                If newItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(CacheItem:=newItem)
+                If newItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
                 Return newItem
 
             Finally

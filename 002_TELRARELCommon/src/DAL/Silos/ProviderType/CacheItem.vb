@@ -16,7 +16,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
         Get
             Return New List(Of SqlClient.SqlParameter) From {
-                    DAL.Helpers.ParameterHelper.CreateParameter("ProviderTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ProviderTypeID)}
+                    DAL.Helpers.ParameterHelper.CreateParameter("ProviderTypeID", SqlDbType.Int, ParameterDirection.Input, ProviderTypeID)}
         End Get
     End Property
     ''' <summary>

@@ -54,11 +54,14 @@ Public Class API
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
                 If item.IsMaxRows Then
-                    If (Not GeneralHelpers.ExactMatch(item.RemoteServerID, RemoteServerID)) Then
+                    If (Not GeneralHelpers.ExactMatch(item.RemoteServerID, RemoteServerID)) OrElse (Not GeneralHelpers.ExactMatch(item.RemoteServerTypeID, RemoteServerTypeID)) Then
                         Continue For
                     End If
                 Else
                     If item.RemoteServerID.HasValue AndAlso (Not GeneralHelpers.ExactMatch(item.RemoteServerID, RemoteServerID)) Then
+                        Continue For
+                    End If
+                    If Not GeneralHelpers.ExactMatch(item.RemoteServerTypeID, RemoteServerTypeID) Then
                         Continue For
                     End If
                 End If

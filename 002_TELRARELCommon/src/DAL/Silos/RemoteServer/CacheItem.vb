@@ -20,7 +20,8 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID)}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID),
+                     ParameterHelper.CreateParameter("RemoteServerTypeID", SqlDbType.Int, ParameterDirection.Input, RemoteServerTypeID)}
         End Get
     End Property
 

@@ -2,7 +2,7 @@ Imports TELRAREL.Common.DAL.Constants.Enums
 Imports TELRAREL.Common.DAL.Framework
 Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Common.Interfaces
-Imports Microsoft.Data
+Imports SqlClient = Microsoft.Data.SqlClient
 Imports Microsoft.Data.SqlClient
 Imports System.Data
 

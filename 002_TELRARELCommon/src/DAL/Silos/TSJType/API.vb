@@ -33,8 +33,11 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional TSJTypeID As Integer? = Nothing, Optional IsActive As Boolean = False, Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional TSJTypeID As Integer? = Nothing, Optional IsActive As Boolean = False, Optional WebUID As Integer? = Nothing, Optional tid As Integer? = Nothing, Optional id As Integer? = Nothing, Optional isWithBlankRow As Boolean = False, Optional suppressErrors As Boolean = False, Optional isOverseas As Boolean = False) As CacheItem
 
+        ' Some callers name the filter differently or pass flags that change nothing here.
+        If TSJTypeID Is Nothing Then TSJTypeID = tid
+        If TSJTypeID Is Nothing Then TSJTypeID = id
         Dim result As New CacheItem(TSJTypeID, IsActive)
         result.ProcName = "usp_GetTSJType"
         result.RootName = "TSJType"

@@ -13,7 +13,7 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
     ''' <summary>
     ''' BlockingCollection allows the cache to be added to and taken from across threads.
     ''' </summary>
-    Friend Property CacheItemList() As Collections.Concurrent.BlockingCollection(Of Framework.CacheItem)
+    Friend Property CacheItemList() As Collections.Concurrent.BlockingCollection(Of CacheItem)
 
     Friend Property CacheName() As String
 
@@ -31,7 +31,7 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
     ''' </summary>
     Public Sub New(appDbCredentials As AppDBCredentials)
 
-      Me.CacheItemList = New Collections.Concurrent.BlockingCollection(Of Framework.CacheItem)
+      Me.CacheItemList = New Collections.Concurrent.BlockingCollection(Of CacheItem)
       Me.CacheName = "TaxCapitalGainPropertyImprovement"
 
       _appDbCredentials = appDbCredentials
@@ -44,9 +44,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
     Public Function [Get](
         Optional TaxCapitalGainPropertyImprovementID As Integer? = Nothing,
         Optional WebUID As Integer? = Nothing
-    ) As Framework.CacheItem
+    ) As CacheItem
 
-      Dim item As New Framework.CacheItem(TaxCapitalGainPropertyImprovementID)
+      Dim item As New CacheItem(TaxCapitalGainPropertyImprovementID)
       item.ProcName = "usp_GetTaxCapitalGainPropertyImprovement"
       item.RootName = "TaxCapitalGainPropertyImprovement"
       item.RootDisplayName = "TaxCapitalGainPropertyImprovement"
@@ -287,7 +287,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
         Dim change As New DAL.Helpers.ChangeLogHelper(IsNew, False, False)
 
-        Dim oldData As Framework.CacheItem = Nothing
+        Dim oldData As CacheItem = Nothing
 
         Dim oldTaxCapitalGainPropertyImprovementID As Integer? = Nothing
         Dim oldTaxCapitalGainPropertyID As Integer? = Nothing
@@ -424,14 +424,14 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
           ' The related cache is expired in Finally, so it happens after failed saves as well as
           ' successful ones.
-          DAL.CacheExpiry.ExpireSaveRelatedCache()
+          CacheExpiry.ExpireSaveRelatedCache()
 
           ' The change log is written only when the save succeeded and at least one compared field
           ' differs. The saved row is read back to get its full name and tax return, which are not
           ' among the save parameters.
           If changeLog AndAlso procResult.Success AndAlso change.HasChanges Then
 
-            Dim newData As Framework.CacheItem = Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement.Get(procResult.ReturnValue, WebUID)
+            Dim newData As CacheItem = Helpers.RENNONOR.DataLayer.TaxCapitalGainPropertyImprovement.Get(procResult.ReturnValue, WebUID)
 
             Dim newTaxReturnID = newData.Data.SafeRows(0)?.Field(Of Integer?)(Fields.TAXRETURNID)
 
@@ -550,7 +550,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
         Dim change As New DAL.Helpers.ChangeLogHelper(False, True, False)
 
-        Dim oldData As Framework.CacheItem = Nothing
+        Dim oldData As CacheItem = Nothing
 
         Dim oldTaxCapitalGainPropertyImprovementID As Integer? = Nothing
         Dim oldTaxCapitalGainPropertyID As Integer? = Nothing

@@ -76,9 +76,9 @@ Public Class API
 
             item.CacheItemID = DateTime.Now.Ticks
             ' The same value is passed to all three settings lookups, so keep them in step.
-            item.QueryTimeout = GetQueryTimeout(19895)
-            item.CacheExpiryMins = GetCacheExpiryMins(19895)
-            item.MaxRows = GetMaxRows(19895)
+            item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19895)
+            item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19895)
+            item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19895)
 
             Dim conn As New Connection
             Dim cmd As SqlCommand

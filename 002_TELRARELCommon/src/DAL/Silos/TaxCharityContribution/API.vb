@@ -15,7 +15,7 @@ Public Class API
 
   Private ReadOnly _appDbCredentials As TELRAREL.Common.DAL.Framework.AppDBCredentials
 
-  Friend Property CacheItemList As BlockingCollection(Of TELRAREL.Common.DAL.Framework.CacheItem) = New BlockingCollection(Of TELRAREL.Common.DAL.Framework.CacheItem)
+  Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
 
   Friend Property CacheName As String = "TaxCharityContribution"
 
@@ -30,9 +30,9 @@ Public Class API
   End Sub
 
   Public Function [Get](Optional TaxCharityContributionID As Integer? = Nothing,
-                          Optional WebUID As Integer? = Nothing) As TELRAREL.Common.DAL.Framework.CacheItem
+                          Optional WebUID As Integer? = Nothing) As CacheItem
 
-    Dim ReturnSet As TELRAREL.Common.DAL.Framework.CacheItem = New TELRAREL.Common.DAL.Framework.CacheItem(TaxCharityContributionID) With {.ProcName = "usp_GetTaxCharityContribution",
+    Dim ReturnSet As CacheItem = New CacheItem(TaxCharityContributionID) With {.ProcName = "usp_GetTaxCharityContribution",
       .RootName = "TaxCharityContribution",
       .RootDisplayName = "TaxCharityContribution"
     }
@@ -62,13 +62,13 @@ Public Class API
       End If
 
       'check for stale data and delete it
-      For Each item As TELRAREL.Common.DAL.Framework.CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+      For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
         CacheItemList.TryTake(item)
       Next
 
       'get index from cache
       'start with the newest first
-      For Each item As TELRAREL.Common.DAL.Framework.CacheItem In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+      For Each item As CacheItem In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
         If item.IsMaxRows Then
           'max rows searches are only valid for not a parameterised get, so only consider those with no parameters sent
           If ExactMatch(item.TaxCharityContributionID, TaxCharityContributionID) Then

@@ -27,7 +27,7 @@ Public Class CacheItem
 			Dim l = New List(Of SqlClient.SqlParameter)
 			' The parameter name must match the stored procedure's parameter, because the value is
 			' passed to the call as it stands.
-			l.Add(Helpers.ParameterHelper.CreateParameter("TaxDependentExpenseID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TaxDependentExpenseID))
+			l.Add(Helpers.ParameterHelper.CreateParameter("TaxDependentExpenseID", SqlDbType.Int, ParameterDirection.Input, TaxDependentExpenseID))
 			Return l
 		End Get
 	End Property

@@ -262,7 +262,7 @@ Namespace DAL.Silos.TaxDividend
 						If Parent_REFID_Value IsNot Nothing Then Parent_REFID_FullName = TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get(Parent_REFID_Value, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
 						'Set record values in the change log helper to detect changes (if any).
 						If TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(OriginalDataSet.Data) Then
-							original_TAXDIVIDENDID = OriginalDataSet.Data.Rows(0).Field(Of Integer?)(TAXDIVIDENDID)
+							original_TAXDIVIDENDID = OriginalDataSet.Data.Rows(0).Field(Of Integer?)(Fields.TAXDIVIDENDID)
 							Dim original_TAXRETURNID As Integer? = OriginalDataSet.Data.Rows(0).Field(Of Integer?)(TAXRETURNID)
 							Dim original_PAYERNAME As String = OriginalDataSet.Data.Rows(0).Field(Of String)(PAYERNAME)
 							Dim original_TSJTYPEID As Integer? = OriginalDataSet.Data.Rows(0).Field(Of Integer?)(TSJTYPEID)

@@ -225,7 +225,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
 
             ' The action code follows isEdit, so a save with an ID is always logged as Edit, even
             ' if the row was gone beforehand.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, CacheItem.Enums.ChangeLogActionCode.Edit, CacheItem.Enums.ChangeLogActionCode.Add), cl.ChangeText, result.ReturnValue, afterData.Data.SafeRows(0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME),
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), cl.ChangeText, result.ReturnValue, afterData.Data.SafeRows(0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME),
                                           afterTaxReturnID, afterTaxReturnFullName,
                                           10850, WebUID, Nothing, Nothing)
           End If

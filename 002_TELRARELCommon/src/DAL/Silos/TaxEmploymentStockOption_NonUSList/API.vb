@@ -64,9 +64,9 @@ Public Class API
 
                 ' Ticks give each loaded item its ID for CacheExists lookups.
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = GetQueryTimeout(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
-                result.CacheExpiryMins = GetCacheExpiryMins(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
-                result.MaxRows = GetMaxRows(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcNames.usp_GetTaxEmploymentStockOption_NonUSList)
 
                 Dim Connection As New Framework.Connection
                 Dim SqlCmd As SqlCommand

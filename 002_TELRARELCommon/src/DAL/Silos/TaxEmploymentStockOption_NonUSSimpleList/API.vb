@@ -78,11 +78,11 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = GetQueryTimeout(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
-                result.CacheExpiryMins = GetCacheExpiryMins(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
                 ' When more rows come back than this, only the first MaxRows are kept. MaxRows of
                 ' 0 makes CopyToDataTable throw, and the call fails.
-                result.MaxRows = GetMaxRows(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcNames.usp_GetTaxEmploymentStockOption_NonUSSimpleList)
 
                 Dim Connection As New Framework.Connection
                 Dim SqlCmd As SqlCommand

@@ -57,13 +57,13 @@ Public Class API
     Try
 
       'Remove Expired CacheItems
-      For Each cache In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+      For Each cache As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
         ' Expired items are removed first, so the lookup below never returns one.
         CacheItemList.TryTake(cache)
       Next
 
       'Get newest CacheItem first, since older duplicates may exist (e.g. different Max Row value)
-      For Each cache In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
+      For Each cache As CacheItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
         If cache.IsMaxRows Then
           If GeneralHelpers.ExactMatch(cache.TaxReturnID, TaxReturnID) Then
             ' Items are ordered by expiry descending, so the newest match wins.

@@ -55,13 +55,13 @@ Namespace DAL.Silos.TaxIRAContribution
 					' Rows(0) assumes a successful user lookup returns at least one row.
 					compositeUserName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 				End If
-				For Each data In (From cached As CacheItem In CacheItemList Where
+				For Each data As CacheItem In (From cached As CacheItem In CacheItemList Where
 									  cached.ExpiryDateTime <= Date.Now)
 					CacheItemList.TryTake(data)
 				Next
 				' Ordering by expiry descending means the most recently loaded matching entry wins
 				' when several match.
-				For Each data In (From cached As CacheItem In CacheItemList Order By
+				For Each data As CacheItem In (From cached As CacheItem In CacheItemList Order By
 									  cached.ExpiryDateTime Descending)
 					If data.IsMaxRows Then
 						If GeneralHelpers.ExactMatch(data.TaxIRAContributionID, TaxIRAContributionID) Then item = data : Exit For

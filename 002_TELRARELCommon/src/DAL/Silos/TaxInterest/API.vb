@@ -372,14 +372,14 @@ Namespace DAL.Silos.TaxInterest
 
                                 ' The action type is 1 for an insert and 2 for an update. Delete
                                 ' writes 3 under the same DALSilosID.
-                                RENNONOR.DataLayer.ChangeLog.Save(FormID:=Nothing,
-                                                             ChangeLogActionTypeID:=If(IsInsert, 1, 2),
-                                                             ChangeLogText:=changeLogHelper.ChangeText,
-                                                             PrimaryKeyID:=item.ReturnValue,
-                                                             PrimaryKeyDisplay:=savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXINTERESTFULLNAME),
-                                                             RelatedPrimaryKeyID:=SaveRelatedlTaxReturnID,
-                                                             RelatedPrimaryKeyDisplay:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                             DALSilosID:=10879)
+                                RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
+                                                             ChangeLogTypeID:=If(IsInsert, 1, 2),
+                                                             ChangeText:=changeLogHelper.ChangeText,
+                                                             ItemID:=item.ReturnValue,
+                                                             ItemName:=savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXINTERESTFULLNAME),
+                                                             ParentItemID:=SaveRelatedlTaxReturnID,
+                                                             ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
+                                                             ProcRootID:=10879)
                             End If
                         End If
                     End If
@@ -577,14 +577,14 @@ Namespace DAL.Silos.TaxInterest
                     If HasChangeLog Then
                         ' A delete of an id with no stored row writes no change-log entry.
                         If GeneralHelpers.IsNotEmpty(existingItem.Data) Then
-                            RENNONOR.DataLayer.ChangeLog.Save(FormID:=Nothing,
-                                                         ChangeLogActionTypeID:=3,
-                                                         ChangeLogText:=changeLogHelper.ChangeText,
-                                                         PrimaryKeyID:=SaveSaveTaxInterestID,
-                                                         PrimaryKeyDisplay:=existingItem.Data.Rows(0).Field(Of String)(Fields.TAXINTERESTFULLNAME),
-                                                         RelatedPrimaryKeyID:=SaveRelatedlTaxReturnID,
-                                                         RelatedPrimaryKeyDisplay:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                         DALSilosID:=10879, WebUID:=WebUID)
+                            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
+                                                         ChangeLogTypeID:=3,
+                                                         ChangeText:=changeLogHelper.ChangeText,
+                                                         ItemID:=SaveSaveTaxInterestID,
+                                                         ItemName:=existingItem.Data.Rows(0).Field(Of String)(Fields.TAXINTERESTFULLNAME),
+                                                         ParentItemID:=SaveRelatedlTaxReturnID,
+                                                         ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
+                                                         ProcRootID:=10879, WebUID:=WebUID)
                         End If
                     End If
 

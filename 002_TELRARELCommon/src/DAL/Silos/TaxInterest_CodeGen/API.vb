@@ -69,9 +69,9 @@ Public Class API
 
                 'If no cached item matches then get the master data from the database
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.DataLayer.DataLoadID.TaxInterest_CodeGen)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.DataLayer.DataLoadID.TaxInterest_CodeGen)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(RENNONOR.DataLayer.DataLoadID.TaxInterest_CodeGen)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxInterest_CodeGen)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxInterest_CodeGen)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxInterest_CodeGen)
 
                 Dim mySQLConn As New Connection()
 

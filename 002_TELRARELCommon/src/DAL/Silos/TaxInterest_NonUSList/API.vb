@@ -167,7 +167,7 @@ Namespace DAL.Silos.TaxInterest_NonUSList
         
         If result.IsMaxRows Then
           ' This runs each time a capped item is returned, from the cache or freshly fetched.
-          RENNONOR.HandleDALIsMaxRows?.Invoke(data := result)
+          RENNONOR.HandleDALIsMaxRows?.Invoke(result)
         End If
         
         

@@ -173,7 +173,7 @@ Namespace DAL.Silos.TaxInterest_NonUSSimpleList
         End If
         
         If result.IsMaxRows Then
-          RENNONOR.HandleDALIsMaxRows?.Invoke(data := result)
+          RENNONOR.HandleDALIsMaxRows?.Invoke(result)
         End If
         
         

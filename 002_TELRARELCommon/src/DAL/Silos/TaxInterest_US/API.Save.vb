@@ -105,7 +105,7 @@ Namespace DAL.Silos.TaxInterest_US
         RENNONOR.ShowDALHourGlass?.Invoke()
 
         'Get the audit trail items
-        Dim ChangeLog As New ChangeLogHelper(InEditMode:=IsEditMode, IsAddOut:=False, IsDelete:=False)
+        Dim ChangeLog As New ChangeLogHelper(isEdit:=IsEditMode, IsDelete:=False)
         Dim cggv As Framework.CacheItem = Nothing
         Dim cggc As Integer? = Nothing
         Dim cggd As String = Nothing
@@ -220,7 +220,7 @@ Namespace DAL.Silos.TaxInterest_US
               cggd = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(cggc, WebUID:=WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
             ' Type 2 is logged for an edit and type 1 for a new row.
-            RENNONOR.DataLayer.ChangeLog.Save(SystemControlNameID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ControllingID:=pr.ReturnValue, ControllingName:=GeneralHelpers.SafeRows(cggv.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentID:=cggc, ParentName:=cggd, WebModuleID:=10861, SaveBatchID:=Nothing, ReportBatchID:=Nothing, WebUID:=WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ItemID:=pr.ReturnValue, ItemName:=GeneralHelpers.SafeRows(cggv.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentItemID:=cggc, ParentItemName:=cggd, ProcRootID:=10861, FileRefID:=Nothing, WebUID:=WebUID)
           End If
 
           If (Conn IsNot Nothing) Then Conn.CloseConn()

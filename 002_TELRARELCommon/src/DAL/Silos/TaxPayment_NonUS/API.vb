@@ -203,7 +203,7 @@ Public Class API
             Finally
                 ' This runs in Finally, so related cache is expired after success, SQL errors and
                 ' other failures alike.
-                ExpireSaveRelatedCache()
+                CacheExpiry.ExpireSaveRelatedCache()
                 'change log
                 If trackChanges AndAlso procRes.Success AndAlso changeLog.HasChanges Then
                     Dim res As CacheItem = Helpers.RENNONOR.DataLayer.TaxPayment.Get(procRes.ReturnValue, WebUID)

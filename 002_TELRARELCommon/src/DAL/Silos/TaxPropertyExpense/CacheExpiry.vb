@@ -86,7 +86,7 @@ Namespace DAL.Silos.TaxPropertyExpense
             Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
                 Get
                 Return New List(Of SqlClient.SqlParameter) From {
-        ParameterHelper.CreateParameter("TaxPropertyExpenseID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TaxPropertyExpenseID)
+        ParameterHelper.CreateParameter("TaxPropertyExpenseID", SqlDbType.Int, ParameterDirection.Input, TaxPropertyExpenseID)
 }
                 End Get
             End Property

@@ -202,7 +202,7 @@ Namespace DAL.Silos.TaxPropertyExpense_CodeGen
             Get
                 Return New List(Of SqlClient.SqlParameter) From
             {
-                ParameterHelper.CreateParameter("TaxReturnID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TaxReturnID)
+                ParameterHelper.CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID)
             }
             End Get
         End Property
@@ -221,7 +221,7 @@ Namespace DAL.Silos.TaxPropertyExpense_CodeGen
             Get
                 Dim SQLParams As New List(Of SqlClient.SqlParameter) From
                  {
-                ParameterHelper.CreateParameter("TaxPropertyID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TaxPropertyID)
+                ParameterHelper.CreateParameter("TaxPropertyID", SqlDbType.Int, ParameterDirection.Input, TaxPropertyID)
             }
                 SQLParams.AddRange(SQLParameters)
                 Return SQLParams

@@ -186,10 +186,10 @@ Public Class API
         End Try
     End Function
 
-    Public Function Save(TaxReturnFileID As Integer?,
-                          TaxReturnID As Integer?,
-                          FileRefID As Integer?,
-                          WebUID As Integer?,
+    Public Function Save(Optional TaxReturnFileID As Integer? = Nothing,
+                          Optional TaxReturnID As Integer? = Nothing,
+                          Optional FileRefID As Integer? = Nothing,
+                          Optional WebUID As Integer? = Nothing,
                          Optional ClientID As Integer? = Nothing
                         ) As ProcResult
         'input params 

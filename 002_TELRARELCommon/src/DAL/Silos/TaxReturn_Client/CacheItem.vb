@@ -13,8 +13,8 @@ Namespace DAL.Silos.TaxReturn_Client
                 Return New List(Of SqlParameter) From {
                     Helpers.ParameterHelper.CreateParameter(
                         "TaxReturnID",
-                        Data.SqlDbType.Int,
-                        Data.ParameterDirection.Input,
+                        SqlDbType.Int,
+                        ParameterDirection.Input,
                         TaxReturnID
                         )
                 }

@@ -18,7 +18,7 @@ Namespace DAL.Silos.TaxReturn_CopyFromList
         ' Builds new parameter objects on each read, because a SqlParameter can belong to only one
         ' command's parameter collection.
         Return New List(Of SqlParameter) From {
-          ParameterHelper.CreateParameter("ClientID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ClientID)
+          ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID)
         }
       End Get
     End Property

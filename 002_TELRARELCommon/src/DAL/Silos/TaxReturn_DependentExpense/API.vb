@@ -316,7 +316,7 @@ Public Class API
                 resultItem.Finalise(SecurityCompositeUsername, sqlDateTime, Nothing, ex, Nothing, False)
             Finally
                 ' Related cache expiry runs whether the save succeeded or failed.
-                ExpireSaveRelatedCache()
+                CacheExpiry.ExpireSaveRelatedCache()
 
                 ' The log entry needs the saved record's full name, so it is re-read after a
                 ' successful save.

@@ -378,12 +378,12 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
              crudHelper.HasChanges Then
 
             ' Reads the record back by its returned ID to get TAXRETURNFULLNAME for the log entry.
-            Dim keyName As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FATCAAsset.Get(result.ReturnValue, WebUID)
+            Dim keyName As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FATCAAsset.Get(CType(result.ReturnValue, Integer?), WebUID)
             ' Uses 2 for an update and 1 for a new record, matching doCRUDLogic.
             TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing,
                                                If(doCRUDLogic, 2, 1),
                                                crudHelper.ChangeText,
-                                               result.ReturnValue,
+                                               CType(result.ReturnValue, Integer?),
                                                TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(keyName.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                rtnID,
                                                parentName,

@@ -305,7 +305,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
 
                     ' The role check uses the user's USERROLEID. An empty result means no
                     ' permission rather than an error.
-                    Dim RoleSecurityResult As CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, getUserResult.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
+                    Dim RoleSecurityResult As Framework.CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, getUserResult.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
 
                     If Not RoleSecurityResult.Success Then
                         result.Finalise(compositeUser, Nothing, RoleSecurityResult.ExtendedErrorMessage, Nothing, Nothing, False)
@@ -546,9 +546,9 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                         ' This reload exists only to get TaxReturnFullName for the log entry. The
                         ' save connection stays open during this reload and during ChangeLog.Save,
                         ' because it is closed only further down.
-                        Dim getResultAfter As CacheItem = RENNONOR.DataLayer.TaxReturn_MaritalStatus.Get(result.ReturnValue, WebUID)
+                        Dim getResultAfter As CacheItem = RENNONOR.DataLayer.TaxReturn_MaritalStatus.Get(CType(result.ReturnValue, Integer?), WebUID)
                         ' Action code 2 is passed for an update and 1 for an insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue,
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, CType(result.ReturnValue, Integer?),
                                                       getResultAfter.Data.SafeRows(0)?.Field(Of String)(Fields.TaxReturnFullName),
                                                       subjectID, subjectText, 9210, WebUID, Nothing, Nothing)
                     End If

@@ -329,7 +329,7 @@ Public Class API
             Finally
                 ' Cache expiry runs whether the save succeeded or failed, and before the re-read
                 ' below.
-                DAL.Framework.CacheExpiry.ExpireSaveRelatedCache()
+                CacheExpiry.ExpireSaveRelatedCache()
                 ' A log entry is written only when change logging is on, the save succeeded and at
                 ' least one compared field differs. The record is re-read after the save so a
                 ' newly inserted record's full name is available. The action code is 1 for insert

@@ -441,17 +441,16 @@ Namespace DAL.Silos.TaxReturn_NonUSTrust
             Dim ci As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSTrust.Get(TaxReturnID:=ProcResult.ReturnValue,
                                                                           WebUID:=WebUID)
 
-            RENNONOR.DataLayer.ChangeLog.Save(ApplicationUserID:=Nothing,
+            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
                                           ChangeLogTypeID:=If(RecordExists, CInt(ChangeLogType.UpdateRecord), CInt(ChangeLogType.NewRecord)),
                                           ChangeText:=lh.ChangeText,
-                                          OperationID:=ProcResult.ReturnValue,
-                                          OperationDescription:=GeneralHelpers.SafeRows(ci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                          TableNameDM:=_ClientID,
-                                          ProcessNameDM:=_TaxReturn_NonUSTrustName,
-                                          ScreenID:=9240,
+                                          ItemID:=ProcResult.ReturnValue,
+                                          ItemName:=GeneralHelpers.SafeRows(ci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
+                                          ParentItemID:=_ClientID,
+                                          ParentItemName:=_TaxReturn_NonUSTrustName,
+                                          ProcRootID:=9240,
                                           WebUID:=WebUID,
-                                          ForeignKey:=Nothing,
-                                          SecondaryForeignKey:=Nothing)
+                                          FileRefID:=Nothing)
           End If
 
 

@@ -54,12 +54,12 @@ Public Class API
 			'find first matching item...
 			For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
 					If item.IsMaxRows Then
-						If GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID)  Then
+						If TELRAREL.Common.Helpers.GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID)  Then
 							newItem = item
 							Exit For
 						End If
 					Else
-						If GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID)  Then
+						If TELRAREL.Common.Helpers.GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID)  Then
 							newItem = item
 							Exit For
 						End If
@@ -168,7 +168,7 @@ End Function
                             procResult.Finalise(compositeUserName, Nothing, itm.ExtendedErrorMessage,,,false)
                             Return procResult
                         End If
-                        If GeneralHelpers.IsEmpty(itm.Data) Then
+                        If TELRAREL.Common.Helpers.GeneralHelpers.IsEmpty(itm.Data) Then
                             procResult.Finalise(compositeUserName, Nothing, $"The current user does not have role security permission to edit this data",,,false)
                             Return procResult
                         End If
@@ -177,7 +177,7 @@ End Function
                             procResult.Finalise(compositeUserName, Nothing, itm.ExtendedErrorMessage,,,false)
                             Return procResult
                         End If
-                        If GeneralHelpers.IsEmpty(itm.Data) Then
+                        If TELRAREL.Common.Helpers.GeneralHelpers.IsEmpty(itm.Data) Then
                             procResult.Finalise(compositeUserName, Nothing, $"The current user does not have row security permission to edit this data",,,false)
                             Return procResult
                         End If
@@ -202,7 +202,7 @@ End Function
 							procResult.Finalise(Nothing, Nothing,  itm_TaxReturn_PFIC.ExtendedErrorMessage,,,false)
 							Return procResult
 						End If
-						If GeneralHelpers.IsNotEmpty(itm_TaxReturn_PFIC.Data) Then
+						If TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(itm_TaxReturn_PFIC.Data) Then
 							oldPFICYNAnswerID = itm_TaxReturn_PFIC.Data.Rows(0).Field(Of Integer?)(Fields.PFICYNANSWERID)
 							oldTaxReturnID = itm_TaxReturn_PFIC.Data.Rows(0).Field(Of Integer?)(Fields.TAXRETURNID)
 							oldPFICCriteriaYNAnswerID = itm_TaxReturn_PFIC.Data.Rows(0).Field(Of Integer?)(Fields.PFICCRITERIAYNANSWERID)
@@ -210,10 +210,10 @@ End Function
 						End If
 					End If
 
-					changeLog.Compare(Of Integer?)("PFIC Accounts?", PFICYNAnswerID, oldPFICYNAnswerID,If(PFICYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
+					changeLog.Compare(Of Integer?)("PFIC Accounts?", PFICYNAnswerID, oldPFICYNAnswerID,If(PFICYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
 					changeLog.Compare(Of Integer?)("TaxReturnID", TaxReturnID, oldTaxReturnID, Nothing, Nothing, False)
-					changeLog.Compare(Of Integer?)("PFIC Criteria Met?", PFICCriteriaYNAnswerID, oldPFICCriteriaYNAnswerID,If(PFICCriteriaYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICCriteriaYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICCriteriaYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICCriteriaYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
-					changeLog.Compare(Of Integer?)("PFIC Statements Uploaded?", PFICStatementYNAnswerID, oldPFICStatementYNAnswerID,If(PFICStatementYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICStatementYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICStatementYNAnswerID.HasValue, GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICStatementYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
+					changeLog.Compare(Of Integer?)("PFIC Criteria Met?", PFICCriteriaYNAnswerID, oldPFICCriteriaYNAnswerID,If(PFICCriteriaYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICCriteriaYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICCriteriaYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICCriteriaYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
+					changeLog.Compare(Of Integer?)("PFIC Statements Uploaded?", PFICStatementYNAnswerID, oldPFICStatementYNAnswerID,If(PFICStatementYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, PFICStatementYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing),If(oldPFICStatementYNAnswerID.HasValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(Helpers.RENNONOR.DataLayer.YNAnswer.Get(False, oldPFICStatementYNAnswerID, False,WebUID).Data,0)?.Field(Of String)(silos.YNAnswer.Fields.YNANSWERNAME), Nothing), False)
 
 			End If
 
@@ -250,7 +250,7 @@ End Function
                                                           (If (isEdit, 2, 1)),
                                                           changeLog.ChangeText,
                                                           procResult.ReturnValue,
-                                                          GeneralHelpers.SafeRows(savedItem.Data,0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
+                                                          TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(savedItem.Data,0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                           changeLogParentID,
                                                           changeLogParentName,
                                                           10796,

@@ -181,7 +181,7 @@ Public Class API
           ' The user's own change-log setting replaces the application default from above.
           HasChangeLog = wuItem.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
         End If
-        Dim role As CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(TELRAREL.Common.Constants.Enums.DBEntity.TaxReturn_Start, wuItem.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
+        Dim role As CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, wuItem.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
         If Not role.Success Then
           r.Finalise(CompositeUserName, Nothing, role.ExtendedErrorMessage, Nothing, Nothing, False)
           Return r

@@ -24,7 +24,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
             Dim _SqlParameters As New List(Of SqlParameter) From { _
-                ParameterHelper.CreateParameter("TaxReturnID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TaxReturnID) _
+                ParameterHelper.CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID) _
                           }
             Return _SqlParameters
         End Get

@@ -33,8 +33,10 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional TaxReturnID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional TaxReturnID As Integer? = Nothing, Optional WebUID As Integer? = Nothing, Optional _taxReturnID As Integer? = Nothing) As CacheItem
 
+        ' Some callers name the filter differently or pass flags that change nothing here.
+        If TaxReturnID Is Nothing Then TaxReturnID = _taxReturnID
         Dim result As New CacheItem(TaxReturnID)
         result.ProcName = "usp_GetTaxReturn_USCapitalGainNonProperty"
         result.RootName = "TaxReturn_USCapitalGainNonProperty"

@@ -245,7 +245,7 @@ Public Class API
 
                 ' Row permission is checked against the optional ClientID. An empty result stops
                 ' the save with a row security message.
-                retVal = RENNONOR.DataLayer.RowSecurity.Get(ClientID:=ClientID, WebUID:=WebUID, checkClientsWithNoUser:=True, checkClients:=False)
+                retVal = RENNONOR.DataLayer.RowSecurity.Get(ClientID:=ClientID, WebUID:=WebUID, CheckForAddEditDelete:=True, checkClients:=False)
                 If Not retVal.Success Then
                     SaveCacheItem.Finalise(loggedinuser:=currentuser, rowSecurityErrorMessage:=retVal.ExtendedErrorMessage, queryExecutionTime:=Nothing, exception:=Nothing, sqlException:=Nothing, isSecurityError:=False)
                     Return SaveCacheItem
@@ -262,8 +262,8 @@ Public Class API
             End If
 
             Dim cl As New DAL.Helpers.ChangeLogHelper(
-                IsUpdate:=isNewRecord,
-                IsDeleteOperation:=False, hasBLTChangesInDelete:=False
+                isEdit:=isNewRecord,
+                isDelete:=False
             )
 
             Dim ExistingRecord As DAL.Framework.CacheItem = Nothing
@@ -347,16 +347,13 @@ Public Class API
                     ' Nothing when no row comes back.
                     Dim TaxReturnWobble As Silos.TaxReturn_USEmploymentIncome.CacheItem = RENNONOR.DataLayer.TaxReturn_USEmploymentIncome.Get(TaxReturnID:=SaveCacheItem.ReturnValue, WebUID:=WebUID)
                     RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
-                        ChangeTypeID:=If(isNewRecord, 2, 1),
+                        ChangeLogTypeID:=If(isNewRecord, 2, 1),
                         ChangeText:=cl.ChangeText,
-                        TableRowID:=SaveCacheItem.ReturnValue,
-                        RowDisplayName:=GeneralHelpers.SafeRows(TaxReturnWobble.Data, 0)?.Field(Of String)(Silos.TaxReturn_USEmploymentIncome.Fields.TAXRETURNFULLNAME),
+                        ItemID:=SaveCacheItem.ReturnValue,
+                        ItemName:=GeneralHelpers.SafeRows(TaxReturnWobble.Data, 0)?.Field(Of String)(Silos.TaxReturn_USEmploymentIncome.Fields.TAXRETURNFULLNAME),
                         ClientID:=param_ClientID,
-                        TaxYear:=Nothing,
-                        SilosDTOWebScreenID:=10868,
-                        WebUID:=WebUID,
-                        WinUID:=Nothing,
-                        ClientLinkingID:=Nothing)
+                        ProcRootID:=10868,
+                        WebUID:=WebUID)
                 End If
                 If Not c Is Nothing Then c.CloseConn()
                 c.Dispose()

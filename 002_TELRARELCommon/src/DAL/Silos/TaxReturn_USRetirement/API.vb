@@ -296,7 +296,7 @@ Namespace DAL.Silos.TaxReturn_USRetirement
 
 				Finally
 					' This is in Finally, so it runs whether or not the save succeeded.
-					ExpireSaveRelatedCache()
+					CacheExpiry.ExpireSaveRelatedCache()
 					If haschangelog Then
 						' A log entry is written only when the save succeeded and a value changed.
 						' The row is read again after saving to get TAXRETURNFULLNAME. The log

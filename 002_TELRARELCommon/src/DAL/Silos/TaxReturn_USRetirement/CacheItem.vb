@@ -42,10 +42,10 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq(TaxReturnID As Integer?, WebUID As Integer?) As CacheItem
+    Public Function ApplyLinq(WebUID As Integer?) As CacheItem
 
         Dim result As New CacheItem(Me.TaxReturnID)
-        result.TaxReturnID = TaxReturnID
+
         result.CacheItemID = CacheItemID
         result.CacheExpiryMins = CacheExpiryMins
         result.ExpiryDateTime = ExpiryDateTime
@@ -61,7 +61,7 @@ Public Class CacheItem
             Dim rows As IEnumerable(Of DataRow)
             Try
                 rows = From row In MasterData
-                      Where (If(result.TaxReturnID Is Nothing, True, row.Field(Of Integer?)(Fields.TAXRETURNID) = result.TaxReturnID)) AndAlso (If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
+                      Where (If(WebUID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID).HasValue, clientIDList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True))
                       Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxReturn_USRetirement", ex)

@@ -124,9 +124,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' Instantiate the various settings
                 result.CacheItemID = Date.Now().Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.DataLayer.EnumTables.TaxReturn_USSelfEmploymentVehicle)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.DataLayer.EnumTables.TaxReturn_USSelfEmploymentVehicle)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(RENNONOR.DataLayer.EnumTables.TaxReturn_USSelfEmploymentVehicle)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USSelfEmploymentVehicle)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USSelfEmploymentVehicle)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USSelfEmploymentVehicle)
                 Dim myConnection As New Framework.Connection
                 Dim cmdSQL As SqlCommand
                 Dim adp As New SqlDataAdapter
@@ -207,7 +207,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
             Return New List(Of SqlParameter) From {
-                                    CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID)
+                                    CreateParameter("TaxReturnID", System.Data.SqlDbType.Int, ParameterDirection.Input, TaxReturnID)
                                 }
         End Get
     End Property

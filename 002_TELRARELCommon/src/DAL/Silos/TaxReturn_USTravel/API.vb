@@ -234,7 +234,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
                     .ProcName = "usp_SaveTaxReturn_USTravel",
                     .RootName = "TaxReturn_USTravel",
                     .Parameters = parameters,
-                    .ProcType = ProcType.SAVE
+                    .ProcType = Constants.Enums.ProcType.SAVE
                 }
 
                 '1. If row security on, do not allow save/delete unless Web. Web does access control for Write through Row Security Get Procedure

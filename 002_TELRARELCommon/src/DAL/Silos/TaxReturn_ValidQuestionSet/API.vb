@@ -94,9 +94,9 @@ Public Class API
             If dbCache.MasterData Is Nothing Then
                 ' Ticks are 100 ns units. Two loads in the same tick would share an id.
                 dbCache.CacheItemID = Date.Now.Ticks
-                dbCache.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.TaxReturn_ValidQuestionSet)
-                dbCache.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.TaxReturn_ValidQuestionSet)
-                dbCache.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(RENNONOR.TaxReturn_ValidQuestionSet)
+                dbCache.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_ValidQuestionSet)
+                dbCache.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_ValidQuestionSet)
+                dbCache.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_ValidQuestionSet)
 
                 Dim cnx As Connection = New Connection
                 Dim da As New SqlDataAdapter

@@ -168,7 +168,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle_CodeGen
                     ' The handler is optional. A truncated result is returned whether or not one
                     ' is set.
                     If RENNONOR.HandleDALIsMaxRows Is Nothing = False Then
-                        RENNONOR.HandleDALIsMaxRows(uspCacheItem)
+                        RENNONOR.HandleDALIsMaxRows?.Invoke(uspCacheItem)
                     End If
                 End If
 

@@ -40,7 +40,7 @@ Namespace DAL.Silos.TaxStateFiling_List
       cacheItem.RootName = "TaxStateFiling_List"
       cacheItem.RootDisplayName = "TaxStateFiling_List"
       Dim errMessage As String = Nothing
-      RENNONOR.LastActivityDateTime = DateTime.Now
+      TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         For Each removeItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
           CacheItemList.TryTake(removeItem)
@@ -61,9 +61,9 @@ Namespace DAL.Silos.TaxStateFiling_List
         Next
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = DateTime.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18810)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18810)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18810)
+          cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18810)
+          cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18810)
+          cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18810)
           Dim sqlConnection As New Framework.Connection()
           Dim sqlCommand As SqlCommand
           Dim sqlDataAdapter As New SqlDataAdapter
@@ -71,7 +71,7 @@ Namespace DAL.Silos.TaxStateFiling_List
           Dim start As Long = DateTime.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
-            RENNONOR.ShowDALHourGlass?.Invoke()
+            TELRAREL.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             If Not sqlConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
               Throw New Exception(sqlConnection.ConnectionError)
             End If
@@ -109,11 +109,11 @@ Namespace DAL.Silos.TaxStateFiling_List
           End If
         End If
         If cacheItem.IsMaxRows Then
-          RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+          TELRAREL.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
         End If
         Return cacheItem
       Finally
-        RENNONOR.HideDALHourGlass?.Invoke()
+        TELRAREL.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
       End Try
     End Function
   End Class

@@ -26,7 +26,7 @@ Public Class CacheItem
     ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
             Dim result = New List(Of SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("TaxReturnID", Data.SqlDbType.Int, , TaxReturnID))
+            result.Add(ParameterHelper.CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID))
             Return result
         End Get
     End Property
@@ -57,7 +57,7 @@ Public Class CacheItem
     ''' </summary>
     ReadOnly Property LinqParameters() As List(Of SqlParameter)
         Get
-            Dim result = New List(Of SqlParameter) From {ParameterHelper.CreateParameter("IsSpouse", Data.SqlDbType.Bit, , IsSpouse), ParameterHelper.CreateParameter("IsTaxPayer", Data.SqlDbType.Bit, , IsTaxPayer)}
+            Dim result = New List(Of SqlParameter) From {ParameterHelper.CreateParameter("IsSpouse", SqlDbType.Bit, ParameterDirection.Input, IsSpouse), ParameterHelper.CreateParameter("IsTaxPayer", SqlDbType.Bit, ParameterDirection.Input, IsTaxPayer)}
             result.AddRange(SQLParameters)
             Return result
         End Get

@@ -62,7 +62,7 @@ Namespace DAL.Silos.TaxTrip_CodeGen
 
                 ' Clear expired caches
 
-                For Each cache In CacheItemList.
+                For Each cache As CacheItem In CacheItemList.
                                 Where(Function(item) item.ExpiryDateTime <= Date.Now)
                     ' Expired entries are dropped before the lookup, so an expired result is never
                     ' returned.
@@ -71,7 +71,7 @@ Namespace DAL.Silos.TaxTrip_CodeGen
 
                 ' If there is a cache pull the latest one
 
-                For Each cache In CacheItemList.
+                For Each cache As CacheItem In CacheItemList.
                                 OrderByDescending(Function(item) item.ExpiryDateTime)
                     ' Both branches take the newest entry whose TaxReturnID matches exactly. A
                     ' truncated (IsMaxRows) entry is reused just like a complete one.

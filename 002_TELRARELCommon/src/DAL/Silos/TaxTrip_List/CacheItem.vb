@@ -24,7 +24,7 @@ Public Class CacheItem
     ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
             Dim result = New List(Of SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("TaxReturnID", Data.SqlDbType.Int, , TaxReturnID))
+            result.Add(ParameterHelper.CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID))
             Return result
         End Get
     End Property

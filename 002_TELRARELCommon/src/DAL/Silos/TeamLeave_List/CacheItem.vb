@@ -133,16 +133,16 @@ Namespace DAL.Silos.TeamLeave_List
         Public ReadOnly Property SQLParameters As List(Of Microsoft.Data.SqlClient.SqlParameter)
             Get
                 Return New List(Of Microsoft.Data.SqlClient.SqlParameter) From {
-                CreateParameter("LeaveTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, LeaveTypeID),
-                CreateParameter("LocationID", Data.SqlDbType.Int, Data.ParameterDirection.Input, LocationID),
-                CreateParameter("TeamMemberUID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TeamMemberUID),
-                CreateParameter("IsApproved", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsApproved),
-                CreateParameter("IsNotApproved", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsNotApproved),
-                CreateParameter("LeaveYear", Data.SqlDbType.Int, Data.ParameterDirection.Input, LeaveYear),
-                CreateParameter("JobTitleID", Data.SqlDbType.Int, Data.ParameterDirection.Input, JobTitleID),
-                CreateParameter("FilterFromDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, FilterFromDate),
-                CreateParameter("FilterToDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, FilterToDate),
-                CreateParameter("LeaveApproverUID", Data.SqlDbType.Int, Data.ParameterDirection.Input, LeaveApproverUID)
+                CreateParameter("LeaveTypeID", SqlDbType.Int, ParameterDirection.Input, LeaveTypeID),
+                CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID),
+                CreateParameter("TeamMemberUID", SqlDbType.Int, ParameterDirection.Input, TeamMemberUID),
+                CreateParameter("IsApproved", SqlDbType.Bit, ParameterDirection.Input, IsApproved),
+                CreateParameter("IsNotApproved", SqlDbType.Bit, ParameterDirection.Input, IsNotApproved),
+                CreateParameter("LeaveYear", SqlDbType.Int, ParameterDirection.Input, LeaveYear),
+                CreateParameter("JobTitleID", SqlDbType.Int, ParameterDirection.Input, JobTitleID),
+                CreateParameter("FilterFromDate", SqlDbType.Date, ParameterDirection.Input, FilterFromDate),
+                CreateParameter("FilterToDate", SqlDbType.Date, ParameterDirection.Input, FilterToDate),
+                CreateParameter("LeaveApproverUID", SqlDbType.Int, ParameterDirection.Input, LeaveApproverUID)
             }
             End Get
         End Property

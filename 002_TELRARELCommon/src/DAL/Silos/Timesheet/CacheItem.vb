@@ -16,7 +16,7 @@ Namespace DAL.Silos.Timesheet
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of Microsoft.Data.SqlClient.SqlParameter)
       Get
-        Return New List(Of Microsoft.Data.SqlClient.SqlParameter) From {ParameterHelper.CreateParameter("TimesheetID", Data.SqlDbType.Int, Data.ParameterDirection.Input, TimesheetID)}
+        Return New List(Of Microsoft.Data.SqlClient.SqlParameter) From {ParameterHelper.CreateParameter("TimesheetID", SqlDbType.Int, ParameterDirection.Input, TimesheetID)}
       End Get
     End Property
     ''' <summary>

@@ -38,7 +38,7 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq() As CacheItem
+    Public Function ApplyLinq(TrafficLightID As Integer?) As CacheItem
 
         Dim result As New CacheItem()
 

@@ -1,7 +1,7 @@
 #If NETSTANDARD Then
 Imports Microsoft.Data.SqlClient
 #Else
-Imports System.Data.SqlClient
+Imports Microsoft.Data.SqlClient
 #End If
 Imports System.Data
 Imports System.Collections.Concurrent

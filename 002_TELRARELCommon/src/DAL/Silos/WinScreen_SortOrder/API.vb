@@ -53,7 +53,7 @@ Public Class API
                 .RootName = "WinScreen_SortOrder",
                     .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
-            If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+            If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
             Dim db As New Framework.Connection
             Dim cmd As New SqlCommand
@@ -110,7 +110,7 @@ Public Class API
             Return result
         Finally
             ' Hides the hourglass even if anything above throws, pairing with the show call.
-            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
         End Try
     End Function
 

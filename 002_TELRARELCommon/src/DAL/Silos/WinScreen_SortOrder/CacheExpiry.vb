@@ -1,5 +1,5 @@
 Imports TELRAREL.Common.DAL.Helpers
-Imports DataLayer = TELRAREL.Common.Helpers.RENNONOR.DataLayer
+Imports TELRAREL.Common.Helpers.RENNONOR
 
 
 Namespace DAL.Silos.WinScreen_SortOrder

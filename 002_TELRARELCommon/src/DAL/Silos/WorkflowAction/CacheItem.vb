@@ -51,11 +51,10 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq(WorkflowStatusID As Integer?, WorkflowTypeID As Integer?, IsActive As Boolean, IsNotUniversal As Boolean) As CacheItem
+    Public Function ApplyLinq(WorkflowStatusID As Integer?, IsActive As Boolean, IsNotUniversal As Boolean) As CacheItem
 
         Dim result As New CacheItem(Me.WorkflowStatusID, Me.WorkflowTypeID, Me.IsActive, Me.IsNotUniversal)
         result.WorkflowStatusID = WorkflowStatusID
-        result.WorkflowTypeID = WorkflowTypeID
         result.IsActive = IsActive
         result.IsNotUniversal = IsNotUniversal
         result.CacheItemID = CacheItemID
@@ -69,7 +68,7 @@ Public Class CacheItem
             Dim rows As IEnumerable(Of DataRow)
             Try
                 rows = From row In MasterData
-                      Where (If(result.WorkflowStatusID Is Nothing, True, row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = result.WorkflowStatusID)) AndAlso (If(result.WorkflowTypeID Is Nothing, True, row.Field(Of Integer?)(Fields.WORKFLOWTYPEID) = result.WorkflowTypeID)) AndAlso (If(result.IsActive, row.Field(Of Boolean?)(Fields.ISACTIVE) = True, True)) AndAlso (If(result.IsNotUniversal, row.Field(Of Boolean?)(Fields.ISNOTUNIVERSAL) = True, True))
+                      Where (If(result.WorkflowStatusID Is Nothing, True, row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = result.WorkflowStatusID)) AndAlso (If(result.IsActive, row.Field(Of Boolean?)(Fields.ISACTIVE) = True, True)) AndAlso (If(result.IsNotUniversal, row.Field(Of Boolean?)(Fields.ISNOTUNIVERSAL) = True, True))
                       Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for WorkflowAction", ex)

@@ -71,9 +71,9 @@ Namespace DAL.Silos.WorkflowStatus
 
 				If ci.MasterData Is Nothing Then
 					ci.CacheItemID = DateTime.Now.Ticks
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheName)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CacheName)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(CacheName)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWorkflowStatus)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWorkflowStatus)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWorkflowStatus)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
@@ -166,7 +166,7 @@ Namespace DAL.Silos.WorkflowStatus
 					sc = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout("WorkflowStatus"),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWorkflowStatus),
 						.CommandText = pr.ProcName
 					}
 					sc.Parameters.AddRange(spp.ToArray)  'Adds all parameters to the SQL command object
@@ -216,7 +216,7 @@ Namespace DAL.Silos.WorkflowStatus
 					sc = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout("WorkflowStatus"),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteWorkflowStatus),
 						.CommandText = pr.ProcName
 					}
 					sc.Parameters.AddRange(spp.ToArray)  'Adds all parameters to the SQL command object

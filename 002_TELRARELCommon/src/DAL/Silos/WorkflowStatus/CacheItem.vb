@@ -45,8 +45,8 @@ Namespace DAL.Silos.WorkflowStatus
         Public Overrides ReadOnly Property SQLParameters() As System.Collections.Generic.List(Of Microsoft.Data.SqlClient.SqlParameter)
             Get
                 Return New List(Of Microsoft.Data.SqlClient.SqlParameter)(New Microsoft.Data.SqlClient.SqlParameter() {
-                    DAL.Helpers.ParameterHelper.CreateParameter("WorkflowStatusID", data.SqlDbType.Int, data.ParameterDirection.Input, WorkflowStatusID),
-                    DAL.Helpers.ParameterHelper.CreateParameter("IsActive", data.SqlDbType.Bit, data.ParameterDirection.Input, IsActive)})
+                    DAL.Helpers.ParameterHelper.CreateParameter("WorkflowStatusID", SqlDbType.Int, ParameterDirection.Input, WorkflowStatusID),
+                    DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive)})
             End Get
         End Property
 

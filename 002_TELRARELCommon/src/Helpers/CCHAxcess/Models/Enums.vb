@@ -28,6 +28,7 @@ Public Enum BatchStatus
   BASTD
   BASTG
   BATRD
+  BAFIN
 End Enum
 
 ''' <summary>

@@ -3,7 +3,7 @@ Imports RalnoRo.WinForms.Settings
 Imports Xunit
 
 Namespace Framework
-    Public Class PermissionTests
+    Public Class SecurityTests
         Implements IDisposable
 
         ''' <summary>Records what ApplyPermissionType pushed to its control.</summary>

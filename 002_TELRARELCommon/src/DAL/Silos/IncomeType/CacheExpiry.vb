@@ -1,0 +1,7 @@
+Namespace DAL.Silos.IncomeType
+''' <summary>
+''' Declares no members. Expiry is carried by each cached item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

@@ -1,0 +1,26 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace ProjectComplexityValue.List
+
+  ''' <summary>
+  ''' Cached data of the screen, kept between refreshes so that unchanged data is not fetched again.
+  ''' IsValid tells the screen when an item is gone from the data layer cache or expired.
+  ''' </summary>
+  Module FILTER_PANEL_DATA
+
+    Public Property CacheItem As CacheItem
+
+    ''' <summary>
+    ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
+    ''' </summary>
+    Public Function IsValid(fields As Fields) As Boolean
+      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+        CacheItem = Nothing
+        Return False
+      End If
+      Return True
+    End Function
+
+  End Module
+
+End Namespace

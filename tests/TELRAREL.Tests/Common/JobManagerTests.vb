@@ -1,0 +1,37 @@
+Imports TELRAREL.Common.DAL
+Imports TELRAREL.Common.DAL.Constants
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Jobs
+Imports Xunit
+
+''' <summary>
+''' JobManager.Execute against the loaded database: the schedule row's operation subtype picks the
+''' job class that runs.
+''' </summary>
+Public Class JobManagerTests
+
+    Private Shared Function ScheduledJobID(operationSubTypeID As Integer) As Integer?
+        Dim service As New AppDBService()
+        Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
+        RENNONOR.DataLayer = service
+        Dim jobs = service.DBScheduleJob.Get(False)
+        Assert.True(jobs.Success, jobs.ExtendedErrorMessage)
+        Return jobs.Data.AsEnumerable.First(Function(r) r.Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.OPERATIONSUBTYPEID) = operationSubTypeID).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.JOBID)
+    End Function
+
+    <Fact>
+    Public Sub Subtype52_RunsFileRefDeleteOrphans()
+        Dim result = JobManager.Execute(jobID:=ScheduledJobID(52))
+        Assert.Equal(Enums.EventStatus.Completed, result.Result)
+        Assert.Matches("\d+ orphaned File Ref record\(s\) found", result.Information)
+        Assert.True(result.EventLogID.HasValue)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownJobID_AbortsWithoutRunningAJob()
+        Dim result = JobManager.Execute(jobID:=-1)
+        Assert.Equal(Enums.EventStatus.AbortedWithCriticalError, result.Result)
+        Assert.Contains("could not be found", result.JobErrorMessage)
+    End Sub
+
+End Class
