@@ -33,6 +33,14 @@ LANGUAGE sql AS $$
     DELETE FROM extensiontype WHERE extensiontype.extensiontypeid = p_extensiontypeid;
 $$;
 
+-- usp_DeleteFileRef (delete)
+CREATE FUNCTION usp_deletefileref(
+    p_filerefid int DEFAULT NULL)
+RETURNS void
+LANGUAGE sql AS $$
+    DELETE FROM fileref WHERE fileref.filerefid = p_filerefid;
+$$;
+
 -- usp_DeleteHelpText (delete)
 CREATE FUNCTION usp_deletehelptext(
     p_helptextid int DEFAULT NULL)
@@ -82,7 +90,7 @@ $$;
 -- usp_GetAddress (get-entity)
 CREATE FUNCTION usp_getaddress(
     p_addressid int DEFAULT NULL)
-RETURNS TABLE (addressid int, apartmentno varchar, countryid int, county varchar, fulladdress varchar, isuk boolean, isus boolean, postcode varchar, postcodeurl varchar, shortaddress varchar, streetaddress varchar, taxreturnid int, town varchar, usstateid int)
+RETURNS TABLE (addressid int, apartmentno varchar, countryid int, county varchar, fulladdress varchar, isuk boolean, isus boolean, postcode varchar, postcodeurl varchar, shortaddress varchar, streetaddress varchar, taxreturnid int, town varchar, usstateid int, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.addressid::int AS addressid,
            t.apartmentno::varchar AS apartmentno,
@@ -97,7 +105,8 @@ LANGUAGE sql STABLE AS $$
            t.streetaddress::varchar AS streetaddress,
            t.taxreturnid::int AS taxreturnid,
            t.town::varchar AS town,
-           t.usstateid::int AS usstateid
+           t.usstateid::int AS usstateid,
+           t.clientid::int AS clientid
     FROM address t
     WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
     ORDER BY t.addressid
@@ -1354,7 +1363,13 @@ $$;
 
 -- usp_GetLocation (get-lookup)
 CREATE FUNCTION usp_getlocation(
-    p_locationid int DEFAULT NULL)
+    p_locationid int DEFAULT NULL,
+    p_locationname varchar DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_defaultleaveallowance int DEFAULT NULL,
+    p_defaultsickleaveallowance int DEFAULT NULL,
+    p_defaultworkpatternid int DEFAULT NULL,
+    p_timezoneid int DEFAULT NULL)
 RETURNS TABLE (defaultleaveallowance int, defaultsickleaveallowance int, defaultworkpatternid int, isactive boolean, locationid int, locationname varchar, timezoneid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.defaultleaveallowance::int AS defaultleaveallowance,
@@ -1366,6 +1381,12 @@ LANGUAGE sql STABLE AS $$
            t.timezoneid::int AS timezoneid
     FROM location t
     WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
+      AND (p_locationname IS NULL OR t.locationname = p_locationname)
+      AND (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_defaultleaveallowance IS NULL OR t.defaultleaveallowance = p_defaultleaveallowance)
+      AND (p_defaultsickleaveallowance IS NULL OR t.defaultsickleaveallowance = p_defaultsickleaveallowance)
+      AND (p_defaultworkpatternid IS NULL OR t.defaultworkpatternid = p_defaultworkpatternid)
+      AND (p_timezoneid IS NULL OR t.timezoneid = p_timezoneid)
     ORDER BY t.locationid
 $$;
 
@@ -2402,6 +2423,21 @@ BEGIN
         END IF;
     END IF;
     RETURN QUERY SELECT p_extensiontypeid;
+END $$;
+
+-- usp_SaveFileRef (save)
+CREATE FUNCTION usp_savefileref(
+    p_filerefid int DEFAULT NULL)
+RETURNS TABLE (filerefid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF p_filerefid IS NULL THEN
+        INSERT INTO fileref DEFAULT VALUES
+        RETURNING fileref.filerefid INTO p_filerefid;
+    ELSE
+        PERFORM 1 FROM fileref WHERE fileref.filerefid = p_filerefid;
+    END IF;
+    RETURN QUERY SELECT p_filerefid;
 END $$;
 
 -- usp_SaveHelpText (save)

@@ -67,7 +67,13 @@ $$;
 
 -- usp_DeleteLocation (delete)
 CREATE FUNCTION usp_deletelocation(
-    p_locationid int DEFAULT NULL)
+    p_locationid int DEFAULT NULL,
+    p_locationname varchar DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_defaultleaveallowance int DEFAULT NULL,
+    p_defaultsickleaveallowance int DEFAULT NULL,
+    p_defaultworkpatternid int DEFAULT NULL,
+    p_timezoneid int DEFAULT NULL)
 RETURNS void
 LANGUAGE sql AS $$
     DELETE FROM location WHERE location.locationid = p_locationid;
@@ -500,10 +506,11 @@ $$;
 -- usp_GetEngagementLetter_SimpleList (get-list)
 CREATE FUNCTION usp_getengagementletter_simplelist(
     p_engagementletterid int DEFAULT NULL)
-RETURNS TABLE (engagementletterid int, engagementlettername varchar)
+RETURNS TABLE (engagementletterid int, engagementlettername varchar, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS engagementlettername
+           NULL::varchar AS engagementlettername,
+           t.clientid::int AS clientid
     FROM engagementletter t
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
     ORDER BY t.engagementletterid

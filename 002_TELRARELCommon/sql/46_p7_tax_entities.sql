@@ -835,7 +835,8 @@ $$;
 
 -- usp_GetTaxCapitalGainPropertyRentalPeriod_SimpleList (get-list)
 CREATE FUNCTION usp_gettaxcapitalgainpropertyrentalperiod_simplelist(
-    p_taxcapitalgainpropertyrentalperiodid int DEFAULT NULL)
+    p_taxcapitalgainpropertyid int DEFAULT NULL,
+    p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (clientid int, rentalperiodfullname varchar, taxcapitalgainpropertyid int, taxcapitalgainpropertyrentalperiodid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
@@ -844,7 +845,8 @@ LANGUAGE sql STABLE AS $$
            t.taxcapitalgainpropertyrentalperiodid::int AS taxcapitalgainpropertyrentalperiodid,
            t.taxreturnid::int AS taxreturnid
     FROM taxcapitalgainpropertyrentalperiod t
-    WHERE (p_taxcapitalgainpropertyrentalperiodid IS NULL OR t.taxcapitalgainpropertyrentalperiodid = p_taxcapitalgainpropertyrentalperiodid)
+    WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
+      AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxcapitalgainpropertyrentalperiodid
 $$;
 
@@ -985,7 +987,7 @@ $$;
 
 -- usp_GetTaxCompany_SimpleList (get-list)
 CREATE FUNCTION usp_gettaxcompany_simplelist(
-    p_taxcompanyid int DEFAULT NULL)
+    p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (clientid int, taxcompanyfullname varchar, taxcompanyid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
@@ -994,7 +996,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            NULL::int AS trafficlightid
     FROM taxcompany t
-    WHERE (p_taxcompanyid IS NULL OR t.taxcompanyid = p_taxcompanyid)
+    WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxcompanyid
 $$;
 

@@ -4,7 +4,7 @@ Namespace Helpers
     ''' Shared cache of screen-control and view-cell captions. Initialise must run before any
     ''' lookup, because both lists stay Nothing until then and Find on them would throw.
     ''' </summary>
-    Public Class CaptionHelper
+    Partial Public Class CaptionHelper
 
         ''' <summary>
         ''' Initialise a new instance of the CaptionHelper class.

@@ -10,11 +10,14 @@ Imports Xunit
 ''' </summary>
 Public Class JobManagerTests
 
-    Private Shared Function ScheduledJobID(operationSubTypeID As Integer) As Integer?
+    Public Sub New()
         Dim service As New AppDBService()
-        Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
         RENNONOR.DataLayer = service
-        Dim jobs = service.DBScheduleJob.Get(False)
+        Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
+    End Sub
+
+    Private Shared Function ScheduledJobID(operationSubTypeID As Integer) As Integer?
+        Dim jobs = RENNONOR.DataLayer.DBScheduleJob.Get(False)
         Assert.True(jobs.Success, jobs.ExtendedErrorMessage)
         Return jobs.Data.AsEnumerable.First(Function(r) r.Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.OPERATIONSUBTYPEID) = operationSubTypeID).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.JOBID)
     End Function

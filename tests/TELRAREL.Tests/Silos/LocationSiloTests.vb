@@ -11,9 +11,9 @@ Public Class LocationSiloTests
 
     Private Shared Function DataLayer() As AppDBService
         If RENNONOR.DataLayer Is Nothing Then
-            Dim service As New AppDBService()
-            Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"))
-            RENNONOR.DataLayer = service
+            ' The silos reach their own service through RENNONOR while OpenConn loads DBProcData.
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"))
         End If
         Return RENNONOR.DataLayer
     End Function

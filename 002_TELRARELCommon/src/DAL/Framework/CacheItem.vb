@@ -4,7 +4,7 @@ Imports TELRAREL.Common.Structures
 Imports Microsoft.Data.SqlClient
 
 Namespace DAL.Framework
-Public Class CacheItem
+Partial Public Class CacheItem
 
 #Region "Generally Populated Properties"
 

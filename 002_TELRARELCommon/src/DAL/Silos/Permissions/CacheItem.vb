@@ -53,8 +53,26 @@ Public Class CacheItem
         result.RootName = RootName
         result.RootDisplayName = RootDisplayName
         result.IsMaxRows = IsMaxRows
-        ' The procedure has already filtered the rows; the caller gets its own copy.
-        result.MasterData = MasterData.Copy
+        If LinqParameters IsNot Nothing AndAlso (LinqParameters.Count > 0) Then
+            Dim rows As IEnumerable(Of DataRow)
+            Try
+                rows = From row In MasterData
+                      Where (If(result.DBUserID Is Nothing, True, row.Field(Of Integer?)(Fields.DBUSERID) = result.DBUserID))
+                      Select row
+            Catch ex As Exception
+                Throw New Exception("Linq filtering exception for Permissions", ex)
+            End Try
+
+            ' CopyToDataTable throws on an empty sequence, so no match yields an empty table with
+            ' the same columns.
+            If (Not rows Is Nothing) AndAlso rows.Count > 0 Then
+                result.MasterData = rows.CopyToDataTable
+            Else
+                result.MasterData = MasterData.Clone
+            End If
+        Else
+            result.MasterData = MasterData.Copy
+        End If
 
         Return result
 

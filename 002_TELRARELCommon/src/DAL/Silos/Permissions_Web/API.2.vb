@@ -58,7 +58,7 @@ Public Class API
                         Continue For
                     End If
                 Else
-                    If Not GeneralHelpers.ExactMatch(item.DBUserID, DBUserID) Then
+                    If item.DBUserID.HasValue AndAlso (Not GeneralHelpers.ExactMatch(item.DBUserID, DBUserID)) Then
                         Continue For
                     End If
                 End If

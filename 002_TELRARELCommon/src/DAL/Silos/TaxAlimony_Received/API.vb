@@ -27,7 +27,7 @@ Namespace DAL.Silos.TaxAlimony_Received
         ''' reported through Finalise rather than thrown.
         ''' </summary>
         Public Function Save(TaxAlimonyID As Integer?, TaxReturnID As Integer?, TSJTypeID As Integer?, CurrencyID As Integer?,
-                             AlimonyAmt As Decimal?, AgreementDate As Date?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+                             AlimonyAmt As Decimal?, AgreementDate As Date?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
             'Setup
             Dim parameters = New List(Of Microsoft.Data.SqlClient.SqlParameter)()
             Dim currUserName As String = Nothing

@@ -202,7 +202,7 @@ Namespace DAL.Silos.TaxCapitalGain
 			ByVal CurrencyID As Integer?,
 			ByVal PurchasePrice As Decimal?,
 			ByVal SalePrice As Decimal?,
-			ByVal WebUID As Integer?,
+			Optional ByVal WebUID As Integer? = Nothing,
 			Optional ByVal ClientID As Integer? = Nothing
 						) As DAL.Framework.ProcResult
 

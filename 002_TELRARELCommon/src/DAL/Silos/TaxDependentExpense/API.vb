@@ -189,7 +189,7 @@ ByVal TaxDependentProviderID As Integer?,
 ByVal TaxDependentID As Integer?,
 ByVal CurrencyID As Integer?,
 ByVal ExpenseAmt As Decimal?,
-         ByVal WebUID As Integer?,
+         Optional ByVal WebUID As Integer? = Nothing,
 Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
         Dim procParams As New List(Of SqlParameter)
         Dim compositeUsername As String = Nothing

@@ -37,7 +37,7 @@ Namespace DAL.Silos.TaxDividend_US
         ''' comes back in the ProcResult rather than being thrown.
         ''' </summary>
         Public Function Save(TaxDividendID As Integer?, TaxReturnID As Integer?, PayerName As String,
-                  TSJTypeID As Integer?, DividendAmt As Decimal?, TaxAmt As Decimal?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+                  TSJTypeID As Integer?, DividendAmt As Decimal?, TaxAmt As Decimal?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
             ' Declare a ProcResult
             Dim sqlParameters As New List(Of SqlParameter)
             Dim procResult As ProcResult

@@ -185,7 +185,7 @@ Namespace DAL.Silos.TaxExpense
                          OtherExpenseText As String,
                          CurrencyID As Integer?,
                          ExpenseAmt As Decimal?,
-                         WebUID As Integer?,
+                         Optional WebUID As Integer? = Nothing,
                          Optional ClientID As Integer? = Nothing) As ProcResult
       Dim parameters As New List(Of SqlClient.SqlParameter)
 

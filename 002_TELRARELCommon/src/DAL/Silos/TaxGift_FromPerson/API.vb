@@ -44,7 +44,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 		''' is used only for the row security lookup. Failures come back inside the ProcResult, not
 		''' as exceptions.
 		''' </summary>
-		Public Function Save(ByVal TaxGiftID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal CurrencyID As Integer?, ByVal GiftAmt As Decimal?, ByVal GiftDate As Date?, ByVal GiftDesc As String, ByVal GiftToFromText As String, ByVal TaxRelationshipID As Integer?, ByVal OtherRelationshipText As String, ByVal GiftReasonText As String, ByVal WebUID As Integer?, Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
+		Public Function Save(ByVal TaxGiftID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal CurrencyID As Integer?, ByVal GiftAmt As Decimal?, ByVal GiftDate As Date?, ByVal GiftDesc As String, ByVal GiftToFromText As String, ByVal TaxRelationshipID As Integer?, ByVal OtherRelationshipText As String, ByVal GiftReasonText As String, Optional ByVal WebUID As Integer? = Nothing, Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
 			Dim parameters As New List(Of SqlParameter)
 			Dim compositeUserName As String = Nothing

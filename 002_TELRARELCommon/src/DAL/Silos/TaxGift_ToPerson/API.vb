@@ -51,7 +51,7 @@ Public Class API
                          TaxRelationshipID As Integer?,
                          OtherRelationshipText As String,
                          GiftReasonText As String,
-                         WebUID As Integer?,
+                         Optional WebUID As Integer? = Nothing,
                          Optional ClientID As Integer? = Nothing) As ProcResult
 
         ' These parameters go both into the ProcResult and onto the command. TaxGiftID is

@@ -149,7 +149,7 @@ Namespace DAL.Silos.TaxPFICSale
                              SaleNoOfUnits As Decimal?,
                              SaleValue As Decimal?,
                              SoldInFullYNAnswerID As Integer?,
-                             WebUID As Integer?,
+                             Optional WebUID As Integer? = Nothing,
                                 Optional ClientID As Integer? = Nothing
                              ) As ProcResult
             Dim Parameters As New List(Of SqlParameter)

@@ -29,7 +29,7 @@ Namespace DAL.Silos.TaxPayment_IRS
         ''' thrown, but exceptions from the security and change-log lookups before it propagate to
         ''' the caller.
         ''' </summary>
-        Public Function Save(ByVal TaxPaymentID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal PaymentBasisTypeID As Integer?, ByVal TaxDate As Date?, ByVal TaxAmt As Decimal?, ByVal WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+        Public Function Save(ByVal TaxPaymentID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal PaymentBasisTypeID As Integer?, ByVal TaxDate As Date?, ByVal TaxAmt As Decimal?, Optional ByVal WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
             'get the SQL parameters for the proc
             Dim parameters As New List(Of SqlParameter)
             Dim userLoginName As String = Nothing

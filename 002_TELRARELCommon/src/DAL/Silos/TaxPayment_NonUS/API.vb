@@ -25,7 +25,7 @@ Public Class API
     ''' Returns a ProcResult. On success, ReturnValue holds the saved TaxPaymentID, and failures are
     ''' reported through Finalise rather than thrown.
     ''' </summary>
-    Public Function Save(TaxPaymentID As Integer?, TaxReturnID As Integer?, TSJTypeID As Integer?, TaxPaymentTypeID As Integer?, CountryID As Integer?, TaxTypeID As Integer?, TaxDate As Date?, CurrencyID As Integer?, TaxAmt As Decimal?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+    Public Function Save(TaxPaymentID As Integer?, TaxReturnID As Integer?, TSJTypeID As Integer?, TaxPaymentTypeID As Integer?, CountryID As Integer?, TaxTypeID As Integer?, TaxDate As Date?, CurrencyID As Integer?, TaxAmt As Decimal?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
         Dim procRes As ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
         Dim err As String = Nothing

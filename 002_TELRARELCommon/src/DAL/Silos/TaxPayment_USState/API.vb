@@ -44,7 +44,7 @@ Public Class API
       ByVal USStateID As Integer?,
       ByVal TaxDate As Date?,
       ByVal TaxAmt As Decimal?,
-      ByVal WebUID As Integer?,
+      Optional ByVal WebUID As Integer? = Nothing,
       Optional ByVal ClientID As Integer? = Nothing) As ProcResult
 
       Dim prms As New List(Of SqlClient.SqlParameter)

@@ -228,7 +228,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
         ''' </summary>
         Public Function Save(TaxPropertyImprovementID? As Integer, TaxPropertyID? As Integer, ImprovementTypeID? As Integer, OtherImprovementText As String, CurrencyID? As Integer, ImprovementDate? As Date, ImprovementAmt? As Decimal, _
             IsActive As Boolean, _
-            WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
+            Optional WebUID? As Integer = Nothing, Optional ClientID? As Integer = Nothing) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
             Dim userName As String = Nothing

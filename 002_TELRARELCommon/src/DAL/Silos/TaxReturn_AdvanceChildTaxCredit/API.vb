@@ -182,7 +182,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
             End Try
         End Function
 
-        Public Function Save(TaxReturnID As Integer?, AdvanceChildTaxCreditYNAnswerID As Integer?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+        Public Function Save(TaxReturnID As Integer?, AdvanceChildTaxCreditYNAnswerID As Integer?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
             Dim sqlParams As New List(Of SqlParameter)()
             Dim currentUserName As String = Nothing
 

@@ -176,7 +176,7 @@ Public Class API
         USBankAccountNo As String, 
         USBankRoutingNo As String, 
         USBankAccountTypeID As Integer?, 
-        WebUID As Integer?, 
+        Optional WebUID As Integer? = Nothing, 
         Optional ClientID As Integer? = Nothing) As ProcResult
 
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)

@@ -206,7 +206,7 @@ Public Class API
     ''' a missing TaxReturnID means insert; ClientID is used only for the row security check and is
     ''' not sent to the procedure
     ''' </summary>
-    Public Function Save(TaxReturnID As Integer?, CapitalGainPropertyYNAnswerID As Integer?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
+    Public Function Save(TaxReturnID As Integer?, CapitalGainPropertyYNAnswerID As Integer?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
         Dim procParameters As New List(Of SqlClient.SqlParameter)
 
         Dim oResult As Framework.ProcResult

@@ -189,7 +189,7 @@ Public Class API
                         Occupation As String,
                         PhoneCodeCountryID As Integer?,
                         PhoneNo As String,
-                        WebUID As Integer?,
+                        Optional WebUID As Integer? = Nothing,
                         Optional ClientID As Integer? = Nothing) As ProcResult
       Dim args As New List(Of SqlParameter)
       Dim CompositeUserName As String = Nothing

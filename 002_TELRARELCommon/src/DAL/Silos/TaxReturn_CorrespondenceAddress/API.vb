@@ -165,7 +165,7 @@ Public Class API
   ''' Inserts when TaxReturnID is Nothing and updates otherwise. The new or existing id comes back
   ''' through the InputOutput parameter as ReturnValue.
   ''' </summary>
-  Public Function Save(ByVal TaxReturnID As Integer?, ByVal CorrespondenceAddressYNAnswerID As Integer?, ByVal CorrespondenceTown As String, ByVal CorrespondenceCountryID As Integer?, ByVal CorrespondenceCounty As String, ByVal CorrespondenceUSStateID As Integer?, ByVal CorrespondencePostCode As String, ByVal WebUID As Integer?, ByVal CorrespondenceApartmentNo As String, ByVal CorrespondenceStreetAddress As String, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
+  Public Function Save(ByVal TaxReturnID As Integer?, ByVal CorrespondenceAddressYNAnswerID As Integer?, ByVal CorrespondenceTown As String, ByVal CorrespondenceCountryID As Integer?, ByVal CorrespondenceCounty As String, ByVal CorrespondenceUSStateID As Integer?, ByVal CorrespondencePostCode As String, Optional ByVal WebUID As Integer? = Nothing, Optional ByVal CorrespondenceApartmentNo As String = Nothing, Optional ByVal CorrespondenceStreetAddress As String = Nothing, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
     Dim listParams As New List(Of SqlParameter)
     Dim strCompositeUserName As String = Nothing
     Dim blnIsUpdate As Boolean = TaxReturnID.HasValue

@@ -199,7 +199,7 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
     ''' A null TaxReturnID creates a new record and a value updates one. The procedure returns the
     ''' record's ID. ClientID is used for the row security check.
     ''' </summary>
-    Public Function Save(TaxReturnID As Integer?, FATCAAssetYNAnswerID As Integer?, FBARAssetCountryText As String, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+    Public Function Save(TaxReturnID As Integer?, FATCAAssetYNAnswerID As Integer?, FBARAssetCountryText As String, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
 
       Dim params As New List(Of SqlClient.SqlParameter)
       Dim userName As String = Nothing

@@ -179,7 +179,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                               ByVal FBARAssetYNAnswerID As Integer?,
                               ByVal FBARFiledYNAnswerID As Integer?,
                               ByVal FBARFilingReqYNAnswerID As Integer?,
-                              ByVal WebUID As Integer?,
+                              Optional ByVal WebUID As Integer? = Nothing,
                               Optional ByVal ClientID As Integer? = Nothing) As ProcResult
 
             Dim params As New List(Of SqlParameter)

@@ -190,7 +190,7 @@ Public Class API
 
 #Region "Save"
 
-        Public Function [Save](ByVal TaxReturnID As Integer?, IPPINYNAnswerID As Integer?, IPPIN As String, SpouseIPPINYNAnswerID As Integer?, SpouseIPPIN As String, ByVal WebUID As Integer?, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
+        Public Function [Save](ByVal TaxReturnID As Integer?, IPPINYNAnswerID As Integer?, IPPIN As String, SpouseIPPINYNAnswerID As Integer?, SpouseIPPIN As String, Optional ByVal WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
 
       Dim sqlParams As List(Of SqlParameter) = New List(Of SqlParameter)
       Dim changeUserName As String = Nothing

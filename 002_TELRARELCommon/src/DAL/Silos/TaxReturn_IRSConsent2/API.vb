@@ -185,7 +185,7 @@ Public Class API
         IRSConsent2FirstName As String,
         IRSConsent2LastName As String,
         IRSConsent2YNAnswerID As Integer?,
-        WebUID As Integer?,
+        Optional WebUID As Integer? = Nothing,
         Optional ClientID As Integer? = Nothing) As ProcResult
 
         Dim paramList As New List(Of SqlParameter)

@@ -164,7 +164,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
         LifeInsuranceYNAnswerID As Integer?,
         LifeInsuranceTypeID As Integer?,
         LifeInsuranceNotes As String,
-        WebUID As Integer?,
+        Optional WebUID As Integer? = Nothing,
         Optional ClientID As Integer? = Nothing) As ProcResult
             Dim _parameters As New List(Of SqlParameter)
             Dim _compositeUsername As String = Nothing

@@ -227,7 +227,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
         ''' <remarks></remarks>
         Public Function Save(TaxReturnID As Integer?,
                              NonUSCapitalGainNonPropertyYNAnswerID As Integer?,
-                             WebUID As Integer?,
+                             Optional WebUID As Integer? = Nothing,
                              Optional ClientID As Integer? = Nothing) As ProcResult
 
 

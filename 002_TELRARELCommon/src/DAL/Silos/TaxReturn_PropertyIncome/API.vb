@@ -209,7 +209,7 @@ Namespace DAL.Silos.TaxReturn_PropertyIncome
         Public Function [Save](
               TaxReturnID As Integer?,
               PropertyIncomeYNAnswerID As Integer?,
-              WebUID As Integer?,
+              Optional WebUID As Integer? = Nothing,
               Optional ClientID As Integer? = Nothing
              ) As ProcResult
 

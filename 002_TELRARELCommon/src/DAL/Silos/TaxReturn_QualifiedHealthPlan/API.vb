@@ -139,7 +139,7 @@ Public Class API
     ''' Inserts when TaxReturnID is Nothing and updates otherwise. Web users must pass role and row
     ''' security checks first. ReturnValue holds the saved TaxReturnID.
     ''' </summary>
-    Public Function Save(QualifiedHealthPlanYNAnswerID As Integer?, QualifiedHealthPlanAdvancePaymentYNAnswerID As Integer?, TaxReturnID As Integer?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
+    Public Function Save(QualifiedHealthPlanYNAnswerID As Integer?, QualifiedHealthPlanAdvancePaymentYNAnswerID As Integer?, TaxReturnID As Integer?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
         Dim returnProcResult As DAL.Framework.ProcResult
         Dim SQLParameters As New List(Of Microsoft.Data.SqlClient.SqlParameter)
         Dim CompositeUsername As String = Nothing

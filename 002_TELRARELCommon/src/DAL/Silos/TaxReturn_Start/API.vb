@@ -134,7 +134,7 @@ Public Class API
 
   End Function
 
-  Public Function Save(TaxReturnID As Integer?, ClientID As Integer?, TaxYear As Integer?, ProformaYNAnswerID As Integer?, ValidateBirthDate As Date?, CompositeValidateSocialSecurityNo As String, CopyFromYNAnswerID As Integer?, FromTaxReturnID As Integer?, CountryID As Integer?, ConsentYNAnswerID As Integer?, WebUID As Integer?) As ProcResult
+  Public Function Save(TaxReturnID As Integer?, ClientID As Integer?, TaxYear As Integer?, ProformaYNAnswerID As Integer?, ValidateBirthDate As Date?, CompositeValidateSocialSecurityNo As String, CopyFromYNAnswerID As Integer?, FromTaxReturnID As Integer?, CountryID As Integer?, ConsentYNAnswerID As Integer?, Optional WebUID As Integer? = Nothing) As ProcResult
 
     Dim l As New List(Of SqlParameter)
     Dim CompositeUserName As String = Nothing

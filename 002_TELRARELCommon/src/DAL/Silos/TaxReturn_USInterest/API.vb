@@ -211,7 +211,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                 TaxReturnID As Integer?,
                 USInterestYNAnswerID As Integer?,
                 USInterestForm1099AnswerTypeID As Integer?,
-                WebUID As Integer?,
+                Optional WebUID As Integer? = Nothing,
                 Optional ClientID As Integer? = Nothing
             ) As DAL.Framework.ProcResult
 

@@ -173,7 +173,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
 		''' TaxReturnID is InputOutput. When it is Nothing the save is logged as a new record, and
 		''' the id comes back in ReturnValue. ClientID is used only for the row security check.
 		''' </summary>
-		Public Function Save(ByVal TaxReturnID As Integer?, ByVal USPropertyEnergySavingText As String, ByVal USPropertyEnergySavingYNAnswerID As Integer?, ByVal USPropertyFTBYNAnswerID As Integer?, ByVal USPropertyPurchaseMonth As Integer?, ByVal USPropertyPurchaseYear As Integer?, ByVal USPropertyYNAnswerID As Integer?, ByVal WebUID As Integer?, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
+		Public Function Save(ByVal TaxReturnID As Integer?, ByVal USPropertyEnergySavingText As String, ByVal USPropertyEnergySavingYNAnswerID As Integer?, ByVal USPropertyFTBYNAnswerID As Integer?, ByVal USPropertyPurchaseMonth As Integer?, ByVal USPropertyPurchaseYear As Integer?, ByVal USPropertyYNAnswerID As Integer?, Optional ByVal WebUID As Integer? = Nothing, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
             Dim params As List(Of SqlParameter) = New List(Of SqlParameter)
 
             Dim CompositeUserName As String = Nothing

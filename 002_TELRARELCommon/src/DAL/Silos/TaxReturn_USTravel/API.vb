@@ -212,7 +212,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
         Public Function Save(
             ByVal TaxReturnID As Integer?,
             ByVal USTravelYNAnswerID As Integer?,
-            ByVal WebUID As Integer?,
+            Optional ByVal WebUID As Integer? = Nothing,
             Optional ClientID As Integer? = Nothing
             ) As ProcResult
 

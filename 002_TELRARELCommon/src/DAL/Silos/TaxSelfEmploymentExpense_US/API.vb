@@ -41,7 +41,7 @@ Public Class API
 
 #Region " Methods "
 
-  Public Function Save(TaxSelfEmploymentExpenseID As Integer?, TaxReturnID As Integer?, TaxSelfEmploymentID As Integer?, ExpenseTypeID As Integer?, OtherExpenseText As String, ExpenseAmt As Decimal?, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
+  Public Function Save(TaxSelfEmploymentExpenseID As Integer?, TaxReturnID As Integer?, TaxSelfEmploymentID As Integer?, ExpenseTypeID As Integer?, OtherExpenseText As String, ExpenseAmt As Decimal?, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As Framework.ProcResult
 
     Dim ds As Framework.CacheItem
     Dim params As New List(Of Microsoft.Data.SqlClient.SqlParameter)()

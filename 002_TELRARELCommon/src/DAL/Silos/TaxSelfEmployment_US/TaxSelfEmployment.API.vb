@@ -49,7 +49,7 @@ Public Class API
     ''' <param name="HomeSqFt">Sq Ft of Home.</param>
     ''' <param name="Notes">Notes.</param>
     ''' <param name="WebUID">Logged in user ID.</param>
-    Public Function Save(TaxSelfEmploymentID As Integer?, TaxReturnID As Integer?, TSJTypeID As Integer?, BusinessName As String, BusinessActivityAreaID As Integer?, BusinessActivityID As Integer?, OtherBusinessActivityName As String, AddressID As Integer?, Income As Decimal?, ExpenseYNAnswerID As Integer?, StartDate As Date?, UsedHomeYNAnswerID As Integer?, BusinessSqFt As Integer?, HomeSqFt As Integer?, Notes As String, WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+    Public Function Save(TaxSelfEmploymentID As Integer?, TaxReturnID As Integer?, TSJTypeID As Integer?, BusinessName As String, BusinessActivityAreaID As Integer?, BusinessActivityID As Integer?, OtherBusinessActivityName As String, AddressID As Integer?, Income As Decimal?, ExpenseYNAnswerID As Integer?, StartDate As Date?, UsedHomeYNAnswerID As Integer?, BusinessSqFt As Integer?, HomeSqFt As Integer?, Notes As String, Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
         Dim userName As String = Nothing
         ' A null TaxSelfEmploymentID means an insert. This flag also decides whether old values

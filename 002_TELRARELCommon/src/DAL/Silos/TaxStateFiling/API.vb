@@ -217,7 +217,7 @@ Public Class API
                          ByVal TaxReturnID As Integer?,
                          ByVal TSJTypeID As Integer?,
                          ByVal USStateID As Integer?,
-                         ByVal WebUID As Integer?,
+                         Optional ByVal WebUID As Integer? = Nothing,
                          Optional ByVal ClientID As Integer? = Nothing) As ProcResult
 
         Dim params As New Generic.List(Of SqlParameter)
