@@ -133,11 +133,11 @@ LANGUAGE sql STABLE AS $$
                     AND s.permissiontypeid = 1)
 $$;
 
--- usp_Permissions_GetRowSecurity: the clients the user may see (CheckClients) or edit. A user whose
--- role holds full access on everything reaches every client; others the clients they are the
--- admin, salesperson or tax contact of, and with CheckClientsWithNoUser also the clients nobody is
--- assigned to. With no ClientID and no CheckClients the data is not a client's, so one row with no
--- client allows it.
+-- usp_Permissions_GetRowSecurity: the clients the user may see (CheckClients: the list) or edit (a
+-- ClientID; CheckClientsWithNoUser is what the caller passes for an add, edit or delete). A user
+-- whose role holds full access on everything reaches every client; others the clients they are
+-- the admin, salesperson or tax contact of, and the clients nobody is assigned to. With no ClientID
+-- and no CheckClients the data is not a client's, so one row with no client allows it.
 CREATE FUNCTION usp_permissions_getrowsecurity(
     p_clientid int DEFAULT NULL,
     p_webuid int DEFAULT NULL,
@@ -156,8 +156,7 @@ LANGUAGE sql STABLE AS $$
       AND (p_clientid IS NULL OR c.clientid = p_clientid)
       AND (u.isall
            OR u.dbuserid IN (c.adminuid, c.salespersonuid, c.taxcontactuid)
-           OR (p_checkclientswithnouser IS TRUE
-               AND c.adminuid IS NULL AND c.salespersonuid IS NULL AND c.taxcontactuid IS NULL))
+           OR (c.adminuid IS NULL AND c.salespersonuid IS NULL AND c.taxcontactuid IS NULL))
 $$;
 
 -- usp_Permissions_GetPermissions: the user's permission on every security group (the user's own

@@ -283,7 +283,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS itemtypename,
            t.procrootid::int AS procrootid,
            NULL::varchar AS shortchangetext,
-           NULL::int AS taxreturnid,
+           0::int AS taxreturnid,
            NULL::int AS trafficlightid,
            t.clientid::int AS clientid,
            t.filerefid::int AS filerefid,
@@ -305,7 +305,7 @@ LANGUAGE sql STABLE AS $$
            t.changetext::varchar AS changetext,
            t.itemname::varchar AS itemname,
            NULL::varchar AS itemtypename,
-           NULL::int AS taxreturnid
+           0::int AS taxreturnid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
     ORDER BY t.changelogid
@@ -956,7 +956,7 @@ RETURNS TABLE (extensiondate date, extensiontypeid int, taxyear int)
 LANGUAGE sql STABLE AS $$
     SELECT t.extensiondate::date AS extensiondate,
            t.extensiontypeid::int AS extensiontypeid,
-           NULL::int AS taxyear
+           0::int AS taxyear
     FROM extensiontype t
     WHERE (p_extensiontypeid IS NULL OR t.extensiontypeid = p_extensiontypeid)
     ORDER BY t.extensiontypeid
@@ -1980,7 +1980,7 @@ CREATE FUNCTION usp_gettsjtype_usage(
     p_isnottaxpayer boolean DEFAULT NULL)
 RETURNS TABLE (taxreturnid int, isnottaxpayer boolean, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS taxreturnid,
+    SELECT 0::int AS taxreturnid,
            false AS isnottaxpayer,
            NULL::int AS clientid
     FROM tsjtype t

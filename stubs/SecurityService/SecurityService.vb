@@ -40,13 +40,16 @@ Public Module Program
         listener.Start()
         Dim listenLoop As New Threading.Thread(
             Sub()
-                While listener.IsListening
+                Do
+                    Dim context As HttpListenerContext
                     Try
-                        Dim context As HttpListenerContext = listener.GetContext()
-                        Threading.ThreadPool.QueueUserWorkItem(Sub() service.Answer(context))
-                    Catch ex As Exception When Not listener.IsListening
+                        context = listener.GetContext()
+                    Catch ex As Exception
+                        ' The listener was closed.
+                        Exit Do
                     End Try
-                End While
+                    Threading.ThreadPool.QueueUserWorkItem(Sub() service.Answer(context))
+                Loop
             End Sub) With {.IsBackground = True}
         listenLoop.Start()
         Return listener

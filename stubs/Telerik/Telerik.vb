@@ -291,7 +291,7 @@ Namespace Telerik.WinControls.UI
 
 		Private WithEvents _editor As New TextBox With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill}
 		Private ReadOnly _nullLabel As New System.Windows.Forms.Label With {.Dock = DockStyle.Fill, .ForeColor = SystemColors.GrayText, .BackColor = Color.Transparent, .AutoSize = False}
-		Private ReadOnly _buttons As New FlowLayoutPanel With {.Dock = DockStyle.Right, .AutoSize = True, .WrapContents = False, .Margin = New Padding(0), .Padding = New Padding(0), .Visible = False}
+		Private ReadOnly _buttons As New FlowLayoutPanel With {.Dock = DockStyle.Right, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .WrapContents = False, .Margin = New Padding(0), .Padding = New Padding(0), .Visible = False}
 
 		Public ReadOnly Property TextBoxElement As New RadTextBoxElement
 
@@ -303,7 +303,10 @@ Namespace Telerik.WinControls.UI
 			_editor.Controls.Add(_nullLabel)
 			AddHandler _nullLabel.Click, Sub(s, e) _editor.Focus()
 			AddHandler TextBoxElement.ButtonsStack.Changed, AddressOf RebuildButtons
+			' A click on the buttons strip focuses the box too, as it does anywhere on the box.
+			AddHandler _buttons.MouseDown, Sub(s, e) _editor.Focus()
 			Size = New Size(100, 20)
+			UpdateNullText()
 		End Sub
 
 #Region "Properties"
@@ -464,6 +467,7 @@ Namespace Telerik.WinControls.UI
 				Dim button As New PictureBox With {.Size = New Size(18, 16), .SizeMode = PictureBoxSizeMode.CenterImage, .Margin = New Padding(0), .Cursor = Cursors.Hand}
 				If visual IsNot Nothing AndAlso visual.DrawImage Then button.Image = visual.Image
 				Dim target = element
+				AddHandler button.MouseDown, Sub(s, me2) _editor.Focus()
 				AddHandler button.MouseClick, Sub(s, me2) target.PerformClick(me2)
 				_buttons.Controls.Add(button)
 			Next

@@ -1,4 +1,5 @@
 Imports System.Runtime.CompilerServices
+Imports Microsoft.Data.SqlClient
 Imports TELRAREL.Common.DAL.Constants
 
 Namespace Helpers
@@ -227,7 +228,10 @@ Public Module GeneralHelpers
 
     ''' <summary>
     ''' Writes one entry to the application log: errors at Error level (Warn for validations),
-    ''' traces of successful calls at Debug level. Returns True when the entry was written.
+    ''' traces of successful calls at Debug level. Errors (not traces) are also saved to the
+    ''' ErrorLog table (usp_System_SaveErrorLog) when the data layer is connected; that save goes
+    ''' straight to the database, so a failure there is not logged again. Returns True when the
+    ''' entry was written.
     ''' </summary>
     Public Function LogError(eventName As String,
                              errorType As Enums.ErrorType,
@@ -261,12 +265,45 @@ Public Module GeneralHelpers
             Else
                 _log.Error(entry.ToString, exception)
             End If
+            If errorType <> Enums.ErrorType.Trace Then
+                SaveErrorLog(eventName, errorType, If(errorText, userErrorText), errorNumber, exception?.ToString, rowCount, executionMS, parameterText, webUserName, screenName)
+            End If
             Return True
         Catch
             ' Logging never breaks the caller
             Return False
         End Try
     End Function
+
+    Private Sub SaveErrorLog(eventName As String, errorType As Enums.ErrorType, errorText As String, errorNumber As Integer?, stackTrace As String,
+                             rowCount As Integer?, executionMS As Integer?, parameterText As String, userName As String, screenName As String)
+        Dim credentials = RENNONOR.DataLayer?.DBConnection?.AppDbCredentials
+        If credentials Is Nothing OrElse credentials.Server Is Nothing Then Exit Sub
+        Try
+            Using conn As New SqlConnection(DAL.Framework.Connection.BuildConnectionString(credentials.Server, credentials.Database, credentials.UserName, credentials.Password))
+                conn.Open()
+                Using cmd As New SqlCommand("usp_System_SaveErrorLog", conn) With {.CommandType = CommandType.StoredProcedure}
+                    cmd.Parameters.AddRange({
+                        DAL.Helpers.ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, eventName),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ErrorTypeID", SqlDbType.Int, ParameterDirection.Input, CInt(errorType)),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, errorText),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ErrorNumber", SqlDbType.Int, ParameterDirection.Input, errorNumber),
+                        DAL.Helpers.ParameterHelper.CreateParameter("StackTrace", SqlDbType.VarChar, ParameterDirection.Input, stackTrace),
+                        DAL.Helpers.ParameterHelper.CreateParameter("RowCount", SqlDbType.Int, ParameterDirection.Input, rowCount),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ExecutionTime", SqlDbType.Int, ParameterDirection.Input, executionMS),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, parameterText),
+                        DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, userName),
+                        DAL.Helpers.ParameterHelper.CreateParameter("MachineName", SqlDbType.VarChar, ParameterDirection.Input, Environment.MachineName),
+                        DAL.Helpers.ParameterHelper.CreateParameter("AppName", SqlDbType.VarChar, ParameterDirection.Input, RENNONOR.AppNamespace),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ScreenName", SqlDbType.VarChar, ParameterDirection.Input, screenName),
+                        DAL.Helpers.ParameterHelper.CreateParameter("ProcessID", SqlDbType.Int, ParameterDirection.Input, Process.GetCurrentProcess.Id)})
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Using
+        Catch ex As Exception
+            _log.Warn($"The error could not be saved to the ErrorLog: {ex.Message}")
+        End Try
+    End Sub
 
 #End Region
 

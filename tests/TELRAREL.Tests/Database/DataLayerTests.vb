@@ -5,7 +5,7 @@ Imports Xunit
 ''' <summary>
 ''' The data layer's own code against the loaded database: the connect (server edition, DBProcData,
 ''' Config), a lookup seeded from Enums, a Save that passes the role and row security procedures and
-''' hands back its new key, and a procedure the database lacks.
+''' hands back its new key, row security between users, and a procedure the database lacks.
 ''' </summary>
 Public Class DataLayerTests
 
@@ -37,6 +37,16 @@ Public Class DataLayerTests
         Assert.True(result.Success, result.ExtendedErrorMessage)
         Dim id = DirectCast(result.ReturnValue, Integer?)
         Assert.Equal("Springfield", DataLayer().Address.Get(id, 2).GetSingleValue(Of String)(Silos.Address.Fields.TOWN))
+    End Sub
+
+    <Fact>
+    Public Sub RowSecurity_PlainUserReachesOnlyTheirClients()
+        Dim others = DataLayer().Client.Save(1, Nothing, Nothing, "RS1", Nothing, "Ann", True, "Other", Nothing, Nothing, Nothing, Nothing, Nothing, False, 1, Nothing, False, Nothing, Nothing, False)
+        Dim own = DataLayer().Client.Save(2, Nothing, Nothing, "RS2", Nothing, "Bob", True, "Own", Nothing, Nothing, Nothing, Nothing, Nothing, False, 1, Nothing, False, Nothing, Nothing, False)
+        Assert.True(others.Success, others.ExtendedErrorMessage)
+        Assert.True(DataLayer().RowSecurity.Get(CInt(others.ReturnValue), 2, True).IsEmpty)
+        Assert.False(DataLayer().RowSecurity.Get(CInt(own.ReturnValue), 2, True).IsEmpty)
+        Assert.False(DataLayer().RowSecurity.Get(CInt(others.ReturnValue), 1, True).IsEmpty)
     End Sub
 
     <Fact>

@@ -58,7 +58,8 @@ Namespace Controls.Labels
 		Public Sub New()
 			MyBase.New()
 			BackColor = Color.Transparent
-			TabStop = False
+			' Not a tab stop, also after a permission is applied.
+			DefaultTabStop = False
 			Dock = DockStyle.Top
 			Height = 23
 			Controls.Add(_label)

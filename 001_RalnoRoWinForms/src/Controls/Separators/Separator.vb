@@ -5,7 +5,8 @@ Namespace Controls.Separators
 
 		Public Sub New()
 			MyBase.New()
-			TabStop = False
+			' Not a tab stop, also after a permission is applied.
+			DefaultTabStop = False
 			Height = 10
 			SetStyle(ControlStyles.ResizeRedraw, True)
 		End Sub

@@ -4,7 +4,6 @@ Imports TELRAREL.Common.Helpers
 Imports RalnoRo.WinForms.Interfaces
 Imports Telerik.WinControls.UI
 Imports TELRAREL.Common.DAL.Framework
-Imports TELRAREL.Common.DAL.Silos.TaxReturn_IRSConsent1
 Imports TELRAREL.Common.DAL.Silos
 #End Region
 

@@ -7,8 +7,8 @@ Imports TELRAREL.Common.Structures
 
 Namespace TaxReturn_VirtualCurrency.Editor
 Module SCREENDATA
-    Public Property CacheItem As CacheItem
-    Public Property VirtualCurrencyYNAnswerIDComboBox_CACHEITEM As CacheItem
+    Public Property CacheItem As DAL.Framework.CacheItem
+    Public Property VirtualCurrencyYNAnswerIDComboBox_CACHEITEM As DAL.Framework.CacheItem
     ''' <summary>
     ''' True only while the return's cache entry exists and is unexpired. The answer list is checked
     ''' only once loaded. A stale entry is set to Nothing, so later calls fail at the first check.

@@ -63,7 +63,7 @@ Public Class API
 
             If WebUID.HasValue Then
 
-                Dim securityUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim securityUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                 If Not securityUser.Success Then
 

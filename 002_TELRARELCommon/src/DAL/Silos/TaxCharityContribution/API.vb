@@ -211,7 +211,7 @@ Public Class API
 
       'get the user name
       If WebUID.HasValue Then
-        Dim cache As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim cache As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not cache.Success Then
           ReturnSet.Finalise(Username, Nothing, cache.ExtendedErrorMessage, Nothing, Nothing, False)
           Return ReturnSet
@@ -394,7 +394,7 @@ Public Class API
 
       'get the user name
       If WebUID.HasValue Then
-        Dim cache As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim cache As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not cache.Success Then
           ReturnSet.Finalise(Username, Nothing, cache.ExtendedErrorMessage, Nothing, Nothing, False)
           Return ReturnSet

@@ -58,7 +58,7 @@ Namespace DAL.Silos.TaxGift
                     ' The user record supplies the composite username passed to Finalise. On
                     ' success the first row is read without a count check, so a successful lookup
                     ' must return a row.
-                    Dim userCache As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim userCache As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not userCache.Success Then
                         cacheResult.Finalise(compositeUsername, Nothing, userCache.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return cacheResult
@@ -395,7 +395,7 @@ Namespace DAL.Silos.TaxGift
                 End If
 
                 If WebUID IsNot Nothing Then
-                    Dim userCache As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim userCache As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                     If Not userCache.Success Then
                         result.Finalise(compositeUsername, Nothing, userCache.ExtendedErrorMessage, Nothing, Nothing, False)

@@ -107,7 +107,7 @@ Public Class API
 
                 ' The user's row supplies the username, the change log setting and the role ID
                 ' used below, and is read at Rows(0) whenever the lookup succeeds.
-                Dim cacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim cacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                 If Not cacheItem.Success Then
                     procResult.Finalise(compositeUsername, Nothing, cacheItem.ExtendedErrorMessage)

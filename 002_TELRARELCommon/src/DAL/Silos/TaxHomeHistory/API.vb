@@ -47,7 +47,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim userNameCache As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim userNameCache As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not userNameCache.Success Then
                     cachedMetaData.Finalise(userName, Nothing, userNameCache.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return cachedMetaData
@@ -195,7 +195,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim cacheUserName As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim cacheUserName As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not cacheUserName.Success Then
                     saveResult.Finalise(userName, Nothing, cacheUserName.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return saveResult
@@ -361,7 +361,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim cacheUserName As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim cacheUserName As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not cacheUserName.Success Then
                     deleteResult.Finalise(userName, Nothing, cacheUserName.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return deleteResult

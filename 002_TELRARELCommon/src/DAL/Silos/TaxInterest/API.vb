@@ -46,7 +46,7 @@ Namespace DAL.Silos.TaxInterest
                 Else
                     If WebUID IsNot Nothing Then
 
-                        Dim userItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                        Dim userItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                         If Not userItem.Success Then
                             item.Finalise(CompositeUserName, ExtendedErrorMessage:=userItem.ExtendedErrorMessage)
@@ -430,7 +430,7 @@ Namespace DAL.Silos.TaxInterest
                 Else
                     If WebUID IsNot Nothing Then
 
-                        Dim securityItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                        Dim securityItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                         If Not securityItem.Success Then
                             item.Finalise(CompositeUserName, ExtendedErrorMessage:=securityItem.ExtendedErrorMessage)

@@ -81,7 +81,7 @@ Public Class API
             ' With no WebUID and no row security, the role and row checks are skipped and the user
             ' name stays Nothing.
             If WebUID.HasValue Then
-                Dim _CacheResult As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim _CacheResult As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not _CacheResult.Success Then
                     _BlResult.Finalise(_CompositeUserName, Nothing, _CacheResult.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return _BlResult

@@ -87,7 +87,7 @@ Public Class API
 
       'Table Security - current user has to have full access to update this data
       If WebUID.HasValue Then
-        Dim result As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim result As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not result.Success Then
           processResult.Finalise(responsibleUserName, Nothing, result.ExtendedErrorMessage, Nothing, Nothing, False)
           Return processResult
@@ -110,7 +110,7 @@ Public Class API
       'Row Security: check the user has permission to update the client
       If WebUID.HasValue Then
         ' ClientID is passed as given, including Nothing.
-        Dim result As CacheItem = RENNONOR.DataLayer.RowSecurity.Get(ClientID, WebUID, True, False)
+        Dim result As Framework.CacheItem = RENNONOR.DataLayer.RowSecurity.Get(ClientID, WebUID, True, False)
         If Not result.Success Then
           processResult.Finalise(responsibleUserName, Nothing, result.ExtendedErrorMessage, Nothing, Nothing, False)
           Return processResult

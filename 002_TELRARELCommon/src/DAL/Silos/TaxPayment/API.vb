@@ -55,7 +55,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim ci As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim ci As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not ci.Success Then
                     item.Finalise(UID, Nothing, ci.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return item
@@ -394,7 +394,7 @@ Public Class API
                 If WebUID.HasValue Then
 
                     'role level
-                    Dim ci As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim ci As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                     If Not ci.Success Then
                         proc.Finalise(UID, Nothing, ci.ExtendedErrorMessage, Nothing, Nothing, False)

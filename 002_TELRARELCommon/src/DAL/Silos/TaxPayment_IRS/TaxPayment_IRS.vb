@@ -71,7 +71,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                 'start get the current user if web user
                 If WebUID IsNot Nothing Then
                     'get the current user
-                    Dim currentUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim currentUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If currentUser.Success = False Then
                         result.Finalise(userLoginName, Nothing, currentUser.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return result

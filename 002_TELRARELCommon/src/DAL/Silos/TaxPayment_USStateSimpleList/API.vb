@@ -83,7 +83,7 @@ Namespace DAL.Silos.TaxPayment_USStateSimpleList
 
 				'Get the username for logging
 				If WebUID.HasValue Then
-					Dim cacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+					Dim cacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 					If cacheItem.Success = False Then
 						result.Finalise(username, Nothing, cacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
 						Return result

@@ -64,7 +64,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                 End If
 
                 If WebUID IsNot Nothing Then
-                    Dim securityStatus As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim securityStatus As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not securityStatus.Success Then
                         result.Finalise(currentUserName, Nothing, securityStatus.ExtendedErrorMessage)
                         Return result
@@ -218,7 +218,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                 ' The checks run in order: user lookup, role access, then row access. Any failure
                 ' returns before the hourglass is shown and before anything is written.
                 If WebUID.HasValue Then
-                    Dim securityStatus As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim securityStatus As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not securityStatus.Success Then
                         result.Finalise(currentUserName, Nothing, securityStatus.ExtendedErrorMessage)
                         Return result

@@ -51,7 +51,7 @@ Public Class API
       End If
 
       If WebUID.HasValue Then
-        Dim result As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim result As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not result.Success Then
           procResult.Finalise(compositeUserName, Nothing, result.ExtendedErrorMessage, Nothing, Nothing, False)
           Return procResult

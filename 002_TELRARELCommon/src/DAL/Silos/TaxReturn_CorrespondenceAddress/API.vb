@@ -60,7 +60,7 @@ Public Class API
       End If
 
       If WebUID.HasValue Then
-        Dim userCacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim userCacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not userCacheItem.Success Then
           resultItem.Finalise(strCompositeUserName, Nothing, userCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
           Return resultItem
@@ -195,7 +195,7 @@ Public Class API
       End If
 
       If WebUID.HasValue Then
-        Dim userCacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim userCacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not userCacheItem.Success Then
           item.Finalise(strCompositeUserName, Nothing, userCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
           Return item

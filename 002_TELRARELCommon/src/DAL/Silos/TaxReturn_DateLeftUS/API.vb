@@ -67,7 +67,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                 End If
 
                 If WebUID.HasValue Then
-                    Dim uResult As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim uResult As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not uResult.Success Then
                         CachedItem.Finalise(username, Nothing, uResult.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return CachedItem
@@ -254,7 +254,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     Return r
                 End If
                 If WebUID.HasValue Then
-                    Dim uResult As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim uResult As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not uResult.Success Then
                         r.Finalise(username, Nothing, uResult.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return r

@@ -48,7 +48,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
 
                 If WebUID IsNot Nothing Then
                     'Get current composite UserName
-                    Dim result As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim result As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not result.Success Then
                         dataItem.Finalise(userName, Nothing, result.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return dataItem
@@ -214,7 +214,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
 
                 If WebUID IsNot Nothing Then
                     'Get current composite UserName
-                    Dim result As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim result As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not result.Success Then
                         saveResult.Finalise(userName, Nothing, result.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return saveResult

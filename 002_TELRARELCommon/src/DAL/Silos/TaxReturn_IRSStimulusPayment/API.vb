@@ -60,7 +60,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim CacheItemUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim CacheItemUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not CacheItemUser.Success Then
                     CacheItem.Finalise(CompositeUserName, Nothing, CacheItemUser.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return CacheItem
@@ -227,7 +227,7 @@ Public Class API
       ' before the hourglass is shown or the database is touched.
       If WebUID.HasValue Then
 
-        Dim cachedUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim cachedUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not cachedUser.Success Then
           ProcResult.Finalise(CompositeUserName, Nothing, cachedUser.ExtendedErrorMessage, Nothing, Nothing, False)
           Return ProcResult

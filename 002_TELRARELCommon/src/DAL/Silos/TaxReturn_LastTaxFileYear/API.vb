@@ -57,7 +57,7 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
 
                 'LOAD UpdatedBy from WebUser if Web
                 If WebUID.HasValue Then
-                    Dim dbWebUserCacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim dbWebUserCacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 
                     If Not dbWebUserCacheItem.Success Then
                         item.Finalise(updatedBy, Nothing, dbWebUserCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
@@ -232,7 +232,7 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
 
                 'WEB CHECKS
                 If WebUID.HasValue Then
-                    Dim dbWebUserCacheItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim dbWebUserCacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not dbWebUserCacheItem.Success Then
                         item.Finalise(Nothing, Nothing, dbWebUserCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return item

@@ -63,7 +63,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployment
         'start RoleSecurity
         If WebUID.HasValue Then
 
-          Dim r As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          Dim r As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
           If Not r.Success Then
             retObj.Finalise(compositeUserName, Nothing, r.ExtendedErrorMessage, Nothing, Nothing, False)
             Return retObj
@@ -218,7 +218,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployment
 
         If WebUID.HasValue Then
 
-          Dim r As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          Dim r As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
           If Not r.Success Then
             result.Finalise(compositeUserName, Nothing, r.ExtendedErrorMessage, Nothing, Nothing, False)
             Return result

@@ -89,7 +89,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
 
         ' Get User Full Name
         If WebUID.HasValue Then
-          Dim ur As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          Dim ur As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
           If Not ur.Success Then
             result.Finalise(sOwner, Nothing, ur.ExtendedErrorMessage, Nothing, Nothing)
             Return result
@@ -292,7 +292,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
         ' if row-security is passed in for web, check that the userid is linked to a persons record
         If WebUID.HasValue Then
 
-          Dim uResp As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          Dim uResp As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
           If Not uResp.Success Then
             result.Finalise(sOwner, Nothing, uResp.ExtendedErrorMessage, Nothing, Nothing)
             Return result

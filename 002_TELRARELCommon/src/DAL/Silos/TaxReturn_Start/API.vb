@@ -39,7 +39,7 @@ Public Class API
         Return item
       End If
       If WebUID.HasValue Then
-        Dim wuItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim wuItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not wuItem.Success Then
           item.Finalise(CompositeUserName, Nothing, wuItem.ExtendedErrorMessage, Nothing, Nothing, False)
           Return item
@@ -172,7 +172,7 @@ Public Class API
       End If
       '  Now get the web user details if there is one
       If WebUID.HasValue Then
-        Dim wuItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+        Dim wuItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
         If Not wuItem.Success Then
           r.Finalise(CompositeUserName, Nothing, wuItem.ExtendedErrorMessage, Nothing, Nothing, False)
           Return r
@@ -181,7 +181,7 @@ Public Class API
           ' The user's own change-log setting replaces the application default from above.
           HasChangeLog = wuItem.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
         End If
-        Dim role As CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, wuItem.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
+        Dim role As Framework.CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, wuItem.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
         If Not role.Success Then
           r.Finalise(CompositeUserName, Nothing, role.ExtendedErrorMessage, Nothing, Nothing, False)
           Return r
@@ -190,7 +190,7 @@ Public Class API
           Return r
         End If
         ' Row security is checked against the ClientID being saved, not against any stored client.
-        Dim rowSecurity As CacheItem = RENNONOR.DataLayer.RowSecurity.Get(ClientID, WebUID, True, False)
+        Dim rowSecurity As Framework.CacheItem = RENNONOR.DataLayer.RowSecurity.Get(ClientID, WebUID, True, False)
         If Not rowSecurity.Success Then
           r.Finalise(CompositeUserName, Nothing, rowSecurity.ExtendedErrorMessage, Nothing, Nothing, False)
           Return r

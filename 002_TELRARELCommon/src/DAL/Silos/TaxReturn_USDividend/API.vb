@@ -46,7 +46,7 @@ Namespace DAL.Silos.TaxReturn_USDividend
 				End If
 
 				If WebUID.HasValue Then
-					Dim webItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+					Dim webItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 					If Not webItem.Success Then
 						item.Finalise(uname, errorMessage:=webItem.ExtendedErrorMessage)
 						Return item
@@ -215,7 +215,7 @@ Namespace DAL.Silos.TaxReturn_USDividend
 
 				If WebUID.HasValue Then
 
-					Dim webItem As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+					Dim webItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 					If Not webItem.Success Then
 						item.Finalise(uname, errorMessage:=webItem.ExtendedErrorMessage)
 						Return item

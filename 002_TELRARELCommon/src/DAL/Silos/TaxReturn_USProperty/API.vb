@@ -55,7 +55,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                 End If
 
                 If WebUID.HasValue Then
-					Dim ciDBUser_DALSecurity As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+					Dim ciDBUser_DALSecurity As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
 					If Not ciDBUser_DALSecurity.Success Then
 						cc.Finalise(Nothing, Nothing, ciDBUser_DALSecurity.ExtendedErrorMessage)
 						Return cc
@@ -208,7 +208,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                 End If
 
                 If WebUID.HasValue Then
-                    Dim ciDBUser_DALSecurity As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    Dim ciDBUser_DALSecurity As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                     If Not ciDBUser_DALSecurity.Success Then
                         proc.Finalise(CompositeUserName, , ciDBUser_DALSecurity.ExtendedErrorMessage)
                         Return proc

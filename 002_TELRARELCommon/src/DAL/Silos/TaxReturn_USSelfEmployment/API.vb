@@ -44,7 +44,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim dbUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim dbUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not dbUser.Success Then
                     result.Finalise(compositeUsername, Nothing, dbUser.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return result
@@ -169,7 +169,7 @@ Public Class API
             End If
 
             If WebUID.HasValue Then
-                Dim dbUser As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                Dim dbUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If Not dbUser.Success Then
                     result.Finalise(compositeUsername, Nothing, dbUser.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return result
