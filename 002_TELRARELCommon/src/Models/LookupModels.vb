@@ -1,10 +1,10 @@
 ' The lookup models that the lookup and list silos name as their type argument
-' (DALBaseStaticList(Of Common.X)), and the data-access classes that the factory silos name
-' beside them (DALBaseFactoryGet(Of X_DAO, Common.X)). Nothing reads their members, so each is an
-' empty class. They are nested in a module: Common.X still finds them, while a file that imports
-' TELRAREL.Common keeps X for the type or namespace its other imports give (PermissionType,
-' JobTitle.Fields...).
-Public Module LookupModels
+' (DALBaseStaticList(Of Common.LookupModels.X)), and the data-access classes that the factory
+' silos name beside them (DALBaseFactoryGet(Of LookupModels.X_DAO, Common.LookupModels.X)).
+' Nothing reads their members, so each is an empty class. They have a namespace of their own,
+' so that no name of the TELRAREL.Common namespaces hides a silo or a framework type of the same
+' name (PermissionType, Project_List.Fields...).
+Namespace LookupModels
     Public Class GiftCorpType
     End Class
     Public Class HSACoverageType
@@ -127,7 +127,7 @@ Public Module LookupModels
     End Class
     Public Class Project_Copy_DAO
     End Class
-End Module
+End Namespace
 
 ''' <summary>
 ''' DAL.Constants.SecurityGroup under the name some screens write (SECURITYGROUPS.TDOSUBMISSIONS).

@@ -26,4 +26,16 @@ Public Class PermissionTests
             Assert.False(button.Enabled)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ApplyPermissionType_FullAccessKeepsCaptionsOutOfTabOrder()
+        Using label As New RalnoRo.WinForms.Controls.Labels.Label, box As New NonMaskedTextBox
+            For Each control As RalnoRo.WinForms.Controls.Base.BaseControl In {label, box}
+                control.ControlPermissions.DesignPermissionType = PermissionType.Edit
+                control.ControlPermissions.ApplyPermissionType()
+            Next
+            Assert.False(label.TabStop)
+            Assert.True(box.TabStop)
+        End Using
+    End Sub
 End Class

@@ -65,6 +65,11 @@ Namespace Controls.ComboBoxes
 			Height = 23
 		End Sub
 
+		''' <summary>Binds the list; the type arguments name the value and display column types.</summary>
+		Public Sub Initialize(Of TValue, TDisplay)(listDataSource As DataTable, valueMember As String, displayMember As String)
+			Initialize(listDataSource, valueMember, displayMember)
+		End Sub
+
 		''' <summary>
 		''' Binds the list. The selection is kept when its value is still in the new list, and is
 		''' cleared otherwise.

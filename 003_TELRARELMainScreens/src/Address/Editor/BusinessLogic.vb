@@ -55,7 +55,7 @@ Public Class BusinessLogic
               ' button.
               If .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
                 .MainSaveButton.Select()
-                .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
+                _cfg.BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
               End If
             End With
 
@@ -65,7 +65,7 @@ Public Class BusinessLogic
             With .Fields
               If .MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
                 .MainCancelButton.Select()
-                .BusinessLogic.CancelButton_Click(Nothing, Nothing)
+                _cfg.BusinessLogic.CancelButton_Click(Nothing, Nothing)
               End If
             End With
 

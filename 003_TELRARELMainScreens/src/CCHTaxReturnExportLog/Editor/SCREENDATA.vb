@@ -2,6 +2,11 @@ Namespace CCHTaxReturnExportLog.Editor
 Module SCREENDATA
     Public Property CacheItem As TELRAREL.Common.DAL.Framework.CacheItem
     ''' <summary>
+    ''' Rows of this screen kept by key; ShowScreen drops the one under Key before its first Refresh.
+    ''' </summary>
+    Public ReadOnly Property CacheItems As New Dictionary(Of String, TELRAREL.Common.DAL.Framework.CacheItem)
+    Public Property Key As String = String.Empty
+    ''' <summary>
     ''' A missing or expired item (expiry at or before now) is cleared, so later calls return False
     ''' without a lookup.
     ''' </summary>

@@ -28,7 +28,7 @@ Namespace CSVImport_ExchangeRateDate.Editor
 				.Height = 88
 			       })
 			screenViewSections(0).AddViewColumn(New ViewColumn() With {
-				.Id = HEADER_PANEL,
+				.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
 				.BackColor = TELRAREL.Main.MAINFORMSV.ApplicationColor,
 				.ForeColor = TELRAREL.Main.MAINFORMSV.ForeColor,
 				.Padding = New Padding(10, 10, 10, 10)
@@ -56,7 +56,7 @@ Namespace CSVImport_ExchangeRateDate.Editor
 
 			' Unlike the header, this content section is given no height type or height.
 			screenViewSections.Add(New ViewSection)
-			screenViewSections(1).AddViewColumn(New ViewColumn() With {.Id = CONTENT_PANEL})
+			screenViewSections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 			screenViewSections(1).ViewColumns(0).AddViewRow(New ViewRow With {
 				.ViewCells = New List(Of ViewCell) From {
 					New ViewCell With {
@@ -66,7 +66,7 @@ Namespace CSVImport_ExchangeRateDate.Editor
 				}
 			})
 
-			Dim screenPanel As New LayoutPanel(screenViewSections) With {.Id = SCREEN_PANEL}
+			Dim screenPanel As New LayoutPanel(screenViewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 			Return screenPanel
 		End Function
 

@@ -72,7 +72,7 @@ Public Class CustomMethods
             importModel.AddColumn("ErrorMessage", Nothing, GetType(String), Nothing)
 
             'Clear out any existing import rows for this user
-            Dim result As ProcResult = ExchangeRateDateImport_Delete.Execute()
+            Dim result As ProcResult = RENNONOR.DataLayer.ExchangeRateDateImport_Delete.Execute()
             ' If the delete fails, the import stops before the file is read. Old staging rows are
             ' then never mixed with rows from this file.
             If Not result.Success Then
@@ -104,7 +104,7 @@ Public Class CustomMethods
             Next
 
             'fire in the SQL bulk copy
-            importResult = importHelper.SQLBulkCopy(ImportRoutine:="ExchangeRateDateImport")
+            importResult = importHelper.SQLBulkCopy(tableName:="ExchangeRateDateImport")
             If Not importResult.IsSuccess Then
                 Dim message As String
                 ' Two known server error texts get friendlier messages. The match is by substring,
@@ -128,7 +128,7 @@ Public Class CustomMethods
 
             'begin validation of the rows
             UpdateProgress("Validating import...")
-            Dim validateResult As ProcResult = ExchangeRateDateImport_Validate.Execute()
+            Dim validateResult As ProcResult = RENNONOR.DataLayer.ExchangeRateDateImport_Validate.Execute()
             If Not validateResult.Success Then
                 UpdateProgress("Import validation failed")
                 .IsImportInProgress = False
@@ -136,7 +136,7 @@ Public Class CustomMethods
 
                 ' After a failed validation the staging rows are removed. If that delete also
                 ' fails, its error is returned instead of the validation error.
-                result = ExchangeRateDateImport_Delete.Execute()
+                result = RENNONOR.DataLayer.ExchangeRateDateImport_Delete.Execute()
                 If Not result.Success Then
                     Return New Structures.CustomMethodError(result)
                 End If
@@ -146,12 +146,12 @@ Public Class CustomMethods
 
             'the validation has completed we can query the cache data to find out the import status
             'and clean up and prompt appropriately
-            Dim validResult As CacheItem = ExchangeRateDate_ValidImport.Get
+            Dim validResult As CacheItem = RENNONOR.DataLayer.ExchangeRateDate_ValidImport.Get
             If Not validResult.Success Then
                 Return New Structures.CustomMethodError(validResult)
             End If
 
-            Dim invalidResult As CacheItem = ExchangeRateDate_InvalidImport.Get
+            Dim invalidResult As CacheItem = RENNONOR.DataLayer.ExchangeRateDate_InvalidImport.Get
             If Not invalidResult.Success Then
                 Return New Structures.CustomMethodError(invalidResult)
             End If

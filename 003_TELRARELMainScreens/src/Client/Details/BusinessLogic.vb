@@ -591,7 +591,7 @@ Namespace Client.Details
 		''' touches other windows.
 		''' </summary>
 		Private _screenIsModal As Boolean
-		Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = UserInteractionType.None, Optional gridName As String = Nothing)
 			With _cfg.Fields
 				Dim dataRowIsDirty As Boolean = _cfg.DataBinder.IsDirty
 				Dim dataRowIsValid As Boolean = True

@@ -137,7 +137,7 @@ Public Class DataBinder
             'Initialise Tax Authority Filter
             FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM = RENNONOR.DataLayer.TaxAuthority.Get(False, Nothing)
             If Not FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM, False, False)
-            .TaxAuthorityIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Data, TaxAuthority.Fields.TAXAUTHORITYID, TaxAuthority.Fields.TAXAUTHORITYNAME)
+            .TaxAuthorityIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYID, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYNAME)
 
             'Initialise Tax Contact Filter
             FILTER_PANEL_DATA.TaxContactUID_CACHEITEM = RENNONOR.DataLayer.DBUser_TeamRole.Get(False, False, True)
@@ -161,7 +161,7 @@ Public Class DataBinder
                 'get extension type for the selected tax authority
                 FILTER_PANEL_DATA.ExtensionTypeID_CACHEITEM = RENNONOR.DataLayer.ExtensionType.Get(.TaxAuthorityIDFilterComboBox.SelectedValue, False, Nothing)
                 If Not FILTER_PANEL_DATA.ExtensionTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ExtensionTypeID_CACHEITEM, False, False)
-                .ExtensionTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExtensionTypeID_CACHEITEM.Data, ExtensionType.Fields.EXTENSIONTYPEID, ExtensionType.Fields.EXTENSIONTYPENAME)
+                .ExtensionTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExtensionTypeID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.ExtensionType.Fields.EXTENSIONTYPEID, TELRAREL.Common.DAL.Silos.ExtensionType.Fields.EXTENSIONTYPENAME)
                 .ExtensionTypeIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Full
             Else
                 .ExtensionTypeIDFilterComboBox.SelectedValue = Nothing

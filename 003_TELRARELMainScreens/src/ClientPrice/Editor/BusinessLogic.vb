@@ -315,14 +315,14 @@ Public Class BusinessLogic
                 If .EngagementLetterIDComboBox.SelectedValue IsNot Nothing Then
                     ' Calendar year and currency both come from the selected engagement letter,
                     ' and clearing the letter clears both.
-                    .CalendarYear = RENNONOR.DataLayer.EngagementLetter.Get(.EngagementLetterIDComboBox.SelectedValue).GetSingleValue(Of Nullable(Of [Integer]))(DAL.Silos.EngagementLetter.Fields.CALENDARYEAR, True)
+                    .CalendarYear = RENNONOR.DataLayer.EngagementLetter.Get(.EngagementLetterIDComboBox.SelectedValue).GetSingleValue(Of Nullable(Of Integer))(DAL.Silos.EngagementLetter.Fields.CALENDARYEAR, True)
                 Else
                     .CalendarYear = Nothing
                 End If
 
 
                 If .EngagementLetterIDComboBox.SelectedValue IsNot Nothing Then
-                    .CurrencyID = RENNONOR.DataLayer.EngagementLetter.Get(.EngagementLetterIDComboBox.SelectedValue).GetSingleValue(Of Nullable(Of [Integer]))(DAL.Silos.EngagementLetter.Fields.CURRENCYID, True)
+                    .CurrencyID = RENNONOR.DataLayer.EngagementLetter.Get(.EngagementLetterIDComboBox.SelectedValue).GetSingleValue(Of Nullable(Of Integer))(DAL.Silos.EngagementLetter.Fields.CURRENCYID, True)
                 Else
                     .CurrencyID = Nothing
                 End If

@@ -144,7 +144,7 @@ Public Class Configuration
       Me.SetContentPanelVisibility(Me.IsContentShowing)
 
       Select Case Me.Fields.Tabs.SelectedTab
-        Case Common.Constants.Screen.TAB_GRID
+        Case TAB_GRID
           If Me.IsContentShowing() Then Me._businessLogic.RefreshGrids_GridTab()
           If Me.IsAbortAndClose Then Exit Sub
       End Select

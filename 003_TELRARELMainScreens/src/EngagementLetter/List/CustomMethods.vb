@@ -25,7 +25,7 @@ Namespace EngagementLetter.List
             ' address" on the next line.
             Dim errAtLeastOne As String = String.Format("{0} sending the Engagement Letter email:{1}", "An error occurred while", vbCrLf)
 
-            Dim result = Common.Helpers.RENNONOR.DataLayer.Config.Get()
+            Dim result As Common.DAL.Framework.CacheItem = Common.Helpers.RENNONOR.DataLayer.Config.Get()
             If Not result.Success Then Return New Common.Structures.CustomMethodError(result)
             ' Rows(0) below relies on this check. Zero or several config rows stop here.
             If Not result.IsSingleRow Then Return New Common.Structures.CustomMethodSingleRowDataError(result)

@@ -41,7 +41,7 @@ Module FILTER_PANEL_DATA
                 Return False
             Else
                 ' Tax contact and admin caches are both checked against DBUser_TeamRole.
-                If Not DBUser_TeamRole.CacheExists(TaxContactUID_CACHEITEM.CacheItemID) Or DateTime.Compare(TaxContactUID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
+                If Not RENNONOR.DataLayer.DBUser_TeamRole.CacheExists(TaxContactUID_CACHEITEM.CacheItemID) Or DateTime.Compare(TaxContactUID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
                     TaxContactUID_CACHEITEM = Nothing
                     Return False
                 End If
@@ -52,7 +52,7 @@ Module FILTER_PANEL_DATA
             If AdminUID_CACHEITEM Is Nothing Then
                 Return False
             Else
-                If Not DBUser_TeamRole.CacheExists(AdminUID_CACHEITEM.CacheItemID) Or DateTime.Compare(AdminUID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
+                If Not RENNONOR.DataLayer.DBUser_TeamRole.CacheExists(AdminUID_CACHEITEM.CacheItemID) Or DateTime.Compare(AdminUID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
                     AdminUID_CACHEITEM = Nothing
                     Return False
                 End If
@@ -63,7 +63,7 @@ Module FILTER_PANEL_DATA
             If FilterEngagementLetterStatusID_CACHEITEM Is Nothing Then
                 Return False
             Else
-                If Not EngagementLetterStatus.CacheExists(FilterEngagementLetterStatusID_CACHEITEM.CacheItemID) Or DateTime.Compare(FilterEngagementLetterStatusID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
+                If Not RENNONOR.DataLayer.EngagementLetterStatus.CacheExists(FilterEngagementLetterStatusID_CACHEITEM.CacheItemID) Or DateTime.Compare(FilterEngagementLetterStatusID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
                     FilterEngagementLetterStatusID_CACHEITEM = Nothing
                     Return False
                 End If

@@ -16,7 +16,7 @@ Module Grid_DATA
         Else
             ' An expiry equal to the current time counts as expired. A stale item is dropped, so
             ' later calls fail at the Nothing check.
-            If Not EngagementLetter_List.CacheExists(CacheItem.CacheItemID) Or DateTime.Compare(CacheItem.ExpiryDateTime, DateTime.Now) <= 0 Then
+            If Not RENNONOR.DataLayer.EngagementLetter_List.CacheExists(CacheItem.CacheItemID) Or DateTime.Compare(CacheItem.ExpiryDateTime, DateTime.Now) <= 0 Then
                 CacheItem = Nothing
                 Return False
             Else

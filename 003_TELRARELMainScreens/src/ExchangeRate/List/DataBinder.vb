@@ -303,7 +303,7 @@ Namespace ExchangeRate.List
 			'Reload the data that changes between screen loads.
 			FILTER_PANEL_DATA.CurrencyID_CACHEITEM = RENNONOR.DataLayer.Currency.Get(Nothing, False, True, Nothing)
 			If Not FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.CurrencyID_CACHEITEM, False, False)
-			screenFields.CurrencyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+			screenFields.CurrencyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYID, TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
 
 			FILTER_PANEL_DATA.CalendarYear_CACHEITEM = RENNONOR.DataLayer.CalendarYear.Get(False, True, True, False, False, False, False, Nothing, False, False, Nothing)
 			If Not FILTER_PANEL_DATA.CalendarYear_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.CalendarYear_CACHEITEM, False, False)
@@ -321,7 +321,7 @@ Namespace ExchangeRate.List
 
 			FILTER_PANEL_DATA.FilterExchangeRateSourceID_CACHEITEM = RENNONOR.DataLayer.ExchangeRateSource.Get(False)
 			If Not FILTER_PANEL_DATA.FilterExchangeRateSourceID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.FilterExchangeRateSourceID_CACHEITEM, False, False)
-			screenFields.FilterExchangeRateSourceIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterExchangeRateSourceID_CACHEITEM.Data, ExchangeRateSource.Fields.EXCHANGERATESOURCEID, ExchangeRateSource.Fields.EXCHANGERATESOURCENAME)
+			screenFields.FilterExchangeRateSourceIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterExchangeRateSourceID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.ExchangeRateSource.Fields.EXCHANGERATESOURCEID, TELRAREL.Common.DAL.Silos.ExchangeRateSource.Fields.EXCHANGERATESOURCENAME)
 
 			If Not _cfg.IsInitialised Then
 				If _cfg.SpawnParameters.HasSpawnCallValue Then

@@ -140,7 +140,7 @@ Namespace ExchangeRateDate.List
 
                         ' Display any errored rows that could not be re-applied to the refreshed grid
                         If errorDataDisplayBreaks.Count > 0 Then
-                            MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbCrLf}{vbCrLf}Rows affected:{vbCrLf}{vbCrLf}{String.Join(BR, errorDataDisplayBreaks.ToArray)}")
+                            MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbCrLf}{vbCrLf}Rows affected:{vbCrLf}{vbCrLf}{String.Join(vbCrLf, errorDataDisplayBreaks.ToArray)}")
                         End If
 
                         ' Show the error button if errors can still be viewed. (Errors hidden related to deleted grid rows that no longer exist).
@@ -238,10 +238,10 @@ Namespace ExchangeRateDate.List
 
                 If Not FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.CurrencyID_CACHEITEM)
 
-                .CurrencyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+                .CurrencyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYID, TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
                 FILTER_PANEL_DATA.ExchangeRateSourceID_CACHEITEM = RENNONOR.DataLayer.ExchangeRateSource.Get(False)
                 If Not FILTER_PANEL_DATA.ExchangeRateSourceID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ExchangeRateSourceID_CACHEITEM)
-                .ExchangeRateSourceIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExchangeRateSourceID_CACHEITEM.Data, ExchangeRateSource.Fields.EXCHANGERATESOURCEID, ExchangeRateSource.Fields.EXCHANGERATESOURCENAME)
+                .ExchangeRateSourceIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExchangeRateSourceID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.ExchangeRateSource.Fields.EXCHANGERATESOURCEID, TELRAREL.Common.DAL.Silos.ExchangeRateSource.Fields.EXCHANGERATESOURCENAME)
 
                 ' Defaults to the whole previous calendar year relative to system date. This only
                 ' happens on first load and when no spawn value was supplied.

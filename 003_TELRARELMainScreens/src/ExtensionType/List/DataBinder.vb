@@ -168,7 +168,7 @@ Public Class DataBinder
 
 			FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM = RENNONOR.DataLayer.TaxAuthority.Get(False, Nothing)
 			If Not FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM, False, False)
-			.TaxAuthorityIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Data, TaxAuthority.Fields.TAXAUTHORITYID, TaxAuthority.Fields.TAXAUTHORITYNAME)
+			.TaxAuthorityIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYID, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYNAME)
 
 
 			' Active is checked by default on first load, unless a spawn value was given. In that

@@ -352,7 +352,7 @@ Public Class BusinessLogic
 
 #Region "State"
 
-  Public Sub RefreshState()
+  Public Sub RefreshState(Optional sender As Object = Nothing)
 
     Try
 

@@ -87,7 +87,7 @@ Public Class DataBinder
                     '*** RowID is null when adding a new row (hasn't yet been saved to the DB)
                     If RowID IsNot Nothing Then
                         '*** if row no longer exists in data table
-                        If dsDisplay.Rows.Cast(Of DataRow).Where(Function(row1) row1.Field(Of Integer?)(Fields.Grid_Columns.CaptionID.ColumnName) = RowID).Select(Function(row2) row2).Any = False Then
+                        If dsDisplay.Rows.Cast(Of DataRow).Where(Function(row1) If(row1.Field(Of Integer?)(Fields.Grid_Columns.CaptionID.ColumnName) = RowID, False)).Select(Function(row2) row2).Any = False Then
                             '*** row was changed since being added to error table
                             Dim ErrText As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                             ' Each entry lists the caption ID and the part of the error text from
@@ -95,7 +95,7 @@ Public Class DataBinder
                             syncErrors.Add($"{Fields.Grid_Columns.CaptionID.ColumnName}: {RowID}{vbNewLine}{If(ErrText.Substring(ErrText.IndexOf("*"c)) & vbNewLine, "")}")
                         Else
                             '*** update existing row with error column data
-                            dsDisplay.Rows(dsDisplay.Rows.IndexOf(dsDisplay.Rows.Cast(Of DataRow).Where(Function(row1) row1.Field(Of Integer?)(Fields.Grid_Columns.CaptionID.ColumnName) = RowID).Select(Function(row2) row2)(0))).ItemArray = row.ItemArray
+                            dsDisplay.Rows(dsDisplay.Rows.IndexOf(dsDisplay.Rows.Cast(Of DataRow).Where(Function(row1) If(row1.Field(Of Integer?)(Fields.Grid_Columns.CaptionID.ColumnName) = RowID, False)).Select(Function(row2) row2)(0))).ItemArray = row.ItemArray
                         End If
                     Else
                         '*** new row - add to top of data table

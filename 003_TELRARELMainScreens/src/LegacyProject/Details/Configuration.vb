@@ -75,8 +75,8 @@ Namespace LegacyProject.Details
       Me.ScreenTitle = "Legacy Project Details"
       ' The permission check runs before any helper object is created, so a denied user gets no
       ' fields, binder, logic or handlers for this screen.
-      If (WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.Enums.ServerSideSecurity.LegacyProjects.Description, False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied) Then
-        AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Common.Enums.ServerSideSecurity.LegacyProjects.Description), "You do not have permission to access to this screen", "Initialise")
+      If (WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.DAL.Constants.SecurityGroup.LEGACY_PROJECTS, False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied) Then
+        AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Common.DAL.Constants.SecurityGroup.LEGACY_PROJECTS), "You do not have permission to access to this screen", "Initialise")
       Else
         Try
           ' Creation order matters: Controller's constructor reads Fields and BusinessLogic, so

@@ -145,14 +145,14 @@ Namespace Location.List
 
             ' Events are suppressed so that setting the default filter value does not fire the
             ' screen's handlers.
-            RENNONOR.IsSuppressEvents = True
+            WFSV.IsSuppressEvents = True
 
             ' On first load the filter is checked unless the screen was spawned with a call value.
             ' In that case it stays unchecked.
             If Not _cfg.IsInitialised Then f.IsActiveFilterCheckBox.IsChecked = False
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsActiveFilterCheckBox.IsChecked = True
 
-            RENNONOR.IsSuppressEvents = False
+            WFSV.IsSuppressEvents = False
 
             If _cfg.DataBinder.Filters_IsValid Then
                 f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled

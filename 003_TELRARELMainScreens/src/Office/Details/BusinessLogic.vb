@@ -319,8 +319,8 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' Add and edit mode are opposite sides of whether OfficeID has a value, so exactly one
             ' of them is True.
-            Return New State(isAdd:=Not .OfficeID.HasValue, _
-                             isEdit:= .OfficeID.HasValue, _
+            Return New State(Add:=Not .OfficeID.HasValue, _
+                             Edit:= .OfficeID.HasValue, _
                              isNotEUST:=GeneralHelpers.ExactMatch(.IsEUST, False))
         End With
     End Function

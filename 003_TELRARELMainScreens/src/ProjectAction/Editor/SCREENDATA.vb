@@ -44,7 +44,7 @@ Namespace ProjectAction.Editor
                 Return False
 
             ElseIf OverrideAddedByUIDComboBox_CACHEITEM IsNot Nothing AndAlso
-                (Not DBUser_SimpleList.CacheExists(OverrideAddedByUIDComboBox_CACHEITEM.CacheItemID) Or
+                (Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(OverrideAddedByUIDComboBox_CACHEITEM.CacheItemID) Or
                 OverrideAddedByUIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now()) Then
                 ' If the combobox cache item has expired
                 ' Then return false
@@ -55,7 +55,7 @@ Namespace ProjectAction.Editor
                 Return False
 
             ElseIf WorkflowActionIDComboBox_CACHEITEM IsNot Nothing AndAlso
-                (Not WorkflowAction_SimpleList.CacheExists(WorkflowActionIDComboBox_CACHEITEM.CacheItemID) Or
+                (Not RENNONOR.DataLayer.WorkflowAction_SimpleList.CacheExists(WorkflowActionIDComboBox_CACHEITEM.CacheItemID) Or
                 WorkflowActionIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now()) Then
                 ' If the combobox cache item has expired
                 ' Then return false

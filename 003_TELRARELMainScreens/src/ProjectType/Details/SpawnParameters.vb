@@ -8,6 +8,11 @@ Public Class SpawnParameters
   Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
   Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
+  ''' <summary>
+  ''' How the list opens the screen (ProjectType.List sets Edit).
+  ''' </summary>
+  Public Property Mode As TELRAREL.Common.DAL.Constants.Enums.Action
+
   Private _ProjectTypeID? As Integer = Nothing
   Public Property ProjectTypeID As Integer?
     Set(value As Integer?)

@@ -137,7 +137,7 @@ Partial Public Class BusinessLogic
           ' Rows without a ProjectTypeID are ignored.
           If row.Value(.Grid_Columns.ProjectTypeID) IsNot Nothing Then
             Dim spawnParameters As New TELRAREL.Main.Screens.ProjectType.Details.SpawnParameters
-            spawnParameters.Mode = TELRAREL.Common.Constants.Data.EDIT_MODE
+            spawnParameters.Mode = TELRAREL.Common.DAL.Constants.Enums.Action.EDIT
             spawnParameters.ProjectTypeID = row.Value(.Grid_Columns.ProjectTypeID)
             App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.ProjectType.Details.Configuration), spawnParameters, False)
           End If

@@ -27,7 +27,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.TeamRoleIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If TeamRoleID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					' An entry whose expiry equals the current time counts as expired. Clearing it
 					' makes later calls fail at the Nothing test without querying the cache again.
 					TeamRoleID_CACHEITEM = Nothing
@@ -38,7 +38,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.TeamMemberUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If TeamMemberUID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not DBUser_SimpleList.CacheExists(TeamMemberUID_CACHEITEM.CacheItemID) Or TeamMemberUID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(TeamMemberUID_CACHEITEM.CacheItemID) Or TeamMemberUID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					TeamMemberUID_CACHEITEM = Nothing
 					Return False
 				End If
@@ -56,7 +56,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.ParentUserGroupIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If ParentUserGroupID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not ParentUserGroup.CacheExists(ParentUserGroupID_CACHEITEM.CacheItemID) Or ParentUserGroupID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.ParentUserGroup.CacheExists(ParentUserGroupID_CACHEITEM.CacheItemID) Or ParentUserGroupID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					ParentUserGroupID_CACHEITEM = Nothing
 					Return False
 				End If
@@ -64,7 +64,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.OfficeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If OfficeID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not Office_SimpleList.CacheExists(OfficeID_CACHEITEM.CacheItemID) Or OfficeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.Office_SimpleList.CacheExists(OfficeID_CACHEITEM.CacheItemID) Or OfficeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					OfficeID_CACHEITEM = Nothing
 					Return False
 				End If
@@ -72,7 +72,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.WorkflowTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If WorkflowTypeID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not WorkflowType.CacheExists(WorkflowTypeID_CACHEITEM.CacheItemID) Or WorkflowTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.WorkflowType.CacheExists(WorkflowTypeID_CACHEITEM.CacheItemID) Or WorkflowTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					WorkflowTypeID_CACHEITEM = Nothing
 					Return False
 				End If
@@ -96,7 +96,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.Project_DIRKPIPerformanceByTeamMember_RoleKPIReportStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If RoleKPIReportStatusID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not KPIReportStatus.CacheExists(RoleKPIReportStatusID_CACHEITEM.CacheItemID) Or RoleKPIReportStatusID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.KPIReportStatus.CacheExists(RoleKPIReportStatusID_CACHEITEM.CacheItemID) Or RoleKPIReportStatusID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					RoleKPIReportStatusID_CACHEITEM = Nothing
 					Return False
 				End If

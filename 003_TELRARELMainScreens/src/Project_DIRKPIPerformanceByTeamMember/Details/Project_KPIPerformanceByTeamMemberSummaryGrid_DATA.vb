@@ -15,7 +15,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
 			If CacheItem Is Nothing Then
 				Return False
-			ElseIf Not Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+			ElseIf Not RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
 				' Dropping the stale entry makes later calls return False at the Nothing test.
 				CacheItem = Nothing
 				Return False
@@ -35,7 +35,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
 			If CacheItem Is Nothing Then
 				Return False
-			ElseIf Not Project_DIRKPIPerformanceByTeamMemberList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+			ElseIf Not RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
 				CacheItem = Nothing
 				Return False
 			End If

@@ -28,17 +28,17 @@ Namespace QualityDesc.Editor
         'return false if any of the associated cache items do not exist
         If CacheItem Is Nothing Then Return False
         ' An item whose expiry equals the current time counts as expired.
-        If Not Helpers.RENNONOR.DataLayer.QualityDesc.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+        If Not Common.Helpers.RENNONOR.DataLayer.QualityDesc.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
             CacheItem = Nothing
             Return False
         End If
 
-        If (Not JobTitleGroupIDComboBox_CACHEITEM Is Nothing) AndAlso (Not Helpers.RENNONOR.DataLayer.JobTitleGroup.CacheExists(JobTitleGroupIDComboBox_CACHEITEM.CacheItemID) Or JobTitleGroupIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
+        If (Not JobTitleGroupIDComboBox_CACHEITEM Is Nothing) AndAlso (Not Common.Helpers.RENNONOR.DataLayer.JobTitleGroup.CacheExists(JobTitleGroupIDComboBox_CACHEITEM.CacheItemID) Or JobTitleGroupIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
             JobTitleGroupIDComboBox_CACHEITEM = Nothing
             Return False
         End If
 
-        If (Not TeamRoleIDComboBox_CACHEITEM Is Nothing) AndAlso (Not Helpers.RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleIDComboBox_CACHEITEM.CacheItemID) Or TeamRoleIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
+        If (Not TeamRoleIDComboBox_CACHEITEM Is Nothing) AndAlso (Not Common.Helpers.RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleIDComboBox_CACHEITEM.CacheItemID) Or TeamRoleIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
             TeamRoleIDComboBox_CACHEITEM = Nothing
             Return False
         End If

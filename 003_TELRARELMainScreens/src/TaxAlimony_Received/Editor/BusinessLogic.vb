@@ -352,10 +352,10 @@ Namespace TaxAlimony_Received.Editor
                 Return New State(
                     Not .TaxAlimonyID.HasValue,
                     .TaxAlimonyID.HasValue,
-                    Helpers.GeneralHelpers.ExactMatch(.HasProformaData, True),
-                    Helpers.GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True),
-                    Helpers.GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True),
-                    Helpers.GeneralHelpers.ExactMatch(.VersionNo, 1)
+                    Common.Helpers.GeneralHelpers.ExactMatch(.HasProformaData, True),
+                    Common.Helpers.GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True),
+                    Common.Helpers.GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True),
+                    Common.Helpers.GeneralHelpers.ExactMatch(.VersionNo, 1)
                 )
 
             End With

@@ -91,7 +91,7 @@ Public Class DataBinder
             ' An existing record takes its property and tax return IDs from the stored row. A new
             ' record takes them from SpawnParameters, and only on the first load.
             If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then
-                .TaxCapitalGainPropertyID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainPropertyImprovement.Fields.TAXCAPITALGAINPROPERTYID)
+                .TaxCapitalGainPropertyID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.TAXCAPITALGAINPROPERTYID)
             End If
 
             If .TaxCapitalGainPropertyImprovementID Is Nothing AndAlso _cfg.IsInitialised = False Then
@@ -99,7 +99,7 @@ Public Class DataBinder
             End If
 
             If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then
-                .TaxReturnID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainPropertyImprovement.Fields.TAXRETURNID)
+                .TaxReturnID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.TAXRETURNID)
             End If
 
             If .TaxCapitalGainPropertyImprovementID Is Nothing AndAlso _cfg.IsInitialised = False Then
@@ -114,13 +114,13 @@ Public Class DataBinder
             .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
 
             'CurrencyIDComboBox
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainPropertyImprovement.Fields.CURRENCYID)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.CURRENCYID)
 
             'ImprovementAmtTextBox
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTAMT)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTAMT)
 
             'ImprovementDateDatePicker
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTDATE)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTDATE)
 
             'ImprovementTypeIDComboBox
             SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ImprovementType.Get(Nothing, Nothing)
@@ -128,13 +128,13 @@ Public Class DataBinder
             .ImprovementTypeIDComboBox.Initialize(SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM.Data, ImprovementType.Fields.IMPROVEMENTTYPEID, ImprovementType.Fields.IMPROVEMENTTYPENAME)
 
             'ImprovementTypeIDComboBox
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTTYPEID)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .ImprovementTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.IMPROVEMENTTYPEID)
 
             'OtherImprovementTextTextBox
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .OtherImprovementTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxCapitalGainPropertyImprovement.Fields.OTHERIMPROVEMENTTEXT)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .OtherImprovementTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.OTHERIMPROVEMENTTEXT)
 
             'PropertyShortAddressTextBox
-            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .PropertyShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxCapitalGainPropertyImprovement.Fields.PROPERTYSHORTADDRESS)
+            If .TaxCapitalGainPropertyImprovementID IsNot Nothing Then .PropertyShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxCapitalGainPropertyImprovement.Fields.PROPERTYSHORTADDRESS)
 
             ' A new record has no stored row, so the address is read from the parent property.
             If .TaxCapitalGainPropertyImprovementID Is Nothing AndAlso .TaxCapitalGainPropertyID IsNot Nothing Then

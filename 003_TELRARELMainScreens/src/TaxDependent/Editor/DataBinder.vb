@@ -32,7 +32,7 @@ Namespace TaxDependent.Editor
 			With _cfg.Fields
 
 				If .TaxDependentID IsNot Nothing Then
-					Dim cacheItem As CacheItem = RENNONOR.DataLayer.TaxDependent.Get(.TaxDependentID, Nothing)
+					Dim cacheItem As Common.DAL.Framework.CacheItem = RENNONOR.DataLayer.TaxDependent.Get(.TaxDependentID, Nothing)
 					If Not cacheItem.Success Then Throw New Common.Structures.ScreenDataException(cacheItem, False, False)
 					If Not cacheItem.IsSingleRow Then Throw New Common.Structures.ScreenDataException(cacheItem, True, False)
 					SCREENDATA.CacheItem = cacheItem

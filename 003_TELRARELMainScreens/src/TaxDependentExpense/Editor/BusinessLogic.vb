@@ -243,7 +243,7 @@ Public Class BusinessLogic
         If .TaxDependentProviderIDComboBox.SelectedValue.HasValue Then
           ' The provider's default currency is stored as PrevCurrencyID. When it is not Nothing,
           ' RefreshState disables the currency combo, so that currency is fixed by the provider.
-          .PrevCurrencyID = RENNONOR.DataLayer.TaxDependentProvider.Get(.TaxDependentProviderIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(TaxDependentProvider.Fields.DEFAULTCURRENCYID, True)
+          .PrevCurrencyID = RENNONOR.DataLayer.TaxDependentProvider.Get(.TaxDependentProviderIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxDependentProvider.Fields.DEFAULTCURRENCYID, True)
         Else
           .PrevCurrencyID = Nothing
         End If
@@ -252,7 +252,7 @@ Public Class BusinessLogic
         ' This runs after PrevCurrencyID is set. Changing the currency selection raises its own
         ' SelectedValueChanged handler, which also marks the screen dirty.
         If .TaxDependentProviderIDComboBox.SelectedValue.HasValue Then
-          .CurrencyIDComboBox.SelectedValue = RENNONOR.DataLayer.TaxDependentProvider.Get(.TaxDependentProviderIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(TaxDependentProvider.Fields.DEFAULTCURRENCYID, True)
+          .CurrencyIDComboBox.SelectedValue = RENNONOR.DataLayer.TaxDependentProvider.Get(.TaxDependentProviderIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxDependentProvider.Fields.DEFAULTCURRENCYID, True)
         Else
           .CurrencyIDComboBox.SelectedValue = Nothing
         End If

@@ -1,7 +1,6 @@
 Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Common.DAL
 Imports TELRAREL.Common.DAL.Framework
-Imports RENNONOR = TELRAREL.Common.Helpers.RENNONOR.DataLayer
 
 Namespace TaxDependentProvider.Editor
 ''' <summary>
@@ -23,16 +22,16 @@ Module SCREENDATA
 
         If CacheItem Is Nothing Then
             Return False
-        ElseIf RENNONOR.TaxDependentProvider.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= Date.Now Then
+        ElseIf RENNONOR.DataLayer.TaxDependentProvider.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= Date.Now Then
             CacheItem = Nothing
             Return False
         End If
 
-        If ProviderTypeIDComboBox_CACHEITEM Is Nothing = False AndAlso (RENNONOR.ProviderType.CacheExists(ProviderTypeIDComboBox_CACHEITEM.CacheItemID) = False Or ProviderTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        If ProviderTypeIDComboBox_CACHEITEM Is Nothing = False AndAlso (RENNONOR.DataLayer.ProviderType.CacheExists(ProviderTypeIDComboBox_CACHEITEM.CacheItemID) = False Or ProviderTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
             ProviderTypeIDComboBox_CACHEITEM = Nothing
             Return False
         End If
-        If TSJTypeIDComboBox_CACHEITEM Is Nothing = False AndAlso (RENNONOR.TSJType.CacheExists(TSJTypeIDComboBox_CACHEITEM.CacheItemID) = False Or TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        If TSJTypeIDComboBox_CACHEITEM Is Nothing = False AndAlso (RENNONOR.DataLayer.TSJType.CacheExists(TSJTypeIDComboBox_CACHEITEM.CacheItemID) = False Or TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
             TSJTypeIDComboBox_CACHEITEM = Nothing
             Return False
         End If

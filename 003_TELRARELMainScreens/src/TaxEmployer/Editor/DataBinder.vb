@@ -127,7 +127,7 @@ Public Class DataBinder
             If .TaxEmployerID IsNot Nothing Then .EmployerFullAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxEmployerSilo.Fields.EMPLOYERFULLADDRESS, True)
             ' A new entry shows an address only if an address ID is already set. On the first load
             ' it was cleared, so the box stays empty.
-            If .TaxEmployerID Is Nothing Then If .EmployerAddressID IsNot Nothing Then .EmployerFullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.EmployerAddressID, Nothing).GetSingleValue(Of String)(Address.Fields.FULLADDRESS, True)
+            If .TaxEmployerID Is Nothing Then If .EmployerAddressID IsNot Nothing Then .EmployerFullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.EmployerAddressID, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Address.Fields.FULLADDRESS, True)
 
             WFSV.IsSuppressEvents = False
 

@@ -23,7 +23,7 @@ Namespace TaxEmployment.Editor
     Public Function IsValid() As Boolean
       If CacheItem Is Nothing Then Return False
       ' An expiry equal to the current local time already counts as expired.
-      If Not RENNONOR.TaxEmployment.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+      If Not RENNONOR.DataLayer.TaxEmployment.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
         ' Clearing the reference makes later calls fail at the Nothing check without querying the
         ' service again.
         CacheItem = Nothing
@@ -34,25 +34,25 @@ Namespace TaxEmployment.Editor
       If TaxEmployerIDComboBox_CACHEITEM IsNot Nothing Then
         ' The first stale list returns at once, so later lists are not checked or cleared on this
         ' call.
-        If Not RENNONOR.TaxEmployer_SimpleList.CacheExists(TaxEmployerIDComboBox_CACHEITEM.CacheItemID) Or TaxEmployerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.TaxEmployer_SimpleList.CacheExists(TaxEmployerIDComboBox_CACHEITEM.CacheItemID) Or TaxEmployerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           TaxEmployerIDComboBox_CACHEITEM = Nothing
           Return False
         End If
       End If
       If CurrencyIDComboBox_CACHEITEM IsNot Nothing Then
-        If Not RENNONOR.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) Or CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) Or CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           CurrencyIDComboBox_CACHEITEM = Nothing
           Return False
         End If
       End If
       If IncomeTypeIDComboBox_CACHEITEM IsNot Nothing Then
-        If Not RENNONOR.TaxReturnTypeIncomeType.CacheExists(IncomeTypeIDComboBox_CACHEITEM.CacheItemID) Or IncomeTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.TaxReturnTypeIncomeType.CacheExists(IncomeTypeIDComboBox_CACHEITEM.CacheItemID) Or IncomeTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           IncomeTypeIDComboBox_CACHEITEM = Nothing
           Return False
         End If
       End If
       If TaxPeriodIDComboBox_CACHEITEM IsNot Nothing Then
-        If Not RENNONOR.TaxReturnTypeTaxPeriod.CacheExists(TaxPeriodIDComboBox_CACHEITEM.CacheItemID) Or TaxPeriodIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.TaxReturnTypeTaxPeriod.CacheExists(TaxPeriodIDComboBox_CACHEITEM.CacheItemID) Or TaxPeriodIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           TaxPeriodIDComboBox_CACHEITEM = Nothing
           Return False
         End If

@@ -18,7 +18,7 @@ Module SCREENDATA
 
         If CacheItem Is Nothing Then Return False
         ' An expiry equal to now already counts as expired.
-        If Not TaxEmploymentStockOption.CacheExists(CacheItem.CacheItemID) _
+        If Not RENNONOR.DataLayer.TaxEmploymentStockOption.CacheExists(CacheItem.CacheItemID) _
         Or CacheItem.ExpiryDateTime <= DateTime.Now Then
             ' Cleared so later calls fail at the Nothing check. Checking stops at the first stale
             ' entry, so entries after it stay set.
@@ -26,21 +26,21 @@ Module SCREENDATA
             Return False
         End If
         If CompensationTypeIDComboBox_CACHEITEM IsNot Nothing Then
-            If Not CompensationType.CacheExists(CompensationTypeIDComboBox_CACHEITEM.CacheItemID) _
+            If Not RENNONOR.DataLayer.CompensationType.CacheExists(CompensationTypeIDComboBox_CACHEITEM.CacheItemID) _
             Or CompensationTypeIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 CompensationTypeIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If CurrencyIDComboBox_CACHEITEM IsNot Nothing Then
-            If Not Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) _
+            If Not RENNONOR.DataLayer.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) _
             Or CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 CurrencyIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If TaxEmployerIDComboBox_CACHEITEM IsNot Nothing Then
-            If Not TaxEmployer_SimpleList.CacheExists(TaxEmployerIDComboBox_CACHEITEM.CacheItemID) _
+            If Not RENNONOR.DataLayer.TaxEmployer_SimpleList.CacheExists(TaxEmployerIDComboBox_CACHEITEM.CacheItemID) _
             Or TaxEmployerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 TaxEmployerIDComboBox_CACHEITEM = Nothing
                 Return False

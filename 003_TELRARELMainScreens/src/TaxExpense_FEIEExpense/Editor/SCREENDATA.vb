@@ -17,7 +17,7 @@ Module SCREENDATA
 
       ' Or evaluates both sides, so ExpiryDateTime is read even when the cache no longer exists.
       ' An expiry equal to Date.Now counts as expired, and the stale item is cleared.
-      If Not TaxExpense.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+      If Not RENNONOR.DataLayer.TaxExpense.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
          CacheItem = Nothing
 
          Return False
@@ -25,7 +25,7 @@ Module SCREENDATA
 
       ' A lookup cache that was never set passes.
       If CurrencyIDComboBox_CACHEITEM IsNot Nothing Then
-         If Not Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) Or CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+         If Not RENNONOR.DataLayer.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) Or CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
             CurrencyIDComboBox_CACHEITEM = Nothing
 
             Return False
@@ -33,7 +33,7 @@ Module SCREENDATA
       End If
 
       If ExpenseTypeIDComboBox_CACHEITEM IsNot Nothing Then
-         If Not ExpenseType.CacheExists(ExpenseTypeIDComboBox_CACHEITEM.CacheItemID) Or ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+         If Not RENNONOR.DataLayer.ExpenseType.CacheExists(ExpenseTypeIDComboBox_CACHEITEM.CacheItemID) Or ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
             ExpenseTypeIDComboBox_CACHEITEM = Nothing
 
             Return False

@@ -26,7 +26,7 @@ Namespace TaxExpense_NonUSExpense.Editor
         If SCREENDATA.CacheItem Is Nothing Then Return False
         ' An item counts as expired when its expiry time equals or precedes now. Clearing it makes
         ' later calls fail at the check above.
-        If (Not CacheItem.CacheExists OrElse CacheItem.ExpiryDateTime <= Date.Now) Then
+        If (Not RENNONOR.DataLayer.TaxExpense.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now) Then
             SCREENDATA.CacheItem = Nothing
             Return False
         End If
@@ -34,13 +34,13 @@ Namespace TaxExpense_NonUSExpense.Editor
         If SCREENDATA.CurrencyIDComboBox_CACHEITEM IsNot Nothing Then
             ' Checking stops at the first stale item. Items after it are neither examined nor
             ' cleared in that call.
-            If (Not CurrencyIDComboBox_CACHEITEM.CacheExists OrElse CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+            If (Not RENNONOR.DataLayer.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID) OrElse CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                 SCREENDATA.CurrencyIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM IsNot Nothing Then
-            If (Not ExpenseTypeIDComboBox_CACHEITEM.CacheExists OrElse ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+            If (Not RENNONOR.DataLayer.ExpenseType.CacheExists(ExpenseTypeIDComboBox_CACHEITEM.CacheItemID) OrElse ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                 SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = Nothing
                 Return False
             End If

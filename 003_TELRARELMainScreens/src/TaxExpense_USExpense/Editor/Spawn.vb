@@ -19,12 +19,12 @@ Friend Module SCREENDATA
 
     If CacheItem Is Nothing Then
       Return False
-    ElseIf Not TELRAREL.Common.DAL.TaxExpense.CacheExists(CacheItem.CacheItemID) _
+    ElseIf Not RENNONOR.DataLayer.TaxExpense.CacheExists(CacheItem.CacheItemID) _
     OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
     ElseIf ExpenseTypeIDComboBox_CACHEITEM IsNot Nothing AndAlso
-    (Not TELRAREL.Common.DAL.ExpenseType.CacheExists(ExpenseTypeIDComboBox_CACHEITEM.CacheItemID) OrElse ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+    (Not RENNONOR.DataLayer.ExpenseType.CacheExists(ExpenseTypeIDComboBox_CACHEITEM.CacheItemID) OrElse ExpenseTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
         ExpenseTypeIDComboBox_CACHEITEM = Nothing
         Return False
     End If

@@ -8,7 +8,6 @@ Imports Telerik.WinControls.UI
 
 Namespace TaxFBAR.Editor
 Partial Public Class BusinessLogic
-    Inherits RalnoRo.WinForms.Base.BusinessLogic
 
     '******************************************************************************
     'Control Event logic...

@@ -414,8 +414,8 @@ Public Class Configuration
     ' Starting from the form itself selects its first tab-stop control.
     Me.Screen.SelectNextControl(ctl:=Me.Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
     ' ResetSelection is only called when the first selected control is a NonMaskedTextBox.
-    If TypeOf Me.Screen.ActiveControl Is TextBoxes.NonMaskedTextBox Then
-      DirectCast(Me.Screen.ActiveControl, TextBoxes.NonMaskedTextBox).ResetSelection()
+    If TypeOf Me.Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+      DirectCast(Me.Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
     End If
   End Sub
 #End Region

@@ -423,7 +423,7 @@ Namespace TaxGift_FromCorp.Editor
 
         If _cfg.IsAbortAndClose Then
 
-          Screens.USP.MainForm.ScreenCriticalError(_cfg)
+          MainForm.ScreenCriticalError(_cfg)
         Else
 
         End If

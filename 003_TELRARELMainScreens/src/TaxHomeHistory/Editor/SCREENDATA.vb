@@ -46,6 +46,13 @@ Module SCREENDATA
 
     End Function
 
+    ''' <summary>
+    ''' True when the signed-in user's permission for the security group is Access Denied.
+    ''' </summary>
+    Public Function IsSecurityAccessDenied(securityGroupName As String) As Boolean
+        Return WFSV.CurrentUser.SecurityContext.GetPermissionType(securityGroupName, False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied
+    End Function
+
 End Module
 
 End Namespace

@@ -27,7 +27,7 @@ Namespace TaxPayment_USState.Editor
 					' A failed read or a result without exactly one row stops the load.
 					If Not screenData.Success Then Throw New ScreenDataException(screenData)
 					If Not screenData.IsSingleRow Then Throw New ScreenDataException(screenData, True)
-					SCREENDATA.CacheItem = screenData
+					TaxPayment_USState.Editor.SCREENDATA.CacheItem = screenData
 				Else
 					' A new payment has no saved row, and every cache read below is guarded by
 					' TaxPaymentID.
@@ -189,7 +189,7 @@ Namespace TaxPayment_USState.Editor
 					' Validation failures are shown to the user but not logged. All other failures
 					' are logged and shown.
 					If result.IsNotValidation Then
-						Screens.MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxPayment_USState\TaxPayment_USState.Editor\DataBinder.vb", "Main_Save")
+						MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxPayment_USState\TaxPayment_USState.Editor\DataBinder.vb", "Main_Save")
 					End If
 					MessageBoxHelper.ShowOK(result.UserErrorMessage())
 				End If
@@ -207,7 +207,7 @@ Namespace TaxPayment_USState.Editor
 				Return True
 			Else
 				If result.IsNotValidation Then
-					Screens.MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxPayment_USState\TaxPayment_USState.Editor\DataBinder.vb", "Delete")
+					MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxPayment_USState\TaxPayment_USState.Editor\DataBinder.vb", "Delete")
 				End If
 				MessageBoxHelper.ShowOK(result.UserErrorMessage())
 				Return False

@@ -97,38 +97,38 @@ Namespace TaxPropertyImprovement.Editor
           Exit Sub
         End If
 
-        If .TaxPropertyImprovementID.HasValue Then .HasProformaData = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxPropertyImprovement.Fields.HASPROFORMADATA)
+        If .TaxPropertyImprovementID.HasValue Then .HasProformaData = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxPropertyImprovement.Fields.HASPROFORMADATA)
         ' A new record gets HasProformaData False, IsActive True and the parent TaxPropertyID from
         ' spawn parameters. This happens only before initialisation, so a refresh does not
         ' overwrite them.
         If Not .TaxPropertyImprovementID.HasValue AndAlso Not _cfg.IsInitialised Then .HasProformaData = False
 
-        If .TaxPropertyImprovementID.HasValue Then .IsActive = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxPropertyImprovement.Fields.ISACTIVE)
+        If .TaxPropertyImprovementID.HasValue Then .IsActive = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxPropertyImprovement.Fields.ISACTIVE)
         If Not .TaxPropertyImprovementID.HasValue AndAlso Not _cfg.IsInitialised Then .IsActive = True
 
-        If .TaxPropertyImprovementID.HasValue Then .TaxPropertyID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxPropertyImprovement.Fields.TAXPROPERTYID)
+        If .TaxPropertyImprovementID.HasValue Then .TaxPropertyID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.TAXPROPERTYID)
         If Not .TaxPropertyImprovementID.HasValue AndAlso Not _cfg.IsInitialised Then .TaxPropertyID = _cfg.SpawnParameters.TaxPropertyID
 
         ' isUseCache is False, so the currency list is fetched again on every refresh.
-        SCREENDATA.CurrencyIDComboBox_CACHEITEM = RENNONOR.DataLayer.Currency.Get(CurrencyID:=Nothing, isUseCache:=False, isCacheReset:=False, JurisdictionID:=Nothing)
+        SCREENDATA.CurrencyIDComboBox_CACHEITEM = RENNONOR.DataLayer.Currency.Get(Nothing, False, False, Nothing)
         If Not SCREENDATA.CurrencyIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.CurrencyIDComboBox_CACHEITEM)
         ' Initialize the list before setting SelectedValue, otherwise the stored ID has no item to
         ' match.
         .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
-        If .TaxPropertyImprovementID.HasValue Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxPropertyImprovement.Fields.CURRENCYID)
+        If .TaxPropertyImprovementID.HasValue Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.CURRENCYID)
 
-        If .TaxPropertyImprovementID.HasValue Then .ImprovementAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(TaxPropertyImprovement.Fields.IMPROVEMENTAMT)
+        If .TaxPropertyImprovementID.HasValue Then .ImprovementAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.IMPROVEMENTAMT)
 
-        If .TaxPropertyImprovementID.HasValue Then .ImprovementDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(TaxPropertyImprovement.Fields.IMPROVEMENTDATE)
+        If .TaxPropertyImprovementID.HasValue Then .ImprovementDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.IMPROVEMENTDATE)
 
-        SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ImprovementType.Get(ImprovementTypeID:=Nothing, JurisdictionID:=Nothing)
+        SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ImprovementType.Get(Nothing, Nothing)
         If Not SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM)
         .ImprovementTypeIDComboBox.Initialize(SCREENDATA.ImprovementTypeIDComboBox_CACHEITEM.Data, ImprovementType.Fields.IMPROVEMENTTYPEID, ImprovementType.Fields.IMPROVEMENTTYPENAME)
-        If .TaxPropertyImprovementID.HasValue Then .ImprovementTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxPropertyImprovement.Fields.IMPROVEMENTTYPEID)
+        If .TaxPropertyImprovementID.HasValue Then .ImprovementTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.IMPROVEMENTTYPEID)
 
-        If .TaxPropertyImprovementID.HasValue Then .OtherImprovementTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxPropertyImprovement.Fields.OTHERIMPROVEMENTTEXT)
+        If .TaxPropertyImprovementID.HasValue Then .OtherImprovementTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxPropertyImprovement.Fields.OTHERIMPROVEMENTTEXT)
 
-        If .TaxPropertyImprovementID.HasValue Then .PropertyShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxPropertyImprovement.Fields.PROPERTYSHORTADDRESS)
+        If .TaxPropertyImprovementID.HasValue Then .PropertyShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxPropertyImprovement.Fields.PROPERTYSHORTADDRESS)
         ' A new record has no stored address, so it is read from the parent property.
         If Not .TaxPropertyImprovementID.HasValue AndAlso .TaxPropertyID.HasValue Then .PropertyShortAddressTextBox.Value = RENNONOR.DataLayer.TaxProperty_SimpleList.Get(.TaxPropertyID, Nothing, False, False, Nothing).GetSingleValue(Of String)(TaxProperty_SimpleList.Fields.PROPERTYSHORTADDRESS)
 

@@ -54,7 +54,7 @@ Public Class DataBinder
             End If
 
             ' It is an Edit screen, so load the existing file data into the cache item
-            Dim pr As CacheItem = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing)
+            Dim pr As Common.DAL.Framework.CacheItem = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing)
 
             ' ALWAYS check if the loading of data was successful
             If (pr.Success = False) Then

@@ -25,7 +25,7 @@ Namespace TaxReturnTypeCaption.Editor
 			Else
 				' Or evaluates both sides, so CacheExists runs even when the expiry test alone
 				' would decide. Using <= means an item expiring exactly now is already stale.
-				If Not TaxReturnTypeCaption_All.CacheExists(CacheItem.CacheItemID) Or
+				If Not RENNONOR.DataLayer.TaxReturnTypeCaption_All.CacheExists(CacheItem.CacheItemID) Or
 				CacheItem.ExpiryDateTime <= DateTime.Now Then
 					' Clearing makes every later call return False until a new cache item is
 					' assigned.
@@ -35,7 +35,7 @@ Namespace TaxReturnTypeCaption.Editor
 			End If
 
 			If Not CCHExportQuestionInfoStatusIDComboBox_CACHEITEM Is Nothing Then
-				If Not QuestionInfoStatus.CacheExists(CCHExportQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
+				If Not RENNONOR.DataLayer.QuestionInfoStatus.CacheExists(CCHExportQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
 				CCHExportQuestionInfoStatusIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					' Once cleared, a later call skips this slot as not loaded rather than failing
 					' on it again.
@@ -45,7 +45,7 @@ Namespace TaxReturnTypeCaption.Editor
 			End If
 
 			If Not CCHImportQuestionInfoStatusIDComboBox_CACHEITEM Is Nothing Then
-				If Not QuestionInfoStatus.CacheExists(CCHImportQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
+				If Not RENNONOR.DataLayer.QuestionInfoStatus.CacheExists(CCHImportQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
 				CCHImportQuestionInfoStatusIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					CCHImportQuestionInfoStatusIDComboBox_CACHEITEM = Nothing
 					Return False
@@ -53,7 +53,7 @@ Namespace TaxReturnTypeCaption.Editor
 			End If
 
 			If Not CopyQuestionInfoStatusIDComboBox_CACHEITEM Is Nothing Then
-				If Not QuestionInfoStatus.CacheExists(CopyQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
+				If Not RENNONOR.DataLayer.QuestionInfoStatus.CacheExists(CopyQuestionInfoStatusIDComboBox_CACHEITEM.CacheItemID) Or
 				CopyQuestionInfoStatusIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					CopyQuestionInfoStatusIDComboBox_CACHEITEM = Nothing
 					Return False

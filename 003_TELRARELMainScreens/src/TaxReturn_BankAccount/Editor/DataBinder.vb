@@ -114,7 +114,7 @@ Public Class DataBinder
   ''' </summary>
   Public Function Main_Save() As Boolean
     With _cfg.Fields
-      Dim procResult = RENNONOR.DataLayer.TaxReturn_BankAccount.Save(ID:=.TaxReturnID,
+      Dim procResult = RENNONOR.DataLayer.TaxReturn_BankAccount.Save(TaxReturnID:=.TaxReturnID,
                                                                   USBankYNANswerID:=.USBankYNANswerIDComboBox.SelectedValue,
                                                                   USBankAccountNo:=.USBankAccountNoTextBox.Value,
                                                                   USBankRoutingNo:=.USBankRoutingNoTextBox.Value,

@@ -91,7 +91,7 @@ Namespace TaxReturn_CapitalGainProperty.Editor
                             If .ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
 
                                 .Select()
-                                .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
+                                _cfg.BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
 
                             End If
 
@@ -111,7 +111,7 @@ Namespace TaxReturn_CapitalGainProperty.Editor
                             If .ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
 
                                 .Select()
-                                .BusinessLogic.CancelButton_Click(Nothing, Nothing)
+                                _cfg.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 
                             End If
 
@@ -388,9 +388,9 @@ Namespace TaxReturn_CapitalGainProperty.Editor
 
                 ' "Is not Yes" holds when nothing is selected, or when the selected row's ISYES
                 ' field is not True.
-                Return New State(isNew:=Not .TaxReturnID.HasValue,
+                Return New State(Add:=Not .TaxReturnID.HasValue,
                                  capitalGainPropertyYNAnswerID_IsNotYes:=(Not .CapitalGainPropertyYNAnswerIDComboBox.SelectedValue.HasValue OrElse Not ExactMatch(.CapitalGainPropertyYNAnswerIDComboBox.SelectedDataRow.Field(Of Boolean)(YNAnswer.Fields.ISYES), True)),
-                                 taxReturnID_HasValue:=.TaxReturnID.HasValue,
+                                 Edit:=.TaxReturnID.HasValue,
                                  hasNoTaxCapitalGainProperty:=ExactMatch(.HasTaxCapitalGainProperty, False),
                                  isNotValidNationality:=ExactMatch(.IsNotValidNationality, True),
                                  taxReturnStatusID_IsFinal:=ExactMatch(.TaxReturnStatusID_IsFinal, True))

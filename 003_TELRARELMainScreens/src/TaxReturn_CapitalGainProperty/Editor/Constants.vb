@@ -8,5 +8,12 @@ Module Constants
     Public Const GRID As String = "Grid"
     Public Const MAIN_ADDTAXCAPITALGAINPROPERTYBUTTON As String = "MAIN_ADDTAXCAPITALGAINPROPERTYBUTTON"
     Public Const GRID_EDITTAXCAPITALGAINPROPERTYBUTTON As String = "GRID_EDITTAXCAPITALGAINPROPERTYBUTTON"
+
+    ''' <summary>
+    ''' Security group names the access check reads.
+    ''' </summary>
+    Public NotInheritable Class ModuleNames
+        Public Const TDOSubmissions As String = "TDO Submissions"
+    End Class
 End Module
 End Namespace

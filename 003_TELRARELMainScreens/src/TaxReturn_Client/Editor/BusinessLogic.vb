@@ -308,8 +308,8 @@ Namespace TaxReturn_Client.Editor
 
 			With _cfg.Fields
 				Return New State(
-					isInsertMode:=(Not .TaxReturnID.HasValue),
-					isEditMode:=.TaxReturnID.HasValue,
+					Add:=(Not .TaxReturnID.HasValue),
+					Edit:=.TaxReturnID.HasValue,
 					hasProformaAndIsNotDefaultSocialSecurityNo:=GeneralHelpers.ExactMatch(.HasProformaData, True) AndAlso GeneralHelpers.ExactMatch(.IsPlaceholderSocialSecurityNo, False),
 					hasProformaData:=GeneralHelpers.ExactMatch(.HasProformaData, True),
 					taxReturnStatusID_IsFinal:=GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True)

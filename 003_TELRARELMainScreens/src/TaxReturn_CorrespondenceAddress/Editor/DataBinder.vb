@@ -240,10 +240,8 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
                                                 CorrespondenceCounty:=.CorrespondenceCountyTextBox.Value,
                                                 CorrespondenceUSStateID:=.CorrespondenceUSStateIDComboBox.SelectedValue,
                                                 CorrespondencePostCode:=.CorrespondencePostCodeTextBox.Value,
-                                                CorrespondenceAddressID:=Nothing,
                                                 CorrespondenceApartmentNo:=.CorrespondenceApartmentNoTextBox.Value,
-                                                CorrespondenceStreetAddress:=.CorrespondenceStreetAddressTextBox.Value,
-                                                AddressCopiedForTaxReturnNoteID:=Nothing)
+                                                CorrespondenceStreetAddress:=.CorrespondenceStreetAddressTextBox.Value)
 
 
                 If Not result.Success Then

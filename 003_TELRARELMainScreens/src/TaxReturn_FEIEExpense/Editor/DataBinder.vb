@@ -77,10 +77,10 @@ Partial Public Class DataBinder
 
             ' Each read is guarded because SCREENDATA.CacheItem is Nothing when there is no
             ' TaxReturnID.
-            If .TaxReturnID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxReturn_FEIEExpense.Fields.CLIENTID, True)
-            If .TaxReturnID IsNot Nothing Then .HasTaxExpense_FEIE = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_FEIEExpense.Fields.HASTAXEXPENSE_FEIE, True) 'Not Nullable
-            If .TaxReturnID IsNot Nothing Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_FEIEExpense.Fields.ISNOTVALIDNATIONALITY, True) 'Not Nullable
-            If .TaxReturnID IsNot Nothing Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_FEIEExpense.Fields.TaxReturnStatusID_ISFINAL, True) 'Not Nullable
+            If .TaxReturnID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.CLIENTID, True)
+            If .TaxReturnID IsNot Nothing Then .HasTaxExpense_FEIE = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.HASTAXEXPENSE_FEIE, True) 'Not Nullable
+            If .TaxReturnID IsNot Nothing Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.ISNOTVALIDNATIONALITY, True) 'Not Nullable
+            If .TaxReturnID IsNot Nothing Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.TaxReturnStatusID_ISFINAL, True) 'Not Nullable
 
             'FEIEExpenseYNAnswerIDComboBox
             SCREENDATA.FEIEExpenseYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
@@ -88,7 +88,7 @@ Partial Public Class DataBinder
             .FEIEExpenseYNAnswerIDComboBox.Initialize(SCREENDATA.FEIEExpenseYNAnswerIDComboBox_CACHEITEM.Data,
                                                       YNAnswer.Fields.YNANSWERID,
                                                       YNAnswer.Fields.YNANSWERNAME)
-            If .TaxReturnID IsNot Nothing Then .FEIEExpenseYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID, True)
+            If .TaxReturnID IsNot Nothing Then .FEIEExpenseYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID, True)
 
             WFSV.IsSuppressEvents = False
 

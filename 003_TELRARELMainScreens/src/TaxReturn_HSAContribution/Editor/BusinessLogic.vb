@@ -187,8 +187,8 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' With no TaxReturnID the screen is in add mode. After a save the ID is passed back
             ' before a refresh, so the screen reopens in edit mode.
-            Return New State(IsAddMode:=.TaxReturnID Is Nothing,
-                             IsEdit:=.TaxReturnID IsNot Nothing,
+            Return New State(Add:=.TaxReturnID Is Nothing,
+                             Edit:=.TaxReturnID IsNot Nothing,
                              HSAContributionYNAnswerID_IsNotYes:=(.HSAContributionYNAnswerIDComboBox.SelectedValue Is Nothing OrElse Not Common.Helpers.ExactMatch(.HSAContributionYNAnswerIDComboBox.SelectedDataRow.Field(Of Boolean)(YNAnswer.Fields.IsYes), True)),
                              IsNotValidNationality:=Common.Helpers.ExactMatch(.IsNotValidNationality, True),
                              TaxReturnStatusID_IsFinal:=Common.Helpers.ExactMatch(.TaxReturnStatusID_IsFinal, True))

@@ -80,36 +80,36 @@ Namespace TaxReturn_IPPIN.Editor
                     Return
                 End If
 
-                If .TaxReturnID.HasValue Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxReturn_IPPIN.Fields.CLIENTID)
-                If .TaxReturnID.HasValue Then .InclSpouse_IsNo = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_IPPIN.Fields.INCLSPOUSE_ISNO)
+                If .TaxReturnID.HasValue Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.CLIENTID)
+                If .TaxReturnID.HasValue Then .InclSpouse_IsNo = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.INCLSPOUSE_ISNO)
 
                 ' With no return loaded, the flags fall back to False only on the first load.
                 ' Later refreshes keep their current values.
                 If Not .TaxReturnID.HasValue AndAlso Not _cfg.IsInitialised Then .InclSpouse_IsNo = False
 
-                If .TaxReturnID.HasValue Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_IPPIN.Fields.ISNOTVALIDNATIONALITY)
+                If .TaxReturnID.HasValue Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.ISNOTVALIDNATIONALITY)
 
                 If Not .TaxReturnID.HasValue AndAlso Not _cfg.IsInitialised Then .IsNotValidNationality = False
 
-                If .TaxReturnID.HasValue Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxReturn_IPPIN.Fields.TAXRETURNSTATUSID_ISFINAL)
+                If .TaxReturnID.HasValue Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.TAXRETURNSTATUSID_ISFINAL)
 
                 If Not .TaxReturnID.HasValue AndAlso Not _cfg.IsInitialised Then .TaxReturnStatusID_IsFinal = False
 
-                If .TaxReturnID.HasValue Then .IPPINTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxReturn_IPPIN.Fields.IPPIN)
+                If .TaxReturnID.HasValue Then .IPPINTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.IPPIN)
 
                 ' Each combo gets its own copy of the yes/no list. Initialize must run before
                 ' SelectedValue is set so the stored ID can match an item.
                 SCREENDATA.IPPINYNAnswerIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.YNAnswer.Get()
                 If Not SCREENDATA.IPPINYNAnswerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.IPPINYNAnswerIDComboBox_CACHEITEM)
                 .IPPINYNAnswerIDComboBox.Initialize(SCREENDATA.IPPINYNAnswerIDComboBox_CACHEITEM.Data, YNAnswer.Fields.YNANSWERID, YNAnswer.Fields.YNANSWERNAME)
-                If .TaxReturnID.HasValue Then .IPPINYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxReturn_IPPIN.Fields.IPPINYNANSWERID)
+                If .TaxReturnID.HasValue Then .IPPINYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.IPPINYNANSWERID)
 
-                If .TaxReturnID.HasValue Then .SpouseIPPINTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxReturn_IPPIN.Fields.SPOUSEIPPIN)
+                If .TaxReturnID.HasValue Then .SpouseIPPINTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.SPOUSEIPPIN)
 
                 SCREENDATA.SpouseIPPINYNAnswerIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.YNAnswer.Get()
                 If Not SCREENDATA.SpouseIPPINYNAnswerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.SpouseIPPINYNAnswerIDComboBox_CACHEITEM)
                 .SpouseIPPINYNAnswerIDComboBox.Initialize(SCREENDATA.SpouseIPPINYNAnswerIDComboBox_CACHEITEM.Data, YNAnswer.Fields.YNANSWERID, YNAnswer.Fields.YNANSWERNAME)
-                If .TaxReturnID.HasValue Then .SpouseIPPINYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxReturn_IPPIN.Fields.SPOUSEIPPINYNANSWERID)
+                If .TaxReturnID.HasValue Then .SpouseIPPINYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.SPOUSEIPPINYNANSWERID)
 
                 WFSV.IsSuppressEvents = False
 

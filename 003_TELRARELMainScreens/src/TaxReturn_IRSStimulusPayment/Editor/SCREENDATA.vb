@@ -39,7 +39,7 @@ Friend Module SCREENDATA
 
         ' A combo cache that is still Nothing is skipped and does not make the screen invalid.
         If IRSNotice1444YNAnswerIDComboBox_CACHEITEM IsNot Nothing _
-                AndAlso (YNAnswer.CacheExists(IRSNotice1444YNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
+                AndAlso (RENNONOR.DataLayer.YNAnswer.CacheExists(IRSNotice1444YNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
                         OrElse IRSNotice1444YNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
 
             IRSNotice1444YNAnswerIDComboBox_CACHEITEM = Nothing
@@ -47,7 +47,7 @@ Friend Module SCREENDATA
         End If
 
         If IRSStimulus2ndPaymentYNAnswerIDComboBox_CACHEITEM IsNot Nothing _
-                AndAlso (YNAnswer.CacheExists(IRSStimulus2ndPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
+                AndAlso (RENNONOR.DataLayer.YNAnswer.CacheExists(IRSStimulus2ndPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
                         OrElse IRSStimulus2ndPaymentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
 
             IRSStimulus2ndPaymentYNAnswerIDComboBox_CACHEITEM = Nothing
@@ -55,7 +55,7 @@ Friend Module SCREENDATA
         End If
 
         If IRSStimulus3rdPaymentYNAnswerIDComboBox_CACHEITEM IsNot Nothing _
-                AndAlso (YNAnswer.CacheExists(IRSStimulus3rdPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
+                AndAlso (RENNONOR.DataLayer.YNAnswer.CacheExists(IRSStimulus3rdPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
                         OrElse IRSStimulus3rdPaymentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
 
             IRSStimulus3rdPaymentYNAnswerIDComboBox_CACHEITEM = Nothing
@@ -63,7 +63,7 @@ Friend Module SCREENDATA
         End If
 
         If IRSStimulusPaymentYNAnswerIDComboBox_CACHEITEM IsNot Nothing _
-                AndAlso (YNAnswer.CacheExists(IRSStimulusPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
+                AndAlso (RENNONOR.DataLayer.YNAnswer.CacheExists(IRSStimulusPaymentYNAnswerIDComboBox_CACHEITEM.CacheItemID) = False _
                         OrElse IRSStimulusPaymentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now) Then
 
             IRSStimulusPaymentYNAnswerIDComboBox_CACHEITEM = Nothing

@@ -102,28 +102,28 @@ Namespace TaxReturn_NonUSCompany.Editor
             ' skipped. A stale one is cleared and fails the whole check, and the caches after it
             ' are not examined in that call.
             If NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompany10PercentYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompany50PercentYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyFamilyAcquiredThisYearYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
@@ -132,28 +132,28 @@ Namespace TaxReturn_NonUSCompany.Editor
             If NonUSCompanyFamilyPercentIDComboBox_CACHEITEM IsNot Nothing Then
                 ' The family percentage list is checked against CompanyFamilyPercent, unlike the
                 ' yes/no lists, which all use YNAnswer.
-                If Not CompanyFamilyPercent.CacheExists(NonUSCompanyFamilyPercentIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyPercentIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.CompanyFamilyPercent.CacheExists(NonUSCompanyFamilyPercentIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyPercentIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyFamilyPercentIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyFamilyYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyQuestionnaireYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If NonUSCompanyYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not YNAnswer.CacheExists(NonUSCompanyYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.YNAnswer.CacheExists(NonUSCompanyYNAnswerIDComboBox_CACHEITEM.CacheItemID) Or NonUSCompanyYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     NonUSCompanyYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
@@ -178,7 +178,7 @@ Namespace TaxReturn_NonUSCompany.Editor
         Public Function IsValid() As Boolean
             If CacheItem Is Nothing Then Return False
             ' Uses the same expiry rule as the screen data, checked against TaxCompany_List.
-            If Not TaxCompany_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not RENNONOR.DataLayer.TaxCompany_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 CacheItem = Nothing
                 Return False
             End If

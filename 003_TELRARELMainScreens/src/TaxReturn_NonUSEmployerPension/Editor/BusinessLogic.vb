@@ -199,8 +199,8 @@ Namespace TaxReturn_NonUSEmployerPension.Editor
       Protected Function GetState() As State
          With _cfg.Fields
             ' A missing TaxReturnID means the record has not been saved yet.
-            Return New State(IsNewRecord:=Not .TaxReturnID.HasValue,
-                             IsNotNewRecord:=.TaxReturnID.HasValue,
+            Return New State(Add:=Not .TaxReturnID.HasValue,
+                             Edit:=.TaxReturnID.HasValue,
                              IsNotValidNationality:=ExactMatch(.IsNotValidNationality, True),
                              NonUSEmployerPensionContributionTypeID_IsNotMoreThanEmployer:=(Not .NonUSEmployerPensionContributionTypeIDComboBox.SelectedValue.HasValue OrElse ExactMatch(.NonUSEmployerPensionContributionTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.PensionContributionType.Fields.ISNOTMORETHANEMPLOYER), True)),
                              NonUSEmployerPensionYNAnswerID_IsNotYes:=(Not .NonUSEmployerPensionYNAnswerIDComboBox.SelectedValue.HasValue OrElse Not (ExactMatch(.NonUSEmployerPensionYNAnswerIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.YNAnswer.Fields.ISYES), True))),

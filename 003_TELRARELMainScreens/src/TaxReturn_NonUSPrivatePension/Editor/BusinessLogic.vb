@@ -214,8 +214,8 @@ End Sub
       Dim VersionNo_GreaterThan1 as Boolean = GH.GreaterThan(.VersionNo, 1)
 
       ' IsSaved and IsNotSaved depend only on whether a TaxReturnID is present.
-      Return New State(IsNotSaved:=Not .TaxReturnID.HasValue,
-        IsSaved:=.TaxReturnID.HasValue,
+      Return New State(Add:=Not .TaxReturnID.HasValue,
+        Edit:=.TaxReturnID.HasValue,
         IsNotValidNationality:=IsNotValidNationality,
         NonUSPrivatePensionYNAnswerID_IsNotYes:=NonUSPrivatePensionYNAnswerID_IsNotYes,
         TaxReturnStatusID_IsFinal:=TaxReturnStatusID_IsFinal,

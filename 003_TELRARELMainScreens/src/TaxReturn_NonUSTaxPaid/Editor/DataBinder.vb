@@ -22,7 +22,7 @@ Public Class DataBinder
     Private Sub LoadScreenData()
         With _cfg.Fields
             If .TaxReturnID IsNot Nothing Then
-                Dim cacheItem As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSTaxPaid.Get(.TaxReturnID, Nothing)
+                Dim cacheItem As Common.DAL.Framework.CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSTaxPaid.Get(.TaxReturnID, Nothing)
                 If Not cacheItem.Success Then
                     Throw New ScreenDataException(cacheItem, False, False)
                 End If

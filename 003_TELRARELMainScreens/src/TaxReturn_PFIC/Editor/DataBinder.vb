@@ -38,7 +38,7 @@ Public Class DataBinder
    Private Sub LoadScreenData()
       With _cfg.Fields
          If .TaxReturnID.HasValue Then
-            Dim screenItem As CacheItem = RENNONOR.DataLayer.TaxReturn_PFIC.Get(.TaxReturnID, Nothing)
+            Dim screenItem As Common.DAL.Framework.CacheItem = RENNONOR.DataLayer.TaxReturn_PFIC.Get(.TaxReturnID, Nothing)
             If Not screenItem.Success Then Throw New ScreenDataException(screenItem, False, False)
             If Not screenItem.IsSingleRow Then Throw New ScreenDataException(screenItem, True, False)
             ' Holds the single row that the reads in RefreshControls expect.

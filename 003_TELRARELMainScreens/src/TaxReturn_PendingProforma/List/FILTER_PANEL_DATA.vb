@@ -36,7 +36,7 @@ Module FILTER_PANEL_DATA
 
         If fields.OfficeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Write Then
             If OfficeID_CACHEITEM Is Nothing Then Return False
-            If Not Office_SimpleList.CacheExists(OfficeID_CACHEITEM.CacheItemID) _
+            If Not RENNONOR.DataLayer.Office_SimpleList.CacheExists(OfficeID_CACHEITEM.CacheItemID) _
             Or OfficeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 OfficeID_CACHEITEM = Nothing
                 Return False
@@ -56,7 +56,7 @@ Module FILTER_PANEL_DATA
 
         If fields.TaxContactUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Write Then
             If TaxContactUID_CACHEITEM Is Nothing Then Return False
-            If Not DBUser_TeamRole.CacheExists(TaxContactUID_CACHEITEM.CacheItemID) _
+            If Not RENNONOR.DataLayer.DBUser_TeamRole.CacheExists(TaxContactUID_CACHEITEM.CacheItemID) _
             Or TaxContactUID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 TaxContactUID_CACHEITEM = Nothing
                 Return False

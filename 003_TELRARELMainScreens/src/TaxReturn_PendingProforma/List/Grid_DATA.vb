@@ -13,7 +13,7 @@ Module Grid_DATA
         ' Returns False when no item is held; a missing or expired entry also clears CacheItem, so
         ' it must be reassigned before this can return True again.
         If CacheItem Is Nothing Then Return False
-        If Not TaxReturn_ProformaPendingList.CacheExists(CacheItem.CacheItemID) _
+        If Not RENNONOR.DataLayer.TaxReturn_ProformaPendingList.CacheExists(CacheItem.CacheItemID) _
             Or CacheItem.ExpiryDateTime <= DateTime.Now Then
             CacheItem = Nothing
             Return False

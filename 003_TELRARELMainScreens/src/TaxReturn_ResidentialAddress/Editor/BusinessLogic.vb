@@ -240,8 +240,8 @@ Public Class BusinessLogic
             Dim currentState As New State(Not (.TaxReturnID.HasValue),
                                           .TaxReturnID.HasValue,
                                           ExactMatch(.IsNotValidNationality, True),
-                                          Not (.ResidentialCountryIDComboBox.SelectedValue.HasValue) OrElse ExactMatch(.ResidentialCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Country.Fields.ISNOTUS), True),
-                                          Not (.ResidentialCountryIDComboBox.SelectedValue.HasValue) OrElse ExactMatch(.ResidentialCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Country.Fields.ISUS), True),
+                                          Not (.ResidentialCountryIDComboBox.SelectedValue.HasValue) OrElse ExactMatch(.ResidentialCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.Country.Fields.ISNOTUS), True),
+                                          Not (.ResidentialCountryIDComboBox.SelectedValue.HasValue) OrElse ExactMatch(.ResidentialCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.Country.Fields.ISUS), True),
                                           ExactMatch(.TaxReturnStatusID_IsFinal, True),
                                           ExactMatch(.VersionNo, 1)
                                 )

@@ -28,7 +28,7 @@ Public Class DataBinder
         If cacheItem.Success = False Then
           Throw New ScreenDataException(cacheItem)
         ElseIf cacheItem.IsSingleRow = False Then
-          Throw New ScreenDataException(cacheItem, isSingleRowFail:=True)
+          Throw New ScreenDataException(cacheItem, isSingleRowDataError:=True)
         End If
 
         SCREENDATA.CacheItem = cacheItem
@@ -93,7 +93,7 @@ Public Class DataBinder
       If .TaxReturnID.HasValue Then .USInterestForm1099AnswerTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of System.Nullable(Of Integer))(TELRAREL.Common.DAL.Silos.TaxReturn_USInterest.Fields.USINTERESTFORM1099ANSWERTYPEID, allowNulls:=True)
 
       ' An empty row is added so the Y/N answer can be left unset.
-      SCREENDATA.USInterestYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(EmptyCodeFieldExcluded:=False, YNANSWERID:=Nothing, AddEmptyCodeRow:=True)
+      SCREENDATA.USInterestYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(YNANSWERID:=Nothing)
 
       If SCREENDATA.USInterestYNAnswerIDComboBox_CACHEITEM.Success = False Then
         Throw New ScreenDataException(SCREENDATA.USInterestYNAnswerIDComboBox_CACHEITEM)

@@ -43,7 +43,7 @@ Namespace TaxReturn_USProperty.Editor
         If .TaxReturnID IsNot Nothing Then
           Dim CacheItem = RENNONOR.DataLayer.TaxReturn_USProperty.Get(TaxReturnID:=.TaxReturnID)
           If Not CacheItem.Success Then Throw New TELRAREL.Common.Structures.ScreenDataException(CacheItem)
-          If Not CacheItem.IsSingleRow Then Throw New TELRAREL.Common.Structures.ScreenDataException(CacheItem, IsMultiRowError:=True)
+          If Not CacheItem.IsSingleRow Then Throw New TELRAREL.Common.Structures.ScreenDataException(CacheItem, isSingleRowDataError:=True)
           SCREENDATA.CacheItem = CacheItem
         Else
           ' With no TaxReturnID there is nothing to fetch, so fields keep their cleared values.
@@ -97,13 +97,13 @@ Namespace TaxReturn_USProperty.Editor
 
 
         ' Lookup lists are reloaded on every refresh. The blank row lets an answer stay unset.
-        SCREENDATA.USPropertyEnergySavingYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(ShowInactives:=False, AddBlankRow:=True)
+        SCREENDATA.USPropertyEnergySavingYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get()
         If Not SCREENDATA.USPropertyEnergySavingYNAnswerIDComboBox_CACHEITEM.Success Then Throw New TELRAREL.Common.Structures.ScreenDataException(SCREENDATA.USPropertyEnergySavingYNAnswerIDComboBox_CACHEITEM)
         .USPropertyEnergySavingYNAnswerIDComboBox.Initialize(SCREENDATA.USPropertyEnergySavingYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
 
         ' The saved value is applied only after Initialize has filled the list.
         If .TaxReturnID IsNot Nothing Then .USPropertyEnergySavingYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USProperty.Fields.USPROPERTYENERGYSAVINGYNANSWERID, True)
-        SCREENDATA.USPropertyFTBYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(ShowInactives:=False, AddBlankRow:=True)
+        SCREENDATA.USPropertyFTBYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get()
         If Not SCREENDATA.USPropertyFTBYNAnswerIDComboBox_CACHEITEM.Success Then Throw New TELRAREL.Common.Structures.ScreenDataException(SCREENDATA.USPropertyFTBYNAnswerIDComboBox_CACHEITEM)
         .USPropertyFTBYNAnswerIDComboBox.Initialize(SCREENDATA.USPropertyFTBYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
 
@@ -114,13 +114,13 @@ Namespace TaxReturn_USProperty.Editor
         .USPropertyPurchaseMonthComboBox.Initialize(SCREENDATA.USPropertyPurchaseMonthComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.MonthOfYear.Fields.MONTHOFYEARID, TELRAREL.Common.DAL.Silos.MonthOfYear.Fields.MONTHNAME)
 
         If .TaxReturnID IsNot Nothing Then .USPropertyPurchaseMonthComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USProperty.Fields.USPROPERTYPURCHASEMONTH, True)
-        SCREENDATA.USPropertyPurchaseYearComboBox_CACHEITEM = RENNONOR.DataLayer.CalendarYear.Get(ShowInactives:=False, AddBlankRow:=True)
+        SCREENDATA.USPropertyPurchaseYearComboBox_CACHEITEM = RENNONOR.DataLayer.CalendarYear.Get()
         If Not SCREENDATA.USPropertyPurchaseYearComboBox_CACHEITEM.Success Then Throw New TELRAREL.Common.Structures.ScreenDataException(SCREENDATA.USPropertyPurchaseYearComboBox_CACHEITEM)
         ' The calendar year serves as both the stored value and the display text.
         .USPropertyPurchaseYearComboBox.Initialize(SCREENDATA.USPropertyPurchaseYearComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.CalendarYear.Fields.CALENDARYEAR, TELRAREL.Common.DAL.Silos.CalendarYear.Fields.CALENDARYEAR)
 
         If .TaxReturnID IsNot Nothing Then .USPropertyPurchaseYearComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USProperty.Fields.USPROPERTYPURCHASEYEAR, True)
-        SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(ShowInactives:=False, AddBlankRow:=True)
+        SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get()
         If Not SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM.Success Then Throw New TELRAREL.Common.Structures.ScreenDataException(SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM)
         .USPropertyYNAnswerIDComboBox.Initialize(SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
 

@@ -57,7 +57,7 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
             ' Exactly one row is expected per tax return; none or several aborts the screen.
             Throw New ScreenDataException(cacheItem, True)
           ElseIf cacheItem.Data.Rows(0).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USSelfEmploymentExpense.Fields.TAXRETURNID) Is Nothing Then
-            Throw New ScreenDataException("An error occurred while filtering results for 'Main_TaxSelfEmploymentIDFilterComboBox': 'TaxReturnID' is NULL", , True, , cacheItem.ParameterText)
+            Throw New ScreenDataException("An error occurred while filtering results for 'Main_TaxSelfEmploymentIDFilterComboBox': 'TaxReturnID' is NULL", False, True, , cacheItem.ParameterText)
           End If
           SCREENDATA.CacheItem = cacheItem
 

@@ -302,8 +302,8 @@ Public Class BusinessLogic
 		' hasNoTaxTrip needs HasTaxTrip to be exactly False. OrElse avoids reading SelectedDataRow
 		' when nothing is selected, and no selection counts as not yes.
 		Return New State(
-		isNew:=_if.TaxReturnID Is Nothing,
-		existingId:=_if.TaxReturnID IsNot Nothing,
+		Add:=_if.TaxReturnID Is Nothing,
+		Edit:=_if.TaxReturnID IsNot Nothing,
 		hasNoTaxTrip:=ExactMatch(_if.HasTaxTrip, False),
 		isNotValidNationality:=ExactMatch(_if.IsNotValidNationality, True),
 		taxReturnStatusID_IsFinal:=ExactMatch(_if.TaxReturnStatusID_IsFinal, True),

@@ -121,7 +121,7 @@ Public Class DataBinder
 			End If
 			If Not .Fields.TaxSelfEmploymentExpenseID Is Nothing Then .Fields.ExpenseAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.TaxSelfEmploymentExpense.Fields.EXPENSEAMT)
 
-			SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ExpenseType.Get(vIsSimpleList:=True)
+			SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ExpenseType.Get()
 			If Not SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM)
 			.Fields.ExpenseTypeIDComboBox.Initialize(SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM.Data, Silos.ExpenseType.Fields.EXPENSETYPEID, Silos.ExpenseType.Fields.EXPENSETYPENAME)
 			If Not .Fields.TaxSelfEmploymentExpenseID Is Nothing Then .Fields.ExpenseTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxSelfEmploymentExpense.Fields.EXPENSETYPEID)
@@ -153,7 +153,7 @@ Public Class DataBinder
 			' locked out and no list is loaded.
 			If Not .Fields.TaxReturnID Is Nothing Then
 				.Fields.TaxSelfEmploymentIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.LookupStarred
-				SCREENDATA.TaxSelfEmploymentIDComboBox_CACHEITEM = RENNONOR.DataLayer.TaxSelfEmployment_USSimpleList.Get(vTaxReturnID:=.Fields.TaxReturnID, vIsSimpleList:=True)
+				SCREENDATA.TaxSelfEmploymentIDComboBox_CACHEITEM = RENNONOR.DataLayer.TaxSelfEmployment_USSimpleList.Get(TaxReturnID:=.Fields.TaxReturnID)
 				If Not SCREENDATA.TaxSelfEmploymentIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.TaxSelfEmploymentIDComboBox_CACHEITEM)
 				.Fields.TaxSelfEmploymentIDComboBox.Initialize(SCREENDATA.TaxSelfEmploymentIDComboBox_CACHEITEM.Data, Silos.TaxSelfEmployment_USSimpleList.Fields.TAXSELFEMPLOYMENTID, Silos.TaxSelfEmployment_USSimpleList.Fields.BUSINESSFULLNAME)
 			Else

@@ -17,7 +17,7 @@ Namespace TaxSelfEmploymentVehicle_US.Editor
 
             ' Or does not short-circuit, so the expiry is read even when the cache is gone. A
             ' stale item is cleared, and later calls return False at once.
-            If Not TaxSelfEmploymentVehicle.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not RENNONOR.DataLayer.TaxSelfEmploymentVehicle.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 CacheItem = Nothing
                 Return False
             End If
@@ -25,7 +25,7 @@ Namespace TaxSelfEmploymentVehicle_US.Editor
             'IDContainedInCombo
             If TaxSelfEmploymentIDComboBox_CACHEITEM Is Nothing Then
             Else
-                If Not TaxSelfEmployment_USSimpleList.CacheExists(TaxSelfEmploymentIDComboBox_CACHEITEM.CacheItemID) Or TaxSelfEmploymentIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.TaxSelfEmployment_USSimpleList.CacheExists(TaxSelfEmploymentIDComboBox_CACHEITEM.CacheItemID) Or TaxSelfEmploymentIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     TaxSelfEmploymentIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If

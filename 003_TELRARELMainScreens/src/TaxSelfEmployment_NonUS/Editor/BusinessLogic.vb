@@ -270,7 +270,7 @@ Namespace TaxSelfEmployment_NonUS.Editor
                     If .CurrencyIDComboBox.SelectedValue.HasValue Then .USDLocalTaxTextBox.Value = Nothing
                     ' The currency code display follows the selection and is cleared when no
                     ' currency is chosen.
-                    If .CurrencyIDComboBox.SelectedValue.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyIDComboBox.SelectedValue, False, False, Nothing).GetSingleValue(Of String)(Currency.Fields.CURRENCYCODE, True) Else .CurrencyCodeTextBox.Value = Nothing
+                    If .CurrencyIDComboBox.SelectedValue.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyIDComboBox.SelectedValue, False, False, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Currency.Fields.CURRENCYCODE, True) Else .CurrencyCodeTextBox.Value = Nothing
 
                 End With
                 _cfg.DataBinder.IsDirty = True

@@ -64,7 +64,7 @@ Friend Module SCREENDATA
 
         ' An entry that is gone from the cache or whose expiry time is now or past counts as
         ' stale. It is cleared so the next load has to fetch it again.
-        If (Not (TaxSelfEmployment.CacheExists(CacheItem.CacheItemID)) OrElse (CacheItem.ExpiryDateTime <= DateTime.Now)) Then
+        If (Not (RENNONOR.DataLayer.TaxSelfEmployment.CacheExists(CacheItem.CacheItemID)) OrElse (CacheItem.ExpiryDateTime <= DateTime.Now)) Then
             CacheItem = Nothing
             Return False
         End If
@@ -73,13 +73,13 @@ Friend Module SCREENDATA
         ' stops at the first stale list, so the lists after it are only looked at on the next
         ' call.
         If (Not (BusinessActivityAreaIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (BusinessActivityArea.CacheExists(BusinessActivityAreaIDComboBox_CACHEITEM.CacheItemID)) OrElse (BusinessActivityAreaIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.BusinessActivityArea.CacheExists(BusinessActivityAreaIDComboBox_CACHEITEM.CacheItemID)) OrElse (BusinessActivityAreaIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 BusinessActivityAreaIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If (Not (CurrencyIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID)) OrElse (CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.Currency.CacheExists(CurrencyIDComboBox_CACHEITEM.CacheItemID)) OrElse (CurrencyIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 CurrencyIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
@@ -87,31 +87,31 @@ Friend Module SCREENDATA
         ' The three YNAnswer lists each hold their own cache item, so each one is checked and
         ' cleared on its own.
         If (Not (ExpenseYNAnswerIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (YNAnswer.CacheExists(ExpenseYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (ExpenseYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.YNAnswer.CacheExists(ExpenseYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (ExpenseYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 ExpenseYNAnswerIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If (Not (LocalTaxYNAnswerIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (YNAnswer.CacheExists(LocalTaxYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (LocalTaxYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.YNAnswer.CacheExists(LocalTaxYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (LocalTaxYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 LocalTaxYNAnswerIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If (Not (TSJTypeIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (TSJType.CacheExists(TSJTypeIDComboBox_CACHEITEM.CacheItemID)) OrElse (TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.TSJType.CacheExists(TSJTypeIDComboBox_CACHEITEM.CacheItemID)) OrElse (TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 TSJTypeIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If (Not (UsedHomeYNAnswerIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (YNAnswer.CacheExists(UsedHomeYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (UsedHomeYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.YNAnswer.CacheExists(UsedHomeYNAnswerIDComboBox_CACHEITEM.CacheItemID)) OrElse (UsedHomeYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 UsedHomeYNAnswerIDComboBox_CACHEITEM = Nothing
                 Return False
             End If
         End If
         If (Not (BusinessActivityIDComboBox_CACHEITEM Is Nothing)) Then
-            If (Not (BusinessActivity.CacheExists(BusinessActivityIDComboBox_CACHEITEM.CacheItemID)) OrElse (BusinessActivityIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
+            If (Not (RENNONOR.DataLayer.BusinessActivity.CacheExists(BusinessActivityIDComboBox_CACHEITEM.CacheItemID)) OrElse (BusinessActivityIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now)) Then
                 BusinessActivityIDComboBox_CACHEITEM = Nothing
                 Return False
             End If

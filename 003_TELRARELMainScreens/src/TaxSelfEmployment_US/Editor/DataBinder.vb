@@ -226,9 +226,9 @@ Namespace TaxSelfEmployment_US.Editor
         End If
         If .TaxSelfEmploymentID IsNot Nothing Then .BusinessActivityIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxSelfEmployment.Fields.BUSINESSACTIVITYID)
         If .TaxSelfEmploymentID IsNot Nothing Then .CurrencyCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxSelfEmployment.Fields.CURRENCYCODE)
-        If .TaxSelfEmploymentID Is Nothing AndAlso .CurrencyID IsNot Nothing Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID, False, False).GetSingleValue(Of String)(Currency.Fields.CURRENCYCODE)
+        If .TaxSelfEmploymentID Is Nothing AndAlso .CurrencyID IsNot Nothing Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID, False, False).GetSingleValue(Of String)(Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
         If .TaxSelfEmploymentID IsNot Nothing Then .FullAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxSelfEmployment.Fields.FULLADDRESS)
-        If .TaxSelfEmploymentID Is Nothing AndAlso .AddressID IsNot Nothing Then .FullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.FULLADDRESS)
+        If .TaxSelfEmploymentID Is Nothing AndAlso .AddressID IsNot Nothing Then .FullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Common.DAL.Silos.Address.Fields.FULLADDRESS)
 
         WFSV.IsSuppressEvents = False
         ' Loading changes control values, so the screen is marked clean only after all bindings

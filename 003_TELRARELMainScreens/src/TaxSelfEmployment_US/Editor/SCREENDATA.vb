@@ -52,26 +52,26 @@ Namespace TaxSelfEmployment_US.Editor
             If SCREENDATA.CacheItem Is Nothing Then Return False
             ' Or does not short-circuit, so CacheExists is called even when the expiry has already
             ' passed; an item expiring exactly now counts as expired.
-            If Not TaxSelfEmployment.CacheExists(SCREENDATA.CacheItem.CacheItemID) Or SCREENDATA.CacheItem.ExpiryDateTime <= DateTime.Now Then
+            If Not RENNONOR.DataLayer.TaxSelfEmployment.CacheExists(SCREENDATA.CacheItem.CacheItemID) Or SCREENDATA.CacheItem.ExpiryDateTime <= DateTime.Now Then
                 SCREENDATA.CacheItem = Nothing
                 Return False
             End If
             ' A lookup item left as Nothing is skipped, not a failure. Checks stop at the first
             ' stale item, so later stale items stay until the next call.
             If SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not (BusinessActivityArea.CacheExists(SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not (RENNONOR.DataLayer.BusinessActivityArea.CacheExists(SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     SCREENDATA.BusinessActivityAreaIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not (YNAnswer.CacheExists(SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not (RENNONOR.DataLayer.YNAnswer.CacheExists(SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     SCREENDATA.ExpenseYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If SCREENDATA.TSJTypeIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not (TSJType.CacheExists(SCREENDATA.TSJTypeIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not (RENNONOR.DataLayer.TSJType.CacheExists(SCREENDATA.TSJTypeIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.TSJTypeIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     SCREENDATA.TSJTypeIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
@@ -79,13 +79,13 @@ Namespace TaxSelfEmployment_US.Editor
             If SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM IsNot Nothing Then
                 ' Both answer lookups are checked against the same YNAnswer cache, but each is
                 ' cleared on its own.
-                If Not (YNAnswer.CacheExists(SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not (RENNONOR.DataLayer.YNAnswer.CacheExists(SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     SCREENDATA.UsedHomeYNAnswerIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If SCREENDATA.BusinessActivityIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not (BusinessActivity.CacheExists(SCREENDATA.BusinessActivityIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.BusinessActivityIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not (RENNONOR.DataLayer.BusinessActivity.CacheExists(SCREENDATA.BusinessActivityIDComboBox_CACHEITEM.CacheItemID)) Or SCREENDATA.BusinessActivityIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     SCREENDATA.BusinessActivityIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If

@@ -99,13 +99,13 @@ Public Class DataBinder
             If .TaxTripID IsNot Nothing Then
                 ' Each value is read from the cache only for an existing trip. A new trip keeps
                 ' the defaults set on first load.
-                .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxTrip.Fields.CLIENTID, True)
+                .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxTrip.Fields.CLIENTID, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .HasProformaData = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxTrip.Fields.HASPROFORMADATA, True)
+                .HasProformaData = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxTrip.Fields.HASPROFORMADATA, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .TaxReturnID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxTrip.Fields.TAXRETURNID, True)
+                .TaxReturnID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxTrip.Fields.TAXRETURNID, True)
             End If
             If .TaxTripID Is Nothing AndAlso Not _cfg.IsInitialised Then
                 ' For a new trip the parent tax return comes from the spawn parameters, and only
@@ -113,10 +113,10 @@ Public Class DataBinder
                 .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
             End If
             If .TaxTripID IsNot Nothing Then
-                .ArrivalDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(TaxTrip.Fields.ARRIVALDATE, True)
+                .ArrivalDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(Common.DAL.Silos.TaxTrip.Fields.ARRIVALDATE, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .DepartureDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(TaxTrip.Fields.DEPARTUREDATE, True)
+                .DepartureDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(Common.DAL.Silos.TaxTrip.Fields.DEPARTUREDATE, True)
             End If
             ' The trip type list is reloaded on every refresh. Initialize must run before
             ' SelectedValue is set so the value can match a loaded item.
@@ -126,13 +126,13 @@ Public Class DataBinder
             End If
             .TSJTypeIDComboBox.Initialize(SCREENDATA.TSJTypeIDComboBox_CACHEITEM.Data, TSJType.Fields.TSJTYPEID, TSJType.Fields.TSJTYPENAME)
             If .TaxTripID IsNot Nothing Then
-                .TSJTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxTrip.Fields.TSJTYPEID, True)
+                .TSJTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxTrip.Fields.TSJTYPEID, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .WorkingDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxTrip.Fields.WORKINGDAYS, True)
+                .WorkingDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxTrip.Fields.WORKINGDAYS, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .InclSpouse_IsNo = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxTrip.Fields.INCLSPOUSE_ISNO, True)
+                .InclSpouse_IsNo = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxTrip.Fields.INCLSPOUSE_ISNO, True)
             End If
             If .TaxTripID Is Nothing AndAlso .TaxReturnID IsNot Nothing Then
                 ' For a new trip these flags and the version come from the parent tax return, one
@@ -140,13 +140,13 @@ Public Class DataBinder
                 .InclSpouse_IsNo = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.INCLSPOUSE_ISNO, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(TaxTrip.Fields.TAXRETURNSTATUSID_ISFINAL, True)
+                .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxTrip.Fields.TAXRETURNSTATUSID_ISFINAL, True)
             End If
             If .TaxTripID Is Nothing AndAlso .TaxReturnID IsNot Nothing Then
                 .TaxReturnStatusID_IsFinal = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.TAXRETURNSTATUSID_ISFINAL, True)
             End If
             If .TaxTripID IsNot Nothing Then
-                .VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxTrip.Fields.VERSIONNO, True)
+                .VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxTrip.Fields.VERSIONNO, True)
             End If
             If .TaxTripID Is Nothing AndAlso .TaxReturnID IsNot Nothing Then
                 .VersionNo = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing).GetSingleValue(Of Integer?)(TaxReturn_Simple.Fields.VERSIONNO, True)

@@ -171,7 +171,7 @@ Public Class DataBinder
 
             FILTER_PANEL_DATA.LocationID_CACHEITEM = RENNONOR.DataLayer.Location.Get()
             If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM)
-            .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location.Fields.LOCATIONID, Location.Fields.LOCATIONNAME)
+            .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Common.DAL.Silos.Location.Fields.LOCATIONID, Common.DAL.Silos.Location.Fields.LOCATIONNAME)
 
             FILTER_PANEL_DATA.LeaveApproverUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get()
             If Not FILTER_PANEL_DATA.LeaveApproverUID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LeaveApproverUID_CACHEITEM)
@@ -183,7 +183,7 @@ Public Class DataBinder
 
             FILTER_PANEL_DATA.JobTitleID_CACHEITEM = RENNONOR.DataLayer.JobTitle.Get(False)
             If Not FILTER_PANEL_DATA.JobTitleID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.JobTitleID_CACHEITEM)
-            .JobTitleIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleID_CACHEITEM.Data, JobTitle.Fields.JOBTITLEID, JobTitle.Fields.JOBTITLENAME)
+            .JobTitleIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleID_CACHEITEM.Data, Common.DAL.Silos.JobTitle.Fields.JOBTITLEID, Common.DAL.Silos.JobTitle.Fields.JOBTITLENAME)
 
             If Not _cfg.IsInitialised Then
                 If Not _cfg.SpawnParameters.HasSpawnCallValue Then

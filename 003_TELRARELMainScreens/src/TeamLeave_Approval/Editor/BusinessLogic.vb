@@ -122,8 +122,8 @@ Public Class BusinessLogic
 
         With _cfg.Fields
             Return New State(
-                newState:=Not .TeamLeaveID.HasValue,
-                editState:=.TeamLeaveID.HasValue)
+                Add:=Not .TeamLeaveID.HasValue,
+                Edit:=.TeamLeaveID.HasValue)
         End With
 
     End Function

@@ -19,7 +19,7 @@ Namespace TeamMemberPerformance.Details
                     Return False
                 End If
 
-                If Not DBUser_SimpleList.CacheExists(TeamMemberUID_CACHEITEM.CacheItemID) Or TeamMemberUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(TeamMemberUID_CACHEITEM.CacheItemID) Or TeamMemberUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     TeamMemberUID_CACHEITEM = Nothing
                     Return False
                 End If

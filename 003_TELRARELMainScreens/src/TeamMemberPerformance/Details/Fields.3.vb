@@ -135,7 +135,7 @@ Module ProjectEfficiency_ByTeamMemberGrid_DATA
 
         ' Clearing CacheItem on failure means later calls return False at the first check without
         ' asking the list again, until a caller assigns a new item.
-        If Not ProjectEfficiency_ByTeamMemberList.CacheExists(CacheItem.CacheItemID) Then
+        If Not RENNONOR.DataLayer.ProjectEfficiency_ByTeamMemberList.CacheExists(CacheItem.CacheItemID) Then
             CacheItem = Nothing
             Return False
         End If
@@ -163,7 +163,7 @@ Module TimesheetKPI_SummaryGrid_DATA
             Return False
         End If
 
-        If Not TimesheetKPI_SummaryList.CacheExists(CacheItem.CacheItemID) Then
+        If Not RENNONOR.DataLayer.TimesheetKPI_SummaryList.CacheExists(CacheItem.CacheItemID) Then
             CacheItem = Nothing
             Return False
         End If
@@ -189,7 +189,7 @@ Module ProjectEfficiencyGrid_DATA
             Return False
         End If
 
-        If Not ProjectEfficiency_TeamMemberPerformanceList.CacheExists(CacheItem.CacheItemID) Then
+        If Not RENNONOR.DataLayer.ProjectEfficiency_TeamMemberPerformanceList.CacheExists(CacheItem.CacheItemID) Then
             CacheItem = Nothing
             Return False
         End If
@@ -215,7 +215,7 @@ Module Project_DIRKPIPerformanceByTeamMemberSummaryGrid_DATA
             Return False
         End If
 
-        If Not Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheExists(CacheItem.CacheItemID) Then
+        If Not RENNONOR.DataLayer.Project_DIRKPIPerformanceByTeamMemberSummaryList.CacheExists(CacheItem.CacheItemID) Then
             CacheItem = Nothing
             Return False
         End If
@@ -241,7 +241,7 @@ Module ProjectQuality_ByTeamMemberGrid_DATA
             Return False
         End If
 
-        If Not ProjectQuality_ByTeamMemberList.CacheExists(CacheItem.CacheItemID) Then
+        If Not RENNONOR.DataLayer.ProjectQuality_ByTeamMemberList.CacheExists(CacheItem.CacheItemID) Then
             CacheItem = Nothing
             Return False
         End If

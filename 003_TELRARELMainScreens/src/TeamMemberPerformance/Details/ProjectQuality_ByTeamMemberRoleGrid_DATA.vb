@@ -20,7 +20,7 @@ Namespace TeamMemberPerformance.Details
 
             ' Expiry equal to Date.Now already counts as expired. Or evaluates both sides, so the
             ' Nothing check above must come first.
-            If Not ProjectQuality_ByTeamMemberRoleList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not RENNONOR.DataLayer.ProjectQuality_ByTeamMemberRoleList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 CacheItem = Nothing
                 Return False
             End If

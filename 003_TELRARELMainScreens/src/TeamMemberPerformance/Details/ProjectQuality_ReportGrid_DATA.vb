@@ -18,7 +18,7 @@ Namespace TeamMemberPerformance.Details
                 Return False
             End If
 
-            If Not ProjectQuality_ReportList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not RENNONOR.DataLayer.ProjectQuality_ReportList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 ' Cleared so that later calls fail at the Nothing check until a fresh item is
                 ' stored.
                 CacheItem = Nothing

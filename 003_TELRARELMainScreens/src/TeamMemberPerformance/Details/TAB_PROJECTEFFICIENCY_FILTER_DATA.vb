@@ -24,7 +24,7 @@ Namespace TeamMemberPerformance.Details
                     Return False
                 End If
 
-                If Not Client_ProjectEfficienyList.CacheExists(ClientID_CACHEITEM.CacheItemID) Or ClientID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.Client_ProjectEfficienyList.CacheExists(ClientID_CACHEITEM.CacheItemID) Or ClientID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     ClientID_CACHEITEM = Nothing
                     Return False
                 End If
@@ -36,7 +36,7 @@ Namespace TeamMemberPerformance.Details
                     Return False
                 End If
 
-                If Not Project_SimpleList.CacheExists(ProjectID_CACHEITEM.CacheItemID) Or ProjectID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.Project_SimpleList.CacheExists(ProjectID_CACHEITEM.CacheItemID) Or ProjectID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     ProjectID_CACHEITEM = Nothing
                     Return False
                 End If
@@ -50,7 +50,7 @@ Namespace TeamMemberPerformance.Details
 
                 ' Checks the same TeamRole cache as the quality report tab, but through this
                 ' module's own item.
-                If Not TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     TeamRoleID_CACHEITEM = Nothing
                     Return False
                 End If

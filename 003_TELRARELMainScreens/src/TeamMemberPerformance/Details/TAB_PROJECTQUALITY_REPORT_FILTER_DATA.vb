@@ -18,7 +18,7 @@ Namespace TeamMemberPerformance.Details
                     Return False
                 End If
 
-                If Not TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleID_CACHEITEM.CacheItemID) Or TeamRoleID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     ' Clearing here does not touch the project efficiency tab's own team role
                     ' item.
                     TeamRoleID_CACHEITEM = Nothing

@@ -115,7 +115,7 @@ Public Class DataBinder
 			' The client comes from the loaded record, not from a control. It must be set before
 			' ClientIDSelector_SetDisplayValue and before the project list is loaded below, since
 			' both read .ClientID.
-			If .TimesheetID IsNot Nothing Then .ClientID = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.CLIENTID, True)
+			If .TimesheetID IsNot Nothing Then .ClientID = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.CLIENTID, True)
 
 
 			'REFRESH CONTROLS
@@ -132,7 +132,7 @@ Public Class DataBinder
 				Throw New ScreenDataException(ScreenData.CostCentreIDComboBox_CACHEITEM, False, False)
 			End If
 			.CostCentreIDComboBox.Initialize(ScreenData.CostCentreIDComboBox_CACHEITEM.Data, CostCentre.Fields.COSTCENTREID, CostCentre.Fields.COSTCENTRENAME)
-			If .TimesheetID IsNot Nothing Then .CostCentreIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.COSTCENTREID, True)
+			If .TimesheetID IsNot Nothing Then .CostCentreIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.COSTCENTREID, True)
 
 
 			' Load combo box ScreenData and assign to Configuration control
@@ -142,15 +142,15 @@ Public Class DataBinder
 				Throw New ScreenDataException(ScreenData.TeamMemberUIDComboBox_CACHEITEM, False, False)
 			End If
 			.TeamMemberUIDComboBox.Initialize(ScreenData.TeamMemberUIDComboBox_CACHEITEM.Data, DBUser_SimpleList.Fields.DBUSERID, DBUser_SimpleList.Fields.DISPLAYNAME)
-			If .TimesheetID IsNot Nothing Then .TeamMemberUIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.TEAMMEMBERUID, True)
+			If .TimesheetID IsNot Nothing Then .TeamMemberUIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.TEAMMEMBERUID, True)
 
 			' New entries default to the current user and, below, to the system date.
 			If .TimesheetID Is Nothing AndAlso _cfg.IsInitialised = False Then .TeamMemberUIDComboBox.SelectedValue = WFSV.CurrentUser.UserID
 
-			If .TimesheetID IsNot Nothing Then .TimesheetDateDatePicker.Value = ScreenData.CacheItem.GetSingleValue(Of Date?)(Timesheet.Fields.TIMESHEETDATE, True)
+			If .TimesheetID IsNot Nothing Then .TimesheetDateDatePicker.Value = ScreenData.CacheItem.GetSingleValue(Of Date?)(Common.DAL.Silos.Timesheet.Fields.TIMESHEETDATE, True)
 			If .TimesheetID Is Nothing AndAlso _cfg.IsInitialised = False Then .TimesheetDateDatePicker.Value = RENNONOR.SysDate
 
-			If .TimesheetID IsNot Nothing Then .TimesheetHoursTextBox.Value = ScreenData.CacheItem.GetSingleValue(Of Decimal?)(Timesheet.Fields.TIMESHEETHOURS, True)
+			If .TimesheetID IsNot Nothing Then .TimesheetHoursTextBox.Value = ScreenData.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.Timesheet.Fields.TIMESHEETHOURS, True)
 
 
 			' Load combo box ScreenData and assign to Configuration control
@@ -160,7 +160,7 @@ Public Class DataBinder
 				Throw New ScreenDataException(ScreenData.TimesheetSubTypeIDComboBox_CACHEITEM, False, False)
 			End If
 			.TimesheetSubTypeIDComboBox.Initialize(ScreenData.TimesheetSubTypeIDComboBox_CACHEITEM.Data, TimesheetSubType.Fields.TIMESHEETSUBTYPEID, TimesheetSubType.Fields.TIMESHEETSUBTYPENAME)
-			If .TimesheetID IsNot Nothing Then .TimesheetSubTypeIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.TIMESHEETSUBTYPEID, True)
+			If .TimesheetID IsNot Nothing Then .TimesheetSubTypeIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.TIMESHEETSUBTYPEID, True)
 
 
 			' Load combo box ScreenData and assign to Configuration control
@@ -170,11 +170,11 @@ Public Class DataBinder
 				Throw New ScreenDataException(ScreenData.TimesheetTypeIDComboBox_CACHEITEM, False, False)
 			End If
 			.TimesheetTypeIDComboBox.Initialize(ScreenData.TimesheetTypeIDComboBox_CACHEITEM.Data, TimesheetType.Fields.TIMESHEETTYPEID, TimesheetType.Fields.TIMESHEETTYPENAME)
-			If .TimesheetID IsNot Nothing Then .TimesheetTypeIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.TIMESHEETTYPEID, True)
+			If .TimesheetID IsNot Nothing Then .TimesheetTypeIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.TIMESHEETTYPEID, True)
 
 			If .TimesheetID Is Nothing AndAlso _cfg.IsInitialised = False Then .TimesheetTypeIDComboBox.SelectedValue = _cfg.SpawnParameters.TimesheetTypeID
 
-			If .TimesheetID IsNot Nothing Then .IsInternal = ScreenData.CacheItem.GetSingleValue(Of Boolean)(Timesheet.Fields.ISINTERNAL, True)
+			If .TimesheetID IsNot Nothing Then .IsInternal = ScreenData.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.Timesheet.Fields.ISINTERNAL, True)
 			' A new entry has no stored flag, so it is read from the selected timesheet type's own
 			' record. This must follow the spawn default for the type above, or the flag would
 			' miss that default.
@@ -185,7 +185,7 @@ Public Class DataBinder
 				.TimesheetSubTypeIDComboBox_Label.Caption = "Internal Task Type: "
 			End If
 
-			If .TimesheetID IsNot Nothing Then .IsProject = ScreenData.CacheItem.GetSingleValue(Of Boolean)(Timesheet.Fields.ISPROJECT, True)
+			If .TimesheetID IsNot Nothing Then .IsProject = ScreenData.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.Timesheet.Fields.ISPROJECT, True)
 			' Same rule as IsInternal: a stored entry keeps its saved flag, and a new one takes it
 			' from the chosen type. When no type is selected the flag stays as it was.
 			If .TimesheetID Is Nothing Then If .TimesheetTypeIDComboBox.SelectedValue IsNot Nothing Then .IsProject = RENNONOR.DataLayer.TimesheetType.Get(.TimesheetTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(TimesheetType.Fields.ISPROJECT, True)
@@ -213,7 +213,7 @@ Public Class DataBinder
 			End If
 			' The selected value is assigned after Initialize, so it is matched against the list
 			' just loaded.
-			If .TimesheetID IsNot Nothing Then .ProjectIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Timesheet.Fields.PROJECTID, True)
+			If .TimesheetID IsNot Nothing Then .ProjectIDComboBox.SelectedValue = ScreenData.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Timesheet.Fields.PROJECTID, True)
 			If .TimesheetID Is Nothing AndAlso _cfg.IsInitialised = False Then .ProjectIDComboBox.SelectedValue = _cfg.SpawnParameters.ProjectID
 
 

@@ -319,12 +319,12 @@ Namespace TimesheetKPI.Details
             'Location combobox
             FILTER_PANEL_DATA.LocationID_CACHEITEM = RENNONOR.DataLayer.Location.Get(False, Nothing)
             If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM)
-            fields.LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location.Fields.LOCATIONID, Location.Fields.LOCATIONNAME)
+            fields.LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Common.DAL.Silos.Location.Fields.LOCATIONID, Common.DAL.Silos.Location.Fields.LOCATIONNAME)
 
             'JobTitleGroup combobox
             FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM = RENNONOR.DataLayer.JobTitleGroup.Get()
             If Not FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM)
-            fields.JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, JobTitleGroup.Fields.JOBTITLEGROUPID, JobTitleGroup.Fields.JOBTITLEGROUPNAME)
+            fields.JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPID, Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPNAME)
 
             'ParentUserGroup combobox
             FILTER_PANEL_DATA.ParentUserGroupID_CACHEITEM = RENNONOR.DataLayer.ParentUserGroup.Get()

@@ -200,7 +200,7 @@ Namespace WinScreen.List
                 Throw New ScreenDataException(FILTER_PANEL_DATA.QuestionID_CACHEITEM)
             End If
 
-            f.QuestionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.QuestionID_CACHEITEM.Data, QuestionSet.Fields.QUESTIONID, QuestionSet.Fields.QUESTIONTEXT)
+            f.QuestionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.QuestionID_CACHEITEM.Data, Common.DAL.Silos.QuestionSet.Fields.QUESTIONID, Common.DAL.Silos.QuestionSet.Fields.QUESTIONTEXT)
 
             WFSV.IsSuppressEvents = False
 

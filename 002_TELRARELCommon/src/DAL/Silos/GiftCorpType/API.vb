@@ -1,5 +1,5 @@
 Namespace DAL.Silos.GiftCorpType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.GiftCorpType) : Implements ILookupListDAL(Of Common.GiftCorpType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.GiftCorpType) : Implements ILookupListDAL(Of Common.LookupModels.GiftCorpType)
 
 #Region "File-specific Properties and Features"
 

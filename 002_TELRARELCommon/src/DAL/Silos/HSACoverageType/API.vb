@@ -1,5 +1,5 @@
 Namespace DAL.Silos.HSACoverageType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.HSACoverageType) : Implements ILookupListDAL(Of Common.HSACoverageType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HSACoverageType) : Implements ILookupListDAL(Of Common.LookupModels.HSACoverageType)
 
 #Region "File-specific Properties and Features"
 

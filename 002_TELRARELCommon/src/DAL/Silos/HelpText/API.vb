@@ -1,5 +1,5 @@
 Namespace DAL.Silos.HelpText
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.HelpText)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HelpText)
 
 ''' <summary>
 ''' AppDBService.HelpText builds this once, on first read, passing DBConnection.AppDbCredentials

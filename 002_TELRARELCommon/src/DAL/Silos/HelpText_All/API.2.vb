@@ -27,7 +27,9 @@ Namespace DAL.Silos.HelpText_All
     ''' <summary>
     ''' HasHelpText defaults to False, which applies no help-text filter.
     ''' </summary>
-    Public Function [Get](Optional HelpTextID As Integer? = Nothing, Optional ScreenID As Integer? = Nothing, Optional HasHelpText As Boolean = Nothing) As CacheItem
+    Public Function [Get](Optional HelpTextID As Integer? = Nothing, Optional ScreenID As Integer? = Nothing, Optional HasHelpText As Boolean = Nothing, Optional HasText As Boolean? = Nothing) As CacheItem
+      ' HelpText.List passes the filter as HasText.
+      If HasText.HasValue Then HasHelpText = HasText.Value
 
       ' MasterData starts as Nothing. A cache hit replaces Item, which is how the database call is
       ' skipped.

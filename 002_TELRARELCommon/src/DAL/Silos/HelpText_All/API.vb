@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.HelpText_All
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.HelpText_All)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HelpText_All)
 
 ''' <summary>
 ''' AppDBService.HelpText_All creates this handler on its first read and hands

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.HourOfDay
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.HourOfDay)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HourOfDay)
 
 #Region "File-specific Properties and Features"
 

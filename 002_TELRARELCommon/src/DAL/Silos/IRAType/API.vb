@@ -1,5 +1,5 @@
 Namespace DAL.Silos.IRAType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.IRAType) : Implements ILookupListDAL(Of Common.IRAType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.IRAType) : Implements ILookupListDAL(Of Common.LookupModels.IRAType)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.ISAType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.ISAType) : Implements ILookupListDAL(Of Common.ISAType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.ISAType) : Implements ILookupListDAL(Of Common.LookupModels.ISAType)
 
 #Region "File-specific Properties and Features"
 

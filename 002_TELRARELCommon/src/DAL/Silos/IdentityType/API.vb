@@ -1,5 +1,5 @@
 Namespace DAL.Silos.IdentityType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.IdentityType) : Implements ILookupListDAL(Of Common.IdentityType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.IdentityType) : Implements ILookupListDAL(Of Common.LookupModels.IdentityType)
 
 #Region "File-specific Properties and Features"
 

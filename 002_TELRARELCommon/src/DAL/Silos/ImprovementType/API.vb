@@ -1,5 +1,5 @@
 Namespace DAL.Silos.ImprovementType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.ImprovementType) : Implements ILookupListDAL(Of Common.ImprovementType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.ImprovementType) : Implements ILookupListDAL(Of Common.LookupModels.ImprovementType)
 
 #Region "File-specific Properties and Features"
 

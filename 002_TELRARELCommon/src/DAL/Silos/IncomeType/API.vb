@@ -1,5 +1,5 @@
 Namespace DAL.Silos.IncomeType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.IncomeType) : Implements ILookupListDAL(Of Common.IncomeType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.IncomeType) : Implements ILookupListDAL(Of Common.LookupModels.IncomeType)
 
 #Region "File-specific Properties and Features"
 

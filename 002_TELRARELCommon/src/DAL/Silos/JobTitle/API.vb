@@ -1,5 +1,5 @@
 Namespace DAL.Silos.JobTitle
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.JobTitle) : Implements ILookupListDAL(Of Common.JobTitle)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.JobTitle) : Implements ILookupListDAL(Of Common.LookupModels.JobTitle)
 
 #Region "File-specific Properties and Features"
 

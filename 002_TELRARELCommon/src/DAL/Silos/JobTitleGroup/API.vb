@@ -1,5 +1,5 @@
 Namespace DAL.Silos.JobTitleGroup
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.JobTitleGroup)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.JobTitleGroup)
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Imports TELRAREL.Common.DAL
 Imports System.Data.Common
 
 Namespace DAL.Silos.KPIReportStatus
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.KPIReportStatus)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.KPIReportStatus)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.KPIStatus
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.KPIStatus)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.KPIStatus)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.LastTaxFileYearType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LastTaxFileYearType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LastTaxFileYearType)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.LegacyProject
-Partial Public Class API : Inherits DALBaseFactoryGet(Of LegacyProject_DAO, Common.LegacyProject) : Implements IDAL(Of Common.LegacyProject), ISaveableDAL, IDeleteableDAL
+Partial Public Class API : Inherits DALBaseFactoryGet(Of LookupModels.LegacyProject_DAO, Common.LookupModels.LegacyProject) : Implements IDAL(Of Common.LookupModels.LegacyProject), ISaveableDAL, IDeleteableDAL
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.LegacyProjectStatus
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LegacyProjectStatus)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LegacyProjectStatus)
 
 #Region "File-specific Properties and Features"
 

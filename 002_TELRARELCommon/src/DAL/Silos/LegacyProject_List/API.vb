@@ -1,5 +1,5 @@
 Namespace DAL.Silos.LegacyProject_List
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LegacyProject_List)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LegacyProject_List)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.LifeInsuranceType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LifeInsuranceType) : Implements ILookupListDAL(Of Common.LifeInsuranceType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LifeInsuranceType) : Implements ILookupListDAL(Of Common.LookupModels.LifeInsuranceType)
 
 #Region "File-specific Properties and Features"
 

@@ -2,7 +2,7 @@ Imports TELRAREL.Common.DAL.Silos.LivedWith
 Imports System.Data.Common
 
 Namespace DAL.Silos.LivedWith
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LivedWith)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LivedWith)
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Imports TELRAREL.Common.DAL
 Imports System.Data.Common
 
 Namespace DAL.Silos.LocalDateTime
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.LocalDateTime)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.LocalDateTime)
 
 #Region "File-specific Properties and Features"
 

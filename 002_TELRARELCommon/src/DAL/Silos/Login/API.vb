@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Login
-Partial Public Class API : Inherits DALBaseFactoryGet(Of Login_DAO, Common.Login) : Implements IDAL(Of Common.Login), ISaveableDAL, IDeleteableDAL, ILookupListDAL
+Partial Public Class API : Inherits DALBaseFactoryGet(Of LookupModels.Login_DAO, Common.LookupModels.Login) : Implements IDAL(Of Common.LookupModels.Login), ISaveableDAL, IDeleteableDAL, ILookupListDAL
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Imports TELRAREL.Common.DAL
 Imports System.Data.Common
 
 Namespace DAL.Silos.LoginSession
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.LoginSession)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.LoginSession)
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Imports TELRAREL.Common.DAL
 Imports System.Data.Common
 
 Namespace DAL.Silos.LoginSession_Overnight
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.LoginSession_Overnight)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.LoginSession_Overnight)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.MaritalStatus
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.MaritalStatus) : Implements ILookupListDAL(Of Common.MaritalStatus)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.MaritalStatus) : Implements ILookupListDAL(Of Common.LookupModels.MaritalStatus)
 
 #Region "File-specific Properties and Features"
 

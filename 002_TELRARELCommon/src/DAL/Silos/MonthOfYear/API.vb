@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.MonthOfYear
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.MonthOfYear) : Implements ILookupListDAL(Of Common.MonthOfYear)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.MonthOfYear) : Implements ILookupListDAL(Of Common.LookupModels.MonthOfYear)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.NationalityType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.NationalityType) : Implements ILookupListDAL(Of Common.NationalityType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.NationalityType) : Implements ILookupListDAL(Of Common.LookupModels.NationalityType)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Office
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Office) : Implements IDAL(Of Common.Office), ISaveableDAL, IDeleteableDAL
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Office) : Implements IDAL(Of Common.LookupModels.Office), ISaveableDAL, IDeleteableDAL
 
 #Region "File-specific Properties and Features"
 

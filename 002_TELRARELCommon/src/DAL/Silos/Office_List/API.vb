@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Office_List
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Office_List)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Office_List)
 
   ''' <summary>
   ''' AppDBService.Office_List builds this on first access. The connection goes to the no-get base

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Office_SimpleList
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.Office_SimpleList) : Implements ILookupListDAL(Of Common.Office_SimpleList)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.Office_SimpleList) : Implements ILookupListDAL(Of Common.LookupModels.Office_SimpleList)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Overnight
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Overnight)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Overnight)
 
   ''' <summary>
   ''' AppDBService.Overnight creates this lazily with the app credentials, which the base

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.ParentUserGroup
-Partial Public Class API : Inherits DALBaseFactoryGet(Of ParentUserGroup_DAO, Common.ParentUserGroup)
+Partial Public Class API : Inherits DALBaseFactoryGet(Of LookupModels.ParentUserGroup_DAO, Common.LookupModels.ParentUserGroup)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.PaymentBasisType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.PaymentBasisType) : Implements ILookupListDAL(Of Common.PaymentBasisType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.PaymentBasisType) : Implements ILookupListDAL(Of Common.LookupModels.PaymentBasisType)
 
 #Region "File-specific Properties and Features"
 

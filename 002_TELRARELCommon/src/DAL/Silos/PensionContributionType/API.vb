@@ -1,5 +1,5 @@
 Namespace DAL.Silos.PensionContributionType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.PensionContributionType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.PensionContributionType)
 
 #Region "File-specific Properties and Features"
 

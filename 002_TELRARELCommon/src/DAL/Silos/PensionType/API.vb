@@ -1,5 +1,5 @@
 Namespace DAL.Silos.PensionType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.PensionType) : Implements ILookupListDAL(Of Common.PensionType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.PensionType) : Implements ILookupListDAL(Of Common.LookupModels.PensionType)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.PermissionType
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.PermissionType) : Implements ILookupListDAL(Of Common.PermissionType)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.PermissionType) : Implements ILookupListDAL(Of Common.LookupModels.PermissionType)
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Imports TELRAREL.Common.DAL
 Imports System.Data.Common
 
 Namespace DAL.Silos.Permissions
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Permissions) : Implements IDAL(Of Common.Permissions), ISaveableDAL, IDeleteableDAL
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Permissions) : Implements IDAL(Of Common.LookupModels.Permissions), ISaveableDAL, IDeleteableDAL
 
 #Region "File-specific Properties and Features"
 

@@ -3,7 +3,7 @@ Namespace DAL.Silos.Permissions_Web
 ''' <summary>
 ''' Data access class
 ''' </summary>
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Permissions_Web)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Permissions_Web)
 
 #Region "File-specific Properties and Features"
 

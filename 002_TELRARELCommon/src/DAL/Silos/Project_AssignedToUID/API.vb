@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_AssignedToUID
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_AssignedToUID) : Implements IDAL(Of Common.Project_AssignedToUID), ISaveableDAL, IDeleteableDAL
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_AssignedToUID) : Implements IDAL(Of Common.LookupModels.Project_AssignedToUID), ISaveableDAL, IDeleteableDAL
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_AtRiskList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_AtRiskList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_AtRiskList)
 
 #Region "File-specific Properties and Features"
 

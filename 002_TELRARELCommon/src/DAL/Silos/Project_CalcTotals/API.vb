@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_CalcTotals
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_CalcTotals)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_CalcTotals)
 
 #Region "File-specific Properties and Features"
 

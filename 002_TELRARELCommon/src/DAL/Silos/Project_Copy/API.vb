@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_Copy
-Partial Public Class API : Inherits DALBaseFactoryGet(Of Project_Copy_DAO, Common.Project_Copy) : Implements IDAL(Of Common.Project_Copy)
+Partial Public Class API : Inherits DALBaseFactoryGet(Of LookupModels.Project_Copy_DAO, Common.LookupModels.Project_Copy) : Implements IDAL(Of Common.LookupModels.Project_Copy)
 
 #Region "File-specific Properties and Features"
 

@@ -1,7 +1,7 @@
 Imports System.Data.Common
 
 Namespace DAL.Silos.Project_CurrentSimpleList
-Partial Public Class API : Inherits DALBaseStaticList(Of Common.Project_CurrentSimpleList) : Implements ILookupListDAL(Of Common.Project_CurrentSimpleList)
+Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.Project_CurrentSimpleList) : Implements ILookupListDAL(Of Common.LookupModels.Project_CurrentSimpleList)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_DIHKPIPerformanceByProjectComplexitySummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIHKPIPerformanceByProjectComplexitySummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceByProjectComplexitySummaryList)
 
     ''' <summary>
     ''' AppDBService creates one instance on the first read of its matching property and reuses it,

@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_DIHKPIPerformanceList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIHKPIPerformanceList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceList)
 
 	''' <summary>
 	''' AppDBService.Project_DIHKPIPerformanceList calls this only while its field is Nothing, so a

@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_DIHKPIPerformanceSummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIHKPIPerformanceSummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceSummaryList)
 
 	''' <summary>
 	''' Runs when AppDBService.Project_DIHKPIPerformanceSummaryList is first read. Later reads

@@ -33,7 +33,7 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional ID1 As Integer? = Nothing, Optional ID2 As Integer? = Nothing, Optional TeamRoleID As Integer? = Nothing, Optional HasNoParentProject As Boolean = False, Optional OfficeID As Integer? = Nothing, Optional WorkflowTypeID As Integer? = Nothing, Optional JobTitleGroupID As Integer? = Nothing, Optional TeamMemberUID As Integer? = Nothing, Optional ParentUserGroupID As Integer? = Nothing, Optional IsTeamMemberActive As Boolean = False, Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional ID1 As Date? = Nothing, Optional ID2 As Date? = Nothing, Optional TeamRoleID As Integer? = Nothing, Optional HasNoParentProject As Boolean = False, Optional OfficeID As Integer? = Nothing, Optional WorkflowTypeID As Integer? = Nothing, Optional JobTitleGroupID As Integer? = Nothing, Optional TeamMemberUID As Integer? = Nothing, Optional ParentUserGroupID As Integer? = Nothing, Optional IsTeamMemberActive As Boolean = False, Optional WebUID As Integer? = Nothing) As CacheItem
 
         Dim result As New CacheItem(ID1, ID2, TeamRoleID, HasNoParentProject, OfficeID, WorkflowTypeID, JobTitleGroupID, TeamMemberUID, ParentUserGroupID, IsTeamMemberActive)
         result.ProcName = "usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList"

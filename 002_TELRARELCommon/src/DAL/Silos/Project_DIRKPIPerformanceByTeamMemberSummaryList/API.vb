@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_DIRKPIPerformanceByTeamMemberSummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIRKPIPerformanceByTeamMemberSummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIRKPIPerformanceByTeamMemberSummaryList)
 
 #Region "File-specific Properties and Features"
 

@@ -11,8 +11,8 @@ Namespace DAL.Silos.Project_DIRKPIPerformanceByTeamMemberSummaryList
 Public Class CacheItem
     Inherits Framework.CacheItem
 
-    Public Property ID1 As Integer?
-    Public Property ID2 As Integer?
+    Public Property ID1 As Date?
+    Public Property ID2 As Date?
     Public Property TeamRoleID As Integer?
     Public Property HasNoParentProject As Boolean
     Public Property OfficeID As Integer?
@@ -43,7 +43,7 @@ Public Class CacheItem
     Public Sub New()
     End Sub
 
-    Public Sub New(ID1 As Integer?, ID2 As Integer?, TeamRoleID As Integer?, HasNoParentProject As Boolean, OfficeID As Integer?, WorkflowTypeID As Integer?, JobTitleGroupID As Integer?, TeamMemberUID As Integer?, ParentUserGroupID As Integer?, IsTeamMemberActive As Boolean)
+    Public Sub New(ID1 As Date?, ID2 As Date?, TeamRoleID As Integer?, HasNoParentProject As Boolean, OfficeID As Integer?, WorkflowTypeID As Integer?, JobTitleGroupID As Integer?, TeamMemberUID As Integer?, ParentUserGroupID As Integer?, IsTeamMemberActive As Boolean)
         Me.ID1 = ID1
         Me.ID2 = ID2
         Me.TeamRoleID = TeamRoleID
@@ -60,7 +60,7 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq(ID1 As Integer?, ID2 As Integer?, TeamRoleID As Integer?, HasNoParentProject As Boolean, OfficeID As Integer?, WorkflowTypeID As Integer?, JobTitleGroupID As Integer?, TeamMemberUID As Integer?, ParentUserGroupID As Integer?, IsTeamMemberActive As Boolean) As CacheItem
+    Public Function ApplyLinq(ID1 As Date?, ID2 As Date?, TeamRoleID As Integer?, HasNoParentProject As Boolean, OfficeID As Integer?, WorkflowTypeID As Integer?, JobTitleGroupID As Integer?, TeamMemberUID As Integer?, ParentUserGroupID As Integer?, IsTeamMemberActive As Boolean) As CacheItem
 
         Dim result As New CacheItem(Me.ID1, Me.ID2, Me.TeamRoleID, Me.HasNoParentProject, Me.OfficeID, Me.WorkflowTypeID, Me.JobTitleGroupID, Me.TeamMemberUID, Me.ParentUserGroupID, Me.IsTeamMemberActive)
         result.ID1 = ID1

@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_DIRKPIPerformanceList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIRKPIPerformanceList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIRKPIPerformanceList)
 
 #Region "File-specific Properties and Features"
 

@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_DIRKPIPerformanceSummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_DIRKPIPerformanceSummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIRKPIPerformanceSummaryList)
 
 #Region "File-specific Properties and Features"
 

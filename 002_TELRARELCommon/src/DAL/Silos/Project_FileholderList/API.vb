@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_FileholderList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_FileholderList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_FileholderList)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_HasWorkFlowTypeChangedCount
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_HasWorkFlowTypeChangedCount)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_HasWorkFlowTypeChangedCount)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_List
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_List)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_List)
 
   ''' <summary>
   ''' AppDBService.Project_List builds this on first read with DBConnection.AppDbCredentials and

@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Web
 
 Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_PipelinePerformanceByTeamRoleList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_PipelinePerformanceByTeamRoleList)
 
   ''' <summary>
   ''' AppDBService.Project_PipelinePerformanceByTeamRoleList calls this once per service object, on

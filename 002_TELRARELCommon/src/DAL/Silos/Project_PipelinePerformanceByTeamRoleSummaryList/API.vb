@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleSummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_PipelinePerformanceByTeamRoleSummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_PipelinePerformanceByTeamRoleSummaryList)
 
 #Region "File-specific Properties and Features"
 

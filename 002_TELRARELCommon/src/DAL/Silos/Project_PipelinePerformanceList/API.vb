@@ -2,7 +2,7 @@ Imports TELRAREL.Common.DAL.Silos.Project_PipelinePerformanceList
 Imports TELRAREL.Common.DAL
 
 Namespace DAL.Silos.Project_PipelinePerformanceList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_PipelinePerformanceList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_PipelinePerformanceList)
 
 #Region "File-specific Properties and Features"
 

@@ -1,5 +1,5 @@
 Namespace DAL.Silos.Project_PipelinePerformanceSummaryList
-Partial Public Class API : Inherits DALBaseNoGet(Of Common.Project_PipelinePerformanceSummaryList)
+Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_PipelinePerformanceSummaryList)
 
 #Region "File-specific Properties and Features"
 

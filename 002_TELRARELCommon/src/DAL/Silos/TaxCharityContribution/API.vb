@@ -172,7 +172,7 @@ Public Class API
   ''' on.
   ''' </summary>
   Public Function Save(TaxCharityContributionID As Integer?, TaxReturnID As Integer?, CharityName As String, CostAmt As Decimal?, DonationDate As Date?, Notes As String, PropertyAcquiredDate As Date?, CharityAddressID As Integer?, FairMarketValue As Decimal?,
-                      WebUID As Integer?, Optional ClientID As Integer? = Nothing) As TELRAREL.Common.DAL.Framework.ProcResult
+                      Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As TELRAREL.Common.DAL.Framework.ProcResult
 
     Dim params As New List(Of SqlParameter)
     Dim Username As String = Nothing

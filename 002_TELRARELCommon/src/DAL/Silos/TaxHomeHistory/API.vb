@@ -163,7 +163,7 @@ Public Class API
         End Try
     End Function
 
-    Public Function Save(ByVal TaxHomeHistoryID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal CountryID As Integer?, ByVal StartDate As Date?, ByVal WebUID As Integer?, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
+    Public Function Save(ByVal TaxHomeHistoryID As Integer?, ByVal TaxReturnID As Integer?, ByVal TSJTypeID As Integer?, ByVal CountryID As Integer?, ByVal StartDate As Date?, Optional ByVal WebUID As Integer? = Nothing, Optional ByVal ClientID As Integer? = Nothing) As ProcResult
         Dim sqlParameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
         Dim userName As String = Nothing
         ' A supplied ID means update. Without one the proc inserts and returns the new ID through

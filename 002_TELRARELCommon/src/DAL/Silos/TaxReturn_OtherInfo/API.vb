@@ -195,7 +195,7 @@ Public Class API
                           ByVal OtherInfoYNAnswerID As Integer?,
                           ByVal OtherInfoText As String,
                           ByVal OtherFileYNAnswerID As Integer?,
-                          ByVal WebUID As Integer?,
+                          Optional ByVal WebUID As Integer? = Nothing,
                          Optional ByVal ClientID As Integer? = Nothing) As ProcResult
         Dim params As New List(Of SqlParameter)
         Dim CompositeUserName As String = Nothing

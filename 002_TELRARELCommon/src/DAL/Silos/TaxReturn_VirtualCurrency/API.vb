@@ -179,7 +179,7 @@ Public Class API
   End Function
 
   Public Function Save(TaxReturnID As Integer?, VirtualCurrencyNotes As String, VirtualCurrencyYNAnswerID As Integer?,
-                     WebUID As Integer?, Optional ClientID As Integer? = Nothing) As ProcResult
+                     Optional WebUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
     Dim Parameters As New List(Of SqlParameter)
     Dim Result As ProcResult
     Dim CompositeUsername As String = Nothing

@@ -5,6 +5,7 @@ Imports TELRAREL.Common.DAL
 Imports TELRAREL.Common.DAL.Framework
 Imports TELRAREL.Common.DAL.Silos
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.Reports.Interfaces
 Imports TELRAREL.Common.Schema.Reports
 Imports TELRAREL.Common.Structures

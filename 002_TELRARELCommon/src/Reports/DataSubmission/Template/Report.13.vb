@@ -5,6 +5,7 @@ Imports RalnoRo.Reporting.Rendering
 Imports RalnoRo.Reporting.Sections
 Imports TELRAREL.Common.DAL
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.Structures
 
 Namespace Reports.DataSubmission.Template

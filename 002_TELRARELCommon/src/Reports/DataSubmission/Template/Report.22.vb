@@ -6,6 +6,7 @@ Imports RalnoRo.Reporting.Interfaces
 Imports RalnoRo.Reporting.Rendering
 Imports RalnoRo.Reporting.Sections
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 
 Namespace Reports.DataSubmission.Template
     Partial Public Class Report

@@ -8,11 +8,13 @@ Imports RalnoRo.Reporting.Items
 Imports RalnoRo.Reporting.Rendering
 Imports RalnoRo.Reporting.Sections
 Imports TELRAREL.Common.DAL.Framework
+Imports CacheItem = TELRAREL.Common.DAL.Framework.CacheItem
 Imports TELRAREL.Common.DAL.PRD_TELRAREL
 Imports TELRAREL.Common.DAL.Silos.ScreenControl
 Imports TELRAREL.Common.DAL.Silos.TaxCapitalGain
 Imports TELRAREL.Common.DAL.Silos.TaxCapitalGain_SimpleList
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.Helpers.Queries
 Imports TELRAREL.Common.Reports.DataSubmission.Template
 Imports TELRAREL.Common.Structures

@@ -34,7 +34,7 @@ Partial Public Class Report
     Private Sub TaxReturn_AlimonyPaid()
 
         ' Does section have data ?
-        Dim result = Helpers.RENNONOR.DataLayer.TaxReturn_QuestionScreen.Get(, _taxReturnID, 138)
+        Dim result As DAL.Framework.CacheItem = Helpers.RENNONOR.DataLayer.TaxReturn_QuestionScreen.Get(, _taxReturnID, 138)
         ' A failure throws. Only an empty screen result skips the section, title included.
         If Not result.Success Then Throw New Structures.CacheItemException(result)
 

@@ -5,6 +5,7 @@ Imports TELRAREL.Common.Structures
 Imports TELRAREL.Common.DAL.ViewSilos
 Imports RalnoRo.Reporting.Constants
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.DAL.Silos
 
 Namespace Reports.DataSubmission.Template

@@ -3,6 +3,7 @@ Imports RalnoRo.Reporting.Rendering
 Imports TELRAREL.Common.DAL.Framework
 Imports TELRAREL.Common.DAL.Silos
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.Structures
 
 Namespace Reports.DataSubmission.Template

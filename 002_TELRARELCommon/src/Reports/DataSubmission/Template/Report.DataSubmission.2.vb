@@ -7,6 +7,7 @@ Imports TELRAREL.Common.DAL.Framework
 Imports TELRAREL.Common.ValidationStructures
 Imports TELRAREL.Common.Structures
 Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Helpers.CaptionHelper
 Imports TELRAREL.Common.DAL.Enums
 Imports System.Drawing
 Imports TELRAREL.Common.Messages.Forms

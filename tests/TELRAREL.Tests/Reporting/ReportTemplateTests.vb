@@ -1,0 +1,40 @@
+Imports TELRAREL.Common.Helpers
+Imports Xunit
+
+Namespace Reporting
+
+  ''' <summary>
+  ''' First-commit report templates run over the loaded database through the program's own silos,
+  ''' rendered by ReportHelper.
+  ''' </summary>
+  Public Class ReportTemplateTests
+
+    Public Sub New()
+      Dim service As New TELRAREL.Common.DAL.AppDBService()
+      RENNONOR.DataLayer = service
+      Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
+    End Sub
+
+    <Fact>
+    Public Sub ClientTemplate_PdfAndXlsxHoldTheClientsOfTheDatabase()
+      Dim clients = RENNONOR.DataLayer.Client_List.Get(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True)
+      Assert.True(clients.Success, clients.ExtendedErrorMessage)
+      Assert.NotEmpty(clients.Data.Rows)
+      Dim first = clients.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.Client_List.Fields.CLIENTREF)
+
+      Dim helper As New RalnoRo.Reporting.Helpers.ReportHelper(New TELRAREL.Common.Reports.Client.Excel.Report(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True))
+      Using pdf = UglyToad.PdfPig.PdfDocument.Open(helper.RenderAsPDF())
+        Dim text = pdf.GetPage(1).Text
+        Assert.Contains("Client Name", text)
+        Assert.Contains(first, text)
+      End Using
+      Using workbook As New ClosedXML.Excel.XLWorkbook(New IO.MemoryStream(helper.RenderAsXLSX("Clients", Nothing)))
+        Dim cells = workbook.Worksheet(1).CellsUsed().Select(Function(c) c.GetString()).ToList()
+        Assert.Contains("Client Name", cells)
+        Assert.Contains(first, cells)
+      End Using
+    End Sub
+
+  End Class
+
+End Namespace
