@@ -35,16 +35,18 @@ Namespace Helpers
 
         ''' <summary>
         ''' GetViewCellCaption under the names InterviewScreenDataViewCellId / screenControlID for
-        ''' the cell id.
+        ''' the cell id, Client, TaxReturnType, isSpouse and WorkflowType for the others.
         ''' </summary>
         Public Shared Function GetViewCellCaption(Optional cellID As Object = Nothing, Optional clientID As Integer? = Nothing,
                                                   Optional taxReturnTypeID As Integer? = Nothing, Optional taxYear As Integer? = Nothing, Optional inclSpouse_IsYes As Boolean? = Nothing,
                                                   Optional workflowTypeID As Integer? = Nothing, Optional isReport As Boolean = False,
                                                   Optional currencyCode As String = Nothing, Optional webUID As Integer? = Nothing,
                                                   Optional InterviewScreenDataViewCellId As Object = Nothing, Optional screenControlID As Object = Nothing,
-                                                  Optional IsReportItem As Boolean = False) As String
-            Return GetViewCellCaption(CInt(FirstGiven(cellID, InterviewScreenDataViewCellId, screenControlID)), clientID, taxReturnTypeID, taxYear,
-                                      inclSpouse_IsYes.GetValueOrDefault, workflowTypeID, isReport OrElse IsReportItem, currencyCode, webUID)
+                                                  Optional Client As Integer? = Nothing, Optional TaxReturnType As Integer? = Nothing,
+                                                  Optional isSpouse As Boolean? = Nothing, Optional WorkflowType As Integer? = Nothing,
+                                                  Optional IsReportItem As Boolean = False, Optional showUserCaption As Boolean = False) As String
+            Return GetViewCellCaption(CInt(FirstGiven(cellID, InterviewScreenDataViewCellId, screenControlID)), If(clientID, Client), If(taxReturnTypeID, TaxReturnType), taxYear,
+                                      If(inclSpouse_IsYes, isSpouse).GetValueOrDefault, If(workflowTypeID, WorkflowType), isReport OrElse IsReportItem, currencyCode, webUID)
         End Function
 
         Private Shared Function FirstGiven(ParamArray values() As Object) As Object

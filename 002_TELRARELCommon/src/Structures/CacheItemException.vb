@@ -26,6 +26,13 @@ Public Class CacheItemException
         Me.IsEmptyDataError = isEmptyDataError AndAlso cacheItem IsNot Nothing AndAlso cacheItem.Success
     End Sub
 
+    ''' <summary>
+    ''' The form the report helpers use for a lookup that did not return its single row.
+    ''' </summary>
+    Public Sub New(cacheItem As CacheItem, bMissingData As Boolean?)
+        Me.New(cacheItem, bMissingData.GetValueOrDefault, False)
+    End Sub
+
     Public Sub New(message As String, Optional userErrorMessage As String = Nothing, Optional parameterText As String = Nothing, Optional innerException As Exception = Nothing)
         MyBase.New(message, innerException)
         Me.UserErrorMessage = If(userErrorMessage, message)

@@ -23,5 +23,16 @@ Namespace Controls.TextBoxes
 			BackColor = ReadOnlyBackColor
 		End Sub
 
+		''' <summary>The cell padding around the inner box shows the panel's colour, not the box's.</summary>
+		Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
+			If Parent Is Nothing Then
+				MyBase.OnPaintBackground(e)
+				Return
+			End If
+			Using brush As New SolidBrush(Parent.BackColor)
+				e.Graphics.FillRectangle(brush, ClientRectangle)
+			End Using
+		End Sub
+
 	End Class
 End Namespace

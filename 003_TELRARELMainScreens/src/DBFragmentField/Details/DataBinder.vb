@@ -586,7 +586,7 @@ Namespace DBFragmentField.Details
                 Throw New ScreenDataException(FILTER_PANEL_DATA.FragmentID_CACHEITEM)
             End If
             ' The combo's value is FRAGMENTID and its display text is WORKSHEETNAME.
-            cfg_Fields.FragmentIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FragmentID_CACHEITEM.Data, Fragment.Fields.FRAGMENTID, Fragment.Fields.WORKSHEETNAME)
+            cfg_Fields.FragmentIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FragmentID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.Fragment.Fields.FRAGMENTID, TELRAREL.Common.DAL.Silos.Fragment.Fields.WORKSHEETNAME)
 
 
             WFSV.IsSuppressEvents = False

@@ -136,7 +136,7 @@ Namespace DBUser.Details
         ''' not initialised yet, the grid has pending changes, or its cached data is no longer
         ''' valid. A reload also restores the grid's dependency permission to Edit.
         ''' </summary>
-        Public Sub RefreshGrids_DBUserTeamRoleTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_DBUserTeamRoleTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
             If Not _cfg.Fields.DBUserTeamRoleGrid.IsInitialised Then
                 _cfg.Fields.DBUserTeamRoleGrid.Initialise()
@@ -153,7 +153,7 @@ Namespace DBUser.Details
         ''' The leave allowance tab follows the same lazy initialise and conditional reload rules as
         ''' the Team Roles tab.
         ''' </summary>
-        Public Sub RefreshGrids_TeamLeaveAllowanceTab(sender As Object, e As EventArgs)
+        Public Sub RefreshGrids_TeamLeaveAllowanceTab(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
 
             If Not _cfg.Fields.TeamLeaveAllowanceGrid.IsInitialised Then
                 _cfg.Fields.TeamLeaveAllowanceGrid.Initialise()
@@ -776,7 +776,7 @@ Namespace DBUser.Details
         ''' refresh methods has its own flag. The lock block below runs only when the dirty state
         ''' flips, not on every keystroke.
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = UserInteractionType.None, Optional gridName As String = Nothing)
 
             Static tabStateIsDirty As Boolean
             Dim dataEntryPermissionType As PermissionType
@@ -838,7 +838,7 @@ Namespace DBUser.Details
 
         End Sub
 
-        Public Sub DBUserTeamRole_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub DBUserTeamRole_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = UserInteractionType.None, Optional gridName As String = Nothing)
 
             Static tabStateIsDirty As Boolean
             Dim dataEntryPermissionType As PermissionType
@@ -899,7 +899,7 @@ Namespace DBUser.Details
 
         End Sub
 
-        Public Sub TeamLeaveAllowance_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub TeamLeaveAllowance_RefreshControlPermissions(Optional userInteractionType As UserInteractionType = UserInteractionType.None, Optional gridName As String = Nothing)
 
             Static tabStateIsDirty As Boolean
             Dim dataEntryPermissionType As PermissionType

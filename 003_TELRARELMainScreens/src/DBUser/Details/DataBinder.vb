@@ -180,8 +180,8 @@ Public Class DataBinder
             If Not (SCREENDATA.JobTitleIDComboBox_CACHEITEM.Success) Then Throw New ScreenDataException(SCREENDATA.JobTitleIDComboBox_CACHEITEM)
             .JobTitleIDComboBox.Initialize(
                 SCREENDATA.JobTitleIDComboBox_CACHEITEM.Data,
-                JobTitle.Fields.JOBTITLEID,
-                JobTitle.Fields.JOBTITLENAME)
+                TELRAREL.Common.DAL.Silos.JobTitle.Fields.JOBTITLEID,
+                TELRAREL.Common.DAL.Silos.JobTitle.Fields.JOBTITLENAME)
             If .DBUserID.HasValue Then
                 .JobTitleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(JOBTITLEID, True)
             End If
@@ -200,8 +200,8 @@ Public Class DataBinder
             If Not (SCREENDATA.LocationIDComboBox_CACHEITEM.Success) Then Throw New ScreenDataException(SCREENDATA.LocationIDComboBox_CACHEITEM)
             .LocationIDComboBox.Initialize(
                 SCREENDATA.LocationIDComboBox_CACHEITEM.Data,
-                Location.Fields.LOCATIONID,
-                Location.Fields.LOCATIONNAME)
+                TELRAREL.Common.DAL.Silos.Location.Fields.LOCATIONID,
+                TELRAREL.Common.DAL.Silos.Location.Fields.LOCATIONNAME)
             If .DBUserID.HasValue Then
                 .LocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(LOCATIONID, True)
             End If
@@ -244,8 +244,8 @@ Public Class DataBinder
             If Not (SCREENDATA.UserRoleIDComboBox_CACHEITEM.Success) Then Throw New ScreenDataException(SCREENDATA.UserRoleIDComboBox_CACHEITEM)
             .UserRoleIDComboBox.Initialize(
                 SCREENDATA.UserRoleIDComboBox_CACHEITEM.Data,
-                DBUserRole.Fields.USERROLEID,
-                DBUserRole.Fields.USERROLENAME)
+                TELRAREL.Common.DAL.Silos.DBUserRole.Fields.USERROLEID,
+                TELRAREL.Common.DAL.Silos.DBUserRole.Fields.USERROLENAME)
             If .DBUserID.HasValue Then
                 .UserRoleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(USERROLEID, True)
             End If
@@ -270,7 +270,7 @@ Public Class DataBinder
             ' DEFAULTWORKPATTERNID. On the first load the location was just cleared, so this only
             ' takes effect on later refreshes. It must stay after the location combo is filled.
             If Not (.DBUserID.HasValue) AndAlso .LocationIDComboBox.SelectedValue.HasValue Then
-                .WorkPatternIDComboBox.SelectedValue = RENNONOR.DataLayer.Location.Get(False, .LocationIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(Location.Fields.DEFAULTWORKPATTERNID, True)
+                .WorkPatternIDComboBox.SelectedValue = RENNONOR.DataLayer.Location.Get(False, .LocationIDComboBox.SelectedValue).GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.Location.Fields.DEFAULTWORKPATTERNID, True)
             End If
 
             WFSV.IsSuppressEvents = False

@@ -225,12 +225,12 @@ Namespace Project.List
                     Case "GRID_EDITLEGACYPROJECTBUTTON"
                         If row.Value(.Grid_Columns.ProjectID) IsNot Nothing Then
                             App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.LegacyProject.Details.Configuration),
-                                                        New TELRAREL.Main.Screens.LegacyProject.Details.SpawnParameters With {.LegacyProjectID = row.Value(.Grid_Columns.LegacyProjectID)})
+                                                        New TELRAREL.Main.Screens.LegacyProject.Details.SpawnParameters With {.LegacyProjectID = row.Value(Fields.Grid_Columns.LegacyProjectID)})
                         End If
                     Case "GRID_EDITPROJECTBUTTON"
                         If row.Value(.Grid_Columns.ProjectID) IsNot Nothing Then
                             App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.Project.Details.Configuration),
-                                                        New TELRAREL.Main.Screens.Project.Details.SpawnParameters With {.ProjectID = row.Value(.Grid_Columns.ProjectID)})
+                                                        New TELRAREL.Main.Screens.Project.Details.SpawnParameters With {.ProjectID = row.Value(Fields.Grid_Columns.ProjectID)})
                         End If
 
                 End Select

@@ -281,8 +281,8 @@ Public Class Fields
       "Standard Fees",
       ColumnSummaryType.None, Nothing, False, Nothing,
       ContentAlignment.MiddleLeft,
-      Currency.Fields.CURRENCYID,
-      Currency.Fields.CURRENCYCODE,
+      TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYID,
+      TELRAREL.Common.DAL.Silos.Currency.Fields.CURRENCYCODE,
       Nothing, Nothing, Nothing, Nothing)
     Grid_Columns.CurrencyCode = New GridColumn(TELRAREL.Common.DAL.Silos.ProjectPrice.Fields.CURRENCYCODE, ColumnType.TextColumn, Nothing, Nothing,
       PinnedColumnPosition.None, PermissionType.READONLY, False, False, False, False, Nothing, Nothing, Nothing, Nothing,

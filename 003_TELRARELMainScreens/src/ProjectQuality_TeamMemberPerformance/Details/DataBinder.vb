@@ -483,7 +483,7 @@ Namespace ProjectQuality_TeamMemberPerformance.Details
 
             If Not FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM, False, False)
 
-            f.JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, JobTitleGroup.Fields.JOBTITLEGROUPID, JobTitleGroup.Fields.JOBTITLEGROUPNAME)
+            f.JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPID, TELRAREL.Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPNAME)
 
             ' Only replace filter value from spawn parameters when screen first initialises and replacement value is supplied
             If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then f.JobTitleGroupIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.JobTitleGroupID
@@ -501,7 +501,7 @@ Namespace ProjectQuality_TeamMemberPerformance.Details
 
             If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM, False, False)
 
-            f.LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location.Fields.LOCATIONID, Location.Fields.LOCATIONNAME)
+            f.LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.Location.Fields.LOCATIONID, TELRAREL.Common.DAL.Silos.Location.Fields.LOCATIONNAME)
 
             ' Only replace filter value from spawn parameters when screen first initialises and replacement value is supplied
             If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then f.LocationIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.LocationID

@@ -327,7 +327,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
                 FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM = DataLayer.JobTitleGroup.Get()
                 If Not FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM, False, False)
-                .JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, JobTitleGroup.Fields.JOBTITLEGROUPID, JobTitleGroup.Fields.JOBTITLEGROUPNAME)
+                .JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPID, TELRAREL.Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPNAME)
 
                 If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then
                     .JobTitleGroupIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.JobTitleGroupID

@@ -87,7 +87,7 @@ Public Class DataBinder
         ' SelectedValue is set so the value can match a list item.
         SCREENDATA.CurrencyIDComboBox_CACHEITEM = RENNONOR.DataLayer.Currency.Get(Nothing, False, False, Nothing)
         If Not SCREENDATA.CurrencyIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.CurrencyIDComboBox_CACHEITEM, False, False)
-        f.CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+        f.CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Currency.Fields.CURRENCYID, Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
         If f.TaxAlimonyID IsNot Nothing Then f.CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxAlimony.Fields.CURRENCYID, True)
         If f.TaxAlimonyID IsNot Nothing Then f.PriorYearAlimonyAmtUSDTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(TaxAlimony.Fields.PRIORYEARALIMONYAMTUSD, True)
         If f.TaxAlimonyID IsNot Nothing Then f.SocialSecurityNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxAlimony.Fields.SOCIALSECURITYNO, True)

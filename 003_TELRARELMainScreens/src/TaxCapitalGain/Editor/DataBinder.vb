@@ -96,7 +96,7 @@ Public Class DataBinder
             With SCREENDATA.CountryIDComboBox_CACHEITEM
                 If Not .Success Then Throw New ScreenDataException(SCREENDATA.CountryIDComboBox_CACHEITEM)
             End With
-            .CountryIDComboBox.Initialize(SCREENDATA.CountryIDComboBox_CACHEITEM.Data, Country.Fields.COUNTRYID, Country.Fields.COUNTRYNAME)
+            .CountryIDComboBox.Initialize(SCREENDATA.CountryIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Country.Fields.COUNTRYID, Common.DAL.Silos.Country.Fields.COUNTRYNAME)
             ' The list must be initialised before SelectedValue is set, so the stored ID has a
             ' matching item to select.
             If .TaxCapitalGainID IsNot Nothing Then .CountryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainSilo.Fields.COUNTRYID)
@@ -105,7 +105,7 @@ Public Class DataBinder
             With SCREENDATA.CurrencyIDComboBox_CACHEITEM
                 If Not .Success Then Throw New ScreenDataException(SCREENDATA.CurrencyIDComboBox_CACHEITEM)
             End With
-            .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+            .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Currency.Fields.CURRENCYID, Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
             If .TaxCapitalGainID IsNot Nothing Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainSilo.Fields.CURRENCYID)
             If .TaxCapitalGainID IsNot Nothing Then .PurchaseDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(TaxCapitalGainSilo.Fields.PURCHASEDATE)
             If .TaxCapitalGainID IsNot Nothing Then .PurchasePriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(TaxCapitalGainSilo.Fields.PURCHASEPRICE)

@@ -292,7 +292,7 @@ Public Class BusinessLogic
                     .HasTaxCompanySocialSecurityAgreement =
                         RENNONOR.DataLayer.Country.Get(.CountryIDComboBox.SelectedValue, False, False, False, Nothing) _
                             .GetSingleValue(Of Boolean) _
-                            (Country.Fields.HASTAXCOMPANYSOCIALSECURITYAGREEMENT, True)
+                            (Common.DAL.Silos.Country.Fields.HASTAXCOMPANYSOCIALSECURITYAGREEMENT, True)
                 Else
                     .HasTaxCompanySocialSecurityAgreement = False
                 End If

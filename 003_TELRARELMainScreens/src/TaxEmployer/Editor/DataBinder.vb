@@ -92,7 +92,7 @@ Public Class DataBinder
             If Not SCREENDATA.DefaultCurrencyIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.DefaultCurrencyIDComboBox_CACHEITEM, False, False)
             ' Each list is filled before the stored ID is selected, so the selection is matched
             ' against loaded items.
-            .DefaultCurrencyIDComboBox.Initialize(SCREENDATA.DefaultCurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+            .DefaultCurrencyIDComboBox.Initialize(SCREENDATA.DefaultCurrencyIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Currency.Fields.CURRENCYID, Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
             If .TaxEmployerID IsNot Nothing Then .DefaultCurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(TaxEmployerSilo.Fields.DEFAULTCURRENCYID, True)
 
             If .TaxEmployerID IsNot Nothing Then .EmployerNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxEmployerSilo.Fields.EMPLOYERNAME, True)

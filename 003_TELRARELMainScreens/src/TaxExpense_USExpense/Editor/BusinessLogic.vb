@@ -79,7 +79,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 ' The displayed currency code follows the ID and is cleared when no currency is
                 ' chosen.
-                If .CurrencyID.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID, False, False, Nothing).GetSingleValue(Of String)(Currency.Fields.CURRENCYCODE, True) Else .CurrencyCodeTextBox.Value = Nothing
+                If .CurrencyID.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID, False, False, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Currency.Fields.CURRENCYCODE, True) Else .CurrencyCodeTextBox.Value = Nothing
             End With
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage)

@@ -93,7 +93,7 @@ Namespace TaxExpense_USExpense.Editor
         ' return.
         If .TaxExpenseID Is Nothing AndAlso .TaxReturnID IsNot Nothing Then .TaxReturnStatusID_IsFinal = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.TAXRETURNSTATUSID_ISFINAL)
         If .TaxExpenseID IsNot Nothing Then .CurrencyCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(TaxExpense.Fields.CURRENCYCODE)
-        If .TaxExpenseID Is Nothing AndAlso .CurrencyID IsNot Nothing Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID).GetSingleValue(Of String)(Currency.Fields.CURRENCYCODE)
+        If .TaxExpenseID Is Nothing AndAlso .CurrencyID IsNot Nothing Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Currency.Get(.CurrencyID).GetSingleValue(Of String)(Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
 
         ' The expense type list is filtered by category. Without a category the combo gets
         ' NoAccess and no list is loaded.

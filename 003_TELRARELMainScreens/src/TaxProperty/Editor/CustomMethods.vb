@@ -42,7 +42,7 @@ Namespace TaxProperty.Editor
                 ' read, so the UK flag and rented answer stay unchanged.
                 If Not r.IsSingleRow Then Return New CustomMethodSingleRowDataError(r)
 
-                .CountryID_IsUK = r.Data.Rows(0).Field(Of Boolean)(Country.Fields.ISUK)
+                .CountryID_IsUK = r.Data.Rows(0).Field(Of Boolean)(Common.DAL.Silos.Country.Fields.ISUK)
                 ' A non-UK address clears the rented answer rather than keeping the earlier value.
                 If .CountryID_IsUK <> True Then .EverRentedYNAnswerIDComboBox.SelectedValue = Nothing
 

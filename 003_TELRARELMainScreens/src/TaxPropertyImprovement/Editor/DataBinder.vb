@@ -114,7 +114,7 @@ Namespace TaxPropertyImprovement.Editor
         If Not SCREENDATA.CurrencyIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.CurrencyIDComboBox_CACHEITEM)
         ' Initialize the list before setting SelectedValue, otherwise the stored ID has no item to
         ' match.
-        .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Currency.Fields.CURRENCYID, Currency.Fields.CURRENCYCODE)
+        .CurrencyIDComboBox.Initialize(SCREENDATA.CurrencyIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Currency.Fields.CURRENCYID, Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
         If .TaxPropertyImprovementID.HasValue Then .CurrencyIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.CURRENCYID)
 
         If .TaxPropertyImprovementID.HasValue Then .ImprovementAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.TaxPropertyImprovement.Fields.IMPROVEMENTAMT)

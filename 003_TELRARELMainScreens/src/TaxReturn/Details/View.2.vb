@@ -6,7 +6,6 @@ Imports RalnoRo.WinForms.Forms.Detail.CommandSets
 Imports RalnoRo.WinForms.Controls.Separators
 Namespace TaxReturn.Details
     Partial Public Class View
-        Inherits RalnoRo.WinForms.Forms.Views.DetailView(Of TaxReturnDetailsViewModel)
 
 #Region "Form setup"
         ''' <summary>

@@ -514,8 +514,8 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
                 Return New State(
                      Not .TaxReturnID.HasValue,
                      Not .CorrespondenceAddressYNAnswerIDComboBox.SelectedValue.HasValue OrElse Not .CorrespondenceAddressYNAnswerIDComboBox.SelectedDataRow.Field(Of Boolean)(YNAnswer.Fields.ISYES).ExactMatch(True),
-                     Not .CorrespondenceCountryIDComboBox.SelectedValue.HasValue OrElse .CorrespondenceCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Country.Fields.ISNOTUS).ExactMatch(True),
-                     Not .CorrespondenceCountryIDComboBox.SelectedValue.HasValue OrElse .CorrespondenceCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Country.Fields.ISUS).ExactMatch(True),
+                     Not .CorrespondenceCountryIDComboBox.SelectedValue.HasValue OrElse .CorrespondenceCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.Country.Fields.ISNOTUS).ExactMatch(True),
+                     Not .CorrespondenceCountryIDComboBox.SelectedValue.HasValue OrElse .CorrespondenceCountryIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.Country.Fields.ISUS).ExactMatch(True),
                      .TaxReturnID.HasValue,
                      .IsNotValidNationality.ExactMatch(True),
                      .TaxReturnStatusID_IsFinal.ExactMatch(True))

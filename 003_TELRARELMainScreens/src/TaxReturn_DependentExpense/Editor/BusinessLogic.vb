@@ -151,7 +151,7 @@ Public Class BusinessLogic
                 Case "TAXDEPENDENTEXPENSEGRID_EDITTAXDEPENDENTEXPENSEBUTTON"
                     ' Rows without an ID are ignored, so no editor opens for them.
                     If row.Value(.TaxDependentExpenseGrid_Columns.TaxDependentExpenseID) IsNot Nothing Then
-                        Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentExpense.Editor.SpawnParameters With {.TaxDependentExpenseID = row.Value(.TaxDependentExpenseGrid_Columns.TaxDependentExpenseID)}
+                        Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentExpense.Editor.SpawnParameters With {.TaxDependentExpenseID = row.Value(_cfg.Fields.TaxDependentExpenseGrid_Columns.TaxDependentExpenseID)}
                         Dim scPopupResult = MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxDependentExpense.Editor.Configuration), ssParameters)
                         If scPopupResult.Result <> DialogResult.Cancel OrElse scPopupResult.HasRowVersionValidation Then
                             _cfg.Refresh()
@@ -182,7 +182,7 @@ Public Class BusinessLogic
             Select Case buttonName
                 Case "TAXDEPENDENTPROVIDERGRID_EDITTAXDEPENDENTPROVIDERBUTTON"
                     If row.Value(.TaxDependentProviderGrid_Columns.TaxDependentProviderID) IsNot Nothing Then
-                        Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentProvider.Editor.SpawnParameters With {.TaxDependentProviderID = row.Value(.TaxDependentProviderGrid_Columns.TaxDependentProviderID)}
+                        Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentProvider.Editor.SpawnParameters With {.TaxDependentProviderID = row.Value(_cfg.Fields.TaxDependentProviderGrid_Columns.TaxDependentProviderID)}
                         Dim scPopupResult = MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxDependentProvider.Editor.Configuration), ssParameters)
                         If scPopupResult.Result <> DialogResult.Cancel OrElse scPopupResult.HasRowVersionValidation Then
                             _cfg.Refresh()

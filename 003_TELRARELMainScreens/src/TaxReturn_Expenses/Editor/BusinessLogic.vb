@@ -147,7 +147,7 @@ Namespace TaxReturn_Expenses.Editor
             ' shared cache is invalid. Otherwise the cached rows are kept.
             If Not _cfg.IsInitialised OrElse         ' If not initialised - always refresh
                _cfg.Fields.TaxExpense_NonUSGrid.IsDirty OrElse  ' If the local dataset is dirty -or-
-               Not Main.TaxExpense_NonUSGrid_DATA.IsValid Then   ' If the global data cache has been invalidated (or never set) for the current parameter hash - refresh
+               Not TaxExpense_NonUSGrid_DATA.IsValid Then   ' If the global data cache has been invalidated (or never set) for the current parameter hash - refresh
                 _cfg.DataBinder.Refresh_TaxExpense_NonUSGrid()
                 ' After a reload, the dependency permission is lifted to modifiable.
                 _cfg.Fields.TaxExpense_NonUSGrid.ControlPermissions.DependencyPermissionType = Security.PermissionType.Modifiable
@@ -159,7 +159,7 @@ Namespace TaxReturn_Expenses.Editor
 
             If Not _cfg.IsInitialised OrElse         ' If not initialised - always refresh
                _cfg.Fields.TaxExpense_USGrid.IsDirty OrElse  ' If the local dataset is dirty -or-
-               Not Main.TaxExpense_USGrid_DATA.IsValid Then   ' If the global data cache has been invalidated (or never set) for the current parameter hash - refresh
+               Not TaxExpense_USGrid_DATA.IsValid Then   ' If the global data cache has been invalidated (or never set) for the current parameter hash - refresh
                 _cfg.DataBinder.Refresh_TaxExpense_USGrid()
                 _cfg.Fields.TaxExpense_USGrid.ControlPermissions.DependencyPermissionType = Security.PermissionType.Modifiable
             End If

@@ -204,7 +204,7 @@ Namespace TaxReturn_IRAAccount.Editor
                                 ' ID never satisfy the Where comparison.
                                 Dim rowKey As Integer? = errorRow.Field(Of Integer?)(Fields.Grid_Columns.TaxIRAContributionID.ColumnName)
                                 If rowKey IsNot Nothing Then
-                                    Dim findRows As IEnumerable(Of DataRow) = From row As DataRow In gridTable.Rows().Cast(Of Object)
+                                    Dim findRows As IEnumerable(Of DataRow) = From row As DataRow In gridTable.Rows().Cast(Of DataRow)
                                                                               Where row.Field(Of Integer?)(Fields.Grid_Columns.TaxIRAContributionID.ColumnName) = rowKey
                                                                               Select row
                                     If Not findRows.Any() Then

@@ -103,7 +103,7 @@ Public Class Configuration
 
         'This screen is a Data Management Screen
 
-        If RENNONOR.CurrentUser.SecurityContext.GetPermissionType(SCREEN_SECURITYGROUPCODE) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
+        If WFSV.CurrentUser.SecurityContext.GetPermissionType(SCREEN_SECURITYGROUPCODE) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
 
             ' Exits before the Try, so no parts are created and no critical error is reported for
             ' a denied user.
@@ -224,7 +224,7 @@ Public Class Configuration
         '*******************************************************************************
 
         'Reset Screen Level Cache Items
-        RENNONOR.IsSuppressEvents = True
+        WFSV.IsSuppressEvents = True
 
         ' Events stay suppressed while the cached rows are cleared, so change handlers do not run
         ' against empty data.
@@ -232,7 +232,7 @@ Public Class Configuration
         SCREENDATA.ISATypeIDComboBox_CACHEITEM = Nothing
         SCREENDATA.ISAYNAnswerIDComboBox_CACHEITEM = Nothing
 
-        RENNONOR.IsSuppressEvents = False
+        WFSV.IsSuppressEvents = False
 
         ' IsInitialised is still False from Initialise here, so Refresh always reloads the
         ' controls on first show.
@@ -267,7 +267,7 @@ Public Class Configuration
 
             ' Permissions are applied before RefreshState and before focus is chosen, so focus
             ' lands on a control in its final state.
-            _businessLogic.Main_RefreshControlPermissions(InteractionType:=UserInteractionType.Change)
+            _businessLogic.Main_RefreshControlPermissions(userInteractionType:=UserInteractionType.Change)
 
             _businessLogic.RefreshState()
 

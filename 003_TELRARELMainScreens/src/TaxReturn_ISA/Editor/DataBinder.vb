@@ -76,7 +76,7 @@ Public Class DataBinder
 
     Public Sub RefreshControls()
 
-        RENNONOR.IsSuppressEvents = True
+        WFSV.IsSuppressEvents = True
 
         With _cfg.Fields
 
@@ -105,7 +105,7 @@ Public Class DataBinder
 
             ' Events are switched back on before leaving. Otherwise they would stay suppressed.
             If _cfg.IsAbortAndClose Then
-                RENNONOR.IsSuppressEvents = False
+                WFSV.IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -125,7 +125,7 @@ Public Class DataBinder
 
             ' The choice lists are loaded on every refresh, even with no TaxReturnID, so a new
             ' record still offers its choices.
-            SCREENDATA.ISATypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ISAType.Get(ISATypeID:=Nothing, proxy:=Nothing)
+            SCREENDATA.ISATypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ISAType.Get(Nothing, Nothing)
 
             If SCREENDATA.ISATypeIDComboBox_CACHEITEM.Success = False Then
                 Throw New ScreenDataException(SCREENDATA.ISATypeIDComboBox_CACHEITEM, False, False)
@@ -138,7 +138,7 @@ Public Class DataBinder
 
             '--------------------------------------------------------------------------------------------------------
 
-            SCREENDATA.ISAYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(Now:=False, YNAnswerID:=Nothing, add:=True, proxy:=Nothing)
+            SCREENDATA.ISAYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
 
             If SCREENDATA.ISAYNAnswerIDComboBox_CACHEITEM.Success = False Then
                 Throw New ScreenDataException(SCREENDATA.ISAYNAnswerIDComboBox_CACHEITEM, False, False)
@@ -152,7 +152,7 @@ Public Class DataBinder
 
         End With
 
-        RENNONOR.IsSuppressEvents = False
+        WFSV.IsSuppressEvents = False
 
         ' Values set while loading do not count as user changes.
         IsDirty = False

@@ -130,16 +130,16 @@ Public Class DataBinder
                   ' Error rows with an ID overwrite the matching grid row; rows without an ID have
                   ' never been saved and are inserted at the top.
                   For Each errorRow As DataRow In .Grid.ErrorData.Rows
-                     Dim taxdividend_NonUSID As Integer? = errorRow.Field(Of Integer?)(Fields.Grid_Columns.TaxDividend_NonUSID.ColumnName)
+                     Dim taxdividend_NonUSID As Integer? = errorRow.Field(Of Integer?)(Fields.Grid_Columns.TaxDividendID.ColumnName)
                      If taxdividend_NonUSID IsNot Nothing Then
                         Dim gridRows = From row As DataRow In GridTable.Rows
                                        Select row
-                                       Where row.Field(Of Integer?)(Fields.Grid_Columns.TaxDividend_NonUSID.ColumnName) = taxdividend_NonUSID
+                                       Where row.Field(Of Integer?)(Fields.Grid_Columns.TaxDividendID.ColumnName) = taxdividend_NonUSID
                         If Not gridRows.Any Then
                            Dim errorText As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                            ' Only the error text from the first "*" onward is kept for the
                            ' message.
-                           missingRows.Add($"{Fields.Grid_Columns.TaxDividend_NonUSID.ColumnName}: {taxdividend_NonUSID}{vbCrLf}{errorText.Substring(errorText.IndexOf("*"c))}{vbCrLf}")
+                           missingRows.Add($"{Fields.Grid_Columns.TaxDividendID.ColumnName}: {taxdividend_NonUSID}{vbCrLf}{errorText.Substring(errorText.IndexOf("*"c))}{vbCrLf}")
                         Else
                            ' ItemArray copies values by position, so the error table must have the
                            ' same column order as this table, including the appended columns.

@@ -100,8 +100,8 @@ Public Class Configuration
         ScreenTitle = "Non-US Partnerships"
 
         'This check is made at the highest level to ensure other security groups can access the screen
-        If WFSV.CurrentUser.SecurityContext.GetPermissionType(SecurityGroup.TDOSubmissions) = PermissionType.None Then
-            AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", SecurityGroup.TDOSubmissions))
+        If WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS) = PermissionType.None Then
+            AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS))
             Return
         End If
 

@@ -115,9 +115,9 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
 			' Events stay suppressed while caches and the filter value are cleared. Otherwise the
 			' combo's SelectedValueChanged would refresh the grid against half-cleared data.
 			Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.SCREENDATA.CacheItem = Nothing
-			Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.Tabs.Main.Filters.TAB_MAIN_FILTER_DATA.TaxSelfEmploymentID_CACHEITEM = Nothing
+			Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.TAB_MAIN_FILTER_DATA.TaxSelfEmploymentID_CACHEITEM = Nothing
 			Fields.Main_TaxSelfEmploymentIDFilterComboBox.SelectedValue = Nothing
-			Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.Tabs.Main.GRID.Grid_DATA.CacheItem = Nothing
+			Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.Grid_DATA.CacheItem = Nothing
 			Fields.Grid.Clear()
 
 			'CW-2160: reset the event handlers set at the top of the routine
@@ -144,7 +144,7 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
 				' RefreshState and the grid refresh check this flag and return early until the
 				' filters are rebuilt.
 				IsScreenTabFilterRefreshInProgress = True
-				If Not MainTab_IsInitialised OrElse Not Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.Tabs.Main.Filters.TAB_MAIN_FILTER_DATA.IsValid(Fields) Then
+				If Not MainTab_IsInitialised OrElse Not Screens.TaxReturn_NonUSSelfEmploymentVehicle.Editor.TAB_MAIN_FILTER_DATA.IsValid(Fields) Then
 					_dataBinder.RefreshTabFilters_MainTab()
 				End If
 				IsScreenTabFilterRefreshInProgress = False

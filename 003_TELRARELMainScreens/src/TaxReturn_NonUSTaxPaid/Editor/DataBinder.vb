@@ -69,35 +69,35 @@ Public Class DataBinder
                 Exit Sub
             End If
 
-            If .TaxReturnID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Fields.CLIENTID, True)
-            If .TaxReturnID IsNot Nothing Then .HasTaxPayment_NonUS = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Fields.HASTAXPAYMENT_NONUS, True)
-            If .TaxReturnID IsNot Nothing Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Fields.ISNOTVALIDNATIONALITY, True)
-            If .TaxReturnID IsNot Nothing Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Fields.TAXRETURNSTATUSID_ISFINAL, True)
-            If .TaxReturnID IsNot Nothing Then .VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Fields.VERSIONNO, True)
+            If .TaxReturnID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.CLIENTID, True)
+            If .TaxReturnID IsNot Nothing Then .HasTaxPayment_NonUS = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.HASTAXPAYMENT_NONUS, True)
+            If .TaxReturnID IsNot Nothing Then .IsNotValidNationality = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.ISNOTVALIDNATIONALITY, True)
+            If .TaxReturnID IsNot Nothing Then .TaxReturnStatusID_IsFinal = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.TAXRETURNSTATUSID_ISFINAL, True)
+            If .TaxReturnID IsNot Nothing Then .VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.VERSIONNO, True)
 
             'get data for NonUSTaxReturnFileYNAnswerIDComboBox
             SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
             If Not SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxReturnFileYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
-            If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnFileYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Fields.NONUSTAXRETURNFILEYNANSWERID, True)
+            .NonUSTaxReturnFileYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnFileYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXRETURNFILEYNANSWERID, True)
 
             'get data for NonUSTaxReturnYNAnswerIDComboBox
             SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
             If Not SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxReturnYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
-            If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Fields.NONUSTAXRETURNYNANSWERID, True)
+            .NonUSTaxReturnYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXRETURNYNANSWERID, True)
 
             'get data for NonUSTaxYNAnswerIDComboBox
             SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
             If Not SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Silos.YNAnswer.Fields.YNANSWERID, Silos.YNAnswer.Fields.YNANSWERNAME)
-            If .TaxReturnID IsNot Nothing Then .NonUSTaxYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Fields.NONUSTAXYNANSWERID, True)
+            .NonUSTaxYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            If .TaxReturnID IsNot Nothing Then .NonUSTaxYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXYNANSWERID, True)
 
 
             WFSV.IsSuppressEvents = False

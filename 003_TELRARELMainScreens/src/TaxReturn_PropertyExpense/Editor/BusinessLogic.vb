@@ -161,7 +161,7 @@ Namespace TaxReturn_PropertyExpense.Editor
           Case "GRID_EDITTAXPROPERTYEXPENSEBUTTON"
             ' Rows with no expense ID open no dialog.
             If row.Value(.Grid_Columns.TaxPropertyExpenseID) IsNot Nothing Then
-              Dim res = App.MainForm.OpenDialog(GetType(TaxPropertyExpense.Editor.Configuration), New TaxPropertyExpense.Editor.SpawnParameters() With {.TaxPropertyExpenseID = row.Value(.Grid_Columns.TaxPropertyExpenseID)})
+              Dim res = App.MainForm.OpenDialog(GetType(TaxPropertyExpense.Editor.Configuration), New TaxPropertyExpense.Editor.SpawnParameters() With {.TaxPropertyExpenseID = row.Value(Fields.Grid_Columns.TaxPropertyExpenseID)})
               If res.Result <> DialogResult.Cancel OrElse res.HasRowVersionValidation Then
                 _cfg.Refresh()
 

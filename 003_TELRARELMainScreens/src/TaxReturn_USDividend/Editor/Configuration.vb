@@ -141,8 +141,8 @@ Namespace TaxReturn_USDividend.Editor
       ScreenTitle = "US Dividend Income"
 
       'VerifySecurityContext
-      If WFSV.CurrentUser.SecurityContext.GetPermissionType(Structures.SCREENDATA.SECURITYGROUPNAME) = PermissionType.AccessDenied Then
-        AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Structures.SCREENDATA.SECURITYGROUPNAME))
+      If WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS) = PermissionType.AccessDenied Then
+        AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS))
         Exit Sub
       End If
 

@@ -335,7 +335,7 @@ Namespace TaxReturn_USEmploymentIncome.Editor
 
 			With _cfg.Fields
 
-				Dim procResultTr As ProcResult
+				Dim procResultTr As Framework.ProcResult
 
 				'********************************************************
 				'File: C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_USEmploymentIncome\TaxReturn_USEmploymentIncome.Editor\DataBinder.vb

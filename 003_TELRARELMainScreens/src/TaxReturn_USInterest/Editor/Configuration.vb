@@ -133,10 +133,10 @@ Namespace TaxReturn_USInterest.Editor
             ScreenTitle = "US Bank Interest"
 
 			' Check security
-            If WFSV.CurrentUser.SecurityContext.GetPermissionType(SecuritySet.TDOSubmissions, False) = PermissionType.AccessDenied Then
+            If WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS, False) = PermissionType.AccessDenied Then
                 ' The Return leaves Fields and the other parts unbuilt, so nothing after this
                 ' point may assume they exist.
-                AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", SecuritySet.TDOSubmissions), "You do not have permission to access to this screen")
+                AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS), "You do not have permission to access to this screen")
 				Return
 			End If
 
@@ -146,7 +146,7 @@ Namespace TaxReturn_USInterest.Editor
 				' Each part is created only when missing, so running Initialise again reuses the
 				' existing instances.
 				If (Fields Is Nothing) Then
-					_fields = New Fields(config:=Me)
+					_fields = New Fields(configuration:=Me)
 				End If
 
 				If (CustomMethods Is Nothing) Then
@@ -154,7 +154,7 @@ Namespace TaxReturn_USInterest.Editor
 				End If
 
 				If _dataBinder Is Nothing Then
-					_dataBinder = New DataBinder(config:=Me)
+					_dataBinder = New DataBinder(configuration:=Me)
 				End If
 
 				If _businessLogic Is Nothing Then

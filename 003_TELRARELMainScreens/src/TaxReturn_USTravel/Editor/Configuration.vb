@@ -170,7 +170,7 @@ Public Class Configuration
 				Me.IsContentShowing = True
 
 				'IF FORM IS DIRTY DATABINDING SECTION REFRESHES GRIDS
-				If Me.IsContentShowing Then _businessLogic.RefreshGrids_MainTab(RalnoRo.WinForms.Constants.UserInteractionType.True,RalnoRo.WinForms.Constants.UserInteractionType.True)
+				If Me.IsContentShowing Then _businessLogic.RefreshGrids_MainTab(RalnoRo.WinForms.Constants.UserInteractionType.True, EventArgs.Empty)
 
 				'IF THERE IS AN ERROR DO NOT REFRESH FORM STATE
 				If Me.IsAbortAndClose Then Exit Sub 'This is checked in Try section, but refresh state could be making code updates that we don't want to do

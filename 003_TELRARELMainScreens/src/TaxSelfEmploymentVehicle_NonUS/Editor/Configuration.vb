@@ -89,7 +89,7 @@ Public Class Configuration
             ' Order matters: Controller wires handlers onto Fields and BusinessLogic, so both must
             ' exist before it is built. Parts that already exist are reused.
             If _fields Is Nothing Then
-                _fields = New TaxSelfEmploymentVehicle_NonUS.Fields(Me)
+                _fields = New Fields(Me)
             End If
             If _dataBinder Is Nothing Then
                 _dataBinder = New DataBinder(Me)

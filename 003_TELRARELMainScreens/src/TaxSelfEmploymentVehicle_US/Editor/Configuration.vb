@@ -77,10 +77,10 @@ Public Class Configuration
     ScreenName = "TaxSelfEmploymentVehicle_US.Editor"
     ScreenTitle = "US Self-Employment Vehicle"
 
-    With RalnoRo.WinForms.Settings.WFSV
+    With RalnoRo.WinForms.Settings.WFSV.CurrentUser
       ' The permission check runs before any parts are built. On denial the method returns with
       ' Fields, DataBinder and BusinessLogic still unset.
-      If .CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
+      If .SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
         AccessDenied(String.Format("User has Access Denied permission for {0} Security Group", "TDO Submissions"), "You do not have permission to access to this screen", "Initialise")
         Exit Sub
       End If

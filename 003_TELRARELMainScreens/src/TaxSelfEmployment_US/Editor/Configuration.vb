@@ -93,8 +93,8 @@ Namespace TaxSelfEmployment_US.Editor
 
 			' The permission check comes before anything is built, so a denied user leaves every
 			' part unset.
-			If WFSV.CurrentUser.SecurityContext.GetPermissionType(SecurityGroup.TDO_SUBMISSIONS) = PermissionType.AccessDenied Then
-				AccessDenied($"User has Access Denied permission for {SecurityGroup.TDO_SUBMISSIONS} Security Group", "You do not have permission to access to this screen")
+			If WFSV.CurrentUser.SecurityContext.GetPermissionType(Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS) = PermissionType.AccessDenied Then
+				AccessDenied($"User has Access Denied permission for {Common.DAL.Constants.SecurityGroup.TDO_SUBMISSIONS} Security Group", "You do not have permission to access to this screen")
 				Exit Sub
 			End If
 

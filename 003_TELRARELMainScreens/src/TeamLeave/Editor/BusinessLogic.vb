@@ -4,7 +4,6 @@ Imports RalnoRo.WinForms.Helpers
 Imports TELRAREL.Common.DAL.Framework
 Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Common.Structures
-Imports DataLayer = TELRAREL.Common.Helpers.RENNONOR.DataLayer
 
 Namespace TeamLeave.Editor
 

@@ -197,7 +197,7 @@ Partial Public Class Configuration
       Call _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Show)
       Call _businessLogic.RefreshState()
       SelectInitialControl()
-      If Helpers.RENNONOR.IsRefreshMenuCount Then Call Main.MainForm.RefreshMenuItems()
+      If Common.Helpers.RENNONOR.IsRefreshMenuCount Then Call Main.MainForm.RefreshMenuItems()
     Catch ex As Common.Structures.ScreenDataException
       SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing, CallerMemberName:=MethodBase.GetCurrentMethod.Name)
     Catch ex2 As Exception

@@ -174,7 +174,7 @@ Public Class DataBinder
 
   Public Function Main_Save() As Boolean
     With _cfg.Fields
-      Dim pr As Common.DAL.Framework.ProcResult = RENNONOR.DataLayer.TeamLeave.Save(FromDateDate:=.FromDateDatePicker.Value, LeaveTypeID:=.LeaveTypeIDComboBox.SelectedValue, RequestDateDate:=.RequestDateDatePicker.Value, TeamLeaveID:=.TeamLeaveID, TeamMemberUID:=.TeamMemberUIDComboBox.SelectedValue, ToDateDate:=.ToDateDatePicker.Value, LeaveYear:=.LeaveYearComboBox.SelectedValue, TeamHolidayID:=.TeamHolidayIDComboBox.SelectedValue, NoOfHours:=.NoOfHoursTextBox.Value)
+      Dim pr As Common.DAL.Framework.ProcResult = RENNONOR.DataLayer.TeamLeave.Save(FromDate:=.FromDateDatePicker.Value, LeaveTypeID:=.LeaveTypeIDComboBox.SelectedValue, RequestDate:=.RequestDateDatePicker.Value, TeamLeaveID:=.TeamLeaveID, TeamMemberUID:=.TeamMemberUIDComboBox.SelectedValue, ToDate:=.ToDateDatePicker.Value, LeaveYear:=.LeaveYearComboBox.SelectedValue, TeamHolidayID:=.TeamHolidayIDComboBox.SelectedValue, NoOfHours:=.NoOfHoursTextBox.Value)
       If pr.Success Then
         ' The returned ID is kept, so later saves and Delete act on this row.
         .TeamLeaveID = pr.ReturnValue

@@ -193,7 +193,7 @@ Public Class DataBinder
 
             ' The team member list depends on the selected location, so it must be loaded after
             ' the location combo is set.
-            FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(____LocationID:= .LocationIDFilterComboBox.SelectedValue)
+            FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(LocationID:=.LocationIDFilterComboBox.SelectedValue)
             If Not FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM)
             .TeamMemberUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TeamMemberUID_CACHEITEM.Data, DBUser_SimpleList.Fields.DBUSERID, DBUser_SimpleList.Fields.DISPLAYNAME)
 

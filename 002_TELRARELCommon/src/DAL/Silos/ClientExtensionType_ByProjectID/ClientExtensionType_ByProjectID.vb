@@ -29,7 +29,9 @@ Namespace DAL.Silos.ClientExtensionType_ByProjectID
 		''' procedure. Database errors are caught and reported through the returned item's Success
 		''' rather than thrown.
 		''' </summary>
-		Public Function [Get](Optional ByVal FilterProjectID As Integer? = Nothing) As CacheItem
+		Public Function [Get](Optional ByVal FilterProjectID As Integer? = Nothing, Optional ByVal projectID As Integer? = Nothing) As CacheItem
+			' Project.Details passes the project as projectID.
+			If projectID.HasValue Then FilterProjectID = projectID
 			Dim cacheItem As CacheItem = New CacheItem(FilterProjectID) With {.ProcName = "usp_GetClientExtensionType_ByProjectID", .RootName = "ClientExtensionType_ByProjectID", .RootDisplayName = "ClientExtensionType_ByProjectID"}
 			Dim thisMethodName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now

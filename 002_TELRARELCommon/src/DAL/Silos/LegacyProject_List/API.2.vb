@@ -237,6 +237,23 @@ Namespace DAL.Silos.LegacyProject_List
 
         End Function
 
+        ''' <summary>
+        ''' The legacy projects of one project, as Project.Details asks for them: the client's list
+        ''' (narrowed by project type) with only the rows whose PROJECTID is projectID. The other
+        ''' arguments are the ones that caller names; they narrow nothing.
+        ''' </summary>
+        Public Function [Get](clientBoxID As Integer?, clientID As Integer?, fromDate As Date?, legacyProjectID As Integer?, legacyProjectTypeID As Integer?, projectID As Integer?, projectTypeID As Integer?, toDate As Date?, userID As Integer?) As CacheItem
+            Dim result As CacheItem = [Get](ProjectTypeID:=projectTypeID, ClientID:=clientID)
+            If Not result.Success OrElse projectID Is Nothing Then Return result
+            Dim filtered As New CacheItem(Nothing, Nothing, Nothing, projectTypeID, Nothing, Nothing, clientID, Nothing, Nothing, False, Nothing) With {
+                .CacheItemID = result.CacheItemID, .ExpiryDateTime = result.ExpiryDateTime, .ProcName = result.ProcName,
+                .RootName = result.RootName, .RootDisplayName = result.RootDisplayName, .MasterData = result.MasterData.Clone()}
+            For Each row As DataRow In result.MasterData.Rows
+                If ExactMatch(row.Field(Of Integer?)(Fields.PROJECTID), projectID) Then filtered.MasterData.ImportRow(row)
+            Next
+            Return filtered
+        End Function
+
     End Class
 
 End Namespace

@@ -34,7 +34,9 @@ Namespace DAL.Silos.Project_ChildList
     ''' Always returns a CacheItem. Database and .NET errors are recorded on it through Finalise
     ''' rather than thrown, so callers must check Success.
     ''' </summary>
-    Public Overloads Function [Get](Optional ByVal ParentProjectID? As Integer = Nothing) As CacheItem
+    Public Overloads Function [Get](Optional ByVal ParentProjectID? As Integer = Nothing, Optional ByVal projectID As Integer? = Nothing) As CacheItem
+      ' Project.Details passes the parent project as projectID.
+      If projectID.HasValue Then ParentProjectID = projectID
 
       Dim cacheItem As New CacheItem(ParentProjectID)
       cacheItem.ProcName = "usp_GetProject_ChildList"

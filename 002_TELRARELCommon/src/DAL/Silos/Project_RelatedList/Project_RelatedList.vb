@@ -30,7 +30,9 @@ Namespace DAL.Silos.Project_RelatedList
         ''' Either argument may be omitted and stays Nothing. It is passed to the procedure as
         ''' given.
         ''' </summary>
-        Public Function [Get](Optional ByVal ClientID As Integer? = Nothing, Optional ByVal FilterProjectID As Integer? = Nothing) As CacheItem
+        Public Function [Get](Optional ByVal ClientID As Integer? = Nothing, Optional ByVal FilterProjectID As Integer? = Nothing, Optional ByVal projectID As Integer? = Nothing) As CacheItem
+            ' Project.Details passes the project as projectID.
+            If projectID.HasValue Then FilterProjectID = projectID
 
             ' Created before the lookup so that, on a miss, this item carries the parameters used
             ' for the database call.
