@@ -34,7 +34,8 @@ Namespace Helpers
         End Function
 
         ''' <summary>
-        ''' GetViewCellCaption under the names InterviewScreenDataViewCellId / screenControlID for
+        ''' GetViewCellCaption under the names InterviewScreenDataViewCellId / screenControlID /
+        ''' InterviewScreenCaptionID for
         ''' the cell id, Client, TaxReturnType, isSpouse and WorkflowType for the others.
         ''' </summary>
         Public Shared Function GetViewCellCaption(Optional cellID As Object = Nothing, Optional clientID As Integer? = Nothing,
@@ -42,10 +43,11 @@ Namespace Helpers
                                                   Optional workflowTypeID As Integer? = Nothing, Optional isReport As Boolean = False,
                                                   Optional currencyCode As String = Nothing, Optional webUID As Integer? = Nothing,
                                                   Optional InterviewScreenDataViewCellId As Object = Nothing, Optional screenControlID As Object = Nothing,
+                                                  Optional InterviewScreenCaptionID As Object = Nothing, Optional IncludeCaptionHeader As Boolean = False,
                                                   Optional Client As Integer? = Nothing, Optional TaxReturnType As Integer? = Nothing,
                                                   Optional isSpouse As Boolean? = Nothing, Optional WorkflowType As Integer? = Nothing,
                                                   Optional IsReportItem As Boolean = False, Optional showUserCaption As Boolean = False) As String
-            Return GetViewCellCaption(CInt(FirstGiven(cellID, InterviewScreenDataViewCellId, screenControlID)), If(clientID, Client), If(taxReturnTypeID, TaxReturnType), taxYear,
+            Return GetViewCellCaption(CInt(FirstGiven(cellID, InterviewScreenDataViewCellId, screenControlID, InterviewScreenCaptionID)), If(clientID, Client), If(taxReturnTypeID, TaxReturnType), taxYear,
                                       If(inclSpouse_IsYes, isSpouse).GetValueOrDefault, If(workflowTypeID, WorkflowType), isReport OrElse IsReportItem, currencyCode, webUID)
         End Function
 

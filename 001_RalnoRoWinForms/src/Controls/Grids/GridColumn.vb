@@ -70,6 +70,11 @@ Namespace Controls.Grids
 			Me.Width = If(width, columnWidth)
 			Me.PinnedPosition = If(isPinned, If(columnPin, If(pinnedColumnPosition, pinnedPosition)))
 			ControlPermissions.DesignPermissionType = If(permissionType, defaultControlType)
+			' A column that names neither a caption nor a permission (the state and key columns of
+			' many screens) is data the grid carries but does not show.
+			If ControlPermissions.DesignPermissionType = Security.PermissionType.None AndAlso caption Is Nothing Then
+				ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+			End If
 			ControlPermissions.SecurityGroup = If(securityGroup, editPermissionGroup)
 			Me.IsDoubleClickColumn = isDoubleClickColumn
 			Me.IsDataAction = isDataAction

@@ -34,12 +34,12 @@ Namespace DBUser.Selector
       End Set
     End Property
 
-    Private _Main_IsActive As String
-    Public Property Main_IsActive As String
+    Private _Main_IsActive As Boolean?
+    Public Property Main_IsActive As Boolean?
       Get
         Return _Main_IsActive
       End Get
-      Set(value As String)
+      Set(value As Boolean?)
         _Main_IsActive = value
         If value IsNot Nothing Then HasSpawnCallValue = True
       End Set

@@ -27,7 +27,7 @@ Public Class CustomMethods
 
         With _cfg.Fields
             'JOB/PROJECT ACTION ASSIGNMENTS
-            If .AssignToTeamRoleID = ENUM_SYSTEM_TEAM_ROLES.PREPARER AndAlso If(.PrevAssignToTeamRoleID, -1) <> .AssignToTeamRoleID Then
+            If .AssignToTeamRoleID = TELRAREL.Common.DAL.Constants.Enums.TeamRole.Preparer AndAlso If(.PrevAssignToTeamRoleID, -1) <> .AssignToTeamRoleID Then
                 ' Reached only when the role is newly set to Preparer. If(..., -1) counts a
                 ' missing previous role as a change, so re-saving an unchanged Preparer assignment
                 ' does not ask again.

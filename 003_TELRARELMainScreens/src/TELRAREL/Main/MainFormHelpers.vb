@@ -44,6 +44,13 @@ Namespace Global.TELRAREL.Main
         End Sub
 
         ''' <summary>
+        ''' MainForm.LogScreenProcResultError, for the screens that call it unqualified.
+        ''' </summary>
+        Public Sub LogScreenProcResultError(result As DAL.Framework.ProcResult, Optional sourceFile As String = Nothing, Optional methodName As String = Nothing)
+            MainForm.LogScreenProcResultError(result, sourceFile, methodName)
+        End Sub
+
+        ''' <summary>
         ''' Opens a folder in the system's file browser.
         ''' </summary>
         Public Sub ViewFolder(path As String)

@@ -119,7 +119,8 @@ Public Class API
     Public Function Save(ByVal OverrideEfficiencyHours As Decimal?,
 ByVal ProjectEfficiencyID As Integer?,
 ByVal Notes As String,
-Optional ByVal ClientID As Integer? = Nothing) As Framework.ProcResult
+Optional ByVal ClientID As Integer? = Nothing,
+Optional ByVal RowVersion As Byte() = Nothing) As Framework.ProcResult
 
         Dim args As New List(Of Microsoft.Data.SqlClient.SqlParameter)
         Dim ApplicationLog As String = Nothing
