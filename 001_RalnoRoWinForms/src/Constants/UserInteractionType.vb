@@ -89,6 +89,7 @@ Public Enum UserInteractionType
     ControlUpdate = ControlChanged
     ChangedValueOfAComponent = ControlChanged
     FieldChanged = ControlChanged
+    DefaultTrigger = ControlChanged
     FieldValueChanged = ControlChanged
     ValueChanged = ControlChanged
     ValueChange = ControlChanged

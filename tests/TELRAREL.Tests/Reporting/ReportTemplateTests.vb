@@ -35,6 +35,15 @@ Namespace Reporting
       End Using
     End Sub
 
+    <Fact>
+    Public Sub JobManager_Subtype57_RunsTheSQLTimeoutAlertJob()
+      Dim jobs = RENNONOR.DataLayer.DBScheduleJob.Get(False)
+      Assert.True(jobs.Success, jobs.ExtendedErrorMessage)
+      Dim jobID = jobs.Data.AsEnumerable.First(Function(r) r.Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.OPERATIONSUBTYPEID) = 57).Field(Of Integer?)(TELRAREL.Common.DAL.Silos.DBScheduleJob.Fields.JOBID)
+      Dim result = TELRAREL.Common.Jobs.JobManager.Execute(jobID:=jobID)
+      Assert.True(TELRAREL.Common.DAL.Constants.Enums.EventStatus.Completed = result.Result, result.JobErrorMessage)
+    End Sub
+
   End Class
 
 End Namespace
