@@ -11,6 +11,8 @@ Namespace Rendering
     Public RepeatOnNewPage As LayoutBlock
     Public PageBreakBefore As Boolean
     Public Bookmark As String
+    ''' <summary>Space only: dropped where it does not fit, so it never starts a page.</summary>
+    Public IsBlankSpace As Boolean
 
     Public Sub New(height As Double, draw As Action(Of IReportCanvas, Double, Double))
       Me.Height = height

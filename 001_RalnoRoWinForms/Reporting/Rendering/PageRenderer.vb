@@ -91,6 +91,7 @@ Namespace Rendering
       Dim context As New LayoutContext With {.Canvas = canvas, .Width = _pageType.ContentWidth, .PageContentHeight = bottom - _pageType.Margin}
       For Each section In _report.ReportSections
         For Each block In section.Layout(context)
+          If block.IsBlankSpace AndAlso y + block.Height > bottom Then Continue For
           If page.Blocks.Count > 0 AndAlso (block.PageBreakBefore OrElse y + block.Height > bottom) Then
             newPage()
             If block.RepeatOnNewPage IsNot Nothing Then

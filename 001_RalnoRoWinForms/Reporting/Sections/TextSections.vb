@@ -205,7 +205,7 @@ Namespace Sections
       Dim block As New LayoutBlock(Height,
         Sub(c, x, y)
           If self.DrawLine Then c.DrawLine(Color.Gray, 0.75, x, y + self.Height / 2, x + context.Width, y + self.Height / 2)
-        End Sub) With {.PageBreakBefore = PageBreak, .Bookmark = Bookmark}
+        End Sub) With {.PageBreakBefore = PageBreak, .Bookmark = Bookmark, .IsBlankSpace = Not (PageBreak OrElse DrawLine OrElse Bookmark IsNot Nothing)}
       Return New List(Of LayoutBlock) From {block}
     End Function
 

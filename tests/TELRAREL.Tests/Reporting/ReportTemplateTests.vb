@@ -17,14 +17,13 @@ Namespace Reporting
 
     <Fact>
     Public Sub ClientTemplate_PdfAndXlsxHoldTheClientsOfTheDatabase()
-      Dim clients = RENNONOR.DataLayer.Client_List.Get(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True)
-      Assert.True(clients.Success, clients.ExtendedErrorMessage)
-      Assert.NotEmpty(clients.Data.Rows)
-      Dim first = clients.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.Client_List.Fields.CLIENTREF)
+      Dim saved = RENNONOR.DataLayer.Client.Save(1, Nothing, Nothing, "RPT1", Nothing, "Ann", True, "Report", Nothing, Nothing, Nothing, Nothing, Nothing, False, 1, Nothing, False, Nothing, Nothing, False)
+      Assert.True(saved.Success, saved.ExtendedErrorMessage)
+      Dim first = "RPT1"
 
       Dim helper As New RalnoRo.Reporting.Helpers.ReportHelper(New TELRAREL.Common.Reports.Client.Excel.Report(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True))
       Using pdf = UglyToad.PdfPig.PdfDocument.Open(helper.RenderAsPDF())
-        Dim text = pdf.GetPage(1).Text
+        Dim text = String.Concat(pdf.GetPages().Select(Function(page) page.Text))
         Assert.Contains("Client Name", text)
         Assert.Contains(first, text)
       End Using

@@ -43,6 +43,23 @@ Namespace Reporting
 
   End Class
 
+  ''' <summary>One line of text followed by more blank space than a page holds.</summary>
+  Friend Class SpacedReport
+    Implements RalnoRo.Reporting.Interfaces.IReport
+
+    Public ReadOnly Property DocumentFileName As String = "Spaced" Implements RalnoRo.Reporting.Interfaces.IReport.DocumentFileName
+
+    Public Function GenerateReport() As RalnoRo.Reporting.Rendering.RalnoRoReport Implements RalnoRo.Reporting.Interfaces.IReport.GenerateReport
+      Dim report As New RalnoRo.Reporting.Rendering.RalnoRoReport(PageTypes.A4_Portrait)
+      report.AddTextSection("Only line")
+      For i = 1 To 100
+        report.AddVerticalSpacerSection()
+      Next
+      Return report
+    End Function
+
+  End Class
+
   Public Class ReportingTests
 
     <Fact>
@@ -133,6 +150,13 @@ Namespace Reporting
       Dim helper As New RalnoRo.Reporting.Helpers.ReportHelper(New FeeReport(1))
       Assert.True(helper.OpenAsExcel(Nothing, Nothing), helper.ErrorMessage)
       Assert.Equal("Client Service Fees_ 2026.xlsx", helper.SafeDocumentName("xlsx"))
+    End Sub
+
+    <Fact>
+    Public Sub BlankSpaceThatDoesNotFit_StartsNoPage()
+      Using pdf = UglyToad.PdfPig.PdfDocument.Open(New RalnoRo.Reporting.Helpers.ReportHelper(New SpacedReport()).RenderAsPDF())
+        Assert.Equal(1, pdf.NumberOfPages)
+      End Using
     End Sub
 
   End Class

@@ -57,9 +57,9 @@ Namespace CCHTaxReturnExportLog.Editor
 					' does not keep the colours from an earlier refresh.
 					.ForeColor = Nothing
 					.ReadOnlyBackColor  = TrafficLightHelper.TrafficLightBGColour(12)
-					If .TrafficLightID.HasValue Then
-						.ForeColor =  TrafficLightHelper.TrafficLightFGColour(.TrafficLightID)
-						.ReadOnlyBackColor  = TrafficLightHelper.TrafficLightBGColour(.TrafficLightID)
+					If _cfg.Fields.TrafficLightID.HasValue Then
+						.ForeColor =  TrafficLightHelper.TrafficLightFGColour(_cfg.Fields.TrafficLightID)
+						.ReadOnlyBackColor  = TrafficLightHelper.TrafficLightBGColour(_cfg.Fields.TrafficLightID)
 					End if
 				End With
 				

@@ -26,7 +26,7 @@ Public Class BusinessLogic
 
 				With .Fields
 
-					If e.KeyCode = KeyBinding.CancelButton Then
+					If e.KeyCode = Keys.F11 Then
 						_cfg.Fields.MainCancelButton.Highlight()
 
 					ElseIf e.Alt And e.KeyCode = Keys.C Then
@@ -44,13 +44,13 @@ Public Class BusinessLogic
 			Catch ex As ScreenDataException
 				' A ScreenDataException passes its parameter and user-facing text on; any other
 				' exception aborts with the exception alone.
-				.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing, SourcePath, ReflectionHelper.GetCurrentMethod)
+				.SetAbortAndClose(ex, ex.Message, ex.ParameterText, ex.UserErrorMessage, Nothing, "ChangeLog.Editor.BusinessLogic", NameOf(KeyDown))
 			Catch ex As Exception
 				.SetAbortAndClose(ex)
 			Finally
 				' The abort flag is checked whether or not this call raised an error.
 				If .IsAbortAndClose Then
-					GetMainForm.ScreenCriticalError(_cfg)
+					MainForm.ScreenCriticalError(_cfg)
 				End If
 			End Try
 
@@ -82,7 +82,7 @@ Public Class BusinessLogic
 		With _cfg.Fields
 
 			.AddedTextTextBox.ForeColor = Nothing
-			.AddedTextTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(RalnoRo.Constants.Screen.Gen.TrafficLightType.Grey)
+			.AddedTextTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(TELRAREL.Common.DAL.Constants.Enums.TrafficLight.Grey)
 			If .TrafficLightID.HasValue Then
 				.AddedTextTextBox.ForeColor = Helpers.TrafficLightHelper.TrafficLightFGColour(.TrafficLightID.Value)
 				.AddedTextTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(.TrafficLightID.Value)
@@ -91,28 +91,28 @@ Public Class BusinessLogic
 			' all three steps.
 			.AddedTextTextBox.ControlPermissions.ApplyPermissionType()
 			.ChangeLogTypeNameTextBox.ForeColor = Nothing
-			.ChangeLogTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(RalnoRo.Constants.Screen.Gen.TrafficLightType.Grey)
+			.ChangeLogTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(TELRAREL.Common.DAL.Constants.Enums.TrafficLight.Grey)
 			If .TrafficLightID.HasValue Then
 				.ChangeLogTypeNameTextBox.ForeColor = Helpers.TrafficLightHelper.TrafficLightFGColour(.TrafficLightID.Value)
 				.ChangeLogTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(.TrafficLightID.Value)
 			End If
 			.ChangeLogTypeNameTextBox.ControlPermissions.ApplyPermissionType()
 			.ItemNameTextBox.ForeColor = Nothing
-			.ItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(RalnoRo.Constants.Screen.Gen.TrafficLightType.Grey)
+			.ItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(TELRAREL.Common.DAL.Constants.Enums.TrafficLight.Grey)
 			If .TrafficLightID.HasValue Then
 				.ItemNameTextBox.ForeColor = Helpers.TrafficLightHelper.TrafficLightFGColour(.TrafficLightID.Value)
 				.ItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(.TrafficLightID.Value)
 			End If
 			.ItemNameTextBox.ControlPermissions.ApplyPermissionType()
 			.ItemTypeNameTextBox.ForeColor = Nothing
-			.ItemTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(RalnoRo.Constants.Screen.Gen.TrafficLightType.Grey)
+			.ItemTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(TELRAREL.Common.DAL.Constants.Enums.TrafficLight.Grey)
 			If .TrafficLightID.HasValue Then
 				.ItemTypeNameTextBox.ForeColor = Helpers.TrafficLightHelper.TrafficLightFGColour(.TrafficLightID.Value)
 				.ItemTypeNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(.TrafficLightID.Value)
 			End If
 			.ItemTypeNameTextBox.ControlPermissions.ApplyPermissionType()
 			.ParentItemNameTextBox.ForeColor = Nothing
-			.ParentItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(RalnoRo.Constants.Screen.Gen.TrafficLightType.Grey)
+			.ParentItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(TELRAREL.Common.DAL.Constants.Enums.TrafficLight.Grey)
 			If .TrafficLightID.HasValue Then
 				.ParentItemNameTextBox.ForeColor = Helpers.TrafficLightHelper.TrafficLightFGColour(.TrafficLightID.Value)
 				.ParentItemNameTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(.TrafficLightID.Value)

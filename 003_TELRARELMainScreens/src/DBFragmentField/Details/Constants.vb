@@ -22,5 +22,13 @@ Module Constants
     Public Const DBFRAGMENTFIELDGRID_EDITDBFRAGMENTFIELDBUTTON As String = "DBFRAGMENTFIELDGRID_EDITDBFRAGMENTFIELDBUTTON"
     Public Const CCHTAXRETURNWORKSHEETSECTIONGRID_DELETEBUTTON As String = "CCHTAXRETURNWORKSHEETSECTIONGRID_DELETEBUTTON"
     Public Const CCHTAXRETURNFIELDGRID_DELETEBUTTON As String = "CCHTAXRETURNFIELDGRID_DELETEBUTTON"
+
+    ''' <summary>
+    ''' The user roles the screen tests: dev is the System role (the developers' role, the one
+    ''' DBUser.Details gives system-only buttons to).
+    ''' </summary>
+    Public Enum EUserRole
+        dev = TELRAREL.Common.DAL.Constants.Enums.DBUserRole.System
+    End Enum
 End Module
 End Namespace

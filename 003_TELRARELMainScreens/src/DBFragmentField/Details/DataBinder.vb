@@ -699,8 +699,8 @@ Namespace DBFragmentField.Details
                 ' *****************************************************************************************************************************************************
 
                 For Each changedRow As DataRow In cfg_Fields.DBFragmentFieldGrid.Data.AsEnumerable() _
-          .Where(Function(row) row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
-                                                                 row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(row) row)
+          .Where(Function(row) If(row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
+                                                                 row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True, False)).Select(Function(row) row)
 
                     ' This grid saves edited rows only. Rows flagged deleted are excluded by the
                     ' filter above and are never sent for deletion. A null ISCOMPLETE is sent as
@@ -772,7 +772,7 @@ Namespace DBFragmentField.Details
                 ' *****************************************************************************************************************************************************
 
                 For Each deletedRow As DataRow In cfg_Fields.CCHTaxReturnWorksheetSectionGrid.Data.AsEnumerable() _
-          .Where(Function(row) row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(row) row)
+          .Where(Function(row) If(row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISDELETED.ColumnName) = True, False)).Select(Function(row) row)
 
                     ' Deletes are sent before edits. The edit loop below excludes rows flagged
                     ' deleted, so a row that is both changed and deleted is only deleted.
@@ -809,8 +809,8 @@ Namespace DBFragmentField.Details
                 ' *****************************************************************************************************************************************************
 
                 For Each changedRow As DataRow In cfg_Fields.CCHTaxReturnWorksheetSectionGrid.Data.AsEnumerable() _
-          .Where(Function(row) row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
-                                                                 row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(row) row)
+          .Where(Function(row) If(row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
+                                                                 row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True, False)).Select(Function(row) row)
 
                     ' Each changed row is saved on its own call. A failure on one row does not
                     ' stop the loop; it only adds that row to ErrorData and to ErrorCount.
@@ -873,7 +873,7 @@ Namespace DBFragmentField.Details
                 ' *****************************************************************************************************************************************************
 
                 For Each deletedRow As DataRow In cfg_Fields.CCHTaxReturnFieldGrid.Data.AsEnumerable() _
-          .Where(Function(row) row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(row) row)
+          .Where(Function(row) If(row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) = True, False)).Select(Function(row) row)
 
                     ' Deletes run first. Changed rows that are also flagged deleted are skipped by
                     ' the edit loop, so no row is both deleted and saved in one pass.
@@ -910,8 +910,8 @@ Namespace DBFragmentField.Details
                 ' *****************************************************************************************************************************************************
 
                 For Each changedRow As DataRow In cfg_Fields.CCHTaxReturnFieldGrid.Data.AsEnumerable() _
-          .Where(Function(row) row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
-                                                                 row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(row) row)
+          .Where(Function(row) If(row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso
+                                                                 row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True, False)).Select(Function(row) row)
 
                     ' Saved one row at a time. Failures are collected in ErrorData and counted,
                     ' and the loop continues with the remaining rows.

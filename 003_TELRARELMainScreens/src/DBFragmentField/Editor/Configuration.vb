@@ -141,10 +141,10 @@ Public Class Configuration
 
         ' Events are suppressed only while the cached items are cleared, and are re-enabled before
         ' Refresh runs.
-        RENNONOR.IsSuppressEvents = True
+        WFSV.IsSuppressEvents = True
         SCREENDATA.CacheItem = Nothing
         SCREENDATA.ScreenControlIDComboBox_CACHEITEM = Nothing
-        RENNONOR.IsSuppressEvents = False
+        WFSV.IsSuppressEvents = False
 
         'get content and initialise
         Me.Refresh()

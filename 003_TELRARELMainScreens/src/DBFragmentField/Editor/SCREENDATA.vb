@@ -29,7 +29,7 @@ Namespace DBFragmentField.Editor
             If CacheItem Is Nothing Then Return False
 
             ' An expiry equal to now already counts as expired, and a stale item is dropped.
-            If RENNONOR.DataLayer.DBFragmentField.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= DateTimeExtensions.Now Then
+            If RENNONOR.DataLayer.DBFragmentField.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
                 CacheItem = Nothing
                 Return False
             End If
@@ -40,7 +40,7 @@ Namespace DBFragmentField.Editor
 
             ' The combo cache is checked only once it has been loaded.
             If ScreenControlIDComboBox_CACHEITEM IsNot Nothing Then
-                If RENNONOR.DataLayer.DBScreenControl.CacheExists(ScreenControlIDComboBox_CACHEITEM.CacheItemID) = False OrElse ScreenControlIDComboBox_CACHEITEM.ExpiryDateTime <= DateTimeExtensions.Now Then
+                If RENNONOR.DataLayer.DBScreenControl.CacheExists(ScreenControlIDComboBox_CACHEITEM.CacheItemID) = False OrElse ScreenControlIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     ScreenControlIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If

@@ -210,7 +210,7 @@ Public Class BusinessLogic
             ' Drill-down opens another instance of this same screen on the By Team Role tab. It
             ' carries the current date, job title group, user group and location filters, with the
             ' row's team member in place of the team member filter.
-            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With { .DateFrom = _cfg.Fields.DateFromFilterDatePicker.Value, .DateTo = _cfg.Fields.DateToFilterDatePicker.Value, .IsProjectQuality_ByTeamMemberRoleTab = True, .JobTitleGroupID = _cfg.Fields.JobTitleGroupIDFilterComboBox.SelectedValue, .LocationID = _cfg.Fields.LocationIDFilterComboBox.SelectedValue,.ParentUserGroupID = _cfg.Fields.ParentUserGroupIDFilterComboBox.SelectedValue, .TeamMemberUID = row.Value(.ProjectQuality_ByTeamMemberGrid_Columns.TeamMemberUID) }, False)
+            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With { .DateFrom = _cfg.Fields.DateFromFilterDatePicker.Value, .DateTo = _cfg.Fields.DateToFilterDatePicker.Value, .IsProjectQuality_ByTeamMemberRoleTab = True, .JobTitleGroupID = _cfg.Fields.JobTitleGroupIDFilterComboBox.SelectedValue, .LocationID = _cfg.Fields.LocationIDFilterComboBox.SelectedValue,.ParentUserGroupID = _cfg.Fields.ParentUserGroupIDFilterComboBox.SelectedValue, .TeamMemberUID = row.Value(Fields.ProjectQuality_ByTeamMemberGrid_Columns.TeamMemberUID) }, False)
           End If
       End Select
     End With
@@ -223,7 +223,7 @@ Public Class BusinessLogic
           If row.Value(.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamMemberUID) IsNot Nothing Then
             ' Drill-down opens this same screen on the Report tab. It carries the current filters
             ' plus the row's team member and team role.
-            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.DateFrom = _cfg.Fields.DateFromFilterDatePicker.Value, .DateTo = _cfg.Fields.DateToFilterDatePicker.Value, .IsProjectQuality_ReportTab = True, .JobTitleGroupID = _cfg.Fields.JobTitleGroupIDFilterComboBox.SelectedValue, .LocationID = _cfg.Fields.LocationIDFilterComboBox.SelectedValue, .ParentUserGroupID = _cfg.Fields.ParentUserGroupIDFilterComboBox.SelectedValue, .ProjectQuality_Report_TeamRoleID = row.Value(.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamRoleID), .TeamMemberUID = row.Value(.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamMemberUID) }, False)
+            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.DateFrom = _cfg.Fields.DateFromFilterDatePicker.Value, .DateTo = _cfg.Fields.DateToFilterDatePicker.Value, .IsProjectQuality_ReportTab = True, .JobTitleGroupID = _cfg.Fields.JobTitleGroupIDFilterComboBox.SelectedValue, .LocationID = _cfg.Fields.LocationIDFilterComboBox.SelectedValue, .ParentUserGroupID = _cfg.Fields.ParentUserGroupIDFilterComboBox.SelectedValue, .ProjectQuality_Report_TeamRoleID = row.Value(Fields.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamRoleID), .TeamMemberUID = row.Value(Fields.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamMemberUID) }, False)
           End If
       End Select
     End With
@@ -236,7 +236,7 @@ Public Class BusinessLogic
           ' Rows without a ProjectQualityID are ignored. Otherwise the project details screen
           ' opens for the row's ProjectID.
           If row.Value(.ProjectQuality_ReportGrid_Columns.ProjectQualityID) IsNot Nothing Then
-            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.Project.Details.Configuration), New TELRAREL.Main.Screens.Project.Details.SpawnParameters With {.ProjectID = row.Value(.ProjectQuality_ReportGrid_Columns.ProjectID) }, False)
+            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.Project.Details.Configuration), New TELRAREL.Main.Screens.Project.Details.SpawnParameters With {.ProjectID = row.Value(Fields.ProjectQuality_ReportGrid_Columns.ProjectID) }, False)
           End If
       End Select
     End With

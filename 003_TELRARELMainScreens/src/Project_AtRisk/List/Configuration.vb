@@ -211,7 +211,7 @@ Namespace Project_AtRisk.List
                 End If
 
                 'DEV NOTE: Selects the top of the tab.
-                WFSV.MainForm.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 SelectInitialControl()
                 If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()

@@ -9,5 +9,17 @@ Module Constants
     ''' The GRID_ prefix ties the edit button to the grid.
     ''' </summary>
     Public Const GRID_EDITPROJECTBUTTON As String = "GRID_EDITPROJECTBUTTON"
+
+    ''' <summary>
+    ''' The security group that guards the screen (the menu option's group).
+    ''' </summary>
+    Public Const SCREEN_NAME As String = "Projects At Risk"
+
+    ''' <summary>
+    ''' Tab keys as Configuration names them (Constants.Tabs.GRID_Tab).
+    ''' </summary>
+    Public NotInheritable Class Tabs
+        Public Const GRID_Tab As String = TAB_GRID
+    End Class
 End Module
 End Namespace

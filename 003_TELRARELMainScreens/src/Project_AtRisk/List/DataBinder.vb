@@ -97,7 +97,7 @@ Namespace Project_AtRisk.List
                         ' This lists only the rows that could not be placed. The error button is
                         ' still shown if any other row was restored.
                         If lstErrorWarnings.Count > 0 Then
-                            Helpers.MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & vbCrLf & vbCrLf & "Rows affected:" & vbCrLf & vbCrLf & $"{String.Join(vbCrLf, lstErrorWarnings.ToArray)}")
+                            MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & vbCrLf & vbCrLf & "Rows affected:" & vbCrLf & vbCrLf & $"{String.Join(vbCrLf, lstErrorWarnings.ToArray)}")
                         End If
 
                         REM If only some of the error data imported successfully into the grid from where we left off, display the error button

@@ -11,7 +11,13 @@ Namespace Project_AtRisk.List
     Public Property AssignedToUID_CACHEITEM As CacheItem
     Public Property TaxAuthorityID_CACHEITEM As CacheItem
     Public Property ProjectTypeID_CACHEITEM As CacheItem
-    Public Property GetAsFilterData As CacheItem
+    ''' <summary>
+    ''' The filter source the grid tab is refreshed with (passed as the refresh's sender; the grid
+    ''' reads its filters from these fields).
+    ''' </summary>
+    Public Function GetAsFilterData(fields As Fields) As Fields
+      Return fields
+    End Function
 
     ''' <summary>
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.

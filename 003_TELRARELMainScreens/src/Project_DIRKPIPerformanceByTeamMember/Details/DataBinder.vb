@@ -58,7 +58,8 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                     ' ApplyPermissionType runs after the grid has been refreshed.
                     .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ControlPermissions.RuntimePermissionType = PermissionType.ReadOnly
 
-                    With Project_DIRKPIPerformanceByTeamMemberSummaryGrid_DATA.CacheItem.Data
+                    Dim summaryData As DataTable = Project_DIRKPIPerformanceByTeamMemberSummaryGrid_DATA.CacheItem.Data
+                    With summaryData
 
                         ' Adding a column with a DefaultValue fills the existing fetched rows too,
                         ' so every fetched row starts valid, not deleted, unchanged and
@@ -71,11 +72,11 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                         .Columns.Add(New Data.DataColumn(Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
                         .Columns.Add(New Data.DataColumn(Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
 
-                        If .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData IsNot Nothing Then
+                        If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData IsNot Nothing Then
 
                             Dim skippedRows As New Generic.List(Of String)
 
-                            For Each errorRow As Data.DataRow In .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData.Rows
+                            For Each errorRow As Data.DataRow In _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData.Rows
 
                                 ' The summary grid matches error rows to fetched rows by
                                 ' TeamRoleID. The detail grid matches by ProjectID instead.
@@ -127,7 +128,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                             ' The choice counts merged and inserted rows together. For example,
                             ' with 3 error rows and 1 skipped, the result is Hidden. Disabled is
                             ' used only when every error row was skipped.
-                            If .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData.Rows.Count > skippedRows.Count Then
+                            If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData.Rows.Count > skippedRows.Count Then
                                 Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
                             Else
                                 Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
@@ -135,18 +136,18 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
                             ' The grid stays marked dirty while any error data was restored, even
                             ' if all of it was skipped. Otherwise the mark is cleared.
-                            .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.IsDirty = True
+                            _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.IsDirty = True
 
                         Else
                             Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
-                            .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.IsDirty = False
+                            _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.IsDirty = False
                         End If
 
                         ' Error data is cleared once it has been merged, so a later refresh
                         ' fetches clean data and does not merge the same errors again.
-                        .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData = Nothing
+                        _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData = Nothing
 
-                        .Project_DIRKPIPerformanceByTeamMemberSummaryGrid.RefreshGrid(.Data)
+                        _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.RefreshGrid(summaryData)
 
                     End With
 
@@ -183,7 +184,8 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 
                     .Project_DIRKPIPerformanceByTeamMemberGrid.ControlPermissions.RuntimePermissionType = PermissionType.ReadOnly
 
-                    With Project_DIRKPIPerformanceByTeamMemberGrid_DATA.CacheItem.Data
+                    Dim memberData As DataTable = Project_DIRKPIPerformanceByTeamMemberGrid_DATA.CacheItem.Data
+                    With memberData
 
                         ' Same status columns as the summary grid. Their order must match
                         ' ErrorData, because rows are copied by position through ItemArray.
@@ -193,11 +195,11 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                         .Columns.Add(New Data.DataColumn(Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
                         .Columns.Add(New Data.DataColumn(Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
 
-                        If .Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData IsNot Nothing Then
+                        If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData IsNot Nothing Then
 
                             Dim skippedRows As New Generic.List(Of String)
 
-                            For Each errorRow As Data.DataRow In .Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData.Rows
+                            For Each errorRow As Data.DataRow In _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData.Rows
 
                                 Dim ProjectID = errorRow.Field(Of Int32?)(Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.ProjectID.ColumnName)
 
@@ -231,22 +233,22 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                                 MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & ControlChars.CrLf & ControlChars.CrLf & "Rows affected:" & ControlChars.CrLf & ControlChars.CrLf & String.Join(ControlChars.CrLf, skippedRows.ToArray), showProcessingMessage:=False)
                             End If
 
-                            If .Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData.Rows.Count > skippedRows.Count Then
+                            If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData.Rows.Count > skippedRows.Count Then
                                 Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
                             Else
                                 Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                             End If
 
-                            .Project_DIRKPIPerformanceByTeamMemberGrid.IsDirty = True
+                            _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.IsDirty = True
 
                         Else
                             Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
-                            .Project_DIRKPIPerformanceByTeamMemberGrid.IsDirty = False
+                            _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.IsDirty = False
                         End If
 
-                        .Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData = Nothing
+                        _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData = Nothing
 
-                        .Project_DIRKPIPerformanceByTeamMemberGrid.RefreshGrid(.Data)
+                        _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.RefreshGrid(memberData)
 
                     End With
 

@@ -47,7 +47,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
 			If fields.JobTitleGroupIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal Then
 				If JobTitleGroupID_CACHEITEM Is Nothing Then
 					Return False
-				ElseIf Not JobTitleGroup.CacheExists(JobTitleGroupID_CACHEITEM.CacheItemID) Or JobTitleGroupID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+				ElseIf Not RENNONOR.DataLayer.JobTitleGroup.CacheExists(JobTitleGroupID_CACHEITEM.CacheItemID) Or JobTitleGroupID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					JobTitleGroupID_CACHEITEM = Nothing
 					Return False
 				End If

@@ -363,7 +363,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
       SelectInitialControl()
 
       If TELRAREL.Common.Helpers.RENNONOR.IsRefreshMenuCount Then
-        Screens.MainForm.RefreshMenuItems()
+        MainForm.RefreshMenuItems()
       End If
 
       ' The filter panel collapses only when content is showing and auto-collapse is enabled.
