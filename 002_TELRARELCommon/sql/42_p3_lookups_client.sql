@@ -1017,22 +1017,6 @@ LANGUAGE sql STABLE AS $$
     ORDER BY t.filerefid
 $$;
 
--- usp_GetFileRef_OrphanList (get-list)
-CREATE FUNCTION usp_getfileref_orphanlist(
-    p_filerefid int DEFAULT NULL)
-RETURNS TABLE (filerefid int, filereffullname varchar, fileextension varchar, filename varchar, filestoragename varchar, filesubtypeadminname varchar)
-LANGUAGE sql STABLE AS $$
-    SELECT t.filerefid::int AS filerefid,
-           t.filereffullname::varchar AS filereffullname,
-           t.fileextension::varchar AS fileextension,
-           t.filename::varchar AS filename,
-           t.filestoragename::varchar AS filestoragename,
-           t.filesubtypeadminname::varchar AS filesubtypeadminname
-    FROM fileref t
-    WHERE (p_filerefid IS NULL OR t.filerefid = p_filerefid)
-    ORDER BY t.filerefid
-$$;
-
 -- usp_GetFileSubType (get-lookup)
 CREATE FUNCTION usp_getfilesubtype(
     p_filesubtypeid int DEFAULT NULL,
@@ -2423,21 +2407,6 @@ BEGIN
         END IF;
     END IF;
     RETURN QUERY SELECT p_extensiontypeid;
-END $$;
-
--- usp_SaveFileRef (save)
-CREATE FUNCTION usp_savefileref(
-    p_filerefid int DEFAULT NULL)
-RETURNS TABLE (filerefid int)
-LANGUAGE plpgsql AS $$
-BEGIN
-    IF p_filerefid IS NULL THEN
-        INSERT INTO fileref DEFAULT VALUES
-        RETURNING fileref.filerefid INTO p_filerefid;
-    ELSE
-        PERFORM 1 FROM fileref WHERE fileref.filerefid = p_filerefid;
-    END IF;
-    RETURN QUERY SELECT p_filerefid;
 END $$;
 
 -- usp_SaveHelpText (save)

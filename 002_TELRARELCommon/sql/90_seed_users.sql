@@ -68,8 +68,12 @@ UPDATE config SET cchremoteserverid = 4;
 
 INSERT INTO dbscheduler (schedulerid, schedulername) VALUES (1, 'Main');
 SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);
-INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 614, '02:00');
+INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 1934, '02:00');
 
 -- The server's date and time are read on every call: they are never cached.
 UPDATE dbprocdata SET cacheexpirymins = 0
 WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime');
+
+-- The Yes/No answers: the screens' combos list the answers that are not Unsure.
+UPDATE ynanswer SET isyes = (ynanswerid = 1), isno = (ynanswerid = 2),
+    isnotunsure = (ynanswerid IN (1, 2)), isnotyes = (ynanswerid IN (2, 3));

@@ -12,10 +12,15 @@ Namespace Helpers
         Inherits JobHelperResult
 
         Public ReadOnly Property FileRefID As Integer?
+        ''' <summary>
+        ''' The stored file's name with its extension.
+        ''' </summary>
+        Public ReadOnly Property FileName As String
 
-        Public Sub New(fileRefID As Integer?)
+        Public Sub New(fileRefID As Integer?, Optional fileName As String = Nothing)
             MyBase.New()
             Me.FileRefID = fileRefID
+            Me.FileName = fileName
         End Sub
 
         Public Sub New(criticalErrorMessage As String)
@@ -43,7 +48,15 @@ Namespace Helpers
 
             Dim uploadResult = New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output).UploadFile(fileRefID.ToString, content)
             If uploadResult.IsCriticalError Then Return New FileUploadHelperResult(uploadResult.CriticalErrorMessage)
-            Return New FileUploadHelperResult(fileRefID)
+            Return New FileUploadHelperResult(fileRefID, documentName & extension)
+        End Function
+
+        ''' <summary>
+        ''' The screens' form: the file keeps its own name and extension. The last two arguments
+        ''' (False, Nothing in every caller) change nothing here.
+        ''' </summary>
+        Public Function UploadFile(filePathName As String, applicationTypeID As Integer?, clientID As Integer?, folderID As Integer?, documentName As String, isOverwrite As Boolean, extension As String) As FileUploadHelperResult
+            Return UploadFile(filePathName, applicationTypeID, If(documentName, IO.Path.GetFileNameWithoutExtension(filePathName)), If(extension, IO.Path.GetExtension(filePathName)), clientID, folderID)
         End Function
 
         Private Function SaveFileRef(fileName As String, fileExtension As String, applicationTypeID As Integer?, clientID As Integer?, folderID As Integer?, fileSize As Integer) As ProcResult

@@ -4,6 +4,6 @@ Namespace Helpers
     ''' (e.g. the calendar year last chosen in a year filter).
     ''' </summary>
     Public Module FilterAutoPopulateHelper
-        Public Property CalendarYear As Object
+        Public Property CalendarYear As Integer?
     End Module
 End Namespace

@@ -40,6 +40,13 @@ Public Module GeneralHelpers
         If a.HasValue <> b.HasValue Then Return False
         Return Not a.HasValue OrElse a.Value = b.Value
     End Function
+    ''' <summary>
+    ''' A Boolean receiver: VB does not widen an extension's receiver to Boolean?.
+    ''' </summary>
+    <Extension>
+    Public Function ExactMatch(a As Boolean, b As Boolean?) As Boolean
+        Return ExactMatch(New Boolean?(a), b)
+    End Function
     <Extension>
     Public Function ExactMatch(a As Date?, b As Date?) As Boolean
         If a.HasValue <> b.HasValue Then Return False
@@ -68,24 +75,31 @@ Public Module GeneralHelpers
     ''' <summary>
     ''' False when either value is Nothing.
     ''' </summary>
+    <Extension>
     Public Function GreaterThan(a As Integer?, b As Integer?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value > b.Value
     End Function
+    <Extension>
     Public Function GreaterThan(a As Decimal?, b As Decimal?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value > b.Value
     End Function
+    <Extension>
     Public Function GreaterThanOrEqual(a As Integer?, b As Integer?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value >= b.Value
     End Function
+    <Extension>
     Public Function GreaterThanOrEqual(a As Decimal?, b As Decimal?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value >= b.Value
     End Function
+    <Extension>
     Public Function LessThan(a As Integer?, b As Integer?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value < b.Value
     End Function
+    <Extension>
     Public Function LessThan(a As Decimal?, b As Decimal?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value < b.Value
     End Function
+    <Extension>
     Public Function LessThanOrEqual(a As Integer?, b As Integer?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value <= b.Value
     End Function

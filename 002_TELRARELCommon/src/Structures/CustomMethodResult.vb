@@ -84,6 +84,12 @@ Public Class CustomMethodError
     Public Sub New(procResult As ProcResult, Optional sourceFile As String = Nothing, Optional sourceMethod As String = Nothing)
         MyBase.New(procResult.ExtendedErrorMessage, procResult.UserErrorMessage, False, procResult.IsNotValidation, Not procResult.IsNotValidation, procResult.ParameterText, sourceFile, sourceMethod)
     End Sub
+    ''' <summary>
+    ''' A failed helper (e.g. an email sent from a screen).
+    ''' </summary>
+    Public Sub New(jobHelperResult As JobHelperResult, Optional sourceFile As String = Nothing, Optional sourceMethod As String = Nothing)
+        MyBase.New(jobHelperResult.ExtendedErrorMessage, jobHelperResult.UserErrorMessage, False, True, False, Nothing, sourceFile, sourceMethod)
+    End Sub
 End Class
 
 ''' <summary>

@@ -22,8 +22,20 @@ Public Class ScreenDataException
         End Get
     End Property
 
-    Public Sub New(cacheItem As CacheItem, Optional isSingleRowDataError As Boolean = False, Optional isEmptyDataError As Boolean = False)
-        MyBase.New(CacheItemException.DeveloperMessage(cacheItem, isSingleRowDataError, isEmptyDataError))
+    ''' <summary>
+    ''' The screens also name the row-count check isDoubleDataMissing, isSingleRowCheckError,
+    ''' isSingleRowFail or isValidation; isCritical is taken as given (every ScreenDataException
+    ''' closes the screen).
+    ''' </summary>
+    Public Sub New(cacheItem As CacheItem, Optional isSingleRowDataError As Boolean = False, Optional isEmptyDataError As Boolean = False,
+                   Optional isDoubleDataMissing As Boolean = False, Optional isSingleRowCheckError As Boolean = False, Optional isSingleRowFail As Boolean = False,
+                   Optional isValidation As Boolean = False, Optional isCritical As Boolean = True)
+        Me.New(cacheItem, New Boolean?(isSingleRowDataError OrElse isDoubleDataMissing OrElse isSingleRowCheckError OrElse isSingleRowFail OrElse isValidation), isEmptyDataError)
+    End Sub
+
+    Private Sub New(cacheItem As CacheItem, rowCountError As Boolean?, isEmptyDataError As Boolean)
+        MyBase.New(CacheItemException.DeveloperMessage(cacheItem, rowCountError.Value, isEmptyDataError))
+        Dim isSingleRowDataError = rowCountError.Value
         UserErrorMessage = CacheItemException.UserMessage(cacheItem, isSingleRowDataError, isEmptyDataError)
         ParameterText = cacheItem?.ParameterText
         Me.IsSingleRowDataError = isSingleRowDataError AndAlso cacheItem IsNot Nothing AndAlso cacheItem.Success

@@ -5,7 +5,8 @@ Imports Xunit
 ''' <summary>
 ''' The data layer's own code against the loaded database: the connect (server edition, DBProcData,
 ''' Config), a lookup seeded from Enums, a Save that passes the role and row security procedures and
-''' hands back its new key, row security between users, and a procedure the database lacks.
+''' hands back its new key, row security between users, a job definition's seeded job reaching its
+''' class through JobManager, and a procedure the database lacks.
 ''' </summary>
 Public Class DataLayerTests
 
@@ -47,6 +48,13 @@ Public Class DataLayerTests
         Assert.True(DataLayer().RowSecurity.Get(CInt(others.ReturnValue), 2, True).IsEmpty)
         Assert.False(DataLayer().RowSecurity.Get(CInt(own.ReturnValue), 2, True).IsEmpty)
         Assert.False(DataLayer().RowSecurity.Get(CInt(others.ReturnValue), 1, True).IsEmpty)
+    End Sub
+
+    <Fact>
+    Public Sub JobDefinition_RunsThisDatabasesJobThroughTheDispatcher()
+        DataLayer()
+        Dim result = TELRAREL.Common.Jobs.JobManager.Execute(jobDefID:=Constants.Enums.DBScheduleJobDef.ExecProcTimesheetKPIRefresh)
+        Assert.True(Constants.Enums.EventStatus.Completed = result.Result, result.JobErrorMessage)
     End Sub
 
     <Fact>

@@ -25,16 +25,19 @@ Public Class ScreensBTests
         Dim saved = RENNONOR.DataLayer.TaxReturn_BankAccount.Save(Nothing, 1, "12345678", "021000021", Nothing)
         Assert.True(saved.Success, saved.ExtendedErrorMessage)
 
-        ' The dialog is modal: read what it shows once it is up, then close it.
+        ' The dialog is modal: read what it shows once it is up, then close it (or the error box).
         Dim shown As Object() = Nothing
         Dim closer As New Timer With {.Interval = 200}
         AddHandler closer.Tick, Sub()
-                                    Dim dialog = Application.OpenForms.OfType(Of DialogForm).LastOrDefault()
-                                    If dialog Is Nothing Then Return
+                                    Dim open = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x IsNot App.MainForm)
+                                    If open Is Nothing Then Return
                                     closer.Stop()
-                                    Dim f = DirectCast(dialog.Configuration.Fields, BankAccount.Fields)
-                                    shown = {f.USBankAccountNoTextBox.Value, f.USBankRoutingNoTextBox.Value, f.USBankYNANswerIDComboBox.SelectedValue}
-                                    dialog.Close()
+                                    Dim dialog = TryCast(open, DialogForm)
+                                    If dialog IsNot Nothing Then
+                                        Dim f = DirectCast(dialog.Configuration.Fields, BankAccount.Fields)
+                                        shown = {f.USBankAccountNoTextBox.Value, f.USBankRoutingNoTextBox.Value, f.USBankYNANswerIDComboBox.SelectedValue}
+                                    End If
+                                    open.Close()
                                 End Sub
         closer.Start()
         App.MainForm.OpenDialog(GetType(BankAccount.Configuration), New BankAccount.SpawnParameters With {.TaxReturnID = saved.ReturnValue})

@@ -1,3 +1,4 @@
+Imports TELRAREL.Common.DAL.Constants
 Imports TELRAREL.Common.Structures
 
 Namespace DAL.Framework
@@ -22,6 +23,20 @@ Partial Public Class CacheItem
         End If
         Return GetSingleValue(Of T)(fieldName, isValidateSingleRow)
     End Function
+
+    ''' <summary>
+    ''' GetSingleValue without a type: the value as Object (Nothing for a null column).
+    ''' </summary>
+    Public Function GetSingleValue(fieldName As String, Optional isValidateSingleRow As Boolean = True) As Object
+        Return GetSingleValue(Of Object)(fieldName, isValidateSingleRow)
+    End Function
+
+    ''' <summary>
+    ''' A trace line about this item (e.g. why a screen drops it).
+    ''' </summary>
+    Public Sub Log(message As String)
+        TELRAREL.Common.Helpers.GeneralHelpers.LogError(EventName, Enums.ErrorType.Trace, errorText:=$"CacheItemID {CacheItemID}: {message}")
+    End Sub
 
 End Class
 End Namespace

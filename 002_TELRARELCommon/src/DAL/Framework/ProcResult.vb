@@ -31,7 +31,7 @@ Public Class ProcResult
     ''' <summary>
     ''' The procedure's output value, e.g. the new ID of an insert.
     ''' </summary>
-    Public Property ReturnValue As Object
+    Public Property ReturnValue As Integer?
 
     ''' <summary>
     ''' Server messages (PRINT / RAISE NOTICE) collected during the call.

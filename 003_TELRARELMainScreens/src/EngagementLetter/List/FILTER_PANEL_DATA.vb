@@ -29,7 +29,7 @@ Module FILTER_PANEL_DATA
             Else
                 ' An expiry equal to the current time counts as expired. The stale item is cleared
                 ' so it has to be reloaded.
-                If Not CalendarYear.CacheExists(CalendarYear_CACHEITEM.CacheItemID) Or DateTime.Compare(CalendarYear_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
+                If Not RENNONOR.DataLayer.CalendarYear.CacheExists(CalendarYear_CACHEITEM.CacheItemID) Or DateTime.Compare(CalendarYear_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0 Then
                     CalendarYear_CACHEITEM = Nothing
                     Return False
                 End If

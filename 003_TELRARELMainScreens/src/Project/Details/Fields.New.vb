@@ -69,13 +69,13 @@ Namespace Project.Details
       AssignedToTeamRoleNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "AssignedToTeamRoleNameTextBox", .Height = 23}
       AssignedToTeamRoleNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       AssignedToTeamRoleNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      AssignedToTeamRoleNameTextBox_Label = New Labels.Label With {.Caption = "Assigned To Team Role Name:"}
+      AssignedToTeamRoleNameTextBox_Label = New Labels.Label With {.Caption = "Assigned To Team Role:"}
       AssignedToTeamRoleNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       AssignedToWorkflowStatusNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "AssignedToWorkflowStatusNameTextBox", .Height = 23}
       AssignedToWorkflowStatusNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       AssignedToWorkflowStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      AssignedToWorkflowStatusNameTextBox_Label = New Labels.Label With {.Caption = "Assigned To Workflow Status Name:"}
+      AssignedToWorkflowStatusNameTextBox_Label = New Labels.Label With {.Caption = "Assigned To Workflow Status:"}
       AssignedToWorkflowStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       CCHFormIDTextBox = New TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "CCHFormIDTextBox", .FormatString = "n0", .Height = 23}
@@ -87,7 +87,7 @@ Namespace Project.Details
       ClientNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ClientNameTextBox", .Height = 23}
       ClientNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ClientNameTextBox_Label = New Labels.Label With {.Caption = "Client Name:"}
+      ClientNameTextBox_Label = New Labels.Label With {.Caption = "Client:"}
       ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       ClientRefTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ClientRefTextBox", .Height = 23}
@@ -105,13 +105,13 @@ Namespace Project.Details
       CurrentCountryNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "CurrentCountryNameTextBox", .Height = 23}
       CurrentCountryNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       CurrentCountryNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      CurrentCountryNameTextBox_Label = New Labels.Label With {.Caption = "Current Country Name:"}
+      CurrentCountryNameTextBox_Label = New Labels.Label With {.Caption = "Current Country:"}
       CurrentCountryNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       FilingMethodNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "FilingMethodNameTextBox", .Height = 23}
       FilingMethodNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       FilingMethodNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      FilingMethodNameTextBox_Label = New Labels.Label With {.Caption = "Filing Method Name:"}
+      FilingMethodNameTextBox_Label = New Labels.Label With {.Caption = "Filing Method:"}
       FilingMethodNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       FormQtyTextBox = New TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "FormQtyTextBox", .FormatString = "n0", .Height = 23}
@@ -135,13 +135,13 @@ Namespace Project.Details
       InHouseKPIStatusNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "InHouseKPIStatusNameTextBox", .Height = 23}
       InHouseKPIStatusNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       InHouseKPIStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      InHouseKPIStatusNameTextBox_Label = New Labels.Label With {.Caption = "In House KPI Status Name:"}
+      InHouseKPIStatusNameTextBox_Label = New Labels.Label With {.Caption = "In House KPI Status:"}
       InHouseKPIStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       IsUrgentCheckBox = New RalnoRo.WinForms.Controls.CheckBoxes.CheckBox With {.Name = "IsUrgentCheckBox", .Height = 23}
       IsUrgentCheckBox.ControlPermissions.SecurityGroup = "Projects"
       IsUrgentCheckBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      IsUrgentCheckBox_Label = New Labels.Label With {.Caption = "Is Urgent:"}
+      IsUrgentCheckBox_Label = New Labels.Label With {.Caption = "Urgent:"}
       IsUrgentCheckBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       KPIDeliveryDateTextBox = New TextBoxes.MaskedDateTimeTextBox(Of Date?) With {.Name = "KPIDeliveryDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
@@ -159,7 +159,7 @@ Namespace Project.Details
       OfficeNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "OfficeNameTextBox", .Height = 23}
       OfficeNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       OfficeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      OfficeNameTextBox_Label = New Labels.Label With {.Caption = "Office Name:"}
+      OfficeNameTextBox_Label = New Labels.Label With {.Caption = "Office:"}
       OfficeNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       OriginalDueDateTextBox = New TextBoxes.MaskedDateTimeTextBox(Of Date?) With {.Name = "OriginalDueDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
@@ -171,13 +171,13 @@ Namespace Project.Details
       ParentProjectShortNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ParentProjectShortNameTextBox", .Height = 23}
       ParentProjectShortNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ParentProjectShortNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ParentProjectShortNameTextBox_Label = New Labels.Label With {.Caption = "Parent Project Short Name:"}
+      ParentProjectShortNameTextBox_Label = New Labels.Label With {.Caption = "Parent Project:"}
       ParentProjectShortNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       ProjectComplexityNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ProjectComplexityNameTextBox", .Height = 23}
       ProjectComplexityNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ProjectComplexityNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ProjectComplexityNameTextBox_Label = New Labels.Label With {.Caption = "Project Complexity Name:"}
+      ProjectComplexityNameTextBox_Label = New Labels.Label With {.Caption = "Project Complexity:"}
       ProjectComplexityNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       ProjectComplexityNotesTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ProjectComplexityNotesTextBox", .Height = 23}
@@ -189,19 +189,19 @@ Namespace Project.Details
       ProjectNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ProjectNameTextBox", .Height = 23}
       ProjectNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ProjectNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ProjectNameTextBox_Label = New Labels.Label With {.Caption = "Project Name:"}
+      ProjectNameTextBox_Label = New Labels.Label With {.Caption = "Project:"}
       ProjectNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       ProjectStatusNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ProjectStatusNameTextBox", .Height = 23}
       ProjectStatusNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ProjectStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ProjectStatusNameTextBox_Label = New Labels.Label With {.Caption = "Project Status Name:"}
+      ProjectStatusNameTextBox_Label = New Labels.Label With {.Caption = "Project Status:"}
       ProjectStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       ProjectTypeFullNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ProjectTypeFullNameTextBox", .Height = 23}
       ProjectTypeFullNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       ProjectTypeFullNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      ProjectTypeFullNameTextBox_Label = New Labels.Label With {.Caption = "Project Type Full Name:"}
+      ProjectTypeFullNameTextBox_Label = New Labels.Label With {.Caption = "Project Type:"}
       ProjectTypeFullNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       RoleKPIDaysTextBox = New TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "RoleKPIDaysTextBox", .FormatString = "n0", .Height = 23}
@@ -213,19 +213,19 @@ Namespace Project.Details
       RoleKPIStatusNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "RoleKPIStatusNameTextBox", .Height = 23}
       RoleKPIStatusNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       RoleKPIStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      RoleKPIStatusNameTextBox_Label = New Labels.Label With {.Caption = "Role KPI Status Name:"}
+      RoleKPIStatusNameTextBox_Label = New Labels.Label With {.Caption = "Role KPI Status:"}
       RoleKPIStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       TaxAuthorityNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "TaxAuthorityNameTextBox", .Height = 23}
       TaxAuthorityNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       TaxAuthorityNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      TaxAuthorityNameTextBox_Label = New Labels.Label With {.Caption = "Tax Authority Name:"}
+      TaxAuthorityNameTextBox_Label = New Labels.Label With {.Caption = "Tax Authority:"}
       TaxAuthorityNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       TaxYearTextTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "TaxYearTextTextBox", .Height = 23}
       TaxYearTextTextBox.ControlPermissions.SecurityGroup = "Projects"
       TaxYearTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      TaxYearTextTextBox_Label = New Labels.Label With {.Caption = "Tax Year Text:"}
+      TaxYearTextTextBox_Label = New Labels.Label With {.Caption = "Tax Year:"}
       TaxYearTextTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       TeamRoleDaysTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TeamRoleDaysTextBox", .FormatString = "n1", .Height = 23}
@@ -237,7 +237,7 @@ Namespace Project.Details
       WorkflowTypeNameTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "WorkflowTypeNameTextBox", .Height = 23}
       WorkflowTypeNameTextBox.ControlPermissions.SecurityGroup = "Projects"
       WorkflowTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      WorkflowTypeNameTextBox_Label = New Labels.Label With {.Caption = "Workflow Type Name:"}
+      WorkflowTypeNameTextBox_Label = New Labels.Label With {.Caption = "Workflow Type:"}
       WorkflowTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Projects"
 
       AssignedToUIDSelector = New TextBoxes.NonMaskedTextBox With {.Name = "AssignedToUIDSelector", .Height = 23}
@@ -273,21 +273,21 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectActionGrid_Columns.ProjectID = New Grids.GridColumn("PROJECTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.WorkflowTypeName = New Grids.GridColumn("WORKFLOWTYPENAME", Grids.ColumnType.ReadOnly, "Workflow Type Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.WorkflowTypeName = New Grids.GridColumn("WORKFLOWTYPENAME", Grids.ColumnType.ReadOnly, "Workflow Type", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.WorkflowActionName = New Grids.GridColumn("WORKFLOWACTIONNAME", Grids.ColumnType.ReadOnly, "Workflow Action Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.WorkflowActionName = New Grids.GridColumn("WORKFLOWACTIONNAME", Grids.ColumnType.ReadOnly, "Workflow Action", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.AssignToWorkflowStatusName = New Grids.GridColumn("ASSIGNTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assign To Workflow Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.AssignToWorkflowStatusName = New Grids.GridColumn("ASSIGNTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assign To Workflow Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.AssignToTeamRoleName = New Grids.GridColumn("ASSIGNTOTEAMROLENAME", Grids.ColumnType.ReadOnly, "Assign To Team Role Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.AssignToTeamRoleName = New Grids.GridColumn("ASSIGNTOTEAMROLENAME", Grids.ColumnType.ReadOnly, "Assign To Team Role", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.AssignToUserDisplayName = New Grids.GridColumn("ASSIGNTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assign To User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.AssignToUserDisplayName = New Grids.GridColumn("ASSIGNTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assign To", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.AddedText = New Grids.GridColumn("ADDEDTEXT", Grids.ColumnType.ReadOnly, "Added Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.AddedText = New Grids.GridColumn("ADDEDTEXT", Grids.ColumnType.ReadOnly, "Added", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectActionGrid_Columns.PostSeparator111745 = New Grids.GridColumn("PostSeparator111745", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectActionGrid_Columns.IsInHouse = New Grids.GridColumn("ISINHOUSE", Grids.ColumnType.CheckBox, "Is In House?", 60, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectActionGrid_Columns.IsInHouse = New Grids.GridColumn("ISINHOUSE", Grids.ColumnType.CheckBox, "In House?", 60, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectActionGrid_Columns.PostSeparator113171 = New Grids.GridColumn("PostSeparator113171", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -321,21 +321,21 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.TrafficLightID = New Grids.GridColumn("TRAFFICLIGHTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ClientExtensionTypeGrid_Columns.ClientName = New Grids.GridColumn("CLIENTNAME", Grids.ColumnType.ReadOnly, "Client Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ClientExtensionTypeGrid_Columns.ClientName = New Grids.GridColumn("CLIENTNAME", Grids.ColumnType.ReadOnly, "Client", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.TaxYear = New Grids.GridColumn("TAXYEAR", Grids.ColumnType.ReadOnly, "Tax Year", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ClientExtensionTypeGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ClientExtensionTypeGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.ProjectTypeCode = New Grids.GridColumn("PROJECTTYPECODE", Grids.ColumnType.ReadOnly, "Project Type Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.PreSeparator112625 = New Grids.GridColumn("PreSeparator112625", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ClientExtensionTypeGrid_Columns.ExtensionTypeName = New Grids.GridColumn("EXTENSIONTYPENAME", Grids.ColumnType.ReadOnly, "Extension Type Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ClientExtensionTypeGrid_Columns.ExtensionTypeName = New Grids.GridColumn("EXTENSIONTYPENAME", Grids.ColumnType.ReadOnly, "Extension Type", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.ExtensionDate = New Grids.GridColumn("EXTENSIONDATE", Grids.ColumnType.ReadOnly, "Extension Date", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
-      ClientExtensionTypeGrid_Columns.ExtensionStatusName = New Grids.GridColumn("EXTENSIONSTATUSNAME", Grids.ColumnType.ReadOnly, "Extension Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ClientExtensionTypeGrid_Columns.ExtensionStatusName = New Grids.GridColumn("EXTENSIONSTATUSNAME", Grids.ColumnType.ReadOnly, "Extension Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ClientExtensionTypeGrid_Columns.EditClientExtensionTypeButton = New Grids.GridColumn("CLIENTEXTENSIONTYPEGRID_EDITCLIENTEXTENSIONTYPEBUTTON", Grids.ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.ReadWrite, True, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -363,35 +363,35 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.TrafficLightID = New Grids.GridColumn("TRAFFICLIGHTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.ProjectTypeCode = New Grids.GridColumn("PROJECTTYPECODE", Grids.ColumnType.ReadOnly, "Project Type Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.ChildProjectCount = New Grids.GridColumn("CHILDPROJECTCOUNT", Grids.ColumnType.ReadOnly, "Child Project Count", 70, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
-      Project_RelatedGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.CompletedDate = New Grids.GridColumn("COMPLETEDDATE", Grids.ColumnType.ReadOnly, "Completed Date", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
-      Project_RelatedGrid_Columns.FrontloaderUserDisplayName = New Grids.GridColumn("FRONTLOADERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Frontloader User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.FrontloaderUserDisplayName = New Grids.GridColumn("FRONTLOADERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Frontloader", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.PreparerUserDisplayName = New Grids.GridColumn("PREPARERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Preparer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.PreparerUserDisplayName = New Grids.GridColumn("PREPARERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Preparer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.ReviewerUserDisplayName = New Grids.GridColumn("REVIEWERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Reviewer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.ReviewerUserDisplayName = New Grids.GridColumn("REVIEWERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Reviewer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.SignerUserDisplayName = New Grids.GridColumn("SIGNERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Signer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.SignerUserDisplayName = New Grids.GridColumn("SIGNERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Signer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.ParentProjectFullName = New Grids.GridColumn("PARENTPROJECTFULLNAME", Grids.ColumnType.ReadOnly, "Parent Project Full Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.ParentProjectFullName = New Grids.GridColumn("PARENTPROJECTFULLNAME", Grids.ColumnType.ReadOnly, "Parent Project", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.PreSeparator113501 = New Grids.GridColumn("PreSeparator113501", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.AssignedToWorkflowStatusName = New Grids.GridColumn("ASSIGNEDTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assigned To Workflow Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.AssignedToWorkflowStatusName = New Grids.GridColumn("ASSIGNEDTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assigned To Workflow Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.AssignedToUserDisplayName = New Grids.GridColumn("ASSIGNEDTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assigned To User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.AssignedToUserDisplayName = New Grids.GridColumn("ASSIGNEDTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assigned To", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_RelatedGrid_Columns.ProjectStatusName = New Grids.GridColumn("PROJECTSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_RelatedGrid_Columns.ProjectStatusName = New Grids.GridColumn("PROJECTSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_RelatedGrid_Columns.EditProjectButton = New Grids.GridColumn("PROJECT_RELATEDGRID_EDITPROJECTBUTTON", Grids.ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.ReadWrite, True, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -417,17 +417,17 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_ChildGrid_Columns.TrafficLightID = New Grids.GridColumn("TRAFFICLIGHTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_ChildGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_ChildGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_ChildGrid_Columns.ProjectTypeCode = New Grids.GridColumn("PROJECTTYPECODE", Grids.ColumnType.ReadOnly, "Project Type Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_ChildGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_ChildGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_ChildGrid_Columns.AssignedToWorkflowStatusName = New Grids.GridColumn("ASSIGNEDTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assigned To Workflow Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_ChildGrid_Columns.AssignedToWorkflowStatusName = New Grids.GridColumn("ASSIGNEDTOWORKFLOWSTATUSNAME", Grids.ColumnType.ReadOnly, "Assigned To Workflow Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_ChildGrid_Columns.AssignedToUserDisplayName = New Grids.GridColumn("ASSIGNEDTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assigned To User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_ChildGrid_Columns.AssignedToUserDisplayName = New Grids.GridColumn("ASSIGNEDTOUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Assigned To", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Project_ChildGrid_Columns.ProjectStatusName = New Grids.GridColumn("PROJECTSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      Project_ChildGrid_Columns.ProjectStatusName = New Grids.GridColumn("PROJECTSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Project_ChildGrid_Columns.EditProjectButton = New Grids.GridColumn("PROJECT_CHILDGRID_EDITPROJECTBUTTON", Grids.ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.ReadWrite, True, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -465,33 +465,33 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.TrafficLightID = New Grids.GridColumn("TRAFFICLIGHTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.TeamRoleName = New Grids.GridColumn("TEAMROLENAME", Grids.ColumnType.ReadOnly, "Team Role Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.TeamRoleName = New Grids.GridColumn("TEAMROLENAME", Grids.ColumnType.ReadOnly, "Team Role", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.TeamMemberUserDisplayName = New Grids.GridColumn("TEAMMEMBERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Team Member User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.TeamMemberUserDisplayName = New Grids.GridColumn("TEAMMEMBERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Team Member", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.PostSeparator118485 = New Grids.GridColumn("PostSeparator118485", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.JobTitleGroupName = New Grids.GridColumn("JOBTITLEGROUPNAME", Grids.ColumnType.ReadOnly, "Job Title Group Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.JobTitleGroupName = New Grids.GridColumn("JOBTITLEGROUPNAME", Grids.ColumnType.ReadOnly, "Job Title Group", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.CompositeWorkQualityRatingText = New Grids.GridColumn("COMPOSITEWORKQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Work Quality Rating Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.CompositeWorkQualityRatingText = New Grids.GridColumn("COMPOSITEWORKQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Work Quality Rating", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.CompositePaperQualityRatingText = New Grids.GridColumn("COMPOSITEPAPERQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Paper Quality Rating Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.CompositePaperQualityRatingText = New Grids.GridColumn("COMPOSITEPAPERQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Paper Quality Rating", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.CompositeCommsQualityRatingText = New Grids.GridColumn("COMPOSITECOMMSQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Comms Quality Rating Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.CompositeCommsQualityRatingText = New Grids.GridColumn("COMPOSITECOMMSQUALITYRATINGTEXT", Grids.ColumnType.ReadOnly, "Composite Comms Quality Rating", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.CompositeShortAssessmentNotes = New Grids.GridColumn("COMPOSITESHORTASSESSMENTNOTES", Grids.ColumnType.ReadOnly, "Composite Short Assessment Notes", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.CompletedUserDisplayName = New Grids.GridColumn("COMPLETEDUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Completed User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.CompletedUserDisplayName = New Grids.GridColumn("COMPLETEDUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Completed", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.CompletedDateTime = New Grids.GridColumn("COMPLETEDDATETIME", Grids.ColumnType.ReadOnly, "Completed Date Time", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
       ProjectQualityGrid_Columns.PreSeparator118489 = New Grids.GridColumn("PreSeparator118489", Grids.ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ProjectQualityGrid_Columns.QualityTeamRoleName = New Grids.GridColumn("QUALITYTEAMROLENAME", Grids.ColumnType.ReadOnly, "Quality Team Role Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.QualityTeamRoleName = New Grids.GridColumn("QUALITYTEAMROLENAME", Grids.ColumnType.ReadOnly, "Quality Team Role", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.CompositeEfficiencyHours = New Grids.GridColumn("COMPOSITEEFFICIENCYHOURS", Grids.ColumnType.ReadOnly, "Composite Efficiency Hours", 70, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n1", "n1", Nothing)
-      ProjectQualityGrid_Columns.ProjectQualityStatusName = New Grids.GridColumn("PROJECTQUALITYSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Quality Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      ProjectQualityGrid_Columns.ProjectQualityStatusName = New Grids.GridColumn("PROJECTQUALITYSTATUSNAME", Grids.ColumnType.ReadOnly, "Project Quality Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ProjectQualityGrid_Columns.EditProjectQualityButton = New Grids.GridColumn("PROJECTQUALITYGRID_EDITPROJECTQUALITYBUTTON", Grids.ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.ReadWrite, True, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -523,29 +523,29 @@ Namespace Project.Details
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       LegacyProjectGrid_Columns.ProjectID = New Grids.GridColumn("PROJECTID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year Text", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.TaxYearText = New Grids.GridColumn("TAXYEARTEXT", Grids.ColumnType.ReadOnly, "Tax Year", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.TaxAuthorityName = New Grids.GridColumn("TAXAUTHORITYNAME", Grids.ColumnType.ReadOnly, "Tax Authority", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       LegacyProjectGrid_Columns.ProjectTypeCode = New Grids.GridColumn("PROJECTTYPECODE", Grids.ColumnType.ReadOnly, "Project Type Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.ProjectName = New Grids.GridColumn("PROJECTNAME", Grids.ColumnType.ReadOnly, "Project", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.OfficeName = New Grids.GridColumn("OFFICENAME", Grids.ColumnType.ReadOnly, "Office Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.OfficeName = New Grids.GridColumn("OFFICENAME", Grids.ColumnType.ReadOnly, "Office", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.TaxContactUserDisplayName = New Grids.GridColumn("TAXCONTACTUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Tax Contact User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.TaxContactUserDisplayName = New Grids.GridColumn("TAXCONTACTUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Tax Contact", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.AdminUserDisplayName = New Grids.GridColumn("ADMINUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Admin User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.AdminUserDisplayName = New Grids.GridColumn("ADMINUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Admin", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.FrontloaderUserDisplayName = New Grids.GridColumn("FRONTLOADERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Frontloader User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.FrontloaderUserDisplayName = New Grids.GridColumn("FRONTLOADERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Frontloader", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.PreparerUserDisplayName = New Grids.GridColumn("PREPARERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Preparer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.PreparerUserDisplayName = New Grids.GridColumn("PREPARERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Preparer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.ReviewerUserDisplayName = New Grids.GridColumn("REVIEWERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Reviewer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.ReviewerUserDisplayName = New Grids.GridColumn("REVIEWERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Reviewer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.SignerUserDisplayName = New Grids.GridColumn("SIGNERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Signer User Display Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.SignerUserDisplayName = New Grids.GridColumn("SIGNERUSERDISPLAYNAME", Grids.ColumnType.ReadOnly, "Signer", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      LegacyProjectGrid_Columns.ProjectComplexityName = New Grids.GridColumn("PROJECTCOMPLEXITYNAME", Grids.ColumnType.ReadOnly, "Project Complexity Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
+      LegacyProjectGrid_Columns.ProjectComplexityName = New Grids.GridColumn("PROJECTCOMPLEXITYNAME", Grids.ColumnType.ReadOnly, "Project Complexity", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       LegacyProjectGrid_Columns.HasProject = New Grids.GridColumn("HASPROJECT", Grids.ColumnType.CheckBox, "Has Project?", 60, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Projects",
         Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
