@@ -73,7 +73,3 @@ INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Ov
 -- The server's date and time are read on every call: they are never cached.
 UPDATE dbprocdata SET cacheexpirymins = 0
 WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime');
-
--- The Yes/No answers: the screens' combos list the answers that are not Unsure.
-UPDATE ynanswer SET isyes = (ynanswerid = 1), isno = (ynanswerid = 2),
-    isnotunsure = (ynanswerid IN (1, 2)), isnotyes = (ynanswerid IN (2, 3));

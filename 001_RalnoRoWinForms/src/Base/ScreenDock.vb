@@ -31,6 +31,7 @@ Public Class ScreenDock : Inherits TabControl
     End Property
     ''' <summary>While True the user cannot switch to another screen (a screen has unsaved changes).</summary>
     Public Property IsLocked As Boolean
+    Private _isRemoving As Boolean
 
     Public Sub AddScreen(window As ScreenWindow, caption As String)
         Dim page As New TabPage(If(caption, String.Empty)) With {.Padding = New Padding(0), .UseVisualStyleBackColor = True}
@@ -42,6 +43,14 @@ Public Class ScreenDock : Inherits TabControl
         Dim page = TryCast(window?.Parent, TabPage)
         _expandedFilterWidths.Remove(window)
         If page IsNot Nothing Then
+            ' Another page (or none) is selected before the showing page goes: Mono's TabControl
+            ' fails when the selected last page is removed.
+            If SelectedTab Is page Then
+                Dim index As Integer = TabPages.IndexOf(page)
+                _isRemoving = True
+                SelectedIndex = If(TabPages.Count = 1, -1, If(index > 0, index - 1, 1))
+                _isRemoving = False
+            End If
             TabPages.Remove(page)
             page.Dispose()
         End If
@@ -57,7 +66,7 @@ Public Class ScreenDock : Inherits TabControl
         Return Screens.FirstOrDefault(Function(w) w.Configuration Is configuration)
     End Function
     Protected Overrides Sub OnSelecting(e As TabControlCancelEventArgs)
-        If IsLocked Then e.Cancel = True
+        If IsLocked AndAlso Not _isRemoving Then e.Cancel = True
         MyBase.OnSelecting(e)
     End Sub
 #End Region

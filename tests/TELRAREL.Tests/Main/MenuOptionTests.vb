@@ -1,3 +1,6 @@
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Settings
+Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Main
 Imports Xunit
 
@@ -16,5 +19,29 @@ Public Class MenuOptionTests
     <InlineData("Login_TwoFactor_")>
     Public Sub GetScreenConfigurationType_IsNothingWithoutAScreen(optionName As String)
         Assert.Null(MainForm.GetScreenConfigurationType(optionName))
+    End Sub
+
+    <Fact>
+    Public Sub OpenMenuOption_ShowsAListAsATabWithTheDatabaseRows()
+        If RENNONOR.DataLayer Is Nothing Then Assert.Null(SignIn.OpenDataLayer("127.0.0.1", "telrarel", "telrarel", "telrarel"))
+        WFSV.CurrentUser = SignIn.LoadCurrentUser(1)
+        Dim previous = App.MainForm
+        Using form As New MainForm
+            App.MainForm = form
+            Try
+                ' A failure shows a message box: close it, so that the test fails rather than waits.
+                Using closer As New Timer With {.Interval = 500}
+                    AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f IsNot form)?.Close()
+                    closer.Start()
+                    form.OpenMenuOption("USState_List")
+                End Using
+                Dim screen = form.ScreenDock.CurrentScreen?.Configuration
+                Assert.IsType(Of Screens.USState.List.Configuration)(screen)
+                ' The seed holds the 50 states, DC and the territories.
+                Assert.InRange(DirectCast(screen.Fields, Screens.USState.List.Fields).Grid.Data.Rows.Count, 51, 100)
+            Finally
+                App.MainForm = previous
+            End Try
+        End Using
     End Sub
 End Class

@@ -4,14 +4,29 @@ Imports TELRAREL.Main
 Imports Xunit
 
 ''' <summary>
-''' The Security web service stand-in on its own port, answering from the loaded database.
+''' The Security web service stand-in on its own port, answering from the loaded database. It runs as a
+''' process of its own, as .ci/start runs it: closing an HttpListener in the test process can abort Mono.
 ''' </summary>
 Public Class SecurityServiceFixture
     Implements IDisposable
     Public Const Url As String = "http://127.0.0.1:5097/"
-    Private ReadOnly _listener As Net.HttpListener = SecurityService.Program.Start(Url, SecurityService.Program.DefaultDatabase)
+    Private ReadOnly _service As Process = Process.Start(New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, $"SecurityService.exe --url {Url}") With {
+        .UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+    Public Sub New()
+        For i As Integer = 1 To 40
+            Try
+                Using client As New Net.Sockets.TcpClient("127.0.0.1", 5097)
+                    Exit For
+                End Using
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(250)
+            End Try
+        Next
+    End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
-        _listener.Close()
+        _service.Kill()
+        _service.WaitForExit()
+        _service.Dispose()
     End Sub
 End Class
 

@@ -418,8 +418,8 @@ Namespace TaxReturn_NonUSCapitalGainNonProperty.Editor
                 ' nonUSCapitalGainNonPropertyYNAnswerID_IsNotYes is True when nothing is selected,
                 ' or when the selected row's ISYES is not exactly True.
                 Return New State(
-                    isNew:=Not .TaxReturnID.HasValue,
-                    isExist:=.TaxReturnID.HasValue,
+                    Add:=Not .TaxReturnID.HasValue,
+                    Edit:=.TaxReturnID.HasValue,
                     hasNoTaxCapitalGain:=.HasTaxCapitalGain.ExactMatch(False),
                     isNotValidNationality:=.IsNotValidNationality.ExactMatch(True),
                     nonUSCapitalGainNonPropertyYNAnswerID_IsNotYes:=(Not .NonUSCapitalGainNonPropertyYNAnswerIDComboBox.SelectedValue.HasValue) OrElse (Not .NonUSCapitalGainNonPropertyYNAnswerIDComboBox.SelectedDataRow.Field(Of Boolean)(YNAnswer.Fields.ISYES).ExactMatch(True)),

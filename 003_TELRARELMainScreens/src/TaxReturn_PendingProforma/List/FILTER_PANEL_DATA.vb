@@ -26,7 +26,7 @@ Module FILTER_PANEL_DATA
             If TaxYear_CACHEITEM Is Nothing Then Return False
             ' An item counts as expired at the exact expiry moment, and a stale one is set to
             ' Nothing.
-            If Not CalendarYear.CacheExists(TaxYear_CACHEITEM.CacheItemID) _
+            If Not Common.Helpers.RENNONOR.DataLayer.CalendarYear.CacheExists(TaxYear_CACHEITEM.CacheItemID) _
                 Or TaxYear_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                 TaxYear_CACHEITEM = Nothing
                 Return False

@@ -143,7 +143,7 @@ Public Class DataBinder
         SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM = RENNONOR.DataLayer.YNAnswer.Get(False, Nothing, True, Nothing)
         ' The Yes/No lookup is loaded on every refresh, whether or not TaxReturnID is set, and a
         ' failure raises a non-validation error.
-        If Not SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM)
+        If Not SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM, isValidation:=False, isCritical:=False)
 
         ' first comboboxes called so that values are available for validation when setting lookup table controls
         .USGovtPaymentYNAnswerIDComboBox.Initialize(SCREENDATA.USGovtPaymentYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)

@@ -28,7 +28,7 @@ Public Class DataBinder
         If cacheItem.Success = False Then
           Throw New ScreenDataException(cacheItem)
         ElseIf cacheItem.IsSingleRow = False Then
-          Throw New ScreenDataException(cacheItem, isSingleRowDataError:=True)
+          Throw New ScreenDataException(cacheItem, isSingleRowFail:=True)
         End If
 
         SCREENDATA.CacheItem = cacheItem
