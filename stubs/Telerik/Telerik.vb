@@ -108,12 +108,19 @@ Namespace Telerik.WinControls
 
 		Public Overrides Property BackColor As Color
 			Get
-				Return If(_isBackColorSet, MyBase.BackColor, SystemColors.Control)
+				Return If(_isBackColorSet OrElse IsAmbientBackColor, MyBase.BackColor, SystemColors.Control)
 			End Get
 			Set(value As Color)
 				_isBackColorSet = Not value.IsEmpty
 				MyBase.BackColor = value
 			End Set
+		End Property
+
+		''' <summary>True for containers that show their parent's colour until given their own.</summary>
+		Protected Overridable ReadOnly Property IsAmbientBackColor As Boolean
+			Get
+				Return False
+			End Get
 		End Property
 
 		Public Overridable Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -657,6 +664,12 @@ Namespace Telerik.WinControls.UI
 		Public Sub New()
 			AddHandler PanelElement.Border.Changed, Sub(s, e) Invalidate()
 		End Sub
+
+		Protected Overrides ReadOnly Property IsAmbientBackColor As Boolean
+			Get
+				Return True
+			End Get
+		End Property
 
 		''' <summary>Keeps VerticalScrollbar in step with the scrolled location.</summary>
 		Protected Overridable Sub SynchronizeScrollbars(scrolledLocation As Point)

@@ -38,4 +38,13 @@ Public Class PermissionTests
             Assert.True(box.TabStop)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ApplyPermissionType_ReadAccessLeavesFiltersUsable()
+        Using filter As New NonMaskedTextBox With {.IsFilter = True}
+            filter.ControlPermissions.DesignPermissionType = PermissionType.View
+            filter.ControlPermissions.ApplyPermissionType()
+            Assert.False(TextBoxTests.Editor(filter).ReadOnly)
+        End Using
+    End Sub
 End Class

@@ -127,11 +127,16 @@ Namespace Controls.Base
 			Enabled = False
 		End Sub
 
-		Public Overridable Sub ApplyReadOnly() Implements Security.IPermissionOwner.ApplyReadOnly
+		Public Overridable Sub ApplyReadOnly()
 			_isReadOnly = True
 			Visible = True
 			Enabled = True
 			TabStop = False
+		End Sub
+
+		''' <summary>A filter input changes no data, so read access leaves it usable.</summary>
+		Private Sub ApplyReadOnlyPermission() Implements Security.IPermissionOwner.ApplyReadOnly
+			If IsFilter Then ApplyFullAccess() Else ApplyReadOnly()
 		End Sub
 
 		Public Overridable Sub ApplyFullAccess() Implements Security.IPermissionOwner.ApplyFullAccess

@@ -281,7 +281,7 @@ Namespace TeamMemberPerformance.Details
                     .DateFrom = _cfg.Fields.DateFromFilterDatePicker.Value,
                     .DateTo = _cfg.Fields.DateToFilterDatePicker.Value,
                     .IsProjectQuality_ReportTab = True,
-                    .ProjectQuality_Report_TeamRoleID = row.Value(.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamRoleID),
+                    .ProjectQuality_Report_TeamRoleID = row.Value(Fields.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamRoleID),
                     .TeamMemberUID = _cfg.Fields.TeamMemberUIDFilterComboBox.SelectedValue
                     })
             End If
