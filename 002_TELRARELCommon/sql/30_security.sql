@@ -354,6 +354,45 @@ LANGUAGE sql STABLE AS $$
     WHERE lower(u.username) = lower(trim(p_username))
 $$;
 
+-- usp_Permissions_GetDBUser_List: the users screen's list. A user is active in full (composite)
+-- when active, neither locked nor inactive and not past their end date; the team role and tax
+-- authority filters go through the user's team roles.
+CREATE FUNCTION usp_permissions_getdbuser_list(
+    p_dbsearchtext varchar DEFAULT NULL,
+    p_userroleid int DEFAULT NULL,
+    p_isnotsystem boolean DEFAULT NULL,
+    p_filtertaxauthorityid int DEFAULT NULL,
+    p_filterteamroleid int DEFAULT NULL,
+    p_iscompositeactive boolean DEFAULT NULL)
+RETURNS TABLE (dbuserid int, displayname varchar, emailaddress varchar, userinitials varchar, username varchar, userroleid int, userrolename varchar, isnotsystem boolean, iswebuser boolean, filtertaxauthorityid int, filterteamroleid int, jobtitlename varchar, locationname varchar, usergroupname varchar, assignedprojectcount int, isworkingtodayortomorrow boolean, nextworkingdate date, enddate date, startdate date, trafficlightid int, hastwofactor boolean, cafno varchar, cpano varchar, ptinno varchar, istestsystemuser boolean, hasdropdown boolean, canhaveadminpasswordreset boolean, isalllocked boolean, iscompositeactive boolean, isnotverified boolean, userstatusname varchar, canhavetwofactorauthenticatoremail boolean, lastlogindatetime timestamp)
+LANGUAGE sql STABLE AS $$
+    SELECT t.dbuserid, t.displayname, t.emailaddress, t.userinitials, t.username, t.userroleid,
+        r.userrolename, t.isnotsystem, t.iswebuser, p_filtertaxauthorityid, p_filterteamroleid,
+        j1.jobtitlename, j2.locationname, j3.usergroupname, 0, false, t.nextworkingdate, t.enddate,
+        t.startdate, CASE WHEN a.iscompositeactive THEN 1 ELSE 3 END, t.hastwofactor, t.cafno,
+        t.cpano, t.ptinno, false, false, t.isactive AND t.isnotsystem,
+        t.dbuserstatusid IN (8, 9, 10), a.iscompositeactive, t.dbuserstatusid IN (1, 2),
+        (CASE t.dbuserstatusid WHEN 1 THEN 'Verify Email Pending' WHEN 2 THEN 'Not Verified'
+            WHEN 3 THEN 'Password Reset Email Pending' WHEN 4 THEN 'Two Factor Email Pending'
+            WHEN 5 THEN 'Valid No Password And Password Reset Email Pending' WHEN 6 THEN 'Valid No Password'
+            WHEN 7 THEN 'Valid' WHEN 8 THEN 'Locked' WHEN 9 THEN 'Locked Password Reset Email Pending'
+            WHEN 10 THEN 'Locked Until Password Reset' WHEN 11 THEN 'Unauthorised' WHEN 12 THEN 'Inactive'
+            WHEN 13 THEN 'Single Sign On Confirmation Email Pending' END)::varchar,
+        t.isactive AND t.hastwofactor, t.lastlogindatetime
+    FROM dbuser t
+    CROSS JOIN LATERAL (SELECT t.isactive AND t.dbuserstatusid NOT IN (8, 9, 10, 11, 12)
+                               AND (t.enddate IS NULL OR t.enddate >= current_date) AS iscompositeactive) a
+    LEFT JOIN dbuserrole r ON r.userroleid = t.userroleid
+    LEFT JOIN jobtitle j1 ON j1.jobtitleid = t.jobtitleid
+    LEFT JOIN location j2 ON j2.locationid = t.locationid
+    LEFT JOIN usergroup j3 ON j3.usergroupid = t.usergroupid
+    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.emailaddress, t.userinitials, t.username, t.phoneno, t.cchreportname, t.displayname) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_userroleid IS NULL OR t.userroleid = p_userroleid)
+      AND (p_filterteamroleid IS NULL OR EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid = p_filterteamroleid))
+      AND (p_filtertaxauthorityid IS NULL OR EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.taxauthorityid = p_filtertaxauthorityid))
+    ORDER BY t.displayname
+$$;
+
 -- usp_Permissions_SaveDBUser: a user's details; new users start active with no password.
 CREATE FUNCTION usp_permissions_savedbuser(
     p_dbuserid int DEFAULT NULL,

@@ -138,9 +138,9 @@ RETURNS TABLE (dbuserid int, displayname varchar, isadmin boolean, issalesperson
 LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,
            t.displayname::varchar AS displayname,
-           false AS isadmin,
-           false AS issalesperson,
-           false AS istaxcontact
+           COALESCE(EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (7, 8)), false) AS isadmin,
+           COALESCE(EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (9)), false) AS issalesperson,
+           COALESCE(EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (1)), false) AS istaxcontact
     FROM dbuser t
     ORDER BY t.dbuserid
 $$;
@@ -237,58 +237,6 @@ LANGUAGE sql STABLE AS $$
     ORDER BY t.dbuserid
 $$;
 
--- usp_Permissions_GetDBUser_List (security)
-CREATE FUNCTION usp_permissions_getdbuser_list(
-    p_dbsearchtext varchar DEFAULT NULL,
-    p_userroleid int DEFAULT NULL,
-    p_isnotsystem boolean DEFAULT NULL,
-    p_filtertaxauthorityid int DEFAULT NULL,
-    p_filterteamroleid int DEFAULT NULL,
-    p_iscompositeactive boolean DEFAULT NULL)
-RETURNS TABLE (dbuserid int, displayname varchar, emailaddress varchar, userinitials varchar, username varchar, userroleid int, userrolename varchar, isnotsystem boolean, iswebuser boolean, filtertaxauthorityid int, filterteamroleid int, jobtitlename varchar, locationname varchar, usergroupname varchar, assignedprojectcount int, isworkingtodayortomorrow boolean, nextworkingdate date, enddate date, startdate date, trafficlightid int, hastwofactor boolean, cafno varchar, cpano varchar, ptinno varchar, istestsystemuser boolean, hasdropdown boolean, canhaveadminpasswordreset boolean, isalllocked boolean, iscompositeactive boolean, isnotverified boolean, userstatusname varchar, canhavetwofactorauthenticatoremail boolean, lastlogindatetime timestamp)
-LANGUAGE sql STABLE AS $$
-    SELECT t.dbuserid::int AS dbuserid,
-           t.displayname::varchar AS displayname,
-           t.emailaddress::varchar AS emailaddress,
-           t.userinitials::varchar AS userinitials,
-           t.username::varchar AS username,
-           t.userroleid::int AS userroleid,
-           NULL::varchar AS userrolename,
-           false AS isnotsystem,
-           COALESCE(t.iswebuser, false) AS iswebuser,
-           NULL::int AS filtertaxauthorityid,
-           NULL::int AS filterteamroleid,
-           j1.jobtitlename::varchar AS jobtitlename,
-           j2.locationname::varchar AS locationname,
-           j3.usergroupname::varchar AS usergroupname,
-           0::int AS assignedprojectcount,
-           false AS isworkingtodayortomorrow,
-           t.nextworkingdate::date AS nextworkingdate,
-           t.enddate::date AS enddate,
-           t.startdate::date AS startdate,
-           NULL::int AS trafficlightid,
-           COALESCE(t.hastwofactor, false) AS hastwofactor,
-           t.cafno::varchar AS cafno,
-           t.cpano::varchar AS cpano,
-           t.ptinno::varchar AS ptinno,
-           false AS istestsystemuser,
-           false AS hasdropdown,
-           false AS canhaveadminpasswordreset,
-           false AS isalllocked,
-           false AS iscompositeactive,
-           false AS isnotverified,
-           NULL::varchar AS userstatusname,
-           false AS canhavetwofactorauthenticatoremail,
-           t.lastlogindatetime::timestamp AS lastlogindatetime
-    FROM dbuser t
-    LEFT JOIN jobtitle j1 ON j1.jobtitleid = t.jobtitleid
-    LEFT JOIN location j2 ON j2.locationid = t.locationid
-    LEFT JOIN usergroup j3 ON j3.usergroupid = t.usergroupid
-    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.emailaddress, t.userinitials, t.username, t.phoneno, t.cchreportname, t.displayname) ILIKE '%' || p_dbsearchtext || '%')
-      AND (p_userroleid IS NULL OR t.userroleid = p_userroleid)
-    ORDER BY t.dbuserid
-$$;
-
 -- usp_Permissions_GetDBUser_Options (security)
 CREATE FUNCTION usp_permissions_getdbuser_options(
     p_dbuserid int DEFAULT NULL)
@@ -333,7 +281,7 @@ CREATE FUNCTION usp_permissions_getdbuser_sqlserverlist(
 RETURNS TABLE (dbuserid int, isnotsystem boolean, username varchar, isallpasswordresetemailpending boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,
-           false AS isnotsystem,
+           COALESCE(t.isnotsystem, false) AS isnotsystem,
            t.username::varchar AS username,
            false AS isallpasswordresetemailpending
     FROM dbuser t

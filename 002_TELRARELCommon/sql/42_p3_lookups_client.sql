@@ -683,7 +683,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS clientpricetext,
            j2.clientref::varchar AS clientref,
            t.formqty::int AS formqty,
-           false AS hasprice,
+           COALESCE(t.clientprice IS NOT NULL, false) AS hasprice,
            j2.officeid::int AS officeid,
            NULL::varchar AS officename,
            NULL::varchar AS prevyearclientfullpricetext,
@@ -1166,7 +1166,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS shorthelptext,
            t.videourl::varchar AS videourl,
            NULL::varchar AS columnfullname,
-           false AS hashelptext,
+           COALESCE(COALESCE(t.helptext, '') <> '', false) AS hashelptext,
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid

@@ -969,7 +969,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isurgent, false) AS isurgent,
            j2.projecttypecode::varchar AS projecttypecode,
            j6.clientref::varchar AS clientref,
-           false AS hasnoparentproject,
+           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
            NULL::numeric AS inhousedays,
            NULL::numeric AS teamroledays,
            j7.displayname::varchar AS frontloaderuserdisplayname,
@@ -1048,7 +1048,7 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid,
            t.projectcomplexityid::int AS projectcomplexityid,
            t.clientid::int AS clientid,
-           false AS hasnoparentproject,
+           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
            COALESCE(j1.isactive, false) AS isactive,
            t.frontloaderuid::int AS frontloaderuid,
            j2.projectcomplexityname::varchar AS projectcomplexityname
@@ -1161,7 +1161,7 @@ LANGUAGE sql STABLE AS $$
            j3.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
            t.standardprice::numeric AS standardprice,
-           false AS hasprice
+           COALESCE(t.standardprice IS NOT NULL, false) AS hasprice
     FROM projectprice t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN projectcomplexity j2 ON j2.projectcomplexityid = t.projectcomplexityid
@@ -1217,7 +1217,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasparentproject, false) AS hasparentproject,
            t.defaultfilingmethodid::int AS defaultfilingmethodid,
            COALESCE(t.ismultiyear, false) AS ismultiyear,
-           false AS hasnoparentproject
+           COALESCE(NOT t.hasparentproject, false) AS hasnoparentproject
     FROM projecttype t
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
@@ -1350,8 +1350,8 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS leavetypename,
            j1.displayname::varchar AS teammemberuserdisplayname,
            j2.displayname::varchar AS approvedbyuserdisplayname,
-           false AS isapproved,
-           false AS isnotapproved,
+           COALESCE(t.approveddatetime IS NOT NULL, false) AS isapproved,
+           COALESCE(t.approveddatetime IS NULL, false) AS isnotapproved,
            NULL::int AS trafficlightid,
            j3.holidayname::varchar AS holidayname,
            0::int AS workingdaycount,

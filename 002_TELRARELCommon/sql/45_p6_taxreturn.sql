@@ -969,7 +969,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           false AS hasconsent
+           COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -991,7 +991,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           false AS hasconsent,
+           COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
            t.irsconsent2datetime::timestamp AS irsconsent2datetime
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1859,7 +1859,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
            false AS isdatasubmissionreportrequired,
            t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
-           false AS hasconsent,
+           COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
            0::int AS taxreturnopencount
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2113,7 +2113,7 @@ LANGUAGE sql STABLE AS $$
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
            t.winscreenid::int AS winscreenid,
            NULL::int AS versionno,
-           false AS hasconsent
+           COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2964,7 +2964,7 @@ LANGUAGE sql STABLE AS $$
            false AS hasotherincome_matchandupdate,
            COALESCE(t.livedinusynanswerid = 1, false) AS livedinus_isyes,
            COALESCE(t.spouselivedinusynanswerid = 1, false) AS spouselivedinus_isyes,
-           false AS hasproforma,
+           COALESCE(t.proformaynanswerid = 1, false) AS hasproforma,
            COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxdividend,
            COALESCE(EXISTS (SELECT FROM taxinterest c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxinterest,
            false AS iseustserviceline,

@@ -732,8 +732,8 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS taxcapitalgainpropertyfullname,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           false AS haspropertyimprovement,
-           false AS hasrented,
+           COALESCE(t.propertyimprovementynanswerid = 1, false) AS haspropertyimprovement,
+           COALESCE(t.everrentedynanswerid = 1, false) AS hasrented,
            NULL::varchar AS propertyshortaddress
     FROM taxcapitalgainproperty t
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
@@ -3125,8 +3125,8 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           false AS haspropertyexpense,
-           false AS haspropertyimprovement,
+           COALESCE(t.propertyexpenseynanswerid = 1, false) AS haspropertyexpense,
+           COALESCE(t.propertyimprovementynanswerid = 1, false) AS haspropertyimprovement,
            NULL::int AS trafficlightid,
            NULL::varchar AS taxpropertyfullname,
            t.currencyid::int AS currencyid

@@ -45,9 +45,13 @@ WHERE g.securitygroupname IN ('TDO Submissions', 'Projects', 'Clients Basic Info
 
 INSERT INTO dbuser (dbuserid, username, displayname, userinitials, emailaddress, userroleid, isactive,
     dbuserstatusid, isnotsystem, startdate) VALUES
-    (1, 'admin', 'Administrator', 'ADM', 'admin@127.0.0.1', 1, true, 7, false, DATE '2020-01-01'),
+    (1, 'admin', 'Administrator', 'ADM', 'admin@127.0.0.1', 1, true, 7, true, DATE '2020-01-01'),
     (2, 'user', 'Plain User', 'USR', 'user@127.0.0.1', 5, true, 7, true, DATE '2020-01-01');
 SELECT setval(pg_get_serial_sequence('dbuser', 'dbuserid'), 100);
+
+-- Their team roles: admin is an Admin, Salesperson and Tax Contact Coordinator, user a Tax
+-- Contact Coordinator and Preparer (the client screens' user combos list these).
+INSERT INTO dbuserteamrole (dbuserid, teamroleid) VALUES (1, 7), (1, 9), (1, 1), (2, 1), (2, 3);
 
 SELECT FROM usp_permissions_savedbuserpassword(1, 'telrarel1', 1);
 SELECT FROM usp_permissions_savedbuserpassword(2, 'telrarel1', 1);

@@ -20,11 +20,7 @@ Public Class ScreensDTests
             Try
                 ' A failure shows a message box: close it, so that the test fails rather than waits.
                 Using closer As New Timer With {.Interval = 500}
-                    AddHandler closer.Tick, Sub()
- Dim o = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x IsNot form)
- If o IsNot Nothing Then System.IO.File.AppendAllText("/tmp/sD/box.txt", o.Text & ": " & String.Join(" | ", o.Controls.Cast(Of Control).SelectMany(Function(c) {c.Text}.Concat(c.Controls.Cast(Of Control).Select(Function(d) d.Text)))) & vbLf)
- o?.Close()
- End Sub
+                    AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x IsNot form)?.Close()
                     closer.Start()
                     form.OpenScreen(GetType(MyPerformance.Configuration), New MyPerformance.SpawnParameters)
                 End Using

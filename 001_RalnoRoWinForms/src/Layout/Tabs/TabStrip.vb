@@ -82,12 +82,10 @@ Public Class TabStrip
         _isRaiseTabChanged = isRaise
         Try
             Dim page As TabPage = GetPage(_defaultTab)
-            If page IsNot Nothing AndAlso _tabDock.TabPages.Contains(page) Then
-                If _tabDock.SelectedTab Is page Then
-                    If isRaise Then OnTabChanged()
-                Else
-                    _tabDock.SelectedTab = page
-                End If
+            ' As with a click, only a change of tab raises TabChanged (screens call this from their
+            ' own Refresh, which TabChanged runs).
+            If page IsNot Nothing AndAlso _tabDock.TabPages.Contains(page) AndAlso _tabDock.SelectedTab IsNot page Then
+                _tabDock.SelectedTab = page
             End If
         Finally
             _isRaiseTabChanged = True
@@ -116,7 +114,10 @@ Public Class TabStrip
         If _isRaiseTabChanged Then OnTabChanged()
     End Sub
     Private Sub OnTabChanged()
-        If Not Settings.WFSV.IsSuppressEvents Then RaiseEvent TabChanged(Me, EventArgs.Empty)
+        ' Only a strip that shows in a window raises it: while a screen is still being built
+        ' (Initialise selects its default tab) its content cannot load yet.
+        If Settings.WFSV.IsSuppressEvents OrElse _tabDock.FindForm() Is Nothing Then Exit Sub
+        RaiseEvent TabChanged(Me, EventArgs.Empty)
     End Sub
 #End Region
 

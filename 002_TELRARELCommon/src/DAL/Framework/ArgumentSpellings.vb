@@ -29,7 +29,7 @@ Friend Module ArgumentSpellings
         Dim anyException As Exception = FirstOf(exception, ex, e, caughtException, generalex, GenEx, vbex, nEx, nException, netException, genericException, other)
         Dim anySqlException As SqlException = If(sqlException, If(sqlEx, If(sx, If(sqlE, If(nSqlException, If(nSQLEx, If(sexception, TryCast(anyException, SqlException))))))))
         item.Finalise(UserName(webUserName, loggedinuser, ProcResult),
-                      StartTicks(FirstOf(startTimer, startTick, startTicks, queryExecutionTime, ExecutionMS)),
+                      StartTimeTicks(FirstOf(startTimer, startTick, startTicks, queryExecutionTime, ExecutionMS)),
                       If(errorMessage, If(ErrMsg, If(ExtendedErrorMessage, If(lastExtendedErrorMessage, rowSecurityErrorMessage)))),
                       If(anySqlException Is Nothing, anyException, Nothing),
                       anySqlException,
@@ -56,7 +56,7 @@ Friend Module ArgumentSpellings
         Dim anyException As Exception = FirstOf(exception, ex, e, caughtException, generalex, GenEx, vbex, nEx, nException, netException, genericException, other)
         Dim anySqlException As SqlException = If(sqlException, If(sqlEx, If(sx, If(sqlE, If(nSqlException, If(nSQLEx, If(sexception, TryCast(anyException, SqlException))))))))
         item.Finalise(UserName(webUserName, loggedinuser, ProcResult),
-                      StartTicks(FirstOf(startTimer, startTick, startTicks, queryExecutionTime, ExecutionMS)),
+                      StartTimeTicks(FirstOf(startTimer, startTick, startTicks, queryExecutionTime, ExecutionMS)),
                       If(errorMessage, If(ErrMsg, If(ExtendedErrorMessage, If(lastExtendedErrorMessage, rowSecurityErrorMessage)))),
                       If(anySqlException Is Nothing, anyException, Nothing),
                       anySqlException,
@@ -74,7 +74,7 @@ Friend Module ArgumentSpellings
     ''' <summary>
     ''' DateTime ticks from a tick count, a start Date or a running Stopwatch; Nothing otherwise.
     ''' </summary>
-    Private Function StartTicks(value As Object) As Long?
+    Private Function StartTimeTicks(value As Object) As Long?
         If TypeOf value Is Date Then Return DirectCast(value, Date).Ticks
         If TypeOf value Is Stopwatch Then Return Date.Now.Ticks - DirectCast(value, Stopwatch).Elapsed.Ticks
         If TypeOf value Is Long OrElse TypeOf value Is Integer Then Return Convert.ToInt64(value)

@@ -470,7 +470,7 @@ Namespace CCHTaxReturnImportLog.Details
                             Dim result As ScreenResult = App.MainForm.OpenDialog(
                                 GetType(EventLog.Editor.Configuration),
                                 New EventLog.Editor.SpawnParameters With {
-                                    .EventLogID = row.Value(.EventLog_CCHTaxReturnImportGrid_Columns.EventLogID)
+                                    .EventLogID = row.Value(Fields.EventLog_CCHTaxReturnImportGrid_Columns.EventLogID)
                                 })
 
                             'Check if the dialog was not cancelled or a row version validation occurred

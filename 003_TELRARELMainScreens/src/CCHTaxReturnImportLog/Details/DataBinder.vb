@@ -70,8 +70,8 @@ Namespace CCHTaxReturnImportLog.Details
     End Sub
 
     ''' <summary>
-    ''' Adds the grid's row state columns to the data and shows it; neither grid saves, so the error
-    ''' button column stays hidden.
+    ''' Adds the grid's row state columns to the data and shows it; a failed save is reported by
+    ''' message (GridSaveButton_Click), so the error button column stays hidden.
     ''' </summary>
     Private Sub RefreshGrid(grid As RalnoRo.WinForms.Controls.Grids.Grid, result As DataTable, errorButtonColumn As RalnoRo.WinForms.Controls.Grids.GridColumn)
       grid.ControlPermissions.RuntimePermissionType = WFSC.PermissionType.Visible
@@ -86,6 +86,29 @@ Namespace CCHTaxReturnImportLog.Details
       grid.RefreshGrid(result)
       grid.ControlPermissions.ApplyPermissionType()
     End Sub
+
+    ''' <summary>
+    ''' Saves the Suppress? flag of each changed row; a row that fails keeps its error and counts
+    ''' against the grid.
+    ''' </summary>
+    Public Function Grid_Save() As Boolean
+      Dim screenFields As Fields = _cfg.Fields
+      If screenFields.Grid.IsDirty Then
+        screenFields.Grid.ResetCounts()
+        For Each changedRow As DataRow In From row As DataRow In screenFields.Grid.Data Where row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName) = True Select row
+          Dim saveProc As DAL.Framework.ProcResult = RENNONOR.DataLayer.CCHTaxReturnImportLog_Suppressed.Execute(changedRow.Field(Of Boolean?)(DAL.Silos.CCHTaxReturnImportLog.Fields.ISSUPPRESSED).GetValueOrDefault(), changedRow.Field(Of Integer?)(DAL.Silos.CCHTaxReturnImportLog.Fields.TAXRETURNIMPORTLOGID))
+          If Not saveProc.Success Then
+            If saveProc.IsNotValidation Then My.Forms.MainForm.LogScreenProcResultError(saveProc)
+            changedRow.SetField(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, saveProc.UserErrorMessage)
+            changedRow.SetField(Of Boolean)(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+            screenFields.Grid.ErrorCount += 1
+          Else
+            screenFields.Grid.SuccessCount += 1
+          End If
+        Next
+      End If
+      Return screenFields.Grid.IsSuccess
+    End Function
 #End Region
 
 #Region "Filters"

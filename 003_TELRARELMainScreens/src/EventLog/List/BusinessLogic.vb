@@ -22,7 +22,7 @@ Namespace EventLog.List
             Case e.KeyCode = Keys.F4
               ' A width of 0 means the filter panel is collapsed, so F4 highlights whichever
               ' button would toggle it from its current state.
-              If CStWin.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CStWin.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+              If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                 _cfg.Fields.FilterPanelExpandButton.Highlight()
               Else
                 _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -30,12 +30,12 @@ Namespace EventLog.List
             Case e.Alt And e.KeyCode = Keys.F
               ' The shortcut only acts when the button itself is usable (Read). The handler is
               ' called with Nothing for sender and e, which it does not read.
-              If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = CStWin.Security.PermissionType.Read Then
+              If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Read Then
                 .Fields.FilterPanelFilterButton.Select()
                 .BusinessLogic.FilterButton_Click(Nothing, Nothing)
               End If
             Case e.Alt And e.KeyCode = Keys.L
-              If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = CStWin.Security.PermissionType.Read Then
+              If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Read Then
                 .Fields.FilterPanelClearButton.Select()
                 .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
               End If
@@ -74,7 +74,7 @@ Namespace EventLog.List
       ' data is no longer valid. Otherwise switching to the tab reuses the rows already loaded.
       If Not _cfg.IsInitialised OrElse _cfg.Fields.Grid.IsDirty OrElse Not Grid_DATA.IsValid Then
         _cfg.DataBinder.Refresh_Grid()
-        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = CStWin.Security.PermissionType.Read
+        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
       End If
 
     End Sub
@@ -82,7 +82,7 @@ Namespace EventLog.List
 
     Public Sub Grid_ButtonClick(sender As Object,
                                 buttonName As String,
-                                row As CStWin.Controls.Grids.GridRow)
+                                row As RalnoRo.WinForms.Controls.Grids.GridRow)
 
       Dim screenFields As Fields = _cfg.Fields
 
@@ -91,7 +91,7 @@ Namespace EventLog.List
         Case "GRID_EDITEVENTLOGBUTTON"
           ' Rows without an EventLogID have no record to open, so the click does nothing.
           If Not row.Value(Fields.Grid_Columns.EventLogID) Is Nothing Then
-            Dim screenResult As CStWin.Layout.Screens.ScreenResult = CStWin.App.MainForm.OpenDialog(GetType(Editor.Configuration),
+            Dim screenResult As RalnoRo.WinForms.Layout.Screens.ScreenResult = App.MainForm.OpenDialog(GetType(Editor.Configuration),
                                                                                                   New TELRAREL.Main.Screens.EventLog.Editor.SpawnParameters With
                                                                                                       {
                                                                                                         .EventLogID = row.Value(Fields.Grid_Columns.EventLogID)
@@ -114,15 +114,15 @@ Namespace EventLog.List
 
     End Sub
 
-    Friend Sub Grid_RowDoubleClick(sender As Object, row As CStWin.Controls.Grids.GridRow)
+    Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
 
       Dim screenFields As Fields = _cfg.Fields
 
       ' AndAlso binds tighter than OrElse, so this reads as Read, or else Modify together with a
       ' non-data-action, non-modal button. With Read, a double-click opens the editor no matter
       ' the other two flags.
-      If Fields.Grid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = CStWin.Security.PermissionType.Read OrElse
-         Fields.Grid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = CStWin.Security.PermissionType.Modify AndAlso
+      If Fields.Grid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Read OrElse
+         Fields.Grid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Modify AndAlso
          Fields.Grid_Columns.EditEventLogButton.IsDataAction = False AndAlso Not Fields.Grid_Columns.EditEventLogButton.ControlPermissions.IsModal Then
         Grid_ButtonClick(sender, "GRID_EDITEVENTLOGBUTTON", row)
 
@@ -167,16 +167,16 @@ Namespace EventLog.List
 
     Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 
-      CStWin.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
+      App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves to the first control of the content panel. This relies on that panel holding
       ' at least one control.
-      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CStWin.Constants.View.CONTENT_PANEL).Controls(0), True)
+      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), True)
 
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
 
-      CStWin.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
+      App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
       _cfg.SelectFirstFilter()
 
     End Sub
@@ -188,9 +188,9 @@ Namespace EventLog.List
           ' The Filter button stays enabled only while the whole filter set is valid. Every filter
           ' handler repeats this check so the button follows the latest edit.
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -228,9 +228,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -265,9 +265,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           'Schedule
@@ -285,7 +285,7 @@ Namespace EventLog.List
                                                DAL.Silos.DBSchedule.Fields.SCHEDULEID,
                                                DAL.Silos.DBSchedule.Fields.SCHEDULENAME)
           WFSV.IsSuppressEvents = False
-          .ScheduleIDFilterComboBox.ControlPermissions.DependencyPermissionType = CStWin.Security.PermissionType.Read
+          .ScheduleIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
 
           'Job
           .JobIDFilterComboBox.SelectedValue = Nothing
@@ -300,7 +300,7 @@ Namespace EventLog.List
                                           DAL.Silos.DBScheduleJob.Fields.JOBID,
                                           DAL.Silos.DBScheduleJob.Fields.JOBDISPLAYNAME)
           WFSV.IsSuppressEvents = False
-          .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = CStWin.Security.PermissionType.Read
+          .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
 
           Grid_DATA.CacheItem = Nothing
 
@@ -334,9 +334,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -371,9 +371,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -408,9 +408,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -445,9 +445,9 @@ Namespace EventLog.List
       Try
         With _cfg.Fields
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Read
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CStWin.Security.PermissionType.Disabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -500,7 +500,7 @@ Namespace EventLog.List
     ''' Returns False when the procedure fails. Only non-validation failures are logged, but the
     ''' user always sees the message.
     ''' </summary>
-    Friend Function DBScheduleJob_ClearBlockedUntilDateTime(row As CStWin.Controls.Grids.GridRow) As Boolean
+    Friend Function DBScheduleJob_ClearBlockedUntilDateTime(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
 
       Dim screenFields As Fields = _cfg.Fields
 
@@ -532,7 +532,7 @@ Namespace EventLog.List
     ''' Same contract as the clear-block action: False on failure, non-validation errors logged,
     ''' message shown, list refreshed either way.
     ''' </summary>
-    Friend Function DBScheduleJob_Reset(row As CStWin.Controls.Grids.GridRow) As Boolean
+    Friend Function DBScheduleJob_Reset(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
 
       Dim screenFields As Fields = _cfg.Fields
 

@@ -41,7 +41,7 @@ Namespace TeamMemberPerformance.Details
 
       '*************************************** Start Workspace Panel Controls Defaults ********************************************
       ' Tab names are the TAB_ constants, which View and Configuration select by.
-      ProjectEfficiency_ByTeamMemberTab = New Tab With {.Name = TAB_PROJECTEFFICIENCY_BYTEAMMEMBER, .Caption = "Timesheets & Efficiency"}
+      ProjectEfficiency_ByTeamMemberTab = New Tab With {.Name = TAB_PROJECTEFFICIENCY_BYTEAMMEMBER, .Caption = "Timesheets and Efficiency"}
       ProjectEfficiency_ByTeamMemberTab.ControlPermissions.SecurityGroup = "My Performance"
 
       ProjectEfficiencyTab = New Tab With {.Name = TAB_PROJECTEFFICIENCY, .Caption = "Project Efficiency"}

@@ -5,5 +5,7 @@ Namespace DAL.Silos.DBScheduler
 Public Module Fields
     Public DBSCHEDULERID As String = "DBSCHEDULERID"
     Public DBSCHEDULERNAME As String = "DBSCHEDULERNAME"
+    Public SCHEDULERID As String = "SCHEDULERID"
+    Public SCHEDULERNAME As String = "SCHEDULERNAME"
 End Module
 End Namespace

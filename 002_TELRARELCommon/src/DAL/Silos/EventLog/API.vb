@@ -33,9 +33,9 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional WebUID As Integer? = Nothing, Optional EventLogID As Integer? = Nothing) As CacheItem
 
-        Dim result As New CacheItem()
+        Dim result As New CacheItem() With {.EventLogID = EventLogID}
         result.ProcName = "usp_System_GetEventLog"
         result.RootName = "EventLog"
         result.RootDisplayName = "EventLog"
@@ -69,8 +69,8 @@ Public Class API
             ' wins. A truncated item serves only identical parameters.
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
-                ' The procedure takes no parameters, so every cached item holds all rows and
-                ' ApplyLinq filters them.
+                ' An item serves only the event log it was read for.
+                If Not GeneralHelpers.ExactMatch(item.EventLogID, EventLogID) Then Continue For
                 result = item
                 Exit For
             Next

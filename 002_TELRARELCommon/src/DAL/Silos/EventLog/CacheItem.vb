@@ -11,6 +11,8 @@ Namespace DAL.Silos.EventLog
 Public Class CacheItem
     Inherits Framework.CacheItem
 
+    Public Property EventLogID As Integer?
+
 
 
     ''' <summary>
@@ -19,7 +21,7 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.Input, EventLogID)}
         End Get
     End Property
 
@@ -40,7 +42,7 @@ Public Class CacheItem
     ''' </summary>
     Public Function ApplyLinq() As CacheItem
 
-        Dim result As New CacheItem()
+        Dim result As New CacheItem() With {.EventLogID = EventLogID}
 
         result.CacheItemID = CacheItemID
         result.CacheExpiryMins = CacheExpiryMins

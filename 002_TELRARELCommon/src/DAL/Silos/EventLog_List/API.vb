@@ -33,9 +33,9 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional EventStatusID As Integer? = Nothing, Optional JobID As Integer? = Nothing, Optional FromDateTime As Date? = Nothing, Optional ToDateTime As Date? = Nothing, Optional WebUID As Integer? = Nothing) As CacheItem
 
-        Dim result As New CacheItem()
+        Dim result As New CacheItem() With {.EventStatusID = EventStatusID, .JobID = JobID, .FromDateTime = FromDateTime, .ToDateTime = ToDateTime}
         result.ProcName = "usp_System_GetEventLog_List"
         result.RootName = "EventLog_List"
         result.RootDisplayName = "EventLog_List"
@@ -69,8 +69,9 @@ Public Class API
             ' wins. A truncated item serves only identical parameters.
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
-                ' The procedure takes no parameters, so every cached item holds all rows and
-                ' ApplyLinq filters them.
+                ' An item serves only the filter values it was read for.
+                If Not (GeneralHelpers.ExactMatch(item.EventStatusID, EventStatusID) AndAlso GeneralHelpers.ExactMatch(item.JobID, JobID) AndAlso
+                        GeneralHelpers.ExactMatch(item.FromDateTime, FromDateTime) AndAlso GeneralHelpers.ExactMatch(item.ToDateTime, ToDateTime)) Then Continue For
                 result = item
                 Exit For
             Next

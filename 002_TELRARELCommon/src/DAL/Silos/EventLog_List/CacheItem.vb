@@ -11,6 +11,11 @@ Namespace DAL.Silos.EventLog_List
 Public Class CacheItem
     Inherits Framework.CacheItem
 
+    Public Property EventStatusID As Integer?
+    Public Property JobID As Integer?
+    Public Property FromDateTime As Date?
+    Public Property ToDateTime As Date?
+
 
 
     ''' <summary>
@@ -19,7 +24,10 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID),
+                     ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID),
+                     ParameterHelper.CreateParameter("FromDateTime", SqlDbType.DateTime, ParameterDirection.Input, FromDateTime),
+                     ParameterHelper.CreateParameter("ToDateTime", SqlDbType.DateTime, ParameterDirection.Input, ToDateTime)}
         End Get
     End Property
 
@@ -40,7 +48,7 @@ Public Class CacheItem
     ''' </summary>
     Public Function ApplyLinq() As CacheItem
 
-        Dim result As New CacheItem()
+        Dim result As New CacheItem() With {.EventStatusID = EventStatusID, .JobID = JobID, .FromDateTime = FromDateTime, .ToDateTime = ToDateTime}
 
         result.CacheItemID = CacheItemID
         result.CacheExpiryMins = CacheExpiryMins

@@ -9,5 +9,12 @@ Public Module Fields
     Public REMOTESERVERID As String = "REMOTESERVERID"
     Public SERVERNAME As String = "SERVERNAME"
     Public USERNAME As String = "USERNAME"
+    Public REMOTESERVERNAME As String = "REMOTESERVERNAME"
+    Public REMOTESERVERTYPEID As String = "REMOTESERVERTYPEID"
+    Public DISPLAYNAME As String = "DISPLAYNAME"
+    Public EMAILSIGNATURE As String = "EMAILSIGNATURE"
+    Public ISSECURE As String = "ISSECURE"
+    Public ROOTFOLDER As String = "ROOTFOLDER"
+    Public UNCFOLDER As String = "UNCFOLDER"
 End Module
 End Namespace
