@@ -97,7 +97,14 @@ CREATE FUNCTION usp_system_saveconfig(
     p_passwordminlength int DEFAULT NULL,
     p_passwordmaxlength int DEFAULT NULL,
     p_passwordmaxchangesperday int DEFAULT NULL,
-    p_webuid int DEFAULT NULL)
+    p_webuid int DEFAULT NULL,
+    p_currentdatetime timestamp DEFAULT NULL,
+    p_engagementletterccemailaddress varchar DEFAULT NULL,
+    p_etotaxreturnnotificationemailaddress varchar DEFAULT NULL,
+    p_eusttaxreturnnotificationemailaddress varchar DEFAULT NULL,
+    p_fftaxreturnnotificationemailaddress varchar DEFAULT NULL,
+    p_iswebsiteoffline boolean DEFAULT NULL,
+    p_trainingtaxreturnnotificationemailaddress varchar DEFAULT NULL)
 RETURNS TABLE (configid int)
 LANGUAGE plpgsql AS $$
 BEGIN
@@ -110,6 +117,13 @@ BEGIN
         passwordminlength = COALESCE(p_passwordminlength, c.passwordminlength),
         passwordmaxlength = COALESCE(p_passwordmaxlength, c.passwordmaxlength),
         passwordmaxchangesperday = COALESCE(p_passwordmaxchangesperday, c.passwordmaxchangesperday),
+        currentdatetime = COALESCE(p_currentdatetime, c.currentdatetime),
+        engagementletterccemailaddress = COALESCE(p_engagementletterccemailaddress, c.engagementletterccemailaddress),
+        etotaxreturnnotificationemailaddress = COALESCE(p_etotaxreturnnotificationemailaddress, c.etotaxreturnnotificationemailaddress),
+        eusttaxreturnnotificationemailaddress = COALESCE(p_eusttaxreturnnotificationemailaddress, c.eusttaxreturnnotificationemailaddress),
+        fftaxreturnnotificationemailaddress = COALESCE(p_fftaxreturnnotificationemailaddress, c.fftaxreturnnotificationemailaddress),
+        iswebsiteoffline = COALESCE(p_iswebsiteoffline, c.iswebsiteoffline),
+        trainingtaxreturnnotificationemailaddress = COALESCE(p_trainingtaxreturnnotificationemailaddress, c.trainingtaxreturnnotificationemailaddress),
         lastupdatedbyuid = p_webuid,
         lastupdateddatetime = localtimestamp
     WHERE c.configid = COALESCE(p_configid, 1);

@@ -11,7 +11,12 @@ CREATE TABLE remoteserver (
     port int,
     username varchar,
     loginpassword varchar,
-    isautodelete boolean NOT NULL DEFAULT false
+    isautodelete boolean NOT NULL DEFAULT false,
+    displayname varchar,
+    emailsignature varchar,
+    issecure boolean NOT NULL DEFAULT false,
+    rootfolder varchar,
+    uncfolder varchar
 );
 
 CREATE TABLE dbscheduler (
@@ -60,10 +65,11 @@ CREATE TABLE dbscreencontrol (
 -- usp_System_GetRemoteServer: one server by id, or the servers of a type.
 CREATE FUNCTION usp_system_getremoteserver(p_remoteserverid int DEFAULT NULL, p_remoteservertypeid int DEFAULT NULL)
 RETURNS TABLE (remoteserverid int, remoteservername varchar, remoteservertypeid int, servername varchar,
-    port int, username varchar, loginpassword varchar, isautodelete boolean)
+    port int, username varchar, loginpassword varchar, isautodelete boolean, displayname varchar,
+    emailsignature varchar, issecure boolean, rootfolder varchar, uncfolder varchar)
 LANGUAGE sql STABLE AS $$
     SELECT r.remoteserverid, r.remoteservername, r.remoteservertypeid, r.servername, r.port, r.username,
-        r.loginpassword, r.isautodelete
+        r.loginpassword, r.isautodelete, r.displayname, r.emailsignature, r.issecure, r.rootfolder, r.uncfolder
     FROM remoteserver r
     WHERE (p_remoteserverid IS NULL OR r.remoteserverid = p_remoteserverid)
       AND (p_remoteservertypeid IS NULL OR r.remoteservertypeid = p_remoteservertypeid)
@@ -78,7 +84,13 @@ CREATE FUNCTION usp_system_saveremoteserver(
     p_port int DEFAULT NULL,
     p_username varchar DEFAULT NULL,
     p_loginpassword varchar DEFAULT NULL,
-    p_isautodelete boolean DEFAULT NULL)
+    p_isautodelete boolean DEFAULT NULL,
+    p_displayname varchar DEFAULT NULL,
+    p_emailsignature varchar DEFAULT NULL,
+    p_issecure boolean DEFAULT NULL,
+    p_rootfolder varchar DEFAULT NULL,
+    p_uncfolder varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
 RETURNS TABLE (remoteserverid int)
 LANGUAGE plpgsql AS $$
 BEGIN
@@ -86,15 +98,19 @@ BEGIN
         RAISE EXCEPTION '* A server name is required';
     END IF;
     IF p_remoteserverid IS NULL THEN
-        INSERT INTO remoteserver (remoteservername, remoteservertypeid, servername, port, username, loginpassword, isautodelete)
+        INSERT INTO remoteserver (remoteservername, remoteservertypeid, servername, port, username, loginpassword, isautodelete,
+            displayname, emailsignature, issecure, rootfolder, uncfolder)
         VALUES (COALESCE(p_remoteservername, p_servername), COALESCE(p_remoteservertypeid, 3), p_servername, p_port,
-            p_username, p_loginpassword, COALESCE(p_isautodelete, false))
+            p_username, p_loginpassword, COALESCE(p_isautodelete, false),
+            p_displayname, p_emailsignature, COALESCE(p_issecure, false), p_rootfolder, p_uncfolder)
         RETURNING remoteserver.remoteserverid INTO p_remoteserverid;
     ELSE
         UPDATE remoteserver r SET remoteservername = COALESCE(p_remoteservername, r.remoteservername),
             remoteservertypeid = COALESCE(p_remoteservertypeid, r.remoteservertypeid), servername = p_servername,
             port = p_port, username = p_username, loginpassword = p_loginpassword,
-            isautodelete = COALESCE(p_isautodelete, r.isautodelete)
+            isautodelete = COALESCE(p_isautodelete, r.isautodelete), displayname = p_displayname,
+            emailsignature = p_emailsignature, issecure = COALESCE(p_issecure, r.issecure),
+            rootfolder = p_rootfolder, uncfolder = p_uncfolder
         WHERE r.remoteserverid = p_remoteserverid;
         IF NOT FOUND THEN
             RAISE EXCEPTION '* The Remote Server record could not be found. It may have been deleted by another user.';
@@ -242,5 +258,6 @@ $$;
 
 CREATE FUNCTION usp_system_getremoteserver_updatescript(p_remoteserverid int DEFAULT NULL)
 RETURNS TABLE (remoteserverid int, remoteservername varchar, remoteservertypeid int, servername varchar,
-    port int, username varchar, loginpassword varchar, isautodelete boolean)
+    port int, username varchar, loginpassword varchar, isautodelete boolean, displayname varchar,
+    emailsignature varchar, issecure boolean, rootfolder varchar, uncfolder varchar)
 LANGUAGE sql STABLE AS $$ SELECT * FROM usp_system_getremoteserver(p_remoteserverid) $$;

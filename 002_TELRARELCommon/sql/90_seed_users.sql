@@ -69,6 +69,10 @@ INSERT INTO remoteserver (remoteserverid, remoteservername, remoteservertypeid, 
     (9, 'EUST Email', 3, '127.0.0.1', 8025, 'eust@127.0.0.1', NULL);
 SELECT setval(pg_get_serial_sequence('remoteserver', 'remoteserverid'), 100);
 UPDATE config SET cchremoteserverid = 4;
+UPDATE remoteserver SET displayname = 'TELRAREL', emailsignature = 'TELRAREL' WHERE remoteservertypeid = 3;
+UPDATE config SET engagementletterccemailaddress = 'letters@127.0.0.1', etotaxreturnnotificationemailaddress = 'eto@127.0.0.1',
+    eusttaxreturnnotificationemailaddress = 'eust@127.0.0.1', fftaxreturnnotificationemailaddress = 'ff@127.0.0.1',
+    trainingtaxreturnnotificationemailaddress = 'training@127.0.0.1', iswebsiteoffline = false;
 
 INSERT INTO dbscheduler (schedulerid, schedulername) VALUES (1, 'Main');
 SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);

@@ -5,6 +5,14 @@ Namespace Security
 ''' Dependency and Runtime. The current permission is the most restrictive layer that is set
 ''' (None takes no part; with nothing set the control has full access). Nothing reaches the control
 ''' until ApplyPermissionType runs.
+''' The Design layer gives the baseline edit right (ReadOnly, Disabled) but a Design Hidden or
+''' AccessDenied does not hide: in the screens' Fields 527 controls get a Design value that means
+''' hidden, 442 of them are never lifted by a later layer, and among them are required inputs
+''' (TaxCapitalGainProperty.Editor's CurrencyIDComboBox, IsRequired with Design Invisible) and the
+''' required filters of ProjectPrice/ClientPrice/EngagementLetter.List; screens that do show such a
+''' control lift it with a later layer (Location.List's grid: Runtime Enabled). Hiding comes from the
+''' security group (AccessDenied), State, Modal, Dependency and Runtime. A grid column's declared
+''' Hidden does hide (IsDesignHiding): those are the data and state columns a grid carries.
 ''' </summary>
 Public Class ControlPermissions : Implements IControlPermissions
 
@@ -23,6 +31,8 @@ Public Class ControlPermissions : Implements IControlPermissions
     Public Property ModalPermissionType As PermissionType Implements IControlPermissions.ModalPermissionType
     Public Property DependencyPermissionType As PermissionType Implements IControlPermissions.DependencyPermissionType
     Public Property RuntimePermissionType As PermissionType Implements IControlPermissions.RuntimePermissionType
+    ''' <summary>True where a Design Hidden or AccessDenied hides (grid columns).</summary>
+    Friend Property IsDesignHiding As Boolean
 #End Region
 
 #Region "Current permission"
@@ -41,7 +51,9 @@ Public Class ControlPermissions : Implements IControlPermissions
     Public ReadOnly Property CurrentPermissionType As PermissionType Implements IControlPermissions.CurrentPermissionType
         Get
             Dim current As PermissionType = PermissionType.Enabled
-            For Each layer In {DesignPermissionType, SecurityPermissionType, StatePermissionType, ModalPermissionType, DependencyPermissionType, RuntimePermissionType}
+            Dim design As PermissionType = DesignPermissionType
+            If Not IsDesignHiding AndAlso (design = PermissionType.Hidden OrElse design = PermissionType.AccessDenied) Then design = PermissionType.None
+            For Each layer In {design, SecurityPermissionType, StatePermissionType, ModalPermissionType, DependencyPermissionType, RuntimePermissionType}
                 If layer <> PermissionType.None AndAlso layer < current Then
                     current = layer
                 End If

@@ -7,9 +7,10 @@ Public Class PermissionTests
     <Fact>
     Public Sub ApplyPermissionType_HidesDisablesAndMakesReadOnly()
         Using box As New NonMaskedTextBox, button As New Button
-            box.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            box.ControlPermissions.StatePermissionType = PermissionType.Hidden
             box.ControlPermissions.ApplyPermissionType()
             Assert.False(box.Visible)
+            box.ControlPermissions.ResetState()
 
             box.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             box.ControlPermissions.ApplyPermissionType()

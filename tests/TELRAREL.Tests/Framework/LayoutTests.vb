@@ -1,5 +1,6 @@
 Imports RalnoRo.WinForms.Layout.Panels
 Imports RalnoRo.WinForms.Layout.Views
+Imports RalnoRo.WinForms.Layout.Tabs
 Imports Xunit
 
 Namespace Framework
@@ -18,6 +19,24 @@ Namespace Framework
             Assert.Same(panel.FindPanelById("CONTENT"), row.Parent)
             Assert.Null(panel.FindPanelById("MISSING"))
             Assert.Null(panel.FindPanelById(""))
+        End Sub
+
+        <Fact>
+        Public Sub SelectDefaultTabRaisesTabChangedOnlyOnAChange()
+            ' Screens call SelectDefaultTab from the Refresh that TabChanged runs.
+            Dim strip As New TabStrip(New List(Of Tab) From {New Tab With {.Name = "A"}, New Tab With {.Name = "B"}}, "A")
+            Using form As New Form
+                form.Controls.Add(strip.TabDock)
+                form.Show()
+                Dim raised As Integer
+                AddHandler strip.TabChanged, Sub(s, e) raised += 1
+                strip.SelectDefaultTab()
+                Assert.Equal(0, raised)
+                strip.SelectTab("B")
+                strip.SelectDefaultTab()
+                Assert.Equal("A", strip.SelectedTab)
+                Assert.Equal(2, raised)
+            End Using
         End Sub
     End Class
 End Namespace

@@ -47,6 +47,20 @@ Namespace Framework
         End Sub
 
         <Fact>
+        Public Sub DesignHiddenDoesNotHide()
+            Dim owner As New Owner
+            Dim p As New ControlPermissions(owner) With {.DesignPermissionType = PermissionType.Hidden}
+            p.ApplyPermissionType()
+            Assert.Equal("FullAccess", owner.Applied)
+            p.StatePermissionType = PermissionType.Hidden
+            p.ApplyPermissionType()
+            Assert.Equal("Hidden", owner.Applied)
+            p = New ControlPermissions(owner) With {.DesignPermissionType = PermissionType.ReadOnly, .ModalPermissionType = PermissionType.Enabled}
+            p.ApplyPermissionType()
+            Assert.Equal("ReadOnly", owner.Applied)
+        End Sub
+
+        <Fact>
         Public Sub UsersGroupRightIsALayer()
             Dim owner As New Owner
             Dim p As New ControlPermissions(owner) With {.DesignPermissionType = PermissionType.Editable, .SecurityGroup = "Fees"}

@@ -63,7 +63,7 @@ Namespace Controls.Grids
 					   Optional horizontalAlignment As ContentAlignment? = Nothing,
 					   Optional horizontalHeaderAlignment As ContentAlignment? = Nothing)
 
-			_controlPermissions = New Security.ControlPermissions(Me)
+			_controlPermissions = New Security.ControlPermissions(Me) With {.IsDesignHiding = True}
 			ColumnName = name
 			Me.ColumnType = If(type, If(isButton, ColumnType.Button, columnType))
 			Me.Caption = caption
