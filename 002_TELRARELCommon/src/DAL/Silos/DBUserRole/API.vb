@@ -126,5 +126,55 @@ Public Class API
 
     End Function
 
+#Region "Delete"
+
+    ''' <summary>
+    ''' Deletes one user role; the role caches are cleared on every outcome, as in the sibling Deletes.
+    ''' </summary>
+    Public Function Delete(UserRoleID As Integer?) As ProcResult
+
+        Dim parameters As New List(Of SqlParameter)
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            parameters.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+            Dim result As New ProcResult With {.ProcName = "usp_Permissions_DeleteDBUserRole",
+                                               .RootName = "DBUserRole",
+                                               .Parameters = parameters,
+                                               .ProcType = Enums.ProcType.DELETE}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection()
+            Dim enterDateTime = Date.Now.Ticks
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server,
+                                   _appDbCredentials.Database,
+                                   _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+                Dim cmd As New SqlCommand With {.Connection = cn.Conn,
+                                                .CommandType = CommandType.StoredProcedure,
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16542),
+                                                .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                result.Finalise(Nothing, enterDateTime)
+            Catch sqlException As SqlException
+                result.Finalise(Nothing, enterDateTime, Nothing, Nothing, sqlException)
+            Catch ex As Exception
+                result.Finalise(Nothing, enterDateTime, Nothing, ex)
+            Finally
+                CacheExpiry.ExpireDeleteRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
 End Class
 End Namespace

@@ -6,5 +6,6 @@ Public Module Fields
     Public ISCLIENT As String = "ISCLIENT"
     Public USERROLEID As String = "USERROLEID"
     Public USERROLENAME As String = "USERROLENAME"
+    Public USERCOUNT As String = "USERCOUNT"
 End Module
 End Namespace

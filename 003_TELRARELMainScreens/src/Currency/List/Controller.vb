@@ -1,0 +1,15 @@
+Namespace Currency.List
+
+  ''' <summary>
+  ''' Routes control events to BusinessLogic. Configuration creates this only once, after Fields and
+  ''' BusinessLogic, so each handler is attached once.
+  ''' </summary>
+  Public Class Controller
+    Public Sub New(config As Configuration)
+      With config
+        AddHandler .Fields.Grid.RowClick, AddressOf .BusinessLogic.Grid_RowClick
+      End With
+    End Sub
+  End Class
+
+End Namespace

@@ -1,0 +1,20 @@
+Namespace TemplateFile.List
+''' <summary>
+''' Connects grid events to BusinessLogic. It is built after Fields and BusinessLogic exist.
+''' </summary>
+Public Class Controller
+
+    Public Sub New(ByVal config As Configuration)
+
+        With config
+
+            AddHandler .Fields.AddTemplateFileButton.Click, AddressOf .BusinessLogic.ADDTEMPLATEFILEBUTTON_Click
+            AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
+            AddHandler .Fields.Grid.RowDoubleClick, AddressOf .BusinessLogic.Grid_RowDoubleClick
+
+        End With
+
+    End Sub
+
+End Class
+End Namespace
