@@ -239,7 +239,9 @@ $$;
 
 -- usp_Permissions_GetDBUser_Options (security)
 CREATE FUNCTION usp_permissions_getdbuser_options(
-    p_dbuserid int DEFAULT NULL)
+    p_dbuserid int DEFAULT NULL,
+    p_haschangelog boolean DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
 RETURNS TABLE (dbuserid int, emailaddress varchar, isactive boolean, userinitials varchar, username varchar, userroleid int, phoneno varchar, jobtitleid int, leaveapproveruid int, locationid int, usergroupid int, workinghours int, workpatternid int, cchreportname varchar, coachuid int, displayname varchar, enddate date, startdate date, alternativeleaveapproveruid int, hastwofactor boolean, cafno varchar, cpano varchar, ptinno varchar, nextworkingdate date, emailremoteserverid int, iswebuser boolean, forcedlogoutdatetime timestamp, lastlogindatetime timestamp)
 LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,

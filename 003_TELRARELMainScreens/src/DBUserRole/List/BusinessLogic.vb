@@ -1,6 +1,6 @@
 Namespace DBUserRole.List
     ''' <summary>
-    ''' Handles key presses, the add button and grid events for the user rights role list. Any failure is turned into
+    ''' Handles key presses and the grid's delete button for the user rights role list. Any failure is turned into
     ''' abort-and-close on the shared configuration.
     ''' </summary>
     Public Class BusinessLogic
@@ -68,27 +68,17 @@ Namespace DBUserRole.List
 
                 Select Case buttonName
                     Case GRID_DELETEBUTTON
-                        ' Rows with no RemoteServerID, such as error rows for servers that are not
-                        ' saved yet, do not open the editor.
-                        If row.Value(.Grid_Columns.UserRoleID) IsNot Nothing Then
-                            Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.DBUserRole.Editor.Configuration), New Screens.DBUserRole.Editor.SpawnParameters With {.UserRoleID = CType(row.Value(Fields.Grid_Columns.UserRoleID), Integer?)})
-                            If returnValue.Result <> DialogResult.Cancel OrElse returnValue.HasRowVersionValidation Then _cfg.Refresh()
+                        ' A role still held by users is refused by the procedure; its message is
+                        ' shown and the list stays as it was.
+                        If row.Value(.Grid_Columns.UserRoleID) IsNot Nothing AndAlso
+                           RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowYesNo(String.Format("Delete the role '{0}'?", row.Value(.Grid_Columns.UserRoleName))) = DialogResult.Yes Then
+                            Dim result = RENNONOR.DataLayer.DBUserRole.Delete(CType(row.Value(Fields.Grid_Columns.UserRoleID), Integer?))
+                            If Not result.Success Then
+                                RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage, False)
+                            End If
+                            _cfg.Refresh()
                         End If
                 End Select
-
-            End With
-
-        End Sub
-
-        Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
-
-            With _cfg.Fields
-
-                ' AndAlso binds tighter than OrElse. An Enabled button always opens the row. A
-                ' Visible button opens it only when it is neither a data action nor modal.
-                If .Grid_Columns.DeleteButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled OrElse .Grid_Columns.DeleteButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible AndAlso Not .Grid_Columns.DeleteButton.IsDataAction AndAlso Not .Grid_Columns.DeleteButton.ControlPermissions.IsModal Then
-                    Grid_ButtonClick(sender, GRID_DELETEBUTTON, row)
-                End If
 
             End With
 

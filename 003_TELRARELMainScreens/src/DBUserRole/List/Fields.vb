@@ -110,7 +110,7 @@ Namespace DBUserRole.List
 			Grid_Columns.UserCount = New GridColumn(DAL.Silos.DBUserRole.Fields.USERCOUNT, ColumnType.GridColumn, "Users", , , PermissionType.ReadOnly, , , , , 25, , , "Admin")
 			' The button column has no data field behind it, so its name is the GRID_ constant. It
 			' is the only column with full permission, while all data columns are read-only.
-			Grid_Columns.DeleteButton = New GridColumn(GRID_DELETEBUTTON, ColumnType.GridButtonColumn, ">>", 29, PinnedColumnPosition.Right, PermissionType.Full, True, , , , , , , "Admin")
+			Grid_Columns.DeleteButton = New GridColumn(GRID_DELETEBUTTON, ColumnType.GridButtonColumn, "X", 29, PinnedColumnPosition.Right, PermissionType.Full, True, , , , , , , "Admin")
 
 			Grid = New Grid("Grid", GetType(Grid_Columns),
 							DAL.Silos.DBUserRole.Fields.USERROLEID, PermissionType.Full, , , , , , , "Admin")

@@ -1,6 +1,6 @@
 Namespace DBUserRoleSecurity.List
     ''' <summary>
-    ''' Handles key presses, the add button and grid events for the role permission list. Any failure is turned into
+    ''' Handles key presses and grid events for the role permission list. Any failure is turned into
     ''' abort-and-close on the shared configuration.
     ''' </summary>
     Public Class BusinessLogic
@@ -68,7 +68,7 @@ Namespace DBUserRoleSecurity.List
 
                 Select Case buttonName
                     Case GRID_EDITDBUSERROLESECURITYBUTTON
-                        ' Rows with no RemoteServerID, such as error rows for servers that are not
+                        ' Rows with no DBUserRoleSecurityID, such as error rows for records that are not
                         ' saved yet, do not open the editor.
                         If row.Value(.Grid_Columns.DBUserRoleSecurityID) IsNot Nothing Then
                             Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.DBUserRoleSecurity.Editor.Configuration), New Screens.DBUserRoleSecurity.Editor.SpawnParameters With {.DBUserRoleSecurityID = CType(row.Value(Fields.Grid_Columns.DBUserRoleSecurityID), Integer?)})

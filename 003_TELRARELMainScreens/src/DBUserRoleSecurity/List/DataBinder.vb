@@ -58,8 +58,8 @@ Namespace DBUserRoleSecurity.List
                         For Each errorRow As DataRow In .Grid.ErrorData.Rows
                             Dim identifier As Integer? = errorRow.Field(Of Integer?)(.Grid_Columns.DBUserRoleSecurityID.ColumnName)
                             If identifier IsNot Nothing Then
-                                ' The error row is matched to a fetched row by RemoteServerID. No match
-                                ' means the server is no longer in the list.
+                                ' The error row is matched to a fetched row by DBUserRoleSecurityID. No match
+                                ' means the record is no longer in the list.
                                 Dim rows = From row As DataRow In grid_table.Rows Where row.Field(Of Integer?)(.Grid_Columns.DBUserRoleSecurityID.ColumnName) = identifier Select row
                                 If Not rows.Any Then
                                     Dim message = errorRow.Field(Of String)(.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
@@ -74,7 +74,7 @@ Namespace DBUserRoleSecurity.List
                                     grid_table.Rows(grid_table.Rows.IndexOf(rows(0))).ItemArray = errorRow.ItemArray
                                 End If
                             Else
-                                ' Rows with no id, such as unsaved new servers, are put at the top
+                                ' Rows with no id, such as unsaved new records, are put at the top
                                 ' of the grid.
                                 Dim row As DataRow = grid_table.NewRow
                                 row.ItemArray = errorRow.ItemArray

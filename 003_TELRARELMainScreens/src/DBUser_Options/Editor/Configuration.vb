@@ -5,8 +5,8 @@ Imports RalnoRo.WinForms.Settings
 
 Namespace DBUser_Options.Editor
   ''' <summary>
-  ''' Builds the user options editor's parts and shows the signed-in user's own options. The options
-  ''' are the ones the main program keeps in WFSV for this session.
+  ''' Builds the user options editor's parts and shows the signed-in user's own options: the change
+  ''' log option saved on the user's row, and the ones the main program keeps in WFSV.
   ''' </summary>
   Public Class Configuration
     Inherits RalnoRo.WinForms.Base.Configuration
@@ -36,7 +36,7 @@ Namespace DBUser_Options.Editor
 
       'screen settings
       MyBase.DialogWidth = 450
-      MyBase.DialogHeight = 220
+      MyBase.DialogHeight = 250
       MyBase.ScreenName = "DBUser_Options.Editor"
       MyBase.ScreenTitle = "User Options"
 
@@ -60,6 +60,8 @@ Namespace DBUser_Options.Editor
 
     Public Overrides Sub ApplyInitialPermissions()
       With Fields
+        .HasChangeLogCheckBox.ControlPermissions.ApplyPermissionType()
+        .HasChangeLogCheckBox_Label.ControlPermissions.ApplyPermissionType()
         .IsAutoCollapseFilterPanelCheckBox.ControlPermissions.ApplyPermissionType()
         .IsAutoCollapseFilterPanelCheckBox_Label.ControlPermissions.ApplyPermissionType()
         .MainSaveButton.ControlPermissions.ApplyPermissionType()
@@ -67,10 +69,18 @@ Namespace DBUser_Options.Editor
     End Sub
 
     ''' <summary>
-    ''' The options are read from this session's values each time the screen shows.
+    ''' The options are read each time the screen shows: the change log option from the user's row,
+    ''' the others from this session's values.
     ''' </summary>
     Public Overrides Sub ShowScreen()
+      Dim userResult = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WFSV.CurrentUser.UserID)
+      If Not userResult.Success Then
+        SetAbortAndClose(New Exception(userResult.ExtendedErrorMessage))
+        My.Forms.MainForm.ScreenCriticalError(Me)
+        Exit Sub
+      End If
       WFSV.IsSuppressEvents = True
+      Fields.HasChangeLogCheckBox.IsChecked = userResult.Data.Rows(0).Field(Of Boolean)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
       Fields.IsAutoCollapseFilterPanelCheckBox.IsChecked = WFSV.IsAutoCollapseFilterPanel
       WFSV.IsSuppressEvents = False
       Refresh()

@@ -52,6 +52,17 @@ Public Class Fields
             .SecurityGroup = "Universal Full Access"
         End With
 
+        'HasChangeLogCheckBox --------------------------------------------------------------------------------
+        HasChangeLogCheckBox = New CheckBox With {.Name = "HasChangeLogCheckBox", .Height = 23}
+        With HasChangeLogCheckBox.ControlPermissions
+            .SecurityGroup = "Universal Full Access"
+        End With
+        'HasChangeLogCheckBox_Label --------------------------------------------------------------------------
+        HasChangeLogCheckBox_Label = New Label With {.Caption = "Keep change log?:"}
+        With HasChangeLogCheckBox_Label.ControlPermissions
+            .SecurityGroup = "Universal Full Access"
+        End With
+
     End Sub
 
 #Region " Header "
@@ -67,6 +78,8 @@ Public Class Fields
 
 #Region " Screen "
 
+    Public Property HasChangeLogCheckBox_Label As Label
+    Public Property HasChangeLogCheckBox As CheckBox
     Public Property IsAutoCollapseFilterPanelCheckBox_Label As Label
     Public Property IsAutoCollapseFilterPanelCheckBox As CheckBox
 #End Region

@@ -43,12 +43,15 @@ Namespace DBUser_Options.Editor
     Private Function GetMainPanel() As RalnoRo.WinForms.Layout.Panels.Panel
 
       Dim mySections As New List(Of ViewSection)
-      ' One field row of 29, plus 10 top and 10 bottom padding.
-      mySections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 49})
+      ' Two field rows of 29, plus 10 top and 10 bottom padding.
+      mySections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 78})
       mySections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 420, .Padding = New Padding(10, 10, 10, 10)})
       mySections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
       mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.IsAutoCollapseFilterPanelCheckBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 200, .Padding = New Padding(0, 0, 0, 6)})
       mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.IsAutoCollapseFilterPanelCheckBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+      mySections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
+      mySections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HasChangeLogCheckBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 200, .Padding = New Padding(0, 0, 0, 6)})
+      mySections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HasChangeLogCheckBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
 
       ' The footer is the 5 separator row plus the 40 button row plus 10 bottom padding.

@@ -1,6 +1,6 @@
 Namespace ErrorLog.List
     ''' <summary>
-    ''' Handles key presses, the add button and grid events for the error log list. Any failure is turned into
+    ''' Handles key presses and grid events for the error log list. Any failure is turned into
     ''' abort-and-close on the shared configuration.
     ''' </summary>
     Public Class BusinessLogic
@@ -68,7 +68,7 @@ Namespace ErrorLog.List
 
                 Select Case buttonName
                     Case GRID_EDITERRORLOGBUTTON
-                        ' Rows with no RemoteServerID, such as error rows for servers that are not
+                        ' Rows with no ErrorLogID, such as error rows for records that are not
                         ' saved yet, do not open the editor.
                         If row.Value(.Grid_Columns.ErrorLogID) IsNot Nothing Then
                             Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.ErrorLog.Editor.Configuration), New Screens.ErrorLog.Editor.SpawnParameters With {.ErrorLogID = CType(row.Value(Fields.Grid_Columns.ErrorLogID), Integer?)})

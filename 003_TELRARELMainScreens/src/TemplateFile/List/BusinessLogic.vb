@@ -81,7 +81,7 @@ Namespace TemplateFile.List
 
                 Select Case buttonName
                     Case GRID_EDITTEMPLATEFILEBUTTON
-                        ' Rows with no RemoteServerID, such as error rows for servers that are not
+                        ' Rows with no TemplateFileID, such as error rows for records that are not
                         ' saved yet, do not open the editor.
                         If row.Value(.Grid_Columns.TemplateFileID) IsNot Nothing Then
                             Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.TemplateFile.Editor.Configuration), New Screens.TemplateFile.Editor.SpawnParameters With {.TemplateFileID = CType(row.Value(Fields.Grid_Columns.TemplateFileID), Integer?)})

@@ -33,7 +33,7 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional WebUID As Integer? = Nothing, Optional DBUserRoleSecurityID As Integer? = Nothing) As CacheItem
 
         Dim result As New CacheItem()
         result.ProcName = "usp_Permissions_GetDBUserRoleSecurity"
@@ -135,12 +135,72 @@ Public Class API
             End If
             ' The caller receives a new CacheItem with its own table, filtered to the requested
             ' values.
-            Return result.ApplyLinq()
+            Return result.ApplyLinq(DBUserRoleSecurityID)
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
     End Function
+
+#Region "Save"
+
+    ''' <summary>
+    ''' Saves one role's permission on one security group and returns its DBUserRoleSecurityID; the
+    ''' permission caches are cleared on every outcome, as in the sibling Saves.
+    ''' </summary>
+    Public Function Save(DBUserRoleSecurityID As Integer?, UserRoleID As Integer?, SecurityGroupID As Integer?, PermissionTypeID As Integer?, Optional WebUID As Integer? = Nothing) As ProcResult
+
+        Dim parameters As New List(Of SqlParameter)
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            ' InputOutput so the procedure can write the saved row's ID back into this parameter.
+            parameters.Add(ParameterHelper.CreateParameter("DBUserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserRoleSecurityID))
+            parameters.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+            parameters.Add(ParameterHelper.CreateParameter("SecurityGroupID", SqlDbType.Int, ParameterDirection.Input, SecurityGroupID))
+            parameters.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+            Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity",
+                                               .RootName = "DBUserRoleSecurity",
+                                               .Parameters = parameters,
+                                               .ProcType = Enums.ProcType.SAVE}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection()
+            Dim enterDateTime = Date.Now.Ticks
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server,
+                                   _appDbCredentials.Database,
+                                   _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+                Dim cmd As New SqlCommand With {.Connection = cn.Conn,
+                                                .CommandType = CommandType.StoredProcedure,
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16505),
+                                                .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@DBUserRoleSecurityID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for DBUserRoleSecurityID")
+                End If
+                result.ReturnValue = cmd.Parameters("@DBUserRoleSecurityID").Value
+                result.Finalise(Nothing, enterDateTime)
+            Catch sqlException As SqlException
+                result.Finalise(Nothing, enterDateTime, Nothing, Nothing, sqlException)
+            Catch ex As Exception
+                result.Finalise(Nothing, enterDateTime, Nothing, ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
 
 End Class
 End Namespace

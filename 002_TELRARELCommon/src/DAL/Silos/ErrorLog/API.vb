@@ -33,7 +33,7 @@ Public Class API
 
     End Sub
 
-    Public Function [Get](Optional WebUID As Integer? = Nothing) As CacheItem
+    Public Function [Get](Optional WebUID As Integer? = Nothing, Optional ErrorLogID As Integer? = Nothing) As CacheItem
 
         Dim result As New CacheItem()
         result.ProcName = "usp_System_GetErrorLog"
@@ -135,7 +135,7 @@ Public Class API
             End If
             ' The caller receives a new CacheItem with its own table, filtered to the requested
             ' values.
-            Return result.ApplyLinq()
+            Return result.ApplyLinq(ErrorLogID)
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

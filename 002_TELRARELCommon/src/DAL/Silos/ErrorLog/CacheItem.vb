@@ -38,7 +38,7 @@ Public Class CacheItem
     ''' Copies this item's metadata but takes the caller's filter values and builds a separate
     ''' table.
     ''' </summary>
-    Public Function ApplyLinq() As CacheItem
+    Public Function ApplyLinq(Optional ErrorLogID As Integer? = Nothing) As CacheItem
 
         Dim result As New CacheItem()
 
@@ -49,8 +49,14 @@ Public Class CacheItem
         result.RootName = RootName
         result.RootDisplayName = RootDisplayName
         result.IsMaxRows = IsMaxRows
-        ' The procedure has already filtered the rows; the caller gets its own copy.
+        ' The procedure has already filtered the rows; the caller gets its own copy, narrowed
+        ' to one error when an ErrorLogID is given.
         result.MasterData = MasterData.Copy
+        If ErrorLogID.HasValue Then
+            For Each row In result.MasterData.AsEnumerable.ToList
+                If Not Equals(row(Fields.ERRORLOGID), ErrorLogID.Value) Then result.MasterData.Rows.Remove(row)
+            Next
+        End If
 
         Return result
 

@@ -322,7 +322,7 @@ Namespace DAL.Silos.JobTitle
                 Finally
                     ' Runs in Finally, so the dependent caches are cleared even when the save
                     ' fails.
-                    JobTitleGroup.CacheExpiry.ExpireSaveRelatedCache()
+                    CacheExpiry.ExpireSaveRelatedCache()
                     If oConn IsNot Nothing Then oConn.CloseConn()
                     oConn.Dispose()
                 End Try
@@ -387,7 +387,7 @@ Namespace DAL.Silos.JobTitle
                 Finally
                     ' Runs in Finally, so the dependent caches are cleared whether or not the
                     ' delete succeeded.
-                    JobTitleGroup.CacheExpiry.ExpireDeleteRelatedCache()
+                    CacheExpiry.ExpireDeleteRelatedCache()
                     If oConn IsNot Nothing Then oConn.CloseConn()
                     oConn.Dispose()
                 End Try

@@ -1,0 +1,100 @@
+Imports Microsoft.Data.SqlClient
+Imports TELRAREL.Common.DAL.Framework
+Imports TELRAREL.Common.DAL.Helpers
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.DAL.Constants
+
+Namespace DAL.Silos.DBUser_Options
+Partial Public Class API
+
+    ''' <summary>
+    ''' Saves a user's own options through usp_Permissions_SaveDBUser_Options. DBUserID goes in and
+    ''' comes back, and its returned value becomes ReturnValue. A WebUID is checked for role
+    ''' security first; the related caches are expired whether or not the save worked.
+    ''' </summary>
+    Public Function Save(DBUserID As Integer?,
+                         HasChangeLog As Boolean?,
+                         Optional WebUID As Integer? = Nothing) As ProcResult
+        Dim params As New List(Of SqlParameter)
+        Dim currentUsername As String = Nothing
+
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+            ' InputOutput so the procedure can hand back the user ID it saved.
+            params.Add(ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+            params.Add(ParameterHelper.CreateParameter("HasChangeLog", SqlDbType.Bit, ParameterDirection.Input, HasChangeLog))
+            params.Add(ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+
+            Dim result As New ProcResult With {
+                .ProcName = "usp_Permissions_SaveDBUser_Options",
+                .RootName = "DBUser_Options",
+                .Parameters = params,
+                .ProcType = Enums.ProcType.SAVE
+            }
+
+            'RoleSecurity
+            If WebUID IsNot Nothing Then
+                With RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    If Not .Success Then
+                        result.Finalise(currentUsername, , .ExtendedErrorMessage)
+                        Return result
+                    End If
+                    currentUsername = .Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+                    With RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(536, .Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
+                        If Not .Success Then
+                            result.Finalise(currentUsername, , .ExtendedErrorMessage)
+                            Return result
+                        End If
+                        If IsEmpty(.Data) Then
+                            result.Finalise(currentUsername, , "The current user does not have role security permission to edit this data")
+                            Return result
+                        End If
+                    End With
+                End With
+            End If
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
+            Dim queryStart As Long = Date.Now.Ticks
+
+            Try
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16700), .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(params.ToArray)
+                cmd.ExecuteNonQuery()
+
+                If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for DBUserID")
+                Else
+                    result.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
+                End If
+
+                ' The web cache expiry is recorded only when not running as web.
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16700)
+
+                result.Finalise(currentUsername, queryStart, Nothing, Nothing, Nothing, False)
+            Catch ex2 As SqlException
+                result.Finalise(currentUsername, queryStart, Nothing, Nothing, ex2, False)
+            Catch ex1 As Exception
+                result.Finalise(currentUsername, queryStart, Nothing, ex1, Nothing, False)
+            Finally
+                ' Runs on success and on failure, so related cache is expired even when the save
+                ' threw.
+                CacheExpiry.ExpireSaveRelatedCache()
+                conn?.CloseConn()
+                conn.Dispose()
+            End Try
+
+            Return result
+
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+End Class
+End Namespace

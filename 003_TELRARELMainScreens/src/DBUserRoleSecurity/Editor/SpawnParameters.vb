@@ -1,0 +1,26 @@
+Imports RalnoRo.WinForms.Interfaces
+
+Namespace DBUserRoleSecurity.Editor
+Public Class SpawnParameters
+    Implements ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    Private _DBUserRoleSecurityID As Integer? = Nothing
+    ''' <summary>
+    ''' Nothing opens the editor for a new role permission; a value opens that one.
+    ''' </summary>
+    Public Property DBUserRoleSecurityID As Integer?
+        Get
+            Return _DBUserRoleSecurityID
+        End Get
+        Set(value As Integer?)
+            _DBUserRoleSecurityID = value
+            If value.HasValue Then HasSpawnCallValue = True
+        End Set
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,35 @@
+Imports TELRAREL.Common.DAL.Framework
+
+Namespace JobTitle.List
+
+  ''' <summary>
+  ''' Cached data of the screen, kept between refreshes so that unchanged data is not fetched again.
+  ''' IsValid tells the screen when an item is gone from the data layer cache or expired.
+  ''' </summary>
+  Module Grid_DATA
+
+    Public Property CacheItem As CacheItem
+    Public Property JobTitleGroupID_CACHEITEM As CacheItem
+
+    ''' <summary>
+    ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
+    ''' </summary>
+    Public Function IsValid() As Boolean
+      If CacheItem Is Nothing OrElse
+        Not RENNONOR.DataLayer.JobTitle.CacheExists(CacheItem.CacheItemID) OrElse
+        CacheItem.ExpiryDateTime <= Date.Now Then
+        CacheItem = Nothing
+        Return False
+      End If
+      If JobTitleGroupID_CACHEITEM IsNot Nothing AndAlso (
+        Not RENNONOR.DataLayer.JobTitleGroup.CacheExists(JobTitleGroupID_CACHEITEM.CacheItemID) OrElse
+        JobTitleGroupID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+        JobTitleGroupID_CACHEITEM = Nothing
+        Return False
+      End If
+      Return True
+    End Function
+
+  End Module
+
+End Namespace
