@@ -133,6 +133,25 @@ BEGIN
     RETURN QUERY SELECT COALESCE(p_configid, 1);
 END $$;
 
+-- usp_SaveConfig_EngagementLetter: the two texts of the engagement letter e-mails.
+CREATE FUNCTION usp_saveconfig_engagementletter(
+    p_configid int DEFAULT NULL,
+    p_engagementletteremailintrotext varchar DEFAULT NULL,
+    p_engagementlettertermsinfotext varchar DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (configid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    UPDATE config c SET engagementletteremailintrotext = p_engagementletteremailintrotext,
+        engagementlettertermsinfotext = p_engagementlettertermsinfotext,
+        lastupdatedbyuid = p_webuid, lastupdateddatetime = localtimestamp
+    WHERE c.configid = COALESCE(p_configid, 1);
+    IF NOT FOUND THEN
+        RAISE EXCEPTION '* The Config record could not be found';
+    END IF;
+    RETURN QUERY SELECT COALESCE(p_configid, 1);
+END $$;
+
 CREATE FUNCTION usp_system_getserveredition()
 RETURNS TABLE (serveredition varchar)
 LANGUAGE sql STABLE AS $$ SELECT version()::varchar $$;

@@ -49,7 +49,7 @@ Public Class AdminBTests
     ''' </summary>
     <Fact>
     Public Sub RoleSecurity_ListsRows_AndEditorKeepsAdminFullAccess()
-        Dim rowID As Integer? = Nothing
+        Dim rowID As Integer? = Nothing, saveEnabled As Boolean = False, closedOK As Boolean = True, roleShown As Object = Nothing
         OnMenuScreen("DBUserRoleSecurity_List",
                      Sub(cfg)
                          Dim screen = Assert.IsType(Of RoleSecurity.List.Configuration)(cfg)
@@ -57,30 +57,28 @@ Public Class AdminBTests
                          Dim rows = DirectCast(screen.Fields, RoleSecurity.List.Fields).Grid.Data.AsEnumerable
                          Assert.NotEmpty(rows)
                          rowID = rows.First(Function(r) r.Field(Of Integer)("USERROLEID") = 1).Field(Of Integer?)("DBUSERROLESECURITYID")
+                         Dim closer As New Timer With {.Interval = 200}
+                         AddHandler closer.Tick, Sub()
+                                                     Dim dialog = Application.OpenForms.OfType(Of DialogForm).LastOrDefault()
+                                                     If dialog Is Nothing Then Return
+                                                     closer.Stop()
+                                                     Dim f = DirectCast(dialog.Configuration.Fields, RoleSecurity.Editor.Fields)
+                                                     roleShown = f.UserRoleNameTextBox.Value
+                                                     f.PermissionTypeIDComboBox.SelectedValue = 2
+                                                     saveEnabled = f.MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                                                     ' The refusal is shown in a message box; close it once it is up.
+                                                     Using okCloser As New Timer With {.Interval = 200}
+                                                         AddHandler okCloser.Tick, Sub() Application.OpenForms.OfType(Of Telerik.WinControls.RadMessageBoxForm).LastOrDefault()?.Close()
+                                                         okCloser.Start()
+                                                         dialog.Configuration.KeyDown(New KeyEventArgs(Keys.Alt Or Keys.S))
+                                                     End Using
+                                                     closedOK = dialog.DialogResult = DialogResult.OK
+                                                     dialog.Close()
+                                                 End Sub
+                         closer.Start()
+                         App.MainForm.OpenDialog(GetType(RoleSecurity.Editor.Configuration), New RoleSecurity.Editor.SpawnParameters With {.DBUserRoleSecurityID = rowID})
+                         closer.Dispose()
                      End Sub)
-
-        Dim saveEnabled As Boolean = False, closedOK As Boolean = True, roleShown As Object = Nothing
-        Dim closer As New Timer With {.Interval = 200}
-        AddHandler closer.Tick, Sub()
-                                    Dim dialog = Application.OpenForms.OfType(Of DialogForm).LastOrDefault()
-                                    If dialog Is Nothing Then Return
-                                    closer.Stop()
-                                    Dim f = DirectCast(dialog.Configuration.Fields, RoleSecurity.Editor.Fields)
-                                    roleShown = f.UserRoleNameTextBox.Value
-                                    f.PermissionTypeIDComboBox.SelectedValue = 2
-                                    saveEnabled = f.MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
-                                    ' The refusal is shown in a message box; close it once it is up.
-                                    Using okCloser As New Timer With {.Interval = 200}
-                                        AddHandler okCloser.Tick, Sub() Application.OpenForms.OfType(Of Telerik.WinControls.RadMessageBoxForm).LastOrDefault()?.Close()
-                                        okCloser.Start()
-                                        dialog.Configuration.KeyDown(New KeyEventArgs(Keys.Alt Or Keys.S))
-                                    End Using
-                                    closedOK = dialog.DialogResult = DialogResult.OK
-                                    dialog.Close()
-                                End Sub
-        closer.Start()
-        App.MainForm.OpenDialog(GetType(RoleSecurity.Editor.Configuration), New RoleSecurity.Editor.SpawnParameters With {.DBUserRoleSecurityID = rowID})
-        closer.Dispose()
 
         Assert.NotNull(roleShown)
         Assert.True(saveEnabled)
