@@ -22,7 +22,7 @@ Public Module Program
 
     Public Sub Main(args As String())
         Dim url As String = If(Arg(args, "--url"), If(Environment.GetEnvironmentVariable("TELRAREL_SECURITY_URL"), DefaultUrl))
-        Dim db As String = If(Arg(args, "--db"), If(Environment.GetEnvironmentVariable("TELRAREL_SECURITY_DB"), DefaultDatabase))
+        Dim db As String = If(Arg(args, "--db"), If(Environment.GetEnvironmentVariable("TELRAREL_SECURITY_DB"), DefaultDatabase.Replace("=telrarel;U", "=" & If(Environment.GetEnvironmentVariable("TELRAREL_DB"), "telrarel") & ";U")))
         Start(url, db)
         Console.WriteLine($"Security web service stand-in listening on {url}")
         Threading.Thread.Sleep(Threading.Timeout.Infinite)

@@ -196,6 +196,8 @@ Namespace Microsoft.Data.SqlClient
                         target.TrustServerCertificate = CBool(value)
                 End Select
             Next
+            ' TELRAREL_DB=name opens that copy of the telrarel database (see sql/load.sh).
+            If target.Database = "telrarel" AndAlso Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("TELRAREL_DB")) Then target.Database = Environment.GetEnvironmentVariable("TELRAREL_DB")
             Return target.ConnectionString
         End Function
     End Class
