@@ -1,6 +1,80 @@
 -- Procedures of part P7-tax-entities: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- The US$ figures of the tax entities. An exchange rate is on the division basis (US$ = amount /
+-- rate, as the Exchange Rates screens say). US$ itself is 1. Another currency takes the daily rate
+-- (exchangeratedate, the latest on or before p_date in the same year) when the figure has a date,
+-- else the annual average of the calendar year (the date's, or else the tax return's tax year)
+-- from exchangerate; p_treasury takes that year's year end (Treasury) rate, as the FBAR does. A
+-- currency with no rate for the year gives NULL, and so does a row with no currency.
+CREATE FUNCTION taxentity_rate(p_currencyid int, p_taxreturnid int, p_date date DEFAULT NULL, p_treasury boolean DEFAULT false)
+RETURNS numeric
+LANGUAGE sql STABLE AS $$
+    SELECT CASE WHEN c.currencycode = 'USD' THEN 1::numeric ELSE COALESCE(
+               (SELECT d.exchangerate FROM exchangeratedate d
+                WHERE NOT p_treasury AND d.currencyid = c.currencyid AND d.exchangeratedate <= p_date
+                  AND extract(year FROM d.exchangeratedate) = extract(year FROM p_date)
+                ORDER BY d.exchangeratedate DESC LIMIT 1),
+               (SELECT CASE WHEN p_treasury THEN e.treasuryexchangerate ELSE e.exchangerate END FROM exchangerate e
+                WHERE e.currencyid = c.currencyid
+                  AND e.calendaryear = COALESCE(extract(year FROM p_date)::int, (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = p_taxreturnid))
+                ORDER BY e.exchangerateid DESC LIMIT 1)) END
+    FROM currency c
+    WHERE c.currencyid = p_currencyid
+$$;
+
+CREATE FUNCTION taxentity_usd(p_amt numeric, p_currencyid int, p_taxreturnid int, p_date date DEFAULT NULL, p_treasury boolean DEFAULT false)
+RETURNS numeric
+LANGUAGE sql STABLE AS $$
+    SELECT round(p_amt / NULLIF(taxentity_rate(p_currencyid, p_taxreturnid, p_date, p_treasury), 0), 2)
+$$;
+
+-- The rate as the section lists and the DataSubmission report show it under the figure; none for
+-- US$ (the report prints the text only when there is one).
+CREATE FUNCTION taxentity_ratetext(p_currencyid int, p_taxreturnid int, p_date date DEFAULT NULL, p_treasury boolean DEFAULT false)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT (CASE WHEN x.rate IS NULL THEN 'No ' || x.basis || ' exchange rate for ' || c.currencycode
+                 ELSE 'US$1 = ' || to_char(x.rate, 'FM999,999,990.0000') || ' ' || c.currencycode || ' (' || x.basis || ')' END)::varchar
+    FROM currency c
+    LEFT JOIN LATERAL (SELECT d.exchangeratedate FROM exchangeratedate d
+                       WHERE NOT p_treasury AND d.currencyid = c.currencyid AND d.exchangeratedate <= p_date
+                         AND extract(year FROM d.exchangeratedate) = extract(year FROM p_date)
+                       ORDER BY d.exchangeratedate DESC LIMIT 1) d ON true,
+         LATERAL (SELECT taxentity_rate(p_currencyid, p_taxreturnid, p_date, p_treasury) AS rate,
+                         CASE WHEN p_date IS NOT NULL AND NOT p_treasury AND d.exchangeratedate IS NOT NULL THEN to_char(d.exchangeratedate, 'MM/DD/YYYY')
+                              ELSE COALESCE(extract(year FROM p_date)::int, (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = p_taxreturnid))
+                                   || CASE WHEN p_treasury THEN ' year end' ELSE ' annual average' END END AS basis) x
+    WHERE c.currencyid = p_currencyid AND c.currencycode <> 'USD'
+$$;
+
+-- The status of a tax entity's row in its section list and drop-down (Enums.QuestionStatus and
+-- Enums.TrafficLight): Complete and green once the figures its editor asks for are in, else In
+-- Progress and amber. Each Get passes the test for its own table.
+CREATE FUNCTION taxentity_questionstatusname(p_iscomplete boolean)
+RETURNS varchar
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT (CASE WHEN p_iscomplete THEN 'Complete' ELSE 'In Progress' END)::varchar
+$$;
+
+CREATE FUNCTION taxentity_trafficlightid(p_iscomplete boolean)
+RETURNS int
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE WHEN p_iscomplete THEN 1 ELSE 2 END
+$$;
+
+-- An address on one line: in full, or short (street, town and country).
+CREATE FUNCTION taxentity_address(p_addressid int, p_full boolean)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT NULLIF(CASE WHEN p_full THEN concat_ws(', ', NULLIF(a.apartmentno, ''), NULLIF(a.streetaddress, ''), NULLIF(a.town, ''), NULLIF(a.county, ''), s.usstatecode, NULLIF(a.postcode, ''), c.countryname)
+                       ELSE concat_ws(', ', NULLIF(a.streetaddress, ''), NULLIF(a.town, ''), c.countryname) END, '')::varchar
+    FROM address a
+    LEFT JOIN usstate s ON s.usstateid = a.usstateid
+    LEFT JOIN country c ON c.countryid = a.countryid
+    WHERE a.addressid = p_addressid
+$$;
+
 -- usp_DeleteTaxAdvanceChildTaxCredit (delete)
 CREATE FUNCTION usp_deletetaxadvancechildtaxcredit(
     p_taxadvancechildtaxcreditid int DEFAULT NULL,
@@ -331,7 +405,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.creditamt::numeric AS creditamt,
            t.creditdate::date AS creditdate,
-           NULL::varchar AS taxadvancechildtaxcreditfullname,
+           NULLIF(concat_ws(' - ', to_char(t.creditdate, 'MM/DD/YYYY'), to_char(t.creditamt, 'FM999,999,999,990.00')), '')::varchar AS taxadvancechildtaxcreditfullname,
            t.taxadvancechildtaxcreditid::int AS taxadvancechildtaxcreditid,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -362,7 +436,7 @@ CREATE FUNCTION usp_gettaxadvancechildtaxcredit_simplelist(
 RETURNS TABLE (taxreturnid int, taxadvancechildtaxcreditfullname varchar, taxadvancechildtaxcreditid int, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxadvancechildtaxcreditfullname,
+           NULLIF(concat_ws(' - ', to_char(t.creditdate, 'MM/DD/YYYY'), to_char(t.creditamt, 'FM999,999,999,990.00')), '')::varchar AS taxadvancechildtaxcreditfullname,
            t.taxadvancechildtaxcreditid::int AS taxadvancechildtaxcreditid,
            t.clientid::int AS clientid
     FROM taxadvancechildtaxcredit t
@@ -386,13 +460,13 @@ LANGUAGE sql STABLE AS $$
            false AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS alimonyfullname,
-           NULL::int AS versionno,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdalimonyamt,
-           NULL::numeric AS prioryearalimonyamtusd,
+           NULLIF(concat_ws(' - ', t.socialsecurityno, to_char(t.agreementdate, 'MM/DD/YYYY')), '')::varchar AS alimonyfullname,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
+           (SELECT sum(taxentity_usd(p.alimonyamt, p.currencyid, p.taxreturnid)) FROM taxalimony p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.socialsecurityno IS NOT DISTINCT FROM t.socialsecurityno AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearalimonyamtusd,
            false AS hasproformadata,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxalimony t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxalimonyid IS NULL OR t.taxalimonyid = p_taxalimonyid)
@@ -404,14 +478,14 @@ CREATE FUNCTION usp_gettaxalimony_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (agreementdateustext varchar, ispaid boolean, isreceived boolean, pageno varchar, socialsecurityno varchar, taxreturnid int, usdalimonyamt numeric, cchtsjtypename varchar, isactive boolean, isnotactive boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS agreementdateustext,
+    SELECT to_char(t.agreementdate, 'MM/DD/YYYY')::varchar AS agreementdateustext,
            false AS ispaid,
            false AS isreceived,
-           NULL::varchar AS pageno,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxalimonyid))::varchar AS pageno,
            t.socialsecurityno::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdalimonyamt,
-           NULL::varchar AS cchtsjtypename,
+           taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
            false AS isnotactive
     FROM taxalimony t
@@ -432,10 +506,10 @@ LANGUAGE sql STABLE AS $$
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdalimonyamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
+           taxentity_questionstatusname(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxalimony t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -448,11 +522,11 @@ CREATE FUNCTION usp_gettaxalimony_paidsimplelist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (alimonyfullname varchar, clientid int, taxalimonyid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS alimonyfullname,
+    SELECT NULLIF(concat_ws(' - ', t.socialsecurityno, to_char(t.agreementdate, 'MM/DD/YYYY')), '')::varchar AS alimonyfullname,
            t.clientid::int AS clientid,
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid
     FROM taxalimony t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxalimonyid
@@ -469,10 +543,10 @@ LANGUAGE sql STABLE AS $$
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdalimonyamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
+           taxentity_questionstatusname(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxalimony t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -485,11 +559,11 @@ CREATE FUNCTION usp_gettaxalimony_receivedsimplelist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (alimonyfullname varchar, clientid int, taxalimonyid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS alimonyfullname,
+    SELECT NULLIF(concat_ws(' - ', t.socialsecurityno, to_char(t.agreementdate, 'MM/DD/YYYY')), '')::varchar AS alimonyfullname,
            t.clientid::int AS clientid,
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid
     FROM taxalimony t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxalimonyid
@@ -510,17 +584,17 @@ LANGUAGE sql STABLE AS $$
            t.taxcapitalgainid::int AS taxcapitalgainid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           NULL::varchar AS taxcapitalgainfullname,
+           t.sharename::varchar AS taxcapitalgainfullname,
            t.countryid::int AS countryid,
            t.tsjtypeid::int AS tsjtypeid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS compositesaleexchangeratedatetext
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.saledate)::varchar AS compositesaleexchangeratedatetext
     FROM taxcapitalgain t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxcapitalgainid IS NULL OR t.taxcapitalgainid = p_taxcapitalgainid)
@@ -535,13 +609,13 @@ LANGUAGE sql STABLE AS $$
     SELECT t.sharename::varchar AS sharename,
            t.shareqty::numeric AS shareqty,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
-           NULL::varchar AS purchasedateustext,
-           NULL::varchar AS saledateustext,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
+           to_char(t.purchasedate, 'MM/DD/YYYY')::varchar AS purchasedateustext,
+           to_char(t.saledate, 'MM/DD/YYYY')::varchar AS saledateustext,
            j1.cchtaxcountrycode::varchar AS cchtaxcountrycode,
            COALESCE(j1.isus, false) AS isus,
-           NULL::varchar AS cchtsjtypename
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename
     FROM taxcapitalgain t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -562,13 +636,13 @@ LANGUAGE sql STABLE AS $$
            t.shareqty::numeric AS shareqty,
            t.taxcapitalgainid::int AS taxcapitalgainid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
            j1.currencycode::varchar AS currencycode,
            j2.tsjtypename::varchar AS tsjtypename,
            j3.countryname::varchar AS countryname,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS compositesaleexchangeratedatetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.saledate)::varchar AS compositesaleexchangeratedatetext
     FROM taxcapitalgain t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -583,7 +657,7 @@ CREATE FUNCTION usp_gettaxcapitalgain_simplelist(
 RETURNS TABLE (clientid int, taxcapitalgainfullname varchar, taxcapitalgainid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxcapitalgainfullname,
+           t.sharename::varchar AS taxcapitalgainfullname,
            t.taxcapitalgainid::int AS taxcapitalgainid,
            t.taxreturnid::int AS taxreturnid
     FROM taxcapitalgain t
@@ -604,10 +678,10 @@ LANGUAGE sql STABLE AS $$
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxreturnid::int AS taxreturnid,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS propertyfulladdress,
+           taxentity_address(t.propertyaddressid, true)::varchar AS propertyfulladdress,
            t.clientid::int AS clientid,
            t.everrentedynanswerid::int AS everrentedynanswerid,
-           NULL::varchar AS taxcapitalgainpropertyfullname,
+           taxentity_address(t.propertyaddressid, false)::varchar AS taxcapitalgainpropertyfullname,
            t.homeexclusionynanswerid::int AS homeexclusionynanswerid,
            t.othersaleynanswerid::int AS othersaleynanswerid,
            t.primaryresidenceynanswerid::int AS primaryresidenceynanswerid,
@@ -627,22 +701,22 @@ LANGUAGE sql STABLE AS $$
            false AS hasaddressid,
            false AS hasnoaddressid,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
            COALESCE(t.settlementynanswerid = 1, false) AS settlement_isyes,
            t.mortgageoriginationdate::date AS mortgageoriginationdate,
            COALESCE(t.isus, false) AS isus,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
-           NULL::numeric AS usdsettlementamt,
-           NULL::numeric AS usdsettlementamtdiff,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.settlementdate)::numeric AS usdsettlementamt,
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.settlementdate) - taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::numeric AS usdsettlementamtdiff,
            t.mortgagelastnegotiateddate::date AS mortgagelastnegotiateddate,
-           NULL::numeric AS usdmortgageoriginationamt,
-           NULL::varchar AS compositemortgageoriginationexchangeratedatetext,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS compositesaleexchangeratedatetext,
-           NULL::varchar AS compositesettlementexchangeratedatetext,
-           NULL::numeric AS usdsaleexpenseamt
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::numeric AS usdmortgageoriginationamt,
+           taxentity_ratetext(t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::varchar AS compositemortgageoriginationexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.saledate)::varchar AS compositesaleexchangeratedatetext,
+           taxentity_ratetext(t.settlementcurrencyid, t.taxreturnid, t.settlementdate)::varchar AS compositesettlementexchangeratedatetext,
+           taxentity_usd(t.saleexpenseamt, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleexpenseamt
     FROM taxcapitalgainproperty t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
@@ -654,18 +728,18 @@ CREATE FUNCTION usp_gettaxcapitalgainproperty_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, isspouse boolean, saleexpenseamt numeric, taxreturnid int, totalusdimprovementamt numeric, usdpurchaseprice numeric, usdsaleprice numeric, homeexclusion_isyes boolean, pageno varchar, primaryresidence_isno boolean, purchasedateustext varchar, saledateustext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            false AS isspouse,
            t.saleexpenseamt::numeric AS saleexpenseamt,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS totalusdimprovementamt,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
+           (SELECT sum(taxentity_usd(i.improvementamt, i.currencyid, i.taxreturnid, i.improvementdate)) FROM taxcapitalgainpropertyimprovement i WHERE i.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::numeric AS totalusdimprovementamt,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
            COALESCE(t.homeexclusionynanswerid = 1, false) AS homeexclusion_isyes,
-           NULL::varchar AS pageno,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxcapitalgainpropertyid))::varchar AS pageno,
            COALESCE(t.primaryresidenceynanswerid = 2, false) AS primaryresidence_isno,
-           NULL::varchar AS purchasedateustext,
-           NULL::varchar AS saledateustext
+           to_char(t.purchasedate, 'MM/DD/YYYY')::varchar AS purchasedateustext,
+           to_char(t.saledate, 'MM/DD/YYYY')::varchar AS saledateustext
     FROM taxcapitalgainproperty t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxcapitalgainpropertyid
@@ -678,41 +752,41 @@ RETURNS TABLE (clientid int, currencycode varchar, everrented_ynanswername varch
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS everrented_ynanswername,
-           NULL::varchar AS propertyshortaddress,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.everrentedynanswerid)::varchar AS everrented_ynanswername,
+           taxentity_address(t.propertyaddressid, false)::varchar AS propertyshortaddress,
            t.purchasedate::date AS purchasedate,
            t.purchaseprice::numeric AS purchaseprice,
            t.saledate::date AS saledate,
            t.saleprice::numeric AS saleprice,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdsaleprice,
-           NULL::varchar AS homeexclusion_ynanswername,
-           NULL::varchar AS othersale_ynanswername,
-           NULL::varchar AS primaryresidence_ynanswername,
-           NULL::varchar AS propertyimprovement_ynanswername,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.homeexclusionynanswerid)::varchar AS homeexclusion_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.othersaleynanswerid)::varchar AS othersale_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.primaryresidenceynanswerid)::varchar AS primaryresidence_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.propertyimprovementynanswerid)::varchar AS propertyimprovement_ynanswername,
            t.saleexpenseamt::numeric AS saleexpenseamt,
-           NULL::varchar AS settlement_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.settlementynanswerid)::varchar AS settlement_ynanswername,
            t.settlementamt::numeric AS settlementamt,
-           NULL::varchar AS settlementcurrencycode,
+           (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.settlementcurrencyid)::varchar AS settlementcurrencycode,
            t.settlementdate::date AS settlementdate,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS shortsaleexpensetext,
-           NULL::numeric AS usdsettlementamt,
-           NULL::numeric AS usdsettlementamtdiff,
+           left(t.saleexpensetext, 50)::varchar AS shortsaleexpensetext,
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.settlementdate)::numeric AS usdsettlementamt,
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.settlementdate) - taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::numeric AS usdsettlementamtdiff,
            t.mortgagelastnegotiateddate::date AS mortgagelastnegotiateddate,
            t.mortgageoriginationdate::date AS mortgageoriginationdate,
-           NULL::numeric AS usdmortgageoriginationamt,
-           NULL::varchar AS salecurrencycode,
-           NULL::varchar AS compositemortgageoriginationexchangeratedatetext,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS compositesaleexchangeratedatetext,
-           NULL::varchar AS compositesettlementexchangeratedatetext,
-           NULL::numeric AS usdsaleexpenseamt,
-           NULL::varchar AS cchtsjtypename,
+           taxentity_usd(t.settlementamt, t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::numeric AS usdmortgageoriginationamt,
+           (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.currencyid)::varchar AS salecurrencycode,
+           taxentity_ratetext(t.settlementcurrencyid, t.taxreturnid, t.mortgageoriginationdate)::varchar AS compositemortgageoriginationexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.saledate)::varchar AS compositesaleexchangeratedatetext,
+           taxentity_ratetext(t.settlementcurrencyid, t.taxreturnid, t.settlementdate)::varchar AS compositesettlementexchangeratedatetext,
+           taxentity_usd(t.saleexpenseamt, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleexpenseamt,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            false AS isspouse,
-           NULL::numeric AS totalusdimprovementamt
+           (SELECT sum(taxentity_usd(i.improvementamt, i.currencyid, i.taxreturnid, i.improvementdate)) FROM taxcapitalgainpropertyimprovement i WHERE i.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::numeric AS totalusdimprovementamt
     FROM taxcapitalgainproperty t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -729,12 +803,12 @@ CREATE FUNCTION usp_gettaxcapitalgainproperty_simplelist(
 RETURNS TABLE (clientid int, taxcapitalgainpropertyfullname varchar, taxcapitalgainpropertyid int, taxreturnid int, haspropertyimprovement boolean, hasrented boolean, propertyshortaddress varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxcapitalgainpropertyfullname,
+           taxentity_address(t.propertyaddressid, false)::varchar AS taxcapitalgainpropertyfullname,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.propertyimprovementynanswerid = 1, false) AS haspropertyimprovement,
            COALESCE(t.everrentedynanswerid = 1, false) AS hasrented,
-           NULL::varchar AS propertyshortaddress
+           taxentity_address(t.propertyaddressid, false)::varchar AS propertyshortaddress
     FROM taxcapitalgainproperty t
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
       AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -755,10 +829,10 @@ LANGUAGE sql STABLE AS $$
            t.taxcapitalgainpropertyimprovementid::int AS taxcapitalgainpropertyimprovementid,
            t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdimprovementamt,
-           NULL::varchar AS propertyimprovementfullname,
-           NULL::varchar AS propertyshortaddress,
-           NULL::varchar AS compositeimprovementexchangeratedatetext
+           taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), to_char(t.improvementdate, 'MM/DD/YYYY')), '')::varchar AS propertyimprovementfullname,
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxcapitalgainproperty p WHERE p.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::varchar AS propertyshortaddress,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.improvementdate)::varchar AS compositeimprovementexchangeratedatetext
     FROM taxcapitalgainpropertyimprovement t
     WHERE (p_taxcapitalgainpropertyimprovementid IS NULL OR t.taxcapitalgainpropertyimprovementid = p_taxcapitalgainpropertyimprovementid)
     ORDER BY t.taxcapitalgainpropertyimprovementid
@@ -773,11 +847,11 @@ LANGUAGE sql STABLE AS $$
            t.improvementdate::date AS improvementdate,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxcapitalgainpropertyimprovementid::int AS taxcapitalgainpropertyimprovementid,
-           NULL::varchar AS compositeimprovementtypename,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid)::varchar AS compositeimprovementtypename,
            j1.currencycode::varchar AS currencycode,
-           NULL::numeric AS usdimprovementamt,
+           taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
            t.clientid::int AS clientid,
-           NULL::varchar AS compositeimprovementexchangeratedatetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.improvementdate)::varchar AS compositeimprovementexchangeratedatetext
     FROM taxcapitalgainpropertyimprovement t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
@@ -791,7 +865,7 @@ CREATE FUNCTION usp_gettaxcapitalgainpropertyimprovement_simplelist(
 RETURNS TABLE (clientid int, propertyimprovementfullname varchar, taxcapitalgainpropertyid int, taxcapitalgainpropertyimprovementid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS propertyimprovementfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), to_char(t.improvementdate, 'MM/DD/YYYY')), '')::varchar AS propertyimprovementfullname,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxcapitalgainpropertyimprovementid::int AS taxcapitalgainpropertyimprovementid,
            t.taxreturnid::int AS taxreturnid
@@ -812,8 +886,8 @@ LANGUAGE sql STABLE AS $$
            t.taxcapitalgainpropertyrentalperiodid::int AS taxcapitalgainpropertyrentalperiodid,
            t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS rentalperiodfullname,
-           NULL::varchar AS propertyshortaddress
+           NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')::varchar AS rentalperiodfullname,
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxcapitalgainproperty p WHERE p.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::varchar AS propertyshortaddress
     FROM taxcapitalgainpropertyrentalperiod t
     WHERE (p_taxcapitalgainpropertyrentalperiodid IS NULL OR t.taxcapitalgainpropertyrentalperiodid = p_taxcapitalgainpropertyrentalperiodid)
     ORDER BY t.taxcapitalgainpropertyrentalperiodid
@@ -827,7 +901,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxcapitalgainpropertyrentalperiodid::int AS taxcapitalgainpropertyrentalperiodid,
            t.clientid::int AS clientid,
-           NULL::varchar AS rentalperiodfullname
+           NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')::varchar AS rentalperiodfullname
     FROM taxcapitalgainpropertyrentalperiod t
     WHERE (p_taxcapitalgainpropertyid IS NULL OR t.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid)
     ORDER BY t.taxcapitalgainpropertyrentalperiodid
@@ -840,7 +914,7 @@ CREATE FUNCTION usp_gettaxcapitalgainpropertyrentalperiod_simplelist(
 RETURNS TABLE (clientid int, rentalperiodfullname varchar, taxcapitalgainpropertyid int, taxcapitalgainpropertyrentalperiodid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS rentalperiodfullname,
+           NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')::varchar AS rentalperiodfullname,
            t.taxcapitalgainpropertyid::int AS taxcapitalgainpropertyid,
            t.taxcapitalgainpropertyrentalperiodid::int AS taxcapitalgainpropertyrentalperiodid,
            t.taxreturnid::int AS taxreturnid
@@ -864,8 +938,8 @@ LANGUAGE sql STABLE AS $$
            t.propertyacquireddate::date AS propertyacquireddate,
            t.taxcharitycontributionid::int AS taxcharitycontributionid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS charityfulladdress,
-           NULL::varchar AS contributionfullname,
+           taxentity_address(t.charityaddressid, true)::varchar AS charityfulladdress,
+           t.charityname::varchar AS contributionfullname,
            false AS hasaddressid,
            false AS hasnoaddressid,
            t.fairmarketvalue::numeric AS fairmarketvalue
@@ -880,22 +954,22 @@ CREATE FUNCTION usp_gettaxcharitycontribution_codegen(
 RETURNS TABLE (charity_isus boolean, charitycchtaxcountrycode varchar, charitycounty varchar, charityname varchar, charitypostcode varchar, charitystreetaddress varchar, charitytown varchar, charityusstatecode varchar, costamt numeric, donationdateustext varchar, fairmarketvalue numeric, isfairmarketvalue5000orless boolean, isfairmarketvaluegreatthan5000 boolean, notes varchar, propertyacquireddateustext varchar, taxreturnid int, pageno varchar)
 LANGUAGE sql STABLE AS $$
     SELECT false AS charity_isus,
-           NULL::varchar AS charitycchtaxcountrycode,
-           NULL::varchar AS charitycounty,
+           (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.charityaddressid)::varchar AS charitycchtaxcountrycode,
+           (SELECT a.county FROM address a WHERE a.addressid = t.charityaddressid)::varchar AS charitycounty,
            t.charityname::varchar AS charityname,
-           NULL::varchar AS charitypostcode,
-           NULL::varchar AS charitystreetaddress,
-           NULL::varchar AS charitytown,
-           NULL::varchar AS charityusstatecode,
+           (SELECT a.postcode FROM address a WHERE a.addressid = t.charityaddressid)::varchar AS charitypostcode,
+           (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.charityaddressid)::varchar AS charitystreetaddress,
+           (SELECT a.town FROM address a WHERE a.addressid = t.charityaddressid)::varchar AS charitytown,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.charityaddressid)::varchar AS charityusstatecode,
            t.costamt::numeric AS costamt,
-           NULL::varchar AS donationdateustext,
+           to_char(t.donationdate, 'MM/DD/YYYY')::varchar AS donationdateustext,
            t.fairmarketvalue::numeric AS fairmarketvalue,
            false AS isfairmarketvalue5000orless,
            false AS isfairmarketvaluegreatthan5000,
            t.notes::varchar AS notes,
-           NULL::varchar AS propertyacquireddateustext,
+           to_char(t.propertyacquireddate, 'MM/DD/YYYY')::varchar AS propertyacquireddateustext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS pageno
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxcharitycontributionid))::varchar AS pageno
     FROM taxcharitycontribution t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxcharitycontributionid
@@ -907,7 +981,7 @@ CREATE FUNCTION usp_gettaxcharitycontribution_list(
 RETURNS TABLE (charityname varchar, charityshortaddress varchar, costamt numeric, donationdate date, fairmarketvalue numeric, propertyacquireddate date, taxcharitycontributionid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.charityname::varchar AS charityname,
-           NULL::varchar AS charityshortaddress,
+           taxentity_address(t.charityaddressid, false)::varchar AS charityshortaddress,
            t.costamt::numeric AS costamt,
            t.donationdate::date AS donationdate,
            t.fairmarketvalue::numeric AS fairmarketvalue,
@@ -946,7 +1020,7 @@ LANGUAGE sql STABLE AS $$
            t.taxcompanyid::int AS taxcompanyid,
            t.taxreturnid::int AS taxreturnid,
            t.treatasfdeynanswerid::int AS treatasfdeynanswerid,
-           NULL::varchar AS taxcompanyfullname,
+           t.companyname::varchar AS taxcompanyfullname,
            t.completebeforeapril15ynanswerid::int AS completebeforeapril15ynanswerid,
            COALESCE(j1.hastaxcompanysocialsecurityagreement, false) AS hastaxcompanysocialsecurityagreement,
            COALESCE(t.completebeforeapril15ynanswerid = 2, false) AS completebeforeapril15_isno,
@@ -966,18 +1040,18 @@ CREATE FUNCTION usp_gettaxcompany_list(
 RETURNS TABLE (companyname varchar, continuetofile_ynanswername varchar, countryname varchar, extension_ynanswername varchar, filedtypename varchar, ownership100percent_ynanswername varchar, taxcompanyid int, taxreturnid int, treatasfde_ynanswername varchar, completebeforeapril15_ynanswername varchar, questionstatusname varchar, trafficlightid int, companyquestionnaire_ynanswername varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.companyname::varchar AS companyname,
-           NULL::varchar AS continuetofile_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.continuetofileynanswerid)::varchar AS continuetofile_ynanswername,
            j1.countryname::varchar AS countryname,
-           NULL::varchar AS extension_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.extensionynanswerid)::varchar AS extension_ynanswername,
            j2.filedtypename::varchar AS filedtypename,
-           NULL::varchar AS ownership100percent_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.ownership100percentynanswerid)::varchar AS ownership100percent_ynanswername,
            t.taxcompanyid::int AS taxcompanyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS treatasfde_ynanswername,
-           NULL::varchar AS completebeforeapril15_ynanswername,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS companyquestionnaire_ynanswername
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.treatasfdeynanswerid)::varchar AS treatasfde_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.completebeforeapril15ynanswerid)::varchar AS completebeforeapril15_ynanswername,
+           taxentity_questionstatusname(t.companyname IS NOT NULL AND t.countryid IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.companyname IS NOT NULL AND t.countryid IS NOT NULL)::int AS trafficlightid,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.companyquestionnaireynanswerid)::varchar AS companyquestionnaire_ynanswername
     FROM taxcompany t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     LEFT JOIN form5471filedtype j2 ON j2.form5471filedtypeid = t.form5471filedtypeid
@@ -991,10 +1065,10 @@ CREATE FUNCTION usp_gettaxcompany_simplelist(
 RETURNS TABLE (clientid int, taxcompanyfullname varchar, taxcompanyid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxcompanyfullname,
+           t.companyname::varchar AS taxcompanyfullname,
            t.taxcompanyid::int AS taxcompanyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.companyname IS NOT NULL AND t.countryid IS NOT NULL)::int AS trafficlightid
     FROM taxcompany t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxcompanyid
@@ -1006,16 +1080,16 @@ CREATE FUNCTION usp_gettaxdependent(
 RETURNS TABLE (birthdate date, dependentfullname varchar, taxdependentid int, taxreturnid int, contributionynanswerid int, fteynanswerid int, uscitizenynanswerid int, ischildtaxcreditqualifyingdependent boolean, dependentage int, isheadofhouseholdqualifyingdependent boolean, livedwith_ynanswername varchar, clientid int, greencardynanswerid int, firstname varchar, lastname varchar, otherrelationshiptext varchar, taxrelationshipid int, householddays int, householdynanswerid int, middlename varchar, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, enddate date, startdate date, hasprevyeardata boolean, hasproformadata boolean, compositesocialsecurityno varchar, isplaceholdersocialsecurityno boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.birthdate::date AS birthdate,
-           NULL::varchar AS dependentfullname,
+           NULLIF(concat_ws(' ', t.firstname, t.middlename, t.lastname), '')::varchar AS dependentfullname,
            t.taxdependentid::int AS taxdependentid,
            t.taxreturnid::int AS taxreturnid,
            t.contributionynanswerid::int AS contributionynanswerid,
            t.fteynanswerid::int AS fteynanswerid,
            t.uscitizenynanswerid::int AS uscitizenynanswerid,
            COALESCE(t.ischildtaxcreditqualifyingdependent, false) AS ischildtaxcreditqualifyingdependent,
-           NULL::int AS dependentage,
+           extract(year FROM age(make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31), t.birthdate))::int AS dependentage,
            COALESCE(t.isheadofhouseholdqualifyingdependent, false) AS isheadofhouseholdqualifyingdependent,
-           NULL::varchar AS livedwith_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = CASE WHEN t.householddays >= 183 THEN 1 WHEN t.householddays IS NOT NULL THEN 2 END)::varchar AS livedwith_ynanswername,
            t.clientid::int AS clientid,
            t.greencardynanswerid::int AS greencardynanswerid,
            t.firstname::varchar AS firstname,
@@ -1046,11 +1120,11 @@ RETURNS TABLE (socialsecurityno varchar, taxreturnid int, birthdateustext varcha
 LANGUAGE sql STABLE AS $$
     SELECT j1.socialsecurityno::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS birthdateustext,
-           NULL::varchar AS compositerelationshiptext,
+           to_char(t.birthdate, 'MM/DD/YYYY')::varchar AS birthdateustext,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
            t.firstname::varchar AS firstname,
            t.lastname::varchar AS lastname,
-           NULL::varchar AS middleinitial,
+           left(t.middlename, 1)::varchar AS middleinitial,
            COALESCE(j1.isactive, false) AS isactive,
            false AS isnotactive
     FROM taxdependent t
@@ -1066,27 +1140,27 @@ RETURNS TABLE (birthdate date, clientid int, compositerelationshiptext varchar, 
 LANGUAGE sql STABLE AS $$
     SELECT t.birthdate::date AS birthdate,
            t.clientid::int AS clientid,
-           NULL::varchar AS compositerelationshiptext,
-           NULL::varchar AS contribution_ynanswername,
-           NULL::int AS dependentage,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.contributionynanswerid)::varchar AS contribution_ynanswername,
+           extract(year FROM age(make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31), t.birthdate))::int AS dependentage,
            t.firstname::varchar AS firstname,
-           NULL::varchar AS fte_ynanswername,
-           NULL::varchar AS greencard_ynanswername,
-           NULL::varchar AS household_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.fteynanswerid)::varchar AS fte_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.greencardynanswerid)::varchar AS greencard_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.householdynanswerid)::varchar AS household_ynanswername,
            t.householddays::int AS householddays,
            COALESCE(t.ischildtaxcreditqualifyingdependent, false) AS ischildtaxcreditqualifyingdependent,
            COALESCE(t.isheadofhouseholdqualifyingdependent, false) AS isheadofhouseholdqualifyingdependent,
            t.lastname::varchar AS lastname,
-           NULL::varchar AS livedwith_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = CASE WHEN t.householddays >= 183 THEN 1 WHEN t.householddays IS NOT NULL THEN 2 END)::varchar AS livedwith_ynanswername,
            t.middlename::varchar AS middlename,
            j1.socialsecurityno::varchar AS socialsecurityno,
            t.taxdependentid::int AS taxdependentid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS uscitizen_ynanswername,
-           NULL::varchar AS questionstatusname,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.uscitizenynanswerid)::varchar AS uscitizen_ynanswername,
+           taxentity_questionstatusname(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL AND t.birthdate IS NOT NULL)::varchar AS questionstatusname,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL AND t.birthdate IS NOT NULL)::int AS trafficlightid
     FROM taxdependent t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1098,11 +1172,11 @@ CREATE FUNCTION usp_gettaxdependent_simplelist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (dependentfullname varchar, taxdependentid int, taxreturnid int, clientid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS dependentfullname,
+    SELECT NULLIF(concat_ws(' ', t.firstname, t.middlename, t.lastname), '')::varchar AS dependentfullname,
            t.taxdependentid::int AS taxdependentid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL AND t.birthdate IS NOT NULL)::int AS trafficlightid
     FROM taxdependent t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxdependentid
@@ -1118,14 +1192,14 @@ LANGUAGE sql STABLE AS $$
            t.taxdependentexpenseid::int AS taxdependentexpenseid,
            t.taxdependentid::int AS taxdependentid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxdependentexpensefullname,
+           NULLIF(concat_ws(' - ', (SELECT NULLIF(concat_ws(' ', d.firstname, d.lastname), '') FROM taxdependent d WHERE d.taxdependentid = t.taxdependentid), (SELECT p.providername FROM taxdependentprovider p WHERE p.taxdependentproviderid = t.taxdependentproviderid)), '')::varchar AS taxdependentexpensefullname,
            t.clientid::int AS clientid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdexpenseamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            t.taxdependentproviderid::int AS taxdependentproviderid,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxdependentexpense t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdependentexpenseid IS NULL OR t.taxdependentexpenseid = p_taxdependentexpenseid)
@@ -1139,8 +1213,8 @@ RETURNS TABLE (taxdependentproviderid int, taxreturnid int, dependentfirstnamean
 LANGUAGE sql STABLE AS $$
     SELECT t.taxdependentproviderid::int AS taxdependentproviderid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS dependentfirstnameandmiddleinitial,
-           NULL::numeric AS usdexpenseamt
+           (SELECT concat_ws(' ', d.firstname, left(d.middlename, 1)) FROM taxdependent d WHERE d.taxdependentid = t.taxdependentid)::varchar AS dependentfirstnameandmiddleinitial,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt
     FROM taxdependentexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxdependentexpenseid
@@ -1156,9 +1230,9 @@ LANGUAGE sql STABLE AS $$
            t.expenseamt::numeric AS expenseamt,
            t.taxdependentexpenseid::int AS taxdependentexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS taxdependentexpensefullname,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           NULLIF(concat_ws(' - ', (SELECT NULLIF(concat_ws(' ', d.firstname, d.lastname), '') FROM taxdependent d WHERE d.taxdependentid = t.taxdependentid), (SELECT p.providername FROM taxdependentprovider p WHERE p.taxdependentproviderid = t.taxdependentproviderid)), '')::varchar AS taxdependentexpensefullname,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxdependentexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1171,7 +1245,7 @@ CREATE FUNCTION usp_gettaxdependentexpense_simplelist(
 RETURNS TABLE (clientid int, taxdependentexpensefullname varchar, taxdependentexpenseid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxdependentexpensefullname,
+           NULLIF(concat_ws(' - ', (SELECT NULLIF(concat_ws(' ', d.firstname, d.lastname), '') FROM taxdependent d WHERE d.taxdependentid = t.taxdependentid), (SELECT p.providername FROM taxdependentprovider p WHERE p.taxdependentproviderid = t.taxdependentproviderid)), '')::varchar AS taxdependentexpensefullname,
            t.taxdependentexpenseid::int AS taxdependentexpenseid,
            t.taxreturnid::int AS taxreturnid
     FROM taxdependentexpense t
@@ -1189,11 +1263,11 @@ LANGUAGE sql STABLE AS $$
            false AS hasnoaddressid,
            false AS hasproformadata,
            t.provideraddressid::int AS provideraddressid,
-           NULL::varchar AS providerfulladdress,
+           taxentity_address(t.provideraddressid, true)::varchar AS providerfulladdress,
            t.providername::varchar AS providername,
            t.providerref::varchar AS providerref,
            t.providertypeid::int AS providertypeid,
-           NULL::varchar AS taxdependentproviderfullname,
+           t.providername::varchar AS taxdependentproviderfullname,
            t.taxdependentproviderid::int AS taxdependentproviderid,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -1212,19 +1286,19 @@ CREATE FUNCTION usp_gettaxdependentprovider_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtaxcountrycode varchar, isnotus boolean, isuscorporation boolean, isusindividual boolean, pageno varchar, postcode varchar, providername varchar, providerref varchar, streetaddress varchar, taxreturnid int, totalusdexpenseamt numeric, town varchar, usstatecode varchar, isactive boolean, isnotactive boolean, tsjtypeid int, taxdependentproviderid int, isus boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtaxcountrycode,
+    SELECT (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.provideraddressid)::varchar AS cchtaxcountrycode,
            COALESCE(j1.isnotus, false) AS isnotus,
            false AS isuscorporation,
            false AS isusindividual,
-           NULL::varchar AS pageno,
-           NULL::varchar AS postcode,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxdependentproviderid))::varchar AS pageno,
+           (SELECT a.postcode FROM address a WHERE a.addressid = t.provideraddressid)::varchar AS postcode,
            t.providername::varchar AS providername,
            t.providerref::varchar AS providerref,
-           NULL::varchar AS streetaddress,
+           (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.provideraddressid)::varchar AS streetaddress,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS totalusdexpenseamt,
-           NULL::varchar AS town,
-           NULL::varchar AS usstatecode,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxdependentexpense e WHERE e.taxdependentproviderid = t.taxdependentproviderid)::numeric AS totalusdexpenseamt,
+           (SELECT a.town FROM address a WHERE a.addressid = t.provideraddressid)::varchar AS town,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.provideraddressid)::varchar AS usstatecode,
            COALESCE(j2.isactive, false) AS isactive,
            false AS isnotactive,
            t.tsjtypeid::int AS tsjtypeid,
@@ -1248,7 +1322,7 @@ LANGUAGE sql STABLE AS $$
            j1.providertypename::varchar AS providertypename,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           NULL::varchar AS providershortaddress
+           taxentity_address(t.provideraddressid, false)::varchar AS providershortaddress
     FROM taxdependentprovider t
     LEFT JOIN providertype j1 ON j1.providertypeid = t.providertypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1260,7 +1334,7 @@ CREATE FUNCTION usp_gettaxdependentprovider_simplelist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (taxdependentproviderfullname varchar, taxdependentproviderid int, taxreturnid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS taxdependentproviderfullname,
+    SELECT t.providername::varchar AS taxdependentproviderfullname,
            t.taxdependentproviderid::int AS taxdependentproviderid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
@@ -1277,7 +1351,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.entityid::int AS entityid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::varchar AS cchtsjtypename,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive
     FROM taxdependentprovider t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
@@ -1300,16 +1374,16 @@ LANGUAGE sql STABLE AS $$
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxdividendfullname,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usddividendamt,
-           NULL::numeric AS usdtaxamt,
-           NULL::numeric AS prioryeardividendamtusd,
+           t.payername::varchar AS taxdividendfullname,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.dividendamt, t.currencyid, t.taxreturnid)::numeric AS usddividendamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
+           (SELECT sum(taxentity_usd(p.dividendamt, p.currencyid, p.taxreturnid)) FROM taxdividend p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.payername IS NOT DISTINCT FROM t.payername AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryeardividendamtusd,
            false AS hasproformadata,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxdividend t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdividendid IS NULL OR t.taxdividendid = p_taxdividendid)
@@ -1324,9 +1398,9 @@ LANGUAGE sql STABLE AS $$
     SELECT t.payername::varchar AS payername,
            t.taxreturnid::int AS taxreturnid,
            j1.cchtaxcountrycode::varchar AS cchtaxcountrycode,
-           NULL::varchar AS cchtsjtypename,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j2.isactive, false) AS isactive,
-           NULL::numeric AS usddividendamt
+           taxentity_usd(t.dividendamt, t.currencyid, t.taxreturnid)::numeric AS usddividendamt
     FROM taxdividend t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -1348,11 +1422,11 @@ LANGUAGE sql STABLE AS $$
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
            j3.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usddividendamt,
-           NULL::numeric AS usdtaxamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.dividendamt, t.currencyid, t.taxreturnid)::numeric AS usddividendamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
+           taxentity_questionstatusname(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxdividend t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
@@ -1367,10 +1441,10 @@ CREATE FUNCTION usp_gettaxdividend_nonussimplelist(
 RETURNS TABLE (clientid int, taxdividendfullname varchar, taxdividendid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxdividendfullname,
+           t.payername::varchar AS taxdividendfullname,
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid
     FROM taxdividend t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxdividendid
@@ -1388,8 +1462,8 @@ LANGUAGE sql STABLE AS $$
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid
+           taxentity_questionstatusname(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid
     FROM taxdividend t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1402,10 +1476,10 @@ CREATE FUNCTION usp_gettaxdividend_ussimplelist(
 RETURNS TABLE (clientid int, taxdividendfullname varchar, taxdividendid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxdividendfullname,
+           t.payername::varchar AS taxdividendfullname,
            t.taxdividendid::int AS taxdividendid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid
     FROM taxdividend t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxdividendid
@@ -1422,18 +1496,18 @@ LANGUAGE sql STABLE AS $$
            t.employmentstartdate::date AS employmentstartdate,
            t.taxemployerid::int AS taxemployerid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS employerfulladdress,
+           taxentity_address(t.employeraddressid, true)::varchar AS employerfulladdress,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS hasaddressid,
            false AS hasnoaddressid,
-           NULL::numeric AS usdincomeamt,
-           NULL::numeric AS usdtaxamt,
-           NULL::int AS workingdays,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdincomeamt,
+           (SELECT sum(taxentity_usd(e.taxamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdtaxamt,
+           (SELECT count(*) FROM generate_series(GREATEST(t.employmentstartdate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)), LEAST(COALESCE(t.employmentenddate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), interval '1 day') d WHERE extract(isodow FROM d) < 6)::int AS workingdays,
            t.defaultcurrencyid::int AS defaultcurrencyid,
            t.employertypeid::int AS employertypeid,
            t.otheremployertypename::varchar AS otheremployertypename,
@@ -1452,29 +1526,29 @@ RETURNS TABLE (employername varchar, taxreturnid int, town varchar, usdincomeamt
 LANGUAGE sql STABLE AS $$
     SELECT t.employername::varchar AS employername,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS town,
-           NULL::numeric AS usdincomeamt,
-           NULL::int AS workingdays,
-           NULL::varchar AS streetaddress,
-           NULL::varchar AS cchtaxcountrycode,
-           NULL::varchar AS postcode,
-           NULL::varchar AS usstatecode,
+           (SELECT a.town FROM address a WHERE a.addressid = t.employeraddressid)::varchar AS town,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdincomeamt,
+           (SELECT count(*) FROM generate_series(GREATEST(t.employmentstartdate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)), LEAST(COALESCE(t.employmentenddate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), interval '1 day') d WHERE extract(isodow FROM d) < 6)::int AS workingdays,
+           (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.employeraddressid)::varchar AS streetaddress,
+           (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.employeraddressid)::varchar AS cchtaxcountrycode,
+           (SELECT a.postcode FROM address a WHERE a.addressid = t.employeraddressid)::varchar AS postcode,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.employeraddressid)::varchar AS usstatecode,
            false AS isus,
            false AS hasworkingdays,
-           NULL::numeric AS totalbonus_usdincomeamt,
-           NULL::numeric AS totalemployerhousingvalue_usdincomeamt,
-           NULL::numeric AS totalendofservicebenefit_usdincomeamt,
-           NULL::numeric AS totalgrossincomeorbasesalary_usdincomeamt,
-           NULL::numeric AS totalhomeleaveflight_usdincomeamt,
-           NULL::numeric AS totalhousingallowance_usdincomeamt,
-           NULL::numeric AS totalmisc_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'bonus')::numeric AS totalbonus_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'employerhousingvalue')::numeric AS totalemployerhousingvalue_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'endofservicebenefit')::numeric AS totalendofservicebenefit_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid AND e.incometypeid IN (1, 15))::numeric AS totalgrossincomeorbasesalary_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'homeleaveflight')::numeric AS totalhomeleaveflight_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'housingallowance')::numeric AS totalhousingallowance_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'misc')::numeric AS totalmisc_usdincomeamt,
            false AS hasotherallowancesandreimbursements,
            false AS hasendofservicebenefit,
-           NULL::varchar AS cchtsjtypename,
-           NULL::numeric AS totaltravelallowance_usdincomeamt,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'travelallownance')::numeric AS totaltravelallowance_usdincomeamt,
            false AS hasendofservicebenefitorstockoption,
            false AS hasstockoption,
-           NULL::numeric AS totalstockoption_usdincomeamt,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'stockoption')::numeric AS totalstockoption_usdincomeamt,
            COALESCE(j1.isactive, false) AS isactive,
            false AS isnotactive,
            t.taxemployerid::int AS taxemployerid
@@ -1490,19 +1564,19 @@ CREATE FUNCTION usp_gettaxemployer_list(
 RETURNS TABLE (employername varchar, employershortaddress varchar, employmentenddate date, employmentstartdate date, taxemployerid int, taxreturnid int, tsjtypename varchar, usdincomeamt numeric, usdtaxamt numeric, workingdays int, defaultcurrencycode varchar, compositeemployertypename varchar, questionstatusname varchar, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.employername::varchar AS employername,
-           NULL::varchar AS employershortaddress,
+           taxentity_address(t.employeraddressid, false)::varchar AS employershortaddress,
            t.employmentenddate::date AS employmentenddate,
            t.employmentstartdate::date AS employmentstartdate,
            t.taxemployerid::int AS taxemployerid,
            t.taxreturnid::int AS taxreturnid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdincomeamt,
-           NULL::numeric AS usdtaxamt,
-           NULL::int AS workingdays,
-           NULL::varchar AS defaultcurrencycode,
-           NULL::varchar AS compositeemployertypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdincomeamt,
+           (SELECT sum(taxentity_usd(e.taxamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdtaxamt,
+           (SELECT count(*) FROM generate_series(GREATEST(t.employmentstartdate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)), LEAST(COALESCE(t.employmentenddate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), interval '1 day') d WHERE extract(isodow FROM d) < 6)::int AS workingdays,
+           (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.defaultcurrencyid)::varchar AS defaultcurrencycode,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otheremployertypename, x.employertypename) ELSE x.employertypename END FROM employertype x WHERE x.employertypeid = t.employertypeid)::varchar AS compositeemployertypename,
+           taxentity_questionstatusname(t.employername IS NOT NULL AND EXISTS (SELECT 1 FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid))::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.employername IS NOT NULL AND EXISTS (SELECT 1 FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid))::int AS trafficlightid
     FROM taxemployer t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1519,9 +1593,9 @@ LANGUAGE sql STABLE AS $$
            t.employername::varchar AS employername,
            t.taxemployerid::int AS taxemployerid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS employerfullname,
+           t.employername::varchar AS employerfullname,
            t.defaultcurrencyid::int AS defaultcurrencyid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.employername IS NOT NULL AND EXISTS (SELECT 1 FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid))::int AS trafficlightid
     FROM taxemployer t
     WHERE (p_taxemployerid IS NULL OR t.taxemployerid = p_taxemployerid)
       AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1547,11 +1621,11 @@ LANGUAGE sql STABLE AS $$
            t.otherincometypename::varchar AS otherincometypename,
            COALESCE(j2.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdincomeamt,
-           NULL::numeric AS usdtaxamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.incomeamt, t.currencyid, t.taxreturnid)::numeric AS usdincomeamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxemployment t
     LEFT JOIN taxperiod j1 ON j1.taxperiodid = t.taxperiodid
     LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
@@ -1565,8 +1639,8 @@ CREATE FUNCTION usp_gettaxemployment_codegen(
 RETURNS TABLE (taxreturnid int, compositeincometypename varchar, totalusdincomeamt numeric, taxemployerid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS compositeincometypename,
-           NULL::numeric AS totalusdincomeamt,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherincometypename, x.incometypename) ELSE x.incometypename END FROM incometype x WHERE x.incometypeid = t.incometypeid)::varchar AS compositeincometypename,
+           (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid AND e.incometypeid IS NOT DISTINCT FROM t.incometypeid)::numeric AS totalusdincomeamt,
            t.taxemployerid::int AS taxemployerid
     FROM taxemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1583,16 +1657,16 @@ LANGUAGE sql STABLE AS $$
            t.incomeamt::numeric AS incomeamt,
            t.taxamt::numeric AS taxamt,
            t.taxemploymentid::int AS taxemploymentid,
-           NULL::numeric AS usdincomeamt,
-           NULL::numeric AS usdtaxamt,
+           taxentity_usd(t.incomeamt, t.currencyid, t.taxreturnid)::numeric AS usdincomeamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            t.taxemployerid::int AS taxemployerid,
            t.taxreturnid::int AS taxreturnid,
            j1.currencycode::varchar AS currencycode,
            j2.taxperiodname::varchar AS taxperiodname,
-           NULL::varchar AS compositeincometypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherincometypename, x.incometypename) ELSE x.incometypename END FROM incometype x WHERE x.incometypeid = t.incometypeid)::varchar AS compositeincometypename,
+           taxentity_questionstatusname(t.incometypeid IS NOT NULL AND t.incomeamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.incometypeid IS NOT NULL AND t.incomeamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxemployment t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN taxperiod j2 ON j2.taxperiodid = t.taxperiodid
@@ -1610,9 +1684,9 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxemploymentid::int AS taxemploymentid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxemploymentfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherincometypename, x.incometypename) ELSE x.incometypename END FROM incometype x WHERE x.incometypeid = t.incometypeid), (SELECT x.taxperiodname FROM taxperiod x WHERE x.taxperiodid = t.taxperiodid)), '')::varchar AS taxemploymentfullname,
            t.taxemployerid::int AS taxemployerid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.incometypeid IS NOT NULL AND t.incomeamt IS NOT NULL)::int AS trafficlightid
     FROM taxemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxemployerid IS NULL OR t.taxemployerid = p_taxemployerid)
@@ -1638,15 +1712,15 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxemploymentstockoptionfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.othercompensationtypename, x.compensationtypename) ELSE x.compensationtypename END FROM compensationtype x WHERE x.compensationtypeid = t.compensationtypeid), COALESCE(t.employername, (SELECT e.employername FROM taxemployer e WHERE e.taxemployerid = t.taxemployerid)), to_char(t.grantdate, 'MM/DD/YYYY')), '')::varchar AS taxemploymentstockoptionfullname,
            COALESCE(t.isother, false) AS isother,
            t.noofshares::numeric AS noofshares,
            t.vestdate::date AS vestdate,
            COALESCE(t.isnotrestrictedstockunits, false) AS isnotrestrictedstockunits,
-           NULL::numeric AS usdexerciseprice,
-           NULL::numeric AS usdgrantprice,
-           NULL::varchar AS compositeexerciseexchangeratedatetext,
-           NULL::varchar AS compositegrantexchangeratedatetext
+           taxentity_usd(t.exerciseprice, t.currencyid, t.taxreturnid, t.exercisedate)::numeric AS usdexerciseprice,
+           taxentity_usd(t.grantprice, t.currencyid, t.taxreturnid, t.grantdate)::numeric AS usdgrantprice,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.exercisedate)::varchar AS compositeexerciseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.grantdate)::varchar AS compositegrantexchangeratedatetext
     FROM taxemploymentstockoption t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxemploymentstockoptionid IS NULL OR t.taxemploymentstockoptionid = p_taxemploymentstockoptionid)
@@ -1659,8 +1733,8 @@ CREATE FUNCTION usp_gettaxemploymentstockoption_nonuslist(
 RETURNS TABLE (clientid int, compositecompensationtypename varchar, compositeemployername varchar, currencycode varchar, exercisedate date, exerciseprice numeric, grantdate date, grantprice numeric, taxemploymentstockoptionid int, taxreturnid int, usdexerciseprice numeric, usdgrantprice numeric, noofshares numeric, vestdate date, compositeexerciseexchangeratedatetext varchar, compositegrantexchangeratedatetext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS compositecompensationtypename,
-           NULL::varchar AS compositeemployername,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.othercompensationtypename, x.compensationtypename) ELSE x.compensationtypename END FROM compensationtype x WHERE x.compensationtypeid = t.compensationtypeid)::varchar AS compositecompensationtypename,
+           COALESCE(t.employername, (SELECT e.employername FROM taxemployer e WHERE e.taxemployerid = t.taxemployerid))::varchar AS compositeemployername,
            j1.currencycode::varchar AS currencycode,
            t.exercisedate::date AS exercisedate,
            t.exerciseprice::numeric AS exerciseprice,
@@ -1668,12 +1742,12 @@ LANGUAGE sql STABLE AS $$
            t.grantprice::numeric AS grantprice,
            t.taxemploymentstockoptionid::int AS taxemploymentstockoptionid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexerciseprice,
-           NULL::numeric AS usdgrantprice,
+           taxentity_usd(t.exerciseprice, t.currencyid, t.taxreturnid, t.exercisedate)::numeric AS usdexerciseprice,
+           taxentity_usd(t.grantprice, t.currencyid, t.taxreturnid, t.grantdate)::numeric AS usdgrantprice,
            t.noofshares::numeric AS noofshares,
            t.vestdate::date AS vestdate,
-           NULL::varchar AS compositeexerciseexchangeratedatetext,
-           NULL::varchar AS compositegrantexchangeratedatetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.exercisedate)::varchar AS compositeexerciseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.grantdate)::varchar AS compositegrantexchangeratedatetext
     FROM taxemploymentstockoption t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1686,7 +1760,7 @@ CREATE FUNCTION usp_gettaxemploymentstockoption_nonussimplelist(
 RETURNS TABLE (clientid int, taxemploymentstockoptionfullname varchar, taxemploymentstockoptionid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxemploymentstockoptionfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.othercompensationtypename, x.compensationtypename) ELSE x.compensationtypename END FROM compensationtype x WHERE x.compensationtypeid = t.compensationtypeid), COALESCE(t.employername, (SELECT e.employername FROM taxemployer e WHERE e.taxemployerid = t.taxemployerid)), to_char(t.grantdate, 'MM/DD/YYYY')), '')::varchar AS taxemploymentstockoptionfullname,
            t.taxemploymentstockoptionid::int AS taxemploymentstockoptionid,
            t.taxreturnid::int AS taxreturnid
     FROM taxemploymentstockoption t
@@ -1700,8 +1774,8 @@ CREATE FUNCTION usp_gettaxemploymentstockoption_uslist(
 RETURNS TABLE (clientid int, compositecompensationtypename varchar, compositeemployername varchar, exercisedate date, exerciseprice numeric, grantdate date, grantprice numeric, taxemploymentstockoptionid int, taxreturnid int, currencycode varchar, noofshares numeric, vestdate date)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS compositecompensationtypename,
-           NULL::varchar AS compositeemployername,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.othercompensationtypename, x.compensationtypename) ELSE x.compensationtypename END FROM compensationtype x WHERE x.compensationtypeid = t.compensationtypeid)::varchar AS compositecompensationtypename,
+           COALESCE(t.employername, (SELECT e.employername FROM taxemployer e WHERE e.taxemployerid = t.taxemployerid))::varchar AS compositeemployername,
            t.exercisedate::date AS exercisedate,
            t.exerciseprice::numeric AS exerciseprice,
            t.grantdate::date AS grantdate,
@@ -1723,7 +1797,7 @@ CREATE FUNCTION usp_gettaxemploymentstockoption_ussimplelist(
 RETURNS TABLE (clientid int, taxemploymentstockoptionfullname varchar, taxemploymentstockoptionid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxemploymentstockoptionfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.othercompensationtypename, x.compensationtypename) ELSE x.compensationtypename END FROM compensationtype x WHERE x.compensationtypeid = t.compensationtypeid), COALESCE(t.employername, (SELECT e.employername FROM taxemployer e WHERE e.taxemployerid = t.taxemployerid)), to_char(t.grantdate, 'MM/DD/YYYY')), '')::varchar AS taxemploymentstockoptionfullname,
            t.taxemploymentstockoptionid::int AS taxemploymentstockoptionid,
            t.taxreturnid::int AS taxreturnid
     FROM taxemploymentstockoption t
@@ -1749,11 +1823,11 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(t.isother, false) AS isother,
            j3.currencycode::varchar AS currencycode,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdexpenseamt,
-           NULL::numeric AS prioryearexpenseamtusd,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
            false AS hasproformadata,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
@@ -1768,10 +1842,10 @@ CREATE FUNCTION usp_gettaxexpense_feieexpensesimplelist(
 RETURNS TABLE (clientid int, expensefullname varchar, taxexpenseid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS expensefullname,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS expensefullname,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxexpenseid
@@ -1786,10 +1860,10 @@ LANGUAGE sql STABLE AS $$
            t.expenseamt::numeric AS expenseamt,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS compositeexpensetext,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1802,10 +1876,10 @@ CREATE FUNCTION usp_gettaxexpense_nonusexpensesimplelist(
 RETURNS TABLE (clientid int, expensefullname varchar, taxexpenseid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS expensefullname,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS expensefullname,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxexpenseid
@@ -1820,12 +1894,12 @@ LANGUAGE sql STABLE AS $$
            t.expenseamt::numeric AS expenseamt,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS compositeexpensetext,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_questionstatusname(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1838,10 +1912,10 @@ CREATE FUNCTION usp_gettaxexpense_usexpensesimplelist(
 RETURNS TABLE (clientid int, expensefullname varchar, taxexpenseid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS expensefullname,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS expensefullname,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxexpenseid
@@ -1856,12 +1930,12 @@ LANGUAGE sql STABLE AS $$
            t.expenseamt::numeric AS expenseamt,
            t.taxexpenseid::int AS taxexpenseid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS compositeexpensetext,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_questionstatusname(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1909,23 +1983,23 @@ LANGUAGE sql STABLE AS $$
            t.ukcashisaynanswerid::int AS ukcashisaynanswerid,
            t.ukcontractbasedgrouppensionynanswerid::int AS ukcontractbasedgrouppensionynanswerid,
            t.yearendbalance::numeric AS yearendbalance,
-           NULL::varchar AS branchfulladdress,
+           taxentity_address(t.branchaddressid, true)::varchar AS branchfulladdress,
            COALESCE(t.issignatureauthority, false) AS issignatureauthority,
            COALESCE(t.isjointaccountwithothers, false) AS isjointaccountwithothers,
            t.clientid::int AS clientid,
-           NULL::varchar AS fbarfullname,
+           NULLIF(concat_ws(' - ', t.bankname, t.accountref), '')::varchar AS fbarfullname,
            t.otheraccountmedicalynanswerid::int AS otheraccountmedicalynanswerid,
            false AS hasaddressid,
            false AS hasnoaddressid,
-           NULL::numeric AS usdhighestpeakbalance,
-           NULL::numeric AS usdyearendbalance,
+           taxentity_usd(t.highestpeakbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdhighestpeakbalance,
+           taxentity_usd(t.yearendbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdyearendbalance,
            t.tsjtypeid::int AS tsjtypeid,
            t.signatureauthorityfirstname::varchar AS signatureauthorityfirstname,
            t.signatureauthorityreftypeid::int AS signatureauthorityreftypeid,
            false AS hasproformadata,
            false AS inclspouse_isno,
-           NULL::numeric AS treasuryexchangerate,
-           NULL::varchar AS treasuryexchangeratetext
+           taxentity_rate(t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS treasuryexchangerate,
+           taxentity_ratetext(t.accountcurrencyid, t.taxreturnid, NULL, true)::varchar AS treasuryexchangeratetext
     FROM taxfbar t
     WHERE (p_taxfbarid IS NULL OR t.taxfbarid = p_taxfbarid)
     ORDER BY t.taxfbarid
@@ -1938,24 +2012,24 @@ RETURNS TABLE (accountref varchar, bankname varchar, branchpostcode varchar, bra
 LANGUAGE sql STABLE AS $$
     SELECT t.accountref::varchar AS accountref,
            t.bankname::varchar AS bankname,
-           NULL::varchar AS branchpostcode,
-           NULL::varchar AS branchstatecode,
-           NULL::varchar AS branchstreetaddress,
-           NULL::varchar AS branchtown,
-           NULL::varchar AS cchaccountownershiptypename,
-           NULL::varchar AS cchsignatureauthorityreftypename,
-           NULL::varchar AS cchtsjtypename,
+           (SELECT a.postcode FROM address a WHERE a.addressid = t.branchaddressid)::varchar AS branchpostcode,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.branchaddressid)::varchar AS branchstatecode,
+           (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.branchaddressid)::varchar AS branchstreetaddress,
+           (SELECT a.town FROM address a WHERE a.addressid = t.branchaddressid)::varchar AS branchtown,
+           (SELECT x.accountownershiptypename FROM accountownershiptype x WHERE x.accountownershiptypeid = t.accountownershiptypeid)::varchar AS cchaccountownershiptypename,
+           (SELECT x.signatureauthorityreftypename FROM signatureauthorityreftype x WHERE x.signatureauthorityreftypeid = t.signatureauthorityreftypeid)::varchar AS cchsignatureauthorityreftypename,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(t.closedthisyearynanswerid = 1, false) AS closedthisyear_isyes,
-           NULL::varchar AS compositenametext,
-           NULL::varchar AS compositerelationshiptext,
+           NULLIF(concat_ws(' ', t.signatureauthorityfirstname, t.signatureauthorityname), '')::varchar AS compositenametext,
+           COALESCE(t.signatureauthorityrelationshiptext, t.jointaccountholderrelationshiptext)::varchar AS compositerelationshiptext,
            COALESCE(t.openedthisyearynanswerid = 1, false) AS openedthisyear_isyes,
            t.signatureauthorityfirstname::varchar AS signatureauthorityfirstname,
            t.signatureauthorityref::varchar AS signatureauthorityref,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdhighestpeakbalance,
-           NULL::varchar AS branchcch3166countrycode,
-           NULL::varchar AS accountdescription,
-           NULL::varchar AS cchexportfbaraccounttypename
+           taxentity_usd(t.highestpeakbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdhighestpeakbalance,
+           (SELECT c.cchclientcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.branchaddressid)::varchar AS branchcch3166countrycode,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherfbaraccounttypename, x.fbaraccounttypename) ELSE x.fbaraccounttypename END FROM fbaraccounttype x WHERE x.fbaraccounttypeid = t.fbaraccounttypeid), t.bankname, t.accountref), '')::varchar AS accountdescription,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherfbaraccounttypename, x.fbaraccounttypename) ELSE x.fbaraccounttypename END FROM fbaraccounttype x WHERE x.fbaraccounttypeid = t.fbaraccounttypeid)::varchar AS cchexportfbaraccounttypename
     FROM taxfbar t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxfbarid
@@ -1973,11 +2047,11 @@ LANGUAGE sql STABLE AS $$
            j1.accountownershiptypename::varchar AS accountownershiptypename,
            t.clientid::int AS clientid,
            j2.countryname::varchar AS countryname,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
+           taxentity_questionstatusname(t.bankname IS NOT NULL AND t.highestpeakbalance IS NOT NULL AND t.yearendbalance IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.highestpeakbalance IS NOT NULL AND t.yearendbalance IS NOT NULL)::int AS trafficlightid,
            j3.fbaraccounttypename::varchar AS fbaraccounttypename,
-           NULL::numeric AS usdhighestpeakbalance,
-           NULL::numeric AS usdyearendbalance
+           taxentity_usd(t.highestpeakbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdhighestpeakbalance,
+           taxentity_usd(t.yearendbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdyearendbalance
     FROM taxfbar t
     LEFT JOIN accountownershiptype j1 ON j1.accountownershiptypeid = t.accountownershiptypeid
     LEFT JOIN country j2 ON j2.countryid = t.countryid
@@ -1993,9 +2067,9 @@ RETURNS TABLE (taxfbarid int, taxreturnid int, fbarfullname varchar, clientid in
 LANGUAGE sql STABLE AS $$
     SELECT t.taxfbarid::int AS taxfbarid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS fbarfullname,
+           NULLIF(concat_ws(' - ', t.bankname, t.accountref), '')::varchar AS fbarfullname,
            t.clientid::int AS clientid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.highestpeakbalance IS NOT NULL AND t.yearendbalance IS NOT NULL)::int AS trafficlightid
     FROM taxfbar t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxfbarid
@@ -2031,17 +2105,17 @@ LANGUAGE sql STABLE AS $$
            t.giftreasontext::varchar AS giftreasontext,
            t.otherrelationshiptext::varchar AS otherrelationshiptext,
            t.taxrelationshipid::int AS taxrelationshipid,
-           NULL::varchar AS giftfullname,
-           NULL::numeric AS usdgiftamt,
+           NULLIF(concat_ws(' - ', t.gifttofromtext, t.giftdesc), '')::varchar AS giftfullname,
+           taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(t.taxrelationshipid = 16, false) AS taxrelationshipid_isother,
            t.giftcorptypeid::int AS giftcorptypeid,
-           NULL::varchar AS compositeexchangeratedatetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.giftdate)::varchar AS compositeexchangeratedatetext
     FROM taxgift t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxgiftid IS NULL OR t.taxgiftid = p_taxgiftid)
@@ -2058,9 +2132,9 @@ LANGUAGE sql STABLE AS $$
            false AS isfromcorp,
            false AS isfromperson,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdgiftamt,
+           taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::varchar AS giftdateustext
+           to_char(t.giftdate, 'MM/DD/YYYY')::varchar AS giftdateustext
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxgiftid
@@ -2080,8 +2154,8 @@ LANGUAGE sql STABLE AS $$
            t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdgiftamt,
-           NULL::varchar AS compositeexchangeratedatetext
+           taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.giftdate)::varchar AS compositeexchangeratedatetext
     FROM taxgift t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -2095,7 +2169,7 @@ CREATE FUNCTION usp_gettaxgift_fromcorpsimplelist(
 RETURNS TABLE (clientid int, giftfullname varchar, taxgiftid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS giftfullname,
+           NULLIF(concat_ws(' - ', t.gifttofromtext, t.giftdesc), '')::varchar AS giftfullname,
            t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid
     FROM taxgift t
@@ -2108,7 +2182,7 @@ CREATE FUNCTION usp_gettaxgift_frompersonlist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (compositerelationshiptext varchar, currencycode varchar, giftamt numeric, giftdate date, giftdesc varchar, giftreasontext varchar, gifttofromtext varchar, taxgiftid int, taxreturnid int, tsjtypename varchar, usdgiftamt numeric, compositeexchangeratedatetext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS compositerelationshiptext,
+    SELECT (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
            j1.currencycode::varchar AS currencycode,
            t.giftamt::numeric AS giftamt,
            t.giftdate::date AS giftdate,
@@ -2118,8 +2192,8 @@ LANGUAGE sql STABLE AS $$
            t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdgiftamt,
-           NULL::varchar AS compositeexchangeratedatetext
+           taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.giftdate)::varchar AS compositeexchangeratedatetext
     FROM taxgift t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -2133,7 +2207,7 @@ CREATE FUNCTION usp_gettaxgift_frompersonsimplelist(
 RETURNS TABLE (clientid int, giftfullname varchar, taxgiftid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS giftfullname,
+           NULLIF(concat_ws(' - ', t.gifttofromtext, t.giftdesc), '')::varchar AS giftfullname,
            t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid
     FROM taxgift t
@@ -2149,13 +2223,13 @@ LANGUAGE sql STABLE AS $$
     SELECT t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid,
            t.gifttofromtext::varchar AS gifttofromtext,
-           NULL::varchar AS compositerelationshiptext,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
            t.giftreasontext::varchar AS giftreasontext,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS compositeexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.giftdate)::varchar AS compositeexchangeratedatetext,
            j2.currencycode::varchar AS currencycode,
            t.giftamt::numeric AS giftamt,
-           NULL::numeric AS usdgiftamt,
+           taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
            t.giftdesc::varchar AS giftdesc,
            t.giftdate::date AS giftdate
     FROM taxgift t
@@ -2172,7 +2246,7 @@ RETURNS TABLE (taxgiftid int, taxreturnid int, giftfullname varchar, clientid in
 LANGUAGE sql STABLE AS $$
     SELECT t.taxgiftid::int AS taxgiftid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS giftfullname,
+           NULLIF(concat_ws(' - ', t.gifttofromtext, t.giftdesc), '')::varchar AS giftfullname,
            t.clientid::int AS clientid
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2184,7 +2258,7 @@ CREATE FUNCTION usp_gettaxgift_tsjtypecodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, entityid int, taxreturnid int, tsjtypeid int, hasreceivedgiftfromcorp boolean, hasreceivedgiftfromcorpabovethresholdtext boolean, hasreceivedgiftfromperson boolean, hasreceivedgiftfrompersonabovethresholdtext boolean, hasreceivedgiftsgreaterthan100000usdtext boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            t.entityid::int AS entityid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
@@ -2208,7 +2282,7 @@ LANGUAGE sql STABLE AS $$
            t.enddate::date AS enddate,
            false AS hasproformadata,
            t.startdate::date AS startdate,
-           NULL::varchar AS taxhomehistoryfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.countryname FROM country x WHERE x.countryid = t.countryid), NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')), '')::varchar AS taxhomehistoryfullname,
            t.taxhomehistoryid::int AS taxhomehistoryid,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -2230,8 +2304,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            false AS isspouse,
            false AS istaxpayer,
-           NULL::varchar AS enddateustext,
-           NULL::varchar AS startdateustext
+           to_char(t.enddate, 'MM/DD/YYYY')::varchar AS enddateustext,
+           to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext
     FROM taxhomehistory t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2262,7 +2336,7 @@ CREATE FUNCTION usp_gettaxhomehistory_simplelist(
 RETURNS TABLE (clientid int, taxhomehistoryfullname varchar, taxhomehistoryid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxhomehistoryfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.countryname FROM country x WHERE x.countryid = t.countryid), NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')), '')::varchar AS taxhomehistoryfullname,
            t.taxhomehistoryid::int AS taxhomehistoryid,
            t.taxreturnid::int AS taxreturnid
     FROM taxhomehistory t
@@ -2276,17 +2350,17 @@ CREATE FUNCTION usp_gettaxhousehold(
 RETURNS TABLE (householddays int, householdmembername varchar, taxhouseholdid int, taxreturnid int, otherrelationshiptext varchar, taxrelationshipid int, compositerelationshiptext varchar, clientid int, firstname varchar, lastname varchar, tsjtypeid int, versionno int, inclspouse_isno boolean, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, enddate date, startdate date, hasproformadata boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.householddays::int AS householddays,
-           NULL::varchar AS householdmembername,
+           NULLIF(concat_ws(' ', t.firstname, t.lastname), '')::varchar AS householdmembername,
            t.taxhouseholdid::int AS taxhouseholdid,
            t.taxreturnid::int AS taxreturnid,
            t.otherrelationshiptext::varchar AS otherrelationshiptext,
            t.taxrelationshipid::int AS taxrelationshipid,
-           NULL::varchar AS compositerelationshiptext,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
            t.clientid::int AS clientid,
            t.firstname::varchar AS firstname,
            t.lastname::varchar AS lastname,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            false AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2307,12 +2381,12 @@ LANGUAGE sql STABLE AS $$
     SELECT t.firstname::varchar AS firstname,
            t.lastname::varchar AS lastname,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS cchtaxrelationshipname,
+           (SELECT x.taxrelationshipname FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS cchtaxrelationshipname,
            false AS ishouseholdfullyear,
-           NULL::varchar AS enddateustext,
+           to_char(t.enddate, 'MM/DD/YYYY')::varchar AS enddateustext,
            false AS isallspouse,
            false AS isalltaxpayer,
-           NULL::varchar AS startdateustext
+           to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext
     FROM taxhousehold t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxhouseholdid
@@ -2323,15 +2397,15 @@ CREATE FUNCTION usp_gettaxhousehold_list(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (compositerelationshiptext varchar, firstname varchar, householddays int, lastname varchar, taxhouseholdid int, taxreturnid int, tsjtypename varchar, questionstatusname varchar, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS compositerelationshiptext,
+    SELECT (SELECT CASE WHEN x.isother THEN COALESCE(t.otherrelationshiptext, x.taxrelationshipname) ELSE x.taxrelationshipname END FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS compositerelationshiptext,
            t.firstname::varchar AS firstname,
            t.householddays::int AS householddays,
            t.lastname::varchar AS lastname,
            t.taxhouseholdid::int AS taxhouseholdid,
            t.taxreturnid::int AS taxreturnid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid
+           taxentity_questionstatusname(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL)::int AS trafficlightid
     FROM taxhousehold t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2344,10 +2418,10 @@ CREATE FUNCTION usp_gettaxhousehold_simplelist(
 RETURNS TABLE (clientid int, taxhouseholdfullname varchar, taxhouseholdid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxhouseholdfullname,
+           NULLIF(concat_ws(' ', t.firstname, t.lastname), '')::varchar AS taxhouseholdfullname,
            t.taxhouseholdid::int AS taxhouseholdid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.firstname IS NOT NULL AND t.taxrelationshipid IS NOT NULL)::int AS trafficlightid
     FROM taxhousehold t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxhouseholdid
@@ -2369,18 +2443,18 @@ LANGUAGE sql STABLE AS $$
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxinterestfullname,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdinterestamt,
-           NULL::numeric AS usdtaxamt,
+           NULLIF(concat_ws(' - ', t.bankname, t.bankaccountno), '')::varchar AS taxinterestfullname,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.interestamt, t.currencyid, t.taxreturnid)::numeric AS usdinterestamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            t.form1099ynanswerid::int AS form1099ynanswerid,
-           NULL::numeric AS prioryearinterestamtusd,
+           (SELECT sum(taxentity_usd(p.interestamt, p.currencyid, p.taxreturnid)) FROM taxinterest p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.bankname IS NOT DISTINCT FROM t.bankname AND p.bankaccountno IS NOT DISTINCT FROM t.bankaccountno AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearinterestamtusd,
            false AS hasproformadata,
            COALESCE(t.form1099ynanswerid IS DISTINCT FROM 1, false) AS form1099ynanswerid_isnotyes,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxinterest t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxinterestid IS NULL OR t.taxinterestid = p_taxinterestid)
@@ -2393,13 +2467,13 @@ CREATE FUNCTION usp_gettaxinterest_codegen(
 RETURNS TABLE (taxreturnid int, usdinterestamt numeric, cchtaxcountrycode varchar, usdtaxamt numeric, isus boolean, bankaccountno varchar, bankname varchar, cchtsjtypename varchar, isactive boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdinterestamt,
+           taxentity_usd(t.interestamt, t.currencyid, t.taxreturnid)::numeric AS usdinterestamt,
            j1.cchtaxcountrycode::varchar AS cchtaxcountrycode,
-           NULL::numeric AS usdtaxamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            COALESCE(j1.isus, false) AS isus,
            t.bankaccountno::varchar AS bankaccountno,
            t.bankname::varchar AS bankname,
-           NULL::varchar AS cchtsjtypename,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j2.isactive, false) AS isactive
     FROM taxinterest t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
@@ -2423,11 +2497,11 @@ LANGUAGE sql STABLE AS $$
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
            j3.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdinterestamt,
-           NULL::numeric AS usdtaxamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.interestamt, t.currencyid, t.taxreturnid)::numeric AS usdinterestamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
+           taxentity_questionstatusname(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxinterest t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
@@ -2442,10 +2516,10 @@ CREATE FUNCTION usp_gettaxinterest_nonussimplelist(
 RETURNS TABLE (clientid int, taxinterestfullname varchar, taxinterestid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxinterestfullname,
+           NULLIF(concat_ws(' - ', t.bankname, t.bankaccountno), '')::varchar AS taxinterestfullname,
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid
     FROM taxinterest t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxinterestid
@@ -2464,9 +2538,9 @@ LANGUAGE sql STABLE AS $$
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS form1099ynanswername
+           taxentity_questionstatusname(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.form1099ynanswerid)::varchar AS form1099ynanswername
     FROM taxinterest t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2479,10 +2553,10 @@ CREATE FUNCTION usp_gettaxinterest_ussimplelist(
 RETURNS TABLE (clientid int, taxinterestfullname varchar, taxinterestid int, taxreturnid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxinterestfullname,
+           NULLIF(concat_ws(' - ', t.bankname, t.bankaccountno), '')::varchar AS taxinterestfullname,
            t.taxinterestid::int AS taxinterestid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid
     FROM taxinterest t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxinterestid
@@ -2499,9 +2573,9 @@ LANGUAGE sql STABLE AS $$
            t.taxiracontributionid::int AS taxiracontributionid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           NULL::varchar AS contributionfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.iratypename FROM iratype x WHERE x.iratypeid = t.iratypeid), to_char(t.contributionamt, 'FM999,999,999,990.00')), '')::varchar AS contributionfullname,
            false AS inclspouse_isno,
-           NULL::numeric AS prioryearcontributionamt,
+           (SELECT sum(p.contributionamt) FROM taxiracontribution p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.iratypeid IS NOT DISTINCT FROM t.iratypeid AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearcontributionamt,
            false AS hasproformadata
     FROM taxiracontribution t
     WHERE (p_taxiracontributionid IS NULL OR t.taxiracontributionid = p_taxiracontributionid)
@@ -2513,13 +2587,13 @@ CREATE FUNCTION usp_gettaxiracontribution_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, isactive boolean, isnotactive boolean, pageno varchar, taxreturnid int, rothcontributionamt numeric, traditionalcontributionamt numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
            false AS isnotactive,
-           NULL::varchar AS pageno,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxiracontributionid))::varchar AS pageno,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS rothcontributionamt,
-           NULL::numeric AS traditionalcontributionamt
+           CASE WHEN t.iratypeid = 2 THEN t.contributionamt END::numeric AS rothcontributionamt,
+           CASE WHEN t.iratypeid = 1 THEN t.contributionamt END::numeric AS traditionalcontributionamt
     FROM taxiracontribution t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2534,8 +2608,8 @@ LANGUAGE sql STABLE AS $$
     SELECT t.taxiracontributionid::int AS taxiracontributionid,
            t.taxreturnid::int AS taxreturnid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
+           taxentity_questionstatusname(t.iratypeid IS NOT NULL AND t.contributionamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.iratypeid IS NOT NULL AND t.contributionamt IS NOT NULL)::int AS trafficlightid,
            t.contributionamt::numeric AS contributionamt,
            j2.iratypename::varchar AS iratypename
     FROM taxiracontribution t
@@ -2552,9 +2626,9 @@ RETURNS TABLE (taxiracontributionid int, taxreturnid int, contributionfullname v
 LANGUAGE sql STABLE AS $$
     SELECT t.taxiracontributionid::int AS taxiracontributionid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS contributionfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.iratypename FROM iratype x WHERE x.iratypeid = t.iratypeid), to_char(t.contributionamt, 'FM999,999,999,990.00')), '')::varchar AS contributionfullname,
            t.clientid::int AS clientid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.iratypeid IS NOT NULL AND t.contributionamt IS NOT NULL)::int AS trafficlightid
     FROM taxiracontribution t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxiracontributionid
@@ -2572,10 +2646,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.countryid::int AS countryid,
            t.usstateid::int AS usstateid,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdtaxamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            t.clientid::int AS clientid,
-           NULL::varchar AS taxpaymentfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.taxpaymenttypename FROM taxpaymenttype x WHERE x.taxpaymenttypeid = t.taxpaymenttypeid), to_char(t.taxdate, 'MM/DD/YYYY'), to_char(t.taxamt, 'FM999,999,999,990.00')), '')::varchar AS taxpaymentfullname,
            t.taxtypeid::int AS taxtypeid,
            t.paymentbasistypeid::int AS paymentbasistypeid,
            t.taxpaymenttypeid::int AS taxpaymenttypeid,
@@ -2583,10 +2657,10 @@ LANGUAGE sql STABLE AS $$
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
            COALESCE(t.taxpaymenttypeid = 1, false) AS taxpaymenttypeid_ispayment,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxpayment t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpaymentid IS NULL OR t.taxpaymentid = p_taxpaymentid)
@@ -2621,7 +2695,7 @@ CREATE FUNCTION usp_gettaxpayment_irssimplelist(
 RETURNS TABLE (clientid int, taxpaymentfullname varchar, taxpaymentid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxpaymentfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.taxpaymenttypename FROM taxpaymenttype x WHERE x.taxpaymenttypeid = t.taxpaymenttypeid), to_char(t.taxdate, 'MM/DD/YYYY'), to_char(t.taxamt, 'FM999,999,999,990.00')), '')::varchar AS taxpaymentfullname,
            t.taxpaymentid::int AS taxpaymentid,
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
@@ -2641,10 +2715,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            j2.taxtypename::varchar AS taxtypename,
            j3.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdtaxamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            j4.countryname::varchar AS countryname,
            j5.taxpaymenttypename::varchar AS taxpaymenttypename,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxpayment t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN taxtype j2 ON j2.taxtypeid = t.taxtypeid
@@ -2661,7 +2735,7 @@ CREATE FUNCTION usp_gettaxpayment_nonussimplelist(
 RETURNS TABLE (clientid int, taxpaymentfullname varchar, taxpaymentid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxpaymentfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.taxpaymenttypename FROM taxpaymenttype x WHERE x.taxpaymenttypeid = t.taxpaymenttypeid), to_char(t.taxdate, 'MM/DD/YYYY'), to_char(t.taxamt, 'FM999,999,999,990.00')), '')::varchar AS taxpaymentfullname,
            t.taxpaymentid::int AS taxpaymentid,
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
@@ -2674,22 +2748,22 @@ CREATE FUNCTION usp_gettaxpayment_usestimatecodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, isirs boolean, isjoint boolean, isspouse boolean, istaxpayer boolean, isusstate boolean, pageno varchar, taxdate1ustext varchar, taxdate2ustext varchar, taxdate3ustext varchar, taxdate4ustext varchar, taxreturnid int, usdtaxamt1 varchar, usdtaxamt2 varchar, usdtaxamt3 varchar, usdtaxamt4 varchar, usstatecode varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            false AS isirs,
            false AS isjoint,
            false AS isspouse,
            false AS istaxpayer,
            false AS isusstate,
-           NULL::varchar AS pageno,
-           NULL::varchar AS taxdate1ustext,
-           NULL::varchar AS taxdate2ustext,
-           NULL::varchar AS taxdate3ustext,
-           NULL::varchar AS taxdate4ustext,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxpaymentid))::varchar AS pageno,
+           (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 0 LIMIT 1)::varchar AS taxdate1ustext,
+           (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 1 LIMIT 1)::varchar AS taxdate2ustext,
+           (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 2 LIMIT 1)::varchar AS taxdate3ustext,
+           (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 3 LIMIT 1)::varchar AS taxdate4ustext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS usdtaxamt1,
-           NULL::varchar AS usdtaxamt2,
-           NULL::varchar AS usdtaxamt3,
-           NULL::varchar AS usdtaxamt4,
+           (SELECT to_char(taxentity_usd(q.taxamt, q.currencyid, q.taxreturnid), 'FM999999999990.00') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 0 LIMIT 1)::varchar AS usdtaxamt1,
+           (SELECT to_char(taxentity_usd(q.taxamt, q.currencyid, q.taxreturnid), 'FM999999999990.00') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 1 LIMIT 1)::varchar AS usdtaxamt2,
+           (SELECT to_char(taxentity_usd(q.taxamt, q.currencyid, q.taxreturnid), 'FM999999999990.00') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 2 LIMIT 1)::varchar AS usdtaxamt3,
+           (SELECT to_char(taxentity_usd(q.taxamt, q.currencyid, q.taxreturnid), 'FM999999999990.00') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 3 LIMIT 1)::varchar AS usdtaxamt4,
            j1.usstatecode::varchar AS usstatecode
     FROM taxpayment t
     LEFT JOIN usstate j1 ON j1.usstateid = t.usstateid
@@ -2707,8 +2781,8 @@ LANGUAGE sql STABLE AS $$
            false AS isusstate,
            t.taxreturnid::int AS taxreturnid,
            j1.usstatecode::varchar AS usstatecode,
-           NULL::varchar AS taxdateustext,
-           NULL::numeric AS usdtaxamt
+           to_char(t.taxdate, 'MM/DD/YYYY')::varchar AS taxdateustext,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt
     FROM taxpayment t
     LEFT JOIN usstate j1 ON j1.usstateid = t.usstateid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2744,9 +2818,9 @@ CREATE FUNCTION usp_gettaxpayment_usstateprioryearbalancecodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, taxreturnid int, usdtaxamt numeric, usstatecode varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdtaxamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            j1.usstatecode::varchar AS usstatecode
     FROM taxpayment t
     LEFT JOIN usstate j1 ON j1.usstateid = t.usstateid
@@ -2759,10 +2833,10 @@ CREATE FUNCTION usp_gettaxpayment_usstaterefundcodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (cchtsjtypename varchar, pageno varchar, taxreturnid int, usdtaxamt numeric, usstatecode varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchtsjtypename,
-           NULL::varchar AS pageno,
+    SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
+           (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxpaymentid))::varchar AS pageno,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdtaxamt,
+           taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            j1.usstatecode::varchar AS usstatecode
     FROM taxpayment t
     LEFT JOIN usstate j1 ON j1.usstateid = t.usstateid
@@ -2776,7 +2850,7 @@ CREATE FUNCTION usp_gettaxpayment_usstatesimplelist(
 RETURNS TABLE (clientid int, taxpaymentfullname varchar, taxpaymentid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS taxpaymentfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.taxpaymenttypename FROM taxpaymenttype x WHERE x.taxpaymenttypeid = t.taxpaymenttypeid), to_char(t.taxdate, 'MM/DD/YYYY'), to_char(t.taxamt, 'FM999,999,999,990.00')), '')::varchar AS taxpaymentfullname,
            t.taxpaymentid::int AS taxpaymentid,
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
@@ -2830,10 +2904,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
            t.unreversediinclusionynanswerid::int AS unreversediinclusionynanswerid,
-           NULL::varchar AS fulladdress,
+           taxentity_address(t.addressid, true)::varchar AS fulladdress,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxpficfullname,
+           t.pficname::varchar AS taxpficfullname,
            false AS hasaddressid,
            false AS hasnoaddressid,
            t.clientid::int AS clientid,
@@ -2861,8 +2935,8 @@ LANGUAGE sql STABLE AS $$
            j1.countryname::varchar AS countryname,
            j2.tsjtypename::varchar AS tsjtypename,
            j3.currencycode::varchar AS currencycode,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid
+           taxentity_questionstatusname(t.pficname IS NOT NULL AND t.endofyearvalue IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.pficname IS NOT NULL AND t.endofyearvalue IS NOT NULL)::int AS trafficlightid
     FROM taxpfic t
     LEFT JOIN country j1 ON j1.countryid = t.countryid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -2882,12 +2956,12 @@ LANGUAGE sql STABLE AS $$
            t.taxpficid::int AS taxpficid,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::varchar AS taxpficfullname,
+           t.pficname::varchar AS taxpficfullname,
            COALESCE(t.marktomarketynanswerid IS DISTINCT FROM 2, false) AS marktomarket_isnotno,
            COALESCE(t.marktomarketynanswerid = 2, false) AS marktomarket_isno,
            COALESCE(t.saleincapitalgainynanswerid = 2, false) AS saleincapitalgain_isno,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.pficname IS NOT NULL AND t.endofyearvalue IS NOT NULL)::int AS trafficlightid
     FROM taxpfic t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
@@ -2911,10 +2985,10 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxpficsalefullname,
+           NULLIF(concat_ws(' - ', (SELECT p.pficname FROM taxpfic p WHERE p.taxpficid = t.taxpficid), to_char(t.saledate, 'MM/DD/YYYY')), '')::varchar AS taxpficsalefullname,
            false AS marktomarket_isnotno,
            false AS marktomarket_isno,
-           NULL::varchar AS taxpficfullname
+           NULLIF(concat_ws(' - ', (SELECT p.pficname FROM taxpfic p WHERE p.taxpficid = t.taxpficid), to_char(t.saledate, 'MM/DD/YYYY')), '')::varchar AS taxpficfullname
     FROM taxpficsale t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficsaleid IS NULL OR t.taxpficsaleid = p_taxpficsaleid)
@@ -2934,7 +3008,7 @@ LANGUAGE sql STABLE AS $$
            t.taxpficid::int AS taxpficid,
            t.taxpficsaleid::int AS taxpficsaleid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS soldinfull_ynanswername
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.soldinfullynanswerid)::varchar AS soldinfull_ynanswername
     FROM taxpficsale t
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
       AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2951,7 +3025,7 @@ LANGUAGE sql STABLE AS $$
            t.taxpficid::int AS taxpficid,
            t.taxpficsaleid::int AS taxpficsaleid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxpficsalefullname
+           NULLIF(concat_ws(' - ', (SELECT p.pficname FROM taxpfic p WHERE p.taxpficid = t.taxpficid), to_char(t.saledate, 'MM/DD/YYYY')), '')::varchar AS taxpficsalefullname
     FROM taxpficsale t
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
       AND (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2976,18 +3050,18 @@ LANGUAGE sql STABLE AS $$
            t.sharedownershipynanswerid::int AS sharedownershipynanswerid,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS propertyshortaddress,
+           taxentity_address(t.propertyaddressid, false)::varchar AS propertyshortaddress,
            t.currencyid::int AS currencyid,
            t.otherrelationshiptext::varchar AS otherrelationshiptext,
            t.taxrelationshipid::int AS taxrelationshipid,
-           NULL::varchar AS propertyfulladdress,
+           taxentity_address(t.propertyaddressid, true)::varchar AS propertyfulladdress,
            t.clientid::int AS clientid,
            t.everrentedynanswerid::int AS everrentedynanswerid,
            false AS countryid_isuk,
            t.propertyimprovementynanswerid::int AS propertyimprovementynanswerid,
            t.tsjtypeid::int AS tsjtypeid,
            t.propertyexpensedocynanswerid::int AS propertyexpensedocynanswerid,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            false AS hasbeenrented,
            false AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -2996,20 +3070,20 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isversion1, false) AS isversion1,
            false AS hasnopropertyaddressid,
            false AS haspropertyaddressid,
-           NULL::numeric AS usdcurrentvalue,
-           NULL::numeric AS usdlandvalue,
-           NULL::numeric AS usdotherincomeamt,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdrentamt,
-           NULL::numeric AS prioryearotherincomeamtusd,
-           NULL::numeric AS prioryearrentamtusd,
+           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid)::numeric AS usdcurrentvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
+           (SELECT sum(taxentity_usd(p.otherincomeamt, p.currencyid, p.taxreturnid)) FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND p.entityid IS NOT DISTINCT FROM t.entityid)::numeric AS prioryearotherincomeamtusd,
+           (SELECT sum(taxentity_usd(p.rentamt, p.currencyid, p.taxreturnid)) FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND p.entityid IS NOT DISTINCT FROM t.entityid)::numeric AS prioryearrentamtusd,
            false AS hasproformadata,
            false AS hasbeenrentedandnoproformadata,
-           NULL::numeric AS exchangerate,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            t.purchasedate::date AS purchasedate,
-           NULL::varchar AS compositeconverttorentexchangeratedatetext,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.converttorentdate)::varchar AS compositeconverttorentexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxproperty t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3021,56 +3095,56 @@ CREATE FUNCTION usp_gettaxproperty_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (advertisingusdexpenseamt numeric, automobileandtravelusdexpenseamt numeric, cchexchangerate numeric, cleaningandmaintenanceusdexpenseamt numeric, converttorentdateustext varchar, county varchar, haslandvalue boolean, hasotherincome boolean, hastaxpropertyexpenseother boolean, insuranceusdexpenseamt numeric, legalandprofessionalfeesusdexpenseamt numeric, managementfeesusdexpenseamt numeric, postcode varchar, suppliesusdexpenseamt numeric, taxesandlicensesusdexpenseamt numeric, taxpropertyid int, taxreturnid int, town varchar, usdbuildingvalue numeric, usdlandvalue numeric, usdotherincomeamt numeric, usdrentamt numeric, utilitiesusdexpenseamt numeric, entityid int, cchtaxcountrycode varchar, isus boolean, streetaddress varchar, usstatecode varchar, liferate numeric, rentdays int, ownershippercent numeric, currencycode varchar, entityid_8858 varchar, isnonus boolean, functionalcurrencyincomeamt numeric, functionalcurrencynetincomeamt numeric, totalfunctionalcurrencyexpenseamt numeric, usdpurchaseprice numeric, cchcurrencytext varchar, nonusmortgageinterestusdexpenseamt numeric, otherinterestusdexpenseamt numeric, usmortgageinterestusdexpenseamt numeric, isactive boolean, isnotactive boolean, hasproformadata boolean, haspropertyimprovementornoproformadata boolean, cchtsjtypename varchar, commissionsusdexpenseamt numeric, repairsusdexpenseamt numeric, exchangerate numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::numeric AS advertisingusdexpenseamt,
-           NULL::numeric AS automobileandtravelusdexpenseamt,
-           NULL::numeric AS cchexchangerate,
-           NULL::numeric AS cleaningandmaintenanceusdexpenseamt,
-           NULL::varchar AS converttorentdateustext,
-           NULL::varchar AS county,
+    SELECT (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'advertising')::numeric AS advertisingusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'automobileandtravel')::numeric AS automobileandtravelusdexpenseamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS cchexchangerate,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'cleaningandmaintenance')::numeric AS cleaningandmaintenanceusdexpenseamt,
+           to_char(t.converttorentdate, 'MM/DD/YYYY')::varchar AS converttorentdateustext,
+           (SELECT a.county FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS county,
            false AS haslandvalue,
            false AS hasotherincome,
            false AS hastaxpropertyexpenseother,
-           NULL::numeric AS insuranceusdexpenseamt,
-           NULL::numeric AS legalandprofessionalfeesusdexpenseamt,
-           NULL::numeric AS managementfeesusdexpenseamt,
-           NULL::varchar AS postcode,
-           NULL::numeric AS suppliesusdexpenseamt,
-           NULL::numeric AS taxesandlicensesusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'insurance')::numeric AS insuranceusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'legalandprofessionalfees')::numeric AS legalandprofessionalfeesusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'managementfees')::numeric AS managementfeesusdexpenseamt,
+           (SELECT a.postcode FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS postcode,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'supplies')::numeric AS suppliesusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'taxesandlicenses')::numeric AS taxesandlicensesusdexpenseamt,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS town,
-           NULL::numeric AS usdbuildingvalue,
-           NULL::numeric AS usdlandvalue,
-           NULL::numeric AS usdotherincomeamt,
-           NULL::numeric AS usdrentamt,
-           NULL::numeric AS utilitiesusdexpenseamt,
+           (SELECT a.town FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS town,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate) - COALESCE(taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate), 0)::numeric AS usdbuildingvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
+           taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'utilities')::numeric AS utilitiesusdexpenseamt,
            t.entityid::int AS entityid,
-           NULL::varchar AS cchtaxcountrycode,
+           (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid)::varchar AS cchtaxcountrycode,
            false AS isus,
-           NULL::varchar AS streetaddress,
-           NULL::varchar AS usstatecode,
-           NULL::numeric AS liferate,
+           (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS streetaddress,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.propertyaddressid)::varchar AS usstatecode,
+           CASE WHEN (SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid) THEN 27.5 ELSE 30 END::numeric AS liferate,
            t.rentdays::int AS rentdays,
            t.ownershippercent::numeric AS ownershippercent,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS entityid_8858,
+           t.entityid::varchar AS entityid_8858,
            false AS isnonus,
-           NULL::numeric AS functionalcurrencyincomeamt,
-           NULL::numeric AS functionalcurrencynetincomeamt,
-           NULL::numeric AS totalfunctionalcurrencyexpenseamt,
-           NULL::numeric AS usdpurchaseprice,
+           COALESCE(t.rentamt, 0) + COALESCE(t.otherincomeamt, 0)::numeric AS functionalcurrencyincomeamt,
+           COALESCE(t.rentamt, 0) + COALESCE(t.otherincomeamt, 0) - COALESCE((SELECT sum(e.expenseamt) FROM taxpropertyexpense e WHERE e.taxpropertyid = t.taxpropertyid), 0)::numeric AS functionalcurrencynetincomeamt,
+           (SELECT sum(e.expenseamt) FROM taxpropertyexpense e WHERE e.taxpropertyid = t.taxpropertyid)::numeric AS totalfunctionalcurrencyexpenseamt,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
            j1.cchcurrencytext::varchar AS cchcurrencytext,
-           NULL::numeric AS nonusmortgageinterestusdexpenseamt,
-           NULL::numeric AS otherinterestusdexpenseamt,
-           NULL::numeric AS usmortgageinterestusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'nonusmortgageinterest')::numeric AS nonusmortgageinterestusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'otherinterest')::numeric AS otherinterestusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'usmortgageinterest')::numeric AS usmortgageinterestusdexpenseamt,
            COALESCE(j2.isactive, false) AS isactive,
            false AS isnotactive,
            false AS hasproformadata,
            false AS haspropertyimprovementornoproformadata,
-           NULL::varchar AS cchtsjtypename,
-           NULL::numeric AS commissionsusdexpenseamt,
-           NULL::numeric AS repairsusdexpenseamt,
-           NULL::numeric AS exchangerate
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'commissions')::numeric AS commissionsusdexpenseamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'repairs')::numeric AS repairsusdexpenseamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate
     FROM taxproperty t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -3088,24 +3162,24 @@ LANGUAGE sql STABLE AS $$
            t.currentvalue::numeric AS currentvalue,
            t.landvalue::numeric AS landvalue,
            t.otherincomeamt::numeric AS otherincomeamt,
-           NULL::varchar AS propertyexpensedocynanswerid_ynanswername,
-           NULL::varchar AS propertyexpenseynanswerid_ynanswername,
-           NULL::varchar AS propertyshortaddress,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.propertyexpensedocynanswerid)::varchar AS propertyexpensedocynanswerid_ynanswername,
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.propertyexpenseynanswerid)::varchar AS propertyexpenseynanswerid_ynanswername,
+           taxentity_address(t.propertyaddressid, false)::varchar AS propertyshortaddress,
            t.purchaseprice::numeric AS purchaseprice,
            t.rentamt::numeric AS rentamt,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::numeric AS usdcurrentvalue,
-           NULL::numeric AS usdlandvalue,
-           NULL::numeric AS usdotherincomeamt,
-           NULL::numeric AS usdpurchaseprice,
-           NULL::numeric AS usdrentamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS compositeconverttorentexchangeratedatetext,
-           NULL::varchar AS compositepurchaseexchangeratedatetext,
-           NULL::varchar AS exchangeratetext
+           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid)::numeric AS usdcurrentvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
+           taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
+           taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
+           taxentity_questionstatusname(t.propertyaddressid IS NOT NULL AND t.purchaseprice IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.propertyaddressid IS NOT NULL AND t.purchaseprice IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.converttorentdate)::varchar AS compositeconverttorentexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.purchasedate)::varchar AS compositepurchaseexchangeratedatetext,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxproperty t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
@@ -3121,14 +3195,14 @@ CREATE FUNCTION usp_gettaxproperty_simplelist(
     p_haspropertyimprovement boolean DEFAULT NULL)
 RETURNS TABLE (propertyshortaddress varchar, taxpropertyid int, taxreturnid int, clientid int, haspropertyexpense boolean, haspropertyimprovement boolean, trafficlightid int, taxpropertyfullname varchar, currencyid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS propertyshortaddress,
+    SELECT taxentity_address(t.propertyaddressid, false)::varchar AS propertyshortaddress,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
            COALESCE(t.propertyexpenseynanswerid = 1, false) AS haspropertyexpense,
            COALESCE(t.propertyimprovementynanswerid = 1, false) AS haspropertyimprovement,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS taxpropertyfullname,
+           taxentity_trafficlightid(t.propertyaddressid IS NOT NULL AND t.purchaseprice IS NOT NULL)::int AS trafficlightid,
+           taxentity_address(t.propertyaddressid, false)::varchar AS taxpropertyfullname,
            t.currencyid::int AS currencyid
     FROM taxproperty t
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3147,19 +3221,19 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid,
-           NULL::varchar AS propertyexpensefullname,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS propertyexpensefullname,
            t.currencyid::int AS currencyid,
            t.otherexpensetext::varchar AS otherexpensetext,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            j2.expensetypename::varchar AS expensetypename,
-           NULL::varchar AS propertyshortaddress,
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxproperty p WHERE p.taxpropertyid = t.taxpropertyid)::varchar AS propertyshortaddress,
            COALESCE(t.isother, false) AS isother,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdexpenseamt,
-           NULL::numeric AS prioryearexpenseamtusd,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxpropertyexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
            false AS hasproformadata,
-           NULL::varchar AS exchangeratetext
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxpropertyexpense t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     LEFT JOIN expensetype j2 ON j2.expensetypeid = t.expensetypeid
@@ -3173,7 +3247,7 @@ CREATE FUNCTION usp_gettaxpropertyexpense_codegen(
 RETURNS TABLE (taxreturnid int, usdexpenseamt numeric, taxpropertyid int, otherexpensetext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            t.taxpropertyid::int AS taxpropertyid,
            t.otherexpensetext::varchar AS otherexpensetext
     FROM taxpropertyexpense t
@@ -3193,8 +3267,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            j1.expensetypename::varchar AS expensetypename,
            t.clientid::int AS clientid,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS expenseamttext
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxpropertyexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           NULLIF(concat_ws(' ', (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.currencyid), to_char(t.expenseamt, 'FM999,999,999,990.00')), '')::varchar AS expenseamttext
     FROM taxpropertyexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3213,12 +3287,12 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyexpenseid::int AS taxpropertyexpenseid,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS compositeexpensetext,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS propertyshortaddress,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS exchangeratetext
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxproperty p WHERE p.taxpropertyid = t.taxpropertyid)::varchar AS propertyshortaddress,
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxpropertyexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxpropertyexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3239,13 +3313,13 @@ LANGUAGE sql STABLE AS $$
            t.otherimprovementtext::varchar AS otherimprovementtext,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxpropertyimprovementid::int AS taxpropertyimprovementid,
-           NULL::numeric AS usdimprovementamt,
+           taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
            t.clientid::int AS clientid,
            false AS hasproformadata,
-           NULL::varchar AS propertyimprovementfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), to_char(t.improvementdate, 'MM/DD/YYYY')), '')::varchar AS propertyimprovementfullname,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS propertyshortaddress,
-           NULL::varchar AS compositeimprovementexchangeratedatetext
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxproperty p WHERE p.taxpropertyid = t.taxpropertyid)::varchar AS propertyshortaddress,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.improvementdate)::varchar AS compositeimprovementexchangeratedatetext
     FROM taxpropertyimprovement t
     WHERE (p_taxpropertyimprovementid IS NULL OR t.taxpropertyimprovementid = p_taxpropertyimprovementid)
     ORDER BY t.taxpropertyimprovementid
@@ -3256,11 +3330,11 @@ CREATE FUNCTION usp_gettaxpropertyimprovement_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (improvementdateustext varchar, taxpropertyid int, taxreturnid int, usdimprovementamt numeric, compositecchimprovementtypename varchar, isapplianceorfurnitures boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS improvementdateustext,
+    SELECT to_char(t.improvementdate, 'MM/DD/YYYY')::varchar AS improvementdateustext,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdimprovementamt,
-           NULL::varchar AS compositecchimprovementtypename,
+           taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid)::varchar AS compositecchimprovementtypename,
            false AS isapplianceorfurnitures
     FROM taxpropertyimprovement t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3274,17 +3348,17 @@ CREATE FUNCTION usp_gettaxpropertyimprovement_list(
 RETURNS TABLE (clientid int, compositeimprovementtypename varchar, currencycode varchar, improvementamt numeric, propertyshortaddress varchar, taxpropertyid int, taxpropertyimprovementid int, taxreturnid int, usdimprovementamt numeric, questionstatusname varchar, trafficlightid int, compositeimprovementexchangeratedatetext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS compositeimprovementtypename,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid)::varchar AS compositeimprovementtypename,
            j1.currencycode::varchar AS currencycode,
            t.improvementamt::numeric AS improvementamt,
-           NULL::varchar AS propertyshortaddress,
+           (SELECT taxentity_address(p.propertyaddressid, false) FROM taxproperty p WHERE p.taxpropertyid = t.taxpropertyid)::varchar AS propertyshortaddress,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxpropertyimprovementid::int AS taxpropertyimprovementid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdimprovementamt,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS compositeimprovementexchangeratedatetext
+           taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
+           taxentity_questionstatusname(t.improvementtypeid IS NOT NULL AND t.improvementamt IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.improvementtypeid IS NOT NULL AND t.improvementamt IS NOT NULL)::int AS trafficlightid,
+           taxentity_ratetext(t.currencyid, t.taxreturnid, t.improvementdate)::varchar AS compositeimprovementexchangeratedatetext
     FROM taxpropertyimprovement t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3299,10 +3373,10 @@ CREATE FUNCTION usp_gettaxpropertyimprovement_simplelist(
 RETURNS TABLE (clientid int, propertyimprovementfullname varchar, taxpropertyid int, taxpropertyimprovementid int, trafficlightid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS propertyimprovementfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), to_char(t.improvementdate, 'MM/DD/YYYY')), '')::varchar AS propertyimprovementfullname,
            t.taxpropertyid::int AS taxpropertyid,
            t.taxpropertyimprovementid::int AS taxpropertyimprovementid,
-           NULL::int AS trafficlightid,
+           taxentity_trafficlightid(t.improvementtypeid IS NOT NULL AND t.improvementamt IS NOT NULL)::int AS trafficlightid,
            t.taxreturnid::int AS taxreturnid
     FROM taxpropertyimprovement t
     WHERE (p_taxpropertyid IS NULL OR t.taxpropertyid = p_taxpropertyid)
@@ -3320,7 +3394,7 @@ LANGUAGE sql STABLE AS $$
            t.businesssqft::int AS businesssqft,
            t.clientid::int AS clientid,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS fulladdress,
+           taxentity_address(t.addressid, true)::varchar AS fulladdress,
            t.homesqft::int AS homesqft,
            t.income::numeric AS income,
            t.localtax::numeric AS localtax,
@@ -3331,9 +3405,9 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.tsjtypeid::int AS tsjtypeid,
            t.usedhomeynanswerid::int AS usedhomeynanswerid,
-           NULL::numeric AS exchangerate,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            j1.currencycode::varchar AS currencycode,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(t.localtaxynanswerid = 1, false) AS localtax_isyes,
            COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
@@ -3341,19 +3415,19 @@ LANGUAGE sql STABLE AS $$
            t.expenseynanswerid::int AS expenseynanswerid,
            false AS hasaddressid,
            false AS hasnoaddressid,
-           NULL::varchar AS taxselfemploymentfullname,
-           NULL::numeric AS usdincome,
-           NULL::numeric AS usdlocaltax,
+           t.businessname::varchar AS taxselfemploymentfullname,
+           taxentity_usd(t.income, t.currencyid, t.taxreturnid)::numeric AS usdincome,
+           taxentity_usd(t.localtax, t.currencyid, t.taxreturnid)::numeric AS usdlocaltax,
            t.businessactivityid::int AS businessactivityid,
-           NULL::numeric AS prioryearincomeusd,
+           (SELECT sum(taxentity_usd(p.income, p.currencyid, p.taxreturnid)) FROM taxselfemployment p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.businessname IS NOT DISTINCT FROM t.businessname AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearincomeusd,
            t.otherbusinessactivityname::varchar AS otherbusinessactivityname,
            t.businessactivityareaid::int AS businessactivityareaid,
            COALESCE(t.isversion3orless, false) AS isversion3orless,
            COALESCE(t.isversion4orgreater, false) AS isversion4orgreater,
            false AS hasnoproformadata,
            false AS hasproformadata,
-           NULL::varchar AS businessactivitycode,
-           NULL::varchar AS exchangeratetext
+           (SELECT substring(x.businessactivityfullname FROM '[0-9]{6}') FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid)::varchar AS businessactivitycode,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxselfemployment t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
@@ -3365,48 +3439,48 @@ CREATE FUNCTION usp_gettaxselfemployment_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (advertising_usdamt numeric, businessname varchar, carandtruck_usdamt numeric, cchcurrencytext varchar, cchexchangerate numeric, cchtaxcountrycode varchar, commissionsandfees_usdamt numeric, contractlabor_usdamt numeric, county varchar, currencycode varchar, depletion_usdamt numeric, employeebenefitprograms_usdamt numeric, entityid int, hasotherexpense boolean, income numeric, insurance_usdamt numeric, isaddressus boolean, isnotselfemploymentus boolean, legalandprofessionalfees_usdamt numeric, mealsandentertainment_usdamt numeric, pensionandprofitsharing_usdamt numeric, postcode varchar, rentother_usdamt numeric, rentvehicle_usdamt numeric, repairandmaintenance_usdamt numeric, streetaddress varchar, supplies_usdamt numeric, taxesandlicenses_usdamt numeric, taxreturnid int, taxselfemploymentid int, totalfunctionalcurrencyexpenseamt numeric, town varchar, travel_usdamt numeric, usdincome numeric, usstatecode varchar, utilities_usdamt numeric, wagespaid_usdamt numeric, isus boolean, totalfunctionalcurrencynetincomeamt numeric, nonusmortgageinterest_usdamt numeric, otherinterest_usdamt numeric, cchtsjtypename varchar, isactive boolean, isnotactive boolean, businesssqft int, homesqft int, isstartedthisyeartext boolean, hastaxselfemploymentvehicle_matchanddelete boolean, hastaxselfemploymentvehicle_matchandupdate boolean, businesstext_8858 varchar, compositeentityid int, office_usdamt numeric, businessactivitycode varchar, localtax numeric, businesstext_schc varchar, hasproformadata boolean, usedhome_isyes boolean, exchangerate numeric, startdateustext varchar, compositetotalusdnetincomeamt numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::numeric AS advertising_usdamt,
+    SELECT (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'advertising')::numeric AS advertising_usdamt,
            t.businessname::varchar AS businessname,
-           NULL::numeric AS carandtruck_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'carandtruck')::numeric AS carandtruck_usdamt,
            j1.cchcurrencytext::varchar AS cchcurrencytext,
-           NULL::numeric AS cchexchangerate,
-           NULL::varchar AS cchtaxcountrycode,
-           NULL::numeric AS commissionsandfees_usdamt,
-           NULL::numeric AS contractlabor_usdamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS cchexchangerate,
+           (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.addressid)::varchar AS cchtaxcountrycode,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'commissionsandfees')::numeric AS commissionsandfees_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'contractlabor')::numeric AS contractlabor_usdamt,
            j2.county::varchar AS county,
            j1.currencycode::varchar AS currencycode,
-           NULL::numeric AS depletion_usdamt,
-           NULL::numeric AS employeebenefitprograms_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'depletion')::numeric AS depletion_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'employeebenefitprograms')::numeric AS employeebenefitprograms_usdamt,
            t.entityid::int AS entityid,
            false AS hasotherexpense,
            t.income::numeric AS income,
-           NULL::numeric AS insurance_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'insurance')::numeric AS insurance_usdamt,
            false AS isaddressus,
            false AS isnotselfemploymentus,
-           NULL::numeric AS legalandprofessionalfees_usdamt,
-           NULL::numeric AS mealsandentertainment_usdamt,
-           NULL::numeric AS pensionandprofitsharing_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'legalandprofessionalfees')::numeric AS legalandprofessionalfees_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'mealsandentertainment')::numeric AS mealsandentertainment_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'pensionandprofitsharing')::numeric AS pensionandprofitsharing_usdamt,
            j2.postcode::varchar AS postcode,
-           NULL::numeric AS rentother_usdamt,
-           NULL::numeric AS rentvehicle_usdamt,
-           NULL::numeric AS repairandmaintenance_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'rentother')::numeric AS rentother_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'rentvehicle')::numeric AS rentvehicle_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'repairandmaintenance')::numeric AS repairandmaintenance_usdamt,
            j2.streetaddress::varchar AS streetaddress,
-           NULL::numeric AS supplies_usdamt,
-           NULL::numeric AS taxesandlicenses_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'supplies')::numeric AS supplies_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'taxesandlicenses')::numeric AS taxesandlicenses_usdamt,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           NULL::numeric AS totalfunctionalcurrencyexpenseamt,
+           (SELECT sum(e.expenseamt) FROM taxselfemploymentexpense e WHERE e.taxselfemploymentid = t.taxselfemploymentid)::numeric AS totalfunctionalcurrencyexpenseamt,
            j2.town::varchar AS town,
-           NULL::numeric AS travel_usdamt,
-           NULL::numeric AS usdincome,
-           NULL::varchar AS usstatecode,
-           NULL::numeric AS utilities_usdamt,
-           NULL::numeric AS wagespaid_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'travel')::numeric AS travel_usdamt,
+           taxentity_usd(t.income, t.currencyid, t.taxreturnid)::numeric AS usdincome,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.addressid)::varchar AS usstatecode,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'utilities')::numeric AS utilities_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'wagespaid')::numeric AS wagespaid_usdamt,
            COALESCE(j2.isus, false) AS isus,
-           NULL::numeric AS totalfunctionalcurrencynetincomeamt,
-           NULL::numeric AS nonusmortgageinterest_usdamt,
-           NULL::numeric AS otherinterest_usdamt,
-           NULL::varchar AS cchtsjtypename,
+           COALESCE(t.income, 0) - COALESCE((SELECT sum(e.expenseamt) FROM taxselfemploymentexpense e WHERE e.taxselfemploymentid = t.taxselfemploymentid), 0)::numeric AS totalfunctionalcurrencynetincomeamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'nonusmortgageinterest')::numeric AS nonusmortgageinterest_usdamt,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'otherinterest')::numeric AS otherinterest_usdamt,
+           (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j3.isactive, false) AS isactive,
            false AS isnotactive,
            t.businesssqft::int AS businesssqft,
@@ -3414,17 +3488,17 @@ LANGUAGE sql STABLE AS $$
            false AS isstartedthisyeartext,
            false AS hastaxselfemploymentvehicle_matchanddelete,
            false AS hastaxselfemploymentvehicle_matchandupdate,
-           NULL::varchar AS businesstext_8858,
+           NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businesstext_8858,
            t.compositeentityid::int AS compositeentityid,
-           NULL::numeric AS office_usdamt,
-           NULL::varchar AS businessactivitycode,
+           (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'office')::numeric AS office_usdamt,
+           (SELECT substring(x.businessactivityfullname FROM '[0-9]{6}') FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid)::varchar AS businessactivitycode,
            t.localtax::numeric AS localtax,
-           NULL::varchar AS businesstext_schc,
+           COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)::varchar AS businesstext_schc,
            false AS hasproformadata,
            COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
-           NULL::numeric AS exchangerate,
-           NULL::varchar AS startdateustext,
-           NULL::numeric AS compositetotalusdnetincomeamt
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext,
+           to_char(taxentity_usd(t.income, t.currencyid, t.taxreturnid) - COALESCE((SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e WHERE e.taxselfemploymentid = t.taxselfemploymentid), 0), 'FM999,999,999,990.00')::numeric AS compositetotalusdnetincomeamt
     FROM taxselfemployment t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN address j2 ON j2.addressid = t.addressid
@@ -3439,7 +3513,7 @@ CREATE FUNCTION usp_gettaxselfemployment_nonuslist(
 RETURNS TABLE (businesssqft int, countryname varchar, homesqft int, income numeric, localtax numeric, startdate date, taxreturnid int, taxselfemploymentid int, tsjtypename varchar, shortaddress varchar, currencycode varchar, expense_ynanswername varchar, compositebusinessactivityname varchar, compositebusinessname varchar, trafficlightid int, questionstatusname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.businesssqft::int AS businesssqft,
-           NULL::varchar AS countryname,
+           (SELECT c.countryname FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.addressid)::varchar AS countryname,
            t.homesqft::int AS homesqft,
            t.income::numeric AS income,
            t.localtax::numeric AS localtax,
@@ -3447,13 +3521,13 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS shortaddress,
+           taxentity_address(t.addressid, false)::varchar AS shortaddress,
            j2.currencycode::varchar AS currencycode,
-           NULL::varchar AS expense_ynanswername,
-           NULL::varchar AS compositebusinessactivityname,
-           NULL::varchar AS compositebusinessname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS questionstatusname
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.expenseynanswerid)::varchar AS expense_ynanswername,
+           COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)::varchar AS compositebusinessactivityname,
+           t.businessname::varchar AS compositebusinessname,
+           taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid,
+           taxentity_questionstatusname(t.businessname IS NOT NULL AND t.income IS NOT NULL)::varchar AS questionstatusname
     FROM taxselfemployment t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
@@ -3471,13 +3545,13 @@ RETURNS TABLE (clientid int, taxreturnid int, taxselfemploymentfullname varchar,
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxselfemploymentfullname,
+           t.businessname::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
            false AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS businessfullname,
-           NULL::int AS trafficlightid
+           NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businessfullname,
+           taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid
     FROM taxselfemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
@@ -3497,14 +3571,14 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            j1.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS shortaddress,
+           taxentity_address(t.addressid, false)::varchar AS shortaddress,
            j2.currencycode::varchar AS currencycode,
-           NULL::varchar AS expense_ynanswername,
-           NULL::varchar AS usstatecode,
-           NULL::varchar AS compositebusinessactivityname,
-           NULL::varchar AS compositebusinessname,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS questionstatusname
+           (SELECT y.ynanswername FROM ynanswer y WHERE y.ynanswerid = t.expenseynanswerid)::varchar AS expense_ynanswername,
+           (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.addressid)::varchar AS usstatecode,
+           COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)::varchar AS compositebusinessactivityname,
+           t.businessname::varchar AS compositebusinessname,
+           taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid,
+           taxentity_questionstatusname(t.businessname IS NOT NULL AND t.income IS NOT NULL)::varchar AS questionstatusname
     FROM taxselfemployment t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
@@ -3522,13 +3596,13 @@ RETURNS TABLE (clientid int, taxreturnid int, taxselfemploymentfullname varchar,
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxselfemploymentfullname,
+           t.businessname::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
            false AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS businessfullname,
-           NULL::int AS trafficlightid
+           NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businessfullname,
+           taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid
     FROM taxselfemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
@@ -3547,7 +3621,7 @@ LANGUAGE sql STABLE AS $$
            t.expensetypeid::int AS expensetypeid,
            t.otherexpensetext::varchar AS otherexpensetext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxselfemploymentexpensefullname,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS taxselfemploymentexpensefullname,
            t.taxselfemploymentexpenseid::int AS taxselfemploymentexpenseid,
            COALESCE(j2.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j2.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -3555,11 +3629,11 @@ LANGUAGE sql STABLE AS $$
            j3.expensetypename::varchar AS expensetypename,
            j4.businessname::varchar AS businessname,
            COALESCE(t.isother, false) AS isother,
-           NULL::numeric AS exchangerate,
-           NULL::numeric AS usdexpenseamt,
+           taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            false AS hasproformadata,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS exchangeratetext
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxselfemploymentexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN taxreturn j2 ON j2.taxreturnid = t.taxreturnid
@@ -3579,13 +3653,13 @@ LANGUAGE sql STABLE AS $$
            t.expenseamt::numeric AS expenseamt,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentexpenseid::int AS taxselfemploymentexpenseid,
-           NULL::numeric AS usdexpenseamt,
-           NULL::varchar AS compositeexpensetext,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.currencycode::varchar AS currencycode,
            j2.businessname::varchar AS businessname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS exchangeratetext
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxselfemploymentexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN taxselfemployment j2 ON j2.taxselfemploymentid = t.taxselfemploymentid
@@ -3606,8 +3680,8 @@ LANGUAGE sql STABLE AS $$
            t.expensetypeid::int AS expensetypeid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            j1.expensetypename::varchar AS expensetypename,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS expenseamttext
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           NULLIF(concat_ws(' ', (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.currencyid), to_char(t.expenseamt, 'FM999,999,999,990.00')), '')::varchar AS expenseamttext
     FROM taxselfemploymentexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3622,7 +3696,7 @@ RETURNS TABLE (otherexpensetext varchar, taxreturnid int, usdexpenseamt numeric,
 LANGUAGE sql STABLE AS $$
     SELECT t.otherexpensetext::varchar AS otherexpensetext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::numeric AS usdexpenseamt,
+           taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            t.taxselfemploymentid::int AS taxselfemploymentid
     FROM taxselfemploymentexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3638,11 +3712,11 @@ LANGUAGE sql STABLE AS $$
     SELECT t.expenseamt::numeric AS expenseamt,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentexpenseid::int AS taxselfemploymentexpenseid,
-           NULL::varchar AS compositeexpensetext,
+           COALESCE(CASE WHEN t.isother THEN t.otherexpensetext END, (SELECT x.expensetypename FROM expensetype x WHERE x.expensetypeid = t.expensetypeid), t.otherexpensetext)::varchar AS compositeexpensetext,
            j1.businessname::varchar AS businessname,
            j2.currencycode::varchar AS currencycode,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           NULL::numeric AS prioryearexpenseamtusd
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd
     FROM taxselfemploymentexpense t
     LEFT JOIN taxselfemployment j1 ON j1.taxselfemploymentid = t.taxselfemploymentid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
@@ -3663,8 +3737,8 @@ LANGUAGE sql STABLE AS $$
            t.expensetypeid::int AS expensetypeid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            j1.expensetypename::varchar AS expensetypename,
-           NULL::numeric AS prioryearexpenseamtusd,
-           NULL::varchar AS expenseamttext
+           (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
+           NULLIF(concat_ws(' ', (SELECT c.currencycode FROM currency c WHERE c.currencyid = t.currencyid), to_char(t.expenseamt, 'FM999,999,999,990.00')), '')::varchar AS expenseamttext
     FROM taxselfemploymentexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3686,7 +3760,7 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
            t.vehiclename::varchar AS vehiclename,
-           NULL::varchar AS selfemploymentvehiclefullname,
+           t.vehiclename::varchar AS selfemploymentvehiclefullname,
            false AS hasproformadata,
            false AS hasnoproformadata
     FROM taxselfemploymentvehicle t
@@ -3706,7 +3780,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.vehiclename::varchar AS vehiclename,
-           NULL::varchar AS carservicedateustext
+           to_char(t.carservicedate, 'MM/DD/YYYY')::varchar AS carservicedateustext
     FROM taxselfemploymentvehicle t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3728,8 +3802,8 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
            t.vehiclename::varchar AS vehiclename,
            t.taxselfemploymentid::int AS taxselfemploymentid,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS questionstatusname
+           taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid,
+           taxentity_questionstatusname(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::varchar AS questionstatusname
     FROM taxselfemploymentvehicle t
     LEFT JOIN taxselfemployment j1 ON j1.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3743,10 +3817,10 @@ CREATE FUNCTION usp_gettaxselfemploymentvehicle_nonussimplelist(
 RETURNS TABLE (clientid int, selfemploymentvehiclefullname varchar, taxreturnid int, taxselfemploymentvehicleid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS selfemploymentvehiclefullname,
+           t.vehiclename::varchar AS selfemploymentvehiclefullname,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid
     FROM taxselfemploymentvehicle t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxselfemploymentvehicleid
@@ -3767,8 +3841,8 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
            t.vehiclename::varchar AS vehiclename,
-           NULL::varchar AS questionstatusname,
-           NULL::int AS trafficlightid
+           taxentity_questionstatusname(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::varchar AS questionstatusname,
+           taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid
     FROM taxselfemploymentvehicle t
     LEFT JOIN taxselfemployment j1 ON j1.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -3782,10 +3856,10 @@ CREATE FUNCTION usp_gettaxselfemploymentvehicle_ussimplelist(
 RETURNS TABLE (clientid int, selfemploymentvehiclefullname varchar, taxreturnid int, taxselfemploymentvehicleid int, trafficlightid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS selfemploymentvehiclefullname,
+           t.vehiclename::varchar AS selfemploymentvehiclefullname,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
-           NULL::int AS trafficlightid
+           taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid
     FROM taxselfemploymentvehicle t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxselfemploymentvehicleid
@@ -3804,7 +3878,7 @@ LANGUAGE sql STABLE AS $$
            false AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::varchar AS taxstatefilingfullname
+           NULLIF(concat_ws(' - ', (SELECT x.usstatename FROM usstate x WHERE x.usstateid = t.usstateid), (SELECT x.tsjtypename FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)), '')::varchar AS taxstatefilingfullname
     FROM taxstatefiling t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxstatefilingid IS NULL OR t.taxstatefilingid = p_taxstatefilingid)
@@ -3834,7 +3908,7 @@ RETURNS TABLE (clientid int, taxreturnid int, taxstatefilingfullname varchar, ta
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxstatefilingfullname,
+           NULLIF(concat_ws(' - ', (SELECT x.usstatename FROM usstate x WHERE x.usstateid = t.usstateid), (SELECT x.tsjtypename FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)), '')::varchar AS taxstatefilingfullname,
            t.taxstatefilingid::int AS taxstatefilingid,
            j1.tsjtypename::varchar AS tsjtypename,
            j2.usstatename::varchar AS usstatename
@@ -3916,13 +3990,13 @@ LANGUAGE sql STABLE AS $$
            t.taxtripid::int AS taxtripid,
            t.workingdays::int AS workingdays,
            t.clientid::int AS clientid,
-           NULL::varchar AS taxtripfullname,
+           NULLIF(concat_ws(' - ', to_char(t.arrivaldate, 'MM/DD/YYYY'), to_char(t.departuredate, 'MM/DD/YYYY')), '')::varchar AS taxtripfullname,
            t.tsjtypeid::int AS tsjtypeid,
            false AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::int AS usdays,
+           GREATEST(LEAST(t.departuredate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)) - GREATEST(t.arrivaldate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)) + 1, 0)::int AS usdays,
            false AS hasproformadata
     FROM taxtrip t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
@@ -3935,11 +4009,11 @@ CREATE FUNCTION usp_gettaxtrip_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (arrivaldateustext varchar, departuredateustext varchar, taxreturnid int, workingdays int, cchtaxcountrycode varchar, isspouse boolean, istaxpayer boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS arrivaldateustext,
-           NULL::varchar AS departuredateustext,
+    SELECT to_char(t.arrivaldate, 'MM/DD/YYYY')::varchar AS arrivaldateustext,
+           to_char(t.departuredate, 'MM/DD/YYYY')::varchar AS departuredateustext,
            t.taxreturnid::int AS taxreturnid,
            t.workingdays::int AS workingdays,
-           NULL::varchar AS cchtaxcountrycode,
+           (SELECT c.cchtaxcountrycode FROM country c WHERE c.isus LIMIT 1)::varchar AS cchtaxcountrycode,
            false AS isspouse,
            false AS istaxpayer
     FROM taxtrip t
@@ -3957,9 +4031,9 @@ LANGUAGE sql STABLE AS $$
            t.departuredate::date AS departuredate,
            t.taxreturnid::int AS taxreturnid,
            t.taxtripid::int AS taxtripid,
-           NULL::int AS usdays,
+           GREATEST(LEAST(t.departuredate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)) - GREATEST(t.arrivaldate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)) + 1, 0)::int AS usdays,
            t.workingdays::int AS workingdays,
-           NULL::varchar AS taxtripfullname,
+           NULLIF(concat_ws(' - ', to_char(t.arrivaldate, 'MM/DD/YYYY'), to_char(t.departuredate, 'MM/DD/YYYY')), '')::varchar AS taxtripfullname,
            j1.tsjtypename::varchar AS tsjtypename
     FROM taxtrip t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
@@ -3977,7 +4051,7 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            t.benefittypeid::int AS benefittypeid,
            t.otherbenefittypename::varchar AS otherbenefittypename,
-           NULL::varchar AS unemploymentbenefitfullname,
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherbenefittypename, x.benefittypename) ELSE x.benefittypename END FROM benefittype x WHERE x.benefittypeid = t.benefittypeid), to_char(t.benefitamt, 'FM999,999,999,990.00')), '')::varchar AS unemploymentbenefitfullname,
            t.tsjtypeid::int AS tsjtypeid,
            false AS inclspouse_isno,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -4000,7 +4074,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            j1.countryname::varchar AS countryname,
            j2.tsjtypename::varchar AS tsjtypename,
-           NULL::varchar AS compositebenefittypename,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.otherbenefittypename, x.benefittypename) ELSE x.benefittypename END FROM benefittype x WHERE x.benefittypeid = t.benefittypeid)::varchar AS compositebenefittypename,
            t.benefitamt::numeric AS benefitamt,
            j3.currencycode::varchar AS currencycode
     FROM taxunemploymentbenefit t
@@ -4019,7 +4093,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.taxunemploymentbenefitid::int AS taxunemploymentbenefitid,
-           NULL::varchar AS unemploymentbenefitfullname
+           NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherbenefittypename, x.benefittypename) ELSE x.benefittypename END FROM benefittype x WHERE x.benefittypeid = t.benefittypeid), to_char(t.benefitamt, 'FM999,999,999,990.00')), '')::varchar AS unemploymentbenefitfullname
     FROM taxunemploymentbenefit t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxunemploymentbenefitid
