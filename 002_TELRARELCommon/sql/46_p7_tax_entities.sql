@@ -6,11 +6,12 @@
 -- (exchangeratedate, the latest on or before p_date in the same year) when the figure has a date,
 -- else the annual average of the calendar year (the date's, or else the tax return's tax year)
 -- from exchangerate; p_treasury takes that year's year end (Treasury) rate, as the FBAR does. A
--- currency with no rate for the year gives NULL, and so does a row with no currency.
+-- currency with no rate for the year gives NULL. A row with no currency is in US$: the US editors
+-- (US interest, dividends, payments, self-employment ...) take their amounts in US$ and send none.
 CREATE FUNCTION taxentity_rate(p_currencyid int, p_taxreturnid int, p_date date DEFAULT NULL, p_treasury boolean DEFAULT false)
 RETURNS numeric
 LANGUAGE sql STABLE AS $$
-    SELECT CASE WHEN c.currencycode = 'USD' THEN 1::numeric ELSE COALESCE(
+    SELECT CASE WHEN p_currencyid IS NULL OR c.currencycode = 'USD' THEN 1::numeric ELSE COALESCE(
                (SELECT d.exchangerate FROM exchangeratedate d
                 WHERE NOT p_treasury AND d.currencyid = c.currencyid AND d.exchangeratedate <= p_date
                   AND extract(year FROM d.exchangeratedate) = extract(year FROM p_date)
@@ -19,8 +20,8 @@ LANGUAGE sql STABLE AS $$
                 WHERE e.currencyid = c.currencyid
                   AND e.calendaryear = COALESCE(extract(year FROM p_date)::int, (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = p_taxreturnid))
                 ORDER BY e.exchangerateid DESC LIMIT 1)) END
-    FROM currency c
-    WHERE c.currencyid = p_currencyid
+    FROM (SELECT p_currencyid AS currencyid) p
+    LEFT JOIN currency c ON c.currencyid = p.currencyid
 $$;
 
 CREATE FUNCTION taxentity_usd(p_amt numeric, p_currencyid int, p_taxreturnid int, p_date date DEFAULT NULL, p_treasury boolean DEFAULT false)
@@ -457,7 +458,7 @@ LANGUAGE sql STABLE AS $$
            t.taxalimonyid::int AS taxalimonyid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULLIF(concat_ws(' - ', t.socialsecurityno, to_char(t.agreementdate, 'MM/DD/YYYY')), '')::varchar AS alimonyfullname,
@@ -465,7 +466,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
            (SELECT sum(taxentity_usd(p.alimonyamt, p.currencyid, p.taxreturnid)) FROM taxalimony p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.socialsecurityno IS NOT DISTINCT FROM t.socialsecurityno AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearalimonyamtusd,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxalimony p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxalimony t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
@@ -479,15 +480,15 @@ CREATE FUNCTION usp_gettaxalimony_codegen(
 RETURNS TABLE (agreementdateustext varchar, ispaid boolean, isreceived boolean, pageno varchar, socialsecurityno varchar, taxreturnid int, usdalimonyamt numeric, cchtsjtypename varchar, isactive boolean, isnotactive boolean)
 LANGUAGE sql STABLE AS $$
     SELECT to_char(t.agreementdate, 'MM/DD/YYYY')::varchar AS agreementdateustext,
-           false AS ispaid,
-           false AS isreceived,
+           t.ispaid AS ispaid,
+           NOT t.ispaid AS isreceived,
            (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxalimonyid))::varchar AS pageno,
            t.socialsecurityno::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
            taxentity_usd(t.alimonyamt, t.currencyid, t.taxreturnid)::numeric AS usdalimonyamt,
            (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
-           false AS isnotactive
+           NOT COALESCE(j1.isactive, false) AS isnotactive
     FROM taxalimony t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -514,6 +515,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.ispaid
     ORDER BY t.taxalimonyid
 $$;
 
@@ -529,6 +531,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid
     FROM taxalimony t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.ispaid
     ORDER BY t.taxalimonyid
 $$;
 
@@ -551,6 +554,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND NOT t.ispaid
     ORDER BY t.taxalimonyid
 $$;
 
@@ -566,6 +570,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.alimonyamt IS NOT NULL AND t.currencyid IS NOT NULL)::int AS trafficlightid
     FROM taxalimony t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND NOT t.ispaid
     ORDER BY t.taxalimonyid
 $$;
 
@@ -589,7 +594,7 @@ LANGUAGE sql STABLE AS $$
            t.tsjtypeid::int AS tsjtypeid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
            taxentity_usd(t.saleprice, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleprice,
@@ -689,7 +694,7 @@ LANGUAGE sql STABLE AS $$
            t.propertyimprovementynanswerid::int AS propertyimprovementynanswerid,
            t.noofrentaldays::int AS noofrentaldays,
            t.saleexpensetext::varchar AS saleexpensetext,
-           false AS hassaleexpenseamt,
+           COALESCE(t.saleexpenseamt <> 0, false) AS hassaleexpenseamt,
            t.saleexpenseamt::numeric AS saleexpenseamt,
            t.settlementamt::numeric AS settlementamt,
            t.settlementcurrencyid::int AS settlementcurrencyid,
@@ -698,9 +703,9 @@ LANGUAGE sql STABLE AS $$
            t.tsjtypeid::int AS tsjtypeid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
-           false AS inclspouse_isno,
+           t.propertyaddressid IS NOT NULL AS hasaddressid,
+           t.propertyaddressid IS NULL AS hasnoaddressid,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
            COALESCE(t.settlementynanswerid = 1, false) AS settlement_isyes,
@@ -729,7 +734,7 @@ CREATE FUNCTION usp_gettaxcapitalgainproperty_codegen(
 RETURNS TABLE (cchtsjtypename varchar, isspouse boolean, saleexpenseamt numeric, taxreturnid int, totalusdimprovementamt numeric, usdpurchaseprice numeric, usdsaleprice numeric, homeexclusion_isyes boolean, pageno varchar, primaryresidence_isno boolean, purchasedateustext varchar, saledateustext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
-           false AS isspouse,
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
            t.saleexpenseamt::numeric AS saleexpenseamt,
            t.taxreturnid::int AS taxreturnid,
            (SELECT sum(taxentity_usd(i.improvementamt, i.currencyid, i.taxreturnid, i.improvementdate)) FROM taxcapitalgainpropertyimprovement i WHERE i.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::numeric AS totalusdimprovementamt,
@@ -785,7 +790,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_ratetext(t.settlementcurrencyid, t.taxreturnid, t.settlementdate)::varchar AS compositesettlementexchangeratedatetext,
            taxentity_usd(t.saleexpenseamt, t.currencyid, t.taxreturnid, t.saledate)::numeric AS usdsaleexpenseamt,
            (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
-           false AS isspouse,
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
            (SELECT sum(taxentity_usd(i.improvementamt, i.currencyid, i.taxreturnid, i.improvementdate)) FROM taxcapitalgainpropertyimprovement i WHERE i.taxcapitalgainpropertyid = t.taxcapitalgainpropertyid)::numeric AS totalusdimprovementamt
     FROM taxcapitalgainproperty t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
@@ -940,8 +945,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            taxentity_address(t.charityaddressid, true)::varchar AS charityfulladdress,
            t.charityname::varchar AS contributionfullname,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
+           t.charityaddressid IS NOT NULL AS hasaddressid,
+           t.charityaddressid IS NULL AS hasnoaddressid,
            t.fairmarketvalue::numeric AS fairmarketvalue
     FROM taxcharitycontribution t
     WHERE (p_taxcharitycontributionid IS NULL OR t.taxcharitycontributionid = p_taxcharitycontributionid)
@@ -953,7 +958,7 @@ CREATE FUNCTION usp_gettaxcharitycontribution_codegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (charity_isus boolean, charitycchtaxcountrycode varchar, charitycounty varchar, charityname varchar, charitypostcode varchar, charitystreetaddress varchar, charitytown varchar, charityusstatecode varchar, costamt numeric, donationdateustext varchar, fairmarketvalue numeric, isfairmarketvalue5000orless boolean, isfairmarketvaluegreatthan5000 boolean, notes varchar, propertyacquireddateustext varchar, taxreturnid int, pageno varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT false AS charity_isus,
+    SELECT COALESCE((SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.charityaddressid), false) AS charity_isus,
            (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.charityaddressid)::varchar AS charitycchtaxcountrycode,
            (SELECT a.county FROM address a WHERE a.addressid = t.charityaddressid)::varchar AS charitycounty,
            t.charityname::varchar AS charityname,
@@ -964,8 +969,8 @@ LANGUAGE sql STABLE AS $$
            t.costamt::numeric AS costamt,
            to_char(t.donationdate, 'MM/DD/YYYY')::varchar AS donationdateustext,
            t.fairmarketvalue::numeric AS fairmarketvalue,
-           false AS isfairmarketvalue5000orless,
-           false AS isfairmarketvaluegreatthan5000,
+           COALESCE(t.fairmarketvalue <= 5000, false) AS isfairmarketvalue5000orless,
+           COALESCE(t.fairmarketvalue > 5000, false) AS isfairmarketvaluegreatthan5000,
            t.notes::varchar AS notes,
            to_char(t.propertyacquireddate, 'MM/DD/YYYY')::varchar AS propertyacquireddateustext,
            t.taxreturnid::int AS taxreturnid,
@@ -1103,8 +1108,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
-           false AS hasprevyeardata,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxdependent p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasprevyeardata,
+           EXISTS (SELECT 1 FROM taxdependent p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
            COALESCE(t.isplaceholdersocialsecurityno, false) AS isplaceholdersocialsecurityno
     FROM taxdependent t
@@ -1126,7 +1131,7 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            left(t.middlename, 1)::varchar AS middleinitial,
            COALESCE(j1.isactive, false) AS isactive,
-           false AS isnotactive
+           NOT COALESCE(j1.isactive, false) AS isnotactive
     FROM taxdependent t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1259,9 +1264,9 @@ CREATE FUNCTION usp_gettaxdependentprovider(
 RETURNS TABLE (clientid int, hasaddressid boolean, hasnoaddressid boolean, hasproformadata boolean, provideraddressid int, providerfulladdress varchar, providername varchar, providerref varchar, providertypeid int, taxdependentproviderfullname varchar, taxdependentproviderid int, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, tsjtypeid int, defaultcurrencyid int, inclspouse_isno boolean)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
-           false AS hasproformadata,
+           t.provideraddressid IS NOT NULL AS hasaddressid,
+           t.provideraddressid IS NULL AS hasnoaddressid,
+           EXISTS (SELECT 1 FROM taxdependentprovider p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            t.provideraddressid::int AS provideraddressid,
            taxentity_address(t.provideraddressid, true)::varchar AS providerfulladdress,
            t.providername::varchar AS providername,
@@ -1274,7 +1279,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.tsjtypeid::int AS tsjtypeid,
            t.defaultcurrencyid::int AS defaultcurrencyid,
-           false AS inclspouse_isno
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno
     FROM taxdependentprovider t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxdependentproviderid IS NULL OR t.taxdependentproviderid = p_taxdependentproviderid)
@@ -1288,8 +1293,8 @@ RETURNS TABLE (cchtaxcountrycode varchar, isnotus boolean, isuscorporation boole
 LANGUAGE sql STABLE AS $$
     SELECT (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.provideraddressid)::varchar AS cchtaxcountrycode,
            COALESCE(j1.isnotus, false) AS isnotus,
-           false AS isuscorporation,
-           false AS isusindividual,
+           COALESCE(t.providertypeid = 1, false) AS isuscorporation,
+           COALESCE(t.providertypeid = 2, false) AS isusindividual,
            (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxdependentproviderid))::varchar AS pageno,
            (SELECT a.postcode FROM address a WHERE a.addressid = t.provideraddressid)::varchar AS postcode,
            t.providername::varchar AS providername,
@@ -1300,10 +1305,10 @@ LANGUAGE sql STABLE AS $$
            (SELECT a.town FROM address a WHERE a.addressid = t.provideraddressid)::varchar AS town,
            (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.provideraddressid)::varchar AS usstatecode,
            COALESCE(j2.isactive, false) AS isactive,
-           false AS isnotactive,
+           NOT COALESCE(j2.isactive, false) AS isnotactive,
            t.tsjtypeid::int AS tsjtypeid,
            t.taxdependentproviderid::int AS taxdependentproviderid,
-           false AS isus
+           COALESCE(t.providertypeid IN (1, 2), false) AS isus
     FROM taxdependentprovider t
     LEFT JOIN providertype j1 ON j1.providertypeid = t.providertypeid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -1368,7 +1373,7 @@ LANGUAGE sql STABLE AS $$
            t.countryid::int AS countryid,
            t.currencyid::int AS currencyid,
            t.dividendamt::numeric AS dividendamt,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            t.payername::varchar AS payername,
            t.taxamt::numeric AS taxamt,
            t.taxdividendid::int AS taxdividendid,
@@ -1382,7 +1387,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_usd(t.dividendamt, t.currencyid, t.taxreturnid)::numeric AS usddividendamt,
            taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            (SELECT sum(taxentity_usd(p.dividendamt, p.currencyid, p.taxreturnid)) FROM taxdividend p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.payername IS NOT DISTINCT FROM t.payername AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryeardividendamtusd,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxdividend p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxdividend t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
@@ -1432,6 +1437,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     LEFT JOIN tsjtype j3 ON j3.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxdividendid
 $$;
 
@@ -1447,6 +1453,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid
     FROM taxdividend t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxdividendid
 $$;
 
@@ -1467,6 +1474,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxdividend t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxdividendid
 $$;
 
@@ -1482,6 +1490,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.payername IS NOT NULL AND t.dividendamt IS NOT NULL)::int AS trafficlightid
     FROM taxdividend t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxdividendid
 $$;
 
@@ -1499,20 +1508,20 @@ LANGUAGE sql STABLE AS $$
            taxentity_address(t.employeraddressid, true)::varchar AS employerfulladdress,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
+           t.employeraddressid IS NOT NULL AS hasaddressid,
+           t.employeraddressid IS NULL AS hasnoaddressid,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdincomeamt,
            (SELECT sum(taxentity_usd(e.taxamt, e.currencyid, e.taxreturnid)) FROM taxemployment e WHERE e.taxemployerid = t.taxemployerid)::numeric AS usdtaxamt,
            (SELECT count(*) FROM generate_series(GREATEST(t.employmentstartdate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)), LEAST(COALESCE(t.employmentenddate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)), interval '1 day') d WHERE extract(isodow FROM d) < 6)::int AS workingdays,
            t.defaultcurrencyid::int AS defaultcurrencyid,
            t.employertypeid::int AS employertypeid,
            t.otheremployertypename::varchar AS otheremployertypename,
-           false AS hasproformadata,
-           false AS hasnoproformadata
+           EXISTS (SELECT 1 FROM taxemployer p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
+           NOT EXISTS (SELECT 1 FROM taxemployer p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasnoproformadata
     FROM taxemployer t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxemployerid IS NULL OR t.taxemployerid = p_taxemployerid)
@@ -1533,8 +1542,8 @@ LANGUAGE sql STABLE AS $$
            (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.employeraddressid)::varchar AS cchtaxcountrycode,
            (SELECT a.postcode FROM address a WHERE a.addressid = t.employeraddressid)::varchar AS postcode,
            (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.employeraddressid)::varchar AS usstatecode,
-           false AS isus,
-           false AS hasworkingdays,
+           COALESCE((SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.employeraddressid), false) AS isus,
+           t.employmentstartdate IS NOT NULL AS hasworkingdays,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'bonus')::numeric AS totalbonus_usdincomeamt,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'employerhousingvalue')::numeric AS totalemployerhousingvalue_usdincomeamt,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'endofservicebenefit')::numeric AS totalendofservicebenefit_usdincomeamt,
@@ -1542,15 +1551,15 @@ LANGUAGE sql STABLE AS $$
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'homeleaveflight')::numeric AS totalhomeleaveflight_usdincomeamt,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'housingallowance')::numeric AS totalhousingallowance_usdincomeamt,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'misc')::numeric AS totalmisc_usdincomeamt,
-           false AS hasotherallowancesandreimbursements,
-           false AS hasendofservicebenefit,
+           (EXISTS (SELECT 1 FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) IN ('misc', 'other', 'homeleaveflight', 'housingallowance', 'travelallownance', 'unsocialhoursallowance'))) AS hasotherallowancesandreimbursements,
+           EXISTS (SELECT 1 FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) IN ('endofservicebenefit')) AS hasendofservicebenefit,
            (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'travelallownance')::numeric AS totaltravelallowance_usdincomeamt,
-           false AS hasendofservicebenefitorstockoption,
-           false AS hasstockoption,
+           (EXISTS (SELECT 1 FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) IN ('endofservicebenefit')) OR (EXISTS (SELECT 1 FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) IN ('stockoption')) OR EXISTS (SELECT 1 FROM taxemploymentstockoption o WHERE o.taxemployerid = t.taxemployerid))) AS hasendofservicebenefitorstockoption,
+           (EXISTS (SELECT 1 FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) IN ('stockoption')) OR EXISTS (SELECT 1 FROM taxemploymentstockoption o WHERE o.taxemployerid = t.taxemployerid)) AS hasstockoption,
            (SELECT sum(taxentity_usd(e.incomeamt, e.currencyid, e.taxreturnid)) FROM taxemployment e JOIN incometype x ON x.incometypeid = e.incometypeid WHERE e.taxemployerid = t.taxemployerid AND lower(regexp_replace(x.incometypename, '[^A-Za-z]', '', 'g')) = 'stockoption')::numeric AS totalstockoption_usdincomeamt,
            COALESCE(j1.isactive, false) AS isactive,
-           false AS isnotactive,
+           NOT COALESCE(j1.isactive, false) AS isnotactive,
            t.taxemployerid::int AS taxemployerid
     FROM taxemployer t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
@@ -1751,6 +1760,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxemploymentstockoption t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.taxemployerid IS NOT NULL
     ORDER BY t.taxemploymentstockoptionid
 $$;
 
@@ -1765,6 +1775,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxemploymentstockoption t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.taxemployerid IS NOT NULL
     ORDER BY t.taxemploymentstockoptionid
 $$;
 
@@ -1788,6 +1799,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxemploymentstockoption t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.taxemployerid IS NULL
     ORDER BY t.taxemploymentstockoptionid
 $$;
 
@@ -1802,6 +1814,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxemploymentstockoption t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.taxemployerid IS NULL
     ORDER BY t.taxemploymentstockoptionid
 $$;
 
@@ -1826,7 +1839,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxexpense t
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
@@ -1848,6 +1861,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 3
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1867,6 +1881,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 3
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1882,6 +1897,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 2
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1903,6 +1919,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 2
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1918,6 +1935,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.expensetypeid IS NOT NULL AND t.expenseamt IS NOT NULL)::int AS trafficlightid
     FROM taxexpense t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 1
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1939,6 +1957,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxexpense t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.expensecategoryid = 1
     ORDER BY t.taxexpenseid
 $$;
 
@@ -1989,15 +2008,15 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            NULLIF(concat_ws(' - ', t.bankname, t.accountref), '')::varchar AS fbarfullname,
            t.otheraccountmedicalynanswerid::int AS otheraccountmedicalynanswerid,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
+           t.branchaddressid IS NOT NULL AS hasaddressid,
+           t.branchaddressid IS NULL AS hasnoaddressid,
            taxentity_usd(t.highestpeakbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdhighestpeakbalance,
            taxentity_usd(t.yearendbalance, t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS usdyearendbalance,
            t.tsjtypeid::int AS tsjtypeid,
            t.signatureauthorityfirstname::varchar AS signatureauthorityfirstname,
            t.signatureauthorityreftypeid::int AS signatureauthorityreftypeid,
-           false AS hasproformadata,
-           false AS inclspouse_isno,
+           EXISTS (SELECT 1 FROM taxfbar p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            taxentity_rate(t.accountcurrencyid, t.taxreturnid, NULL, true)::numeric AS treasuryexchangerate,
            taxentity_ratetext(t.accountcurrencyid, t.taxreturnid, NULL, true)::varchar AS treasuryexchangeratetext
     FROM taxfbar t
@@ -2109,7 +2128,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
            t.clientid::int AS clientid,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2129,8 +2148,8 @@ RETURNS TABLE (giftdesc varchar, gifttofromtext varchar, isfromcorp boolean, isf
 LANGUAGE sql STABLE AS $$
     SELECT t.giftdesc::varchar AS giftdesc,
            t.gifttofromtext::varchar AS gifttofromtext,
-           false AS isfromcorp,
-           false AS isfromperson,
+           t.isfromcorp AS isfromcorp,
+           NOT t.isfromcorp AND NOT t.istoperson AS isfromperson,
            t.taxreturnid::int AS taxreturnid,
            taxentity_usd(t.giftamt, t.currencyid, t.taxreturnid, t.giftdate)::numeric AS usdgiftamt,
            t.tsjtypeid::int AS tsjtypeid,
@@ -2160,6 +2179,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.isfromcorp
     ORDER BY t.taxgiftid
 $$;
 
@@ -2174,6 +2194,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.isfromcorp
     ORDER BY t.taxgiftid
 $$;
 
@@ -2198,6 +2219,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN tsjtype j2 ON j2.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND NOT t.isfromcorp AND NOT t.istoperson
     ORDER BY t.taxgiftid
 $$;
 
@@ -2212,6 +2234,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND NOT t.isfromcorp AND NOT t.istoperson
     ORDER BY t.taxgiftid
 $$;
 
@@ -2236,6 +2259,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.istoperson
     ORDER BY t.taxgiftid
 $$;
 
@@ -2250,6 +2274,7 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.istoperson
     ORDER BY t.taxgiftid
 $$;
 
@@ -2262,11 +2287,11 @@ LANGUAGE sql STABLE AS $$
            t.entityid::int AS entityid,
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS hasreceivedgiftfromcorp,
-           false AS hasreceivedgiftfromcorpabovethresholdtext,
-           false AS hasreceivedgiftfromperson,
-           false AS hasreceivedgiftfrompersonabovethresholdtext,
-           false AS hasreceivedgiftsgreaterthan100000usdtext
+           EXISTS (SELECT 1 FROM taxgift g WHERE g.taxreturnid = t.taxreturnid AND g.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND g.isfromcorp) AS hasreceivedgiftfromcorp,
+           COALESCE((SELECT sum(taxentity_usd(g.giftamt, g.currencyid, g.taxreturnid, g.giftdate)) FROM taxgift g WHERE g.taxreturnid = t.taxreturnid AND g.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND g.isfromcorp) > (SELECT h.receivedcorporategiftthreshold FROM taxthreshold h JOIN taxreturn r ON r.taxyear = COALESCE(h.taxyear, h.calendaryear) WHERE r.taxreturnid = t.taxreturnid LIMIT 1), false) AS hasreceivedgiftfromcorpabovethresholdtext,
+           EXISTS (SELECT 1 FROM taxgift g WHERE g.taxreturnid = t.taxreturnid AND g.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND NOT g.isfromcorp AND NOT g.istoperson) AS hasreceivedgiftfromperson,
+           COALESCE((SELECT sum(taxentity_usd(g.giftamt, g.currencyid, g.taxreturnid, g.giftdate)) FROM taxgift g WHERE g.taxreturnid = t.taxreturnid AND g.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND NOT g.isfromcorp AND NOT g.istoperson) > (SELECT h.receivedgiftthreshold FROM taxthreshold h JOIN taxreturn r ON r.taxyear = COALESCE(h.taxyear, h.calendaryear) WHERE r.taxreturnid = t.taxreturnid LIMIT 1), false) AS hasreceivedgiftfrompersonabovethresholdtext,
+           COALESCE((SELECT sum(taxentity_usd(g.giftamt, g.currencyid, g.taxreturnid, g.giftdate)) FROM taxgift g WHERE g.taxreturnid = t.taxreturnid AND g.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND NOT g.isfromcorp AND NOT g.istoperson) > 100000, false) AS hasreceivedgiftsgreaterthan100000usdtext
     FROM taxgift t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxgiftid
@@ -2280,7 +2305,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.countryid::int AS countryid,
            t.enddate::date AS enddate,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxhomehistory p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            t.startdate::date AS startdate,
            NULLIF(concat_ws(' - ', (SELECT x.countryname FROM country x WHERE x.countryid = t.countryid), NULLIF(concat_ws(' - ', to_char(t.startdate, 'MM/DD/YYYY'), to_char(t.enddate, 'MM/DD/YYYY')), '')), '')::varchar AS taxhomehistoryfullname,
            t.taxhomehistoryid::int AS taxhomehistoryid,
@@ -2288,7 +2313,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno
     FROM taxhomehistory t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxhomehistoryid IS NULL OR t.taxhomehistoryid = p_taxhomehistoryid)
@@ -2302,8 +2327,8 @@ RETURNS TABLE (cchtaxcountrycode varchar, taxreturnid int, isspouse boolean, ist
 LANGUAGE sql STABLE AS $$
     SELECT j1.cchtaxcountrycode::varchar AS cchtaxcountrycode,
            t.taxreturnid::int AS taxreturnid,
-           false AS isspouse,
-           false AS istaxpayer,
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
+           COALESCE(t.tsjtypeid = 1, false) AS istaxpayer,
            to_char(t.enddate, 'MM/DD/YYYY')::varchar AS enddateustext,
            to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext
     FROM taxhomehistory t
@@ -2361,12 +2386,12 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            t.tsjtypeid::int AS tsjtypeid,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
-           false AS hasproformadata
+           EXISTS (SELECT 1 FROM taxhousehold p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata
     FROM taxhousehold t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxhouseholdid IS NULL OR t.taxhouseholdid = p_taxhouseholdid)
@@ -2382,10 +2407,10 @@ LANGUAGE sql STABLE AS $$
            t.lastname::varchar AS lastname,
            t.taxreturnid::int AS taxreturnid,
            (SELECT x.taxrelationshipname FROM taxrelationship x WHERE x.taxrelationshipid = t.taxrelationshipid)::varchar AS cchtaxrelationshipname,
-           false AS ishouseholdfullyear,
+           COALESCE(t.householddays >= 365, false) AS ishouseholdfullyear,
            to_char(t.enddate, 'MM/DD/YYYY')::varchar AS enddateustext,
-           false AS isallspouse,
-           false AS isalltaxpayer,
+           NOT EXISTS (SELECT 1 FROM taxhousehold h WHERE h.taxreturnid = t.taxreturnid AND h.tsjtypeid IS DISTINCT FROM 2) AS isallspouse,
+           NOT EXISTS (SELECT 1 FROM taxhousehold h WHERE h.taxreturnid = t.taxreturnid AND h.tsjtypeid IS DISTINCT FROM 1) AS isalltaxpayer,
            to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext
     FROM taxhousehold t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2437,7 +2462,7 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            t.countryid::int AS countryid,
            t.currencyid::int AS currencyid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            t.interestamt::numeric AS interestamt,
            t.taxamt::numeric AS taxamt,
            t.taxinterestid::int AS taxinterestid,
@@ -2452,7 +2477,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_usd(t.taxamt, t.currencyid, t.taxreturnid)::numeric AS usdtaxamt,
            t.form1099ynanswerid::int AS form1099ynanswerid,
            (SELECT sum(taxentity_usd(p.interestamt, p.currencyid, p.taxreturnid)) FROM taxinterest p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.bankname IS NOT DISTINCT FROM t.bankname AND p.bankaccountno IS NOT DISTINCT FROM t.bankaccountno AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearinterestamtusd,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxinterest p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            COALESCE(t.form1099ynanswerid IS DISTINCT FROM 1, false) AS form1099ynanswerid_isnotyes,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxinterest t
@@ -2507,6 +2532,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     LEFT JOIN tsjtype j3 ON j3.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxinterestid
 $$;
 
@@ -2522,6 +2548,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid
     FROM taxinterest t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxinterestid
 $$;
 
@@ -2544,6 +2571,7 @@ LANGUAGE sql STABLE AS $$
     FROM taxinterest t
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxinterestid
 $$;
 
@@ -2559,6 +2587,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.bankname IS NOT NULL AND t.interestamt IS NOT NULL)::int AS trafficlightid
     FROM taxinterest t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxinterestid
 $$;
 
@@ -2574,9 +2603,9 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.tsjtypeid::int AS tsjtypeid,
            NULLIF(concat_ws(' - ', (SELECT x.iratypename FROM iratype x WHERE x.iratypeid = t.iratypeid), to_char(t.contributionamt, 'FM999,999,999,990.00')), '')::varchar AS contributionfullname,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT sum(p.contributionamt) FROM taxiracontribution p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.iratypeid IS NOT DISTINCT FROM t.iratypeid AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid)::numeric AS prioryearcontributionamt,
-           false AS hasproformadata
+           EXISTS (SELECT 1 FROM taxiracontribution p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata
     FROM taxiracontribution t
     WHERE (p_taxiracontributionid IS NULL OR t.taxiracontributionid = p_taxiracontributionid)
     ORDER BY t.taxiracontributionid
@@ -2589,7 +2618,7 @@ RETURNS TABLE (cchtsjtypename varchar, isactive boolean, isnotactive boolean, pa
 LANGUAGE sql STABLE AS $$
     SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j1.isactive, false) AS isactive,
-           false AS isnotactive,
+           NOT COALESCE(j1.isactive, false) AS isnotactive,
            (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxiracontributionid))::varchar AS pageno,
            t.taxreturnid::int AS taxreturnid,
            CASE WHEN t.iratypeid = 2 THEN t.contributionamt END::numeric AS rothcontributionamt,
@@ -2656,7 +2685,7 @@ LANGUAGE sql STABLE AS $$
            t.tsjtypeid::int AS tsjtypeid,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
            COALESCE(t.taxpaymenttypeid = 1, false) AS taxpaymenttypeid_ispayment,
@@ -2686,6 +2715,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN paymentbasistype j3 ON j3.paymentbasistypeid = t.paymentbasistypeid
     LEFT JOIN taxpaymenttype j4 ON j4.taxpaymenttypeid = t.taxpaymenttypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.usstateid IS NULL AND t.countryid IS NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2700,6 +2730,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.usstateid IS NULL AND t.countryid IS NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2726,6 +2757,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN country j4 ON j4.countryid = t.countryid
     LEFT JOIN taxpaymenttype j5 ON j5.taxpaymenttypeid = t.taxpaymenttypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.countryid IS NOT NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2740,6 +2772,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.countryid IS NOT NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2749,11 +2782,11 @@ CREATE FUNCTION usp_gettaxpayment_usestimatecodegen(
 RETURNS TABLE (cchtsjtypename varchar, isirs boolean, isjoint boolean, isspouse boolean, istaxpayer boolean, isusstate boolean, pageno varchar, taxdate1ustext varchar, taxdate2ustext varchar, taxdate3ustext varchar, taxdate4ustext varchar, taxreturnid int, usdtaxamt1 varchar, usdtaxamt2 varchar, usdtaxamt3 varchar, usdtaxamt4 varchar, usstatecode varchar)
 LANGUAGE sql STABLE AS $$
     SELECT (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
-           false AS isirs,
-           false AS isjoint,
-           false AS isspouse,
-           false AS istaxpayer,
-           false AS isusstate,
+           t.usstateid IS NULL AND t.countryid IS NULL AS isirs,
+           COALESCE(t.tsjtypeid = 3, false) AS isjoint,
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
+           COALESCE(t.tsjtypeid = 1, false) AS istaxpayer,
+           t.usstateid IS NOT NULL AS isusstate,
            (row_number() OVER (PARTITION BY t.taxreturnid ORDER BY t.taxpaymentid))::varchar AS pageno,
            (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 0 LIMIT 1)::varchar AS taxdate1ustext,
            (SELECT to_char(q.taxdate, 'MM/DD/YYYY') FROM taxpayment q WHERE q.taxreturnid = t.taxreturnid AND q.paymentbasistypeid = 1 AND q.taxtypeid IS NOT DISTINCT FROM t.taxtypeid AND q.usstateid IS NOT DISTINCT FROM t.usstateid AND q.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid ORDER BY q.taxdate, q.taxpaymentid OFFSET 1 LIMIT 1)::varchar AS taxdate2ustext,
@@ -2776,9 +2809,9 @@ CREATE FUNCTION usp_gettaxpayment_usextensioncodegen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (isirs boolean, isspouse boolean, isusstate boolean, taxreturnid int, usstatecode varchar, taxdateustext varchar, usdtaxamt numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT false AS isirs,
-           false AS isspouse,
-           false AS isusstate,
+    SELECT t.usstateid IS NULL AND t.countryid IS NULL AS isirs,
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
+           t.usstateid IS NOT NULL AS isusstate,
            t.taxreturnid::int AS taxreturnid,
            j1.usstatecode::varchar AS usstatecode,
            to_char(t.taxdate, 'MM/DD/YYYY')::varchar AS taxdateustext,
@@ -2810,6 +2843,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN paymentbasistype j4 ON j4.paymentbasistypeid = t.paymentbasistypeid
     LEFT JOIN taxpaymenttype j5 ON j5.taxpaymenttypeid = t.taxpaymenttypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.usstateid IS NOT NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2855,6 +2889,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid
     FROM taxpayment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.usstateid IS NOT NULL
     ORDER BY t.taxpaymentid
 $$;
 
@@ -2908,15 +2943,15 @@ LANGUAGE sql STABLE AS $$
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.pficname::varchar AS taxpficfullname,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
+           t.addressid IS NOT NULL AS hasaddressid,
+           t.addressid IS NULL AS hasnoaddressid,
            t.clientid::int AS clientid,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
            t.pastdistributionyear1amt::numeric AS pastdistributionyear1amt,
            t.pastdistributionyear2amt::numeric AS pastdistributionyear2amt,
            t.pastdistributionyear3amt::numeric AS pastdistributionyear3amt,
-           false AS inclspouse_isno
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno
     FROM taxpfic t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxpficid IS NULL OR t.taxpficid = p_taxpficid)
@@ -2986,8 +3021,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULLIF(concat_ws(' - ', (SELECT p.pficname FROM taxpfic p WHERE p.taxpficid = t.taxpficid), to_char(t.saledate, 'MM/DD/YYYY')), '')::varchar AS taxpficsalefullname,
-           false AS marktomarket_isnotno,
-           false AS marktomarket_isno,
+           (SELECT p.marktomarketynanswerid FROM taxpfic p WHERE p.taxpficid = t.taxpficid) IS DISTINCT FROM 2 AS marktomarket_isnotno,
+           COALESCE((SELECT p.marktomarketynanswerid FROM taxpfic p WHERE p.taxpficid = t.taxpficid) = 2, false) AS marktomarket_isno,
            NULLIF(concat_ws(' - ', (SELECT p.pficname FROM taxpfic p WHERE p.taxpficid = t.taxpficid), to_char(t.saledate, 'MM/DD/YYYY')), '')::varchar AS taxpficfullname
     FROM taxpficsale t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
@@ -3057,28 +3092,28 @@ LANGUAGE sql STABLE AS $$
            taxentity_address(t.propertyaddressid, true)::varchar AS propertyfulladdress,
            t.clientid::int AS clientid,
            t.everrentedynanswerid::int AS everrentedynanswerid,
-           false AS countryid_isuk,
+           COALESCE((SELECT c.isuk FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid), false) AS countryid_isuk,
            t.propertyimprovementynanswerid::int AS propertyimprovementynanswerid,
            t.tsjtypeid::int AS tsjtypeid,
            t.propertyexpensedocynanswerid::int AS propertyexpensedocynanswerid,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
-           false AS hasbeenrented,
-           false AS inclspouse_isno,
+           COALESCE(t.everrentedynanswerid = 1, false) AS hasbeenrented,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.propertyexpenseynanswerid::int AS propertyexpenseynanswerid,
            COALESCE(t.isversion1, false) AS isversion1,
-           false AS hasnopropertyaddressid,
-           false AS haspropertyaddressid,
-           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid)::numeric AS usdcurrentvalue,
-           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           t.propertyaddressid IS NULL AS hasnopropertyaddressid,
+           t.propertyaddressid IS NOT NULL AS haspropertyaddressid,
+           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid, t.converttorentdate)::numeric AS usdcurrentvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.converttorentdate)::numeric AS usdlandvalue,
            taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
            taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
            taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
            (SELECT sum(taxentity_usd(p.otherincomeamt, p.currencyid, p.taxreturnid)) FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND p.entityid IS NOT DISTINCT FROM t.entityid)::numeric AS prioryearotherincomeamtusd,
            (SELECT sum(taxentity_usd(p.rentamt, p.currencyid, p.taxreturnid)) FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.tsjtypeid IS NOT DISTINCT FROM t.tsjtypeid AND p.entityid IS NOT DISTINCT FROM t.entityid)::numeric AS prioryearrentamtusd,
-           false AS hasproformadata,
-           false AS hasbeenrentedandnoproformadata,
+           EXISTS (SELECT 1 FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
+           COALESCE(t.everrentedynanswerid = 1, false) AND NOT EXISTS (SELECT 1 FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasbeenrentedandnoproformadata,
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            t.purchasedate::date AS purchasedate,
            taxentity_ratetext(t.currencyid, t.taxreturnid, t.converttorentdate)::varchar AS compositeconverttorentexchangeratedatetext,
@@ -3101,9 +3136,9 @@ LANGUAGE sql STABLE AS $$
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'cleaningandmaintenance')::numeric AS cleaningandmaintenanceusdexpenseamt,
            to_char(t.converttorentdate, 'MM/DD/YYYY')::varchar AS converttorentdateustext,
            (SELECT a.county FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS county,
-           false AS haslandvalue,
-           false AS hasotherincome,
-           false AS hastaxpropertyexpenseother,
+           COALESCE(t.landvalue <> 0, false) AS haslandvalue,
+           COALESCE(t.otherincomeamt <> 0, false) AS hasotherincome,
+           EXISTS (SELECT 1 FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND x.isother) AS hastaxpropertyexpenseother,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'insurance')::numeric AS insuranceusdexpenseamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'legalandprofessionalfees')::numeric AS legalandprofessionalfeesusdexpenseamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'managementfees')::numeric AS managementfeesusdexpenseamt,
@@ -3114,13 +3149,13 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            (SELECT a.town FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS town,
            taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate) - COALESCE(taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate), 0)::numeric AS usdbuildingvalue,
-           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.converttorentdate)::numeric AS usdlandvalue,
            taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
            taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'utilities')::numeric AS utilitiesusdexpenseamt,
            t.entityid::int AS entityid,
            (SELECT c.cchtaxcountrycode FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid)::varchar AS cchtaxcountrycode,
-           false AS isus,
+           COALESCE((SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid), false) AS isus,
            (SELECT concat_ws(' ', a.apartmentno, a.streetaddress) FROM address a WHERE a.addressid = t.propertyaddressid)::varchar AS streetaddress,
            (SELECT s.usstatecode FROM address a JOIN usstate s ON s.usstateid = a.usstateid WHERE a.addressid = t.propertyaddressid)::varchar AS usstatecode,
            CASE WHEN (SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid) THEN 27.5 ELSE 30 END::numeric AS liferate,
@@ -3128,7 +3163,7 @@ LANGUAGE sql STABLE AS $$
            t.ownershippercent::numeric AS ownershippercent,
            j1.currencycode::varchar AS currencycode,
            t.entityid::varchar AS entityid_8858,
-           false AS isnonus,
+           NOT COALESCE((SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.propertyaddressid), false) AS isnonus,
            COALESCE(t.rentamt, 0) + COALESCE(t.otherincomeamt, 0)::numeric AS functionalcurrencyincomeamt,
            COALESCE(t.rentamt, 0) + COALESCE(t.otherincomeamt, 0) - COALESCE((SELECT sum(e.expenseamt) FROM taxpropertyexpense e WHERE e.taxpropertyid = t.taxpropertyid), 0)::numeric AS functionalcurrencynetincomeamt,
            (SELECT sum(e.expenseamt) FROM taxpropertyexpense e WHERE e.taxpropertyid = t.taxpropertyid)::numeric AS totalfunctionalcurrencyexpenseamt,
@@ -3138,9 +3173,9 @@ LANGUAGE sql STABLE AS $$
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'otherinterest')::numeric AS otherinterestusdexpenseamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'usmortgageinterest')::numeric AS usmortgageinterestusdexpenseamt,
            COALESCE(j2.isactive, false) AS isactive,
-           false AS isnotactive,
-           false AS hasproformadata,
-           false AS haspropertyimprovementornoproformadata,
+           NOT COALESCE(j2.isactive, false) AS isnotactive,
+           EXISTS (SELECT 1 FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
+           (COALESCE(t.propertyimprovementynanswerid = 1, false) OR NOT EXISTS (SELECT 1 FROM taxproperty p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1)) AS haspropertyimprovementornoproformadata,
            (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'commissions')::numeric AS commissionsusdexpenseamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxpropertyexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxpropertyid = t.taxpropertyid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'repairs')::numeric AS repairsusdexpenseamt,
@@ -3170,8 +3205,8 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyid::int AS taxpropertyid,
            t.taxreturnid::int AS taxreturnid,
            j2.tsjtypename::varchar AS tsjtypename,
-           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid)::numeric AS usdcurrentvalue,
-           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdlandvalue,
+           taxentity_usd(t.currentvalue, t.currencyid, t.taxreturnid, t.converttorentdate)::numeric AS usdcurrentvalue,
+           taxentity_usd(t.landvalue, t.currencyid, t.taxreturnid, t.converttorentdate)::numeric AS usdlandvalue,
            taxentity_usd(t.otherincomeamt, t.currencyid, t.taxreturnid)::numeric AS usdotherincomeamt,
            taxentity_usd(t.purchaseprice, t.currencyid, t.taxreturnid, t.purchasedate)::numeric AS usdpurchaseprice,
            taxentity_usd(t.rentamt, t.currencyid, t.taxreturnid)::numeric AS usdrentamt,
@@ -3232,7 +3267,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
            (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxpropertyexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxpropertyexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxpropertyexpense t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
@@ -3315,7 +3350,7 @@ LANGUAGE sql STABLE AS $$
            t.taxpropertyimprovementid::int AS taxpropertyimprovementid,
            taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
            t.clientid::int AS clientid,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxpropertyimprovement p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), to_char(t.improvementdate, 'MM/DD/YYYY')), '')::varchar AS propertyimprovementfullname,
            t.taxreturnid::int AS taxreturnid,
            (SELECT taxentity_address(p.propertyaddressid, false) FROM taxproperty p WHERE p.taxpropertyid = t.taxpropertyid)::varchar AS propertyshortaddress,
@@ -3335,7 +3370,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            taxentity_usd(t.improvementamt, t.currencyid, t.taxreturnid, t.improvementdate)::numeric AS usdimprovementamt,
            (SELECT CASE WHEN x.isother THEN COALESCE(t.otherimprovementtext, x.improvementtypename) ELSE x.improvementtypename END FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid)::varchar AS compositecchimprovementtypename,
-           false AS isapplianceorfurnitures
+           COALESCE((SELECT x.improvementtypename ~* 'appliance|furniture' FROM improvementtype x WHERE x.improvementtypeid = t.improvementtypeid), false) AS isapplianceorfurnitures
     FROM taxpropertyimprovement t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxpropertyimprovementid
@@ -3411,10 +3446,10 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.localtaxynanswerid = 1, false) AS localtax_isyes,
            COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
            COALESCE(t.isversion2orgreater, false) AS isversion2orgreater,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            t.expenseynanswerid::int AS expenseynanswerid,
-           false AS hasaddressid,
-           false AS hasnoaddressid,
+           t.addressid IS NOT NULL AS hasaddressid,
+           t.addressid IS NULL AS hasnoaddressid,
            t.businessname::varchar AS taxselfemploymentfullname,
            taxentity_usd(t.income, t.currencyid, t.taxreturnid)::numeric AS usdincome,
            taxentity_usd(t.localtax, t.currencyid, t.taxreturnid)::numeric AS usdlocaltax,
@@ -3424,8 +3459,8 @@ LANGUAGE sql STABLE AS $$
            t.businessactivityareaid::int AS businessactivityareaid,
            COALESCE(t.isversion3orless, false) AS isversion3orless,
            COALESCE(t.isversion4orgreater, false) AS isversion4orgreater,
-           false AS hasnoproformadata,
-           false AS hasproformadata,
+           NOT EXISTS (SELECT 1 FROM taxselfemployment p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasnoproformadata,
+           EXISTS (SELECT 1 FROM taxselfemployment p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            (SELECT substring(x.businessactivityfullname FROM '[0-9]{6}') FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid)::varchar AS businessactivitycode,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxselfemployment t
@@ -3452,11 +3487,11 @@ LANGUAGE sql STABLE AS $$
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'depletion')::numeric AS depletion_usdamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'employeebenefitprograms')::numeric AS employeebenefitprograms_usdamt,
            t.entityid::int AS entityid,
-           false AS hasotherexpense,
+           EXISTS (SELECT 1 FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND x.isother) AS hasotherexpense,
            t.income::numeric AS income,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'insurance')::numeric AS insurance_usdamt,
-           false AS isaddressus,
-           false AS isnotselfemploymentus,
+           COALESCE((SELECT c.isus FROM address a JOIN country c ON c.countryid = a.countryid WHERE a.addressid = t.addressid), false) AS isaddressus,
+           t.currencyid IS NOT NULL AS isnotselfemploymentus,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'legalandprofessionalfees')::numeric AS legalandprofessionalfees_usdamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'mealsandentertainment')::numeric AS mealsandentertainment_usdamt,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'pensionandprofitsharing')::numeric AS pensionandprofitsharing_usdamt,
@@ -3482,23 +3517,23 @@ LANGUAGE sql STABLE AS $$
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'otherinterest')::numeric AS otherinterest_usdamt,
            (SELECT left(x.tsjtypename, 1) FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)::varchar AS cchtsjtypename,
            COALESCE(j3.isactive, false) AS isactive,
-           false AS isnotactive,
+           NOT COALESCE(j3.isactive, false) AS isnotactive,
            t.businesssqft::int AS businesssqft,
            t.homesqft::int AS homesqft,
-           false AS isstartedthisyeartext,
-           false AS hastaxselfemploymentvehicle_matchanddelete,
-           false AS hastaxselfemploymentvehicle_matchandupdate,
+           COALESCE(extract(year FROM t.startdate) = (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS isstartedthisyeartext,
+           NOT EXISTS (SELECT 1 FROM taxselfemploymentvehicle v WHERE v.taxselfemploymentid = t.taxselfemploymentid) AS hastaxselfemploymentvehicle_matchanddelete,
+           EXISTS (SELECT 1 FROM taxselfemploymentvehicle v WHERE v.taxselfemploymentid = t.taxselfemploymentid) AS hastaxselfemploymentvehicle_matchandupdate,
            NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businesstext_8858,
            t.compositeentityid::int AS compositeentityid,
            (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'office')::numeric AS office_usdamt,
            (SELECT substring(x.businessactivityfullname FROM '[0-9]{6}') FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid)::varchar AS businessactivitycode,
            t.localtax::numeric AS localtax,
            COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)::varchar AS businesstext_schc,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxselfemployment p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            COALESCE(t.usedhomeynanswerid = 1, false) AS usedhome_isyes,
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            to_char(t.startdate, 'MM/DD/YYYY')::varchar AS startdateustext,
-           to_char(taxentity_usd(t.income, t.currencyid, t.taxreturnid) - COALESCE((SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e WHERE e.taxselfemploymentid = t.taxselfemploymentid), 0), 'FM999,999,999,990.00')::numeric AS compositetotalusdnetincomeamt
+           taxentity_usd(t.income, t.currencyid, t.taxreturnid) - COALESCE((SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxselfemploymentexpense e WHERE e.taxselfemploymentid = t.taxselfemploymentid), 0)::numeric AS compositetotalusdnetincomeamt
     FROM taxselfemployment t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
     LEFT JOIN address j2 ON j2.addressid = t.addressid
@@ -3532,6 +3567,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxselfemploymentid
 $$;
 
@@ -3548,13 +3584,14 @@ LANGUAGE sql STABLE AS $$
            t.businessname::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
-           false AS hasexpense_iscarandtruck,
+           EXISTS (SELECT 1 FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'carandtruck') AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
            NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businessfullname,
            taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid
     FROM taxselfemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxselfemploymentid
 $$;
 
@@ -3583,6 +3620,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN tsjtype j1 ON j1.tsjtypeid = t.tsjtypeid
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxselfemploymentid
 $$;
 
@@ -3599,13 +3637,14 @@ LANGUAGE sql STABLE AS $$
            t.businessname::varchar AS taxselfemploymentfullname,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            COALESCE(t.expenseynanswerid = 1, false) AS expense_isyes,
-           false AS hasexpense_iscarandtruck,
+           EXISTS (SELECT 1 FROM taxselfemploymentexpense e JOIN expensetype x ON x.expensetypeid = e.expensetypeid WHERE e.taxselfemploymentid = t.taxselfemploymentid AND lower(regexp_replace(x.expensetypename, '[^A-Za-z]', '', 'g')) = 'carandtruck') AS hasexpense_iscarandtruck,
            t.currencyid::int AS currencyid,
            NULLIF(concat_ws(' - ', t.businessname, COALESCE((SELECT x.businessactivityname FROM businessactivity x WHERE x.businessactivityid = t.businessactivityid), t.otherbusinessactivityname)), '')::varchar AS businessfullname,
            taxentity_trafficlightid(t.businessname IS NOT NULL AND t.income IS NOT NULL)::int AS trafficlightid
     FROM taxselfemployment t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxselfemploymentid
 $$;
 
@@ -3631,7 +3670,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isother, false) AS isother,
            taxentity_rate(t.currencyid, t.taxreturnid)::numeric AS exchangerate,
            taxentity_usd(t.expenseamt, t.currencyid, t.taxreturnid)::numeric AS usdexpenseamt,
-           false AS hasproformadata,
+           EXISTS (SELECT 1 FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
            (SELECT sum(taxentity_usd(p.expenseamt, p.currencyid, p.taxreturnid)) FROM taxselfemploymentexpense p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1 AND p.expensetypeid IS NOT DISTINCT FROM t.expensetypeid AND p.otherexpensetext IS NOT DISTINCT FROM t.otherexpensetext)::numeric AS prioryearexpenseamtusd,
            taxentity_ratetext(t.currencyid, t.taxreturnid)::varchar AS exchangeratetext
     FROM taxselfemploymentexpense t
@@ -3665,6 +3704,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN taxselfemployment j2 ON j2.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxselfemploymentexpenseid
 $$;
 
@@ -3686,6 +3726,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NOT NULL
     ORDER BY t.taxselfemploymentexpenseid
 $$;
 
@@ -3722,6 +3763,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j2 ON j2.currencyid = t.currencyid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxselfemploymentexpenseid
 $$;
 
@@ -3743,6 +3785,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN expensetype j1 ON j1.expensetypeid = t.expensetypeid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND t.currencyid IS NULL
     ORDER BY t.taxselfemploymentexpenseid
 $$;
 
@@ -3761,8 +3804,8 @@ LANGUAGE sql STABLE AS $$
            t.taxselfemploymentvehicleid::int AS taxselfemploymentvehicleid,
            t.vehiclename::varchar AS vehiclename,
            t.vehiclename::varchar AS selfemploymentvehiclefullname,
-           false AS hasproformadata,
-           false AS hasnoproformadata
+           EXISTS (SELECT 1 FROM taxselfemploymentvehicle p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata,
+           NOT EXISTS (SELECT 1 FROM taxselfemploymentvehicle p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasnoproformadata
     FROM taxselfemploymentvehicle t
     WHERE (p_taxselfemploymentvehicleid IS NULL OR t.taxselfemploymentvehicleid = p_taxselfemploymentvehicleid)
     ORDER BY t.taxselfemploymentvehicleid
@@ -3776,7 +3819,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.businessmileagecount::int AS businessmileagecount,
            t.commutingmileagecount::int AS commutingmileagecount,
            COALESCE(j1.isactive, false) AS isactive,
-           false AS isnotactive,
+           NOT COALESCE(j1.isactive, false) AS isnotactive,
            t.taxreturnid::int AS taxreturnid,
            t.taxselfemploymentid::int AS taxselfemploymentid,
            t.vehiclename::varchar AS vehiclename,
@@ -3808,6 +3851,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN taxselfemployment j1 ON j1.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND EXISTS (SELECT 1 FROM taxselfemployment s WHERE s.taxselfemploymentid = t.taxselfemploymentid AND s.currencyid IS NOT NULL)
     ORDER BY t.taxselfemploymentvehicleid
 $$;
 
@@ -3823,6 +3867,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid
     FROM taxselfemploymentvehicle t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND EXISTS (SELECT 1 FROM taxselfemployment s WHERE s.taxselfemploymentid = t.taxselfemploymentid AND s.currencyid IS NOT NULL)
     ORDER BY t.taxselfemploymentvehicleid
 $$;
 
@@ -3847,6 +3892,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN taxselfemployment j1 ON j1.taxselfemploymentid = t.taxselfemploymentid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
       AND (p_taxselfemploymentid IS NULL OR t.taxselfemploymentid = p_taxselfemploymentid)
+      AND EXISTS (SELECT 1 FROM taxselfemployment s WHERE s.taxselfemploymentid = t.taxselfemploymentid AND s.currencyid IS NULL)
     ORDER BY t.taxselfemploymentvehicleid
 $$;
 
@@ -3862,6 +3908,7 @@ LANGUAGE sql STABLE AS $$
            taxentity_trafficlightid(t.vehiclename IS NOT NULL AND t.businessmileagecount IS NOT NULL)::int AS trafficlightid
     FROM taxselfemploymentvehicle t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      AND EXISTS (SELECT 1 FROM taxselfemployment s WHERE s.taxselfemploymentid = t.taxselfemploymentid AND s.currencyid IS NULL)
     ORDER BY t.taxselfemploymentvehicleid
 $$;
 
@@ -3875,7 +3922,7 @@ LANGUAGE sql STABLE AS $$
            t.taxstatefilingid::int AS taxstatefilingid,
            t.usstateid::int AS usstateid,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            NULLIF(concat_ws(' - ', (SELECT x.usstatename FROM usstate x WHERE x.usstateid = t.usstateid), (SELECT x.tsjtypename FROM tsjtype x WHERE x.tsjtypeid = t.tsjtypeid)), '')::varchar AS taxstatefilingfullname
@@ -3992,12 +4039,12 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            NULLIF(concat_ws(' - ', to_char(t.arrivaldate, 'MM/DD/YYYY'), to_char(t.departuredate, 'MM/DD/YYYY')), '')::varchar AS taxtripfullname,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            (SELECT s.versionno FROM usp_gettaxreturn_simple(t.taxreturnid) s)::int AS versionno,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            GREATEST(LEAST(t.departuredate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 12, 31)) - GREATEST(t.arrivaldate, make_date((SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), 1, 1)) + 1, 0)::int AS usdays,
-           false AS hasproformadata
+           EXISTS (SELECT 1 FROM taxtrip p JOIN taxreturn pr ON pr.taxreturnid = p.taxreturnid JOIN taxreturn cr ON cr.taxreturnid = t.taxreturnid WHERE pr.clientid = cr.clientid AND pr.taxyear = cr.taxyear - 1) AS hasproformadata
     FROM taxtrip t
     LEFT JOIN taxreturn j1 ON j1.taxreturnid = t.taxreturnid
     WHERE (p_taxtripid IS NULL OR t.taxtripid = p_taxtripid)
@@ -4014,8 +4061,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.workingdays::int AS workingdays,
            (SELECT c.cchtaxcountrycode FROM country c WHERE c.isus LIMIT 1)::varchar AS cchtaxcountrycode,
-           false AS isspouse,
-           false AS istaxpayer
+           COALESCE(t.tsjtypeid = 2, false) AS isspouse,
+           COALESCE(t.tsjtypeid = 1, false) AS istaxpayer
     FROM taxtrip t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxtripid
@@ -4053,7 +4100,7 @@ LANGUAGE sql STABLE AS $$
            t.otherbenefittypename::varchar AS otherbenefittypename,
            NULLIF(concat_ws(' - ', (SELECT CASE WHEN x.isother THEN COALESCE(t.otherbenefittypename, x.benefittypename) ELSE x.benefittypename END FROM benefittype x WHERE x.benefittypeid = t.benefittypeid), to_char(t.benefitamt, 'FM999,999,999,990.00')), '')::varchar AS unemploymentbenefitfullname,
            t.tsjtypeid::int AS tsjtypeid,
-           false AS inclspouse_isno,
+           COALESCE((SELECT r.inclspouseynanswerid = 2 FROM taxreturn r WHERE r.taxreturnid = t.taxreturnid), false) AS inclspouse_isno,
            COALESCE(COALESCE(j1.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(j1.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.countryid::int AS countryid,
@@ -4124,6 +4171,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Advance Child Tax Credit';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxadvancechildtaxcredit SET clientid = r.clientid FROM taxreturn r WHERE taxadvancechildtaxcredit.taxadvancechildtaxcreditid = p_taxadvancechildtaxcreditid AND r.taxreturnid = taxadvancechildtaxcredit.taxreturnid;
     RETURN QUERY SELECT p_taxadvancechildtaxcreditid;
 END $$;
 
@@ -4141,8 +4190,8 @@ RETURNS TABLE (taxalimonyid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxalimonyid IS NULL THEN
-        INSERT INTO taxalimony (taxreturnid, tsjtypeid, currencyid, alimonyamt, agreementdate, socialsecurityno, addedbyuid)
-        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_alimonyamt, p_agreementdate, p_socialsecurityno, p_webuid)
+        INSERT INTO taxalimony (taxreturnid, tsjtypeid, currencyid, alimonyamt, agreementdate, socialsecurityno, addedbyuid, ispaid)
+        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_alimonyamt, p_agreementdate, p_socialsecurityno, p_webuid, true)
         RETURNING taxalimony.taxalimonyid INTO p_taxalimonyid;
     ELSE
         UPDATE taxalimony SET taxreturnid = p_taxreturnid,
@@ -4158,6 +4207,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Alimony';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxalimony SET clientid = r.clientid FROM taxreturn r WHERE taxalimony.taxalimonyid = p_taxalimonyid AND r.taxreturnid = taxalimony.taxreturnid;
     RETURN QUERY SELECT p_taxalimonyid;
 END $$;
 
@@ -4190,6 +4241,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Alimony';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxalimony SET clientid = r.clientid FROM taxreturn r WHERE taxalimony.taxalimonyid = p_taxalimonyid AND r.taxreturnid = taxalimony.taxreturnid;
     RETURN QUERY SELECT p_taxalimonyid;
 END $$;
 
@@ -4264,6 +4317,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Capital Gain';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxcapitalgain SET clientid = r.clientid FROM taxreturn r WHERE taxcapitalgain.taxcapitalgainid = p_taxcapitalgainid AND r.taxreturnid = taxcapitalgain.taxreturnid;
     RETURN QUERY SELECT p_taxcapitalgainid;
 END $$;
 
@@ -4330,6 +4385,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Capital Gain Property';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxcapitalgainproperty SET clientid = r.clientid FROM taxreturn r WHERE taxcapitalgainproperty.taxcapitalgainpropertyid = p_taxcapitalgainpropertyid AND r.taxreturnid = taxcapitalgainproperty.taxreturnid;
     RETURN QUERY SELECT p_taxcapitalgainpropertyid;
 END $$;
 
@@ -4364,6 +4421,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Capital Gain Property Improvement';
         END IF;
     END IF;
+    -- The row's tax return and client are its capitalgainproperty's (the editor sends neither)
+    UPDATE taxcapitalgainpropertyimprovement SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxcapitalgainproperty p WHERE taxcapitalgainpropertyimprovement.taxcapitalgainpropertyimprovementid = p_taxcapitalgainpropertyimprovementid AND p.taxcapitalgainpropertyid = taxcapitalgainpropertyimprovement.taxcapitalgainpropertyid;
     RETURN QUERY SELECT p_taxcapitalgainpropertyimprovementid;
 END $$;
 
@@ -4392,6 +4451,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Capital Gain Property Rental Period';
         END IF;
     END IF;
+    -- The row's tax return and client are its capitalgainproperty's (the editor sends neither)
+    UPDATE taxcapitalgainpropertyrentalperiod SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxcapitalgainproperty p WHERE taxcapitalgainpropertyrentalperiod.taxcapitalgainpropertyrentalperiodid = p_taxcapitalgainpropertyrentalperiodid AND p.taxcapitalgainpropertyid = taxcapitalgainpropertyrentalperiod.taxcapitalgainpropertyid;
     RETURN QUERY SELECT p_taxcapitalgainpropertyrentalperiodid;
 END $$;
 
@@ -4430,6 +4491,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Charity Contribution';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxcharitycontribution SET clientid = r.clientid FROM taxreturn r WHERE taxcharitycontribution.taxcharitycontributionid = p_taxcharitycontributionid AND r.taxreturnid = taxcharitycontribution.taxreturnid;
     RETURN QUERY SELECT p_taxcharitycontributionid;
 END $$;
 
@@ -4472,6 +4535,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Company';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxcompany SET clientid = r.clientid FROM taxreturn r WHERE taxcompany.taxcompanyid = p_taxcompanyid AND r.taxreturnid = taxcompany.taxreturnid;
     RETURN QUERY SELECT p_taxcompanyid;
 END $$;
 
@@ -4526,6 +4591,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Dependent';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxdependent SET clientid = r.clientid FROM taxreturn r WHERE taxdependent.taxdependentid = p_taxdependentid AND r.taxreturnid = taxdependent.taxreturnid;
     RETURN QUERY SELECT p_taxdependentid;
 END $$;
 
@@ -4556,6 +4623,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Dependent Expense';
         END IF;
     END IF;
+    -- The row's tax return and client are its dependent's (the editor sends neither)
+    UPDATE taxdependentexpense SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxdependent p WHERE taxdependentexpense.taxdependentexpenseid = p_taxdependentexpenseid AND p.taxdependentid = taxdependentexpense.taxdependentid;
     RETURN QUERY SELECT p_taxdependentexpenseid;
 END $$;
 
@@ -4590,6 +4659,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Dependent Provider';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxdependentprovider SET clientid = r.clientid FROM taxreturn r WHERE taxdependentprovider.taxdependentproviderid = p_taxdependentproviderid AND r.taxreturnid = taxdependentprovider.taxreturnid;
     RETURN QUERY SELECT p_taxdependentproviderid;
 END $$;
 
@@ -4626,6 +4697,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Dividend';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxdividend SET clientid = r.clientid FROM taxreturn r WHERE taxdividend.taxdividendid = p_taxdividendid AND r.taxreturnid = taxdividend.taxreturnid;
     RETURN QUERY SELECT p_taxdividendid;
 END $$;
 
@@ -4658,6 +4731,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Dividend';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxdividend SET clientid = r.clientid FROM taxreturn r WHERE taxdividend.taxdividendid = p_taxdividendid AND r.taxreturnid = taxdividend.taxreturnid;
     RETURN QUERY SELECT p_taxdividendid;
 END $$;
 
@@ -4698,6 +4773,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Employer';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxemployer SET clientid = r.clientid FROM taxreturn r WHERE taxemployer.taxemployerid = p_taxemployerid AND r.taxreturnid = taxemployer.taxreturnid;
     RETURN QUERY SELECT p_taxemployerid;
 END $$;
 
@@ -4734,6 +4811,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Employment';
         END IF;
     END IF;
+    -- The row's tax return and client are its employer's (the editor sends neither)
+    UPDATE taxemployment SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxemployer p WHERE taxemployment.taxemploymentid = p_taxemploymentid AND p.taxemployerid = taxemployment.taxemployerid;
     RETURN QUERY SELECT p_taxemploymentid;
 END $$;
 
@@ -4776,6 +4855,10 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Employment Stock Option';
         END IF;
     END IF;
+    -- The row's tax return and client: the US editor sends the tax return, the non-US one the employer
+    UPDATE taxemploymentstockoption SET taxreturnid = COALESCE((SELECT e.taxreturnid FROM taxemployer e WHERE e.taxemployerid = taxemploymentstockoption.taxemployerid), taxemploymentstockoption.taxreturnid),
+        clientid = (SELECT r.clientid FROM taxreturn r WHERE r.taxreturnid = COALESCE((SELECT e.taxreturnid FROM taxemployer e WHERE e.taxemployerid = taxemploymentstockoption.taxemployerid), taxemploymentstockoption.taxreturnid))
+    WHERE taxemploymentstockoption.taxemploymentstockoptionid = p_taxemploymentstockoptionid;
     RETURN QUERY SELECT p_taxemploymentstockoptionid;
 END $$;
 
@@ -4818,6 +4901,10 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Employment Stock Option';
         END IF;
     END IF;
+    -- The row's tax return and client: the US editor sends the tax return, the non-US one the employer
+    UPDATE taxemploymentstockoption SET taxreturnid = COALESCE((SELECT e.taxreturnid FROM taxemployer e WHERE e.taxemployerid = taxemploymentstockoption.taxemployerid), taxemploymentstockoption.taxreturnid),
+        clientid = (SELECT r.clientid FROM taxreturn r WHERE r.taxreturnid = COALESCE((SELECT e.taxreturnid FROM taxemployer e WHERE e.taxemployerid = taxemploymentstockoption.taxemployerid), taxemploymentstockoption.taxreturnid))
+    WHERE taxemploymentstockoption.taxemploymentstockoptionid = p_taxemploymentstockoptionid;
     RETURN QUERY SELECT p_taxemploymentstockoptionid;
 END $$;
 
@@ -4852,6 +4939,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Expense';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxexpense SET clientid = r.clientid FROM taxreturn r WHERE taxexpense.taxexpenseid = p_taxexpenseid AND r.taxreturnid = taxexpense.taxreturnid;
     RETURN QUERY SELECT p_taxexpenseid;
 END $$;
 
@@ -4952,6 +5041,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax FBAR';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxfbar SET clientid = r.clientid FROM taxreturn r WHERE taxfbar.taxfbarid = p_taxfbarid AND r.taxreturnid = taxfbar.taxreturnid;
     RETURN QUERY SELECT p_taxfbarid;
 END $$;
 
@@ -4995,6 +5086,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Gift';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxgift SET clientid = r.clientid FROM taxreturn r WHERE taxgift.taxgiftid = p_taxgiftid AND r.taxreturnid = taxgift.taxreturnid;
     RETURN QUERY SELECT p_taxgiftid;
 END $$;
 
@@ -5015,8 +5108,8 @@ RETURNS TABLE (taxgiftid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxgiftid IS NULL THEN
-        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, giftreasontext, giftcorptypeid, addedbyuid)
-        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_giftreasontext, p_giftcorptypeid, p_webuid)
+        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, giftreasontext, giftcorptypeid, addedbyuid, isfromcorp)
+        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_giftreasontext, p_giftcorptypeid, p_webuid, true)
         RETURNING taxgift.taxgiftid INTO p_taxgiftid;
     ELSE
         UPDATE taxgift SET taxreturnid = p_taxreturnid,
@@ -5035,6 +5128,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Gift';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxgift SET clientid = r.clientid FROM taxreturn r WHERE taxgift.taxgiftid = p_taxgiftid AND r.taxreturnid = taxgift.taxreturnid;
     RETURN QUERY SELECT p_taxgiftid;
 END $$;
 
@@ -5056,8 +5151,8 @@ RETURNS TABLE (taxgiftid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxgiftid IS NULL THEN
-        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid)
-        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid)
+        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid, istoperson)
+        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid, true)
         RETURNING taxgift.taxgiftid INTO p_taxgiftid;
     ELSE
         UPDATE taxgift SET taxreturnid = p_taxreturnid,
@@ -5077,6 +5172,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Gift';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxgift SET clientid = r.clientid FROM taxreturn r WHERE taxgift.taxgiftid = p_taxgiftid AND r.taxreturnid = taxgift.taxreturnid;
     RETURN QUERY SELECT p_taxgiftid;
 END $$;
 
@@ -5119,6 +5216,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Gift';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxgift SET clientid = r.clientid FROM taxreturn r WHERE taxgift.taxgiftid = p_taxgiftid AND r.taxreturnid = taxgift.taxreturnid;
     RETURN QUERY SELECT p_taxgiftid;
 END $$;
 
@@ -5149,6 +5248,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Home History';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxhomehistory SET clientid = r.clientid FROM taxreturn r WHERE taxhomehistory.taxhomehistoryid = p_taxhomehistoryid AND r.taxreturnid = taxhomehistory.taxreturnid;
     RETURN QUERY SELECT p_taxhomehistoryid;
 END $$;
 
@@ -5189,6 +5290,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Household';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxhousehold SET clientid = r.clientid FROM taxreturn r WHERE taxhousehold.taxhouseholdid = p_taxhouseholdid AND r.taxreturnid = taxhousehold.taxreturnid;
     RETURN QUERY SELECT p_taxhouseholdid;
 END $$;
 
@@ -5228,6 +5331,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Interest';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxinterest SET clientid = r.clientid FROM taxreturn r WHERE taxinterest.taxinterestid = p_taxinterestid AND r.taxreturnid = taxinterest.taxreturnid;
     RETURN QUERY SELECT p_taxinterestid;
 END $$;
 
@@ -5266,6 +5371,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Interest';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxinterest SET clientid = r.clientid FROM taxreturn r WHERE taxinterest.taxinterestid = p_taxinterestid AND r.taxreturnid = taxinterest.taxreturnid;
     RETURN QUERY SELECT p_taxinterestid;
 END $$;
 
@@ -5302,6 +5409,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Interest';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxinterest SET clientid = r.clientid FROM taxreturn r WHERE taxinterest.taxinterestid = p_taxinterestid AND r.taxreturnid = taxinterest.taxreturnid;
     RETURN QUERY SELECT p_taxinterestid;
 END $$;
 
@@ -5332,6 +5441,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax IRAContribution';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxiracontribution SET clientid = r.clientid FROM taxreturn r WHERE taxiracontribution.taxiracontributionid = p_taxiracontributionid AND r.taxreturnid = taxiracontribution.taxreturnid;
     RETURN QUERY SELECT p_taxiracontributionid;
 END $$;
 
@@ -5373,6 +5484,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Payment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxpayment SET clientid = r.clientid FROM taxreturn r WHERE taxpayment.taxpaymentid = p_taxpaymentid AND r.taxreturnid = taxpayment.taxreturnid;
     RETURN QUERY SELECT p_taxpaymentid;
 END $$;
 
@@ -5405,6 +5518,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Payment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxpayment SET clientid = r.clientid FROM taxreturn r WHERE taxpayment.taxpaymentid = p_taxpaymentid AND r.taxreturnid = taxpayment.taxreturnid;
     RETURN QUERY SELECT p_taxpaymentid;
 END $$;
 
@@ -5443,6 +5558,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Payment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxpayment SET clientid = r.clientid FROM taxreturn r WHERE taxpayment.taxpaymentid = p_taxpaymentid AND r.taxreturnid = taxpayment.taxreturnid;
     RETURN QUERY SELECT p_taxpaymentid;
 END $$;
 
@@ -5479,6 +5596,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Payment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxpayment SET clientid = r.clientid FROM taxreturn r WHERE taxpayment.taxpaymentid = p_taxpaymentid AND r.taxreturnid = taxpayment.taxreturnid;
     RETURN QUERY SELECT p_taxpaymentid;
 END $$;
 
@@ -5567,6 +5686,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax PFIC';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxpfic SET clientid = r.clientid FROM taxreturn r WHERE taxpfic.taxpficid = p_taxpficid AND r.taxreturnid = taxpfic.taxreturnid;
     RETURN QUERY SELECT p_taxpficid;
 END $$;
 
@@ -5601,6 +5722,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax PFICSale';
         END IF;
     END IF;
+    -- The row's tax return and client are its pfic's (the editor sends neither)
+    UPDATE taxpficsale SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxpfic p WHERE taxpficsale.taxpficsaleid = p_taxpficsaleid AND p.taxpficid = taxpficsale.taxpficid;
     RETURN QUERY SELECT p_taxpficsaleid;
 END $$;
 
@@ -5665,6 +5788,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Property';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxproperty SET clientid = r.clientid FROM taxreturn r WHERE taxproperty.taxpropertyid = p_taxpropertyid AND r.taxreturnid = taxproperty.taxreturnid;
     RETURN QUERY SELECT p_taxpropertyid;
 END $$;
 
@@ -5697,6 +5822,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Property Expense';
         END IF;
     END IF;
+    -- The row's tax return and client are its property's (the editor sends neither)
+    UPDATE taxpropertyexpense SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxproperty p WHERE taxpropertyexpense.taxpropertyexpenseid = p_taxpropertyexpenseid AND p.taxpropertyid = taxpropertyexpense.taxpropertyid;
     RETURN QUERY SELECT p_taxpropertyexpenseid;
 END $$;
 
@@ -5733,6 +5860,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Property Improvement';
         END IF;
     END IF;
+    -- The row's tax return and client are its property's (the editor sends neither)
+    UPDATE taxpropertyimprovement SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxproperty p WHERE taxpropertyimprovement.taxpropertyimprovementid = p_taxpropertyimprovementid AND p.taxpropertyid = taxpropertyimprovement.taxpropertyid;
     RETURN QUERY SELECT p_taxpropertyimprovementid;
 END $$;
 
@@ -5789,6 +5918,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxselfemployment SET clientid = r.clientid FROM taxreturn r WHERE taxselfemployment.taxselfemploymentid = p_taxselfemploymentid AND r.taxreturnid = taxselfemployment.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentid;
 END $$;
 
@@ -5839,6 +5970,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxselfemployment SET clientid = r.clientid FROM taxreturn r WHERE taxselfemployment.taxselfemploymentid = p_taxselfemploymentid AND r.taxreturnid = taxselfemployment.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentid;
 END $$;
 
@@ -5873,6 +6006,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment Expense';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxselfemploymentexpense SET clientid = r.clientid FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentexpenseid;
 END $$;
 
@@ -5905,6 +6040,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment Expense';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxselfemploymentexpense SET clientid = r.clientid FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentexpenseid;
 END $$;
 
@@ -5939,6 +6076,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment Vehicle';
         END IF;
     END IF;
+    -- The row's tax return and client are its selfemployment's (the editor sends neither)
+    UPDATE taxselfemploymentvehicle SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxselfemployment p WHERE taxselfemploymentvehicle.taxselfemploymentvehicleid = p_taxselfemploymentvehicleid AND p.taxselfemploymentid = taxselfemploymentvehicle.taxselfemploymentid;
     RETURN QUERY SELECT p_taxselfemploymentvehicleid;
 END $$;
 
@@ -5967,6 +6106,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax State Filing';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxstatefiling SET clientid = r.clientid FROM taxreturn r WHERE taxstatefiling.taxstatefilingid = p_taxstatefilingid AND r.taxreturnid = taxstatefiling.taxreturnid;
     RETURN QUERY SELECT p_taxstatefilingid;
 END $$;
 
@@ -6058,6 +6199,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Trip';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxtrip SET clientid = r.clientid FROM taxreturn r WHERE taxtrip.taxtripid = p_taxtripid AND r.taxreturnid = taxtrip.taxreturnid;
     RETURN QUERY SELECT p_taxtripid;
 END $$;
 
@@ -6094,5 +6237,7 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Unemployment Benefit';
         END IF;
     END IF;
+    -- The row's client is its tax return's (the editor sends no client)
+    UPDATE taxunemploymentbenefit SET clientid = r.clientid FROM taxreturn r WHERE taxunemploymentbenefit.taxunemploymentbenefitid = p_taxunemploymentbenefitid AND r.taxreturnid = taxunemploymentbenefit.taxreturnid;
     RETURN QUERY SELECT p_taxunemploymentbenefitid;
 END $$;
