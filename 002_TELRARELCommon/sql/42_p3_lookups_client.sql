@@ -382,7 +382,7 @@ RETURNS TABLE (birthdate date, cchclientsortname varchar, cchofficename varchar,
 LANGUAGE sql STABLE AS $$
     SELECT t.birthdate::date AS birthdate,
            NULL::varchar AS cchclientsortname,
-           NULL::varchar AS cchofficename,
+           CASE WHEN t.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
            NULL::varchar AS cchreturngroupname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
@@ -473,9 +473,10 @@ CREATE FUNCTION usp_getclient_readytosendtocch()
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref
     FROM client t
+    WHERE t.isreadytosendtocch
     ORDER BY t.clientid
 $$;
 

@@ -1717,8 +1717,8 @@ RETURNS TABLE (taxreturnimportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnimportlogid IS NULL THEN
-        INSERT INTO cchtaxreturnimportlog (cchreturnid, clientref, taxyear, addedbyuid)
-        VALUES (p_cchreturnid, p_clientref, p_taxyear, NULL)
+        INSERT INTO cchtaxreturnimportlog (cchreturnid, clientref, clientid, taxyear, addedbyuid)
+        VALUES (p_cchreturnid, p_clientref, (SELECT c.clientid FROM client c WHERE c.clientref = p_clientref ORDER BY c.clientid LIMIT 1), p_taxyear, NULL)
         RETURNING cchtaxreturnimportlog.taxreturnimportlogid INTO p_taxreturnimportlogid;
     ELSE
         UPDATE cchtaxreturnimportlog SET cchreturnid = p_cchreturnid,

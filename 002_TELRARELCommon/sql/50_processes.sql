@@ -64,7 +64,9 @@ $$;
 CREATE FUNCTION usp_processcchclientexportlog_sent(p_clientexportlogid int DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$
     UPDATE cchclientexportlog l SET clientexportstatusid = 12, errormessage = NULL, sentdatetime = localtimestamp
-    WHERE l.clientexportlogid = p_clientexportlogid
+    WHERE l.clientexportlogid = p_clientexportlogid;
+    UPDATE client c SET isreadytosendtocch = false, issenttocch = true
+    FROM cchclientexportlog l WHERE l.clientexportlogid = p_clientexportlogid AND c.clientid = l.clientid
 $$;
 
 CREATE FUNCTION usp_processcchclientexportlog_notificationemailsent(p_readytosendtocchbyuid int DEFAULT NULL)

@@ -16,7 +16,8 @@ Namespace Helpers.CCHAxcess
 ''' </summary>
 Public Class CCHAxcessHelper
 
-    Private Const BASE_ADDRESS As String = "https://api.cchaxcess.com/"
+    ' Set by Login from the CCH RemoteServer row's server name.
+    Private BASE_ADDRESS As String
 
     Private Const API_RETURNS_EXPORT_BATCH As String = "taxservices/oiptax/api/v1/ReturnsExportBatch"
     Private Const API_RETURNS_IMPORT_BATCH As String = "taxservices/oiptax/api/v1/ReturnsImportBatch"
@@ -563,7 +564,7 @@ Public Class CCHAxcessHelper
 
         Try
             ' The zip was saved by DownloadZipFile under the same directory and file name.
-            ZipFile.ExtractToDirectory(_downloadDirectory & "\" & zipFileLocation.FileName, _extractDirectory)
+            ZipFile.ExtractToDirectory(Path.Combine(_downloadDirectory, zipFileLocation.FileName), _extractDirectory)
         Catch ex As Exception
             Return New APIError(Of String)($"{"An error occurred while"} extracting the Tax Return zip file: {ex.Message}")
         End Try
@@ -2067,7 +2068,8 @@ Public Class CCHAxcessHelper
         End If
 
         ' The integrator key comes from the Config row. The RemoteServer row, which must also be
-        ' exactly one row, supplies only the user name, password and port.
+        ' exactly one row, supplies the server address, user name, password and port.
+        BASE_ADDRESS = existingRemoteServerCache.Data.Rows(0).Field(Of String)(RemoteServer.Fields.SERVERNAME)
         _integratorKey = existingAPICache.Data.Rows(0).Field(Of String)(Config.Fields.CCHINTEGRATORKEY)
 
 
@@ -2138,7 +2140,7 @@ Public Class CCHAxcessHelper
         Dim payloadSchema As New XmlSchemaSet
         ' The schema file is loaded from the application folder on every call. Import files and
         ' export files are checked against the same Payload.xsd.
-        payloadSchema.Add("", AppDomain.CurrentDomain.BaseDirectory & "Common\Custom\Helpers\CCHAxcess\Payload.xsd")
+        payloadSchema.Add("", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Common", "Custom", "Helpers", "CCHAxcess", "Payload.xsd"))
 
         Try
             ' With no handler, the first schema violation throws, and its message becomes the
@@ -2520,7 +2522,7 @@ Public Class CCHAxcessHelper
                 ' is set only after the write.
                 Using stream = httpResponseMessage.Content.ReadAsStreamAsync.Result
 
-                    Using fileStream As New FileStream($"{downloadDirectory}\{fileName}", FileMode.Create)
+                    Using fileStream As New FileStream(Path.Combine(downloadDirectory, fileName), FileMode.Create)
                         stream.CopyTo(fileStream)
                     End Using
 
