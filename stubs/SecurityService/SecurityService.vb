@@ -3,6 +3,9 @@
 ' passwordchange, passwordreset, TwoFactorAuthenticatorRequest, TwoFactorAccessCodeRequest) from the
 ' users in the TELRAREL database, and grants nothing the database does not hold. A refusal is an
 ' HTTP 400 whose body is {"ErrorMessage": "..."}, which SecurityHelper shows as it is.
+' The same listener stands in for the web site's web service (Config WEBSERVICEURL, also a host not in
+' this repository): GET Base/HelpTextUpdate and CaptionHelper/UpdateCaptions reload the help texts and
+' captions the site shows from the database, and answer how many there are.
 '
 '   mono SecurityService.exe [--url http://127.0.0.1:5081/] [--db "Host=127.0.0.1;Database=telrarel;..."]
 Imports System.IO
@@ -83,7 +86,7 @@ Public Class Service
                 body = If(String.IsNullOrWhiteSpace(text), New JObject(), JObject.Parse(text))
             End Using
             Dim route As String = context.Request.Url.Segments.Last().Trim("/"c).ToLowerInvariant()
-            If context.Request.HttpMethod <> "POST" Then
+            If context.Request.HttpMethod <> "POST" AndAlso Not (route = "helptextupdate" OrElse route = "updatecaptions") Then
                 Throw New Refusal("Only POST requests are answered", 405)
             End If
             Select Case route
@@ -93,6 +96,7 @@ Public Class Service
                 Case "passwordreset" : PasswordReset(body)
                 Case "twofactorauthenticatorrequest" : _users.RequestAuthenticatorEmail(KnownUser(body))
                 Case "twofactoraccesscoderequest" : _users.IssueAccessCode(KnownUser(body))
+                Case "helptextupdate", "updatecaptions" : reply = _users.WebTexts(route = "helptextupdate")
                 Case Else : Throw New Refusal($"Unknown request '{route}'", 404)
             End Select
         Catch ex As Refusal

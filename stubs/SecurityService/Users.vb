@@ -138,6 +138,25 @@ Public Class Users
 
 #Region "Database"
 
+    ''' <summary>
+    ''' The web site's reload: its active help texts, or its tax return question captions, read afresh
+    ''' from the database; the answer says how many it now shows.
+    ''' </summary>
+    Public Function WebTexts(isHelpText As Boolean) As Newtonsoft.Json.Linq.JObject
+        Dim texts As New Dictionary(Of Integer, String)
+        Using conn As New NpgsqlConnection(_connectionString)
+            conn.Open()
+            Using cmd As New NpgsqlCommand(If(isHelpText, "SELECT helptextid, helptext FROM helptext WHERE isactive", "SELECT taxreturntypecaptionid, caption FROM taxreturntypecaption"), conn)
+                Using r = cmd.ExecuteReader()
+                    While r.Read()
+                        texts(r.GetInt32(0)) = If(r.IsDBNull(1), "", r.GetString(1))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return New Newtonsoft.Json.Linq.JObject(New Newtonsoft.Json.Linq.JProperty(If(isHelpText, "HelpTexts", "Captions"), texts.Count))
+    End Function
+
     Private Shared Function RandomCode(length As Integer, characters As String) As String
         Dim bytes(length - 1) As Byte
         Using rng = Security.Cryptography.RandomNumberGenerator.Create()
