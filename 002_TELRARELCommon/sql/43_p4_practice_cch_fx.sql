@@ -1597,6 +1597,11 @@ CREATE FUNCTION usp_savecchclientexportlog(
 RETURNS TABLE (clientexportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- The export's own row is the one "Export To CCH" queued for the client (status 9, not sent).
+    IF p_clientexportlogid IS NULL THEN
+        SELECT l.clientexportlogid INTO p_clientexportlogid FROM cchclientexportlog l
+        WHERE l.clientid = p_clientid AND l.clientexportstatusid = 9 ORDER BY l.clientexportlogid DESC LIMIT 1;
+    END IF;
     IF p_clientexportlogid IS NULL THEN
         INSERT INTO cchclientexportlog (clientid, clientref, addedbyuid)
         VALUES (p_clientid, p_clientref, NULL)
