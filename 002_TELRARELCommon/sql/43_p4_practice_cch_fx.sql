@@ -1627,6 +1627,11 @@ CREATE FUNCTION usp_savecchtaxreturnexportlog(
 RETURNS TABLE (taxreturnexportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- The export's own row is the one "Ready To Send To CCH" queued for the return (status 9).
+    IF p_taxreturnexportlogid IS NULL THEN
+        SELECT l.taxreturnexportlogid INTO p_taxreturnexportlogid FROM cchtaxreturnexportlog l
+        WHERE l.taxreturnid = p_taxreturnid AND l.cchexportstatusid = 9 ORDER BY l.taxreturnexportlogid DESC LIMIT 1;
+    END IF;
     IF p_taxreturnexportlogid IS NULL THEN
         INSERT INTO cchtaxreturnexportlog (taxreturnid, cchreturnid, addedbyuid)
         VALUES (p_taxreturnid, p_cchreturnid, NULL)

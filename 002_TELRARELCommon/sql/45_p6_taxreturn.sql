@@ -1895,10 +1895,13 @@ $$;
 CREATE FUNCTION usp_gettaxreturn_readytosendtocch()
 RETURNS TABLE (cchreturnid varchar, taxreturnid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchreturnid,
+    SELECT COALESCE((SELECT i.cchreturnid FROM cchtaxreturnimportlog i WHERE i.clientid = t.clientid AND i.taxyear = t.taxyear ORDER BY i.taxreturnimportlogid DESC LIMIT 1),
+               t.taxyear || 'I:' || j1.clientref || ':V' || COALESCE(t.cchreturnversion, 1))::varchar AS cchreturnid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
     FROM taxreturn t
+    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    WHERE EXISTS (SELECT FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid AND l.cchexportstatusid = 9)
     ORDER BY t.taxreturnid
 $$;
 
@@ -2787,12 +2790,12 @@ LANGUAGE sql STABLE AS $$
            t.firstname::varchar AS firstname,
            false AS hasusbankaccount,
            t.lastname::varchar AS lastname,
-           NULL::varchar AS outputfilename,
-           NULL::varchar AS outputfilepath,
+           ('TaxReturn' || t.taxreturnid || '.xml')::varchar AS outputfilename,
+           (SELECT c.generatorroot || '/Output' FROM config c LIMIT 1)::varchar AS outputfilepath,
            j1.socialsecurityno::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
-           t.templateid::int AS templateid,
+           COALESCE(t.templateid, (SELECT min(tp.templateid) FROM template tp))::int AS templateid,
            NULL::varchar AS topid_name,
            NULL::varchar AS topkey_name,
            t.usbankaccountno::varchar AS usbankaccountno,
@@ -2801,7 +2804,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS compositecorrespondencepostcode,
            NULL::varchar AS compositecorrespondencetown,
            NULL::varchar AS cchbusinessunitname,
-           NULL::varchar AS cchofficename,
+           CASE WHEN j1.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
            NULL::varchar AS cchreturngroupname,
            COALESCE(EXISTS (SELECT FROM taxcapitalgain c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgain,
            COALESCE(EXISTS (SELECT FROM taxproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxproperty,
@@ -2848,7 +2851,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS feieemployername,
            false AS feie_isus,
            false AS residential_isus,
-           t.cchreturnversion::int AS cchreturnversion,
+           COALESCE(t.cchreturnversion, 1)::int AS cchreturnversion,
            COALESCE(t.irsstimulus2ndpaymentynanswerid = 1, false) AS irsstimulus2ndpayment_isyes,
            COALESCE(t.irsstimuluspaymentynanswerid = 1, false) AS irsstimuluspayment_isyes,
            NULL::varchar AS is2019orlater,
@@ -2858,7 +2861,7 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS birthdateustext,
            t.occupation::varchar AS occupation,
            NULL::varchar AS cchconfigurationsetname,
-           NULL::varchar AS cchcountry,
+           (SELECT c.cchcountry FROM config c LIMIT 1)::varchar AS cchcountry,
            false AS hasnonusselfemploymentorpropertyincome,
            t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
            t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,

@@ -11,7 +11,7 @@ INSERT INTO config (configid, appid, databaseid, appnamespace, appinstanceid, is
     httpretryattemptlimit, httpgatewaytimeoutretrywaittime, httpinternalservererrorretrywaittime,
     httprequesttimeoutretrywaittime, httptoomanyrequestsretrywaittime, httpunauthorizedretrywaittime,
     securitywebserviceurl, webserviceurl, weburl, downloadurl, cchcountry, cchofficename,
-    defaulttaxreturntypeid, lastupdateddatetime, cchintegratorkey)
+    defaulttaxreturntypeid, lastupdateddatetime, cchintegratorkey, generatorroot)
 VALUES (1, 1, 1, 'TELRAREL', 1, false,
     false, false, false, 'alerts@127.0.0.1', 'test@127.0.0.1',
     'sms@127.0.0.1', 8, 128, 5,
@@ -21,7 +21,8 @@ VALUES (1, 1, 1, 'TELRAREL', 1, false,
     3, 5, 5,
     5, 5, 5,
     'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/download', 'US', 'Main Office',
-    1, localtimestamp, 'telrarel-integrator');
+    1, localtimestamp, 'telrarel-integrator', 'Generator');
+INSERT INTO template (templateid, templatefullname) VALUES (1, 'CCH Tax Return Export');
 
 INSERT INTO dbuserrole (userroleid, userrolename, userroletypeid, isclient) VALUES
     (1, 'Admin', 1, false),

@@ -464,7 +464,7 @@ Public Class Firm
                 item.IsError = True
             Else
                 document.Save(held.FileName)
-                item.Log = $"Import started{vbCrLf}Return {held.ReturnId} updated{vbCrLf}Import ended"
+                item.Log = $"Import started{vbCrLf}Import ended"
             End If
             batch.Items.Add(item)
             fileResults.Add(FileResult(fileResults.Count, Nothing, item.ItemGuid))

@@ -64,6 +64,7 @@ Public Class CCHJobTests
 
     Private Const ClientExportJobID As Integer = 1395
     Private Const TaxReturnImportJobID As Integer = 1389
+    Private Const TaxReturnExportJobID As Integer = 1391
     Private ReadOnly _cch As CCHAxcessFixture
 
     Public Sub New(fixture As CCHAxcessFixture)
@@ -98,18 +99,27 @@ Public Class CCHJobTests
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT isreadytosendtocch FROM client WHERE clientid = @p0", clientID)))
     End Sub
 
-    <Fact>
-    Public Sub TaxReturnImport_ImportsTheRolledOverReturnAsATaxReturn()
-        Dim clientRef As String = $"CI{Environment.TickCount Mod 1000000}"
-        Dim clientID As Integer = NewClient(clientRef, "Ian", "Import")
-        Dim taxYear As Integer = Date.Today.Year - 1
+    ''' <summary>
+    ''' A return for the client that the stand-in holds in the Training office, rolled over into taxYear.
+    ''' </summary>
+    Private Function HoldReturn(clientRef As String, taxYear As Integer) As String
         Directory.CreateDirectory(Path.Combine(_cch.DataFolder, "returns"))
+        Dim fileName As String = Path.Combine(_cch.DataFolder, "returns", $"{clientRef}.xml")
         Call New XDocument(
             New XElement("TaxReturn",
                 New XElement("ReturnHeader", New XAttribute("ClientID", clientRef), New XAttribute("TaxYear", taxYear), New XAttribute("ReturnType", "I"),
                              New XAttribute("ReturnGroupName", "Standard"), New XAttribute("Country", "US"), New XAttribute("OfficeName", "Training"),
                              New XAttribute("BusinessUnitName", "Tax"), New XAttribute("ConfigurationSet", "Default"), New XAttribute("ReturnVersion", 1),
-                             New XAttribute("EINorSSN", "123-45-6789"), New XAttribute("ControlNumber", 1)))).Save(Path.Combine(_cch.DataFolder, "returns", $"{clientRef}.xml"))
+                             New XAttribute("EINorSSN", "123-45-6789"), New XAttribute("ControlNumber", 0)))).Save(fileName)
+        Return fileName
+    End Function
+
+    <Fact>
+    Public Sub TaxReturnImport_ImportsTheRolledOverReturnAsATaxReturn()
+        Dim clientRef As String = $"CI{Environment.TickCount Mod 1000000}"
+        Dim clientID As Integer = NewClient(clientRef, "Ian", "Import")
+        Dim taxYear As Integer = Date.Today.Year - 1
+        HoldReturn(clientRef, taxYear)
 
         Dim result = JobManager.Execute(jobID:=TaxReturnImportJobID)
 
@@ -117,6 +127,23 @@ Public Class CCHJobTests
         Dim cchReturnID As String = $"{taxYear}I:{clientRef}:V1"
         Assert.Equal(1, CInt(CCHAxcessFixture.Sql("SELECT cchimportstatusid FROM cchtaxreturnimportlog WHERE cchreturnid = @p0", cchReturnID)))
         Assert.Equal(1L, CLng(CCHAxcessFixture.Sql("SELECT count(*) FROM taxreturn WHERE clientid = @p0 AND taxyear = @p1", clientID, taxYear)))
+    End Sub
+
+    <Fact>
+    Public Sub TaxReturnExport_SendsTheImportedReturnBackToCCH()
+        Dim clientRef As String = $"CE{Environment.TickCount Mod 1000000}"
+        Dim clientID As Integer = NewClient(clientRef, "Eve", "Export")
+        Dim returnFile As String = HoldReturn(clientRef, Date.Today.Year - 1)
+        Assert.True(Enums.EventStatus.Completed = JobManager.Execute(jobID:=TaxReturnImportJobID).Result)
+        Dim taxReturnID As Integer = CInt(CCHAxcessFixture.Sql("SELECT taxreturnid FROM taxreturn WHERE clientid = @p0", clientID))
+        Dim ready = RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.Execute(taxReturnID, Nothing)
+        Assert.True(ready.Success, ready.ExtendedErrorMessage)
+
+        Dim result = JobManager.Execute(jobID:=TaxReturnExportJobID)
+
+        Assert.True(Enums.EventStatus.Completed = result.Result, result.JobErrorMessage & result.Information)
+        Assert.Equal(12, CInt(CCHAxcessFixture.Sql("SELECT cchexportstatusid FROM cchtaxreturnexportlog WHERE taxreturnid = @p0 ORDER BY taxreturnexportlogid DESC LIMIT 1", taxReturnID)))
+        Assert.Equal(CStr(taxReturnID), XDocument.Load(returnFile).Descendants("ReturnHeader").First().Attribute("ControlNumber").Value)
     End Sub
 
 End Class
