@@ -1597,6 +1597,11 @@ CREATE FUNCTION usp_savecchclientexportlog(
 RETURNS TABLE (clientexportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- The export's own row is the one "Export To CCH" queued for the client (status 9, not sent).
+    IF p_clientexportlogid IS NULL THEN
+        SELECT l.clientexportlogid INTO p_clientexportlogid FROM cchclientexportlog l
+        WHERE l.clientid = p_clientid AND l.clientexportstatusid = 9 ORDER BY l.clientexportlogid DESC LIMIT 1;
+    END IF;
     IF p_clientexportlogid IS NULL THEN
         INSERT INTO cchclientexportlog (clientid, clientref, addedbyuid)
         VALUES (p_clientid, p_clientref, NULL)
@@ -1622,6 +1627,11 @@ CREATE FUNCTION usp_savecchtaxreturnexportlog(
 RETURNS TABLE (taxreturnexportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- The export's own row is the one "Ready To Send To CCH" queued for the return (status 9).
+    IF p_taxreturnexportlogid IS NULL THEN
+        SELECT l.taxreturnexportlogid INTO p_taxreturnexportlogid FROM cchtaxreturnexportlog l
+        WHERE l.taxreturnid = p_taxreturnid AND l.cchexportstatusid = 9 ORDER BY l.taxreturnexportlogid DESC LIMIT 1;
+    END IF;
     IF p_taxreturnexportlogid IS NULL THEN
         INSERT INTO cchtaxreturnexportlog (taxreturnid, cchreturnid, addedbyuid)
         VALUES (p_taxreturnid, p_cchreturnid, NULL)
@@ -1717,8 +1727,8 @@ RETURNS TABLE (taxreturnimportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnimportlogid IS NULL THEN
-        INSERT INTO cchtaxreturnimportlog (cchreturnid, clientref, taxyear, addedbyuid)
-        VALUES (p_cchreturnid, p_clientref, p_taxyear, NULL)
+        INSERT INTO cchtaxreturnimportlog (cchreturnid, clientref, clientid, taxyear, addedbyuid)
+        VALUES (p_cchreturnid, p_clientref, (SELECT c.clientid FROM client c WHERE c.clientref = p_clientref ORDER BY c.clientid LIMIT 1), p_taxyear, NULL)
         RETURNING cchtaxreturnimportlog.taxreturnimportlogid INTO p_taxreturnimportlogid;
     ELSE
         UPDATE cchtaxreturnimportlog SET cchreturnid = p_cchreturnid,
