@@ -972,6 +972,7 @@ Namespace Microsoft.Data.SqlClient
 
         Public Overrides Function ExecuteNonQuery() As Integer
             Try
+                If CommandType = CommandType.Text AndAlso TSql.Backup(Me) Then Return -1
                 Using cmd As NpgsqlCommand = BuildCommand()
                     If CommandType <> CommandType.StoredProcedure Then Return cmd.ExecuteNonQuery
                     Using reader As NpgsqlDataReader = cmd.ExecuteReader
@@ -1012,7 +1013,7 @@ Namespace Microsoft.Data.SqlClient
 
     ''' <summary>
     ''' The T-SQL that the code sends as text, in its plainest PostgreSQL form: the edition query,
-    ''' EXEC of a procedure, and the SQL login statements (a login is a PostgreSQL login role, which is
+    ''' EXEC of a procedure, BACKUP DATABASE (a pg_dump) and the SQL login statements (a login is a PostgreSQL login role, which is
     ''' its own database user, so CREATE/DROP USER have nothing left to do).
     ''' </summary>
     Friend Module TSql
@@ -1046,6 +1047,30 @@ Namespace Microsoft.Data.SqlClient
             If m.Success Then Return $"DROP ROLE IF EXISTS {m.Groups(1).Value}"
             If Regex.IsMatch(s, "^(CREATE|DROP)\s+USER\s", RegexOptions.IgnoreCase) Then Return NoOp
             Return s
+        End Function
+
+        ''' <summary>
+        ''' BACKUP DATABASE [name] TO DISK = @File (or 'file'): pg_dump of that database into the named
+        ''' file (the connected database when the name is the one the connection string gives). False
+        ''' for any other statement; pg_dump's error is thrown.
+        ''' </summary>
+        Friend Function Backup(command As SqlCommand) As Boolean
+            Dim m = Regex.Match(command.CommandText.Trim, "^BACKUP\s+DATABASE\s+(?:\[([^\]]*)\]|(\w+))\s+TO\s+DISK\s*=\s*(?:@(\w+)|'((?:[^']|'')*)')", RegexOptions.IgnoreCase)
+            If Not m.Success Then Return False
+            Dim named As String = Regex.Match(command.Connection.ConnectionString, "(?:Initial Catalog|Database)\s*=\s*([^;]*)", RegexOptions.IgnoreCase).Groups(1).Value.Trim
+            Dim target As New NpgsqlConnectionStringBuilder(SqlConnection.ToNpgsql(command.Connection.ConnectionString, ""))
+            Dim database As String = If(m.Groups(1).Success, m.Groups(1).Value, m.Groups(2).Value)
+            If Not String.Equals(database, named, StringComparison.OrdinalIgnoreCase) Then target.Database = database
+            Dim fileName As String = If(m.Groups(3).Success, CStr(command.Parameters("@" & m.Groups(3).Value).Value), m.Groups(4).Value.Replace("''", "'"))
+            Dim info As New ProcessStartInfo("pg_dump", $"--host={target.Host} --port={target.Port} --username=""{target.Username}"" --file=""{fileName}"" ""{target.Database}""") With {
+                .UseShellExecute = False, .RedirectStandardError = True}
+            info.EnvironmentVariables("PGPASSWORD") = target.Password
+            Using dump As Process = Process.Start(info)
+                Dim errorText As String = dump.StandardError.ReadToEnd
+                dump.WaitForExit()
+                If dump.ExitCode <> 0 Then Throw New InvalidOperationException($"BACKUP DATABASE failed: {errorText.Trim}")
+            End Using
+            Return True
         End Function
 
         ' [name] becomes "name" and N'text' becomes 'text', outside string literals.
