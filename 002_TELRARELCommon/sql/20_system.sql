@@ -280,6 +280,8 @@ BEGIN
         VALUES (p_eventname, p_eventtypeid, COALESCE(p_eventstatusid, 1), p_jobid, p_scheduleid,
             p_operationsubtypeid, p_parametertext, p_notes, COALESCE(p_requestedbyuid, p_webuid))
         RETURNING eventlog.eventlogid INTO p_eventlogid;
+        -- A job asked for now (event type 2, Immediate) is taken up once its run is logged.
+        UPDATE dbschedulejob j SET isimmediate = false WHERE j.jobid = p_jobid AND p_eventtypeid = 2;
     ELSE
         UPDATE eventlog e SET
             eventstatusid = COALESCE(p_eventstatusid, e.eventstatusid),

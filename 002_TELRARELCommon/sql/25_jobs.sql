@@ -261,3 +261,9 @@ RETURNS TABLE (remoteserverid int, remoteservername varchar, remoteservertypeid 
     port int, username varchar, loginpassword varchar, isautodelete boolean, displayname varchar,
     emailsignature varchar, issecure boolean, rootfolder varchar, uncfolder varchar)
 LANGUAGE sql STABLE AS $$ SELECT * FROM usp_system_getremoteserver(p_remoteserverid) $$;
+
+-- The backup jobs (operation subtypes 30 Backup Bak and 33 Manage Backups): a dump of this database
+-- into the backup folder, and the removal of the folder's dumps older than the retention days.
+INSERT INTO dbschedulejob (jobid, jobdefid, jobname, jobdisplayname, schedulerid, operationsubtypeid, parametertext, isactive) VALUES
+    (2400, 900, 'BakBackupzalvonixTELRAREL', 'Bak Backup', 1, 30, '@BackupFolder = /tmp/telrarel-backups', true),
+    (2401, 901, 'ManageBackupszalvonixTELRAREL', 'Manage Backups', 1, 33, '@BackupFolder = /tmp/telrarel-backups @RetentionDays = 7', true);

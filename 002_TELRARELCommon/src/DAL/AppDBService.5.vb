@@ -185,6 +185,7 @@ Namespace DAL
 
             '-- execute query
             Try
+                If sqlCmd.Connection.State <> ConnectionState.Open Then sqlCmd.Connection.Open()
                 sqlCmd.ExecuteNonQuery()
                 ' Finalise takes a general exception in the fourth argument and a SqlException in
                 ' the fifth.

@@ -43,6 +43,8 @@ Namespace Helpers
         Private ReadOnly _ccRecipients As New List(Of MailboxAddress)
         Private ReadOnly _replyToRecipients As New List(Of MailboxAddress)
         Private ReadOnly _attachments As New List(Of EmailAttachment)
+        ''' <summary>The display names of recipients added with no address; Send reports them.</summary>
+        Private ReadOnly _missingAddresses As New List(Of String)
 
 #End Region
 
@@ -58,14 +60,17 @@ Namespace Helpers
 #Region "Public Methods"
 
         Public Sub AddRecipient(emailAddress As String, Optional displayName As String = Nothing)
+            If IsMissing(emailAddress, displayName) Then Return
             _recipients.Add(New MailboxAddress(If(displayName, ""), emailAddress))
         End Sub
 
         Public Sub AddCCRecipient(emailAddress As String, Optional displayName As String = Nothing)
+            If IsMissing(emailAddress, displayName) Then Return
             _ccRecipients.Add(New MailboxAddress(If(displayName, ""), emailAddress))
         End Sub
 
         Public Sub AddReplyToRecipient(emailAddress As String, Optional displayName As String = Nothing)
+            If IsMissing(emailAddress, displayName) Then Return
             _replyToRecipients.Add(New MailboxAddress(If(displayName, ""), emailAddress))
         End Sub
 
@@ -92,6 +97,9 @@ Namespace Helpers
         ''' </summary>
         Public Function Send(Optional isHtml As Boolean = True, Optional attachments As IEnumerable(Of EmailAttachment) = Nothing, Optional priority As Integer = MailMessages.Priority.Normal) As EmailHelperResult
             Const errorPrefix As String = "An error occurred while sending the email"
+            If _missingAddresses.Count > 0 Then
+                Return New EmailHelperResult($"The email address of '{String.Join("', '", _missingAddresses)}' is missing", Nothing, False, Nothing, errorPrefix)
+            End If
             If _recipients.Count = 0 Then
                 Return New EmailHelperResult("The email has no recipient", Nothing, False, Nothing, errorPrefix)
             End If
@@ -136,6 +144,19 @@ Namespace Helpers
             End Try
 
             Return New EmailHelperResult()
+        End Function
+
+#End Region
+
+#Region "Private Methods"
+
+        ''' <summary>
+        ''' True, and the recipient noted for Send to report, when the address is empty.
+        ''' </summary>
+        Private Function IsMissing(emailAddress As String, displayName As String) As Boolean
+            If Not String.IsNullOrWhiteSpace(emailAddress) Then Return False
+            _missingAddresses.Add(If(displayName, ""))
+            Return True
         End Function
 
 #End Region

@@ -47,7 +47,11 @@ Namespace Helpers
             Dim fileRefID As Integer? = CType(saveResult.ReturnValue, Integer?)
 
             Dim uploadResult = New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output).UploadFile(fileRefID.ToString, content)
-            If uploadResult.IsCriticalError Then Return New FileUploadHelperResult(uploadResult.CriticalErrorMessage)
+            If uploadResult.IsCriticalError Then
+                ' The record of a file that never reached storage is taken back.
+                DeleteFileRef(fileRefID)
+                Return New FileUploadHelperResult(uploadResult.CriticalErrorMessage)
+            End If
             Return New FileUploadHelperResult(fileRefID, documentName & extension)
         End Function
 
@@ -95,6 +99,24 @@ Namespace Helpers
             End Try
             Return result
         End Function
+
+        ''' <summary>
+        ''' usp_DeleteFileRef of the record just saved.
+        ''' </summary>
+        Private Sub DeleteFileRef(fileRefID As Integer?)
+            Dim credentials = RENNONOR.DataLayer.DBConnection.AppDbCredentials
+            Dim conn As New Connection
+            Try
+                If conn.OpenConn(credentials.Server, credentials.Database, credentials.UserName, credentials.Password) Then
+                    Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = "usp_DeleteFileRef",
+                                                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteFileRef)}
+                    cmd.Parameters.Add(ParameterHelper.CreateParameter("FileRefID", SqlDbType.Int, ParameterDirection.Input, fileRefID))
+                    cmd.ExecuteNonQuery()
+                End If
+            Finally
+                conn.Dispose()
+            End Try
+        End Sub
 
     End Module
 End Namespace
