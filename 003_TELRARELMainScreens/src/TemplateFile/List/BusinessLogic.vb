@@ -1,3 +1,4 @@
+Imports TELRAREL.Common.Helpers
 Namespace TemplateFile.List
     ''' <summary>
     ''' Handles key presses, the add button and grid events for the template file list. Any failure is turned into
@@ -80,6 +81,11 @@ Namespace TemplateFile.List
             With _cfg.Fields
 
                 Select Case buttonName
+                    Case GRID_VIEWFILEBUTTON
+                        ' The stored file, fetched from blob storage into the temp folder and opened.
+                        Main.MainFormHelpers.ViewItem(row.DataRow?.Field(Of Integer?)(DAL.Silos.TemplateFile.Fields.FILEREFID))
+                    Case GRID_DOWNLOADFILEBUTTON
+                        DownloadFile(row.DataRow?.Field(Of Integer?)(DAL.Silos.TemplateFile.Fields.FILEREFID))
                     Case GRID_EDITTEMPLATEFILEBUTTON
                         ' Rows with no TemplateFileID, such as error rows for records that are not
                         ' saved yet, do not open the editor.
@@ -91,6 +97,24 @@ Namespace TemplateFile.List
 
             End With
 
+        End Sub
+
+        ''' <summary>
+        ''' Saves the stored file under its own name in a folder the user chooses.
+        ''' </summary>
+        Private Sub DownloadFile(fileRefID As Integer?)
+            If Not fileRefID.HasValue Then Exit Sub
+            Dim folder As String = Main.MainFormHelpers.ShowFolderBrowserDialog("Download the template file to")
+            If folder Is Nothing Then Exit Sub
+            Dim fileRef As DAL.Framework.CacheItem = RENNONOR.DataLayer.FileRef.Get(fileRefID)
+            If Not fileRef.Success OrElse Not fileRef.IsSingleRow Then
+                RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(fileRef.ExtendedErrorMessage)
+                Exit Sub
+            End If
+            With fileRef.Data.Rows(0)
+                Dim result = New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output).DownloadFile(.Field(Of String)(DAL.Silos.FileRef.Fields.FILESTORAGENAME), .Field(Of String)(DAL.Silos.FileRef.Fields.FILENAME), .Field(Of String)(DAL.Silos.FileRef.Fields.FILEEXTENSION), folder)
+                If result.IsCriticalError Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(result.CriticalErrorMessage)
+            End With
         End Sub
 
         Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
