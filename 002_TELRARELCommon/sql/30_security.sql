@@ -680,7 +680,7 @@ END $$;
 CREATE FUNCTION telrarel_loginname(p_username varchar)
 RETURNS varchar
 LANGUAGE sql STABLE AS $$
-    SELECT lower((SELECT c.appnamespace FROM config c ORDER BY c.configid LIMIT 1) || '_' || p_username)::varchar
+    SELECT ((SELECT c.appnamespace FROM config c ORDER BY c.configid LIMIT 1) || '_' || p_username)::varchar
 $$;
 
 CREATE FUNCTION usp_permissions_getsqluser_missing()
@@ -739,18 +739,19 @@ LANGUAGE sql VOLATILE AS $$
     FROM generate_series(1, p_length)
 $$;
 
-CREATE FUNCTION usp_permissions_processdbuser_adminpasswordresetrequest(p_dbuserid int DEFAULT NULL, p_undo boolean DEFAULT NULL)
+-- usp_Permissions_ProcessDBUser_AdminPasswordResetRequest: a new temporary password for the user,
+-- asked for by an administrator (the Users and Clients lists) or by the security refresh for a user
+-- whose login is missing (IsSystem).
+CREATE FUNCTION usp_permissions_processdbuser_adminpasswordresetrequest(p_dbuserid int DEFAULT NULL, p_issystem boolean DEFAULT NULL)
 RETURNS void
 LANGUAGE plpgsql AS $$
 BEGIN
-    UPDATE dbuser u SET
-        temporarypassword = CASE WHEN p_undo THEN NULL ELSE telrarel_randomcode(12) END,
-        dbuserstatusid = CASE WHEN p_undo THEN 7 ELSE 3 END
+    UPDATE dbuser u SET temporarypassword = telrarel_randomcode(12), dbuserstatusid = 3
     WHERE u.dbuserid = p_dbuserid AND u.isactive;
     IF NOT FOUND THEN
         RAISE EXCEPTION '* The user does not exist or is not active';
     END IF;
-    RAISE NOTICE 'A password reset has been % for user %', CASE WHEN p_undo THEN 'withdrawn' ELSE 'requested' END, p_dbuserid;
+    RAISE NOTICE 'A password reset has been requested for user %', p_dbuserid;
 END $$;
 
 -- usp_Permissions_ProcessDBUser_PasswordResetRequest: a user (by id, username or e-mail address)

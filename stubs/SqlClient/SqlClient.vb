@@ -1032,6 +1032,8 @@ Namespace Microsoft.Data.SqlClient
             End If
 
             s = QuoteNames(s)
+            ' The database's default collation compares without regard to case.
+            s = Regex.Replace(s, "\s+COLLATE\s+DATABASE_DEFAULT\s*(=|LIKE\b)", " ILIKE", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\s+COLLATE\s+DATABASE_DEFAULT", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bsys\.sql_logins\b", "(SELECT rolname AS name, CASE WHEN rolcanlogin THEN 0 ELSE 1 END AS is_disabled, 1 AS is_policy_checked, 'SQL_LOGIN' AS type_desc FROM pg_roles) AS sql_logins", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bsys\.database_principals\b", "(SELECT rolname AS name FROM pg_roles) AS database_principals", RegexOptions.IgnoreCase)

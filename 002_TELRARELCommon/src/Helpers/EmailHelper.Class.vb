@@ -65,12 +65,14 @@ Namespace Helpers
         End Sub
 
         Public Sub AddCCRecipient(emailAddress As String, Optional displayName As String = Nothing)
-            If IsMissing(emailAddress, displayName) Then Return
+            ' No address, no copy: only a missing recipient fails the send.
+            If String.IsNullOrWhiteSpace(emailAddress) Then Return
             _ccRecipients.Add(New MailboxAddress(If(displayName, ""), emailAddress))
         End Sub
 
         Public Sub AddReplyToRecipient(emailAddress As String, Optional displayName As String = Nothing)
-            If IsMissing(emailAddress, displayName) Then Return
+            ' No address, no copy: only a missing recipient fails the send.
+            If String.IsNullOrWhiteSpace(emailAddress) Then Return
             _replyToRecipients.Add(New MailboxAddress(If(displayName, ""), emailAddress))
         End Sub
 

@@ -34,7 +34,7 @@ Public Class API
 
     End Sub
 
-    Public Function Execute(Optional DBUserID As Integer? = Nothing, Optional Undo As Boolean = False) As ProcResult
+    Public Function Execute(Optional DBUserID As Integer? = Nothing, Optional IsSystem As Boolean = False) As ProcResult
         Dim paramList As New List(Of SqlParameter)
         Dim procResult As ProcResult
 
@@ -42,7 +42,7 @@ Public Class API
 
         Try
                 paramList.Add(ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
-                paramList.Add(ParameterHelper.CreateParameter("Undo", SqlDbType.Bit, ParameterDirection.Input, Undo))
+                paramList.Add(ParameterHelper.CreateParameter("IsSystem", SqlDbType.Bit, ParameterDirection.Input, IsSystem))
             procResult = New ProcResult() With {.ProcName = "usp_Permissions_ProcessDBUser_AdminPasswordResetRequest",
                                                 .RootName = "DBUser_AdminPasswordResetRequest",
                                                 .Parameters = paramList,
