@@ -280,6 +280,8 @@ BEGIN
         VALUES (p_eventname, p_eventtypeid, COALESCE(p_eventstatusid, 1), p_jobid, p_scheduleid,
             p_operationsubtypeid, p_parametertext, p_notes, COALESCE(p_requestedbyuid, p_webuid))
         RETURNING eventlog.eventlogid INTO p_eventlogid;
+        -- A job asked for now (event type 2, Immediate) is taken up once its run is logged.
+        UPDATE dbschedulejob j SET isimmediate = false WHERE j.jobid = p_jobid AND p_eventtypeid = 2;
     ELSE
         UPDATE eventlog e SET
             eventstatusid = COALESCE(p_eventstatusid, e.eventstatusid),
@@ -380,7 +382,7 @@ CREATE FUNCTION usp_processconfig_istaxreturnconsentemailrequired(p_istaxreturnc
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('istaxreturnconsentemailrequired', COALESCE(p_istaxreturnconsentemailrequired, p_isactive)) $$;
 
 CREATE FUNCTION usp_processconfig_isdatasubmissionreportrequired(p_isdatasubmissionreportrequired boolean DEFAULT NULL, p_isactive boolean DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('isdatasubmissionreportrequired', COALESCE(p_isdatasubmissionreportrequired, p_isactive, true)) $$;
+RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('isdatasubmissionreportrequired', COALESCE(p_isdatasubmissionreportrequired, p_isactive, false)) $$;
 
 CREATE FUNCTION usp_processconfig_issecurityrefresh()
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('issecurityrefresh', true) $$;
