@@ -1,6 +1,215 @@
 -- Procedures of part P5-reports-kpi: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- Report figures are computed when read, from the projects' workflow actions, timesheets and
+-- assessments. KPI statuses (kpistatus): 1 Within KPI, 2 At Risk (in house 80% or more of the
+-- KPI days), 3 Exceeded KPI, 4 Not Yet In House; 5 and 6 are the role statuses Within KPI and
+-- Exceeded KPI. Report statuses (kpireportstatus, Enums.KPIReportStatus) compare the days with
+-- the KPI days: over 120% exceeded by a large margin, over 100% by a small margin, 80% and over
+-- met, under 80% within by a large margin.
+CREATE FUNCTION telrarel_kpireportstatus(p_days numeric, p_kpidays int)
+RETURNS int LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE WHEN p_days IS NULL OR COALESCE(p_kpidays, 0) <= 0 THEN NULL
+                WHEN p_days > p_kpidays * 1.2 THEN 1
+                WHEN p_days > p_kpidays THEN 2
+                WHEN p_days >= p_kpidays * 0.8 THEN 3
+                ELSE 4 END
+$$;
+
+-- A quality rating as a number: its text when that is a number, else its id.
+CREATE FUNCTION telrarel_ratingvalue(p_qualityratingid int)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+    SELECT COALESCE(NULLIF(substring(r.rating FROM '^\s*([0-9]+(\.[0-9]+)?)'), '')::numeric, r.qualityratingid::numeric)
+    FROM qualityrating r WHERE r.qualityratingid = p_qualityratingid
+$$;
+
+-- Each workflow action of a project, up to the report date, as a span from its date to the next
+-- action's date (or the report date), with the status, team role and team member it moved to.
+CREATE FUNCTION telrarel_projectspan(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, projectactionid int, spanfrom date, spanto date, workflowstatusid int,
+    isinhouse boolean, iscomplete boolean, isworkable boolean, teamroleid int, teammemberuid int)
+LANGUAGE sql STABLE AS $$
+    SELECT a.projectid, a.projectactionid, a.actiondate,
+           COALESCE(lead(a.actiondate) OVER w, COALESCE(p_reportdate, current_date)),
+           a.workflowstatusid, COALESCE(s.isinhouse, false), COALESCE(s.iscomplete, false),
+           COALESCE(s.isworkable, false), a.teamroleid, a.assigntouid
+    FROM (SELECT pa.projectid, pa.projectactionid, pa.assigntouid,
+                 (CASE WHEN pa.isoverrideaddedby THEN COALESCE(pa.overrideaddeddatetime, pa.addeddatetime)
+                       ELSE pa.addeddatetime END)::date AS actiondate,
+                 COALESCE(wa.assigntoworkflowstatusid, pa.workflowstatusid) AS workflowstatusid,
+                 COALESCE(pa.assigntoteamroleid, wa.assigntoteamroleid) AS teamroleid
+          FROM projectaction pa
+          LEFT JOIN workflowaction wa ON wa.workflowactionid = pa.workflowactionid) a
+    LEFT JOIN workflowstatus s ON s.workflowstatusid = a.workflowstatusid
+    WHERE p_reportdate IS NULL OR a.actiondate <= p_reportdate
+    WINDOW w AS (PARTITION BY a.projectid ORDER BY a.actiondate, a.projectactionid)
+$$;
+
+-- Days each team member held each team role on a project (complete spans aside), with the role's
+-- KPI days from the service line of the project's office.
+CREATE FUNCTION telrarel_projectroledays(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, teamroleid int, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpireportstatusid int)
+LANGUAGE sql STABLE AS $$
+    SELECT d.projectid, d.teamroleid, d.teammemberuid, d.days, r.rolekpidays,
+           telrarel_kpireportstatus(d.days, r.rolekpidays)
+    FROM (SELECT s.projectid, s.teamroleid, s.teammemberuid, sum(s.spanto - s.spanfrom)::numeric AS days
+          FROM telrarel_projectspan(p_reportdate) s
+          WHERE NOT s.iscomplete AND s.teamroleid IS NOT NULL
+          GROUP BY s.projectid, s.teamroleid, s.teammemberuid) d
+    JOIN project p ON p.projectid = d.projectid
+    LEFT JOIN office o ON o.officeid = p.officeid
+    LEFT JOIN servicelinerole r ON r.servicelineid = o.servicelineid AND r.teamroleid = d.teamroleid
+$$;
+
+-- One row a project as of the report date: its names, days in house and in its present role, KPI
+-- days and KPI statuses. Projects added after the report date are left out.
+CREATE FUNCTION telrarel_projectrow(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, projectfullname varchar, clientid int, clientname varchar, officeid int, officename varchar,
+    servicelineid int, servicelinename varchar, workflowtypeid int, workflowtypename varchar, projectcomplexityid int,
+    projectcomplexityname varchar, projecttypeid int, hasparentproject boolean, hasnoparentproject boolean, formqty int,
+    taxyearcount int, isurgent boolean, inhousedate date, completeddate date, inhousedays numeric, inhousekpidays int,
+    inhousekpistatusid int, inhousekpireportstatusid int, workflowstatusid int, workflowstatusname varchar, isworkable boolean,
+    teamroleid int, teamrolename varchar, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpistatusid int,
+    trafficlightid int)
+LANGUAGE sql STABLE AS $$
+    WITH s AS (SELECT * FROM telrarel_projectspan(p_reportdate)),
+    f AS (SELECT s.projectid, min(s.spanfrom) FILTER (WHERE s.isinhouse) AS inhousedate,
+                 min(s.spanfrom) FILTER (WHERE s.iscomplete) AS completeddate
+          FROM s GROUP BY s.projectid),
+    c AS (SELECT DISTINCT ON (s.projectid) s.* FROM s ORDER BY s.projectid, s.spanfrom DESC, s.projectactionid DESC),
+    rd AS (SELECT * FROM telrarel_projectroledays(p_reportdate)),
+    k AS (SELECT p.*, cl.firstname, cl.lastname, pt.projecttypename, pt.hasparentproject AS typehasparent,
+                 o.officename, o.servicelineid, sl.servicelinename, sl.inhousekpidays AS slkpidays,
+                 f.inhousedate, COALESCE(f.completeddate, CASE WHEN p_reportdate IS NULL OR p.completeddate <= p_reportdate THEN p.completeddate END) AS donedate,
+                 c.workflowstatusid AS curstatusid, c.isworkable AS curworkable, c.teamroleid AS curroleid, c.teammemberuid AS curuid,
+                 c.iscomplete AS curcomplete
+          FROM project p
+          LEFT JOIN client cl ON cl.clientid = p.clientid
+          LEFT JOIN projecttype pt ON pt.projecttypeid = p.projecttypeid
+          LEFT JOIN office o ON o.officeid = p.officeid
+          LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
+          LEFT JOIN f ON f.projectid = p.projectid
+          LEFT JOIN c ON c.projectid = p.projectid
+          WHERE p_reportdate IS NULL OR p.addeddatetime::date <= p_reportdate),
+    d AS (SELECT k.*, CASE WHEN k.inhousedate IS NOT NULL
+                           THEN (COALESCE(k.donedate, p_reportdate, current_date) - k.inhousedate)::numeric END AS ihdays,
+                 rd.teamroledays AS trdays, rd.rolekpidays AS rkdays
+          FROM k
+          LEFT JOIN LATERAL (SELECT sum(r.teamroledays) AS teamroledays, max(r.rolekpidays) AS rolekpidays
+                             FROM rd r
+                             WHERE r.projectid = k.projectid AND r.teamroleid = k.curroleid AND NOT COALESCE(k.curcomplete, false)) rd ON true),
+    e AS (SELECT d.*, CASE WHEN d.ihdays IS NULL THEN 4
+                           WHEN d.ihdays > d.slkpidays THEN 3
+                           WHEN d.ihdays >= d.slkpidays * 0.8 THEN 2
+                           ELSE 1 END AS ihstatus
+          FROM d)
+    SELECT e.projectid,
+           concat_ws(' - ', NULLIF(concat_ws(' ', e.firstname, e.lastname), ''), COALESCE(e.projectname, e.projecttypename),
+                     CASE WHEN e.taxyearto IS NOT NULL AND e.taxyearto <> e.taxyearfrom THEN e.taxyearfrom || '-' || e.taxyearto
+                          ELSE e.taxyearfrom::text END)::varchar,
+           e.clientid, concat_ws(' ', e.firstname, e.lastname)::varchar, e.officeid, e.officename, e.servicelineid, e.servicelinename,
+           e.workflowtypeid, wt.workflowtypename, e.projectcomplexityid, pc.projectcomplexityname, e.projecttypeid,
+           COALESCE(e.typehasparent, false), e.parentprojectid IS NULL, e.formqty,
+           COALESCE(e.taxyearto - e.taxyearfrom + 1, 1), e.isurgent, e.inhousedate, e.donedate, e.ihdays, e.slkpidays,
+           e.ihstatus, CASE WHEN e.donedate IS NOT NULL THEN telrarel_kpireportstatus(e.ihdays, e.slkpidays) END,
+           e.curstatusid, ws.workflowstatusname, COALESCE(e.curworkable, false),
+           e.curroleid, tr.teamrolename, e.curuid, e.trdays, e.rkdays,
+           CASE WHEN e.trdays IS NULL THEN NULL WHEN e.trdays > e.rkdays THEN 6 ELSE 5 END,
+           CASE e.ihstatus WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 7 END
+    FROM e
+    LEFT JOIN workflowtype wt ON wt.workflowtypeid = e.workflowtypeid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = e.projectcomplexityid
+    LEFT JOIN workflowstatus ws ON ws.workflowstatusid = e.curstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = e.curroleid
+$$;
+
+-- A team member's job title, its group, user group and location.
+CREATE FUNCTION telrarel_teammember()
+RETURNS TABLE (teammemberuid int, teammemberuserdisplayname varchar, isteammemberactive boolean, jobtitlename varchar,
+    jobtitlegroupid int, jobtitlegroupname varchar, targetefficiencyhours numeric, parentusergroupid int, usergroupname varchar,
+    locationid int, locationname varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT u.dbuserid, u.displayname, u.isactive, jt.jobtitlename, jt.jobtitlegroupid, jg.jobtitlegroupname,
+           jt.targetefficiencyhours::numeric, u.usergroupid, ug.usergroupname, u.locationid, l.locationname
+    FROM dbuser u
+    LEFT JOIN jobtitle jt ON jt.jobtitleid = u.jobtitleid
+    LEFT JOIN jobtitlegroup jg ON jg.jobtitlegroupid = jt.jobtitlegroupid
+    LEFT JOIN usergroup ug ON ug.usergroupid = u.usergroupid
+    LEFT JOIN location l ON l.locationid = u.locationid
+$$;
+
+-- Efficiency rows (made by usp_ProcessProjectEfficiency_Refresh) with their standard hours
+-- (projecttypeefficiency by the project's type, complexity and the row's team role), credited
+-- hours (the override, else the standard hours), the team member's timesheet hours on the
+-- project, and the credited hours split into completed and pending by the project's state.
+CREATE FUNCTION telrarel_efficiencyrow()
+RETURNS TABLE (projectefficiencyid int, projectid int, teammemberuid int, teamroleid int, teamrolename varchar,
+    efficiencyhours numeric, overrideefficiencyhours numeric, compositeefficiencyhours numeric, timesheethours numeric,
+    completedefficiencyhours numeric, pendingnotworkableefficiencyhours numeric, pendingworkablenonurgentefficiencyhours numeric,
+    pendingworkableurgentefficiencyhours numeric, completeddate date, iscomplete boolean, notes varchar)
+LANGUAGE sql STABLE AS $$
+    SELECT e.projectefficiencyid, e.projectid, e.teammemberuid, e.teamroleid, tr.teamrolename,
+           x.efficiencyhours, e.overrideefficiencyhours, COALESCE(e.overrideefficiencyhours, x.efficiencyhours, 0),
+           COALESCE((SELECT sum(t.timesheethours) FROM timesheet t WHERE t.projectid = e.projectid AND t.teammemberuid = e.teammemberuid), 0),
+           CASE WHEN r.completeddate IS NOT NULL THEN COALESCE(e.overrideefficiencyhours, x.efficiencyhours, 0) ELSE 0 END,
+           CASE WHEN r.completeddate IS NULL AND NOT r.isworkable THEN COALESCE(e.overrideefficiencyhours, x.efficiencyhours, 0) ELSE 0 END,
+           CASE WHEN r.completeddate IS NULL AND r.isworkable AND NOT r.isurgent THEN COALESCE(e.overrideefficiencyhours, x.efficiencyhours, 0) ELSE 0 END,
+           CASE WHEN r.completeddate IS NULL AND r.isworkable AND r.isurgent THEN COALESCE(e.overrideefficiencyhours, x.efficiencyhours, 0) ELSE 0 END,
+           r.completeddate, r.completeddate IS NOT NULL, e.notes::varchar
+    FROM projectefficiency e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    LEFT JOIN teamrole tr ON tr.teamroleid = e.teamroleid
+    LEFT JOIN LATERAL (SELECT max(pte.efficiencyhours) AS efficiencyhours FROM projecttypeefficiency pte
+                       WHERE pte.projecttypeid = r.projecttypeid AND pte.projectcomplexityid = r.projectcomplexityid
+                         AND pte.teamroleid = e.teamroleid) x ON true
+$$;
+
+-- Quality assessments with their ratings as numbers; an assessment counts once it is complete or
+-- rated, on the day it was completed (else last saved), to its assessor (else who saved it).
+CREATE FUNCTION telrarel_qualityrow(p_datefrom date DEFAULT NULL, p_dateto date DEFAULT NULL)
+RETURNS TABLE (projectqualityid int, projectid int, teammemberuid int, teamroleid int, completedbyuid int,
+    completeddate date, work numeric, paper numeric, comms numeric, average numeric)
+LANGUAGE sql STABLE AS $$
+    SELECT q.projectqualityid, q.projectid, q.teammemberuid, q.teamroleid, COALESCE(q.completedbyuid, q.updatedbyuid),
+           COALESCE(q.completeddatetime, q.updateddatetime, q.addeddatetime)::date,
+           telrarel_ratingvalue(q.workqualityratingid), telrarel_ratingvalue(q.paperqualityratingid),
+           telrarel_ratingvalue(q.commsqualityratingid),
+           (SELECT avg(v) FROM unnest(ARRAY[telrarel_ratingvalue(q.workqualityratingid), telrarel_ratingvalue(q.paperqualityratingid),
+                                            telrarel_ratingvalue(q.commsqualityratingid)]) v)
+    FROM projectquality q
+    WHERE q.projectqualitystatusid <> 5
+      AND (q.projectqualitystatusid = 3 OR q.completeddatetime IS NOT NULL
+           OR COALESCE(q.workqualityratingid, q.paperqualityratingid, q.commsqualityratingid) IS NOT NULL)
+      AND (p_datefrom IS NULL OR COALESCE(q.completeddatetime, q.updateddatetime, q.addeddatetime)::date >= p_datefrom)
+      AND (p_dateto IS NULL OR COALESCE(q.completeddatetime, q.updateddatetime, q.addeddatetime)::date <= p_dateto)
+$$;
+
+-- The team role that assesses a team role's work, as the workflow actions' reviewer and signer
+-- quality flags have it: the reviewer assesses the preparer, the signer the reviewer.
+CREATE FUNCTION telrarel_qualityteamroleid(p_teamroleid int)
+RETURNS int LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE p_teamroleid WHEN 3 THEN 4 WHEN 4 THEN 5 END
+$$;
+
+-- Quality assessments with the project's assessing team member (the last to hold the assessing
+-- role on the project) and the assessment's status name (Enums.ProjectQualityStatus).
+CREATE FUNCTION telrarel_qualityassessor()
+RETURNS TABLE (projectqualityid int, qualityteamroleid int, qualityteamrolename varchar, qualityteammemberuid int,
+    projectqualitystatusname varchar, istodo boolean, isnotrequired boolean)
+LANGUAGE sql STABLE AS $$
+    SELECT q.projectqualityid, qr.teamroleid, qr.teamrolename,
+           (SELECT s.teammemberuid FROM telrarel_projectspan() s
+            WHERE s.projectid = q.projectid AND s.teamroleid = qr.teamroleid
+            ORDER BY s.spanfrom DESC, s.projectactionid DESC LIMIT 1),
+           (CASE q.projectqualitystatusid WHEN 1 THEN 'In Progress' WHEN 2 THEN 'To Do' WHEN 3 THEN 'Complete'
+                 WHEN 4 THEN 'Not Assessable' WHEN 5 THEN 'Not Required' END)::varchar,
+           q.projectqualitystatusid IN (1, 2) AND q.completeddatetime IS NULL
+               AND COALESCE(q.workqualityratingid, q.paperqualityratingid, q.commsqualityratingid) IS NULL,
+           q.projectqualitystatusid = 5
+    FROM projectquality q
+    LEFT JOIN teamrole qr ON qr.teamroleid = telrarel_qualityteamroleid(q.teamroleid)
+$$;
+
 -- usp_DeleteProjectTypeEfficiency (delete)
 CREATE FUNCTION usp_deleteprojecttypeefficiency(
     p_projecttypeefficiencyid int DEFAULT NULL)
@@ -21,25 +230,24 @@ CREATE FUNCTION usp_getproject_dihkpiperformancebyprojectcomplexitysummarylist(
     p_officeid_servicelineid int DEFAULT NULL)
 RETURNS TABLE (officeid int, projectcomplexityid int, projectcomplexityname varchar, projectcount int, projectpercent numeric, workflowtypeid int, hasnoparentproject boolean, inhousekpireportstatusid int, inhousekpireportstatusname varchar, officeid_servicelineid int, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.officeid::int AS officeid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           j1.projectcomplexityname::varchar AS projectcomplexityname,
-           0::int AS projectcount,
-           NULL::numeric AS projectpercent,
-           t.workflowtypeid::int AS workflowtypeid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
-           NULL::varchar AS inhousekpireportstatusname,
-           NULL::int AS officeid_servicelineid,
-           0::int AS projecttaxyearcount,
-           NULL::numeric AS projecttaxyearpercent
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_inhousekpireportstatusid IS NULL OR t.inhousekpireportstatusid = p_inhousekpireportstatusid)
-    ORDER BY t.projectid
+    SELECT p_officeid, g.projectcomplexityid, g.projectcomplexityname, g.n::int,
+           round(100.0 * g.n / sum(g.n) OVER (PARTITION BY g.projectcomplexityid), 2),
+           p_workflowtypeid, COALESCE(p_hasnoparentproject, false), g.inhousekpireportstatusid, ks.kpireportstatusname::varchar,
+           p_officeid_servicelineid, g.ty::int,
+           round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (PARTITION BY g.projectcomplexityid), 0), 2)
+    FROM (SELECT r.projectcomplexityid, r.projectcomplexityname, r.inhousekpireportstatusid, count(*) AS n, sum(r.taxyearcount) AS ty
+          FROM telrarel_projectrow() r
+          WHERE r.completeddate IS NOT NULL AND r.inhousedays IS NOT NULL
+            AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+            AND (p_officeid IS NULL OR r.officeid = p_officeid)
+            AND (p_projectcomplexityid IS NULL OR r.projectcomplexityid = p_projectcomplexityid)
+            AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+            AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+            AND (p_inhousekpireportstatusid IS NULL OR r.inhousekpireportstatusid = p_inhousekpireportstatusid)
+            AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+          GROUP BY r.projectcomplexityid, r.projectcomplexityname, r.inhousekpireportstatusid) g
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = g.inhousekpireportstatusid
+    ORDER BY g.projectcomplexityname, g.inhousekpireportstatusid
 $$;
 
 -- usp_GetProject_DIHKPIPerformanceList (get-report)
@@ -54,33 +262,20 @@ CREATE FUNCTION usp_getproject_dihkpiperformancelist(
     p_officeid_servicelineid int DEFAULT NULL)
 RETURNS TABLE (completeddate date, inhousedays numeric, inhousekpidays int, projectfullname varchar, projectid int, officeid int, officename varchar, workflowtypeid int, workflowtypename varchar, inhousekpireportstatusname varchar, projectcomplexityid int, projectcomplexityname varchar, hasnoparentproject boolean, hasparentproject boolean, inhousekpireportstatusid int, officeid_servicelineid int, officeid_servicelinename varchar, taxyearcount int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.completeddate::date AS completeddate,
-           NULL::numeric AS inhousedays,
-           NULL::int AS inhousekpidays,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           t.officeid::int AS officeid,
-           j1.officename::varchar AS officename,
-           t.workflowtypeid::int AS workflowtypeid,
-           j2.workflowtypename::varchar AS workflowtypename,
-           NULL::varchar AS inhousekpireportstatusname,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           j1.projectcomplexityname::varchar AS projectcomplexityname,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           COALESCE(j3.hasparentproject, false) AS hasparentproject,
-           t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
-           NULL::int AS officeid_servicelineid,
-           NULL::varchar AS officeid_servicelinename,
-           0::int AS taxyearcount
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
-    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
-      AND (p_inhousekpireportstatusid IS NULL OR t.inhousekpireportstatusid = p_inhousekpireportstatusid)
-    ORDER BY t.projectid
+    SELECT r.completeddate, r.inhousedays, r.inhousekpidays, r.projectfullname, r.projectid, r.officeid, r.officename,
+           r.workflowtypeid, r.workflowtypename, ks.kpireportstatusname::varchar, r.projectcomplexityid, r.projectcomplexityname,
+           r.hasnoparentproject, r.hasparentproject, r.inhousekpireportstatusid, r.servicelineid, r.servicelinename, r.taxyearcount
+    FROM telrarel_projectrow() r
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = r.inhousekpireportstatusid
+    WHERE r.completeddate IS NOT NULL AND r.inhousedays IS NOT NULL
+      AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+      AND (p_projectcomplexityid IS NULL OR r.projectcomplexityid = p_projectcomplexityid)
+      AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+      AND (p_inhousekpireportstatusid IS NULL OR r.inhousekpireportstatusid = p_inhousekpireportstatusid)
+      AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+    ORDER BY r.completeddate, r.projectid
 $$;
 
 -- usp_GetProject_DIHKPIPerformanceSummaryList (get-report)
@@ -94,22 +289,21 @@ CREATE FUNCTION usp_getproject_dihkpiperformancesummarylist(
     p_officeid_servicelineid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, officeid int, workflowtypeid int, projectcomplexityid int, hasnoparentproject boolean, inhousekpireportstatusid int, inhousekpireportstatusname varchar, officeid_servicelineid int, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS projectcount,
-           NULL::numeric AS projectpercent,
-           t.officeid::int AS officeid,
-           t.workflowtypeid::int AS workflowtypeid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           t.inhousekpireportstatusid::int AS inhousekpireportstatusid,
-           NULL::varchar AS inhousekpireportstatusname,
-           NULL::int AS officeid_servicelineid,
-           0::int AS projecttaxyearcount,
-           NULL::numeric AS projecttaxyearpercent
-    FROM project t
-    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
-    ORDER BY t.projectid
+    SELECT g.n::int, round(100.0 * g.n / sum(g.n) OVER (), 2), p_officeid, p_workflowtypeid, p_projectcomplexityid,
+           COALESCE(p_hasnoparentproject, false), g.inhousekpireportstatusid, ks.kpireportstatusname::varchar,
+           p_officeid_servicelineid, g.ty::int, round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 2)
+    FROM (SELECT r.inhousekpireportstatusid, count(*) AS n, sum(r.taxyearcount) AS ty
+          FROM telrarel_projectrow() r
+          WHERE r.completeddate IS NOT NULL AND r.inhousedays IS NOT NULL
+            AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+            AND (p_officeid IS NULL OR r.officeid = p_officeid)
+            AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+            AND (p_projectcomplexityid IS NULL OR r.projectcomplexityid = p_projectcomplexityid)
+            AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+            AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+          GROUP BY r.inhousekpireportstatusid) g
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = g.inhousekpireportstatusid
+    ORDER BY g.inhousekpireportstatusid
 $$;
 
 -- usp_GetProject_DIRKPIPerformanceByTeamMemberList (get-report)
@@ -127,45 +321,28 @@ CREATE FUNCTION usp_getproject_dirkpiperformancebyteammemberlist(
     p_isteammemberactive boolean DEFAULT NULL)
 RETURNS TABLE (completeddate date, projectfullname varchar, projectid int, rolekpidays int, teammemberuserdiplayname varchar, teamroledays numeric, teamrolename varchar, teamroleid int, hasnoparentproject boolean, officeid int, officename varchar, workflowtypeid int, workflowtypename varchar, jobtitlename varchar, hasparentproject boolean, jobtitlegroupid int, jobtitlegroupname varchar, projectcomplexityname varchar, rolekpireportstatusid int, rolekpireportstatusname varchar, teammemberuid int, usergroupname varchar, parentusergroupid int, officeid_servicelinename varchar, isteammemberactive boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT t.completeddate::date AS completeddate,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           NULL::int AS rolekpidays,
-           NULL::varchar AS teammemberuserdiplayname,
-           NULL::numeric AS teamroledays,
-           j1.teamrolename::varchar AS teamrolename,
-           t.teamroleid::int AS teamroleid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           t.officeid::int AS officeid,
-           j2.officename::varchar AS officename,
-           t.workflowtypeid::int AS workflowtypeid,
-           j3.workflowtypename::varchar AS workflowtypename,
-           NULL::varchar AS jobtitlename,
-           COALESCE(j4.hasparentproject, false) AS hasparentproject,
-           t.jobtitlegroupid::int AS jobtitlegroupid,
-           j5.jobtitlegroupname::varchar AS jobtitlegroupname,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           t.rolekpireportstatusid::int AS rolekpireportstatusid,
-           NULL::varchar AS rolekpireportstatusname,
-           t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS usergroupname,
-           t.parentusergroupid::int AS parentusergroupid,
-           NULL::varchar AS officeid_servicelinename,
-           false AS isteammemberactive
-    FROM project t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
-    LEFT JOIN jobtitlegroup j5 ON j5.jobtitlegroupid = t.jobtitlegroupid
-    WHERE (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-      AND (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_jobtitlegroupid IS NULL OR t.jobtitlegroupid = p_jobtitlegroupid)
-      AND (p_rolekpireportstatusid IS NULL OR t.rolekpireportstatusid = p_rolekpireportstatusid)
-      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
-      AND (p_parentusergroupid IS NULL OR t.parentusergroupid = p_parentusergroupid)
-    ORDER BY t.projectid
+    SELECT r.completeddate, r.projectfullname, r.projectid, d.rolekpidays, m.teammemberuserdisplayname, d.teamroledays,
+           tr.teamrolename, d.teamroleid, r.hasnoparentproject, r.officeid, r.officename, r.workflowtypeid, r.workflowtypename,
+           m.jobtitlename, r.hasparentproject, m.jobtitlegroupid, m.jobtitlegroupname, r.projectcomplexityname,
+           d.rolekpireportstatusid, ks.kpireportstatusname::varchar, d.teammemberuid, m.usergroupname, m.parentusergroupid,
+           r.servicelinename, COALESCE(m.isteammemberactive, false)
+    FROM telrarel_projectroledays() d
+    JOIN telrarel_projectrow() r ON r.projectid = d.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = d.teammemberuid
+    LEFT JOIN teamrole tr ON tr.teamroleid = d.teamroleid
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = d.rolekpireportstatusid
+    WHERE r.completeddate IS NOT NULL AND d.teammemberuid IS NOT NULL
+      AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+      AND (p_teamroleid IS NULL OR d.teamroleid = p_teamroleid)
+      AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+      AND (p_jobtitlegroupid IS NULL OR m.jobtitlegroupid = p_jobtitlegroupid)
+      AND (p_rolekpireportstatusid IS NULL OR d.rolekpireportstatusid = p_rolekpireportstatusid)
+      AND (p_teammemberuid IS NULL OR d.teammemberuid = p_teammemberuid)
+      AND (p_parentusergroupid IS NULL OR m.parentusergroupid = p_parentusergroupid)
+      AND (NOT COALESCE(p_isteammemberactive, false) OR m.isteammemberactive)
+    ORDER BY m.teammemberuserdisplayname, r.completeddate, r.projectid
 $$;
 
 -- usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList (get-report)
@@ -173,36 +350,32 @@ CREATE FUNCTION usp_getproject_dirkpiperformancebyteammembersummarylist(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (exceededkpibylargemargincount int, exceededkpibylargemarginpeergrouppercent numeric, exceededkpibylargemarginpercent numeric, exceededkpibysmallmargincount int, exceededkpibysmallmarginpeergrouppercent numeric, exceededkpibysmallmarginpercent numeric, hasnoparentproject boolean, isteammemberactive boolean, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, metkpicount int, metkpipeergrouppercent numeric, metkpipercent numeric, officeid int, parentusergroupid int, teammemberuid int, teammemberuserdiplayname varchar, teamroleid int, teamrolename varchar, usergroupname varchar, withinkpibylargemargincount int, withinkpibylargemarginpeergrouppercent numeric, withinkpibylargemarginpercent numeric, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS exceededkpibylargemargincount,
-           NULL::numeric AS exceededkpibylargemarginpeergrouppercent,
-           NULL::numeric AS exceededkpibylargemarginpercent,
-           0::int AS exceededkpibysmallmargincount,
-           NULL::numeric AS exceededkpibysmallmarginpeergrouppercent,
-           NULL::numeric AS exceededkpibysmallmarginpercent,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           false AS isteammemberactive,
-           t.jobtitlegroupid::int AS jobtitlegroupid,
-           j1.jobtitlegroupname::varchar AS jobtitlegroupname,
-           NULL::varchar AS jobtitlename,
-           0::int AS metkpicount,
-           NULL::numeric AS metkpipeergrouppercent,
-           NULL::numeric AS metkpipercent,
-           t.officeid::int AS officeid,
-           t.parentusergroupid::int AS parentusergroupid,
-           t.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdiplayname,
-           t.teamroleid::int AS teamroleid,
-           j2.teamrolename::varchar AS teamrolename,
-           NULL::varchar AS usergroupname,
-           0::int AS withinkpibylargemargincount,
-           NULL::numeric AS withinkpibylargemarginpeergrouppercent,
-           NULL::numeric AS withinkpibylargemarginpercent,
-           t.workflowtypeid::int AS workflowtypeid
-    FROM project t
-    LEFT JOIN jobtitlegroup j1 ON j1.jobtitlegroupid = t.jobtitlegroupid
-    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
-    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
-    ORDER BY t.projectid
+    -- The screen's filters are applied to these rows by the cache (ApplyLinq), so the counts are
+    -- grouped by each filtered column; a peer group is the team members of the same job title
+    -- group in the same team role.
+    WITH g AS (
+        SELECT d.teammemberuid, d.teamroleid, r.officeid, r.workflowtypeid, r.hasnoparentproject,
+               count(*) FILTER (WHERE d.rolekpireportstatusid = 1) AS n1, count(*) FILTER (WHERE d.rolekpireportstatusid = 2) AS n2,
+               count(*) FILTER (WHERE d.rolekpireportstatusid = 3) AS n3, count(*) FILTER (WHERE d.rolekpireportstatusid = 4) AS n4,
+               count(*) FILTER (WHERE d.rolekpireportstatusid IS NOT NULL) AS n
+        FROM telrarel_projectroledays() d
+        JOIN telrarel_projectrow() r ON r.projectid = d.projectid
+        WHERE r.completeddate IS NOT NULL AND d.teammemberuid IS NOT NULL AND (p_projectid IS NULL OR d.projectid = p_projectid)
+        GROUP BY d.teammemberuid, d.teamroleid, r.officeid, r.workflowtypeid, r.hasnoparentproject),
+    p AS (SELECT g.*, m.teammemberuserdisplayname, m.isteammemberactive, m.jobtitlename, m.jobtitlegroupid, m.jobtitlegroupname,
+                 m.parentusergroupid, m.usergroupname, sum(g.n1) OVER pg AS p1, sum(g.n2) OVER pg AS p2, sum(g.n3) OVER pg AS p3, sum(g.n4) OVER pg AS p4,
+                 sum(g.n) OVER pg AS pn
+          FROM g LEFT JOIN telrarel_teammember() m ON m.teammemberuid = g.teammemberuid
+          WINDOW pg AS (PARTITION BY m.jobtitlegroupid, g.teamroleid))
+    SELECT p.n1::int, round(100.0 * p.p1 / NULLIF(p.pn, 0), 2), round(100.0 * p.n1 / NULLIF(p.n, 0), 2),
+           p.n2::int, round(100.0 * p.p2 / NULLIF(p.pn, 0), 2), round(100.0 * p.n2 / NULLIF(p.n, 0), 2),
+           p.hasnoparentproject, COALESCE(p.isteammemberactive, false), p.jobtitlegroupid, p.jobtitlegroupname, p.jobtitlename,
+           p.n3::int, round(100.0 * p.p3 / NULLIF(p.pn, 0), 2), round(100.0 * p.n3 / NULLIF(p.n, 0), 2),
+           p.officeid, p.parentusergroupid, p.teammemberuid, p.teammemberuserdisplayname, p.teamroleid, tr.teamrolename,
+           p.usergroupname, p.n4::int, round(100.0 * p.p4 / NULLIF(p.pn, 0), 2), round(100.0 * p.n4 / NULLIF(p.n, 0), 2),
+           p.workflowtypeid
+    FROM p LEFT JOIN teamrole tr ON tr.teamroleid = p.teamroleid
+    ORDER BY p.teammemberuserdisplayname, tr.teamrolename
 $$;
 
 -- usp_GetProject_DIRKPIPerformanceList (get-report)
@@ -216,33 +389,23 @@ CREATE FUNCTION usp_getproject_dirkpiperformancelist(
     p_rolekpireportstatusid int DEFAULT NULL)
 RETURNS TABLE (completeddate date, projectfullname varchar, projectid int, rolekpidays int, teamroledays numeric, teamrolename varchar, officeid int, officename varchar, workflowtypeid int, workflowtypename varchar, rolekpireportstatusname varchar, hasnoparentproject boolean, teamroleid int, hasparentproject boolean, projectcomplexityname varchar, rolekpireportstatusid int, officeid_servicelinename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.completeddate::date AS completeddate,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           NULL::int AS rolekpidays,
-           NULL::numeric AS teamroledays,
-           j1.teamrolename::varchar AS teamrolename,
-           t.officeid::int AS officeid,
-           j2.officename::varchar AS officename,
-           t.workflowtypeid::int AS workflowtypeid,
-           j3.workflowtypename::varchar AS workflowtypename,
-           NULL::varchar AS rolekpireportstatusname,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           t.teamroleid::int AS teamroleid,
-           COALESCE(j4.hasparentproject, false) AS hasparentproject,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           t.rolekpireportstatusid::int AS rolekpireportstatusid,
-           NULL::varchar AS officeid_servicelinename
-    FROM project t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
-    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-      AND (p_rolekpireportstatusid IS NULL OR t.rolekpireportstatusid = p_rolekpireportstatusid)
-    ORDER BY t.projectid
+    SELECT r.completeddate, r.projectfullname, r.projectid, d.rolekpidays, d.teamroledays, tr.teamrolename, r.officeid,
+           r.officename, r.workflowtypeid, r.workflowtypename, ks.kpireportstatusname::varchar, r.hasnoparentproject,
+           d.teamroleid, r.hasparentproject, r.projectcomplexityname, d.rolekpireportstatusid, r.servicelinename
+    FROM (SELECT x.projectid, x.teamroleid, sum(x.teamroledays) AS teamroledays, max(x.rolekpidays) AS rolekpidays,
+                 telrarel_kpireportstatus(sum(x.teamroledays), max(x.rolekpidays)) AS rolekpireportstatusid
+          FROM telrarel_projectroledays() x GROUP BY x.projectid, x.teamroleid) d
+    JOIN telrarel_projectrow() r ON r.projectid = d.projectid
+    LEFT JOIN teamrole tr ON tr.teamroleid = d.teamroleid
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = d.rolekpireportstatusid
+    WHERE r.completeddate IS NOT NULL
+      AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+      AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+      AND (p_teamroleid IS NULL OR d.teamroleid = p_teamroleid)
+      AND (p_rolekpireportstatusid IS NULL OR d.rolekpireportstatusid = p_rolekpireportstatusid)
+    ORDER BY r.completeddate, r.projectid, tr.teamrolename
 $$;
 
 -- usp_GetProject_DIRKPIPerformanceSummaryList (get-report)
@@ -255,21 +418,24 @@ CREATE FUNCTION usp_getproject_dirkpiperformancesummarylist(
     p_teamroleid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, teamrolename varchar, officeid int, workflowtypeid int, hasnoparentproject boolean, teamroleid int, rolekpireportstatusid int, rolekpireportstatusname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS projectcount,
-           NULL::numeric AS projectpercent,
-           j1.teamrolename::varchar AS teamrolename,
-           t.officeid::int AS officeid,
-           t.workflowtypeid::int AS workflowtypeid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           t.teamroleid::int AS teamroleid,
-           t.rolekpireportstatusid::int AS rolekpireportstatusid,
-           NULL::varchar AS rolekpireportstatusname
-    FROM project t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
-    WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
-      AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-    ORDER BY t.projectid
+    SELECT g.n::int, round(100.0 * g.n / sum(g.n) OVER (PARTITION BY g.teamroleid), 2), tr.teamrolename, p_officeid,
+           p_workflowtypeid, COALESCE(p_hasnoparentproject, false), g.teamroleid, g.rolekpireportstatusid,
+           ks.kpireportstatusname::varchar
+    FROM (SELECT d.teamroleid, d.rolekpireportstatusid, count(*) AS n
+          FROM (SELECT x.projectid, x.teamroleid,
+                       telrarel_kpireportstatus(sum(x.teamroledays), max(x.rolekpidays)) AS rolekpireportstatusid
+                FROM telrarel_projectroledays() x GROUP BY x.projectid, x.teamroleid) d
+          JOIN telrarel_projectrow() r ON r.projectid = d.projectid
+          WHERE r.completeddate IS NOT NULL AND d.rolekpireportstatusid IS NOT NULL
+            AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
+            AND (p_officeid IS NULL OR r.officeid = p_officeid)
+            AND (p_workflowtypeid IS NULL OR r.workflowtypeid = p_workflowtypeid)
+            AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+            AND (p_teamroleid IS NULL OR d.teamroleid = p_teamroleid)
+          GROUP BY d.teamroleid, d.rolekpireportstatusid) g
+    LEFT JOIN teamrole tr ON tr.teamroleid = g.teamroleid
+    LEFT JOIN kpireportstatus ks ON ks.kpireportstatusid = g.rolekpireportstatusid
+    ORDER BY g.teamroleid, g.rolekpireportstatusid
 $$;
 
 -- usp_GetProject_HasWorkFlowTypeChangedCount (get-report)
@@ -278,12 +444,12 @@ CREATE FUNCTION usp_getproject_hasworkflowtypechangedcount(
     p_newofficeid int DEFAULT NULL)
 RETURNS TABLE (workflowtypechangedcount int, clientid int, newofficeid int)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS workflowtypechangedcount,
-           t.clientid::int AS clientid,
-           NULL::int AS newofficeid
+    -- The client's open projects that are not yet in the office the client moves to: saving the
+    -- move changes their office, and with it their workflow type.
+    SELECT count(*)::int, p_clientid, p_newofficeid
     FROM project t
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    WHERE t.clientid = p_clientid AND t.completeddate IS NULL AND NOT t.iscomplete
+      AND t.officeid IS DISTINCT FROM p_newofficeid
 $$;
 
 -- usp_GetProject_PipelinePerformanceByTeamRoleList (get-report)
@@ -295,35 +461,23 @@ CREATE FUNCTION usp_getproject_pipelineperformancebyteamrolelist(
     p_teamroleid int DEFAULT NULL)
 RETURNS TABLE (inhousedays numeric, inhousekpidays int, inhousekpistatusname varchar, projectfullname varchar, projectid int, rolekpidays int, rolekpistatusname varchar, teamroledays numeric, teamrolename varchar, hasnoparentproject boolean, hasparentproject boolean, officename varchar, projectcomplexityname varchar, servicelinename varchar, workflowtypename varchar, inhousekpistatusid int, rolekpistatusid int, teamroleid int, projectefficiencyhours numeric, efficiencyhours numeric, formqty int, taxyearcount int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::numeric AS inhousedays,
-           NULL::int AS inhousekpidays,
-           NULL::varchar AS inhousekpistatusname,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           NULL::int AS rolekpidays,
-           NULL::varchar AS rolekpistatusname,
-           NULL::numeric AS teamroledays,
-           j1.teamrolename::varchar AS teamrolename,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           COALESCE(j2.hasparentproject, false) AS hasparentproject,
-           j3.officename::varchar AS officename,
-           j3.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS servicelinename,
-           j4.workflowtypename::varchar AS workflowtypename,
-           NULL::int AS inhousekpistatusid,
-           NULL::int AS rolekpistatusid,
-           t.teamroleid::int AS teamroleid,
-           NULL::numeric AS projectefficiencyhours,
-           NULL::numeric AS efficiencyhours,
-           t.formqty::int AS formqty,
-           0::int AS taxyearcount
-    FROM project t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j4 ON j4.workflowtypeid = t.workflowtypeid
-    WHERE (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-    ORDER BY t.projectid
+    SELECT r.inhousedays, r.inhousekpidays, k1.kpistatusname, r.projectfullname, r.projectid, r.rolekpidays, k2.kpistatusname,
+           r.teamroledays, r.teamrolename, r.hasnoparentproject, r.hasparentproject, r.officename, r.projectcomplexityname,
+           r.servicelinename, r.workflowtypename, r.inhousekpistatusid, r.rolekpistatusid, r.teamroleid,
+           (SELECT sum(x.efficiencyhours) FROM projecttypeefficiency x
+            WHERE x.projecttypeid = r.projecttypeid AND x.projectcomplexityid = r.projectcomplexityid),
+           (SELECT sum(x.efficiencyhours) FROM projecttypeefficiency x
+            WHERE x.projecttypeid = r.projecttypeid AND x.projectcomplexityid = r.projectcomplexityid AND x.teamroleid = r.teamroleid),
+           r.formqty, r.taxyearcount
+    FROM telrarel_projectrow(p_reportdate) r
+    LEFT JOIN kpistatus k1 ON k1.kpistatusid = r.inhousekpistatusid
+    LEFT JOIN kpistatus k2 ON k2.kpistatusid = r.rolekpistatusid
+    WHERE r.completeddate IS NULL AND r.teamroleid IS NOT NULL
+      AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+      AND (p_inhousekpistatusid IS NULL OR r.inhousekpistatusid = p_inhousekpistatusid)
+      AND (p_rolekpistatusid IS NULL OR r.rolekpistatusid = p_rolekpistatusid)
+      AND (p_teamroleid IS NULL OR r.teamroleid = p_teamroleid)
+    ORDER BY r.teamrolename, r.teamroledays DESC, r.projectid
 $$;
 
 -- usp_GetProject_PipelinePerformanceByTeamRoleSummaryList (get-report)
@@ -332,21 +486,21 @@ CREATE FUNCTION usp_getproject_pipelineperformancebyteamrolesummarylist(
     p_reportdate date DEFAULT NULL)
 RETURNS TABLE (inhouseatriskcount int, inhouseexceededcount int, inhousewithincount int, roleexceededcount int, rolewithincount int, teamroleid int, teamrolename varchar, teamrolecount int, notyetinhousecount int, hasnoparentproject boolean, efficiencyhours numeric, efficiencyhourspercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS inhouseatriskcount,
-           0::int AS inhouseexceededcount,
-           0::int AS inhousewithincount,
-           0::int AS roleexceededcount,
-           0::int AS rolewithincount,
-           t.teamroleid::int AS teamroleid,
-           j1.teamrolename::varchar AS teamrolename,
-           0::int AS teamrolecount,
-           0::int AS notyetinhousecount,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           NULL::numeric AS efficiencyhours,
-           NULL::numeric AS efficiencyhourspercent
-    FROM project t
-    LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
-    ORDER BY t.projectid
+    SELECT g.atrisk::int, g.exceeded::int, g.within::int, g.roleexceeded::int, g.rolewithin::int, g.teamroleid, g.teamrolename,
+           g.n::int, g.notyet::int, COALESCE(p_hasnoparentproject, false), g.hours,
+           round(100.0 * g.hours / NULLIF(sum(g.hours) OVER (), 0), 2)
+    FROM (SELECT r.teamroleid, r.teamrolename, count(*) AS n,
+                 count(*) FILTER (WHERE r.inhousekpistatusid = 1) AS within, count(*) FILTER (WHERE r.inhousekpistatusid = 2) AS atrisk,
+                 count(*) FILTER (WHERE r.inhousekpistatusid = 3) AS exceeded, count(*) FILTER (WHERE r.inhousekpistatusid = 4) AS notyet,
+                 count(*) FILTER (WHERE r.rolekpistatusid = 5) AS rolewithin, count(*) FILTER (WHERE r.rolekpistatusid = 6) AS roleexceeded,
+                 COALESCE(sum((SELECT sum(x.efficiencyhours) FROM projecttypeefficiency x
+                                WHERE x.projecttypeid = r.projecttypeid AND x.projectcomplexityid = r.projectcomplexityid
+                                  AND x.teamroleid = r.teamroleid)), 0) AS hours
+          FROM telrarel_projectrow(p_reportdate) r
+          WHERE r.completeddate IS NULL AND r.teamroleid IS NOT NULL
+            AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+          GROUP BY r.teamroleid, r.teamrolename) g
+    ORDER BY g.teamroleid
 $$;
 
 -- usp_GetProject_PipelinePerformanceList (get-report)
@@ -356,25 +510,15 @@ CREATE FUNCTION usp_getproject_pipelineperformancelist(
     p_inhousekpistatusid int DEFAULT NULL)
 RETURNS TABLE (projectfullname varchar, projectid int, trafficlightid int, hasnoparentproject boolean, hasparentproject boolean, officename varchar, projectcomplexityname varchar, servicelinename varchar, workflowtypename varchar, inhousekpistatusid int, inhousekpistatusname varchar, taxyearcount int, inhousedays numeric, inhousekpidays int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           NULL::int AS trafficlightid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           COALESCE(j1.hasparentproject, false) AS hasparentproject,
-           j2.officename::varchar AS officename,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS servicelinename,
-           j3.workflowtypename::varchar AS workflowtypename,
-           NULL::int AS inhousekpistatusid,
-           NULL::varchar AS inhousekpistatusname,
-           0::int AS taxyearcount,
-           NULL::numeric AS inhousedays,
-           NULL::int AS inhousekpidays
-    FROM project t
-    LEFT JOIN projecttype j1 ON j1.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    ORDER BY t.projectid
+    SELECT r.projectfullname, r.projectid, r.trafficlightid, r.hasnoparentproject, r.hasparentproject, r.officename,
+           r.projectcomplexityname, r.servicelinename, r.workflowtypename, r.inhousekpistatusid, k.kpistatusname,
+           r.taxyearcount, r.inhousedays, r.inhousekpidays
+    FROM telrarel_projectrow(p_reportdate) r
+    LEFT JOIN kpistatus k ON k.kpistatusid = r.inhousekpistatusid
+    WHERE r.completeddate IS NULL
+      AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+      AND (p_inhousekpistatusid IS NULL OR r.inhousekpistatusid = p_inhousekpistatusid)
+    ORDER BY r.inhousedays DESC NULLS LAST, r.projectid
 $$;
 
 -- usp_GetProject_PipelinePerformanceSummaryList (get-report)
@@ -383,17 +527,14 @@ CREATE FUNCTION usp_getproject_pipelineperformancesummarylist(
     p_reportdate date DEFAULT NULL)
 RETURNS TABLE (kpistatusid int, kpistatusname varchar, projectcount int, trafficlightid int, hasnoparentproject boolean, projectpercent numeric, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.kpistatusid::int AS kpistatusid,
-           j1.kpistatusname::varchar AS kpistatusname,
-           0::int AS projectcount,
-           NULL::int AS trafficlightid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           NULL::numeric AS projectpercent,
-           0::int AS projecttaxyearcount,
-           NULL::numeric AS projecttaxyearpercent
-    FROM project t
-    LEFT JOIN kpistatus j1 ON j1.kpistatusid = t.kpistatusid
-    ORDER BY t.projectid
+    SELECT g.inhousekpistatusid, k.kpistatusname, g.n::int, g.trafficlightid, COALESCE(p_hasnoparentproject, false),
+           round(100.0 * g.n / sum(g.n) OVER (), 2), g.ty::int, round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 2)
+    FROM (SELECT r.inhousekpistatusid, max(r.trafficlightid) AS trafficlightid, count(*) AS n, sum(r.taxyearcount) AS ty
+          FROM telrarel_projectrow(p_reportdate) r
+          WHERE r.completeddate IS NULL AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)
+          GROUP BY r.inhousekpistatusid) g
+    LEFT JOIN kpistatus k ON k.kpistatusid = g.inhousekpistatusid
+    ORDER BY g.inhousekpistatusid
 $$;
 
 -- usp_GetProjectEfficiency (get-report)
@@ -401,18 +542,13 @@ CREATE FUNCTION usp_getprojectefficiency(
     p_projectefficiencyid int DEFAULT NULL)
 RETURNS TABLE (clientid int, efficiencyhours numeric, overrideefficiencyhours numeric, projectcomplexityname varchar, projectefficiencyid int, projectfullname varchar, teammemberuserdisplayname varchar, teamrolename varchar, notes varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           NULL::numeric AS efficiencyhours,
-           t.overrideefficiencyhours::numeric AS overrideefficiencyhours,
-           NULL::varchar AS projectcomplexityname,
-           t.projectefficiencyid::int AS projectefficiencyid,
-           NULL::varchar AS projectfullname,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::varchar AS teamrolename,
-           t.notes::varchar AS notes
-    FROM projectefficiency t
-    WHERE (p_projectefficiencyid IS NULL OR t.projectefficiencyid = p_projectefficiencyid)
-    ORDER BY t.projectefficiencyid
+    SELECT r.clientid, e.efficiencyhours, e.overrideefficiencyhours, r.projectcomplexityname, e.projectefficiencyid,
+           r.projectfullname, m.teammemberuserdisplayname, e.teamrolename, e.notes
+    FROM telrarel_efficiencyrow() e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = e.teammemberuid
+    WHERE (p_projectefficiencyid IS NULL OR e.projectefficiencyid = p_projectefficiencyid)
+    ORDER BY e.projectefficiencyid
 $$;
 
 -- usp_GetProjectEfficiency_ByClientList (get-report)
@@ -431,33 +567,30 @@ CREATE FUNCTION usp_getprojectefficiency_byclientlist(
     p_isteammemberactive boolean DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, parentusergroupid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, locationid int, locationname varchar, officeid int, officeid_servicelineid int, isnotcomplete boolean, totalpendingefficiencyhours numeric, iscomplete boolean, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           NULL::int AS jobtitlegroupid,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS jobtitlename,
-           NULL::int AS parentusergroupid,
-           NULL::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::numeric AS totalefficiencyhours,
-           NULL::numeric AS totaltimesheethours,
-           NULL::varchar AS usergroupname,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           j2.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           COALESCE(t.completeddate IS NULL, false) AS isnotcomplete,
-           NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(t.completeddate IS NOT NULL, false) AS iscomplete,
-           false AS isteammemberactive,
-           NULL::numeric AS totalpendingnotworkableefficiencyhours,
-           NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
-           NULL::numeric AS totalpendingworkableurgentefficiencyhours
-    FROM projectefficiency t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectefficiencyid
+    SELECT r.clientid, r.clientname, m.jobtitlegroupid, m.jobtitlegroupname, m.jobtitlename, m.parentusergroupid, e.teammemberuid,
+           m.teammemberuserdisplayname, sum(e.completedefficiencyhours), sum(e.timesheethours), m.usergroupname, m.locationid,
+           m.locationname, p_officeid, p_officeid_servicelineid, bool_or(NOT e.iscomplete),
+           sum(e.compositeefficiencyhours - e.completedefficiencyhours), bool_or(e.iscomplete), COALESCE(m.isteammemberactive, false),
+           sum(e.pendingnotworkableefficiencyhours), sum(e.pendingworkablenonurgentefficiencyhours),
+           sum(e.pendingworkableurgentefficiencyhours)
+    FROM telrarel_efficiencyrow() e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = e.teammemberuid
+    WHERE (p_clientid IS NULL OR r.clientid = p_clientid)
+      AND (p_jobtitlegroupid IS NULL OR m.jobtitlegroupid = p_jobtitlegroupid)
+      AND (p_parentusergroupid IS NULL OR m.parentusergroupid = p_parentusergroupid)
+      AND (p_teammemberuid IS NULL OR e.teammemberuid = p_teammemberuid)
+      AND (p_locationid IS NULL OR m.locationid = p_locationid)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+      AND (NOT COALESCE(p_isnotcomplete, false) OR NOT e.iscomplete)
+      AND (NOT COALESCE(p_iscomplete, false) OR e.iscomplete)
+      AND (p_datefrom IS NULL OR e.completeddate IS NULL OR e.completeddate >= p_datefrom)
+      AND (p_dateto IS NULL OR e.completeddate IS NULL OR e.completeddate <= p_dateto)
+      AND (NOT COALESCE(p_isteammemberactive, false) OR m.isteammemberactive)
+    GROUP BY r.clientid, r.clientname, e.teammemberuid, m.jobtitlegroupid, m.jobtitlegroupname, m.jobtitlename, m.parentusergroupid,
+             m.teammemberuserdisplayname, m.usergroupname, m.locationid, m.locationname, m.isteammemberactive
+    ORDER BY r.clientname, m.teammemberuserdisplayname
 $$;
 
 -- usp_GetProjectEfficiency_ByProjectList (get-report)
@@ -475,39 +608,32 @@ CREATE FUNCTION usp_getprojectefficiency_byprojectlist(
     p_isteammemberactive boolean DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, completeddate date, isnotcomplete boolean, jobtitlegroupname varchar, jobtitlename varchar, locationid int, locationname varchar, officeid int, officeid_servicelineid int, officeid_servicelinename varchar, officename varchar, projectcomplexityname varchar, projectfullname varchar, projectid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, workflowtypename varchar, totalpendingefficiencyhours numeric, iscomplete boolean, assignedtoworkflowstatusname varchar, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           t.completeddate::date AS completeddate,
-           COALESCE(t.completeddate IS NULL, false) AS isnotcomplete,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS jobtitlename,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           j2.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           NULL::varchar AS officeid_servicelinename,
-           NULL::varchar AS officename,
-           NULL::varchar AS projectcomplexityname,
-           NULL::varchar AS projectfullname,
-           NULL::int AS projectid,
-           NULL::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::numeric AS totalefficiencyhours,
-           NULL::numeric AS totaltimesheethours,
-           NULL::varchar AS usergroupname,
-           NULL::varchar AS workflowtypename,
-           NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(t.completeddate IS NOT NULL, false) AS iscomplete,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           false AS isteammemberactive,
-           NULL::numeric AS totalpendingnotworkableefficiencyhours,
-           NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
-           NULL::numeric AS totalpendingworkableurgentefficiencyhours
-    FROM projectefficiency t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectefficiencyid
+    SELECT r.clientid, r.clientname, r.completeddate, r.completeddate IS NULL, m.jobtitlegroupname, m.jobtitlename, m.locationid,
+           m.locationname, r.officeid, r.servicelineid, r.servicelinename, r.officename, r.projectcomplexityname, r.projectfullname,
+           r.projectid, e.teammemberuid, m.teammemberuserdisplayname, sum(e.completedefficiencyhours), sum(e.timesheethours),
+           m.usergroupname, r.workflowtypename, sum(e.compositeefficiencyhours - e.completedefficiencyhours),
+           r.completeddate IS NOT NULL, r.workflowstatusname, COALESCE(m.isteammemberactive, false),
+           sum(e.pendingnotworkableefficiencyhours), sum(e.pendingworkablenonurgentefficiencyhours),
+           sum(e.pendingworkableurgentefficiencyhours)
+    FROM telrarel_efficiencyrow() e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = e.teammemberuid
+    WHERE (p_clientid IS NULL OR r.clientid = p_clientid)
+      AND (p_isnotcomplete IS NOT TRUE OR NOT e.iscomplete)
+      AND (p_locationid IS NULL OR m.locationid = p_locationid)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+      AND (p_projectid IS NULL OR e.projectid = p_projectid)
+      AND (p_teammemberuid IS NULL OR e.teammemberuid = p_teammemberuid)
+      AND (p_datefrom IS NULL OR e.completeddate IS NULL OR e.completeddate >= p_datefrom)
+      AND (p_dateto IS NULL OR e.completeddate IS NULL OR e.completeddate <= p_dateto)
+      AND (p_iscomplete IS NOT TRUE OR e.iscomplete)
+      AND (p_isteammemberactive IS NOT TRUE OR m.isteammemberactive)
+    GROUP BY r.clientid, r.clientname, r.completeddate, r.officeid, r.servicelineid, r.servicelinename, r.officename,
+             r.projectcomplexityname, r.projectfullname, r.projectid, r.workflowtypename, r.workflowstatusname, e.teammemberuid,
+             m.jobtitlegroupname, m.jobtitlename, m.locationid, m.locationname, m.teammemberuserdisplayname, m.usergroupname,
+             m.isteammemberactive
+    ORDER BY r.projectfullname, m.teammemberuserdisplayname
 $$;
 
 -- usp_GetProjectEfficiency_ByTeamMemberList (get-report)
@@ -525,31 +651,35 @@ CREATE FUNCTION usp_getprojectefficiency_byteammemberlist(
     p_isteammemberactive boolean DEFAULT NULL)
 RETURNS TABLE (averagepeergroupefficiencyhours numeric, isnotcomplete boolean, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, locationid int, officeid int, officeid_servicelineid int, parentusergroupid int, teammemberuid int, teammemberuserdisplayname varchar, totalefficiencyhours numeric, totaltimesheethours numeric, usergroupname varchar, locationname varchar, totalpendingefficiencyhours numeric, iscomplete boolean, targetefficiencyhours numeric, isteammemberactive boolean, totalpendingnotworkableefficiencyhours numeric, totalpendingworkablenonurgentefficiencyhours numeric, totalpendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::numeric AS averagepeergroupefficiencyhours,
-           COALESCE(t.completeddate IS NULL, false) AS isnotcomplete,
-           NULL::int AS jobtitlegroupid,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS jobtitlename,
-           NULL::int AS locationid,
-           j1.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           NULL::int AS parentusergroupid,
-           NULL::int AS teammemberuid,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::numeric AS totalefficiencyhours,
-           NULL::numeric AS totaltimesheethours,
-           NULL::varchar AS usergroupname,
-           NULL::varchar AS locationname,
-           NULL::numeric AS totalpendingefficiencyhours,
-           COALESCE(t.completeddate IS NOT NULL, false) AS iscomplete,
-           NULL::numeric AS targetefficiencyhours,
-           false AS isteammemberactive,
-           NULL::numeric AS totalpendingnotworkableefficiencyhours,
-           NULL::numeric AS totalpendingworkablenonurgentefficiencyhours,
-           NULL::numeric AS totalpendingworkableurgentefficiencyhours
-    FROM projectefficiency t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    ORDER BY t.projectefficiencyid
+    -- A peer group is the team members of the same job title group.
+    SELECT round(avg(g.total) OVER (PARTITION BY g.jobtitlegroupid), 2), g.notcomplete, g.jobtitlegroupid, g.jobtitlegroupname,
+           g.jobtitlename, g.locationid, p_officeid, p_officeid_servicelineid, g.parentusergroupid, g.teammemberuid,
+           g.teammemberuserdisplayname, g.total, g.ts, g.usergroupname, g.locationname, g.pending, g.complete,
+           g.targetefficiencyhours, COALESCE(g.isteammemberactive, false), g.pn, g.pnu, g.pu
+    FROM (SELECT e.teammemberuid, m.jobtitlegroupid, m.jobtitlegroupname, m.jobtitlename, m.locationid, m.locationname,
+                 m.parentusergroupid, m.teammemberuserdisplayname, m.usergroupname, m.targetefficiencyhours, m.isteammemberactive,
+                 bool_or(NOT e.iscomplete) AS notcomplete, bool_or(e.iscomplete) AS complete,
+                 sum(e.completedefficiencyhours) AS total, sum(e.timesheethours) AS ts,
+                 sum(e.compositeefficiencyhours - e.completedefficiencyhours) AS pending,
+                 sum(e.pendingnotworkableefficiencyhours) AS pn, sum(e.pendingworkablenonurgentefficiencyhours) AS pnu,
+                 sum(e.pendingworkableurgentefficiencyhours) AS pu
+          FROM telrarel_efficiencyrow() e
+          JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+          LEFT JOIN telrarel_teammember() m ON m.teammemberuid = e.teammemberuid
+          WHERE (p_isnotcomplete IS NOT TRUE OR NOT e.iscomplete)
+            AND (p_jobtitlegroupid IS NULL OR m.jobtitlegroupid = p_jobtitlegroupid)
+            AND (p_locationid IS NULL OR m.locationid = p_locationid)
+            AND (p_officeid IS NULL OR r.officeid = p_officeid)
+            AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+            AND (p_parentusergroupid IS NULL OR m.parentusergroupid = p_parentusergroupid)
+            AND (p_teammemberuid IS NULL OR e.teammemberuid = p_teammemberuid)
+            AND (p_datefrom IS NULL OR e.completeddate IS NULL OR e.completeddate >= p_datefrom)
+            AND (p_dateto IS NULL OR e.completeddate IS NULL OR e.completeddate <= p_dateto)
+            AND (p_iscomplete IS NOT TRUE OR e.iscomplete)
+            AND (p_isteammemberactive IS NOT TRUE OR m.isteammemberactive)
+          GROUP BY e.teammemberuid, m.jobtitlegroupid, m.jobtitlegroupname, m.jobtitlename, m.locationid, m.locationname,
+                   m.parentusergroupid, m.teammemberuserdisplayname, m.usergroupname, m.targetefficiencyhours, m.isteammemberactive) g
+    ORDER BY g.teammemberuserdisplayname
 $$;
 
 -- usp_GetProjectEfficiency_List (get-report)
@@ -568,47 +698,29 @@ CREATE FUNCTION usp_getprojectefficiency_list(
     p_isteammemberactive boolean DEFAULT NULL)
 RETURNS TABLE (completeddate date, compositeefficiencyhours numeric, efficiencyhours numeric, formqty int, isnotcomplete boolean, overrideefficiencyhours numeric, projectid int, taxyearcount int, teammemberuid int, teamroleid int, clientid int, projectefficiencyid int, clientname varchar, jobtitlegroupname varchar, jobtitlename varchar, officeid_servicelinename varchar, officename varchar, projectcomplexityname varchar, projectfullname varchar, teammemberuserdisplayname varchar, teamrolename varchar, usergroupname varchar, workflowtypename varchar, completedefficiencyhours numeric, locationid int, locationname varchar, officeid int, officeid_servicelineid int, iscomplete boolean, assignedtoworkflowstatusname varchar, shortnotes varchar, notes varchar, isteammemberactive boolean, pendingnotworkableefficiencyhours numeric, pendingworkablenonurgentefficiencyhours numeric, pendingworkableurgentefficiencyhours numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.completeddate::date AS completeddate,
-           NULL::numeric AS compositeefficiencyhours,
-           NULL::numeric AS efficiencyhours,
-           0::int AS formqty,
-           COALESCE(t.completeddate IS NULL, false) AS isnotcomplete,
-           t.overrideefficiencyhours::numeric AS overrideefficiencyhours,
-           NULL::int AS projectid,
-           0::int AS taxyearcount,
-           NULL::int AS teammemberuid,
-           NULL::int AS teamroleid,
-           t.clientid::int AS clientid,
-           t.projectefficiencyid::int AS projectefficiencyid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS jobtitlename,
-           NULL::varchar AS officeid_servicelinename,
-           NULL::varchar AS officename,
-           NULL::varchar AS projectcomplexityname,
-           NULL::varchar AS projectfullname,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::varchar AS teamrolename,
-           NULL::varchar AS usergroupname,
-           NULL::varchar AS workflowtypename,
-           NULL::numeric AS completedefficiencyhours,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           j2.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           COALESCE(t.completeddate IS NOT NULL, false) AS iscomplete,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS shortnotes,
-           t.notes::varchar AS notes,
-           false AS isteammemberactive,
-           NULL::numeric AS pendingnotworkableefficiencyhours,
-           NULL::numeric AS pendingworkablenonurgentefficiencyhours,
-           NULL::numeric AS pendingworkableurgentefficiencyhours
-    FROM projectefficiency t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectefficiencyid
+    SELECT e.completeddate, e.compositeefficiencyhours, e.efficiencyhours, r.formqty, NOT e.iscomplete, e.overrideefficiencyhours,
+           e.projectid, r.taxyearcount, e.teammemberuid, e.teamroleid, r.clientid, e.projectefficiencyid, r.clientname,
+           m.jobtitlegroupname, m.jobtitlename, r.servicelinename, r.officename, r.projectcomplexityname, r.projectfullname,
+           m.teammemberuserdisplayname, e.teamrolename, m.usergroupname, r.workflowtypename, e.completedefficiencyhours,
+           m.locationid, m.locationname, r.officeid, r.servicelineid, e.iscomplete, r.workflowstatusname,
+           left(e.notes, 50)::varchar, e.notes, COALESCE(m.isteammemberactive, false), e.pendingnotworkableefficiencyhours,
+           e.pendingworkablenonurgentefficiencyhours, e.pendingworkableurgentefficiencyhours
+    FROM telrarel_efficiencyrow() e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = e.teammemberuid
+    WHERE (p_isnotcomplete IS NOT TRUE OR NOT e.iscomplete)
+      AND (p_projectid IS NULL OR e.projectid = p_projectid)
+      AND (p_teammemberuid IS NULL OR e.teammemberuid = p_teammemberuid)
+      AND (p_teamroleid IS NULL OR e.teamroleid = p_teamroleid)
+      AND (p_clientid IS NULL OR r.clientid = p_clientid)
+      AND (p_locationid IS NULL OR m.locationid = p_locationid)
+      AND (p_officeid IS NULL OR r.officeid = p_officeid)
+      AND (p_officeid_servicelineid IS NULL OR r.servicelineid = p_officeid_servicelineid)
+      AND (p_datefrom IS NULL OR e.completeddate IS NULL OR e.completeddate >= p_datefrom)
+      AND (p_dateto IS NULL OR e.completeddate IS NULL OR e.completeddate <= p_dateto)
+      AND (p_iscomplete IS NOT TRUE OR e.iscomplete)
+      AND (p_isteammemberactive IS NOT TRUE OR m.isteammemberactive)
+    ORDER BY r.projectfullname, m.teammemberuserdisplayname, e.teamrolename
 $$;
 
 -- usp_GetProjectEfficiency_TeamMemberPerformanceList (get-report)
@@ -621,33 +733,20 @@ CREATE FUNCTION usp_getprojectefficiency_teammemberperformancelist(
     p_teamroleid int DEFAULT NULL)
 RETURNS TABLE (assignedtoworkflowstatusname varchar, clientid int, clientname varchar, completeddate date, completedefficiencyhours numeric, compositeefficiencyhours numeric, efficiencyhours numeric, formqty int, officeid_servicelinename varchar, officename varchar, overrideefficiencyhours numeric, pendingnotworkableefficiencyhours numeric, pendingworkablenonurgentefficiencyhours numeric, pendingworkableurgentefficiencyhours numeric, projectcomplexityname varchar, projectefficiencyid int, projectfullname varchar, projectid int, taxyearcount int, teammemberuid int, teamroleid int, teamrolename varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS assignedtoworkflowstatusname,
-           t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           t.completeddate::date AS completeddate,
-           NULL::numeric AS completedefficiencyhours,
-           NULL::numeric AS compositeefficiencyhours,
-           NULL::numeric AS efficiencyhours,
-           0::int AS formqty,
-           NULL::varchar AS officeid_servicelinename,
-           NULL::varchar AS officename,
-           t.overrideefficiencyhours::numeric AS overrideefficiencyhours,
-           NULL::numeric AS pendingnotworkableefficiencyhours,
-           NULL::numeric AS pendingworkablenonurgentefficiencyhours,
-           NULL::numeric AS pendingworkableurgentefficiencyhours,
-           NULL::varchar AS projectcomplexityname,
-           t.projectefficiencyid::int AS projectefficiencyid,
-           NULL::varchar AS projectfullname,
-           NULL::int AS projectid,
-           0::int AS taxyearcount,
-           NULL::int AS teammemberuid,
-           NULL::int AS teamroleid,
-           NULL::varchar AS teamrolename,
-           NULL::varchar AS workflowtypename
-    FROM projectefficiency t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectefficiencyid
+    SELECT r.workflowstatusname, r.clientid, r.clientname, e.completeddate, e.completedefficiencyhours, e.compositeefficiencyhours,
+           e.efficiencyhours, r.formqty, r.servicelinename, r.officename, e.overrideefficiencyhours,
+           e.pendingnotworkableefficiencyhours, e.pendingworkablenonurgentefficiencyhours, e.pendingworkableurgentefficiencyhours,
+           r.projectcomplexityname, e.projectefficiencyid, r.projectfullname, e.projectid, r.taxyearcount, e.teammemberuid,
+           e.teamroleid, e.teamrolename, r.workflowtypename
+    FROM telrarel_efficiencyrow() e
+    JOIN telrarel_projectrow() r ON r.projectid = e.projectid
+    WHERE (p_datefrom IS NULL OR e.completeddate IS NULL OR e.completeddate >= p_datefrom)
+      AND (p_dateto IS NULL OR e.completeddate IS NULL OR e.completeddate <= p_dateto)
+      AND (p_clientid IS NULL OR r.clientid = p_clientid)
+      AND (p_projectid IS NULL OR e.projectid = p_projectid)
+      AND (p_teammemberuid IS NULL OR e.teammemberuid = p_teammemberuid)
+      AND (p_teamroleid IS NULL OR e.teamroleid = p_teamroleid)
+    ORDER BY e.completeddate DESC NULLS FIRST, r.projectfullname
 $$;
 
 -- usp_GetProjectQuality_ByAssessorList (get-report)
@@ -656,19 +755,17 @@ CREATE FUNCTION usp_getprojectquality_byassessorlist(
     p_dateto date DEFAULT NULL)
 RETURNS TABLE (averagecommsqualityrating varchar, averagepaperqualityrating varchar, averagepeergroupcommsqualityrating varchar, averagepeergrouppaperqualityrating varchar, averagepeergroupworkqualityrating varchar, averageworkqualityrating varchar, completedbyuid int, completeduserdisplayname varchar, averagepeergroupqualityrating varchar, averagequalityrating varchar, totalratingcount int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS averagecommsqualityrating,
-           NULL::varchar AS averagepaperqualityrating,
-           NULL::varchar AS averagepeergroupcommsqualityrating,
-           NULL::varchar AS averagepeergrouppaperqualityrating,
-           NULL::varchar AS averagepeergroupworkqualityrating,
-           NULL::varchar AS averageworkqualityrating,
-           t.completedbyuid::int AS completedbyuid,
-           NULL::varchar AS completeduserdisplayname,
-           NULL::varchar AS averagepeergroupqualityrating,
-           NULL::varchar AS averagequalityrating,
-           0::int AS totalratingcount
-    FROM projectquality t
-    ORDER BY t.projectqualityid
+    -- The peer group of an assessor is every assessor.
+    SELECT round(avg(q.comms), 2)::varchar, round(avg(q.paper), 2)::varchar,
+           round(max(a.comms), 2)::varchar, round(max(a.paper), 2)::varchar, round(max(a.work), 2)::varchar,
+           round(avg(q.work), 2)::varchar, q.completedbyuid, u.displayname::varchar,
+           round(max(a.average), 2)::varchar, round(avg(q.average), 2)::varchar, count(*)::int
+    FROM telrarel_qualityrow(p_datefrom, p_dateto) q
+    CROSS JOIN (SELECT avg(x.comms) AS comms, avg(x.paper) AS paper, avg(x.work) AS work, avg(x.average) AS average
+                FROM telrarel_qualityrow(p_datefrom, p_dateto) x) a
+    LEFT JOIN dbuser u ON u.dbuserid = q.completedbyuid
+    GROUP BY q.completedbyuid, u.displayname
+    ORDER BY u.displayname
 $$;
 
 -- usp_GetProjectQuality_ByTeamMemberList (get-report)
@@ -681,29 +778,26 @@ CREATE FUNCTION usp_getprojectquality_byteammemberlist(
     p_dateto date DEFAULT NULL)
 RETURNS TABLE (averagecommsqualityrating varchar, averagepaperqualityrating varchar, averagepeergroupcommsqualityrating varchar, averagepeergrouppaperqualityrating varchar, averagepeergroupworkqualityrating varchar, averageworkqualityrating varchar, jobtitlegroupid int, jobtitlegroupname varchar, parentusergroupid int, parentusergroupname varchar, teammemberuid int, teammemberuserdisplayname varchar, locationid int, locationname varchar, jobtitlename varchar, averagepeergroupqualityrating varchar, averagequalityrating varchar, totalratingcount int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS averagecommsqualityrating,
-           NULL::varchar AS averagepaperqualityrating,
-           NULL::varchar AS averagepeergroupcommsqualityrating,
-           NULL::varchar AS averagepeergrouppaperqualityrating,
-           NULL::varchar AS averagepeergroupworkqualityrating,
-           NULL::varchar AS averageworkqualityrating,
-           j1.jobtitlegroupid::int AS jobtitlegroupid,
-           NULL::varchar AS jobtitlegroupname,
-           j1.parentusergroupid::int AS parentusergroupid,
-           NULL::varchar AS parentusergroupname,
-           t.teammemberuid::int AS teammemberuid,
-           j2.displayname::varchar AS teammemberuserdisplayname,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           NULL::varchar AS jobtitlename,
-           NULL::varchar AS averagepeergroupqualityrating,
-           NULL::varchar AS averagequalityrating,
-           0::int AS totalratingcount
-    FROM projectquality t
-    LEFT JOIN project j1 ON j1.projectid = t.projectid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
-    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
-    ORDER BY t.projectqualityid
+    -- The peer group of a team member is the team members of the same job title group.
+    WITH q AS (SELECT x.*, m.jobtitlegroupid, m.jobtitlegroupname, m.parentusergroupid, m.usergroupname, m.locationid,
+                      m.locationname, m.jobtitlename, m.teammemberuserdisplayname
+               FROM telrarel_qualityrow(p_datefrom, p_dateto) x
+               LEFT JOIN telrarel_teammember() m ON m.teammemberuid = x.teammemberuid),
+    pg AS (SELECT q.jobtitlegroupid, avg(q.comms) AS comms, avg(q.paper) AS paper, avg(q.work) AS work, avg(q.average) AS average
+           FROM q GROUP BY q.jobtitlegroupid)
+    SELECT round(avg(q.comms), 2)::varchar, round(avg(q.paper), 2)::varchar,
+           round(max(pg.comms), 2)::varchar, round(max(pg.paper), 2)::varchar, round(max(pg.work), 2)::varchar,
+           round(avg(q.work), 2)::varchar, q.jobtitlegroupid, q.jobtitlegroupname, q.parentusergroupid, q.usergroupname,
+           q.teammemberuid, q.teammemberuserdisplayname, q.locationid, q.locationname, q.jobtitlename,
+           round(max(pg.average), 2)::varchar, round(avg(q.average), 2)::varchar, count(*)::int
+    FROM q LEFT JOIN pg ON pg.jobtitlegroupid IS NOT DISTINCT FROM q.jobtitlegroupid
+    WHERE (p_jobtitlegroupid IS NULL OR q.jobtitlegroupid = p_jobtitlegroupid)
+      AND (p_parentusergroupid IS NULL OR q.parentusergroupid = p_parentusergroupid)
+      AND (p_teammemberuid IS NULL OR q.teammemberuid = p_teammemberuid)
+      AND (p_locationid IS NULL OR q.locationid = p_locationid)
+    GROUP BY q.teammemberuid, q.teammemberuserdisplayname, q.jobtitlegroupid, q.jobtitlegroupname, q.parentusergroupid,
+             q.usergroupname, q.locationid, q.locationname, q.jobtitlename
+    ORDER BY q.teammemberuserdisplayname
 $$;
 
 -- usp_GetProjectQuality_ByTeamMemberRoleList (get-report)
@@ -717,42 +811,38 @@ CREATE FUNCTION usp_getprojectquality_byteammemberrolelist(
     p_dateto date DEFAULT NULL)
 RETURNS TABLE (averagecommsqualityrating varchar, averagepaperqualityrating varchar, averagepeergroupcommsqualityrating varchar, averagepeergrouppaperqualityrating varchar, averagepeergroupworkqualityrating varchar, averageworkqualityrating varchar, jobtitlegroupid int, jobtitlegroupname varchar, parentusergroupid int, parentusergroupname varchar, teammemberuid int, teammemberuserdisplayname varchar, teamroleid int, teamrolename varchar, locationid int, locationname varchar, jobtitlename varchar, averagepeergroupqualityrating varchar, averagequalityrating varchar, totalratingcount int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS averagecommsqualityrating,
-           NULL::varchar AS averagepaperqualityrating,
-           NULL::varchar AS averagepeergroupcommsqualityrating,
-           NULL::varchar AS averagepeergrouppaperqualityrating,
-           NULL::varchar AS averagepeergroupworkqualityrating,
-           NULL::varchar AS averageworkqualityrating,
-           j1.jobtitlegroupid::int AS jobtitlegroupid,
-           NULL::varchar AS jobtitlegroupname,
-           j1.parentusergroupid::int AS parentusergroupid,
-           NULL::varchar AS parentusergroupname,
-           t.teammemberuid::int AS teammemberuid,
-           j2.displayname::varchar AS teammemberuserdisplayname,
-           t.teamroleid::int AS teamroleid,
-           j3.teamrolename::varchar AS teamrolename,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           NULL::varchar AS jobtitlename,
-           NULL::varchar AS averagepeergroupqualityrating,
-           NULL::varchar AS averagequalityrating,
-           0::int AS totalratingcount
-    FROM projectquality t
-    LEFT JOIN project j1 ON j1.projectid = t.projectid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
-    LEFT JOIN teamrole j3 ON j3.teamroleid = t.teamroleid
-    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
-      AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-    ORDER BY t.projectqualityid
+    -- The peer group of a team member in a team role is the team members of the same job title
+    -- group in that role.
+    WITH q AS (SELECT x.*, m.jobtitlegroupid, m.jobtitlegroupname, m.parentusergroupid, m.usergroupname, m.locationid,
+                      m.locationname, m.jobtitlename, m.teammemberuserdisplayname
+               FROM telrarel_qualityrow(p_datefrom, p_dateto) x
+               LEFT JOIN telrarel_teammember() m ON m.teammemberuid = x.teammemberuid),
+    pg AS (SELECT q.jobtitlegroupid, q.teamroleid, avg(q.comms) AS comms, avg(q.paper) AS paper, avg(q.work) AS work,
+                  avg(q.average) AS average
+           FROM q GROUP BY q.jobtitlegroupid, q.teamroleid)
+    SELECT round(avg(q.comms), 2)::varchar, round(avg(q.paper), 2)::varchar,
+           round(max(pg.comms), 2)::varchar, round(max(pg.paper), 2)::varchar, round(max(pg.work), 2)::varchar,
+           round(avg(q.work), 2)::varchar, q.jobtitlegroupid, q.jobtitlegroupname, q.parentusergroupid, q.usergroupname,
+           q.teammemberuid, q.teammemberuserdisplayname, q.teamroleid, tr.teamrolename, q.locationid, q.locationname,
+           q.jobtitlename, round(max(pg.average), 2)::varchar, round(avg(q.average), 2)::varchar, count(*)::int
+    FROM q
+    LEFT JOIN pg ON pg.jobtitlegroupid IS NOT DISTINCT FROM q.jobtitlegroupid AND pg.teamroleid IS NOT DISTINCT FROM q.teamroleid
+    LEFT JOIN teamrole tr ON tr.teamroleid = q.teamroleid
+    WHERE (p_jobtitlegroupid IS NULL OR q.jobtitlegroupid = p_jobtitlegroupid)
+      AND (p_parentusergroupid IS NULL OR q.parentusergroupid = p_parentusergroupid)
+      AND (p_teammemberuid IS NULL OR q.teammemberuid = p_teammemberuid)
+      AND (p_teamroleid IS NULL OR q.teamroleid = p_teamroleid)
+      AND (p_locationid IS NULL OR q.locationid = p_locationid)
+    GROUP BY q.teammemberuid, q.teammemberuserdisplayname, q.teamroleid, tr.teamrolename, q.jobtitlegroupid,
+             q.jobtitlegroupname, q.parentusergroupid, q.usergroupname, q.locationid, q.locationname, q.jobtitlename
+    ORDER BY q.teammemberuserdisplayname, tr.teamrolename
 $$;
 
 -- usp_GetProjectQuality_Count (get-report)
 CREATE FUNCTION usp_getprojectquality_count()
 RETURNS TABLE (todocount int)
 LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS todocount
-    FROM projectquality t
-    ORDER BY t.projectqualityid
+    SELECT count(*)::int FROM telrarel_qualityassessor() a WHERE a.istodo
 $$;
 
 -- usp_GetProjectQuality_List (get-list)
@@ -760,30 +850,21 @@ CREATE FUNCTION usp_getprojectquality_list(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (projectid int, projectqualityid int, projectqualitystatusname varchar, qualityteamrolename varchar, teammemberuserdisplayname varchar, teamrolename varchar, trafficlightid int, jobtitlegroupname varchar, compositecommsqualityratingtext varchar, compositepaperqualityratingtext varchar, compositeshortassessmentnotes varchar, compositeworkqualityratingtext varchar, completeddatetime timestamp, completeduserdisplayname varchar, caneditprojectquality boolean, compositeefficiencyhours numeric, teammemberuid int, clientid int, teamroleid int, isnotrequired boolean, istodo boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT t.projectid::int AS projectid,
-           t.projectqualityid::int AS projectqualityid,
-           NULL::varchar AS projectqualitystatusname,
-           NULL::varchar AS qualityteamrolename,
-           j1.displayname::varchar AS teammemberuserdisplayname,
-           j2.teamrolename::varchar AS teamrolename,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS compositecommsqualityratingtext,
-           NULL::varchar AS compositepaperqualityratingtext,
-           NULL::varchar AS compositeshortassessmentnotes,
-           NULL::varchar AS compositeworkqualityratingtext,
-           t.completeddatetime::timestamp AS completeddatetime,
-           NULL::varchar AS completeduserdisplayname,
-           false AS caneditprojectquality,
-           NULL::numeric AS compositeefficiencyhours,
-           t.teammemberuid::int AS teammemberuid,
-           t.clientid::int AS clientid,
-           t.teamroleid::int AS teamroleid,
-           false AS isnotrequired,
-           false AS istodo
+    SELECT t.projectid, t.projectqualityid, a.projectqualitystatusname, a.qualityteamrolename, m.teammemberuserdisplayname,
+           tr.teamrolename, CASE WHEN a.isnotrequired THEN 7 WHEN a.istodo THEN 2 ELSE 1 END, m.jobtitlegroupname,
+           rc.rating::varchar, rp.rating::varchar, left(t.assessmentnotes, 50)::varchar, rw.rating::varchar,
+           t.completeddatetime::timestamp, cu.displayname::varchar, NOT a.isnotrequired,
+           (SELECT sum(e.compositeefficiencyhours) FROM telrarel_efficiencyrow() e
+            WHERE e.projectid = t.projectid AND e.teammemberuid = t.teammemberuid AND e.teamroleid = t.teamroleid),
+           t.teammemberuid, t.clientid, t.teamroleid, a.isnotrequired, a.istodo
     FROM projectquality t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
-    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
+    JOIN telrarel_qualityassessor() a ON a.projectqualityid = t.projectqualityid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = t.teammemberuid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.teamroleid
+    LEFT JOIN qualityrating rc ON rc.qualityratingid = t.commsqualityratingid
+    LEFT JOIN qualityrating rp ON rp.qualityratingid = t.paperqualityratingid
+    LEFT JOIN qualityrating rw ON rw.qualityratingid = t.workqualityratingid
+    LEFT JOIN dbuser cu ON cu.dbuserid = COALESCE(t.completedbyuid, t.updatedbyuid)
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
     ORDER BY t.projectqualityid
 $$;
@@ -800,38 +881,28 @@ CREATE FUNCTION usp_getprojectquality_reportlist(
     p_dateto date DEFAULT NULL)
 RETURNS TABLE (averagequalityrating varchar, assessmentnotes varchar, commsqualityrating varchar, jobtitlegroupid int, jobtitlegroupname varchar, paperqualityrating varchar, parentusergroupid int, parentusergroupname varchar, projectid int, projectcompleteddate date, projectfullname varchar, projectqualityid int, shortassessmentnotes varchar, locationid int, locationname varchar, jobtitlename varchar, completedbyuid int, completeduserdisplayname varchar, qualityteamrolename varchar, teammemberuid int, teammemberuserdisplayname varchar, teamroleid int, teamrolename varchar, workqualityrating varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS averagequalityrating,
-           t.assessmentnotes::varchar AS assessmentnotes,
-           NULL::varchar AS commsqualityrating,
-           j1.jobtitlegroupid::int AS jobtitlegroupid,
-           NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS paperqualityrating,
-           j1.parentusergroupid::int AS parentusergroupid,
-           NULL::varchar AS parentusergroupname,
-           t.projectid::int AS projectid,
-           t.projectcompleteddate::date AS projectcompleteddate,
-           NULL::varchar AS projectfullname,
-           t.projectqualityid::int AS projectqualityid,
-           NULL::varchar AS shortassessmentnotes,
-           NULL::int AS locationid,
-           NULL::varchar AS locationname,
-           NULL::varchar AS jobtitlename,
-           t.completedbyuid::int AS completedbyuid,
-           NULL::varchar AS completeduserdisplayname,
-           NULL::varchar AS qualityteamrolename,
-           t.teammemberuid::int AS teammemberuid,
-           j2.displayname::varchar AS teammemberuserdisplayname,
-           t.teamroleid::int AS teamroleid,
-           j3.teamrolename::varchar AS teamrolename,
-           NULL::varchar AS workqualityrating
-    FROM projectquality t
-    LEFT JOIN project j1 ON j1.projectid = t.projectid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.teammemberuid
-    LEFT JOIN teamrole j3 ON j3.teamroleid = t.teamroleid
-    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+    SELECT round(q.average, 2)::varchar, t.assessmentnotes::varchar, rc.rating::varchar, m.jobtitlegroupid, m.jobtitlegroupname,
+           rp.rating::varchar, m.parentusergroupid, m.usergroupname, t.projectid, COALESCE(t.projectcompleteddate, r.completeddate),
+           r.projectfullname, t.projectqualityid, left(t.assessmentnotes, 50)::varchar, m.locationid, m.locationname,
+           m.jobtitlename, q.completedbyuid, cu.displayname::varchar, a.qualityteamrolename, t.teammemberuid,
+           m.teammemberuserdisplayname, t.teamroleid, tr.teamrolename, rw.rating::varchar
+    FROM telrarel_qualityrow(p_datefrom, p_dateto) q
+    JOIN projectquality t ON t.projectqualityid = q.projectqualityid
+    JOIN telrarel_qualityassessor() a ON a.projectqualityid = t.projectqualityid
+    LEFT JOIN telrarel_projectrow() r ON r.projectid = t.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = t.teammemberuid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.teamroleid
+    LEFT JOIN qualityrating rc ON rc.qualityratingid = t.commsqualityratingid
+    LEFT JOIN qualityrating rp ON rp.qualityratingid = t.paperqualityratingid
+    LEFT JOIN qualityrating rw ON rw.qualityratingid = t.workqualityratingid
+    LEFT JOIN dbuser cu ON cu.dbuserid = q.completedbyuid
+    WHERE (p_jobtitlegroupid IS NULL OR m.jobtitlegroupid = p_jobtitlegroupid)
+      AND (p_parentusergroupid IS NULL OR m.parentusergroupid = p_parentusergroupid)
+      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
-      AND (p_completedbyuid IS NULL OR t.completedbyuid = p_completedbyuid)
-    ORDER BY t.projectqualityid
+      AND (p_locationid IS NULL OR m.locationid = p_locationid)
+      AND (p_completedbyuid IS NULL OR q.completedbyuid = p_completedbyuid)
+    ORDER BY q.completeddate DESC, t.projectqualityid
 $$;
 
 -- usp_GetProjectQuality_ToDoList (get-list)
@@ -839,23 +910,17 @@ CREATE FUNCTION usp_getprojectquality_todolist(
     p_qualityteammemberuid int DEFAULT NULL)
 RETURNS TABLE (jobtitlegroupname varchar, projectfullname varchar, projectid int, projectqualityid int, qualityteammemberuid int, qualityteamrolename varchar, teammemberuserdisplayname varchar, teamrolename varchar, trafficlightid int, parentusergroupname varchar, qualityusertext varchar, isnotrequired boolean, istodo boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS jobtitlegroupname,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid,
-           t.projectqualityid::int AS projectqualityid,
-           NULL::int AS qualityteammemberuid,
-           NULL::varchar AS qualityteamrolename,
-           j1.displayname::varchar AS teammemberuserdisplayname,
-           j2.teamrolename::varchar AS teamrolename,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS parentusergroupname,
-           NULL::varchar AS qualityusertext,
-           false AS isnotrequired,
-           false AS istodo
+    SELECT m.jobtitlegroupname, r.projectfullname, t.projectid, t.projectqualityid, a.qualityteammemberuid, a.qualityteamrolename,
+           m.teammemberuserdisplayname, tr.teamrolename, CASE WHEN a.isnotrequired THEN 7 ELSE 2 END, m.usergroupname,
+           concat_ws(' - ', qu.displayname, a.qualityteamrolename)::varchar, a.isnotrequired, a.istodo
     FROM projectquality t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
-    LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
-    ORDER BY t.projectqualityid
+    JOIN telrarel_qualityassessor() a ON a.projectqualityid = t.projectqualityid
+    LEFT JOIN telrarel_projectrow() r ON r.projectid = t.projectid
+    LEFT JOIN telrarel_teammember() m ON m.teammemberuid = t.teammemberuid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.teamroleid
+    LEFT JOIN dbuser qu ON qu.dbuserid = a.qualityteammemberuid
+    WHERE a.istodo AND (p_qualityteammemberuid IS NULL OR a.qualityteammemberuid = p_qualityteammemberuid)
+    ORDER BY r.projectfullname, tr.teamrolename
 $$;
 
 -- usp_GetProjectTypeEfficiency (get-report)

@@ -1,7 +1,8 @@
 -- Process procedures the screens and jobs call: status moves (with Undo where the caller passes
 -- it), CCH export/import log outcomes, team reassignments, price roll-forwards, sort orders, the
 -- exchange-rate file imports, and tax return actions. Totals and KPI figures are computed where
--- they are read, so their Refresh/CalcTotals procedures have nothing to store and only report.
+-- they are read (44_p5_reports_kpi.sql); a Refresh procedure stores only the rows people then work
+-- on (efficiency hours, quality assessments, leave allowances) and the project's workflow state.
 
 ALTER TABLE cchclientexportlog
     ADD COLUMN IF NOT EXISTS errormessage varchar,
@@ -340,7 +341,7 @@ RETURNS void LANGUAGE sql AS $$
     WHERE o.winscreenid = w.winscreenid
 $$;
 
--- Totals and KPI figures are computed when read: nothing is stored, the caller is told so.
+-- Totals and KPI figures are computed when read: where nothing is stored, the caller is told so.
 CREATE FUNCTION telrarel_nothingtostore(p_what text)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -351,11 +352,54 @@ CREATE FUNCTION usp_processproject_calctotals(p_projectid int DEFAULT NULL, p_cl
     p_inclcompletedprojects boolean DEFAULT NULL, p_isovernight boolean DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Project totals') $$;
 
+-- One efficiency row for each team member in each team role of a project that has standard hours
+-- for the project's type and complexity; the hours themselves are read from projecttypeefficiency.
 CREATE FUNCTION usp_processprojectefficiency_refresh(p_isovernight boolean DEFAULT NULL, p_projectid int DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Project efficiency hours') $$;
+RETURNS void
+LANGUAGE plpgsql AS $$
+DECLARE
+    v_count int;
+BEGIN
+    INSERT INTO projectefficiency (projectid, teammemberuid, teamroleid, clientid)
+    SELECT DISTINCT d.projectid, d.teammemberuid, d.teamroleid, p.clientid
+    FROM telrarel_projectroledays() d
+    JOIN project p ON p.projectid = d.projectid
+    WHERE (p_projectid IS NULL OR d.projectid = p_projectid) AND d.teammemberuid IS NOT NULL
+      AND EXISTS (SELECT FROM projecttypeefficiency x WHERE x.projecttypeid = p.projecttypeid
+                  AND x.projectcomplexityid = p.projectcomplexityid AND x.teamroleid = d.teamroleid)
+      AND NOT EXISTS (SELECT FROM projectefficiency e WHERE e.projectid = d.projectid
+                      AND e.teammemberuid = d.teammemberuid AND e.teamroleid = d.teamroleid);
+    GET DIAGNOSTICS v_count = ROW_COUNT;
+    UPDATE projectefficiency e SET completeddate = r.completeddate, clientid = r.clientid
+    FROM telrarel_projectrow() r
+    WHERE r.projectid = e.projectid AND (p_projectid IS NULL OR e.projectid = p_projectid)
+      AND (e.completeddate IS DISTINCT FROM r.completeddate OR e.clientid IS DISTINCT FROM r.clientid);
+    RAISE NOTICE '% project efficiency row(s) added', v_count;
+END $$;
 
+-- One quality assessment for each team member in each team role with a quality rating on a
+-- project; the project's completion is copied onto its assessments.
 CREATE FUNCTION usp_processprojectquality_refresh(p_projectid int DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Project quality assessments') $$;
+RETURNS void
+LANGUAGE plpgsql AS $$
+DECLARE
+    v_count int;
+BEGIN
+    INSERT INTO projectquality (projectid, teammemberuid, teamroleid, clientid)
+    SELECT DISTINCT d.projectid, d.teammemberuid, d.teamroleid, p.clientid
+    FROM telrarel_projectroledays() d
+    JOIN project p ON p.projectid = d.projectid
+    JOIN teamrole tr ON tr.teamroleid = d.teamroleid AND tr.hasqualityrating
+    WHERE (p_projectid IS NULL OR d.projectid = p_projectid) AND d.teammemberuid IS NOT NULL
+      AND NOT EXISTS (SELECT FROM projectquality q WHERE q.projectid = d.projectid
+                      AND q.teammemberuid = d.teammemberuid AND q.teamroleid = d.teamroleid);
+    GET DIAGNOSTICS v_count = ROW_COUNT;
+    UPDATE projectquality q SET projectcompleteddate = r.completeddate, isprojectcomplete = r.completeddate IS NOT NULL
+    FROM telrarel_projectrow() r
+    WHERE r.projectid = q.projectid AND (p_projectid IS NULL OR q.projectid = p_projectid)
+      AND q.projectcompleteddate IS DISTINCT FROM r.completeddate;
+    RAISE NOTICE '% project quality assessment(s) added', v_count;
+END $$;
 
 CREATE FUNCTION usp_processtaxfbar_calctotals(p_taxfbarid int DEFAULT NULL, p_webuid int DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('FBAR totals') $$;
@@ -369,14 +413,49 @@ RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Tax return total
 CREATE FUNCTION usp_processtaxreturncomplexity_refresh(p_taxreturnid int DEFAULT NULL, p_webuid int DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Tax return complexities') $$;
 
+-- This year's leave allowance for each active team member who has none yet, from the defaults of
+-- the team member's location.
 CREATE FUNCTION usp_processteamleaveallowance_refresh(p_overridequerytimeout int DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Team leave allowances') $$;
+RETURNS void
+LANGUAGE plpgsql AS $$
+DECLARE
+    v_count int;
+BEGIN
+    INSERT INTO teamleaveallowance (dbuserid, leaveyear, locationid, leaveallowance, sickleaveallowance)
+    SELECT u.dbuserid, extract(year FROM current_date)::int, u.locationid, l.defaultleaveallowance, l.defaultsickleaveallowance
+    FROM dbuser u
+    LEFT JOIN location l ON l.locationid = u.locationid
+    WHERE u.isactive AND NOT EXISTS (SELECT FROM teamleaveallowance a WHERE a.dbuserid = u.dbuserid
+                                     AND a.leaveyear = extract(year FROM current_date)::int);
+    GET DIAGNOSTICS v_count = ROW_COUNT;
+    RAISE NOTICE '% team leave allowance(s) added', v_count;
+END $$;
 
 CREATE FUNCTION usp_processtimesheetkpi_refresh(p_overridequerytimeout int DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Timesheet KPIs') $$;
 
+-- Each project's workflow state from its workflow actions: the status, team role and team member
+-- it was last moved to, its completion and its KPI statuses.
 CREATE FUNCTION usp_processworkflowaction_refresh(p_overridequerytimeout int DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_nothingtostore('Workflow actions') $$;
+RETURNS void
+LANGUAGE plpgsql AS $$
+DECLARE
+    v_count int;
+BEGIN
+    UPDATE project p SET assignedtoworkflowstatusid = r.workflowstatusid, assignedtoteamroleid = r.teamroleid,
+        assignedtouid = r.teammemberuid, completeddate = r.completeddate, iscomplete = r.completeddate IS NOT NULL,
+        isnotcomplete = r.completeddate IS NULL, kpistatusid = r.inhousekpistatusid,
+        inhousekpireportstatusid = r.inhousekpireportstatusid, inhousekpitrafficlightid = r.trafficlightid,
+        rolekpitrafficlightid = CASE r.rolekpistatusid WHEN 5 THEN 1 WHEN 6 THEN 3 END
+    FROM telrarel_projectrow() r
+    WHERE r.projectid = p.projectid AND r.workflowstatusid IS NOT NULL
+      AND (p.assignedtoworkflowstatusid, p.assignedtoteamroleid, p.assignedtouid, p.completeddate, p.kpistatusid,
+           p.inhousekpireportstatusid, p.inhousekpitrafficlightid)
+          IS DISTINCT FROM (r.workflowstatusid, r.teamroleid, r.teammemberuid, r.completeddate, r.inhousekpistatusid,
+           r.inhousekpireportstatusid, r.trafficlightid);
+    GET DIAGNOSTICS v_count = ROW_COUNT;
+    RAISE NOTICE '% project(s) refreshed from their workflow actions', v_count;
+END $$;
 
 -- Tax returns ----------------------------------------------------------------------------------
 
