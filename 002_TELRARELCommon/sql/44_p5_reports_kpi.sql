@@ -231,10 +231,10 @@ CREATE FUNCTION usp_getproject_dihkpiperformancebyprojectcomplexitysummarylist(
 RETURNS TABLE (officeid int, projectcomplexityid int, projectcomplexityname varchar, projectcount int, projectpercent numeric, workflowtypeid int, hasnoparentproject boolean, inhousekpireportstatusid int, inhousekpireportstatusname varchar, officeid_servicelineid int, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
     SELECT p_officeid, g.projectcomplexityid, g.projectcomplexityname, g.n::int,
-           round(100.0 * g.n / sum(g.n) OVER (PARTITION BY g.projectcomplexityid), 2),
+           round(1.0 * g.n / sum(g.n) OVER (PARTITION BY g.projectcomplexityid), 4),
            p_workflowtypeid, COALESCE(p_hasnoparentproject, false), g.inhousekpireportstatusid, ks.kpireportstatusname::varchar,
            p_officeid_servicelineid, g.ty::int,
-           round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (PARTITION BY g.projectcomplexityid), 0), 2)
+           round(1.0 * g.ty / NULLIF(sum(g.ty) OVER (PARTITION BY g.projectcomplexityid), 0), 4)
     FROM (SELECT r.projectcomplexityid, r.projectcomplexityname, r.inhousekpireportstatusid, count(*) AS n, sum(r.taxyearcount) AS ty
           FROM telrarel_projectrow() r
           WHERE r.completeddate IS NOT NULL AND r.inhousedays IS NOT NULL
@@ -289,9 +289,9 @@ CREATE FUNCTION usp_getproject_dihkpiperformancesummarylist(
     p_officeid_servicelineid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, officeid int, workflowtypeid int, projectcomplexityid int, hasnoparentproject boolean, inhousekpireportstatusid int, inhousekpireportstatusname varchar, officeid_servicelineid int, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT g.n::int, round(100.0 * g.n / sum(g.n) OVER (), 2), p_officeid, p_workflowtypeid, p_projectcomplexityid,
+    SELECT g.n::int, round(1.0 * g.n / sum(g.n) OVER (), 4), p_officeid, p_workflowtypeid, p_projectcomplexityid,
            COALESCE(p_hasnoparentproject, false), g.inhousekpireportstatusid, ks.kpireportstatusname::varchar,
-           p_officeid_servicelineid, g.ty::int, round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 2)
+           p_officeid_servicelineid, g.ty::int, round(1.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 4)
     FROM (SELECT r.inhousekpireportstatusid, count(*) AS n, sum(r.taxyearcount) AS ty
           FROM telrarel_projectrow() r
           WHERE r.completeddate IS NOT NULL AND r.inhousedays IS NOT NULL
@@ -367,12 +367,12 @@ LANGUAGE sql STABLE AS $$
                  sum(g.n) OVER pg AS pn
           FROM g LEFT JOIN telrarel_teammember() m ON m.teammemberuid = g.teammemberuid
           WINDOW pg AS (PARTITION BY m.jobtitlegroupid, g.teamroleid))
-    SELECT p.n1::int, round(100.0 * p.p1 / NULLIF(p.pn, 0), 2), round(100.0 * p.n1 / NULLIF(p.n, 0), 2),
-           p.n2::int, round(100.0 * p.p2 / NULLIF(p.pn, 0), 2), round(100.0 * p.n2 / NULLIF(p.n, 0), 2),
+    SELECT p.n1::int, round(1.0 * p.p1 / NULLIF(p.pn, 0), 4), round(1.0 * p.n1 / NULLIF(p.n, 0), 4),
+           p.n2::int, round(1.0 * p.p2 / NULLIF(p.pn, 0), 4), round(1.0 * p.n2 / NULLIF(p.n, 0), 4),
            p.hasnoparentproject, COALESCE(p.isteammemberactive, false), p.jobtitlegroupid, p.jobtitlegroupname, p.jobtitlename,
-           p.n3::int, round(100.0 * p.p3 / NULLIF(p.pn, 0), 2), round(100.0 * p.n3 / NULLIF(p.n, 0), 2),
+           p.n3::int, round(1.0 * p.p3 / NULLIF(p.pn, 0), 4), round(1.0 * p.n3 / NULLIF(p.n, 0), 4),
            p.officeid, p.parentusergroupid, p.teammemberuid, p.teammemberuserdisplayname, p.teamroleid, tr.teamrolename,
-           p.usergroupname, p.n4::int, round(100.0 * p.p4 / NULLIF(p.pn, 0), 2), round(100.0 * p.n4 / NULLIF(p.n, 0), 2),
+           p.usergroupname, p.n4::int, round(1.0 * p.p4 / NULLIF(p.pn, 0), 4), round(1.0 * p.n4 / NULLIF(p.n, 0), 4),
            p.workflowtypeid
     FROM p LEFT JOIN teamrole tr ON tr.teamroleid = p.teamroleid
     ORDER BY p.teammemberuserdisplayname, tr.teamrolename
@@ -418,7 +418,7 @@ CREATE FUNCTION usp_getproject_dirkpiperformancesummarylist(
     p_teamroleid int DEFAULT NULL)
 RETURNS TABLE (projectcount int, projectpercent numeric, teamrolename varchar, officeid int, workflowtypeid int, hasnoparentproject boolean, teamroleid int, rolekpireportstatusid int, rolekpireportstatusname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT g.n::int, round(100.0 * g.n / sum(g.n) OVER (PARTITION BY g.teamroleid), 2), tr.teamrolename, p_officeid,
+    SELECT g.n::int, round(1.0 * g.n / sum(g.n) OVER (PARTITION BY g.teamroleid), 4), tr.teamrolename, p_officeid,
            p_workflowtypeid, COALESCE(p_hasnoparentproject, false), g.teamroleid, g.rolekpireportstatusid,
            ks.kpireportstatusname::varchar
     FROM (SELECT d.teamroleid, d.rolekpireportstatusid, count(*) AS n
@@ -488,7 +488,7 @@ RETURNS TABLE (inhouseatriskcount int, inhouseexceededcount int, inhousewithinco
 LANGUAGE sql STABLE AS $$
     SELECT g.atrisk::int, g.exceeded::int, g.within::int, g.roleexceeded::int, g.rolewithin::int, g.teamroleid, g.teamrolename,
            g.n::int, g.notyet::int, COALESCE(p_hasnoparentproject, false), g.hours,
-           round(100.0 * g.hours / NULLIF(sum(g.hours) OVER (), 0), 2)
+           round(1.0 * g.hours / NULLIF(sum(g.hours) OVER (), 0), 4)
     FROM (SELECT r.teamroleid, r.teamrolename, count(*) AS n,
                  count(*) FILTER (WHERE r.inhousekpistatusid = 1) AS within, count(*) FILTER (WHERE r.inhousekpistatusid = 2) AS atrisk,
                  count(*) FILTER (WHERE r.inhousekpistatusid = 3) AS exceeded, count(*) FILTER (WHERE r.inhousekpistatusid = 4) AS notyet,
@@ -528,7 +528,7 @@ CREATE FUNCTION usp_getproject_pipelineperformancesummarylist(
 RETURNS TABLE (kpistatusid int, kpistatusname varchar, projectcount int, trafficlightid int, hasnoparentproject boolean, projectpercent numeric, projecttaxyearcount int, projecttaxyearpercent numeric)
 LANGUAGE sql STABLE AS $$
     SELECT g.inhousekpistatusid, k.kpistatusname, g.n::int, g.trafficlightid, COALESCE(p_hasnoparentproject, false),
-           round(100.0 * g.n / sum(g.n) OVER (), 2), g.ty::int, round(100.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 2)
+           round(1.0 * g.n / sum(g.n) OVER (), 4), g.ty::int, round(1.0 * g.ty / NULLIF(sum(g.ty) OVER (), 0), 4)
     FROM (SELECT r.inhousekpistatusid, max(r.trafficlightid) AS trafficlightid, count(*) AS n, sum(r.taxyearcount) AS ty
           FROM telrarel_projectrow(p_reportdate) r
           WHERE r.completeddate IS NULL AND (NOT COALESCE(p_hasnoparentproject, false) OR r.hasnoparentproject)

@@ -94,7 +94,7 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
         Dim row = item.MasterData.AsEnumerable.Single()
         Assert.Equal(CInt(Constants.Enums.KPIReportStatus.ExceededKPIBySmallMargin), row.Field(Of Integer?)("ROLEKPIREPORTSTATUSID"))
         Assert.Equal(2, row.Field(Of Integer?)("PROJECTCOUNT"))
-        Assert.True(row.Field(Of Decimal?)("PROJECTPERCENT") = 100D)
+        Assert.True(row.Field(Of Decimal?)("PROJECTPERCENT") = 1D)
     End Sub
 
     <Fact>
