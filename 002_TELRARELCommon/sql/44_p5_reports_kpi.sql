@@ -165,7 +165,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 -- Quality assessments with their ratings as numbers; an assessment counts once it is complete or
--- rated, on the day it was completed (else last saved), to its assessor (else who saved it).
+-- rated, to its assessor (else who saved it), in the date range by its project's completed date.
 CREATE FUNCTION telrarel_qualityrow(p_datefrom date DEFAULT NULL, p_dateto date DEFAULT NULL)
 RETURNS TABLE (projectqualityid int, projectid int, teammemberuid int, teamroleid int, completedbyuid int,
     completeddate date, work numeric, paper numeric, comms numeric, average numeric)
@@ -180,8 +180,8 @@ LANGUAGE sql STABLE AS $$
     WHERE q.projectqualitystatusid <> 5
       AND (q.projectqualitystatusid = 3 OR q.completeddatetime IS NOT NULL
            OR COALESCE(q.workqualityratingid, q.paperqualityratingid, q.commsqualityratingid) IS NOT NULL)
-      AND (p_datefrom IS NULL OR COALESCE(q.completeddatetime, q.updateddatetime, q.addeddatetime)::date >= p_datefrom)
-      AND (p_dateto IS NULL OR COALESCE(q.completeddatetime, q.updateddatetime, q.addeddatetime)::date <= p_dateto)
+      AND (p_datefrom IS NULL OR COALESCE(q.projectcompleteddate, q.completeddatetime::date) >= p_datefrom)
+      AND (p_dateto IS NULL OR COALESCE(q.projectcompleteddate, q.completeddatetime::date) <= p_dateto)
 $$;
 
 -- The team role that assesses a team role's work, as the workflow actions' reviewer and signer
