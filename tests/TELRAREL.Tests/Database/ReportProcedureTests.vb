@@ -89,7 +89,7 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
 
     <Fact>
     Public Sub DaysInRoleSummary_CountsTheProjectsOfEachRoleAndStatus()
-        Dim item = DataLayer().Project_DIRKPIPerformanceSummaryList.Get(OfficeID:=9701, TeamRoleID:=9701)
+        Dim item = DataLayer().Project_DIRKPIPerformanceSummaryList.Get(#1/1/2026#, #2/28/2026#, OfficeID:=9701, TeamRoleID:=9701)
         Assert.True(item.Success, item.ExtendedErrorMessage)
         Dim row = item.MasterData.AsEnumerable.Single()
         Assert.Equal(CInt(Constants.Enums.KPIReportStatus.ExceededKPIBySmallMargin), row.Field(Of Integer?)("ROLEKPIREPORTSTATUSID"))
@@ -123,7 +123,7 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
         Dim saved = DataLayer().ProjectQuality.Save("Tidy work", 9701, 9701, id, 9702)
         Assert.True(saved.Success, saved.ExtendedErrorMessage)
 
-        Dim item = DataLayer().ProjectQuality_ByTeamMemberList.Get(TeamMemberUID:=9701)
+        Dim item = DataLayer().ProjectQuality_ByTeamMemberList.Get(TeamMemberUID:=9701, DateFrom:=#1/1/2026#, DateTo:=#2/28/2026#)
         Assert.True(item.Success, item.ExtendedErrorMessage)
         Dim row = item.MasterData.AsEnumerable.Single()
         Assert.Equal("3.33", row.Field(Of String)("AVERAGEQUALITYRATING"))
