@@ -805,37 +805,36 @@ CREATE FUNCTION usp_getproject_atrisklist(
     p_projecttypeid int DEFAULT NULL,
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, atrisktext varchar, inhousedays numeric, inhousekpistatusname varchar, nextworkingdate date, projectname varchar, rolekpistatusname varchar, teamroledays numeric, projectid int, clientname varchar, projecttypecode varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, projectstatusname varchar, assignedtouid int, clientid int, projecttypeid int, taxauthorityid int, parentprojectshortname varchar)
-LANGUAGE sql STABLE AS $$
-    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS atrisktext,
-           NULL::numeric AS inhousedays,
-           NULL::varchar AS inhousekpistatusname,
-           t.nextworkingdate::date AS nextworkingdate,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS rolekpistatusname,
-           NULL::numeric AS teamroledays,
-           t.projectid::int AS projectid,
-           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
-           j3.projecttypecode::varchar AS projecttypecode,
-           NULL::varchar AS taxauthorityname,
-           j4.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS projectstatusname,
-           t.assignedtouid::int AS assignedtouid,
-           t.clientid::int AS clientid,
-           t.projecttypeid::int AS projecttypeid,
-           j3.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS parentprojectshortname
-    FROM project t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j4 ON j4.legacyprojectid = t.legacyprojectid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
+LANGUAGE plpgsql STABLE AS $$
+BEGIN
+    RETURN QUERY
+    -- At risk: an open project in house for 80% or more of its KPI days (kpistatus 2 or 3, see
+    -- 44_p5_reports_kpi.sql), or longer than its present team role's KPI days (6), as of today;
+    -- plpgsql, as those rows are defined after this file.
+    SELECT u.displayname::varchar, r.workflowstatusname, concat_ws('; ',
+               CASE WHEN r.inhousekpistatusid IN (2, 3) THEN 'In house ' || r.inhousedays || ' of ' || r.inhousekpidays || ' days' END,
+               CASE WHEN r.rolekpistatusid = 6 THEN r.teamrolename || ' ' || r.teamroledays || ' of ' || r.rolekpidays || ' days' END)::varchar,
+           r.inhousedays, k1.kpistatusname, t.nextworkingdate, t.projectname, k2.kpistatusname, r.teamroledays, t.projectid,
+           r.clientname, pt.projecttypecode, ta.taxauthorityname,
+           (CASE WHEN t.taxyearto IS NOT NULL AND t.taxyearto <> t.taxyearfrom THEN t.taxyearfrom || '-' || t.taxyearto
+                 ELSE t.taxyearfrom::text END)::varchar,
+           r.trafficlightid, r.workflowstatusname, COALESCE(r.teammemberuid, t.assignedtouid), t.clientid, t.projecttypeid,
+           pt.taxauthorityid, pp.projectname::varchar
+    FROM telrarel_projectrow() r
+    JOIN project t ON t.projectid = r.projectid
+    LEFT JOIN dbuser u ON u.dbuserid = COALESCE(r.teammemberuid, t.assignedtouid)
+    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
+    LEFT JOIN taxauthority ta ON ta.taxauthorityid = pt.taxauthorityid
+    LEFT JOIN project pp ON pp.projectid = t.parentprojectid
+    LEFT JOIN kpistatus k1 ON k1.kpistatusid = r.inhousekpistatusid
+    LEFT JOIN kpistatus k2 ON k2.kpistatusid = r.rolekpistatusid
+    WHERE r.completeddate IS NULL AND (r.inhousekpistatusid IN (2, 3) OR r.rolekpistatusid = 6)
+      AND (p_assignedtouid IS NULL OR COALESCE(r.teammemberuid, t.assignedtouid) = p_assignedtouid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-    ORDER BY t.projectid
+      AND (p_taxauthorityid IS NULL OR pt.taxauthorityid = p_taxauthorityid)
+    ORDER BY r.inhousedays DESC NULLS LAST, t.projectid;
+END
 $$;
 
 -- usp_GetProject_ChildList (get-list)
@@ -1384,32 +1383,45 @@ CREATE FUNCTION usp_getteamleaveallowance(
     p_teamleaveid int DEFAULT NULL)
 RETURNS TABLE (approvedleavedays int, approvedsickdays int, dbuserid int, leaveallowance int, leaveyear int, locationid int, remainingleaveallowance int, remainingsickleaveallowance int, sickleaveallowance int, teamholidayallowance int, totalleaveallowance int, approvedleavetodatedays int, remainingleavetodateallowance int, teamleaveid int, teamleaveallowanceid int, leavetypename varchar, teammemberuserdisplayname varchar, trafficlightid int, totalleavetodateallowance int, workingdaycount int, warningtext varchar, teamleavetext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS approvedleavedays,
-           NULL::int AS approvedsickdays,
-           t.dbuserid::int AS dbuserid,
-           t.leaveallowance::int AS leaveallowance,
-           t.leaveyear::int AS leaveyear,
-           t.locationid::int AS locationid,
-           NULL::int AS remainingleaveallowance,
-           NULL::int AS remainingsickleaveallowance,
-           t.sickleaveallowance::int AS sickleaveallowance,
-           NULL::int AS teamholidayallowance,
-           NULL::int AS totalleaveallowance,
-           NULL::int AS approvedleavetodatedays,
-           NULL::int AS remainingleavetodateallowance,
-           t.teamleaveid::int AS teamleaveid,
-           t.teamleaveallowanceid::int AS teamleaveallowanceid,
-           NULL::varchar AS leavetypename,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::int AS trafficlightid,
-           NULL::int AS totalleavetodateallowance,
-           0::int AS workingdaycount,
-           NULL::varchar AS warningtext,
-           NULL::varchar AS teamleavetext
-    FROM teamleaveallowance t
-    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
-      AND (p_teamleaveid IS NULL OR t.teamleaveid = p_teamleaveid)
-    ORDER BY t.teamleaveallowanceid
+    -- Leave is counted in working days (Monday to Friday) of the allowance's leave year: approved
+    -- annual leave (type 1) and sick leave (2), taken to date, and the days of the leave asked about.
+    WITH l AS (SELECT x.*, (SELECT count(*) FROM generate_series(x.fromdate, COALESCE(x.todate, x.fromdate), interval '1 day') d
+                            WHERE extract(isodow FROM d) < 6)::int AS days
+               FROM teamleave x),
+    k AS (SELECT * FROM l WHERE l.teamleaveid = p_teamleaveid),
+    a AS (SELECT t.*,
+                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
+                    AND l.leavetypeid = 1 AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS approvedleave,
+                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
+                    AND l.leavetypeid = 2 AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS approvedsick,
+                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
+                    AND l.leavetypeid = 1 AND l.fromdate <= current_date
+                    AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS takenleave,
+                 (SELECT count(*) FROM teamholiday h WHERE h.locationid = COALESCE(t.locationid, u.locationid)
+                    AND extract(year FROM h.holidaydate) = t.leaveyear)::int AS holidays,
+                 COALESCE(t.leaveallowance * LEAST(GREATEST(current_date - make_date(t.leaveyear, 1, 1) + 1, 0), 365) / 365, 0)::int AS todate,
+                 u.displayname
+          FROM teamleaveallowance t
+          LEFT JOIN dbuser u ON u.dbuserid = t.dbuserid)
+    SELECT a.approvedleave, a.approvedsick, a.dbuserid, a.leaveallowance, a.leaveyear, a.locationid,
+           a.leaveallowance - a.approvedleave, a.sickleaveallowance - a.approvedsick, a.sickleaveallowance, a.holidays,
+           a.leaveallowance, a.takenleave, a.todate - a.takenleave, COALESCE(k.teamleaveid, a.teamleaveid),
+           a.teamleaveallowanceid, lt.teamleavetypename::varchar, a.displayname::varchar,
+           CASE WHEN k.days IS NULL THEN NULL
+                WHEN k.leavetypeid = 1 AND k.approvedbyuid IS NULL AND k.days > a.leaveallowance - a.approvedleave THEN 3
+                ELSE 1 END,
+           a.todate, COALESCE(k.days, 0),
+           (CASE WHEN k.leavetypeid = 1 AND k.approvedbyuid IS NULL AND k.days > a.leaveallowance - a.approvedleave
+                 THEN 'This leave is more than the ' || (a.leaveallowance - a.approvedleave) || ' day(s) of allowance remaining' END)::varchar,
+           (CASE WHEN k.fromdate IS NOT NULL THEN lt.teamleavetypename || ' ' || to_char(k.fromdate, 'DD Mon YYYY')
+                 || ' to ' || to_char(COALESCE(k.todate, k.fromdate), 'DD Mon YYYY') || ', ' || k.days || ' working day(s)' END)::varchar
+    FROM a
+    LEFT JOIN k ON true
+    LEFT JOIN teamleavetype lt ON lt.teamleavetypeid = k.leavetypeid
+    WHERE (p_dbuserid IS NULL OR a.dbuserid = p_dbuserid)
+      AND (p_teamleaveid IS NULL OR (a.dbuserid = k.teammemberuid
+           AND a.leaveyear = COALESCE(k.leaveyear, extract(year FROM k.fromdate)::int)))
+    ORDER BY a.leaveyear DESC, a.teamleaveallowanceid
 $$;
 
 -- usp_GetTeamLeaveBlackout (get-entity)
