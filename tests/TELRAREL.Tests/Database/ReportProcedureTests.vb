@@ -130,4 +130,22 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
         Assert.Equal("4.00", row.Field(Of String)("AVERAGEWORKQUALITYRATING"))
         Assert.Equal(1, row.Field(Of Integer?)("TOTALRATINGCOUNT"))
     End Sub
+
+    <Fact>
+    Public Sub WorkflowActionRefreshJob_StoresEachProjectsStateFromItsActions()
+        DataLayer()
+        Dim result = TELRAREL.Common.Jobs.JobManager.Execute(jobDefID:=Constants.Enums.DBScheduleJobDef.ExecProcWorkflowActionRefresh)
+        Assert.True(Constants.Enums.EventStatus.Completed = result.Result, result.JobErrorMessage)
+        Using conn As New SqlConnection(SqlClientTests.ConnectionString)
+            conn.Open()
+            Using cmd As New SqlCommand("SELECT assignedtoworkflowstatusid, completeddate, iscomplete FROM project WHERE projectid = 9701", conn)
+                Using reader = cmd.ExecuteReader()
+                    Assert.True(reader.Read())
+                    Assert.Equal(9704, reader.GetInt32(0))
+                    Assert.Equal(#1/25/2026#, reader.GetDateTime(1))
+                    Assert.True(reader.GetBoolean(2))
+                End Using
+            End Using
+        End Using
+    End Sub
 End Class
