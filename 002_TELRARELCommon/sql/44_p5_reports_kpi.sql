@@ -5,14 +5,14 @@
 -- assessments. KPI statuses (kpistatus): 1 Within KPI, 2 At Risk (in house 80% or more of the
 -- KPI days), 3 Exceeded KPI, 4 Not Yet In House; 5 and 6 are the role statuses Within KPI and
 -- Exceeded KPI. Report statuses (kpireportstatus, Enums.KPIReportStatus) compare the days with
--- the KPI days: over 120% exceeded by a large margin, over 100% by a small margin, 80% and over
--- met, under 80% within by a large margin.
+-- the KPI days as the screens head them: exceeded by more than 50% (large margin), by more than
+-- 10% (small margin), within +/-10% (met), within by more than 10% (large margin).
 CREATE FUNCTION telrarel_kpireportstatus(p_days numeric, p_kpidays int)
 RETURNS int LANGUAGE sql IMMUTABLE AS $$
     SELECT CASE WHEN p_days IS NULL OR COALESCE(p_kpidays, 0) <= 0 THEN NULL
-                WHEN p_days > p_kpidays * 1.2 THEN 1
-                WHEN p_days > p_kpidays THEN 2
-                WHEN p_days >= p_kpidays * 0.8 THEN 3
+                WHEN p_days > p_kpidays * 1.5 THEN 1
+                WHEN p_days > p_kpidays * 1.1 THEN 2
+                WHEN p_days >= p_kpidays * 0.9 THEN 3
                 ELSE 4 END
 $$;
 

@@ -13,7 +13,7 @@ Public Class ReportProcedureTests
 
     ' Project 9701: awaiting info 5 Jan, preparing (Pat, in house) 10 Jan, reviewing (Rae) 22 Jan,
     ' filed 25 Jan: 15 days in house of 20, Pat 12 days preparing of 10, Rae 3 days reviewing of 5.
-    ' Project 9702: preparing (Pat) 1 Feb, reviewing 12 Feb, filed 14 Feb: Pat 11 days of 10.
+    ' Project 9702: preparing (Pat) 1 Feb, reviewing 13 Feb, filed 14 Feb: Pat 12 days of 10.
     Private Const Scenario As String = "
 DELETE FROM projectquality WHERE projectid IN (9701, 9702);
 DELETE FROM projectefficiency WHERE projectid IN (9701, 9702);
@@ -53,7 +53,7 @@ INSERT INTO project (projectid, clientid, projecttypeid, projectcomplexityid, of
     (9701, 9701, 9701, 9701, 9701, 2025, 2025, '2026-01-01'), (9702, 9701, 9701, 9701, 9701, 2024, 2024, '2026-01-01');
 INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddeddatetime) VALUES
     (9701, 9701, NULL, true, '2026-01-05'), (9701, 9702, 9701, true, '2026-01-10'), (9701, 9703, 9702, true, '2026-01-22'), (9701, 9704, NULL, true, '2026-01-25'),
-    (9702, 9702, 9701, true, '2026-02-01'), (9702, 9703, 9702, true, '2026-02-12'), (9702, 9704, NULL, true, '2026-02-14');
+    (9702, 9702, 9701, true, '2026-02-01'), (9702, 9703, 9702, true, '2026-02-13'), (9702, 9704, NULL, true, '2026-02-14');
 INSERT INTO timesheet (projectid, teammemberuid, timesheetdate, timesheethours) VALUES (9701, 9701, '2026-01-12', 3), (9701, 9701, '2026-01-13', 2.5);
 INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '4');"
 
