@@ -12,7 +12,7 @@ $$;
 -- usp_GetDBUser_Internal (get-special)
 CREATE FUNCTION usp_getdbuser_internal(
     p_dbuserid int DEFAULT NULL)
-RETURNS TABLE (cchreportname varchar, coachuid int, dbuserid int, displayname varchar, emailaddress varchar, isactive boolean, jobtitleid int, leaveapproveruid int, locationid int, phoneno varchar, usergroupid int, userinitials varchar, username varchar, userroleid int, workinghours numeric, workpatternid int, assignedprojectcount int, isworkingtodayortomorrow boolean, nextworkingdate date, enddate date, startdate date, alternativeleaveapproveruid int, isleaveapprover boolean, hastwofactor boolean, userteamrolecount int, cafno varchar, cpano varchar, ptinno varchar)
+RETURNS TABLE (cchreportname varchar, coachuid int, dbuserid int, displayname varchar, emailaddress varchar, isactive boolean, jobtitleid int, leaveapproveruid int, locationid int, phoneno varchar, usergroupid int, userinitials varchar, username varchar, userroleid int, workinghours int, workpatternid int, assignedprojectcount int, isworkingtodayortomorrow boolean, nextworkingdate date, enddate date, startdate date, alternativeleaveapproveruid int, isleaveapprover boolean, hastwofactor boolean, userteamrolecount int, cafno varchar, cpano varchar, ptinno varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.cchreportname::varchar AS cchreportname,
            t.coachuid::int AS coachuid,
@@ -28,17 +28,17 @@ LANGUAGE sql STABLE AS $$
            t.userinitials::varchar AS userinitials,
            t.username::varchar AS username,
            t.userroleid::int AS userroleid,
-           t.workinghours::numeric AS workinghours,
+           t.workinghours::int AS workinghours,
            t.workpatternid::int AS workpatternid,
-           0::int AS assignedprojectcount,
-           false AS isworkingtodayortomorrow,
+           (SELECT count(*) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete)::int AS assignedprojectcount,
+           COALESCE(t.nextworkingdate <= current_date + 1, false) AS isworkingtodayortomorrow,
            t.nextworkingdate::date AS nextworkingdate,
            t.enddate::date AS enddate,
            t.startdate::date AS startdate,
            t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
-           false AS isleaveapprover,
+           EXISTS (SELECT FROM dbuser a WHERE t.dbuserid IN (a.leaveapproveruid, a.alternativeleaveapproveruid)) AS isleaveapprover,
            COALESCE(t.hastwofactor, false) AS hastwofactor,
-           0::int AS userteamrolecount,
+           (SELECT count(*) FROM dbuserteamrole r WHERE r.dbuserid = t.dbuserid)::int AS userteamrolecount,
            t.cafno::varchar AS cafno,
            t.cpano::varchar AS cpano,
            t.ptinno::varchar AS ptinno
@@ -56,28 +56,49 @@ CREATE FUNCTION usp_getdbuser_search(
     p_isactive boolean DEFAULT NULL)
 RETURNS TABLE (dbuserid int, displayname varchar, locationname varchar, projectid int, teamroleid int, maxprojectcomplexityname varchar, dbuserrankname varchar, assigntoteamrolename varchar, assignedatriskprojectcount int, assignedefficiencyhours numeric, assignedefficiencyhourspercent numeric, assignedprojectcount int, isworkingtomorrowandnotassigned boolean, targetworkloadpercent numeric, nextworkingdate date, teamroleworkloadpercent numeric, totalworkinghours numeric, isactive boolean, trafficlightid int, assignedurgenthours numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.dbuserid::int AS dbuserid,
-           t.displayname::varchar AS displayname,
+    -- A user's workload: the projects assigned to the user and not complete, each weighed by its
+    -- form count (hours), against the user's working hours; with a team role, only the users who
+    -- hold it, ranked by their share of that role's assigned projects.
+    WITH w AS (
+        SELECT t.dbuserid, t.displayname, t.nextworkingdate, t.isactive, t.locationid, t.workinghours,
+               r.maxprojectcomplexityid, r.targetworkloadpercent,
+               (SELECT count(*) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete) AS assigned,
+               (SELECT count(*) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete AND p.kpistatusid = 3) AS atrisk,
+               (SELECT count(*) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete AND p.assignedtoteamroleid = p_teamroleid) AS roleassigned,
+               (SELECT sum(COALESCE(p.formqty, 1)) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete) AS hours,
+               (SELECT sum(COALESCE(p.formqty, 1)) FROM project p WHERE p.assignedtouid = t.dbuserid AND NOT p.iscomplete AND p.isurgent) AS urgenthours
+        FROM dbuser t
+        LEFT JOIN dbuserteamrole r ON r.dbuserid = t.dbuserid AND r.teamroleid = p_teamroleid
+        WHERE (p_teamroleid IS NULL OR r.dbuserteamroleid IS NOT NULL)
+    ), s AS (
+        SELECT w.*, CASE WHEN sum(w.roleassigned) OVER () > 0 THEN round(100.0 * w.roleassigned / sum(w.roleassigned) OVER (), 2) ELSE 0 END AS rolepercent
+        FROM w
+    )
+    SELECT s.dbuserid::int AS dbuserid,
+           s.displayname::varchar AS displayname,
            j1.locationname::varchar AS locationname,
-           NULL::int AS projectid,
-           NULL::int AS teamroleid,
-           NULL::varchar AS maxprojectcomplexityname,
-           NULL::varchar AS dbuserrankname,
-           NULL::varchar AS assigntoteamrolename,
-           0::int AS assignedatriskprojectcount,
-           NULL::numeric AS assignedefficiencyhours,
-           NULL::numeric AS assignedefficiencyhourspercent,
-           0::int AS assignedprojectcount,
-           false AS isworkingtomorrowandnotassigned,
-           NULL::numeric AS targetworkloadpercent,
-           t.nextworkingdate::date AS nextworkingdate,
-           NULL::numeric AS teamroleworkloadpercent,
-           NULL::numeric AS totalworkinghours,
-           COALESCE(t.isactive, false) AS isactive,
-           NULL::int AS trafficlightid,
-           NULL::numeric AS assignedurgenthours
-    FROM dbuser t
-    LEFT JOIN location j1 ON j1.locationid = t.locationid
+           p_projectid AS projectid,
+           p_teamroleid AS teamroleid,
+           c.projectcomplexityname::varchar AS maxprojectcomplexityname,
+           CASE WHEN p_teamroleid IS NOT NULL THEN (rank() OVER (ORDER BY s.rolepercent - COALESCE(s.targetworkloadpercent, 0), s.assigned))::varchar END AS dbuserrankname,
+           tr.teamrolename::varchar AS assigntoteamrolename,
+           s.atrisk::int AS assignedatriskprojectcount,
+           COALESCE(s.hours, 0)::numeric AS assignedefficiencyhours,
+           CASE WHEN s.workinghours > 0 THEN round(100.0 * COALESCE(s.hours, 0) / s.workinghours, 2) ELSE 0 END::numeric AS assignedefficiencyhourspercent,
+           s.assigned::int AS assignedprojectcount,
+           (COALESCE(s.nextworkingdate <= current_date + 1, false) AND s.assigned = 0) AS isworkingtomorrowandnotassigned,
+           s.targetworkloadpercent::numeric AS targetworkloadpercent,
+           s.nextworkingdate::date AS nextworkingdate,
+           s.rolepercent::numeric AS teamroleworkloadpercent,
+           s.workinghours::numeric AS totalworkinghours,
+           COALESCE(s.isactive, false) AS isactive,
+           (CASE WHEN s.targetworkloadpercent IS NOT NULL AND s.rolepercent > s.targetworkloadpercent THEN 3 ELSE 1 END)::int AS trafficlightid,
+           COALESCE(s.urgenthours, 0)::numeric AS assignedurgenthours
+    FROM s
+    LEFT JOIN location j1 ON j1.locationid = s.locationid
+    LEFT JOIN projectcomplexity c ON c.projectcomplexityid = s.maxprojectcomplexityid
+    LEFT JOIN teamrole tr ON tr.teamroleid = p_teamroleid
+    JOIN dbuser t ON t.dbuserid = s.dbuserid
     WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.emailaddress, t.userinitials, t.username, t.phoneno, t.cchreportname, t.displayname) ILIKE '%' || p_dbsearchtext || '%')
       AND (p_isactive IS NOT TRUE OR t.isactive)
@@ -110,6 +131,8 @@ CREATE FUNCTION usp_getdbuser_teammemberlist(
     p_teammemberuid int DEFAULT NULL)
 RETURNS TABLE (alternativeleaveapproverdisplayname varchar, alternativeleaveapproveruid int, coachdisplayname varchar, dbuserid int, displayname varchar, isselected boolean, leaveapproverdisplayname varchar, leaveapproveruid int, newalternativeleaveapproveruid int, newcoachuid int, newleaveapproveruid int, teammemberuid int)
 LANGUAGE sql STABLE AS $$
+    -- the users whose coach, leave approver or alternative leave approver is the team member,
+    -- with the replacements the screen is about to hand them to
     SELECT j1.displayname::varchar AS alternativeleaveapproverdisplayname,
            t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
            j2.displayname::varchar AS coachdisplayname,
@@ -118,14 +141,15 @@ LANGUAGE sql STABLE AS $$
            false AS isselected,
            j3.displayname::varchar AS leaveapproverdisplayname,
            t.leaveapproveruid::int AS leaveapproveruid,
-           NULL::int AS newalternativeleaveapproveruid,
-           NULL::int AS newcoachuid,
-           NULL::int AS newleaveapproveruid,
-           NULL::int AS teammemberuid
+           p_newalternativeleaveapproveruid AS newalternativeleaveapproveruid,
+           p_newcoachuid AS newcoachuid,
+           p_newleaveapproveruid AS newleaveapproveruid,
+           p_teammemberuid AS teammemberuid
     FROM dbuser t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.alternativeleaveapproveruid
     LEFT JOIN dbuser j2 ON j2.dbuserid = t.coachuid
     LEFT JOIN dbuser j3 ON j3.dbuserid = t.leaveapproveruid
+    WHERE p_teammemberuid IN (t.alternativeleaveapproveruid, t.coachuid, t.leaveapproveruid)
     ORDER BY t.dbuserid
 $$;
 
@@ -150,20 +174,27 @@ CREATE FUNCTION usp_getdbuser_webemailverify(
     p_dbuserid int DEFAULT NULL)
 RETURNS TABLE (companyname varchar, compositeusername varchar, displayname varchar, emailaddress varchar, emailremoteserverid int, isadminsignup boolean, isemailaddresschanged boolean, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, validationcode varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS companyname,
-           NULL::varchar AS compositeusername,
+    -- a web user is a client's user: the mail goes out under the client's office and workflow
+    -- (company), replying to the office's mail server
+    SELECT COALESCE(w.companyname, cf.appnamespace)::varchar AS companyname,
+           t.username::varchar AS compositeusername,
            t.displayname::varchar AS displayname,
            t.emailaddress::varchar AS emailaddress,
-           t.emailremoteserverid::int AS emailremoteserverid,
+           COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)::int AS emailremoteserverid,
            false AS isadminsignup,
            false AS isemailaddresschanged,
-           false AS iseustserviceline,
-           NULL::varchar AS officephoneno,
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
-           NULL::varchar AS validationcode,
-           NULL::varchar AS workflowtypename
+           COALESCE(o.iseust, false) AS iseustserviceline,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
+           t.validationcode::varchar AS validationcode,
+           w.workflowtypename::varchar AS workflowtypename
     FROM dbuser t
+    LEFT JOIN client c ON c.dbuserid = t.dbuserid
+    LEFT JOIN office o ON o.officeid = c.officeid
+    LEFT JOIN workflowtype w ON w.workflowtypeid = COALESCE(c.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
     WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
     ORDER BY t.dbuserid
 $$;
@@ -197,17 +228,19 @@ CREATE FUNCTION usp_permissions_getdbuser_isallpasswordresetemailpending(
     p_dbuserid int DEFAULT NULL)
 RETURNS TABLE (compositeusername varchar, dbuserid int, displayname varchar, emailaddress varchar, emailremoteserverid int, iswebpasswordresetrequest boolean, iswebuser boolean, temporarypassword varchar, validationcode varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS compositeusername,
+    -- the users whose password reset e-mail is still to go (status Password Reset Email Pending)
+    SELECT t.username::varchar AS compositeusername,
            t.dbuserid::int AS dbuserid,
            t.displayname::varchar AS displayname,
            t.emailaddress::varchar AS emailaddress,
-           t.emailremoteserverid::int AS emailremoteserverid,
-           false AS iswebpasswordresetrequest,
+           COALESCE(t.emailremoteserverid, 1)::int AS emailremoteserverid,
+           (t.validationcode IS NOT NULL AND t.temporarypassword IS NULL) AS iswebpasswordresetrequest,
            COALESCE(t.iswebuser, false) AS iswebuser,
-           NULL::varchar AS temporarypassword,
-           NULL::varchar AS validationcode
+           t.temporarypassword::varchar AS temporarypassword,
+           t.validationcode::varchar AS validationcode
     FROM dbuser t
-    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
+    WHERE t.dbuserstatusid IN (3, 5, 9)
+      AND (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
     ORDER BY t.dbuserid
 $$;
 
@@ -216,11 +249,12 @@ CREATE FUNCTION usp_permissions_getdbuser_istwofactorauthenticatoremailpending(
     p_dbuserid int DEFAULT NULL)
 RETURNS TABLE (compositeusername varchar, dbuserid int, emailaddress varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS compositeusername,
+    SELECT t.username::varchar AS compositeusername,
            t.dbuserid::int AS dbuserid,
            t.emailaddress::varchar AS emailaddress
     FROM dbuser t
-    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
+    WHERE t.dbuserstatusid = 4
+      AND (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
     ORDER BY t.dbuserid
 $$;
 
@@ -229,11 +263,12 @@ CREATE FUNCTION usp_permissions_getdbuser_isverifyemailpending(
     p_dbuserid int DEFAULT NULL)
 RETURNS TABLE (compositeusername varchar, dbuserid int, emailaddress varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS compositeusername,
+    SELECT t.username::varchar AS compositeusername,
            t.dbuserid::int AS dbuserid,
            t.emailaddress::varchar AS emailaddress
     FROM dbuser t
-    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
+    WHERE t.dbuserstatusid IN (1, 13)
+      AND (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
     ORDER BY t.dbuserid
 $$;
 

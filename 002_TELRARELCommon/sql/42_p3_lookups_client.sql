@@ -96,18 +96,21 @@ LANGUAGE sql STABLE AS $$
            t.apartmentno::varchar AS apartmentno,
            t.countryid::int AS countryid,
            t.county::varchar AS county,
-           NULL::varchar AS fulladdress,
+           concat_ws(', ', NULLIF(t.apartmentno, ''), NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.county, ''),
+                     s.usstatecode, NULLIF(t.postcode, ''), c.countryname)::varchar AS fulladdress,
            COALESCE(t.isuk, false) AS isuk,
            COALESCE(t.isus, false) AS isus,
            t.postcode::varchar AS postcode,
-           NULL::varchar AS postcodeurl,
-           NULL::varchar AS shortaddress,
+           CASE WHEN NULLIF(t.postcode, '') IS NOT NULL THEN 'https://www.google.com/maps/search/?api=1&query=' || replace(t.postcode, ' ', '+') END::varchar AS postcodeurl,
+           concat_ws(', ', NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.postcode, ''))::varchar AS shortaddress,
            t.streetaddress::varchar AS streetaddress,
            t.taxreturnid::int AS taxreturnid,
            t.town::varchar AS town,
            t.usstateid::int AS usstateid,
            t.clientid::int AS clientid
     FROM address t
+    LEFT JOIN usstate s ON s.usstateid = t.usstateid
+    LEFT JOIN country c ON c.countryid = t.countryid
     WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
     ORDER BY t.addressid
 $$;
@@ -329,48 +332,52 @@ LANGUAGE sql STABLE AS $$
     SELECT t.adminuid::int AS adminuid,
            t.affiliationid::int AS affiliationid,
            t.birthdate::date AS birthdate,
-           NULL::varchar AS cchresponsetext,
-           false AS clientexportstatusid_isduplicatessn,
-           false AS clientexportstatusid_isnotverified,
-           NULL::varchar AS clientexportstatusname,
+           lx.errormessage::varchar AS cchresponsetext,
+           COALESCE(lx.clientexportstatusid = 7, false) AS clientexportstatusid_isduplicatessn,
+           COALESCE(lx.clientexportstatusid = 6, false) AS clientexportstatusid_isnotverified,
+           xs.cchclientexportstatusname::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS correspondencefulladdress,
+           (SELECT a.fulladdress FROM usp_getaddress() a WHERE a.clientid = t.clientid AND a.taxreturnid IS NULL ORDER BY a.addressid DESC LIMIT 1)::varchar AS correspondencefulladdress,
            t.currentcountryid::int AS currentcountryid,
            t.firstname::varchar AS firstname,
-           false AS hasnamemismatch,
+           false AS hasnamemismatch, -- the name on the tax return is not held apart from the client's
            COALESCE(t.isactive, false) AS isactive,
            COALESCE(t.isnotcchfailure, false) AS isnotcchfailure,
            COALESCE(t.isreadytosendtocch, false) AS isreadytosendtocch,
            COALESCE(t.issenttocch, false) AS issenttocch,
            COALESCE(t.istrainingoffice, false) AS istrainingoffice,
            t.lastconfirmedtaxreturnid::int AS lastconfirmedtaxreturnid,
-           NULL::int AS lastconfirmedtaxyear,
+           (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.lastconfirmedtaxreturnid)::int AS lastconfirmedtaxyear,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
-           NULL::varchar AS occupation,
+           (SELECT r.occupation FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS occupation,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            t.phoneno::varchar AS phoneno,
-           NULL::varchar AS residentialfulladdress,
+           (SELECT a.fulladdress FROM usp_getaddress() a WHERE a.clientid = t.clientid AND a.taxreturnid IS NOT NULL ORDER BY a.addressid DESC LIMIT 1)::varchar AS residentialfulladdress,
            t.salespersonuid::int AS salespersonuid,
-           NULL::varchar AS senttocchtext,
+           CASE WHEN t.issenttocch THEN 'Sent to CCH' WHEN t.isreadytosendtocch THEN 'Ready to send to CCH' ELSE 'Not sent to CCH' END::varchar AS senttocchtext,
            t.taxcontactuid::int AS taxcontactuid,
-           0::int AS taxreturnopencount,
-           NULL::int AS trafficlightid,
+           (SELECT count(*) FROM taxreturn r WHERE r.clientid = t.clientid AND r.taxreturnstatusid IS DISTINCT FROM 2 AND r.taxreturnstatusid IS DISTINCT FROM 3)::int AS taxreturnopencount,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN lx.errormessage IS NOT NULL THEN 3 ELSE 1 END)::int AS trafficlightid,
            COALESCE(t.hasuser, false) AS hasuser,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            COALESCE(t.iswebuser, false) AS iswebuser,
            t.phonecodecountryid::int AS phonecodecountryid,
            t.workflowtypeid::int AS workflowtypeid,
            COALESCE(t.hastaxreturnreminder, false) AS hastaxreturnreminder,
            j1.companyname::varchar AS companyname,
-           NULL::varchar AS spouseemailaddress,
+           (SELECT r.spouseemailaddress FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS spouseemailaddress,
            t.compositeemailaddress::varchar AS compositeemailaddress,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
            COALESCE(t.hastwofactor, false) AS hastwofactor
     FROM client t
     LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN LATERAL (SELECT l.clientexportstatusid, l.errormessage FROM cchclientexportlog l WHERE l.clientid = t.clientid
+                       ORDER BY l.clientexportlogid DESC LIMIT 1) lx ON true
+    LEFT JOIN cchclientexportstatus xs ON xs.cchclientexportstatusid = lx.clientexportstatusid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
@@ -432,9 +439,9 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            t.emailaddress::varchar AS emailaddress,
-           false AS isnotverified,
+           COALESCE(j5.dbuserstatusid IN (1, 2), false) AS isnotverified,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            (SELECT count(*) FROM project c WHERE c.clientid = t.clientid)::int AS projectcount,
            t.salespersonuid::int AS salespersonuid,
            j3.displayname::varchar AS salespersonuserdisplayname,
@@ -443,22 +450,24 @@ LANGUAGE sql STABLE AS $$
            (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid)::int AS taxreturncount,
            t.dbuserid::int AS dbuserid,
            COALESCE(t.hasuser, false) AS hasuser,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            (SELECT count(*) FROM legacyproject c WHERE c.clientid = t.clientid)::int AS legacyprojectcount,
            j5.displayname::varchar AS displayname,
            COALESCE(t.hastwofactor, false) AS hastwofactor,
-           false AS canhaveadminpasswordreset,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS userstatusname,
+           COALESCE(j5.isactive AND j5.dbuserstatusid NOT IN (1, 2), false) AS canhaveadminpasswordreset,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN j5.dbuserstatusid IN (1, 2) THEN 2 ELSE 1 END)::int AS trafficlightid,
+           CASE j5.dbuserstatusid WHEN 1 THEN 'Verify Email Pending' WHEN 2 THEN 'Not Verified' WHEN 3 THEN 'Password Reset Email Pending'
+               WHEN 4 THEN 'Two Factor Email Pending' WHEN 7 THEN 'Valid' WHEN 8 THEN 'Locked' END::varchar AS userstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           false AS canhavetwofactorauthenticatoremail
+           COALESCE(j5.isactive AND t.hastwofactor, false) AS canhavetwofactorauthenticatoremail
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
     LEFT JOIN affiliation j2 ON j2.affiliationid = t.affiliationid
     LEFT JOIN dbuser j3 ON j3.dbuserid = t.salespersonuid
     LEFT JOIN dbuser j4 ON j4.dbuserid = t.taxcontactuid
     LEFT JOIN dbuser j5 ON j5.dbuserid = t.dbuserid
-    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.phoneno, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
+    LEFT JOIN office o ON o.officeid = t.officeid
+    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.phoneno, t.emailaddress, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
       AND (p_adminuid IS NULL OR t.adminuid = p_adminuid)
       AND (p_affiliationid IS NULL OR t.affiliationid = p_affiliationid)
       AND (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -481,19 +490,22 @@ $$;
 
 -- usp_GetClient_Search (get-list)
 CREATE FUNCTION usp_getclient_search(
-    p_clientid int DEFAULT NULL)
+    p_clientid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar, emailaddress varchar, isactive boolean, officename varchar, taxcontactuserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
            t.emailaddress::varchar AS emailaddress,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            j1.displayname::varchar AS taxcontactuserdisplayname
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.taxcontactuid
+    LEFT JOIN office o ON o.officeid = t.officeid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.emailaddress) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientid
 $$;
 
@@ -527,20 +539,23 @@ CREATE FUNCTION usp_getclient_teammemberlist(
     p_newtaxcontactuid int DEFAULT NULL)
 RETURNS TABLE (adminuserdisplayname varchar, clientid int, clientname varchar, salespersonuserdisplayname varchar, taxcontactuserdisplayname varchar, teammemberuid int, isselected boolean, newadminuid int, newsalespersonuid int, newtaxcontactuid int)
 LANGUAGE sql STABLE AS $$
+    -- the clients whose admin, salesperson or tax contact is the team member, with the
+    -- replacements the screen is about to hand them to
     SELECT j1.displayname::varchar AS adminuserdisplayname,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            j2.displayname::varchar AS salespersonuserdisplayname,
            j3.displayname::varchar AS taxcontactuserdisplayname,
-           NULL::int AS teammemberuid,
+           p_teammemberuid AS teammemberuid,
            false AS isselected,
-           NULL::int AS newadminuid,
-           NULL::int AS newsalespersonuid,
-           NULL::int AS newtaxcontactuid
+           p_newadminuid AS newadminuid,
+           p_newsalespersonuid AS newsalespersonuid,
+           p_newtaxcontactuid AS newtaxcontactuid
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
     LEFT JOIN dbuser j2 ON j2.dbuserid = t.salespersonuid
     LEFT JOIN dbuser j3 ON j3.dbuserid = t.taxcontactuid
+    WHERE p_teammemberuid IN (t.adminuid, t.salespersonuid, t.taxcontactuid)
     ORDER BY t.clientid
 $$;
 
@@ -1004,13 +1019,14 @@ $$;
 -- usp_GetFileRef_FileStorageList (get-list)
 CREATE FUNCTION usp_getfileref_filestoragelist(
     p_filerefid int DEFAULT NULL)
-RETURNS TABLE (filerefid int, filereffullname varchar, fileextension varchar, filename varchar, filestoragename varchar, filesubtypeadminname varchar)
+RETURNS TABLE (filerefid int, filestoragename varchar, filereffullname varchar, fileextension varchar, filename varchar, filesubtypeadminname varchar)
 LANGUAGE sql STABLE AS $$
+    -- Jobs/FileChecker reads the storage name second and takes the last row's as the highest id
     SELECT t.filerefid::int AS filerefid,
+           COALESCE(t.filestoragename, t.filerefid::varchar)::varchar AS filestoragename,
            t.filereffullname::varchar AS filereffullname,
            t.fileextension::varchar AS fileextension,
            t.filename::varchar AS filename,
-           t.filestoragename::varchar AS filestoragename,
            t.filesubtypeadminname::varchar AS filesubtypeadminname
     FROM fileref t
     WHERE (p_filerefid IS NULL OR t.filerefid = p_filerefid)
@@ -1431,7 +1447,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.iseust, false) AS iseust,
            COALESCE(t.iseustdubai, false) AS iseustdubai,
            COALESCE(t.iseustmelbourne, false) AS iseustmelbourne,
-           NULL::varchar AS officename,
+           t.officename::varchar AS officename,
            t.phoneno::varchar AS phoneno
     FROM office t
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -1686,8 +1702,9 @@ RETURNS TABLE (inhousekpidays int, servicelineid int, servicelinename varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.inhousekpidays::int AS inhousekpidays,
            t.servicelineid::int AS servicelineid,
-           NULL::varchar AS servicelinename
+           t.servicelinename::varchar AS servicelinename
     FROM serviceline t
+    WHERE (p_hasoffice IS NOT TRUE OR EXISTS (SELECT FROM office o WHERE o.servicelineid = t.servicelineid))
     ORDER BY t.servicelineid
 $$;
 
@@ -1872,8 +1889,8 @@ $$;
 CREATE FUNCTION usp_getteamleavetype()
 RETURNS TABLE (leavetypeid int, leavetypename varchar, ispublicholiday boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT t.leavetypeid::int AS leavetypeid,
-           t.leavetypename::varchar AS leavetypename,
+    SELECT t.teamleavetypeid::int AS leavetypeid,
+           t.teamleavetypename::varchar AS leavetypename,
            COALESCE(t.ispublicholiday, false) AS ispublicholiday
     FROM teamleavetype t
     ORDER BY t.teamleavetypeid
@@ -2037,11 +2054,11 @@ LANGUAGE sql STABLE AS $$
            t.workflowstatusid::int AS workflowstatusid,
            t.workflowstatusname::varchar AS workflowstatusname,
            t.sortorder::int AS sortorder,
-           0::int AS workflowactionstatuscount,
+           (SELECT count(*) FROM workflowaction a WHERE a.workflowstatusid = t.workflowstatusid)::int AS workflowactionstatuscount,
            COALESCE(t.isinitial, false) AS isinitial,
-           NULL::int AS trafficlightid,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN t.iscomplete THEN 4 ELSE 1 END)::int AS trafficlightid,
            COALESCE(t.isactive, false) AS isactive,
-           0::int AS workflowactionassigntostatuscount,
+           (SELECT count(*) FROM workflowaction a WHERE a.assigntoworkflowstatusid = t.workflowstatusid)::int AS workflowactionassigntostatuscount,
            COALESCE(t.isworkable, false) AS isworkable
     FROM workflowstatus t
     WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)

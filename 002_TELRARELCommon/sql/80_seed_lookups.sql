@@ -2402,3 +2402,86 @@ INSERT INTO dbsecuritygroup (securitygroupid, securitygroupname) VALUES
     (597, 'User Leave Allowance'),
     (598, 'User Team Members'),
     (599, 'Web Public');
+
+INSERT INTO taxreturntype (taxreturntypeid, taxreturntypename, ismaster) VALUES
+    (1, 'Master V1', true),
+    (4, 'Master V2', true);
+SELECT setval(pg_get_serial_sequence('taxreturntype', 'taxreturntypeid'), 4);
+
+-- The statuses a project moves through: those Enums.WorkflowStatus names (37, 38, 40, 58) and the
+-- fewest others that lead up to them (a new project starts Not Started, then each team role's step).
+INSERT INTO workflowstatus (workflowstatusid, workflowstatusname, sortorder) VALUES
+    (1, 'Not Started', 1),
+    (2, 'Frontloading', 2),
+    (3, 'Preparing', 3),
+    (4, 'Reviewing', 4),
+    (5, 'Signing', 5),
+    (37, 'Delivered For E-Filing', 6),
+    (38, 'E-File Consent Form Recieved', 7),
+    (40, 'E-Filed', 8),
+    (58, 'Delivered For Paper Filing', 9),
+    (59, 'Paper Filed', 10);
+SELECT setval(pg_get_serial_sequence('workflowstatus', 'workflowstatusid'), 100);
+
+-- Lookups that jobs need and no screen creates: the fewest plain rows that let each job run.
+INSERT INTO projectcomplexity (projectcomplexityid, projectcomplexityname) VALUES
+    (1, 'Simple'),
+    (2, 'Standard'),
+    (3, 'Complex');
+SELECT setval(pg_get_serial_sequence('projectcomplexity', 'projectcomplexityid'), 3);
+
+INSERT INTO filingmethod (filingmethodid, filingmethodname) VALUES
+    (1, 'E-File'),
+    (2, 'Paper');
+SELECT setval(pg_get_serial_sequence('filingmethod', 'filingmethodid'), 2);
+
+-- In-house KPIs: not yet in house, within, at risk, exceeded; role KPIs: within or exceeded
+INSERT INTO kpistatus (kpistatusid, kpistatusname, isrole) VALUES
+    (1, 'Not Yet In House', false),
+    (2, 'Within KPI', true),
+    (3, 'At Risk', false),
+    (4, 'Exceeded KPI', true);
+SELECT setval(pg_get_serial_sequence('kpistatus', 'kpistatusid'), 4);
+
+INSERT INTO qualityrating (qualityratingid, rating) VALUES
+    (1, '1 - Poor'),
+    (2, '2 - Below Standard'),
+    (3, '3 - Standard'),
+    (4, '4 - Good'),
+    (5, '5 - Excellent');
+SELECT setval(pg_get_serial_sequence('qualityrating', 'qualityratingid'), 5);
+
+INSERT INTO projectstatus (projectstatusid, projectstatusname) VALUES
+    (1, 'Not Complete'),
+    (2, 'Complete');
+SELECT setval(pg_get_serial_sequence('projectstatus', 'projectstatusid'), 2);
+
+INSERT INTO engagementletterstatus (engagementletterstatusid, engagementletterstatusname) VALUES
+    (1, 'Not Sent'),
+    (2, 'Sent'),
+    (3, 'Accepted');
+SELECT setval(pg_get_serial_sequence('engagementletterstatus', 'engagementletterstatusid'), 3);
+
+-- One service line and one office (the Offices list has no Add), on the EUST workflow.
+INSERT INTO serviceline (servicelineid, servicelinename, inhousekpidays) VALUES (1, 'Tax Compliance', 30);
+SELECT setval(pg_get_serial_sequence('serviceline', 'servicelineid'), 100);
+INSERT INTO servicelinerole (servicelineid, teamroleid, rolekpidays)
+SELECT 1, t.teamroleid, 5 FROM teamrole t WHERE t.teamroleid IN (2, 3, 4, 5);
+INSERT INTO office (officeid, officename, cchofficename, servicelineid, workflowtypeid, currencyid, emailremoteserverid, phoneno)
+VALUES (1, 'Main Office', 'Main Office', 1, 1, 1, 1, '+1 555 0100');
+SELECT setval(pg_get_serial_sequence('office', 'officeid'), 100);
+
+-- Each workflow type's actions: from each status to the next, to the team role that works it.
+INSERT INTO workflowaction (workflowactionname, workflowtypeid, workflowstatusid, assigntoworkflowstatusid, assigntoteamroleid, isactive)
+SELECT a.workflowactionname, w.workflowtypeid, a.workflowstatusid, a.assigntoworkflowstatusid, a.assigntoteamroleid, true
+FROM workflowtype w CROSS JOIN (VALUES
+    ('Send to Frontloader', 1, 2, 2),
+    ('Send to Preparer', 2, 3, 3),
+    ('Send to Reviewer', 3, 4, 4),
+    ('Send to Signer', 4, 5, 5),
+    ('Deliver for E-Filing', 5, 37, 1),
+    ('Deliver for Paper Filing', 5, 58, 1),
+    ('E-File Consent Form Received', 37, 38, 1),
+    ('E-Filed', 38, 40, 1),
+    ('Paper Filed', 58, 59, 1)) AS a (workflowactionname, workflowstatusid, assigntoworkflowstatusid, assigntoteamroleid)
+ORDER BY w.workflowtypeid, a.workflowstatusid, a.assigntoworkflowstatusid;

@@ -56,3 +56,8 @@ UPDATE taxpaymenttype SET ispayment = (taxpaymenttypeid = 1);
 UPDATE taxpreferredsavingsaccounttype SET istfsa = (taxpreferredsavingsaccounttypeid = 1),
     isresp = (taxpreferredsavingsaccounttypeid = 2), isisa = (taxpreferredsavingsaccounttypeid = 3),
     isother = (taxpreferredsavingsaccounttypeid = 4);
+-- a new project starts Not Started; the team roles' steps are in house and workable; E-Filed and
+-- Paper Filed complete it
+UPDATE workflowstatus SET isactive = true, isinitial = (workflowstatusid = 1),
+    isinhouse = (workflowstatusid BETWEEN 2 AND 5), isworkable = (workflowstatusid NOT IN (40, 59)),
+    iscomplete = (workflowstatusid IN (40, 59));

@@ -49,9 +49,28 @@ INSERT INTO dbuser (dbuserid, username, displayname, userinitials, emailaddress,
     (2, 'user', 'Plain User', 'USR', 'user@127.0.0.1', 5, true, 7, true, DATE '2020-01-01');
 SELECT setval(pg_get_serial_sequence('dbuser', 'dbuserid'), 100);
 
--- Their team roles: admin is an Admin, Salesperson and Tax Contact Coordinator, user a Tax
--- Contact Coordinator and Preparer (the client screens' user combos list these).
-INSERT INTO dbuserteamrole (dbuserid, teamroleid) VALUES (1, 7), (1, 9), (1, 1), (2, 1), (2, 3);
+-- Their team roles: admin is an Admin, Salesperson, Tax Contact Coordinator and works every
+-- workflow step, user a Tax Contact Coordinator, Frontloader and Preparer (the client screens' user
+-- combos and a project action's Assign To list these).
+INSERT INTO dbuserteamrole (dbuserid, teamroleid) VALUES (1, 7), (1, 9), (1, 1), (1, 2), (1, 3), (1, 4), (1, 5),
+    (2, 1), (2, 2), (2, 3);
+
+-- What timesheets, leave and the reports need of them: a location (with its leave allowances),
+-- a job title, a user group, a work pattern and working hours; admin approves both users' leave.
+INSERT INTO location (locationid, locationname, isactive, defaultworkpatternid, defaultleaveallowance, defaultsickleaveallowance)
+VALUES (1, 'Main Location', true, 1, 25, 10);
+SELECT setval(pg_get_serial_sequence('location', 'locationid'), 100);
+INSERT INTO jobtitlegroup (jobtitlegroupid, jobtitlegroupname) VALUES (1, 'Tax Staff');
+SELECT setval(pg_get_serial_sequence('jobtitlegroup', 'jobtitlegroupid'), 100);
+INSERT INTO jobtitle (jobtitleid, jobtitlename, jobtitlegroupid, isactive, targetefficiencyhours) VALUES
+    (1, 'Tax Manager', 1, true, 1200),
+    (2, 'Tax Associate', 1, true, 1200);
+SELECT setval(pg_get_serial_sequence('jobtitle', 'jobtitleid'), 100);
+INSERT INTO usergroup (usergroupid, usergroupname) VALUES (1, 'Tax Team');
+SELECT setval(pg_get_serial_sequence('usergroup', 'usergroupid'), 100);
+UPDATE dbuser SET locationid = 1, usergroupid = 1, workpatternid = 1, workinghours = 8, leaveapproveruid = 1,
+    jobtitleid = CASE WHEN dbuserid = 1 THEN 1 ELSE 2 END, coachuid = CASE WHEN dbuserid = 2 THEN 1 END
+WHERE dbuserid IN (1, 2);
 
 SELECT FROM usp_permissions_savedbuserpassword(1, 'telrarel1', 1);
 SELECT FROM usp_permissions_savedbuserpassword(2, 'telrarel1', 1);

@@ -70,11 +70,11 @@ Public Class API
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
                 If item.IsMaxRows Then
-                    If (Not GeneralHelpers.ExactMatch(item.ClientID, ClientID)) Then
+                    If (Not GeneralHelpers.ExactMatch(item.ClientID, ClientID)) OrElse (Not GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText)) Then
                         Continue For
                     End If
                 Else
-                    If item.ClientID.HasValue AndAlso (Not GeneralHelpers.ExactMatch(item.ClientID, ClientID)) Then
+                    If (item.ClientID.HasValue AndAlso (Not GeneralHelpers.ExactMatch(item.ClientID, ClientID))) OrElse (Not GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText)) Then
                         Continue For
                     End If
                 End If
