@@ -1,6 +1,78 @@
 -- Procedures of part P4-practice-cch-fx: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- Every figure and name the project Gets read, computed once from the project, its client, office,
+-- type and actions: the days in house (since the first action into an in-house status) and with
+-- the current team role (since the last action) against the service line's KPIs, the workflow
+-- status and team role the project is assigned to, and the users who worked each team role.
+CREATE VIEW telrarel_project AS
+SELECT p.*,
+       CASE WHEN p.inhousekpidays IS NULL OR p.inhousedays IS NULL THEN 1
+            WHEN p.inhousedays > p.inhousekpidays THEN 4
+            WHEN p.inhousedays > 0.8 * p.inhousekpidays THEN 3 ELSE 2 END AS inhousekpistatusid,
+       CASE WHEN p.rolekpidays IS NULL OR p.iscomplete THEN NULL WHEN p.teamroledays > p.rolekpidays THEN 4 ELSE 2 END AS rolekpistatusid
+FROM (
+    SELECT t.projectid, t.cchformid, t.filingmethodid, t.formqty, t.originalduedate, t.parentprojectid, t.projectcomplexityid,
+           t.projectname, t.projecttypeid, t.taxyearfrom, t.taxyearto, t.clientid, t.projectcomplexitynotes, t.kpideliverydate,
+           t.rolekpitrafficlightid, t.inhousekpitrafficlightid, t.assignedtouid, t.assignedtoteamroleid, t.compositeduedate,
+           t.isurgent, t.notes, t.legacyprojectid, t.iscomplete, NOT t.iscomplete AS isnotcomplete, t.completeddate, t.officeid,
+           t.teammemberuid, t.assignedtoworkflowstatusid, t.workflowtypeid, t.frontloaderuid,
+           fm.filingmethodname, o.officename, pc.projectcomplexityname, ta.taxauthorityname, pt.taxauthorityid,
+           (t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END) AS taxyeartext,
+           COALESCE(t.taxyearto, t.taxyearfrom) AS compositetaxyearto,
+           wt.workflowtypename, co.countryname AS currentcountryname,
+           concat_ws(' ', c.firstname, c.lastname) AS clientname, c.clientref, c.emailaddress AS clientemailaddress,
+           concat_ws(' - ', concat_ws(' ', c.firstname, c.lastname), COALESCE(pt.projecttypecode, t.projectname),
+               t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END) AS projectfullname,
+           concat_ws(' - ', pt.projecttypecode, pt.projecttypename) AS projecttypefullname, pt.projecttypecode,
+           COALESCE(pt.hasparentproject, false) AS hasparentproject,
+           tr.teamrolename AS assignedtoteamrolename, ws.workflowstatusname AS assignedtoworkflowstatusname,
+           COALESCE(ws.isworkable, false) AS isworkable,
+           CASE WHEN t.iscomplete THEN 2 ELSE 1 END AS projectstatusid,
+           c.adminuid, c.taxcontactuid, c.isactive,
+           ua.displayname AS adminuserdisplayname, ut.displayname AS taxcontactuserdisplayname, us.displayname AS salespersonuserdisplayname,
+           u.displayname AS assignedtouserdisplayname, u.nextworkingdate,
+           sl.inhousekpidays, slr.rolekpidays,
+           (SELECT (COALESCE(t.completeddate, current_date) - min(a.addeddatetime)::date)::numeric FROM projectaction a
+            JOIN workflowaction wa ON wa.workflowactionid = a.workflowactionid
+            JOIN workflowstatus s ON s.workflowstatusid = wa.assigntoworkflowstatusid WHERE a.projectid = t.projectid AND s.isinhouse) AS inhousedays,
+           (current_date - COALESCE((SELECT max(a.addeddatetime) FROM projectaction a WHERE a.projectid = t.projectid), t.addeddatetime)::date)::numeric AS teamroledays,
+           (SELECT count(*) FROM clientextensiontype e WHERE e.clientid = t.clientid AND e.taxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom))::int AS clientextensiontypecount,
+           (SELECT count(*) FROM project r WHERE r.clientid = t.clientid AND r.projectid <> t.projectid)::int AS relatedprojectcount,
+           (SELECT count(*) FROM projectaction a WHERE a.projectid = t.projectid)::int AS projectactioncount,
+           EXISTS (SELECT FROM taxreturn r WHERE r.clientid = t.clientid AND r.taxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom)) AS hastaxreturn,
+           pp.projectname AS parentprojectshortname,
+           CASE WHEN pp.projectid IS NOT NULL THEN concat_ws(' - ', pp.projectname, pp.taxyearfrom::varchar) END AS parentprojectfullname,
+           EXISTS (SELECT FROM legacyproject l WHERE l.projectid = t.projectid) AS haslegacyproject,
+           (SELECT count(*) FROM project r WHERE r.parentprojectid = t.projectid)::int AS childprojectcount,
+           (SELECT count(*) FROM legacyproject l WHERE l.clientid = t.clientid)::int AS relatedlegacyprojectcount,
+           (SELECT count(*) FROM projectquality q WHERE q.projectid = t.projectid)::int AS projectqualitycount,
+           af.affiliationname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 2 ORDER BY a.projectactionid DESC LIMIT 1) AS frontloaderuserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 3 ORDER BY a.projectactionid DESC LIMIT 1) AS prepareruserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 4 ORDER BY a.projectactionid DESC LIMIT 1) AS revieweruserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 5 ORDER BY a.projectactionid DESC LIMIT 1) AS signeruserdisplayname
+    FROM project t
+    LEFT JOIN client c ON c.clientid = t.clientid
+    LEFT JOIN affiliation af ON af.affiliationid = c.affiliationid
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
+    LEFT JOIN servicelinerole slr ON slr.servicelineid = o.servicelineid AND slr.teamroleid = t.assignedtoteamroleid
+    LEFT JOIN filingmethod fm ON fm.filingmethodid = t.filingmethodid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
+    LEFT JOIN taxauthority ta ON ta.taxauthorityid = pt.taxauthorityid
+    LEFT JOIN workflowtype wt ON wt.workflowtypeid = t.workflowtypeid
+    LEFT JOIN workflowstatus ws ON ws.workflowstatusid = t.assignedtoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assignedtoteamroleid
+    LEFT JOIN country co ON co.countryid = c.currentcountryid
+    LEFT JOIN dbuser u ON u.dbuserid = t.assignedtouid
+    LEFT JOIN dbuser ua ON ua.dbuserid = c.adminuid
+    LEFT JOIN dbuser ut ON ut.dbuserid = c.taxcontactuid
+    LEFT JOIN dbuser us ON us.dbuserid = c.salespersonuid
+    LEFT JOIN project pp ON pp.projectid = t.parentprojectid
+) p;
+
 -- usp_DeleteCCHTaxReturnField (delete)
 CREATE FUNCTION usp_deletecchtaxreturnfield(
     p_taxreturnfieldid int DEFAULT NULL)
@@ -697,16 +769,21 @@ CREATE FUNCTION usp_getoffice_list(
     p_iscchtaxreturnimport boolean DEFAULT NULL)
 RETURNS TABLE (cchofficename varchar, currencycode varchar, emailremoteserverusername varchar, iscchtaxreturnimport boolean, officeid int, officename varchar, servicelinename varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchofficename,
+    -- an office takes part in the CCH tax return import when it has a CCH office name
+    SELECT t.cchofficename::varchar AS cchofficename,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS emailremoteserverusername,
-           false AS iscchtaxreturnimport,
+           rs.username::varchar AS emailremoteserverusername,
+           (t.cchofficename IS NOT NULL) AS iscchtaxreturnimport,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::varchar AS servicelinename,
-           NULL::varchar AS workflowtypename
+           t.officename::varchar AS officename,
+           sl.servicelinename::varchar AS servicelinename,
+           w.workflowtypename::varchar AS workflowtypename
     FROM office t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = t.emailremoteserverid
+    LEFT JOIN serviceline sl ON sl.servicelineid = t.servicelineid
+    LEFT JOIN workflowtype w ON w.workflowtypeid = t.workflowtypeid
+    WHERE (p_iscchtaxreturnimport IS NOT TRUE OR t.cchofficename IS NOT NULL)
     ORDER BY t.officeid
 $$;
 
@@ -716,10 +793,11 @@ CREATE FUNCTION usp_getoffice_simplelist(
 RETURNS TABLE (officeid int, officename varchar, servicelineid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::int AS servicelineid
+           t.officename::varchar AS officename,
+           t.servicelineid::int AS servicelineid
     FROM office t
-    ORDER BY t.officeid
+    WHERE (p_servicelineid IS NULL OR t.servicelineid = p_servicelineid)
+    ORDER BY t.officename, t.officeid
 $$;
 
 -- usp_GetProject (get-entity)
@@ -727,75 +805,72 @@ CREATE FUNCTION usp_getproject(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (cchformid int, filingmethodid int, formqty int, originalduedate date, parentprojectid int, projectcomplexityid int, projectid int, projectname varchar, projecttypeid int, taxyearfrom int, taxyearto int, clientid int, filingmethodname varchar, officename varchar, projectcomplexityname varchar, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, currentcountryname varchar, projectfullname varchar, clientname varchar, projecttypefullname varchar, assignedtoteamrolename varchar, assignedtoworkflowstatusname varchar, projectcomplexitynotes varchar, hasparentproject boolean, inhousedays numeric, inhousekpidays int, inhousekpistatusname varchar, rolekpidays int, rolekpistatusname varchar, teamroledays numeric, kpideliverydate date, clientextensiontypecount int, rolekpitrafficlightid int, trafficlightid int, hasrelatedproject boolean, relatedprojectcount int, inhousekpitrafficlightid int, projectstatusname varchar, projectactioncount int, assignedtouid int, assignedtoteamroleid int, compositeduedate date, isurgent boolean, notes varchar, compositetaxyearto int, hastaxreturn boolean, parentprojectshortname varchar, clientref varchar, legacyprojectid int, isnotcomplete boolean, iscomplete boolean, haslegacyproject boolean, childprojectcount int, haschildproject boolean, relatedlegacyprojectcount int, hasrelatedlegacyproject boolean, projectqualitycount int, projectandaffliationfullname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.cchformid::int AS cchformid,
-           t.filingmethodid::int AS filingmethodid,
-           t.formqty::int AS formqty,
-           t.originalduedate::date AS originalduedate,
-           t.parentprojectid::int AS parentprojectid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           t.projecttypeid::int AS projecttypeid,
-           t.taxyearfrom::int AS taxyearfrom,
-           t.taxyearto::int AS taxyearto,
-           t.clientid::int AS clientid,
-           j1.filingmethodname::varchar AS filingmethodname,
-           j2.officename::varchar AS officename,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS taxauthorityname,
-           j2.taxyeartext::varchar AS taxyeartext,
-           j3.workflowtypename::varchar AS workflowtypename,
-           NULL::varchar AS currentcountryname,
-           NULL::varchar AS projectfullname,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
-           NULL::varchar AS projecttypefullname,
-           NULL::varchar AS assignedtoteamrolename,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           t.projectcomplexitynotes::varchar AS projectcomplexitynotes,
-           COALESCE(j5.hasparentproject, false) AS hasparentproject,
-           NULL::numeric AS inhousedays,
-           NULL::int AS inhousekpidays,
-           NULL::varchar AS inhousekpistatusname,
-           NULL::int AS rolekpidays,
-           NULL::varchar AS rolekpistatusname,
-           NULL::numeric AS teamroledays,
-           t.kpideliverydate::date AS kpideliverydate,
-           0::int AS clientextensiontypecount,
-           t.rolekpitrafficlightid::int AS rolekpitrafficlightid,
-           NULL::int AS trafficlightid,
-           false AS hasrelatedproject,
-           0::int AS relatedprojectcount,
-           t.inhousekpitrafficlightid::int AS inhousekpitrafficlightid,
-           NULL::varchar AS projectstatusname,
-           (SELECT count(*) FROM projectaction c WHERE c.projectid = t.projectid)::int AS projectactioncount,
-           t.assignedtouid::int AS assignedtouid,
-           t.assignedtoteamroleid::int AS assignedtoteamroleid,
-           t.compositeduedate::date AS compositeduedate,
-           COALESCE(t.isurgent, false) AS isurgent,
-           t.notes::varchar AS notes,
-           NULL::int AS compositetaxyearto,
-           false AS hastaxreturn,
-           NULL::varchar AS parentprojectshortname,
-           j6.clientref::varchar AS clientref,
-           t.legacyprojectid::int AS legacyprojectid,
-           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
-           COALESCE(t.iscomplete, false) AS iscomplete,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           0::int AS childprojectcount,
-           false AS haschildproject,
-           0::int AS relatedlegacyprojectcount,
-           false AS hasrelatedlegacyproject,
-           (SELECT count(*) FROM projectquality c WHERE c.projectid = t.projectid)::int AS projectqualitycount,
-           NULL::varchar AS projectandaffliationfullname
-    FROM project t
-    LEFT JOIN filingmethod j1 ON j1.filingmethodid = t.filingmethodid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
-    LEFT JOIN projecttype j5 ON j5.projecttypeid = t.projecttypeid
-    LEFT JOIN client j6 ON j6.clientid = t.clientid
-    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
-    ORDER BY t.projectid
+    SELECT v.cchformid::int AS cchformid,
+           v.filingmethodid::int AS filingmethodid,
+           v.formqty::int AS formqty,
+           v.originalduedate::date AS originalduedate,
+           v.parentprojectid::int AS parentprojectid,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxyearfrom::int AS taxyearfrom,
+           v.taxyearto::int AS taxyearto,
+           v.clientid::int AS clientid,
+           v.filingmethodname::varchar AS filingmethodname,
+           v.officename::varchar AS officename,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           v.workflowtypename::varchar AS workflowtypename,
+           v.currentcountryname::varchar AS currentcountryname,
+           v.projectfullname::varchar AS projectfullname,
+           v.clientname::varchar AS clientname,
+           v.projecttypefullname::varchar AS projecttypefullname,
+           v.assignedtoteamrolename::varchar AS assignedtoteamrolename,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.projectcomplexitynotes::varchar AS projectcomplexitynotes,
+           v.hasparentproject::boolean AS hasparentproject,
+           v.inhousedays::numeric AS inhousedays,
+           v.inhousekpidays::int AS inhousekpidays,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           v.rolekpidays::int AS rolekpidays,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           v.teamroledays::numeric AS teamroledays,
+           v.kpideliverydate::date AS kpideliverydate,
+           v.clientextensiontypecount::int AS clientextensiontypecount,
+           (CASE v.rolekpistatusid WHEN 4 THEN 3 WHEN 2 THEN 1 END)::int AS rolekpitrafficlightid,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (v.relatedprojectcount > 0)::boolean AS hasrelatedproject,
+           v.relatedprojectcount::int AS relatedprojectcount,
+           (CASE v.inhousekpistatusid WHEN 4 THEN 3 WHEN 3 THEN 2 WHEN 2 THEN 1 END)::int AS inhousekpitrafficlightid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projectactioncount::int AS projectactioncount,
+           v.assignedtouid::int AS assignedtouid,
+           v.assignedtoteamroleid::int AS assignedtoteamroleid,
+           v.compositeduedate::date AS compositeduedate,
+           v.isurgent::boolean AS isurgent,
+           v.notes::varchar AS notes,
+           v.compositetaxyearto::int AS compositetaxyearto,
+           v.hastaxreturn::boolean AS hastaxreturn,
+           v.parentprojectshortname::varchar AS parentprojectshortname,
+           v.clientref::varchar AS clientref,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.isnotcomplete::boolean AS isnotcomplete,
+           v.iscomplete::boolean AS iscomplete,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.childprojectcount::int AS childprojectcount,
+           (v.childprojectcount > 0)::boolean AS haschildproject,
+           v.relatedlegacyprojectcount::int AS relatedlegacyprojectcount,
+           (v.relatedlegacyprojectcount > 0)::boolean AS hasrelatedlegacyproject,
+           v.projectqualitycount::int AS projectqualitycount,
+           (concat_ws(' - ', v.projectfullname, v.affiliationname))::varchar AS projectandaffliationfullname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_projectid IS NULL OR v.projectid = p_projectid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_AtRiskList (get-list)
@@ -806,36 +881,37 @@ CREATE FUNCTION usp_getproject_atrisklist(
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, atrisktext varchar, inhousedays numeric, inhousekpistatusname varchar, nextworkingdate date, projectname varchar, rolekpistatusname varchar, teamroledays numeric, projectid int, clientname varchar, projecttypecode varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, projectstatusname varchar, assignedtouid int, clientid int, projecttypeid int, taxauthorityid int, parentprojectshortname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS atrisktext,
-           NULL::numeric AS inhousedays,
-           NULL::varchar AS inhousekpistatusname,
-           t.nextworkingdate::date AS nextworkingdate,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS rolekpistatusname,
-           NULL::numeric AS teamroledays,
-           t.projectid::int AS projectid,
-           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
-           j3.projecttypecode::varchar AS projecttypecode,
-           NULL::varchar AS taxauthorityname,
-           j4.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS projectstatusname,
-           t.assignedtouid::int AS assignedtouid,
-           t.clientid::int AS clientid,
-           t.projecttypeid::int AS projecttypeid,
-           j3.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS parentprojectshortname
-    FROM project t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j4 ON j4.legacyprojectid = t.legacyprojectid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           (CASE WHEN v.inhousekpistatusid = 4 THEN 'In house KPI exceeded' WHEN v.inhousekpistatusid = 3 THEN 'In house KPI at risk' WHEN v.rolekpistatusid = 4 THEN 'Team role KPI exceeded' END)::varchar AS atrisktext,
+           v.inhousedays::numeric AS inhousedays,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           v.nextworkingdate::date AS nextworkingdate,
+           v.projectname::varchar AS projectname,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           v.teamroledays::numeric AS teamroledays,
+           v.projectid::int AS projectid,
+           v.clientname::varchar AS clientname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.assignedtouid::int AS assignedtouid,
+           v.clientid::int AS clientid,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.parentprojectshortname::varchar AS parentprojectshortname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE NOT v.iscomplete AND (v.inhousekpistatusid IN (3, 4) OR v.rolekpistatusid = 4)
+      AND (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_ChildList (get-list)
@@ -843,21 +919,21 @@ CREATE FUNCTION usp_getproject_childlist(
     p_parentprojectid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, parentprojectid int, projectid int, projectname varchar, projectstatusname varchar, projecttypecode varchar, taxyeartext varchar, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           t.parentprojectid::int AS parentprojectid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS projectstatusname,
-           j2.projecttypecode::varchar AS projecttypecode,
-           j3.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid
-    FROM project t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
-    WHERE (p_parentprojectid IS NULL OR t.parentprojectid = p_parentprojectid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.parentprojectid::int AS parentprojectid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_parentprojectid IS NULL OR v.parentprojectid = p_parentprojectid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_CurrentSimpleList (get-list)
@@ -865,12 +941,15 @@ CREATE FUNCTION usp_getproject_currentsimplelist(
     p_clientid int DEFAULT NULL)
 RETURNS TABLE (clientid int, projectfullname varchar, projectid int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid
-    FROM project t
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.clientid::int AS clientid,
+           v.projectfullname::varchar AS projectfullname,
+           v.projectid::int AS projectid
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE NOT v.iscomplete AND (p_clientid IS NULL OR v.clientid = p_clientid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_FileholderList (get-list)
@@ -883,39 +962,42 @@ CREATE FUNCTION usp_getproject_fileholderlist(
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouid int, assignedtoworkflowstatusname varchar, childprojectcount int, clientid int, clientname varchar, clientref varchar, compositeduedate date, filterworkflowstatusid int, formqty int, haslegacyproject boolean, isurgent boolean, legacyprojectid int, officename varchar, projectcomplexityname varchar, projectid int, projectstatusid int, projectstatusname varchar, projecttypecode varchar, projecttypeid int, taxauthorityid int, taxyeartext varchar, trafficlightid int, projectname varchar, teamroledays numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.assignedtouid::int AS assignedtouid,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           0::int AS childprojectcount,
-           t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           j2.clientref::varchar AS clientref,
-           t.compositeduedate::date AS compositeduedate,
-           NULL::int AS filterworkflowstatusid,
-           t.formqty::int AS formqty,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           COALESCE(t.isurgent, false) AS isurgent,
-           t.legacyprojectid::int AS legacyprojectid,
-           j3.officename::varchar AS officename,
-           j3.projectcomplexityname::varchar AS projectcomplexityname,
-           t.projectid::int AS projectid,
-           NULL::int AS projectstatusid,
-           NULL::varchar AS projectstatusname,
-           j4.projecttypecode::varchar AS projecttypecode,
-           t.projecttypeid::int AS projecttypeid,
-           j4.taxauthorityid::int AS taxauthorityid,
-           j3.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           t.projectname::varchar AS projectname,
-           NULL::numeric AS teamroledays
-    FROM project t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouid::int AS assignedtouid,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.childprojectcount::int AS childprojectcount,
+           v.clientid::int AS clientid,
+           v.clientname::varchar AS clientname,
+           v.clientref::varchar AS clientref,
+           v.compositeduedate::date AS compositeduedate,
+           (v.assignedtoworkflowstatusid)::int AS filterworkflowstatusid,
+           v.formqty::int AS formqty,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.isurgent::boolean AS isurgent,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.officename::varchar AS officename,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.projectid::int AS projectid,
+           v.projectstatusid::int AS projectstatusid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           v.projectname::varchar AS projectname,
+           v.teamroledays::numeric AS teamroledays
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filterworkflowstatusid IS NULL OR (p_filterworkflowstatusid = -2 AND NOT v.iscomplete)
+           OR (p_filterworkflowstatusid = -1 AND v.isworkable AND NOT v.iscomplete) OR v.assignedtoworkflowstatusid = p_filterworkflowstatusid)
+      AND (p_projectstatusid IS NULL OR v.projectstatusid = p_projectstatusid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_List (get-list)
@@ -937,68 +1019,74 @@ CREATE FUNCTION usp_getproject_list(
     p_completeddateto date DEFAULT NULL)
 RETURNS TABLE (assignedtouid int, clientid int, filtertaxyear int, formqty int, officeid int, officename varchar, projectcomplexityid int, projectcomplexityname varchar, projectid int, projectname varchar, projecttypeid int, taxauthorityid int, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, clientname varchar, assignedtoworkflowstatusname varchar, assignedtouserdisplayname varchar, inhousekpistatusname varchar, rolekpistatusname varchar, trafficlightid int, adminuid int, adminuserdisplayname varchar, taxcontactuid int, taxcontactuserdisplayname varchar, filterworkflowstatusid int, projectstatusid int, projectstatusname varchar, compositeduedate date, isurgent boolean, projecttypecode varchar, clientref varchar, hasnoparentproject boolean, inhousedays numeric, teamroledays numeric, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, haslegacyproject boolean, legacyprojectid int, childprojectcount int, parentprojectfullname varchar, teammemberuid int, completeddate date, clientemailaddress varchar, salespersonuserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.assignedtouid::int AS assignedtouid,
-           t.clientid::int AS clientid,
-           NULL::int AS filtertaxyear,
-           t.formqty::int AS formqty,
-           t.officeid::int AS officeid,
-           j1.officename::varchar AS officename,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           j1.projectcomplexityname::varchar AS projectcomplexityname,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           t.projecttypeid::int AS projecttypeid,
-           j2.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS taxauthorityname,
-           j1.taxyeartext::varchar AS taxyeartext,
-           j3.workflowtypename::varchar AS workflowtypename,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           j5.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS inhousekpistatusname,
-           NULL::varchar AS rolekpistatusname,
-           NULL::int AS trafficlightid,
-           j6.adminuid::int AS adminuid,
-           j1.adminuserdisplayname::varchar AS adminuserdisplayname,
-           j6.taxcontactuid::int AS taxcontactuid,
-           j1.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
-           NULL::int AS filterworkflowstatusid,
-           NULL::int AS projectstatusid,
-           NULL::varchar AS projectstatusname,
-           t.compositeduedate::date AS compositeduedate,
-           COALESCE(t.isurgent, false) AS isurgent,
-           j2.projecttypecode::varchar AS projecttypecode,
-           j6.clientref::varchar AS clientref,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           NULL::numeric AS inhousedays,
-           NULL::numeric AS teamroledays,
-           j7.displayname::varchar AS frontloaderuserdisplayname,
-           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
-           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
-           j1.signeruserdisplayname::varchar AS signeruserdisplayname,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           t.legacyprojectid::int AS legacyprojectid,
-           0::int AS childprojectcount,
-           NULL::varchar AS parentprojectfullname,
-           t.teammemberuid::int AS teammemberuid,
-           t.completeddate::date AS completeddate,
-           NULL::varchar AS clientemailaddress,
-           j1.salespersonuserdisplayname::varchar AS salespersonuserdisplayname
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
-    LEFT JOIN dbuser j5 ON j5.dbuserid = t.assignedtouid
-    LEFT JOIN client j6 ON j6.clientid = t.clientid
-    LEFT JOIN dbuser j7 ON j7.dbuserid = t.frontloaderuid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouid::int AS assignedtouid,
+           v.clientid::int AS clientid,
+           (COALESCE(p_filtertaxyear, v.taxyearfrom))::int AS filtertaxyear,
+           v.formqty::int AS formqty,
+           v.officeid::int AS officeid,
+           v.officename::varchar AS officename,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           v.workflowtypename::varchar AS workflowtypename,
+           v.clientname::varchar AS clientname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           v.adminuid::int AS adminuid,
+           v.adminuserdisplayname::varchar AS adminuserdisplayname,
+           v.taxcontactuid::int AS taxcontactuid,
+           v.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
+           (v.assignedtoworkflowstatusid)::int AS filterworkflowstatusid,
+           v.projectstatusid::int AS projectstatusid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.compositeduedate::date AS compositeduedate,
+           v.isurgent::boolean AS isurgent,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.clientref::varchar AS clientref,
+           (v.parentprojectid IS NULL)::boolean AS hasnoparentproject,
+           v.inhousedays::numeric AS inhousedays,
+           v.teamroledays::numeric AS teamroledays,
+           v.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           v.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           v.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           v.signeruserdisplayname::varchar AS signeruserdisplayname,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.childprojectcount::int AS childprojectcount,
+           v.parentprojectfullname::varchar AS parentprojectfullname,
+           v.teammemberuid::int AS teammemberuid,
+           v.completeddate::date AS completeddate,
+           v.clientemailaddress::varchar AS clientemailaddress,
+           v.salespersonuserdisplayname::varchar AS salespersonuserdisplayname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filtertaxyear IS NULL OR p_filtertaxyear BETWEEN v.taxyearfrom AND v.compositetaxyearto)
+      AND (p_officeid IS NULL OR v.officeid = p_officeid)
+      AND (p_projectcomplexityid IS NULL OR v.projectcomplexityid = p_projectcomplexityid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+      AND (p_adminuid IS NULL OR v.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR v.taxcontactuid = p_taxcontactuid)
+      AND (p_filterworkflowstatusid IS NULL OR (p_filterworkflowstatusid = -2 AND NOT v.iscomplete)
+           OR (p_filterworkflowstatusid = -1 AND v.isworkable AND NOT v.iscomplete) OR v.assignedtoworkflowstatusid = p_filterworkflowstatusid)
+      AND (p_projectstatusid IS NULL OR v.projectstatusid = p_projectstatusid)
+      AND (p_hasnoparentproject IS NOT TRUE OR v.parentprojectid IS NULL)
+      AND (p_teammemberuid IS NULL OR v.teammemberuid = p_teammemberuid)
+      AND (p_completeddatefrom IS NULL OR v.completeddate >= p_completeddatefrom)
+      AND (p_completeddateto IS NULL OR v.completeddate <= p_completeddateto)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_RelatedList (get-list)
@@ -1007,31 +1095,32 @@ CREATE FUNCTION usp_getproject_relatedlist(
     p_filterprojectid int DEFAULT NULL)
 RETURNS TABLE (clientid int, projectid int, projectname varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, filterprojectid int, assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, projectstatusname varchar, childprojectcount int, projecttypecode varchar, parentprojectfullname varchar, completeddate date, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS taxauthorityname,
-           j1.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           NULL::int AS filterprojectid,
-           j2.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS projectstatusname,
-           0::int AS childprojectcount,
-           j3.projecttypecode::varchar AS projecttypecode,
-           NULL::varchar AS parentprojectfullname,
-           t.completeddate::date AS completeddate,
-           j4.displayname::varchar AS frontloaderuserdisplayname,
-           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
-           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
-           j1.signeruserdisplayname::varchar AS signeruserdisplayname
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.assignedtouid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
-    LEFT JOIN dbuser j4 ON j4.dbuserid = t.frontloaderuid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.clientid::int AS clientid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (p_filterprojectid)::int AS filterprojectid,
+           v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.childprojectcount::int AS childprojectcount,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.parentprojectfullname::varchar AS parentprojectfullname,
+           v.completeddate::date AS completeddate,
+           v.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           v.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           v.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           v.signeruserdisplayname::varchar AS signeruserdisplayname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filterprojectid IS NULL OR (v.projectid <> p_filterprojectid
+           AND v.clientid = (SELECT f.clientid FROM project f WHERE f.projectid = p_filterprojectid)))
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_SimpleList (get-list)
@@ -1042,22 +1131,25 @@ CREATE FUNCTION usp_getproject_simplelist(
     p_isactive boolean DEFAULT NULL)
 RETURNS TABLE (projectid int, projectfullname varchar, assignedtoworkflowstatusid int, workflowtypeid int, projectcomplexityid int, clientid int, hasnoparentproject boolean, isactive boolean, frontloaderuid int, projectcomplexityname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.projectid::int AS projectid,
-           NULL::varchar AS projectfullname,
-           t.assignedtoworkflowstatusid::int AS assignedtoworkflowstatusid,
-           t.workflowtypeid::int AS workflowtypeid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           t.clientid::int AS clientid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           COALESCE(j1.isactive, false) AS isactive,
-           t.frontloaderuid::int AS frontloaderuid,
-           j2.projectcomplexityname::varchar AS projectcomplexityname
-    FROM project t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.projectid::int AS projectid,
+           v.projectfullname::varchar AS projectfullname,
+           v.assignedtoworkflowstatusid::int AS assignedtoworkflowstatusid,
+           v.workflowtypeid::int AS workflowtypeid,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.clientid::int AS clientid,
+           (v.parentprojectid IS NULL)::boolean AS hasnoparentproject,
+           v.isactive::boolean AS isactive,
+           v.frontloaderuid::int AS frontloaderuid,
+           v.projectcomplexityname::varchar AS projectcomplexityname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_projectid IS NULL OR v.projectid = p_projectid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_hasnoparentproject IS NOT TRUE OR v.parentprojectid IS NULL)
+      AND (p_isactive IS NOT TRUE OR v.isactive)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProjectAction (get-entity)
@@ -1073,19 +1165,23 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid,
            j2.workflowtypename::varchar AS workflowtypename,
            t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoteamrolename,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            t.assigntouid::int AS assigntouid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isoverrideaddedby, false) AS isoverrideaddedby,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            t.overrideaddedbyuid::int AS overrideaddedbyuid,
            t.overrideaddeddatetime::timestamp AS overrideaddeddatetime,
            t.frontloaderuid::int AS frontloaderuid,
-           NULL::varchar AS projectcomplexityname,
-           NULL::varchar AS projectandaffiliationfullname
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           concat_ws(' - ', v.projectfullname, v.affiliationname)::varchar AS projectandaffiliationfullname
     FROM projectaction t
     LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
     LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
+    LEFT JOIN workflowaction wa ON wa.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = wa.assigntoworkflowstatusid
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
     WHERE (p_projectactionid IS NULL OR t.projectactionid = p_projectactionid)
     ORDER BY t.projectactionid
 $$;
@@ -1095,24 +1191,29 @@ CREATE FUNCTION usp_getprojectaction_list(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, assigntoteamrolename varchar, assigntouserdisplayname varchar, assigntoworkflowstatusname varchar, durationdays int, isinhouse boolean, projectactionid int, projectid int, workflowactionname varchar, workflowtypename varchar, assigntouid int, inhousedays numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
-           NULL::varchar AS assigntoteamrolename,
+    -- each action lasts until the project's next action (or today); its days count in house when
+    -- the status it moved the project to is in house
+    SELECT (to_char(COALESCE(t.overrideaddeddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || ub.displayname, ''))::varchar AS addedtext,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            j1.displayname::varchar AS assigntouserdisplayname,
-           NULL::varchar AS assigntoworkflowstatusname,
-           NULL::int AS durationdays,
-           COALESCE(j2.isinhouse, false) AS isinhouse,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
+           (COALESCE(lead(COALESCE(t.overrideaddeddatetime, t.addeddatetime)) OVER w, localtimestamp)::date - COALESCE(t.overrideaddeddatetime, t.addeddatetime)::date)::int AS durationdays,
+           COALESCE(ts.isinhouse, false) AS isinhouse,
            t.projectactionid::int AS projectactionid,
            t.projectid::int AS projectid,
            j3.workflowactionname::varchar AS workflowactionname,
            j4.workflowtypename::varchar AS workflowtypename,
            t.assigntouid::int AS assigntouid,
-           NULL::numeric AS inhousedays
+           (CASE WHEN ts.isinhouse THEN COALESCE(lead(COALESCE(t.overrideaddeddatetime, t.addeddatetime)) OVER w, localtimestamp)::date - COALESCE(t.overrideaddeddatetime, t.addeddatetime)::date ELSE 0 END)::numeric AS inhousedays
     FROM projectaction t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.assigntouid
-    LEFT JOIN workflowstatus j2 ON j2.workflowstatusid = t.workflowstatusid
+    LEFT JOIN dbuser ub ON ub.dbuserid = CASE WHEN t.isoverrideaddedby THEN t.overrideaddedbyuid ELSE t.addedbyuid END
     LEFT JOIN workflowaction j3 ON j3.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = j3.assigntoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
     LEFT JOIN workflowtype j4 ON j4.workflowtypeid = t.workflowtypeid
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
+    WINDOW w AS (PARTITION BY t.projectid ORDER BY t.projectactionid)
     ORDER BY t.projectactionid
 $$;
 
@@ -1178,6 +1279,9 @@ CREATE FUNCTION usp_getprojectquality(
     p_projectqualityid int DEFAULT NULL)
 RETURNS TABLE (assessmentnotes varchar, commsqualityratingid int, paperqualityratingid int, projectqualityid int, workqualityratingid int, teammemberuserdisplayname varchar, teamrolename varchar, qualityteamrolename varchar, projectfullname varchar, commsqualitydesc varchar, paperqualitydesc varchar, workqualitydesc varchar, isprojectcomplete boolean, cannoteditprojectquality boolean, completeddatetime timestamp, completeduserdisplayname varchar, projectcomplexityname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the assessed member's work is rated by the next team role (a Frontloader's and a
+    -- Preparer's by the Reviewer, a Reviewer's by the Signer), against the descriptions for the
+    -- member's role and job title group
     SELECT t.assessmentnotes::varchar AS assessmentnotes,
            t.commsqualityratingid::int AS commsqualityratingid,
            t.paperqualityratingid::int AS paperqualityratingid,
@@ -1185,19 +1289,25 @@ LANGUAGE sql STABLE AS $$
            t.workqualityratingid::int AS workqualityratingid,
            j1.displayname::varchar AS teammemberuserdisplayname,
            j2.teamrolename::varchar AS teamrolename,
-           NULL::varchar AS qualityteamrolename,
-           NULL::varchar AS projectfullname,
-           NULL::varchar AS commsqualitydesc,
-           NULL::varchar AS paperqualitydesc,
-           NULL::varchar AS workqualitydesc,
+           qr.teamrolename::varchar AS qualityteamrolename,
+           v.projectfullname::varchar AS projectfullname,
+           d.commsqualitydesc::varchar AS commsqualitydesc,
+           d.paperqualitydesc::varchar AS paperqualitydesc,
+           d.workqualitydesc::varchar AS workqualitydesc,
            COALESCE(t.isprojectcomplete, false) AS isprojectcomplete,
-           false AS cannoteditprojectquality,
+           (t.completeddatetime IS NOT NULL AND t.completeddatetime < localtimestamp - interval '30 days') AS cannoteditprojectquality,
            t.completeddatetime::timestamp AS completeddatetime,
-           NULL::varchar AS completeduserdisplayname,
-           NULL::varchar AS projectcomplexityname
+           j3.displayname::varchar AS completeduserdisplayname,
+           v.projectcomplexityname::varchar AS projectcomplexityname
     FROM projectquality t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
     LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
+    LEFT JOIN teamrole qr ON qr.teamroleid = CASE WHEN t.teamroleid IN (2, 3) THEN 4 WHEN t.teamroleid = 4 THEN 5 END
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.completedbyuid
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
+    LEFT JOIN jobtitle jt ON jt.jobtitleid = j1.jobtitleid
+    LEFT JOIN LATERAL (SELECT q.* FROM qualitydesc q WHERE q.teamroleid = t.teamroleid
+                       ORDER BY (q.jobtitlegroupid IS NOT DISTINCT FROM jt.jobtitlegroupid) DESC, q.qualitydescid LIMIT 1) d ON true
     WHERE (p_projectqualityid IS NULL OR t.projectqualityid = p_projectqualityid)
     ORDER BY t.projectqualityid
 $$;
@@ -1239,9 +1349,9 @@ LANGUAGE sql STABLE AS $$
            j2.jobtitlegroupname::varchar AS jobtitlegroupname,
            t.commsqualitydesc::varchar AS commsqualitydesc,
            t.paperqualitydesc::varchar AS paperqualitydesc,
-           NULL::varchar AS shortcommsqualitydesc,
-           NULL::varchar AS shortpaperqualitydesc,
-           NULL::varchar AS shortworkqualitydesc,
+           (CASE WHEN length(t.commsqualitydesc) > 100 THEN left(t.commsqualitydesc, 97) || '...' ELSE t.commsqualitydesc END)::varchar AS shortcommsqualitydesc,
+           (CASE WHEN length(t.paperqualitydesc) > 100 THEN left(t.paperqualitydesc, 97) || '...' ELSE t.paperqualitydesc END)::varchar AS shortpaperqualitydesc,
+           (CASE WHEN length(t.workqualitydesc) > 100 THEN left(t.workqualitydesc, 97) || '...' ELSE t.workqualitydesc END)::varchar AS shortworkqualitydesc,
            t.workqualitydesc::varchar AS workqualitydesc
     FROM qualitydesc t
     LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
@@ -1483,8 +1593,10 @@ CREATE FUNCTION usp_gettimesheet_list(
     p_timesheetsubtypeid int DEFAULT NULL)
 RETURNS TABLE (locationid int, locationname varchar, teammemberuid int, teammemberuserdisplayname varchar, timesheetdate date, timesheethours numeric, timesheetid int, timesheettypename varchar, costcentreid int, projectid int, timesheettypeid int, timesheetyear int, timesheetitemname varchar, officeid int, isnotmissing boolean, trafficlightid int, clientid int, clientname varchar, costcentrename varchar, officename varchar, timesheetsubtypeid int, timesheetsubtypename varchar, localaddedtext varchar, locallastupdatedtext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS locationid,
-           NULL::varchar AS locationname,
+    -- every row is a timesheet that was entered (isnotmissing); its item is the project, else the
+    -- cost centre, else the subtype
+    SELECT j1.locationid::int AS locationid,
+           l.locationname::varchar AS locationname,
            t.teammemberuid::int AS teammemberuid,
            j1.displayname::varchar AS teammemberuserdisplayname,
            t.timesheetdate::date AS timesheetdate,
@@ -1494,33 +1606,42 @@ LANGUAGE sql STABLE AS $$
            t.costcentreid::int AS costcentreid,
            t.projectid::int AS projectid,
            t.timesheettypeid::int AS timesheettypeid,
-           NULL::int AS timesheetyear,
-           NULL::varchar AS timesheetitemname,
+           extract(year FROM t.timesheetdate)::int AS timesheetyear,
+           COALESCE(v.projectfullname, j5.costcentrename, j6.timesheetsubtypename)::varchar AS timesheetitemname,
            j3.officeid::int AS officeid,
-           false AS isnotmissing,
-           NULL::int AS trafficlightid,
+           true AS isnotmissing,
+           (CASE WHEN t.timesheethours > COALESCE(j1.workinghours, 24) THEN 2 ELSE 1 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
+           concat_ws(' ', j3.firstname, j3.lastname)::varchar AS clientname,
            j5.costcentrename::varchar AS costcentrename,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            t.timesheetsubtypeid::int AS timesheetsubtypeid,
            j6.timesheetsubtypename::varchar AS timesheetsubtypename,
-           NULL::varchar AS localaddedtext,
-           NULL::varchar AS locallastupdatedtext
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || ua.displayname, ''))::varchar AS localaddedtext,
+           (to_char(t.updateddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || uu.displayname, ''))::varchar AS locallastupdatedtext
     FROM timesheet t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN location l ON l.locationid = j1.locationid
     LEFT JOIN timesheettype j2 ON j2.timesheettypeid = t.timesheettypeid
-    LEFT JOIN client j3 ON j3.clientid = t.clientid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
+    LEFT JOIN client j3 ON j3.clientid = COALESCE(t.clientid, (SELECT p.clientid FROM project p WHERE p.projectid = t.projectid))
+    LEFT JOIN office o ON o.officeid = j3.officeid
     LEFT JOIN costcentre j5 ON j5.costcentreid = t.costcentreid
     LEFT JOIN timesheetsubtype j6 ON j6.timesheetsubtypeid = t.timesheetsubtypeid
-    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
+    LEFT JOIN dbuser ua ON ua.dbuserid = t.addedbyuid
+    LEFT JOIN dbuser uu ON uu.dbuserid = t.updatedbyuid
+    WHERE (p_locationid IS NULL OR j1.locationid = p_locationid)
+      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_costcentreid IS NULL OR t.costcentreid = p_costcentreid)
       AND (p_projectid IS NULL OR t.projectid = p_projectid)
       AND (p_timesheettypeid IS NULL OR t.timesheettypeid = p_timesheettypeid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_timesheetyear IS NULL OR extract(year FROM t.timesheetdate) = p_timesheetyear)
+      AND (p_datefrom IS NULL OR t.timesheetdate >= p_datefrom)
+      AND (p_dateto IS NULL OR t.timesheetdate <= p_dateto)
+      AND (p_officeid IS NULL OR j3.officeid = p_officeid)
+      AND (p_clientid IS NULL OR j3.clientid = p_clientid)
       AND (p_timesheetsubtypeid IS NULL OR t.timesheetsubtypeid = p_timesheetsubtypeid)
-    ORDER BY t.timesheetid
+    ORDER BY t.timesheetdate, t.timesheetid
 $$;
 
 -- usp_GetWorkflowAction (get-entity)
@@ -1532,9 +1653,9 @@ CREATE FUNCTION usp_getworkflowaction(
 RETURNS TABLE (assigntoteamroleid int, assigntoteamrolename varchar, assigntoworkflowstatusid int, assigntoworkflowstatusname varchar, isactive boolean, isnotuniversal boolean, isreviewerqualityreq boolean, issignerqualityreq boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowstatusname varchar, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoteamrolename,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            t.assigntoworkflowstatusid::int AS assigntoworkflowstatusid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isactive, false) AS isactive,
            COALESCE(t.isnotuniversal, false) AS isnotuniversal,
            COALESCE(t.isreviewerqualityreq, false) AS isreviewerqualityreq,
@@ -1546,6 +1667,8 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid
     FROM workflowaction t
     LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = t.assigntoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
     WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
       AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
       AND (p_isactive IS NOT TRUE OR t.isactive)
@@ -1562,14 +1685,15 @@ CREATE FUNCTION usp_getworkflowaction_simplelist(
 RETURNS TABLE (assigntoteamroleid int, assigntoworkflowstatusname varchar, isactive boolean, isnotcomplete boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           false AS isnotcomplete,
+           NOT COALESCE(ts.iscomplete, false) AS isnotcomplete,
            t.workflowactionid::int AS workflowactionid,
            t.workflowactionname::varchar AS workflowactionname,
            t.workflowstatusid::int AS workflowstatusid,
            t.workflowtypeid::int AS workflowtypeid
     FROM workflowaction t
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = t.assigntoworkflowstatusid
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_workflowactionid IS NULL OR t.workflowactionid = p_workflowactionid)
       AND (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
@@ -2034,13 +2158,15 @@ CREATE FUNCTION usp_saveoffice(
     p_currencyid int DEFAULT NULL,
     p_emailremoteserverid int DEFAULT NULL,
     p_engagementlettertermsinfotext varchar DEFAULT NULL,
-    p_engagementlettertermsemailtext varchar DEFAULT NULL)
+    p_engagementlettertermsemailtext varchar DEFAULT NULL,
+    p_officename varchar DEFAULT NULL)
 RETURNS TABLE (officeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- the Office screen shows the name read only: a save without one keeps the office's name
     IF p_officeid IS NULL THEN
-        INSERT INTO office (emailsignature, engagementletteracceptancetext, engagementletteracceptanceurl, engagementletterinformationtext, engagementletterinformationurl, engagementlettertermstext, engagementlettertermsurl, phoneno, currencyid, emailremoteserverid, engagementlettertermsinfotext, engagementlettertermsemailtext, addedbyuid)
-        VALUES (p_emailsignature, p_engagementletteracceptancetext, p_engagementletteracceptanceurl, p_engagementletterinformationtext, p_engagementletterinformationurl, p_engagementlettertermstext, p_engagementlettertermsurl, p_phoneno, p_currencyid, p_emailremoteserverid, p_engagementlettertermsinfotext, p_engagementlettertermsemailtext, NULL)
+        INSERT INTO office (emailsignature, engagementletteracceptancetext, engagementletteracceptanceurl, engagementletterinformationtext, engagementletterinformationurl, engagementlettertermstext, engagementlettertermsurl, phoneno, currencyid, emailremoteserverid, engagementlettertermsinfotext, engagementlettertermsemailtext, officename, addedbyuid)
+        VALUES (p_emailsignature, p_engagementletteracceptancetext, p_engagementletteracceptanceurl, p_engagementletterinformationtext, p_engagementletterinformationurl, p_engagementlettertermstext, p_engagementlettertermsurl, p_phoneno, p_currencyid, p_emailremoteserverid, p_engagementlettertermsinfotext, p_engagementlettertermsemailtext, p_officename, NULL)
         RETURNING office.officeid INTO p_officeid;
     ELSE
         UPDATE office SET emailsignature = p_emailsignature,
@@ -2055,6 +2181,7 @@ BEGIN
             emailremoteserverid = p_emailremoteserverid,
             engagementlettertermsinfotext = p_engagementlettertermsinfotext,
             engagementlettertermsemailtext = p_engagementlettertermsemailtext,
+            officename = COALESCE(p_officename, office.officename),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE office.officeid = p_officeid;
@@ -2084,6 +2211,8 @@ CREATE FUNCTION usp_saveproject(
     p_legacyprojectid int DEFAULT NULL)
 RETURNS TABLE (projectid int)
 LANGUAGE plpgsql AS $$
+DECLARE
+    v_duedate date;
 BEGIN
     IF COALESCE(trim(p_projectname), '') = '' THEN
         RAISE EXCEPTION '* The Project name is required';
@@ -2092,9 +2221,25 @@ BEGIN
                AND x.projectid IS DISTINCT FROM p_projectid AND x.clientid IS NOT DISTINCT FROM p_clientid) THEN
         RAISE EXCEPTION '* A Project named ''%'' already exists', trim(p_projectname);
     END IF;
+    -- the due date the project type gives for the last tax year (its day and month, the years after)
+    SELECT make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid,
+                     least(pt.defaultdueday, extract(day FROM (make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid, 1) + interval '1 month - 1 day'))::int))
+    INTO v_duedate
+    FROM projecttype pt
+    WHERE pt.projecttypeid = p_projecttypeid AND pt.defaultduemonthid BETWEEN 1 AND 12 AND pt.defaultdueday > 0
+      AND COALESCE(p_taxyearto, p_taxyearfrom) IS NOT NULL;
     IF p_projectid IS NULL THEN
-        INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid, addedbyuid)
-        VALUES (p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, COALESCE(p_isurgent, false), p_notes, p_legacyprojectid, NULL)
+        -- a new project takes its client's office and workflow type, starts at the workflow's
+        -- initial status with the client's tax contact (as Tax Contact Coordinator)
+        INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid,
+            officeid, workflowtypeid, assignedtoworkflowstatusid, assignedtoteamroleid, assignedtouid, originalduedate, compositeduedate, isnotcomplete, addedbyuid)
+        SELECT p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, COALESCE(p_isurgent, false), p_notes, p_legacyprojectid,
+            c.officeid, COALESCE(c.workflowtypeid, o.workflowtypeid),
+            (SELECT s.workflowstatusid FROM workflowstatus s WHERE s.isinitial AND s.isactive ORDER BY s.sortorder, s.workflowstatusid LIMIT 1),
+            1, c.taxcontactuid, v_duedate, v_duedate, true, NULL
+        FROM (SELECT 1) x
+        LEFT JOIN client c ON c.clientid = p_clientid
+        LEFT JOIN office o ON o.officeid = c.officeid
         RETURNING project.projectid INTO p_projectid;
     ELSE
         UPDATE project SET cchformid = p_cchformid,
@@ -2111,6 +2256,9 @@ BEGIN
             isurgent = COALESCE(p_isurgent, false),
             notes = p_notes,
             legacyprojectid = p_legacyprojectid,
+            originalduedate = COALESCE(v_duedate, project.originalduedate),
+            compositeduedate = CASE WHEN project.compositeduedate IS NOT DISTINCT FROM project.originalduedate
+                                    THEN COALESCE(v_duedate, project.originalduedate) ELSE project.compositeduedate END,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE project.projectid = p_projectid;
@@ -2155,11 +2303,41 @@ CREATE FUNCTION usp_saveprojectaction(
     p_overrideaddeddatetime timestamp DEFAULT NULL)
 RETURNS TABLE (projectactionid int)
 LANGUAGE plpgsql AS $$
+DECLARE
+    v_action workflowaction%ROWTYPE;
+    v_project project%ROWTYPE;
+    v_iscomplete boolean;
 BEGIN
     IF p_projectactionid IS NULL THEN
-        INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime, addedbyuid)
-        VALUES (p_projectid, p_workflowactionid, p_assigntouid, COALESCE(p_isoverrideaddedby, false), p_overrideaddedbyuid, p_overrideaddeddatetime, NULL)
+        SELECT * INTO v_action FROM workflowaction a WHERE a.workflowactionid = p_workflowactionid;
+        SELECT * INTO v_project FROM project p WHERE p.projectid = p_projectid;
+        SELECT COALESCE(s.iscomplete, false) INTO v_iscomplete FROM workflowstatus s WHERE s.workflowstatusid = v_action.assigntoworkflowstatusid;
+        INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime,
+            workflowstatusid, workflowtypeid, assigntoteamroleid, isnotcomplete, frontloaderuid, addedbyuid)
+        VALUES (p_projectid, p_workflowactionid, p_assigntouid, COALESCE(p_isoverrideaddedby, false), p_overrideaddedbyuid, p_overrideaddeddatetime,
+            v_project.assignedtoworkflowstatusid, v_project.workflowtypeid, v_action.assigntoteamroleid, NOT COALESCE(v_iscomplete, false),
+            CASE WHEN v_action.assigntoteamroleid = 2 THEN p_assigntouid ELSE v_project.frontloaderuid END, NULL)
         RETURNING projectaction.projectactionid INTO p_projectactionid;
+        -- the work of a quality-rated team role (Frontloader, Preparer, Reviewer) that is handed on
+        -- is to be assessed: one Project Quality to do for the member who held the role
+        INSERT INTO projectquality (projectid, clientid, teammemberuid, teamroleid)
+        SELECT v_project.projectid, v_project.clientid, v_project.assignedtouid, v_project.assignedtoteamroleid
+        FROM teamrole r
+        WHERE r.teamroleid = v_project.assignedtoteamroleid AND r.hasqualityrating AND v_project.assignedtouid IS NOT NULL
+          AND v_project.assignedtoteamroleid IS DISTINCT FROM v_action.assigntoteamroleid
+          AND NOT EXISTS (SELECT FROM projectquality q WHERE q.projectid = v_project.projectid AND q.teamroleid = r.teamroleid
+                          AND q.teammemberuid = v_project.assignedtouid);
+        -- the project moves to the action's status, team role and assignee
+        UPDATE project p SET assignedtoworkflowstatusid = COALESCE(v_action.assigntoworkflowstatusid, p.assignedtoworkflowstatusid),
+            assignedtoteamroleid = COALESCE(v_action.assigntoteamroleid, p.assignedtoteamroleid),
+            assignedtouid = CASE WHEN v_iscomplete THEN NULL ELSE p_assigntouid END,
+            teammemberuid = COALESCE(p_assigntouid, p.teammemberuid),
+            teamroleid = COALESCE(v_action.assigntoteamroleid, p.teamroleid),
+            frontloaderuid = CASE WHEN v_action.assigntoteamroleid = 2 THEN p_assigntouid ELSE p.frontloaderuid END,
+            iscomplete = COALESCE(v_iscomplete, false), isnotcomplete = NOT COALESCE(v_iscomplete, false),
+            completeddate = CASE WHEN v_iscomplete THEN current_date END,
+            updateddatetime = localtimestamp
+        WHERE p.projectid = p_projectid;
     ELSE
         UPDATE projectaction SET projectid = p_projectid,
             workflowactionid = p_workflowactionid,
@@ -2173,6 +2351,10 @@ BEGIN
         IF NOT FOUND THEN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Action';
         END IF;
+        -- a change to the project's last action changes whom the project is assigned to
+        UPDATE project p SET assignedtouid = p_assigntouid, updateddatetime = localtimestamp
+        WHERE p.projectid = p_projectid AND NOT p.iscomplete
+          AND p_projectactionid = (SELECT max(a.projectactionid) FROM projectaction a WHERE a.projectid = p_projectid);
     END IF;
     RETURN QUERY SELECT p_projectactionid;
 END $$;
@@ -2247,22 +2429,33 @@ CREATE FUNCTION usp_saveprojectquality(
 RETURNS TABLE (projectqualityid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- An assessment with all three ratings is complete. Its assessor is the member who took the
+    -- project over from the assessed one (the project's assignee when it is rated): the database
+    -- is reached under one login, so the signed-in user is not known here.
     IF p_projectqualityid IS NULL THEN
         INSERT INTO projectquality (assessmentnotes, commsqualityratingid, paperqualityratingid, workqualityratingid, addedbyuid)
         VALUES (p_assessmentnotes, p_commsqualityratingid, p_paperqualityratingid, p_workqualityratingid, NULL)
         RETURNING projectquality.projectqualityid INTO p_projectqualityid;
     ELSE
-        UPDATE projectquality SET assessmentnotes = p_assessmentnotes,
+        UPDATE projectquality q SET assessmentnotes = p_assessmentnotes,
             commsqualityratingid = p_commsqualityratingid,
             paperqualityratingid = p_paperqualityratingid,
             workqualityratingid = p_workqualityratingid,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
-        WHERE projectquality.projectqualityid = p_projectqualityid;
+        WHERE q.projectqualityid = p_projectqualityid;
         IF NOT FOUND THEN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Quality';
         END IF;
     END IF;
+    UPDATE projectquality q SET
+        isprojectcomplete = (p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL),
+        completeddatetime = CASE WHEN p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL
+                                 THEN COALESCE(q.completeddatetime, localtimestamp) END,
+        completedbyuid = CASE WHEN p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL
+                              THEN COALESCE(q.completedbyuid, (SELECT p.assignedtouid FROM project p WHERE p.projectid = q.projectid)) END,
+        projectcompleteddate = (SELECT p.completeddate FROM project p WHERE p.projectid = q.projectid)
+    WHERE q.projectqualityid = p_projectqualityid;
     RETURN QUERY SELECT p_projectqualityid;
 END $$;
 
