@@ -380,7 +380,7 @@ CREATE FUNCTION usp_processconfig_istaxreturnconsentemailrequired(p_istaxreturnc
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('istaxreturnconsentemailrequired', COALESCE(p_istaxreturnconsentemailrequired, p_isactive)) $$;
 
 CREATE FUNCTION usp_processconfig_isdatasubmissionreportrequired(p_isdatasubmissionreportrequired boolean DEFAULT NULL, p_isactive boolean DEFAULT NULL)
-RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('isdatasubmissionreportrequired', COALESCE(p_isdatasubmissionreportrequired, p_isactive, true)) $$;
+RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('isdatasubmissionreportrequired', COALESCE(p_isdatasubmissionreportrequired, p_isactive, false)) $$;
 
 CREATE FUNCTION usp_processconfig_issecurityrefresh()
 RETURNS void LANGUAGE sql AS $$ SELECT telrarel_setconfigflag('issecurityrefresh', true) $$;

@@ -709,10 +709,15 @@ LANGUAGE sql STABLE AS $$
     ORDER BY r.userrolename
 $$;
 
+-- a role that may run this database's procedures but is no longer a user role's (nor a login)
 CREATE FUNCTION usp_permissions_getdbuserrole_invalidsqlrole()
 RETURNS TABLE (sqlrolename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar WHERE false
+    SELECT DISTINCT g.grantee::varchar FROM information_schema.role_routine_grants g
+    JOIN pg_roles p ON p.rolname = g.grantee AND NOT p.rolcanlogin
+    WHERE g.routine_schema = current_schema() AND g.grantee NOT IN ('PUBLIC', current_user)
+      AND NOT EXISTS (SELECT FROM dbuserrole r WHERE r.userrolename = g.grantee)
+    ORDER BY 1
 $$;
 
 -- usp_Permissions_GetSQLAccess: sessions open under a user's login role.

@@ -481,10 +481,12 @@ $$;
 CREATE FUNCTION usp_getclient_readytosendtocch()
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar)
 LANGUAGE sql STABLE AS $$
+    -- the clients marked ready to send and not yet sent to CCH
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref
     FROM client t
+    WHERE t.isreadytosendtocch AND NOT t.issenttocch
     ORDER BY t.clientid
 $$;
 
@@ -514,20 +516,26 @@ CREATE FUNCTION usp_getclient_taxreturnreminderlist(
     p_clientid int DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
+    -- the active web clients due a tax return reminder, under their office's workflow (company)
+    -- and mail server
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
-           j1.companyname::varchar AS companyname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
+           COALESCE(j1.companyname, cf.appnamespace)::varchar AS companyname,
            t.emailaddress::varchar AS emailaddress,
-           t.emailremoteserverid::int AS emailremoteserverid,
+           COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
-           false AS iseustserviceline,
-           NULL::varchar AS officephoneno,
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
+           COALESCE(o.iseust, false) AS iseustserviceline,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
            j1.workflowtypename::varchar AS workflowtypename
     FROM client t
-    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = COALESCE(t.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
+    WHERE t.hastaxreturnreminder AND t.isactive AND NULLIF(t.emailaddress, '') IS NOT NULL
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
 
@@ -651,6 +659,8 @@ CREATE FUNCTION usp_getclientprice(
     p_clientpriceid int DEFAULT NULL)
 RETURNS TABLE (calendaryear int, clientid int, clientprice numeric, clientpriceid int, currencyid int, formqty int, projectcomplexityid int, projecttypeid int, clientpricepercent numeric, standardprice numeric, clientfullpricetext varchar, prevyearclientfullpricetext varchar, standardfullpricetext varchar, prevyearclientpricetext varchar, prevyearclientprice numeric, prevyearcurrencyid int, taxyearfrom int, taxyearto int, clientpricefullname varchar, engagementletterid int, currencycode varchar)
 LANGUAGE sql STABLE AS $$
+    -- a price in full is the price for each form times the forms; the previous year's is the
+    -- client's price for the same project type and complexity in the calendar year before
     SELECT t.calendaryear::int AS calendaryear,
            t.clientid::int AS clientid,
            t.clientprice::numeric AS clientprice,
@@ -659,21 +669,26 @@ LANGUAGE sql STABLE AS $$
            t.formqty::int AS formqty,
            t.projectcomplexityid::int AS projectcomplexityid,
            t.projecttypeid::int AS projecttypeid,
-           NULL::numeric AS clientpricepercent,
+           (CASE WHEN t.standardprice > 0 THEN round(100 * t.clientprice / t.standardprice, 2) END)::numeric AS clientpricepercent,
            t.standardprice::numeric AS standardprice,
-           NULL::varchar AS clientfullpricetext,
-           NULL::varchar AS prevyearclientfullpricetext,
-           NULL::varchar AS standardfullpricetext,
-           NULL::varchar AS prevyearclientpricetext,
-           NULL::numeric AS prevyearclientprice,
-           t.prevyearcurrencyid::int AS prevyearcurrencyid,
+           (j1.currencycode || ' ' || to_char(t.clientprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS clientfullpricetext,
+           (py.currencycode || ' ' || to_char(py.clientprice * COALESCE(py.formqty, 1), 'FM999,999,990.00'))::varchar AS prevyearclientfullpricetext,
+           (j1.currencycode || ' ' || to_char(t.standardprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS standardfullpricetext,
+           (py.currencycode || ' ' || to_char(py.clientprice, 'FM999,999,990.00'))::varchar AS prevyearclientpricetext,
+           py.clientprice::numeric AS prevyearclientprice,
+           COALESCE(t.prevyearcurrencyid, py.currencyid)::int AS prevyearcurrencyid,
            t.taxyearfrom::int AS taxyearfrom,
            t.taxyearto::int AS taxyearto,
-           NULL::varchar AS clientpricefullname,
+           concat_ws(' - ', pt.projecttypecode, pc.projectcomplexityname, t.calendaryear::varchar)::varchar AS clientpricefullname,
            t.engagementletterid::int AS engagementletterid,
            j1.currencycode::varchar AS currencycode
     FROM clientprice t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN LATERAL (SELECT p.clientprice, p.formqty, p.currencyid, c.currencycode FROM clientprice p LEFT JOIN currency c ON c.currencyid = p.currencyid
+                       WHERE p.clientid = t.clientid AND p.projecttypeid = t.projecttypeid AND p.projectcomplexityid IS NOT DISTINCT FROM t.projectcomplexityid
+                         AND p.calendaryear = t.calendaryear - 1 ORDER BY p.clientpriceid DESC LIMIT 1) py ON true
     WHERE (p_clientpriceid IS NULL OR t.clientpriceid = p_clientpriceid)
     ORDER BY t.clientpriceid
 $$;
@@ -690,43 +705,49 @@ CREATE FUNCTION usp_getclientprice_list(
 RETURNS TABLE (calendaryear int, clientfullpricetext varchar, clientid int, clientname varchar, clientpriceid int, clientpricepercent numeric, clientpricetext varchar, clientref varchar, formqty int, hasprice boolean, officeid int, officename varchar, prevyearclientfullpricetext varchar, prevyearclientpricetext varchar, projectcomplexityname varchar, projecttypecode varchar, projecttypeid int, standardfullpricetext varchar, standardpricetext varchar, taxcontactuid int, taxcontactuserdisplayname varchar, trafficlightid int, clientprice numeric, projecttypename varchar, taxyeartext varchar, itemqty int, engagementletterstatusname varchar, engagementletterid int, prevtaxyearfrom varchar, taxyearfrom int)
 LANGUAGE sql STABLE AS $$
     SELECT t.calendaryear::int AS calendaryear,
-           NULL::varchar AS clientfullpricetext,
+           p.clientfullpricetext::varchar AS clientfullpricetext,
            t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            t.clientpriceid::int AS clientpriceid,
-           NULL::numeric AS clientpricepercent,
-           NULL::varchar AS clientpricetext,
+           p.clientpricepercent::numeric AS clientpricepercent,
+           (p.currencycode || ' ' || to_char(t.clientprice, 'FM999,999,990.00'))::varchar AS clientpricetext,
            j2.clientref::varchar AS clientref,
            t.formqty::int AS formqty,
-           COALESCE(t.clientprice IS NOT NULL, false) AS hasprice,
+           (t.clientprice IS NOT NULL) AS hasprice,
            j2.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::varchar AS prevyearclientfullpricetext,
-           NULL::varchar AS prevyearclientpricetext,
+           o.officename::varchar AS officename,
+           p.prevyearclientfullpricetext::varchar AS prevyearclientfullpricetext,
+           p.prevyearclientpricetext::varchar AS prevyearclientpricetext,
            j3.projectcomplexityname::varchar AS projectcomplexityname,
            j4.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
-           NULL::varchar AS standardfullpricetext,
-           NULL::varchar AS standardpricetext,
+           p.standardfullpricetext::varchar AS standardfullpricetext,
+           (p.currencycode || ' ' || to_char(t.standardprice, 'FM999,999,990.00'))::varchar AS standardpricetext,
            j2.taxcontactuid::int AS taxcontactuid,
-           NULL::varchar AS taxcontactuserdisplayname,
-           NULL::int AS trafficlightid,
+           u.displayname::varchar AS taxcontactuserdisplayname,
+           (CASE WHEN t.clientprice IS NULL THEN 3 WHEN t.clientprice < t.standardprice THEN 2 ELSE 1 END)::int AS trafficlightid,
            t.clientprice::numeric AS clientprice,
            j4.projecttypename::varchar AS projecttypename,
-           NULL::varchar AS taxyeartext,
-           0::int AS itemqty,
-           NULL::varchar AS engagementletterstatusname,
+           (t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END)::varchar AS taxyeartext,
+           COALESCE(t.formqty, 1)::int AS itemqty,
+           CASE WHEN t.engagementletterid IS NULL THEN NULL WHEN e.termssentdatetime IS NOT NULL THEN 'Sent' ELSE 'Not Sent' END::varchar AS engagementletterstatusname,
            t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS prevtaxyearfrom,
+           (t.taxyearfrom - 1)::varchar AS prevtaxyearfrom,
            t.taxyearfrom::int AS taxyearfrom
     FROM clientprice t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    JOIN usp_getclientprice() p ON p.clientpriceid = t.clientpriceid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = j2.officeid
+    LEFT JOIN dbuser u ON u.dbuserid = j2.taxcontactuid
     LEFT JOIN projectcomplexity j3 ON j3.projectcomplexityid = t.projectcomplexityid
     LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
+    LEFT JOIN engagementletter e ON e.engagementletterid = t.engagementletterid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_hasprice IS NULL OR (t.clientprice IS NOT NULL) = p_hasprice)
+      AND (p_officeid IS NULL OR j2.officeid = p_officeid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
       AND (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
     ORDER BY t.clientpriceid
 $$;
@@ -738,15 +759,19 @@ CREATE FUNCTION usp_getclientprice_prevyear(
     p_engagementletterid int DEFAULT NULL)
 RETURNS TABLE (clientfullpricetext varchar, clientprice numeric, clientpricetext varchar, currencyid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientfullpricetext,
+    -- the price the letter's client had for the type and complexity in the year before the letter's
+    SELECT (c.currencycode || ' ' || to_char(t.clientprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS clientfullpricetext,
            t.clientprice::numeric AS clientprice,
-           NULL::varchar AS clientpricetext,
+           (c.currencycode || ' ' || to_char(t.clientprice, 'FM999,999,990.00'))::varchar AS clientpricetext,
            t.currencyid::int AS currencyid
     FROM clientprice t
-    WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+    JOIN engagementletter e ON e.engagementletterid = p_engagementletterid
+    LEFT JOIN currency c ON c.currencyid = t.currencyid
+    WHERE t.clientid = e.clientid AND t.calendaryear = e.calendaryear - 1
+      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-      AND (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
-    ORDER BY t.clientpriceid
+    ORDER BY t.clientpriceid DESC
+    LIMIT 1
 $$;
 
 -- usp_GetClientStatus (get-lookup)

@@ -263,22 +263,26 @@ CREATE FUNCTION usp_getcchclientexportlog(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (addeddatetime timestamp, clientexportlogid int, clientexportstatusid int, clientexportstatusname varchar, clientid int, clientname varchar, clientref varchar, readytosendtocchtext varchar, trafficlightid int, haserrormessage boolean, errormessage varchar, shorterrormessage varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::timestamp AS addeddatetime,
+    SELECT t.addeddatetime::timestamp AS addeddatetime,
            t.clientexportlogid::int AS clientexportlogid,
            t.clientexportstatusid::int AS clientexportstatusid,
-           NULL::varchar AS clientexportstatusname,
+           s.cchclientexportstatusname::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS readytosendtocchtext,
-           NULL::int AS trafficlightid,
-           false AS haserrormessage,
-           NULL::varchar AS errormessage,
-           NULL::varchar AS shorterrormessage
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || u.displayname, ''))::varchar AS readytosendtocchtext,
+           (CASE t.clientexportstatusid WHEN 1 THEN 1 WHEN 4 THEN 3 WHEN 6 THEN 3 WHEN 7 THEN 3 ELSE 2 END)::int AS trafficlightid,
+           (t.errormessage IS NOT NULL) AS haserrormessage,
+           t.errormessage::varchar AS errormessage,
+           (CASE WHEN length(t.errormessage) > 100 THEN left(t.errormessage, 97) || '...' ELSE t.errormessage END)::varchar AS shorterrormessage
     FROM cchclientexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN cchclientexportstatus s ON s.cchclientexportstatusid = t.clientexportstatusid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     WHERE (p_clientexportstatusid IS NULL OR t.clientexportstatusid = p_clientexportstatusid)
-      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, j1.firstname, j1.lastname) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientexportlogid
 $$;
 
@@ -286,17 +290,21 @@ $$;
 CREATE FUNCTION usp_getcchclientexportlog_emailnotificationlist()
 RETURNS TABLE (clientexportstatusid int, clientid int, clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, clientexportstatusname varchar, htmlerrormessage varchar)
 LANGUAGE sql STABLE AS $$
+    -- the exports that ended (sent or failed) and whose requester has not yet been told
     SELECT t.clientexportstatusid::int AS clientexportstatusid,
            t.clientid::int AS clientid,
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS exportrecipentemailaddress,
-           NULL::varchar AS exportrecipientname,
+           u.emailaddress::varchar AS exportrecipentemailaddress,
+           u.displayname::varchar AS exportrecipientname,
            t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
-           NULL::varchar AS clientexportstatusname,
-           NULL::varchar AS htmlerrormessage
+           s.cchclientexportstatusname::varchar AS clientexportstatusname,
+           replace(replace(replace(t.errormessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlerrormessage
     FROM cchclientexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
+    LEFT JOIN cchclientexportstatus s ON s.cchclientexportstatusid = t.clientexportstatusid
+    WHERE t.notificationemailsentdatetime IS NULL AND t.clientexportstatusid IN (1, 4) AND t.readytosendtocchbyuid IS NOT NULL
     ORDER BY t.clientexportlogid
 $$;
 
@@ -309,28 +317,31 @@ CREATE FUNCTION usp_getcchtaxreturnexportlog(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (addeddatetime timestamp, cchexportstatusid int, cchexportstatusname varchar, cchreturnid varchar, clientname varchar, readytosendtocchtext varchar, taxreturnexportlogid int, taxreturnid int, trafficlightid int, clientid int, haserrororwarningmessage boolean, errormessage varchar, warningmessage varchar, shorterrormessage varchar, shortwarningmessage varchar, haserrormessage boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::timestamp AS addeddatetime,
+    SELECT t.addeddatetime::timestamp AS addeddatetime,
            t.cchexportstatusid::int AS cchexportstatusid,
            j1.cchexportstatusname::varchar AS cchexportstatusname,
            t.cchreturnid::varchar AS cchreturnid,
            concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
-           NULL::varchar AS readytosendtocchtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || u.displayname, ''))::varchar AS readytosendtocchtext,
            t.taxreturnexportlogid::int AS taxreturnexportlogid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
+           (CASE t.cchexportstatusid WHEN 12 THEN 1 WHEN 11 THEN 2 WHEN 10 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
-           false AS haserrororwarningmessage,
-           NULL::varchar AS errormessage,
-           NULL::varchar AS warningmessage,
-           NULL::varchar AS shorterrormessage,
-           NULL::varchar AS shortwarningmessage,
-           false AS haserrormessage
+           (t.errormessage IS NOT NULL OR t.warningmessage IS NOT NULL) AS haserrororwarningmessage,
+           t.errormessage::varchar AS errormessage,
+           t.warningmessage::varchar AS warningmessage,
+           (CASE WHEN length(t.errormessage) > 100 THEN left(t.errormessage, 97) || '...' ELSE t.errormessage END)::varchar AS shorterrormessage,
+           (CASE WHEN length(t.warningmessage) > 100 THEN left(t.warningmessage, 97) || '...' ELSE t.warningmessage END)::varchar AS shortwarningmessage,
+           (t.errormessage IS NOT NULL) AS haserrormessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN cchexportstatus j1 ON j1.cchexportstatusid = t.cchexportstatusid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     WHERE (p_cchexportstatusid IS NULL OR t.cchexportstatusid = p_cchexportstatusid)
       AND (p_taxreturnexportlogid IS NULL OR t.taxreturnexportlogid = p_taxreturnexportlogid)
-      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid, j2.clientref, j2.firstname, j2.lastname) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.taxreturnexportlogid
 $$;
 
@@ -338,20 +349,22 @@ $$;
 CREATE FUNCTION usp_getcchtaxreturnexportlog_emailnotificationlist()
 RETURNS TABLE (clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, cchreturnid varchar, cchexportstatusid int, cchexportstatusname varchar, htmlerrormessage varchar, htmlwarningmessage varchar)
 LANGUAGE sql STABLE AS $$
+    -- the exports that ended (failed, with warning or succeeded) whose requester has not yet been told
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           j2.clientref::varchar AS clientref,
-           NULL::varchar AS exportrecipentemailaddress,
-           NULL::varchar AS exportrecipientname,
+           j1.clientref::varchar AS clientref,
+           u.emailaddress::varchar AS exportrecipentemailaddress,
+           u.displayname::varchar AS exportrecipientname,
            t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
            t.cchreturnid::varchar AS cchreturnid,
            t.cchexportstatusid::int AS cchexportstatusid,
            j3.cchexportstatusname::varchar AS cchexportstatusname,
-           NULL::varchar AS htmlerrormessage,
-           NULL::varchar AS htmlwarningmessage
+           replace(replace(replace(t.errormessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlerrormessage,
+           replace(replace(replace(t.warningmessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlwarningmessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     LEFT JOIN cchexportstatus j3 ON j3.cchexportstatusid = t.cchexportstatusid
+    WHERE t.notificationemailsentdatetime IS NULL AND t.cchexportstatusid IN (10, 11, 12) AND t.readytosendtocchbyuid IS NOT NULL
     ORDER BY t.taxreturnexportlogid
 $$;
 
@@ -385,26 +398,29 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog(
     p_issuppressed boolean DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, clientid int, clientref varchar, taxreturnimportlogid int, taxyear int, hasclientid boolean, haserrormessage boolean, trafficlightid int, cchimportstatusname varchar, addeddatetime timestamp, cchimportstatusid int, shortusererrormessage varchar, usererrormessage varchar, errormessage varchar, issuppressed boolean, canbesuppressed boolean)
 LANGUAGE sql STABLE AS $$
+    -- the user's error message is the error less the server's detail after its first line
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            t.taxreturnimportlogid::int AS taxreturnimportlogid,
            t.taxyear::int AS taxyear,
-           false AS hasclientid,
-           false AS haserrormessage,
-           NULL::int AS trafficlightid,
+           (t.clientid IS NOT NULL) AS hasclientid,
+           (t.errormessage IS NOT NULL) AS haserrormessage,
+           (CASE WHEN t.issuppressed THEN 7 WHEN t.errormessage IS NOT NULL THEN 3 ELSE 1 END)::int AS trafficlightid,
            j1.cchimportstatusname::varchar AS cchimportstatusname,
-           NULL::timestamp AS addeddatetime,
+           t.addeddatetime::timestamp AS addeddatetime,
            t.cchimportstatusid::int AS cchimportstatusid,
-           NULL::varchar AS shortusererrormessage,
-           NULL::varchar AS usererrormessage,
-           NULL::varchar AS errormessage,
+           (CASE WHEN length(split_part(t.errormessage, E'\n', 1)) > 100 THEN left(split_part(t.errormessage, E'\n', 1), 97) || '...' ELSE split_part(t.errormessage, E'\n', 1) END)::varchar AS shortusererrormessage,
+           NULLIF(split_part(t.errormessage, E'\n', 1), '')::varchar AS usererrormessage,
+           t.errormessage::varchar AS errormessage,
            COALESCE(t.issuppressed, false) AS issuppressed,
-           false AS canbesuppressed
+           (t.errormessage IS NOT NULL AND NOT t.issuppressed) AS canbesuppressed
     FROM cchtaxreturnimportlog t
     LEFT JOIN cchimportstatus j1 ON j1.cchimportstatusid = t.cchimportstatusid
     WHERE (p_taxreturnimportlogid IS NULL OR t.taxreturnimportlogid = p_taxreturnimportlogid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid, t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
       AND (p_cchimportstatusid IS NULL OR t.cchimportstatusid = p_cchimportstatusid)
       AND (p_issuppressed IS NOT TRUE OR t.issuppressed)
     ORDER BY t.taxreturnimportlogid
@@ -506,24 +522,29 @@ $$;
 CREATE FUNCTION usp_getengagementletter_istermsemailrequired()
 RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, engagementletterid int, firstname varchar, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar, officename varchar, officeid int, engagementlettertermsemailtext varchar, engagementlettertermsinfotext varchar, engagementlettertermstext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           NULL::varchar AS companyname,
-           j2.emailaddress::varchar AS emailaddress,
+    -- the letters whose terms e-mail has not been sent, to clients with an e-mail address, sent
+    -- under the office's workflow (company) and mail server
+    SELECT concat_ws(' ', c.firstname, c.lastname)::varchar AS clientname,
+           COALESCE(w.companyname, cf.appnamespace)::varchar AS companyname,
+           c.emailaddress::varchar AS emailaddress,
            t.engagementletterid::int AS engagementletterid,
-           j2.firstname::varchar AS firstname,
-           NULL::varchar AS officephoneno,
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
-           NULL::varchar AS workflowtypename,
-           NULL::varchar AS officename,
+           c.firstname::varchar AS firstname,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
+           w.workflowtypename::varchar AS workflowtypename,
+           o.officename::varchar AS officename,
            t.officeid::int AS officeid,
-           j3.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
-           j3.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
-           j3.engagementlettertermstext::varchar AS engagementlettertermstext
+           o.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
+           o.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
+           o.engagementlettertermstext::varchar AS engagementlettertermstext
     FROM engagementletter t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN office j3 ON j3.officeid = t.officeid
+    JOIN client c ON c.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = COALESCE(t.officeid, c.officeid)
+    LEFT JOIN workflowtype w ON w.workflowtypeid = COALESCE(c.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(o.emailremoteserverid, 6)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
+    WHERE t.termssentdatetime IS NULL AND NULLIF(c.emailaddress, '') IS NOT NULL
     ORDER BY t.engagementletterid
 $$;
 

@@ -58,13 +58,13 @@ CREATE TABLE exchangeratedateimport (
 
 CREATE FUNCTION usp_processcchclientexportlog_failure(p_clientexportlogid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$
-    UPDATE cchclientexportlog l SET clientexportstatusid = 10, errormessage = p_errormessage, updateddatetime = localtimestamp
+    UPDATE cchclientexportlog l SET clientexportstatusid = 4, errormessage = p_errormessage, updateddatetime = localtimestamp
     WHERE l.clientexportlogid = p_clientexportlogid
 $$;
 
 CREATE FUNCTION usp_processcchclientexportlog_sent(p_clientexportlogid int DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$
-    UPDATE cchclientexportlog l SET clientexportstatusid = 12, errormessage = NULL, sentdatetime = localtimestamp
+    UPDATE cchclientexportlog l SET clientexportstatusid = 1, errormessage = NULL, sentdatetime = localtimestamp
     WHERE l.clientexportlogid = p_clientexportlogid
 $$;
 
@@ -72,7 +72,7 @@ CREATE FUNCTION usp_processcchclientexportlog_notificationemailsent(p_readytosen
 RETURNS void LANGUAGE sql AS $$
     UPDATE cchclientexportlog l SET notificationemailsentdatetime = localtimestamp
     WHERE l.readytosendtocchbyuid = p_readytosendtocchbyuid AND l.notificationemailsentdatetime IS NULL
-      AND l.clientexportstatusid IN (10, 11, 12)
+      AND l.clientexportstatusid IN (1, 4)
 $$;
 
 CREATE FUNCTION usp_processcchtaxreturnexportlog_failure(p_taxreturnexportlogid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL)
@@ -123,7 +123,7 @@ BEGIN
         RAISE EXCEPTION '* The Client record could not be found. It may have been deleted by another user.';
     END IF;
     INSERT INTO cchclientexportlog (clientid, clientref, clientexportstatusid, readytosendtocchbyuid, addedbyuid)
-    SELECT c.clientid, c.clientref, 9, p_webuid, p_webuid FROM client c WHERE c.clientid = p_clientid;
+    SELECT c.clientid, c.clientref, 2, p_webuid, p_webuid FROM client c WHERE c.clientid = p_clientid;
 END $$;
 
 -- usp_ProcessClient_TeamMember: hands the team member's admin, salesperson and tax contact roles
