@@ -1009,6 +1009,9 @@ INSERT INTO canadiantfsatype (canadiantfsatypeid, canadiantfsatypename) VALUES
 SELECT setval(pg_get_serial_sequence('canadiantfsatype', 'canadiantfsatypeid'), 3);
 
 INSERT INTO changelogtype (changelogtypeid, changelogtypename) VALUES
+    (1, 'Added'),
+    (2, 'Modified'),
+    (3, 'Deleted'),
     (4, 'P');
 SELECT setval(pg_get_serial_sequence('changelogtype', 'changelogtypeid'), 4);
 
@@ -2167,6 +2170,7 @@ INSERT INTO errortype (errortypeid, errortypename) VALUES
     (25, 'Malware Identified'),
     (26, 'Security Issue'),
     (27, 'Web DAL Initialised'),
+    (28, 'Trace'),
     (29, 'Screen Runtime Error'),
     (30, 'File Management Error'),
     (31, 'Web Application Exception'),
