@@ -58,7 +58,8 @@ RETURNS TABLE (dbuserid int, displayname varchar, locationname varchar, projecti
 LANGUAGE sql STABLE AS $$
     -- A user's workload: the projects assigned to the user and not complete, each weighed by its
     -- form count (hours), against the user's working hours; with a team role, only the users who
-    -- hold it, ranked by their share of that role's assigned projects.
+    -- hold it, ranked by their share of that role's assigned projects. Percents are fractions (the
+    -- grid formats them).
     WITH w AS (
         SELECT t.dbuserid, t.displayname, t.nextworkingdate, t.isactive, t.locationid, t.workinghours,
                r.maxprojectcomplexityid, r.targetworkloadpercent,
@@ -71,7 +72,7 @@ LANGUAGE sql STABLE AS $$
         LEFT JOIN dbuserteamrole r ON r.dbuserid = t.dbuserid AND r.teamroleid = p_teamroleid
         WHERE (p_teamroleid IS NULL OR r.dbuserteamroleid IS NOT NULL)
     ), s AS (
-        SELECT w.*, CASE WHEN sum(w.roleassigned) OVER () > 0 THEN round(100.0 * w.roleassigned / sum(w.roleassigned) OVER (), 2) ELSE 0 END AS rolepercent
+        SELECT w.*, CASE WHEN sum(w.roleassigned) OVER () > 0 THEN round(1.0 * w.roleassigned / sum(w.roleassigned) OVER (), 4) ELSE 0 END AS rolepercent
         FROM w
     )
     SELECT s.dbuserid::int AS dbuserid,
@@ -84,7 +85,7 @@ LANGUAGE sql STABLE AS $$
            tr.teamrolename::varchar AS assigntoteamrolename,
            s.atrisk::int AS assignedatriskprojectcount,
            COALESCE(s.hours, 0)::numeric AS assignedefficiencyhours,
-           CASE WHEN s.workinghours > 0 THEN round(100.0 * COALESCE(s.hours, 0) / s.workinghours, 2) ELSE 0 END::numeric AS assignedefficiencyhourspercent,
+           CASE WHEN s.workinghours > 0 THEN round(1.0 * COALESCE(s.hours, 0) / s.workinghours, 4) ELSE 0 END::numeric AS assignedefficiencyhourspercent,
            s.assigned::int AS assignedprojectcount,
            (COALESCE(s.nextworkingdate <= current_date + 1, false) AND s.assigned = 0) AS isworkingtomorrowandnotassigned,
            s.targetworkloadpercent::numeric AS targetworkloadpercent,
