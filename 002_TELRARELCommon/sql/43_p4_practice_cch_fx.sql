@@ -1614,9 +1614,11 @@ CREATE FUNCTION usp_gettimesheet_list(
     p_timesheetsubtypeid int DEFAULT NULL)
 RETURNS TABLE (locationid int, locationname varchar, teammemberuid int, teammemberuserdisplayname varchar, timesheetdate date, timesheethours numeric, timesheetid int, timesheettypename varchar, costcentreid int, projectid int, timesheettypeid int, timesheetyear int, timesheetitemname varchar, officeid int, isnotmissing boolean, trafficlightid int, clientid int, clientname varchar, costcentrename varchar, officename varchar, timesheetsubtypeid int, timesheetsubtypename varchar, localaddedtext varchar, locallastupdatedtext varchar)
 LANGUAGE sql STABLE AS $$
-    -- every row is a timesheet that was entered (isnotmissing); its item is the project, else the
-    -- cost centre, else the subtype
-    SELECT j1.locationid::int AS locationid,
+    -- the timesheets entered (isnotmissing; the item is the project, else the cost centre, else
+    -- the subtype) and, for a date range, each working day of an active member (by the work
+    -- pattern, from the start date, not on leave) whose hours fall short of the working hours, as
+    -- a Missing row of the hours short
+    (SELECT j1.locationid::int AS locationid,
            l.locationname::varchar AS locationname,
            t.teammemberuid::int AS teammemberuid,
            j1.displayname::varchar AS teammemberuserdisplayname,
@@ -1662,7 +1664,27 @@ LANGUAGE sql STABLE AS $$
       AND (p_officeid IS NULL OR j3.officeid = p_officeid)
       AND (p_clientid IS NULL OR j3.clientid = p_clientid)
       AND (p_timesheetsubtypeid IS NULL OR t.timesheetsubtypeid = p_timesheetsubtypeid)
-    ORDER BY t.timesheetdate, t.timesheetid
+    ) UNION ALL
+    SELECT u.locationid::int, l.locationname::varchar, u.dbuserid::int, u.displayname::varchar, d.day::date,
+           (u.workinghours - COALESCE((SELECT sum(x.timesheethours) FROM timesheet x WHERE x.teammemberuid = u.dbuserid AND x.timesheetdate = d.day), 0))::numeric,
+           NULL::int, tt.timesheettypename::varchar, NULL::int, NULL::int, 3, extract(year FROM d.day)::int, tt.timesheettypename::varchar,
+           NULL::int, false, 3, NULL::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::varchar, NULL::varchar
+    FROM dbuser u
+    CROSS JOIN generate_series(p_datefrom, p_dateto, interval '1 day') d (day)
+    LEFT JOIN location l ON l.locationid = u.locationid
+    LEFT JOIN timesheettype tt ON tt.timesheettypeid = 3
+    WHERE p_datefrom IS NOT NULL AND p_dateto IS NOT NULL AND u.isactive AND u.isnotsystem AND u.workinghours > 0
+      AND p_costcentreid IS NULL AND p_projectid IS NULL AND p_clientid IS NULL AND p_officeid IS NULL AND p_timesheetsubtypeid IS NULL
+      AND (p_timesheettypeid IS NULL OR p_timesheettypeid = 3)
+      AND (p_locationid IS NULL OR u.locationid = p_locationid)
+      AND (p_teammemberuid IS NULL OR u.dbuserid = p_teammemberuid)
+      AND (p_timesheetyear IS NULL OR extract(year FROM d.day) = p_timesheetyear)
+      AND d.day >= COALESCE(u.startdate, d.day) AND (u.enddate IS NULL OR d.day <= u.enddate)
+      AND CASE WHEN u.workpatternid = 2 THEN extract(dow FROM d.day) BETWEEN 0 AND 4 ELSE extract(isodow FROM d.day) BETWEEN 1 AND 5 END
+      AND NOT EXISTS (SELECT FROM teamleave v WHERE v.teammemberuid = u.dbuserid AND d.day BETWEEN v.fromdate AND v.todate AND v.approvedbyuid IS NOT NULL)
+      AND u.workinghours > COALESCE((SELECT sum(x.timesheethours) FROM timesheet x WHERE x.teammemberuid = u.dbuserid AND x.timesheetdate = d.day), 0)
+    ORDER BY 5, 7
+
 $$;
 
 -- usp_GetWorkflowAction (get-entity)
