@@ -73,6 +73,19 @@ FROM (
     LEFT JOIN project pp ON pp.projectid = t.parentprojectid
 ) p;
 
+-- The working days of a member from one date to another: the days of the member's work pattern
+-- (Sun to Thu, else Mon to Fri) that are not public holidays of the member's location.
+CREATE FUNCTION telrarel_workingdaycount(p_dbuserid int, p_fromdate date, p_todate date)
+RETURNS int
+LANGUAGE sql STABLE AS $$
+    SELECT count(*)::int
+    FROM dbuser u
+    CROSS JOIN generate_series(p_fromdate, p_todate, interval '1 day') d (day)
+    WHERE u.dbuserid = p_dbuserid
+      AND CASE WHEN u.workpatternid = 2 THEN extract(dow FROM d.day) BETWEEN 0 AND 4 ELSE extract(isodow FROM d.day) BETWEEN 1 AND 5 END
+      AND NOT EXISTS (SELECT FROM teamholiday h WHERE h.locationid = u.locationid AND h.holidaydate = d.day::date)
+$$;
+
 -- usp_DeleteCCHTaxReturnField (delete)
 CREATE FUNCTION usp_deletecchtaxreturnfield(
     p_taxreturnfieldid int DEFAULT NULL)
@@ -1424,15 +1437,16 @@ RETURNS TABLE (holidaydate date, holidayname varchar, holidayyear int, isblackou
 LANGUAGE sql STABLE AS $$
     SELECT t.holidaydate::date AS holidaydate,
            t.holidayname::varchar AS holidayname,
-           NULL::int AS holidayyear,
-           false AS isblackout,
+           extract(year FROM t.holidaydate)::int AS holidayyear,
+           EXISTS (SELECT FROM teamleaveblackout b WHERE t.holidaydate BETWEEN b.fromdate AND b.todate) AS isblackout,
            t.locationid::int AS locationid,
            t.teamholidayid::int AS teamholidayid,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS holidayfullname
+           (CASE WHEN t.holidaydate < current_date THEN 7 ELSE 1 END)::int AS trafficlightid,
+           concat_ws(' - ', to_char(t.holidaydate, 'DD Mon YYYY'), t.holidayname)::varchar AS holidayfullname
     FROM teamholiday t
     WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
-    ORDER BY t.teamholidayid
+      AND (p_holidayyear IS NULL OR extract(year FROM t.holidaydate) = p_holidayyear)
+    ORDER BY t.holidaydate, t.teamholidayid
 $$;
 
 -- usp_GetTeamLeave (get-entity)
@@ -1470,43 +1484,55 @@ CREATE FUNCTION usp_getteamleave_list(
     p_leaveapproveruid int DEFAULT NULL)
 RETURNS TABLE (approveddatetime timestamp, fromdate date, leavetypeid int, locationid int, requestdate date, teamleaveid int, teammemberuid int, todate date, leavetypename varchar, teammemberuserdisplayname varchar, approvedbyuserdisplayname varchar, isapproved boolean, isnotapproved boolean, trafficlightid int, holidayname varchar, workingdaycount int, leaveyear int, locationname varchar, jobtitleid int, jobtitlename varchar, isblackout boolean, filterfromdate date, filtertodate date, leaveapproveruserdisplayname varchar, leaveapproveruid int, alternativeleaveapproveruid int, noofhours numeric)
 LANGUAGE sql STABLE AS $$
+    -- a leave is listed for its member's leave approver (or alternative); it is a blackout leave
+    -- when it overlaps a blackout period; the filter dates select the leave that overlaps them
     SELECT t.approveddatetime::timestamp AS approveddatetime,
            t.fromdate::date AS fromdate,
            t.leavetypeid::int AS leavetypeid,
-           t.locationid::int AS locationid,
+           COALESCE(t.locationid, j1.locationid)::int AS locationid,
            t.requestdate::date AS requestdate,
            t.teamleaveid::int AS teamleaveid,
            t.teammemberuid::int AS teammemberuid,
            t.todate::date AS todate,
-           NULL::varchar AS leavetypename,
+           lt.teamleavetypename::varchar AS leavetypename,
            j1.displayname::varchar AS teammemberuserdisplayname,
            j2.displayname::varchar AS approvedbyuserdisplayname,
-           COALESCE(t.approveddatetime IS NOT NULL, false) AS isapproved,
-           COALESCE(t.approveddatetime IS NULL, false) AS isnotapproved,
-           NULL::int AS trafficlightid,
+           (t.approveddatetime IS NOT NULL) AS isapproved,
+           (t.approveddatetime IS NULL) AS isnotapproved,
+           (CASE WHEN t.approveddatetime IS NOT NULL THEN 1 WHEN bo.isblackout THEN 3 ELSE 2 END)::int AS trafficlightid,
            j3.holidayname::varchar AS holidayname,
-           0::int AS workingdaycount,
+           telrarel_workingdaycount(t.teammemberuid, t.fromdate, t.todate)::int AS workingdaycount,
            t.leaveyear::int AS leaveyear,
            j4.locationname::varchar AS locationname,
-           NULL::int AS jobtitleid,
-           NULL::varchar AS jobtitlename,
-           false AS isblackout,
-           NULL::date AS filterfromdate,
-           NULL::date AS filtertodate,
-           NULL::varchar AS leaveapproveruserdisplayname,
-           NULL::int AS leaveapproveruid,
-           t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
+           j1.jobtitleid::int AS jobtitleid,
+           jt.jobtitlename::varchar AS jobtitlename,
+           bo.isblackout AS isblackout,
+           p_filterfromdate AS filterfromdate,
+           p_filtertodate AS filtertodate,
+           la.displayname::varchar AS leaveapproveruserdisplayname,
+           j1.leaveapproveruid::int AS leaveapproveruid,
+           COALESCE(t.alternativeleaveapproveruid, j1.alternativeleaveapproveruid)::int AS alternativeleaveapproveruid,
            t.noofhours::numeric AS noofhours
     FROM teamleave t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
     LEFT JOIN dbuser j2 ON j2.dbuserid = t.approvedbyuid
+    LEFT JOIN dbuser la ON la.dbuserid = j1.leaveapproveruid
     LEFT JOIN teamholiday j3 ON j3.teamholidayid = t.teamholidayid
-    LEFT JOIN location j4 ON j4.locationid = t.locationid
+    LEFT JOIN location j4 ON j4.locationid = COALESCE(t.locationid, j1.locationid)
+    LEFT JOIN jobtitle jt ON jt.jobtitleid = j1.jobtitleid
+    LEFT JOIN teamleavetype lt ON lt.teamleavetypeid = t.leavetypeid
+    CROSS JOIN LATERAL (SELECT EXISTS (SELECT FROM teamleaveblackout b WHERE b.fromdate <= t.todate AND b.todate >= t.fromdate) AS isblackout) bo
     WHERE (p_leavetypeid IS NULL OR t.leavetypeid = p_leavetypeid)
-      AND (p_locationid IS NULL OR t.locationid = p_locationid)
+      AND (p_locationid IS NULL OR COALESCE(t.locationid, j1.locationid) = p_locationid)
       AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+      AND (p_isapproved IS NOT TRUE OR t.approveddatetime IS NOT NULL)
+      AND (p_isnotapproved IS NOT TRUE OR t.approveddatetime IS NULL)
       AND (p_leaveyear IS NULL OR t.leaveyear = p_leaveyear)
-    ORDER BY t.teamleaveid
+      AND (p_jobtitleid IS NULL OR j1.jobtitleid = p_jobtitleid)
+      AND (p_filterfromdate IS NULL OR t.todate >= p_filterfromdate)
+      AND (p_filtertodate IS NULL OR t.fromdate <= p_filtertodate)
+      AND (p_leaveapproveruid IS NULL OR p_leaveapproveruid IN (j1.leaveapproveruid, COALESCE(t.alternativeleaveapproveruid, j1.alternativeleaveapproveruid)))
+    ORDER BY t.fromdate, t.teamleaveid
 $$;
 
 -- usp_GetTeamLeaveAllowance (get-entity)
@@ -1515,32 +1541,66 @@ CREATE FUNCTION usp_getteamleaveallowance(
     p_teamleaveid int DEFAULT NULL)
 RETURNS TABLE (approvedleavedays int, approvedsickdays int, dbuserid int, leaveallowance int, leaveyear int, locationid int, remainingleaveallowance int, remainingsickleaveallowance int, sickleaveallowance int, teamholidayallowance int, totalleaveallowance int, approvedleavetodatedays int, remainingleavetodateallowance int, teamleaveid int, teamleaveallowanceid int, leavetypename varchar, teammemberuserdisplayname varchar, trafficlightid int, totalleavetodateallowance int, workingdaycount int, warningtext varchar, teamleavetext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS approvedleavedays,
-           NULL::int AS approvedsickdays,
-           t.dbuserid::int AS dbuserid,
-           t.leaveallowance::int AS leaveallowance,
-           t.leaveyear::int AS leaveyear,
-           t.locationid::int AS locationid,
-           NULL::int AS remainingleaveallowance,
-           NULL::int AS remainingsickleaveallowance,
-           t.sickleaveallowance::int AS sickleaveallowance,
-           NULL::int AS teamholidayallowance,
-           NULL::int AS totalleaveallowance,
-           NULL::int AS approvedleavetodatedays,
-           NULL::int AS remainingleavetodateallowance,
-           t.teamleaveid::int AS teamleaveid,
-           t.teamleaveallowanceid::int AS teamleaveallowanceid,
-           NULL::varchar AS leavetypename,
-           NULL::varchar AS teammemberuserdisplayname,
-           NULL::int AS trafficlightid,
-           NULL::int AS totalleavetodateallowance,
-           0::int AS workingdaycount,
-           NULL::varchar AS warningtext,
-           NULL::varchar AS teamleavetext
-    FROM teamleaveallowance t
-    WHERE (p_dbuserid IS NULL OR t.dbuserid = p_dbuserid)
-      AND (p_teamleaveid IS NULL OR t.teamleaveid = p_teamleaveid)
-    ORDER BY t.teamleaveallowanceid
+    -- A member's year: the allowance set for it (else the location's defaults), the public holidays
+    -- on working days, and the approved annual and sick leave in working days, in all and up to
+    -- today (the allowance to date is the year's share so far). With a leave, its days are
+    -- weighed against what remains.
+    WITH lv AS (SELECT v.* FROM teamleave v WHERE v.teamleaveid = p_teamleaveid),
+    k AS (
+        SELECT a.dbuserid, a.leaveyear FROM teamleaveallowance a
+        WHERE (p_dbuserid IS NULL OR a.dbuserid = p_dbuserid)
+          AND (p_teamleaveid IS NULL OR (a.dbuserid, a.leaveyear) IN (SELECT lv.teammemberuid, lv.leaveyear FROM lv))
+        UNION
+        SELECT u.dbuserid, COALESCE((SELECT lv.leaveyear FROM lv), extract(year FROM current_date)::int)
+        FROM dbuser u WHERE u.dbuserid = COALESCE(p_dbuserid, (SELECT lv.teammemberuid FROM lv))
+    ), f AS (
+        SELECT k.dbuserid, k.leaveyear, a.teamleaveallowanceid, u.displayname, COALESCE(a.locationid, u.locationid) AS locationid,
+               COALESCE(a.leaveallowance, l.defaultleaveallowance, 0) AS leaveallowance,
+               COALESCE(a.sickleaveallowance, l.defaultsickleaveallowance, 0) AS sickleaveallowance,
+               (SELECT count(*) FROM teamholiday h WHERE h.locationid = COALESCE(a.locationid, u.locationid) AND extract(year FROM h.holidaydate) = k.leaveyear
+                  AND telrarel_workingdaycount(k.dbuserid, h.holidaydate, h.holidaydate) = 1) AS holidays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, v.todate)) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 1) AS leavedays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, least(v.todate, current_date))) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 1 AND v.fromdate <= current_date) AS leavetodatedays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, v.todate)) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 2) AS sickdays,
+               (SELECT telrarel_workingdaycount(lv.teammemberuid, lv.fromdate, lv.todate) FROM lv) AS leavecount,
+               (SELECT lt.teamleavetypename FROM lv JOIN teamleavetype lt ON lt.teamleavetypeid = lv.leavetypeid) AS leavetypename,
+               (SELECT lv.leavetypeid FROM lv) AS leavetypeid,
+               (SELECT to_char(lv.fromdate, 'DD Mon YYYY') || ' to ' || to_char(lv.todate, 'DD Mon YYYY') FROM lv) AS leavedates,
+               least(1.0, greatest(0.0, (current_date - make_date(k.leaveyear, 1, 1) + 1) / 365.0)) AS yearshare
+        FROM k
+        JOIN dbuser u ON u.dbuserid = k.dbuserid
+        LEFT JOIN teamleaveallowance a ON a.dbuserid = k.dbuserid AND a.leaveyear = k.leaveyear
+        LEFT JOIN location l ON l.locationid = COALESCE(a.locationid, u.locationid)
+    )
+    SELECT COALESCE(f.leavedays, 0)::int AS approvedleavedays,
+           COALESCE(f.sickdays, 0)::int AS approvedsickdays,
+           f.dbuserid::int AS dbuserid,
+           f.leaveallowance::int AS leaveallowance,
+           f.leaveyear::int AS leaveyear,
+           f.locationid::int AS locationid,
+           (f.leaveallowance - COALESCE(f.leavedays, 0))::int AS remainingleaveallowance,
+           (f.sickleaveallowance - COALESCE(f.sickdays, 0))::int AS remainingsickleaveallowance,
+           f.sickleaveallowance::int AS sickleaveallowance,
+           f.holidays::int AS teamholidayallowance,
+           f.leaveallowance::int AS totalleaveallowance,
+           COALESCE(f.leavetodatedays, 0)::int AS approvedleavetodatedays,
+           (round(f.leaveallowance * f.yearshare) - COALESCE(f.leavetodatedays, 0))::int AS remainingleavetodateallowance,
+           p_teamleaveid AS teamleaveid,
+           f.teamleaveallowanceid::int AS teamleaveallowanceid,
+           f.leavetypename::varchar AS leavetypename,
+           f.displayname::varchar AS teammemberuserdisplayname,
+           (CASE WHEN f.leaveallowance - COALESCE(f.leavedays, 0) < 0 THEN 3
+                 WHEN f.leavetypeid = 1 AND f.leavecount > f.leaveallowance - COALESCE(f.leavedays, 0) THEN 2 ELSE 1 END)::int AS trafficlightid,
+           round(f.leaveallowance * f.yearshare)::int AS totalleavetodateallowance,
+           COALESCE(f.leavecount, 0)::int AS workingdaycount,
+           CASE WHEN f.leavetypeid = 1 AND f.leavecount > f.leaveallowance - COALESCE(f.leavedays, 0)
+                THEN 'This leave is ' || (f.leavecount - (f.leaveallowance - COALESCE(f.leavedays, 0))) || ' day(s) more than the remaining allowance' END::varchar AS warningtext,
+           CASE WHEN f.leavedates IS NOT NULL THEN f.leavetypename || ': ' || f.leavecount || ' working day(s), ' || f.leavedates END::varchar AS teamleavetext
+    FROM f
+    ORDER BY f.dbuserid, f.leaveyear
 $$;
 
 -- usp_GetTeamLeaveBlackout (get-entity)
@@ -1554,12 +1614,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.fromdate::date AS fromdate,
            t.teamleaveblackoutid::int AS teamleaveblackoutid,
            t.todate::date AS todate,
-           NULL::date AS filterfromdate,
-           NULL::int AS filterleaveyear,
-           NULL::date AS filtertodate
+           p_filterfromdate AS filterfromdate,
+           p_filterleaveyear AS filterleaveyear,
+           p_filtertodate AS filtertodate
     FROM teamleaveblackout t
     WHERE (p_teamleaveblackoutid IS NULL OR t.teamleaveblackoutid = p_teamleaveblackoutid)
-    ORDER BY t.teamleaveblackoutid
+      AND (p_filterfromdate IS NULL OR t.todate >= p_filterfromdate)
+      AND (p_filtertodate IS NULL OR t.fromdate <= p_filtertodate)
+      AND (p_filterleaveyear IS NULL OR p_filterleaveyear BETWEEN extract(year FROM t.fromdate) AND extract(year FROM t.todate))
+    ORDER BY t.fromdate, t.teamleaveblackoutid
 $$;
 
 -- usp_GetTeamRole (get-entity)
