@@ -238,7 +238,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.fragmentid::int AS fragmentid,
            t.taxreturnworksheetsectionid::int AS taxreturnworksheetsectionid,
            t.worksheetsectionname::varchar AS worksheetsectionname,
-           NULL::varchar AS worksheetsectionfullname,
+           (concat_ws(' - ', (SELECT f.worksheetname FROM fragment f WHERE f.fragmentid = t.fragmentid), t.worksheetsectionname, t.worksheetsubsectionname))::varchar AS worksheetsectionfullname,
            t.sortorder::int AS sortorder,
            t.gridname::varchar AS gridname,
            t.worksheetsubsectionname::varchar AS worksheetsubsectionname
@@ -252,14 +252,14 @@ CREATE FUNCTION usp_getchangelog(
     p_changelogid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, changelogid int, changelogtypename varchar, changetext varchar, itemname varchar, itemtypename varchar, parentitemname varchar, trafficlightid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
+    SELECT (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            t.changelogid::int AS changelogid,
            j1.changelogtypename::varchar AS changelogtypename,
            t.changetext::varchar AS changetext,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
+           (t.itemname)::varchar AS itemtypename,
            t.parentitemname::varchar AS parentitemname,
-           NULL::int AS trafficlightid,
+           (CASE t.changelogtypeid WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
@@ -277,24 +277,28 @@ CREATE FUNCTION usp_getchangelog_list(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (addedbyuid int, addedtext varchar, changelogid int, changelogtypeid int, changelogtypename varchar, itemname varchar, itemtypename varchar, procrootid int, shortchangetext varchar, taxreturnid int, trafficlightid int, clientid int, filerefid int, hasfileref boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS addedbyuid,
-           NULL::varchar AS addedtext,
+    SELECT (t.addedbyuid)::int AS addedbyuid,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            t.changelogid::int AS changelogid,
            t.changelogtypeid::int AS changelogtypeid,
            j1.changelogtypename::varchar AS changelogtypename,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
+           (t.itemname)::varchar AS itemtypename,
            t.procrootid::int AS procrootid,
-           NULL::varchar AS shortchangetext,
-           0::int AS taxreturnid,
-           NULL::int AS trafficlightid,
+           (CASE WHEN length(t.changetext) > 100 THEN left(t.changetext, 97) || '...' ELSE t.changetext END)::varchar AS shortchangetext,
+           (CASE WHEN t.parentitemname ILIKE 'taxreturn%' THEN t.parentitemid END)::int AS taxreturnid,
+           (CASE t.changelogtypeid WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
            t.filerefid::int AS filerefid,
-           false AS hasfileref
+           (t.filerefid IS NOT NULL)::boolean AS hasfileref
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
     WHERE (p_changelogtypeid IS NULL OR t.changelogtypeid = p_changelogtypeid)
       AND (p_procrootid IS NULL OR t.procrootid = p_procrootid)
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
+      AND (p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid))
     ORDER BY t.changelogid
 $$;
 
@@ -303,14 +307,15 @@ CREATE FUNCTION usp_getchangelog_reportlist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, changelogtypename varchar, changetext varchar, itemname varchar, itemtypename varchar, taxreturnid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
+    SELECT (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            j1.changelogtypename::varchar AS changelogtypename,
            t.changetext::varchar AS changetext,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
-           0::int AS taxreturnid
+           (t.itemname)::varchar AS itemtypename,
+           (p_taxreturnid)::int AS taxreturnid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
+    WHERE p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid)
     ORDER BY t.changelogid
 $$;
 
@@ -338,7 +343,10 @@ LANGUAGE sql STABLE AS $$
            xs.cchclientexportstatusname::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           (SELECT a.fulladdress FROM usp_getaddress() a WHERE a.clientid = t.clientid AND a.taxreturnid IS NULL ORDER BY a.addressid DESC LIMIT 1)::varchar AS correspondencefulladdress,
+           (SELECT concat_ws(', ', NULLIF(r.correspondenceapartmentno, ''), NULLIF(r.correspondencestreetaddress, ''), NULLIF(r.correspondencetown, ''), NULLIF(r.correspondencecounty, ''),
+                    (SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.correspondenceusstateid), NULLIF(r.correspondencepostcode, ''),
+                    (SELECT c.countryname FROM country c WHERE c.countryid = r.correspondencecountryid))
+            FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS correspondencefulladdress,
            t.currentcountryid::int AS currentcountryid,
            t.firstname::varchar AS firstname,
            false AS hasnamemismatch, -- the name on the tax return is not held apart from the client's
@@ -355,7 +363,10 @@ LANGUAGE sql STABLE AS $$
            t.officeid::int AS officeid,
            o.officename::varchar AS officename,
            t.phoneno::varchar AS phoneno,
-           (SELECT a.fulladdress FROM usp_getaddress() a WHERE a.clientid = t.clientid AND a.taxreturnid IS NOT NULL ORDER BY a.addressid DESC LIMIT 1)::varchar AS residentialfulladdress,
+           (SELECT concat_ws(', ', NULLIF(r.residentialapartmentno, ''), NULLIF(r.residentialstreetaddress, ''), NULLIF(r.residentialtown, ''), NULLIF(r.residentialcounty, ''),
+                    (SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.residentialusstateid), NULLIF(r.residentialpostcode, ''),
+                    (SELECT c.countryname FROM country c WHERE c.countryid = r.residentialcountryid))
+            FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS residentialfulladdress,
            t.salespersonuid::int AS salespersonuid,
            CASE WHEN t.issenttocch THEN 'Sent to CCH' WHEN t.isreadytosendtocch THEN 'Ready to send to CCH' ELSE 'Not sent to CCH' END::varchar AS senttocchtext,
            t.taxcontactuid::int AS taxcontactuid,
@@ -388,35 +399,36 @@ CREATE FUNCTION usp_getclient_cchexport(
 RETURNS TABLE (birthdate date, cchclientsortname varchar, cchofficename varchar, cchreturngroupname varchar, clientid int, clientref varchar, correspondenceapartmentno varchar, correspondencecchclientcountrycode varchar, correspondencecounty varchar, correspondencepostcode varchar, correspondencestreetaddress varchar, correspondencetown varchar, correspondenceusstatecode varchar, emailaddress varchar, firstname varchar, hascorrespondenceaddress boolean, hasresidentialaddress boolean, lastname varchar, middlename varchar, occupation varchar, phoneno varchar, residentialapartmentno varchar, residentialcchclientcountrycode varchar, residentialcounty varchar, residentialpostcode varchar, residentialstreetaddress varchar, residentialtown varchar, residentialusstatecode varchar, socialsecurityno varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.birthdate::date AS birthdate,
-           NULL::varchar AS cchclientsortname,
-           NULL::varchar AS cchofficename,
-           NULL::varchar AS cchreturngroupname,
+           (concat_ws(', ', t.lastname, concat_ws(' ', t.firstname, t.middlename)))::varchar AS cchclientsortname,
+           (COALESCE((SELECT o.cchofficename FROM office o WHERE o.officeid = t.officeid), (SELECT c.cchofficename FROM config c ORDER BY c.configid LIMIT 1)))::varchar AS cchofficename,
+           ((SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = t.officeid))))::varchar AS cchreturngroupname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS correspondenceapartmentno,
-           NULL::varchar AS correspondencecchclientcountrycode,
-           NULL::varchar AS correspondencecounty,
-           NULL::varchar AS correspondencepostcode,
-           NULL::varchar AS correspondencestreetaddress,
-           NULL::varchar AS correspondencetown,
-           NULL::varchar AS correspondenceusstatecode,
+           (r.correspondenceapartmentno)::varchar AS correspondenceapartmentno,
+           ((SELECT c.cchclientcountrycode FROM country c WHERE c.countryid = r.correspondencecountryid))::varchar AS correspondencecchclientcountrycode,
+           (r.correspondencecounty)::varchar AS correspondencecounty,
+           (r.correspondencepostcode)::varchar AS correspondencepostcode,
+           (r.correspondencestreetaddress)::varchar AS correspondencestreetaddress,
+           (r.correspondencetown)::varchar AS correspondencetown,
+           ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.correspondenceusstateid))::varchar AS correspondenceusstatecode,
            t.emailaddress::varchar AS emailaddress,
            t.firstname::varchar AS firstname,
-           false AS hascorrespondenceaddress,
-           false AS hasresidentialaddress,
+           (COALESCE(r.correspondencestreetaddress, '') <> '')::boolean AS hascorrespondenceaddress,
+           (COALESCE(r.residentialstreetaddress, '') <> '')::boolean AS hasresidentialaddress,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
-           NULL::varchar AS occupation,
+           (r.occupation)::varchar AS occupation,
            t.phoneno::varchar AS phoneno,
-           NULL::varchar AS residentialapartmentno,
-           NULL::varchar AS residentialcchclientcountrycode,
-           NULL::varchar AS residentialcounty,
-           NULL::varchar AS residentialpostcode,
-           NULL::varchar AS residentialstreetaddress,
-           NULL::varchar AS residentialtown,
-           NULL::varchar AS residentialusstatecode,
+           (r.residentialapartmentno)::varchar AS residentialapartmentno,
+           ((SELECT c.cchclientcountrycode FROM country c WHERE c.countryid = r.residentialcountryid))::varchar AS residentialcchclientcountrycode,
+           (r.residentialcounty)::varchar AS residentialcounty,
+           (r.residentialpostcode)::varchar AS residentialpostcode,
+           (r.residentialstreetaddress)::varchar AS residentialstreetaddress,
+           (r.residentialtown)::varchar AS residentialtown,
+           ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.residentialusstateid))::varchar AS residentialusstatecode,
            t.socialsecurityno::varchar AS socialsecurityno
     FROM client t
+    LEFT JOIN LATERAL (SELECT x.* FROM taxreturn x WHERE x.clientid = t.clientid ORDER BY x.taxyear DESC, x.taxreturnid DESC LIMIT 1) r ON true
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
@@ -600,15 +612,17 @@ LANGUAGE sql STABLE AS $$
            j2.extensiontypename::varchar AS extensiontypename,
            j3.taxauthorityname::varchar AS taxauthorityname,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
-           NULL::int AS filterprojectid,
-           NULL::varchar AS projecttypecode,
+           (CASE WHEN t.isfiled THEN 4 WHEN t.extensiondate < current_date THEN 3 ELSE 1 END)::int AS trafficlightid,
+           (p_filterprojectid)::int AS filterprojectid,
+           ((SELECT pt.projecttypecode FROM project p JOIN projecttype pt ON pt.projecttypeid = p.projecttypeid WHERE p.projectid = p_filterprojectid))::varchar AS projecttypecode,
            concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname
     FROM clientextensiontype t
     LEFT JOIN extensionstatus j1 ON j1.extensionstatusid = t.extensionstatusid
     LEFT JOIN extensiontype j2 ON j2.extensiontypeid = t.extensiontypeid
     LEFT JOIN taxauthority j3 ON j3.taxauthorityid = t.taxauthorityid
     LEFT JOIN client j4 ON j4.clientid = t.clientid
+    WHERE p_filterprojectid IS NULL OR EXISTS (SELECT FROM project p WHERE p.projectid = p_filterprojectid AND p.clientid = t.clientid
+          AND t.taxyear BETWEEN p.taxyearfrom AND COALESCE(p.taxyearto, p.taxyearfrom))
     ORDER BY t.clientextensiontypeid
 $$;
 
@@ -634,11 +648,11 @@ LANGUAGE sql STABLE AS $$
            j3.extensionstatusname::varchar AS extensionstatusname,
            j4.extensiontypename::varchar AS extensiontypename,
            j2.taxcontactuid::int AS taxcontactuid,
-           NULL::int AS trafficlightid,
+           (CASE WHEN t.isfiled THEN 4 WHEN t.extensiondate < current_date THEN 3 ELSE 1 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
            concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientname,
-           NULL::varchar AS addedtext,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            j2.clientref::varchar AS clientref
     FROM clientextensiontype t
     LEFT JOIN taxauthority j1 ON j1.taxauthorityid = t.taxauthorityid
@@ -651,6 +665,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
       AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j2.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
     ORDER BY t.clientextensiontypeid
 $$;
 
@@ -730,7 +746,8 @@ LANGUAGE sql STABLE AS $$
            j4.projecttypename::varchar AS projecttypename,
            (t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END)::varchar AS taxyeartext,
            COALESCE(t.formqty, 1)::int AS itemqty,
-           CASE WHEN t.engagementletterid IS NULL THEN NULL WHEN e.termssentdatetime IS NOT NULL THEN 'Sent' ELSE 'Not Sent' END::varchar AS engagementletterstatusname,
+           (SELECT s.engagementletterstatusname FROM engagementletterstatus s WHERE s.engagementletterstatusid = CASE WHEN e.isnotrequired THEN 1 WHEN e.isaccepted THEN 5
+                WHEN e.isdeclined THEN 6 WHEN e.issent THEN 4 WHEN e.isreadytosend THEN 3 ELSE 2 END)::varchar AS engagementletterstatusname,
            t.engagementletterid::int AS engagementletterid,
            (t.taxyearfrom - 1)::varchar AS prevtaxyearfrom,
            t.taxyearfrom::int AS taxyearfrom
@@ -834,8 +851,9 @@ CREATE FUNCTION usp_getcountry_phonecode(
     p_countryid int DEFAULT NULL)
 RETURNS TABLE (countryid int, displayphonecode varchar)
 LANGUAGE sql STABLE AS $$
+    -- the database holds no dialling codes (no screen or seed gives them): the country's name
     SELECT t.countryid::int AS countryid,
-           NULL::varchar AS displayphonecode
+           t.countryname::varchar AS displayphonecode
     FROM country t
     WHERE (p_countryid IS NULL OR t.countryid = p_countryid)
     ORDER BY t.countryid
@@ -865,17 +883,19 @@ CREATE FUNCTION usp_getdbfragmentfield(
     p_screencontrolid int DEFAULT NULL)
 RETURNS TABLE (businesslogictext varchar, controlcaption varchar, fragmentfieldfullname varchar, fragmentfieldid int, fragmentid int, iscomplete boolean, screencaption varchar, screencontrolid int, shortbusinesslogictext varchar, sortorder int, trafficlightid int, worksheetname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the screen of a control is not held (no table joins a screen control to its screen): its
+    -- id and caption stay empty
     SELECT t.businesslogictext::varchar AS businesslogictext,
-           NULL::varchar AS controlcaption,
-           NULL::varchar AS fragmentfieldfullname,
+           ((SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS controlcaption,
+           (concat_ws(' - ', j1.worksheetname, (SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1)))::varchar AS fragmentfieldfullname,
            t.fragmentfieldid::int AS fragmentfieldid,
            t.fragmentid::int AS fragmentid,
            COALESCE(t.iscomplete, false) AS iscomplete,
            NULL::varchar AS screencaption,
            t.screencontrolid::int AS screencontrolid,
-           NULL::varchar AS shortbusinesslogictext,
+           (CASE WHEN length(t.businesslogictext) > 100 THEN left(t.businesslogictext, 97) || '...' ELSE t.businesslogictext END)::varchar AS shortbusinesslogictext,
            t.sortorder::int AS sortorder,
-           NULL::int AS trafficlightid,
+           (CASE WHEN t.iscomplete THEN 1 ELSE 2 END)::int AS trafficlightid,
            j1.worksheetname::varchar AS worksheetname
     FROM dbfragmentfield t
     LEFT JOIN fragment j1 ON j1.fragmentid = t.fragmentid
@@ -947,7 +967,7 @@ RETURNS TABLE (expensetypeid int, expensetypename varchar, taxpropertyid int, is
 LANGUAGE sql STABLE AS $$
     SELECT t.expensetypeid::int AS expensetypeid,
            t.expensetypename::varchar AS expensetypename,
-           NULL::int AS taxpropertyid,
+           (p_taxpropertyid)::int AS taxpropertyid,
            COALESCE(t.isother, false) AS isother
     FROM expensetype t
     ORDER BY t.expensetypeid
@@ -979,12 +999,13 @@ LANGUAGE sql STABLE AS $$
            t.extensiontypename::varchar AS extensiontypename,
            t.taxauthorityid::int AS taxauthorityid,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::int AS filterprojecttypeid,
+           (p_filterprojecttypeid)::int AS filterprojecttypeid,
            t.extensiondueyearoffset::int AS extensiondueyearoffset,
            false AS hasextensiondueday
     FROM extensiontype t
     WHERE (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
       AND (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_filterprojecttypeid IS NULL OR EXISTS (SELECT FROM projecttypeextensiontype x WHERE x.extensiontypeid = t.extensiontypeid AND x.projecttypeid = p_filterprojecttypeid))
     ORDER BY t.extensiontypeid
 $$;
 
@@ -996,7 +1017,7 @@ RETURNS TABLE (extensiondate date, extensiontypeid int, taxyear int)
 LANGUAGE sql STABLE AS $$
     SELECT t.extensiondate::date AS extensiondate,
            t.extensiontypeid::int AS extensiontypeid,
-           0::int AS taxyear
+           (p_taxyear)::int AS taxyear
     FROM extensiontype t
     WHERE (p_extensiontypeid IS NULL OR t.extensiontypeid = p_extensiontypeid)
     ORDER BY t.extensiontypeid
@@ -1195,23 +1216,26 @@ CREATE FUNCTION usp_gethelptext_all(
     p_hashelptext boolean DEFAULT NULL)
 RETURNS TABLE (captionid int, columnname varchar, filerefid int, hasfilerefid boolean, helptext varchar, helptextid int, isactive boolean, screenfullcaption varchar, screenid int, shorthelptext varchar, videourl varchar, columnfullname varchar, hashelptext boolean, filereffullname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the screen of a control is not held (no table joins a screen control to its screen): its
+    -- id and caption stay empty
     SELECT t.captionid::int AS captionid,
-           NULL::varchar AS columnname,
+           ((SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS columnname,
            t.filerefid::int AS filerefid,
-           false AS hasfilerefid,
+           (t.filerefid IS NOT NULL)::boolean AS hasfilerefid,
            t.helptext::varchar AS helptext,
            t.helptextid::int AS helptextid,
            COALESCE(t.isactive, false) AS isactive,
            NULL::varchar AS screenfullcaption,
            NULL::int AS screenid,
-           NULL::varchar AS shorthelptext,
+           (CASE WHEN length(t.helptext) > 100 THEN left(t.helptext, 97) || '...' ELSE t.helptext END)::varchar AS shorthelptext,
            t.videourl::varchar AS videourl,
-           NULL::varchar AS columnfullname,
+           (concat_ws(' - ', (SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1), left(t.helptext, 50)))::varchar AS columnfullname,
            COALESCE(COALESCE(t.helptext, '') <> '', false) AS hashelptext,
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
     WHERE (p_helptextid IS NULL OR t.helptextid = p_helptextid)
+      AND (p_hashelptext IS NOT TRUE OR COALESCE(t.helptext, '') <> '')
     ORDER BY t.helptextid
 $$;
 
@@ -1569,16 +1593,17 @@ LANGUAGE sql STABLE AS $$
            t.projecttypeid::int AS projecttypeid,
            t.projecttypename::varchar AS projecttypename,
            t.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS defaultduemonthname,
-           NULL::varchar AS defaultfilingmethodname,
+           (to_char(make_date(2000, t.defaultduemonthid, 1), 'FMMonth'))::varchar AS defaultduemonthname,
+           ((SELECT f.filingmethodname FROM filingmethod f WHERE f.filingmethodid = t.defaultfilingmethodid))::varchar AS defaultfilingmethodname,
            j1.taxauthorityname::varchar AS taxauthorityname,
-           NULL::int AS filterextensiontypeid,
+           (p_filterextensiontypeid)::int AS filterextensiontypeid,
            t.defaultdueyearoffset::int AS defaultdueyearoffset
     FROM projecttype t
     LEFT JOIN taxauthority j1 ON j1.taxauthorityid = t.taxauthorityid
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
+      AND (p_filterextensiontypeid IS NULL OR EXISTS (SELECT FROM projecttypeextensiontype x WHERE x.projecttypeid = t.projecttypeid AND x.extensiontypeid = p_filterextensiontypeid))
     ORDER BY t.projecttypeid
 $$;
 
@@ -1874,8 +1899,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypename::varchar AS taxreturntypename,
            COALESCE(t.ismaster, false) AS ismaster,
            COALESCE(t.isnotmaster, false) AS isnotmaster,
-           NULL::varchar AS taxreturntypefullname,
-           NULL::int AS versionno
+           (concat_ws(' - ', t.taxreturntypename, CASE WHEN t.ismaster THEN 'Master' END))::varchar AS taxreturntypefullname,
+           (rank() OVER (ORDER BY t.taxreturntypeid))::int AS versionno
     FROM taxreturntype t
     ORDER BY t.taxreturntypeid
 $$;
@@ -1940,11 +1965,11 @@ RETURNS TABLE (filename varchar, filerefid int, lastupdatedtext varchar, templat
 LANGUAGE sql STABLE AS $$
     SELECT j1.filename::varchar AS filename,
            t.filerefid::int AS filerefid,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.templatedesc::varchar AS templatedesc,
            t.templatefileid::int AS templatefileid,
            t.templatename::varchar AS templatename,
-           NULL::varchar AS addedtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            j1.filereffullname::varchar AS filereffullname
     FROM templatefile t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
@@ -2005,13 +2030,20 @@ CREATE FUNCTION usp_gettsjtype_usage(
     p_taxreturnid int DEFAULT NULL,
     p_isnottaxpayer boolean DEFAULT NULL)
 RETURNS TABLE (taxreturnid int, isnottaxpayer boolean, clientid int)
-LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS taxreturnid,
-           false AS isnottaxpayer,
-           NULL::int AS clientid
-    FROM tsjtype t
-    ORDER BY t.tsjtypeid
-$$;
+LANGUAGE plpgsql STABLE AS $$
+DECLARE
+    v_table record;
+BEGIN
+    -- the tax return's items held for someone other than the taxpayer (spouse or joint): every table
+    -- with a tax return and a TSJ type is asked, one row an item
+    FOR v_table IN SELECT c.table_name FROM information_schema.columns c
+                   JOIN information_schema.columns r ON r.table_schema = c.table_schema AND r.table_name = c.table_name AND r.column_name = 'taxreturnid'
+                   WHERE c.table_schema = current_schema() AND c.column_name = 'tsjtypeid' LOOP
+        RETURN QUERY EXECUTE format('SELECT x.taxreturnid::int, (x.tsjtypeid IS DISTINCT FROM 1), r.clientid::int FROM %I x JOIN taxreturn r ON r.taxreturnid = x.taxreturnid
+            WHERE x.taxreturnid = $1 AND ($2 IS NOT TRUE OR x.tsjtypeid IS DISTINCT FROM 1)', v_table.table_name)
+            USING p_taxreturnid, p_isnottaxpayer;
+    END LOOP;
+END $$;
 
 -- usp_GetUserGroup (get-lookup)
 CREATE FUNCTION usp_getusergroup(

@@ -472,13 +472,13 @@ CREATE FUNCTION usp_getclient_projectefficienylist(
     p_teammemberuid int DEFAULT NULL)
 RETURNS TABLE (clientfullname varchar, clientid int, isnotcomplete boolean, locationid int, officeid int, officeid_servicelineid int, teammemberuid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientfullname,
+    SELECT (concat_ws(' - ', concat_ws(' ', t.firstname, t.lastname), t.clientref))::varchar AS clientfullname,
            t.clientid::int AS clientid,
            false AS isnotcomplete,
            j1.locationid::int AS locationid,
            t.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           NULL::int AS teammemberuid
+           ((SELECT o.servicelineid FROM office o WHERE o.officeid = t.officeid))::int AS officeid_servicelineid,
+           (p_teammemberuid)::int AS teammemberuid
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.dbuserid
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -506,7 +506,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.currencyid::int AS currencyid,
            t.currencyseriesid::int AS currencyseriesid,
            t.currencyseriesname::varchar AS currencyseriesname,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.exchangeratesourceid::int AS exchangeratesourceid
     FROM currencyseries t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
@@ -524,7 +524,7 @@ LANGUAGE sql STABLE AS $$
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.engagementletterid::int AS engagementletterid,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS engagementlettername
+           (concat_ws(' - ', concat_ws(' ', j1.firstname, j1.lastname), t.calendaryear::varchar))::varchar AS engagementlettername
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
@@ -571,34 +571,34 @@ CREATE FUNCTION usp_getengagementletter_list(
 RETURNS TABLE (adminuid int, adminuserdisplayname varchar, calendaryear int, clientemailaddress varchar, clientid int, clientname varchar, clientref varchar, engagementletterid int, engagementletterstatusname varchar, filterengagementletterstatusid int, isnotreadytosend boolean, isnotrequired boolean, isreadytosend boolean, isrequired boolean, issendable boolean, officeid int, readytosendtext varchar, senttext varchar, taxcontactemailaddress varchar, taxcontactisactive varchar, taxcontactuid int, taxcontactuserdisplayname varchar, totalclientfullpricetext varchar, trafficlightid int, validclientpricetext varchar, currencycode varchar, issent boolean, isacceptable boolean, istermssent boolean, termssentdatetime timestamp)
 LANGUAGE sql STABLE AS $$
     SELECT j1.adminuid::int AS adminuid,
-           NULL::varchar AS adminuserdisplayname,
+           ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = j1.adminuid))::varchar AS adminuserdisplayname,
            t.calendaryear::int AS calendaryear,
-           NULL::varchar AS clientemailaddress,
+           (COALESCE(j1.emailaddress, j1.compositeemailaddress))::varchar AS clientemailaddress,
            t.clientid::int AS clientid,
            concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            j1.clientref::varchar AS clientref,
            t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS engagementletterstatusname,
-           NULL::int AS filterengagementletterstatusid,
-           false AS isnotreadytosend,
-           false AS isnotrequired,
-           false AS isreadytosend,
-           false AS isrequired,
-           false AS issendable,
+           ((SELECT s.engagementletterstatusname FROM engagementletterstatus s WHERE s.engagementletterstatusid = CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END))::varchar AS engagementletterstatusname,
+           (CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END)::int AS filterengagementletterstatusid,
+           (NOT t.isreadytosend)::boolean AS isnotreadytosend,
+           (t.isnotrequired)::boolean AS isnotrequired,
+           (t.isreadytosend)::boolean AS isreadytosend,
+           (NOT t.isnotrequired)::boolean AS isrequired,
+           (t.isreadytosend AND NOT t.issent AND NOT t.isnotrequired AND NULLIF(COALESCE(j1.emailaddress, j1.compositeemailaddress), '') IS NOT NULL)::boolean AS issendable,
            t.officeid::int AS officeid,
-           NULL::varchar AS readytosendtext,
-           NULL::varchar AS senttext,
-           NULL::varchar AS taxcontactemailaddress,
-           NULL::varchar AS taxcontactisactive,
+           (CASE WHEN t.isreadytosend THEN to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') END)::varchar AS readytosendtext,
+           (to_char(t.sentdatetime, 'DD/MM/YYYY HH24:MI'))::varchar AS senttext,
+           ((SELECT u.emailaddress FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactemailaddress,
+           ((SELECT CASE WHEN u.isactive THEN 'Yes' ELSE 'No' END FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactisactive,
            j1.taxcontactuid::int AS taxcontactuid,
-           NULL::varchar AS taxcontactuserdisplayname,
-           NULL::varchar AS totalclientfullpricetext,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS validclientpricetext,
+           ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactuserdisplayname,
+           (j3.currencycode || ' ' || to_char((SELECT sum(p.clientprice * COALESCE(p.formqty, 1)) FROM clientprice p WHERE p.engagementletterid = t.engagementletterid), 'FM999,999,990.00'))::varchar AS totalclientfullpricetext,
+           (CASE WHEN t.isnotrequired THEN 7 WHEN t.isaccepted THEN 1 WHEN t.isdeclined THEN 3 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 5 ELSE 2 END)::int AS trafficlightid,
+           (CASE WHEN EXISTS (SELECT FROM clientprice p WHERE p.engagementletterid = t.engagementletterid AND p.clientprice IS NULL) THEN 'Missing price(s)' WHEN EXISTS (SELECT FROM clientprice p WHERE p.engagementletterid = t.engagementletterid) THEN 'Valid' ELSE 'No prices' END)::varchar AS validclientpricetext,
            j3.currencycode::varchar AS currencycode,
-           false AS issent,
-           false AS isacceptable,
-           false AS istermssent,
+           (t.issent)::boolean AS issent,
+           (t.issent AND NOT t.isaccepted AND NOT t.isdeclined)::boolean AS isacceptable,
+           (t.istermssent OR t.termssentdatetime IS NOT NULL)::boolean AS istermssent,
            t.termssentdatetime::timestamp AS termssentdatetime
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
@@ -606,6 +606,9 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j3 ON j3.currencyid = t.currencyid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j1.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_filterengagementletterstatusid IS NULL OR CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END = p_filterengagementletterstatusid)
     ORDER BY t.engagementletterid
 $$;
 
@@ -615,7 +618,7 @@ CREATE FUNCTION usp_getengagementletter_simplelist(
 RETURNS TABLE (engagementletterid int, engagementlettername varchar, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS engagementlettername,
+           ((SELECT concat_ws(' - ', concat_ws(' ', c.firstname, c.lastname), t.calendaryear::varchar) FROM client c WHERE c.clientid = t.clientid))::varchar AS engagementlettername,
            t.clientid::int AS clientid
     FROM engagementletter t
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
@@ -637,13 +640,15 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotusd, false) AS isnotusd,
            t.treasuryexchangerate::numeric AS treasuryexchangerate,
            t.exchangeratesourceid::int AS exchangeratesourceid,
-           NULL::varchar AS lastupdatedtext,
-           NULL::varchar AS lastupdateddatefrom,
-           NULL::int AS filterexchangeratesourceid,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
+           (to_char(p_lastupdateddatefrom, 'DD/MM/YYYY'))::varchar AS lastupdateddatefrom,
+           (COALESCE(p_filterexchangeratesourceid, t.exchangeratesourceid))::int AS filterexchangeratesourceid,
            t.treasuryexchangeratesourceid::int AS treasuryexchangeratesourceid
     FROM exchangerate t
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_lastupdateddatefrom IS NULL OR COALESCE(t.updateddatetime, t.addeddatetime)::date >= p_lastupdateddatefrom)
+      AND (p_filterexchangeratesourceid IS NULL OR p_filterexchangeratesourceid IN (t.exchangeratesourceid, t.treasuryexchangeratesourceid))
     ORDER BY t.exchangerateid
 $$;
 
@@ -659,12 +664,14 @@ LANGUAGE sql STABLE AS $$
            t.exchangerate::numeric AS exchangerate,
            t.exchangeratedate::date AS exchangeratedate,
            t.exchangeratedateid::int AS exchangeratedateid,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.exchangeratesourceid::int AS exchangeratesourceid,
            COALESCE(t.isfileimport, false) AS isfileimport
     FROM exchangeratedate t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
       AND (p_exchangeratesourceid IS NULL OR t.exchangeratesourceid = p_exchangeratesourceid)
+      AND (p_datefrom IS NULL OR t.exchangeratedate >= p_datefrom)
+      AND (p_dateto IS NULL OR t.exchangeratedate <= p_dateto)
     ORDER BY t.exchangeratedateid
 $$;
 
@@ -675,7 +682,7 @@ RETURNS TABLE (exchangeratesourceid int, exchangeratesourcename varchar, lastupd
 LANGUAGE sql STABLE AS $$
     SELECT t.exchangeratesourceid::int AS exchangeratesourceid,
            t.exchangeratesourcename::varchar AS exchangeratesourcename,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            COALESCE(t.isfileimport, false) AS isfileimport
     FROM exchangeratesource t
     WHERE (p_isfileimport IS NOT TRUE OR t.isfileimport)
@@ -758,7 +765,7 @@ CREATE FUNCTION usp_getlegacyproject_list(
 RETURNS TABLE (adminuid int, fileholderuid int, isnotcomplete boolean, legacyprojectid int, officename varchar, projectcomplexityid int, projectname varchar, projectstatus varchar, projecttypeid int, taxcontactuid int, filtertaxyear int, clientid int, officeid int, endpointtext varchar, adminuserdisplayname varchar, clientref varchar, fileholderuserdisplayname varchar, projectcomplexityname varchar, taxcontactuserdisplayname varchar, taxyeartext varchar, clientname varchar, projecttypecode varchar, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, legacyprojectstatusid int, hasproject boolean, projectid int, isconvertible boolean, teammemberuid int, taxauthorityname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT j1.adminuid::int AS adminuid,
-           NULL::int AS fileholderuid,
+           ((SELECT p.assignedtouid FROM project p WHERE p.projectid = t.projectid))::int AS fileholderuid,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            t.legacyprojectid::int AS legacyprojectid,
            t.officename::varchar AS officename,
@@ -767,7 +774,7 @@ LANGUAGE sql STABLE AS $$
            t.projectstatus::varchar AS projectstatus,
            t.projecttypeid::int AS projecttypeid,
            j1.taxcontactuid::int AS taxcontactuid,
-           NULL::int AS filtertaxyear,
+           (COALESCE(p_filtertaxyear, t.taxyearfrom))::int AS filtertaxyear,
            t.clientid::int AS clientid,
            j1.officeid::int AS officeid,
            t.endpointtext::varchar AS endpointtext,
@@ -783,12 +790,12 @@ LANGUAGE sql STABLE AS $$
            t.prepareruserdisplayname::varchar AS prepareruserdisplayname,
            t.revieweruserdisplayname::varchar AS revieweruserdisplayname,
            t.signeruserdisplayname::varchar AS signeruserdisplayname,
-           NULL::int AS legacyprojectstatusid,
+           ((SELECT s.legacyprojectstatusid FROM legacyprojectstatus s WHERE s.projectstatusname = t.projectstatus))::int AS legacyprojectstatusid,
            COALESCE(t.hasproject, false) AS hasproject,
            t.projectid::int AS projectid,
            COALESCE(t.isconvertible, false) AS isconvertible,
            j2.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS taxauthorityname
+           ((SELECT a.taxauthorityname FROM projecttype pt JOIN taxauthority a ON a.taxauthorityid = pt.taxauthorityid WHERE pt.projecttypeid = t.projecttypeid))::varchar AS taxauthorityname
     FROM legacyproject t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN project j2 ON j2.projectid = t.projectid
@@ -1404,7 +1411,7 @@ RETURNS TABLE (rolekpidays int, servicelineid int, servicelinename varchar, serv
 LANGUAGE sql STABLE AS $$
     SELECT t.rolekpidays::int AS rolekpidays,
            t.servicelineid::int AS servicelineid,
-           NULL::varchar AS servicelinename,
+           ((SELECT s.servicelinename FROM serviceline s WHERE s.servicelineid = t.servicelineid))::varchar AS servicelinename,
            t.servicelineroleid::int AS servicelineroleid,
            t.teamroleid::int AS teamroleid,
            j1.teamrolename::varchar AS teamrolename

@@ -2461,10 +2461,13 @@ INSERT INTO projectstatus (projectstatusid, projectstatusname) VALUES
 SELECT setval(pg_get_serial_sequence('projectstatus', 'projectstatusid'), 2);
 
 INSERT INTO engagementletterstatus (engagementletterstatusid, engagementletterstatusname) VALUES
-    (1, 'Not Sent'),
-    (2, 'Sent'),
-    (3, 'Accepted');
-SELECT setval(pg_get_serial_sequence('engagementletterstatus', 'engagementletterstatusid'), 3);
+    (1, 'Not Required'),
+    (2, 'Not Ready To Send'),
+    (3, 'Ready To Send'),
+    (4, 'Sent'),
+    (5, 'Accepted'),
+    (6, 'Declined');
+SELECT setval(pg_get_serial_sequence('engagementletterstatus', 'engagementletterstatusid'), 6);
 
 -- One service line and one office (the Offices list has no Add), on the EUST workflow.
 INSERT INTO serviceline (servicelineid, servicelinename, inhousekpidays) VALUES (1, 'Tax Compliance', 30);
