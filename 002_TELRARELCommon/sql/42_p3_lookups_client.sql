@@ -1015,7 +1015,10 @@ CREATE FUNCTION usp_getextensiontype_extensiondate(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (extensiondate date, extensiontypeid int, taxyear int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.extensiondate::date AS extensiondate,
+    -- the type's date, else its day and month in the year after the tax year (its year offset)
+    SELECT COALESCE(t.extensiondate, CASE WHEN t.extensionduemonthid BETWEEN 1 AND 12 AND t.extensiondueday > 0 AND p_taxyear IS NOT NULL
+               THEN make_date(p_taxyear + COALESCE(t.extensiondueyearoffset, 1), t.extensionduemonthid, least(t.extensiondueday,
+                    extract(day FROM make_date(p_taxyear + COALESCE(t.extensiondueyearoffset, 1), t.extensionduemonthid, 1) + interval '1 month - 1 day')::int)) END)::date AS extensiondate,
            t.extensiontypeid::int AS extensiontypeid,
            (p_taxyear)::int AS taxyear
     FROM extensiontype t
