@@ -444,10 +444,12 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog_hastaxreturn(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, taxyear int)
 LANGUAGE sql STABLE AS $$
+    -- the CCH returns of the year already imported or already held as a TDO submission
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.taxyear::int AS taxyear
     FROM cchtaxreturnimportlog t
-    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    WHERE t.cchimportstatusid IN (1, 3)
+      AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
     ORDER BY t.taxreturnimportlogid
 $$;
 
@@ -456,10 +458,12 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog_issuppressed(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, taxyear int)
 LANGUAGE sql STABLE AS $$
+    -- the CCH returns of the year whose import is suppressed
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.taxyear::int AS taxyear
     FROM cchtaxreturnimportlog t
-    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    WHERE t.issuppressed
+      AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
     ORDER BY t.taxreturnimportlogid
 $$;
 
