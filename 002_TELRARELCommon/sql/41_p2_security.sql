@@ -167,6 +167,9 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (9)), false) AS issalesperson,
            COALESCE(EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (1)), false) AS istaxcontact
     FROM dbuser t
+    WHERE (p_isadmin IS NOT TRUE OR EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid IN (7, 8)))
+      AND (p_issalesperson IS NOT TRUE OR EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid = 9))
+      AND (p_istaxcontact IS NOT TRUE OR EXISTS (SELECT FROM dbuserteamrole x WHERE x.dbuserid = t.dbuserid AND x.teamroleid = 1))
     ORDER BY t.dbuserid
 $$;
 
@@ -323,6 +326,7 @@ LANGUAGE sql STABLE AS $$
            t.username::varchar AS username,
            false AS isallpasswordresetemailpending
     FROM dbuser t
+    WHERE (p_isnotsystem IS NOT TRUE OR t.isnotsystem)
     ORDER BY t.dbuserid
 $$;
 

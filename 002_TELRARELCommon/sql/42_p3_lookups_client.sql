@@ -843,6 +843,9 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isstandardcountry, false) AS isstandardcountry
     FROM country t
     WHERE (p_countryid IS NULL OR t.countryid = p_countryid)
+      AND (p_isnotus IS NOT TRUE OR t.isnotus)
+      AND (p_isiso3166country IS NOT TRUE OR t.isiso3166country)
+      AND (p_isstandardcountry IS NOT TRUE OR t.isstandardcountry)
     ORDER BY t.countryid
 $$;
 
@@ -873,6 +876,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotusd, false) AS isnotusd
     FROM currency t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_isclientprice IS NOT TRUE OR t.isclientprice)
+      AND (p_isnotusd IS NOT TRUE OR t.isnotusd)
     ORDER BY t.currencyid
 $$;
 
@@ -957,6 +962,7 @@ LANGUAGE sql STABLE AS $$
     FROM expensetype t
     WHERE (p_expensetypeid IS NULL OR t.expensetypeid = p_expensetypeid)
       AND (p_expensecategoryid IS NULL OR t.expensecategoryid = p_expensecategoryid)
+      AND (p_isalltaxselfemployment IS NOT TRUE OR t.isalltaxselfemployment)
     ORDER BY t.expensetypeid
 $$;
 
@@ -1096,6 +1102,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.istaxreturnfile, false) AS istaxreturnfile
     FROM filesubtype t
     WHERE (p_filesubtypeid IS NULL OR t.filesubtypeid = p_filesubtypeid)
+      AND (p_istaxreturnfile IS NOT TRUE OR t.istaxreturnfile)
     ORDER BY t.filesubtypeid
 $$;
 
@@ -1361,6 +1368,7 @@ LANGUAGE sql STABLE AS $$
            t.kpistatusname::varchar AS kpistatusname,
            COALESCE(t.isrole, false) AS isrole
     FROM kpistatus t
+    WHERE (p_isrole IS NOT TRUE OR t.isrole)
     ORDER BY t.kpistatusid
 $$;
 
@@ -1723,6 +1731,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.ispass, false) AS ispass
     FROM reviewstatus t
     WHERE (p_reviewstatusid IS NULL OR t.reviewstatusid = p_reviewstatusid)
+      AND (p_ispass IS NOT TRUE OR t.ispass)
     ORDER BY t.reviewstatusid
 $$;
 
@@ -1881,6 +1890,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotspouse, false) AS isnotspouse
     FROM taxrelationship t
     WHERE (p_taxrelationshipid IS NULL OR t.taxrelationshipid = p_taxrelationshipid)
+      AND (p_isnotspouse IS NOT TRUE OR t.isnotspouse)
     ORDER BY t.taxrelationshipid
 $$;
 
@@ -2072,6 +2082,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasstatefiling, false) AS hasstatefiling
     FROM usstate t
     WHERE (p_usstateid IS NULL OR t.usstateid = p_usstateid)
+      AND (p_hasstatefiling IS NOT TRUE OR t.hasstatefiling)
     ORDER BY t.usstateid
 $$;
 
@@ -2174,6 +2185,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotyes, false) AS isnotyes
     FROM ynanswer t
     WHERE (p_ynanswerid IS NULL OR t.ynanswerid = p_ynanswerid)
+      AND (p_isyes IS NOT TRUE OR t.isyes)
+      AND (p_isnotunsure IS NOT TRUE OR t.isnotunsure)
     ORDER BY t.ynanswerid
 $$;
 

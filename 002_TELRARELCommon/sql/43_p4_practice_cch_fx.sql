@@ -486,6 +486,10 @@ LANGUAGE sql STABLE AS $$
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.dbuserid
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
+      AND (p_isnotcomplete IS NOT TRUE OR EXISTS (SELECT FROM project p WHERE p.clientid = t.clientid AND NOT p.iscomplete))
+      AND (p_locationid IS NULL OR j1.locationid = p_locationid)
+      AND (p_officeid_servicelineid IS NULL OR EXISTS (SELECT FROM office o WHERE o.officeid = t.officeid AND o.servicelineid = p_officeid_servicelineid))
+      AND (p_teammemberuid IS NULL OR EXISTS (SELECT FROM project p WHERE p.clientid = t.clientid AND p.teammemberuid = p_teammemberuid))
     ORDER BY t.clientid
 $$;
 
@@ -806,6 +810,14 @@ LANGUAGE sql STABLE AS $$
     WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j1.adminuid = p_adminuid)
+      AND (p_fileholderuid IS NULL OR j2.assignedtouid = p_fileholderuid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
+      AND (p_filtertaxyear IS NULL OR p_filtertaxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom))
+      AND (p_legacyprojectstatusid IS NULL OR EXISTS (SELECT FROM legacyprojectstatus s WHERE s.legacyprojectstatusid = p_legacyprojectstatusid AND s.projectstatusname = t.projectstatus))
+      AND (p_isconvertible IS NOT TRUE OR t.isconvertible)
+      AND (p_teammemberuid IS NULL OR j2.teammemberuid = p_teammemberuid)
     ORDER BY t.legacyprojectid
 $$;
 
@@ -1316,6 +1328,7 @@ LANGUAGE sql STABLE AS $$
       AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
       AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_hasprice IS NOT TRUE OR t.standardprice IS NOT NULL)
     ORDER BY t.projectpriceid
 $$;
 
@@ -1377,6 +1390,7 @@ LANGUAGE sql STABLE AS $$
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
+      AND (p_hasnoparentproject IS NOT TRUE OR NOT t.hasparentproject)
     ORDER BY t.projecttypeid
 $$;
 
@@ -1649,6 +1663,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasqualityrating, false) AS hasqualityrating
     FROM teamrole t
     WHERE (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
+      AND (p_hasrolekpi IS NOT TRUE OR t.hasrolekpi)
+      AND (p_hasqualityrating IS NOT TRUE OR t.hasqualityrating)
     ORDER BY t.teamroleid
 $$;
 
