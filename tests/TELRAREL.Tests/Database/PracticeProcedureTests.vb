@@ -143,6 +143,17 @@ Public Class PracticeProcedureTests
     End Sub
 
     <Fact>
+    Public Sub UserDetails_ReadWorkingHoursAndLeaveApproverAsTheScreenReadsThem()
+        ' As DBUser/Details loads a user: the seeded user works 8 hours and admin approves the leave.
+        Dim user = DataLayer().DBUser_Internal.Get(2)
+        Assert.True(user.Success, user.ExtendedErrorMessage)
+        Assert.True(user.IsSingleRow)
+        Assert.Equal(8, user.GetSingleValue(Of Integer?)(Silos.DBUser_Internal.Fields.WORKINGHOURS, True))
+        Assert.Equal(1, user.GetSingleValue(Of Integer?)(Silos.DBUser_Internal.Fields.LEAVEAPPROVERUID, True))
+        Assert.True(DataLayer().DBUser_Internal.Get(1).GetSingleValue(Of Boolean)(Silos.DBUser_Internal.Fields.ISLEAVEAPPROVER, True))
+    End Sub
+
+    <Fact>
     Public Sub EveryEnumBackedTable_HoldsItsEnumsIDs()
         Dim enumsType As Type = GetType(TELRAREL.Common.DAL.Constants.Enums)
         Dim missing As New List(Of String)
