@@ -96,18 +96,21 @@ LANGUAGE sql STABLE AS $$
            t.apartmentno::varchar AS apartmentno,
            t.countryid::int AS countryid,
            t.county::varchar AS county,
-           NULL::varchar AS fulladdress,
+           concat_ws(', ', NULLIF(t.apartmentno, ''), NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.county, ''),
+                     s.usstatecode, NULLIF(t.postcode, ''), c.countryname)::varchar AS fulladdress,
            COALESCE(t.isuk, false) AS isuk,
            COALESCE(t.isus, false) AS isus,
            t.postcode::varchar AS postcode,
-           NULL::varchar AS postcodeurl,
-           NULL::varchar AS shortaddress,
+           CASE WHEN NULLIF(t.postcode, '') IS NOT NULL THEN 'https://www.google.com/maps/search/?api=1&query=' || replace(t.postcode, ' ', '+') END::varchar AS postcodeurl,
+           concat_ws(', ', NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.postcode, ''))::varchar AS shortaddress,
            t.streetaddress::varchar AS streetaddress,
            t.taxreturnid::int AS taxreturnid,
            t.town::varchar AS town,
            t.usstateid::int AS usstateid,
            t.clientid::int AS clientid
     FROM address t
+    LEFT JOIN usstate s ON s.usstateid = t.usstateid
+    LEFT JOIN country c ON c.countryid = t.countryid
     WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
     ORDER BY t.addressid
 $$;
@@ -235,7 +238,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.fragmentid::int AS fragmentid,
            t.taxreturnworksheetsectionid::int AS taxreturnworksheetsectionid,
            t.worksheetsectionname::varchar AS worksheetsectionname,
-           NULL::varchar AS worksheetsectionfullname,
+           (concat_ws(' - ', (SELECT f.worksheetname FROM fragment f WHERE f.fragmentid = t.fragmentid), t.worksheetsectionname, t.worksheetsubsectionname))::varchar AS worksheetsectionfullname,
            t.sortorder::int AS sortorder,
            t.gridname::varchar AS gridname,
            t.worksheetsubsectionname::varchar AS worksheetsubsectionname
@@ -249,14 +252,14 @@ CREATE FUNCTION usp_getchangelog(
     p_changelogid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, changelogid int, changelogtypename varchar, changetext varchar, itemname varchar, itemtypename varchar, parentitemname varchar, trafficlightid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
+    SELECT (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            t.changelogid::int AS changelogid,
            j1.changelogtypename::varchar AS changelogtypename,
            t.changetext::varchar AS changetext,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
+           (t.itemname)::varchar AS itemtypename,
            t.parentitemname::varchar AS parentitemname,
-           NULL::int AS trafficlightid,
+           (CASE t.changelogtypeid WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
@@ -274,24 +277,28 @@ CREATE FUNCTION usp_getchangelog_list(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (addedbyuid int, addedtext varchar, changelogid int, changelogtypeid int, changelogtypename varchar, itemname varchar, itemtypename varchar, procrootid int, shortchangetext varchar, taxreturnid int, trafficlightid int, clientid int, filerefid int, hasfileref boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS addedbyuid,
-           NULL::varchar AS addedtext,
+    SELECT (t.addedbyuid)::int AS addedbyuid,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            t.changelogid::int AS changelogid,
            t.changelogtypeid::int AS changelogtypeid,
            j1.changelogtypename::varchar AS changelogtypename,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
+           (t.itemname)::varchar AS itemtypename,
            t.procrootid::int AS procrootid,
-           NULL::varchar AS shortchangetext,
-           0::int AS taxreturnid,
-           NULL::int AS trafficlightid,
+           (CASE WHEN length(t.changetext) > 100 THEN left(t.changetext, 97) || '...' ELSE t.changetext END)::varchar AS shortchangetext,
+           (CASE WHEN t.parentitemname ILIKE 'taxreturn%' THEN t.parentitemid END)::int AS taxreturnid,
+           (CASE t.changelogtypeid WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
            t.filerefid::int AS filerefid,
-           false AS hasfileref
+           (t.filerefid IS NOT NULL)::boolean AS hasfileref
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
     WHERE (p_changelogtypeid IS NULL OR t.changelogtypeid = p_changelogtypeid)
       AND (p_procrootid IS NULL OR t.procrootid = p_procrootid)
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
+      AND (p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid))
     ORDER BY t.changelogid
 $$;
 
@@ -300,14 +307,15 @@ CREATE FUNCTION usp_getchangelog_reportlist(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, changelogtypename varchar, changetext varchar, itemname varchar, itemtypename varchar, taxreturnid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
+    SELECT (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            j1.changelogtypename::varchar AS changelogtypename,
            t.changetext::varchar AS changetext,
            t.itemname::varchar AS itemname,
-           NULL::varchar AS itemtypename,
-           0::int AS taxreturnid
+           (t.itemname)::varchar AS itemtypename,
+           (p_taxreturnid)::int AS taxreturnid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
+    WHERE p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid)
     ORDER BY t.changelogid
 $$;
 
@@ -329,48 +337,58 @@ LANGUAGE sql STABLE AS $$
     SELECT t.adminuid::int AS adminuid,
            t.affiliationid::int AS affiliationid,
            t.birthdate::date AS birthdate,
-           NULL::varchar AS cchresponsetext,
-           false AS clientexportstatusid_isduplicatessn,
-           false AS clientexportstatusid_isnotverified,
-           NULL::varchar AS clientexportstatusname,
+           lx.errormessage::varchar AS cchresponsetext,
+           COALESCE(lx.clientexportstatusid = 7, false) AS clientexportstatusid_isduplicatessn,
+           COALESCE(lx.clientexportstatusid = 6, false) AS clientexportstatusid_isnotverified,
+           xs.cchclientexportstatusname::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS correspondencefulladdress,
+           (SELECT concat_ws(', ', NULLIF(r.correspondenceapartmentno, ''), NULLIF(r.correspondencestreetaddress, ''), NULLIF(r.correspondencetown, ''), NULLIF(r.correspondencecounty, ''),
+                    (SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.correspondenceusstateid), NULLIF(r.correspondencepostcode, ''),
+                    (SELECT c.countryname FROM country c WHERE c.countryid = r.correspondencecountryid))
+            FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS correspondencefulladdress,
            t.currentcountryid::int AS currentcountryid,
            t.firstname::varchar AS firstname,
-           false AS hasnamemismatch,
+           false AS hasnamemismatch, -- the name on the tax return is not held apart from the client's
            COALESCE(t.isactive, false) AS isactive,
            COALESCE(t.isnotcchfailure, false) AS isnotcchfailure,
            COALESCE(t.isreadytosendtocch, false) AS isreadytosendtocch,
            COALESCE(t.issenttocch, false) AS issenttocch,
            COALESCE(t.istrainingoffice, false) AS istrainingoffice,
            t.lastconfirmedtaxreturnid::int AS lastconfirmedtaxreturnid,
-           NULL::int AS lastconfirmedtaxyear,
+           (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.lastconfirmedtaxreturnid)::int AS lastconfirmedtaxyear,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
-           NULL::varchar AS occupation,
+           (SELECT r.occupation FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS occupation,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            t.phoneno::varchar AS phoneno,
-           NULL::varchar AS residentialfulladdress,
+           (SELECT concat_ws(', ', NULLIF(r.residentialapartmentno, ''), NULLIF(r.residentialstreetaddress, ''), NULLIF(r.residentialtown, ''), NULLIF(r.residentialcounty, ''),
+                    (SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.residentialusstateid), NULLIF(r.residentialpostcode, ''),
+                    (SELECT c.countryname FROM country c WHERE c.countryid = r.residentialcountryid))
+            FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS residentialfulladdress,
            t.salespersonuid::int AS salespersonuid,
-           NULL::varchar AS senttocchtext,
+           CASE WHEN t.issenttocch THEN 'Sent to CCH' WHEN t.isreadytosendtocch THEN 'Ready to send to CCH' ELSE 'Not sent to CCH' END::varchar AS senttocchtext,
            t.taxcontactuid::int AS taxcontactuid,
-           0::int AS taxreturnopencount,
-           NULL::int AS trafficlightid,
+           (SELECT count(*) FROM taxreturn r WHERE r.clientid = t.clientid AND r.taxreturnstatusid IS DISTINCT FROM 2 AND r.taxreturnstatusid IS DISTINCT FROM 3)::int AS taxreturnopencount,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN lx.errormessage IS NOT NULL THEN 3 ELSE 1 END)::int AS trafficlightid,
            COALESCE(t.hasuser, false) AS hasuser,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            COALESCE(t.iswebuser, false) AS iswebuser,
            t.phonecodecountryid::int AS phonecodecountryid,
            t.workflowtypeid::int AS workflowtypeid,
            COALESCE(t.hastaxreturnreminder, false) AS hastaxreturnreminder,
            j1.companyname::varchar AS companyname,
-           NULL::varchar AS spouseemailaddress,
+           (SELECT r.spouseemailaddress FROM taxreturn r WHERE r.clientid = t.clientid ORDER BY r.taxyear DESC, r.taxreturnid DESC LIMIT 1)::varchar AS spouseemailaddress,
            t.compositeemailaddress::varchar AS compositeemailaddress,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
            COALESCE(t.hastwofactor, false) AS hastwofactor
     FROM client t
     LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN LATERAL (SELECT l.clientexportstatusid, l.errormessage FROM cchclientexportlog l WHERE l.clientid = t.clientid
+                       ORDER BY l.clientexportlogid DESC LIMIT 1) lx ON true
+    LEFT JOIN cchclientexportstatus xs ON xs.cchclientexportstatusid = lx.clientexportstatusid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
@@ -381,35 +399,36 @@ CREATE FUNCTION usp_getclient_cchexport(
 RETURNS TABLE (birthdate date, cchclientsortname varchar, cchofficename varchar, cchreturngroupname varchar, clientid int, clientref varchar, correspondenceapartmentno varchar, correspondencecchclientcountrycode varchar, correspondencecounty varchar, correspondencepostcode varchar, correspondencestreetaddress varchar, correspondencetown varchar, correspondenceusstatecode varchar, emailaddress varchar, firstname varchar, hascorrespondenceaddress boolean, hasresidentialaddress boolean, lastname varchar, middlename varchar, occupation varchar, phoneno varchar, residentialapartmentno varchar, residentialcchclientcountrycode varchar, residentialcounty varchar, residentialpostcode varchar, residentialstreetaddress varchar, residentialtown varchar, residentialusstatecode varchar, socialsecurityno varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.birthdate::date AS birthdate,
-           NULL::varchar AS cchclientsortname,
-           CASE WHEN t.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
-           NULL::varchar AS cchreturngroupname,
+           (concat_ws(', ', t.lastname, concat_ws(' ', t.firstname, t.middlename)))::varchar AS cchclientsortname,
+           CASE WHEN t.istrainingoffice THEN 'Training' ELSE COALESCE((SELECT o.cchofficename FROM office o WHERE o.officeid = t.officeid), (SELECT c.cchofficename FROM config c ORDER BY c.configid LIMIT 1)) END::varchar AS cchofficename,
+           ((SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = t.officeid))))::varchar AS cchreturngroupname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS correspondenceapartmentno,
-           NULL::varchar AS correspondencecchclientcountrycode,
-           NULL::varchar AS correspondencecounty,
-           NULL::varchar AS correspondencepostcode,
-           NULL::varchar AS correspondencestreetaddress,
-           NULL::varchar AS correspondencetown,
-           NULL::varchar AS correspondenceusstatecode,
+           (r.correspondenceapartmentno)::varchar AS correspondenceapartmentno,
+           ((SELECT c.cchclientcountrycode FROM country c WHERE c.countryid = r.correspondencecountryid))::varchar AS correspondencecchclientcountrycode,
+           (r.correspondencecounty)::varchar AS correspondencecounty,
+           (r.correspondencepostcode)::varchar AS correspondencepostcode,
+           (r.correspondencestreetaddress)::varchar AS correspondencestreetaddress,
+           (r.correspondencetown)::varchar AS correspondencetown,
+           ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.correspondenceusstateid))::varchar AS correspondenceusstatecode,
            t.emailaddress::varchar AS emailaddress,
            t.firstname::varchar AS firstname,
-           false AS hascorrespondenceaddress,
-           false AS hasresidentialaddress,
+           (COALESCE(r.correspondencestreetaddress, '') <> '')::boolean AS hascorrespondenceaddress,
+           (COALESCE(r.residentialstreetaddress, '') <> '')::boolean AS hasresidentialaddress,
            t.lastname::varchar AS lastname,
            t.middlename::varchar AS middlename,
-           NULL::varchar AS occupation,
+           (r.occupation)::varchar AS occupation,
            t.phoneno::varchar AS phoneno,
-           NULL::varchar AS residentialapartmentno,
-           NULL::varchar AS residentialcchclientcountrycode,
-           NULL::varchar AS residentialcounty,
-           NULL::varchar AS residentialpostcode,
-           NULL::varchar AS residentialstreetaddress,
-           NULL::varchar AS residentialtown,
-           NULL::varchar AS residentialusstatecode,
+           (r.residentialapartmentno)::varchar AS residentialapartmentno,
+           ((SELECT c.cchclientcountrycode FROM country c WHERE c.countryid = r.residentialcountryid))::varchar AS residentialcchclientcountrycode,
+           (r.residentialcounty)::varchar AS residentialcounty,
+           (r.residentialpostcode)::varchar AS residentialpostcode,
+           (r.residentialstreetaddress)::varchar AS residentialstreetaddress,
+           (r.residentialtown)::varchar AS residentialtown,
+           ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.residentialusstateid))::varchar AS residentialusstatecode,
            t.socialsecurityno::varchar AS socialsecurityno
     FROM client t
+    LEFT JOIN LATERAL (SELECT x.* FROM taxreturn x WHERE x.clientid = t.clientid ORDER BY x.taxyear DESC, x.taxreturnid DESC LIMIT 1) r ON true
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
@@ -432,9 +451,9 @@ LANGUAGE sql STABLE AS $$
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            t.emailaddress::varchar AS emailaddress,
-           false AS isnotverified,
+           COALESCE(j5.dbuserstatusid IN (1, 2), false) AS isnotverified,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            (SELECT count(*) FROM project c WHERE c.clientid = t.clientid)::int AS projectcount,
            t.salespersonuid::int AS salespersonuid,
            j3.displayname::varchar AS salespersonuserdisplayname,
@@ -443,22 +462,24 @@ LANGUAGE sql STABLE AS $$
            (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid)::int AS taxreturncount,
            t.dbuserid::int AS dbuserid,
            COALESCE(t.hasuser, false) AS hasuser,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            (SELECT count(*) FROM legacyproject c WHERE c.clientid = t.clientid)::int AS legacyprojectcount,
            j5.displayname::varchar AS displayname,
            COALESCE(t.hastwofactor, false) AS hastwofactor,
-           false AS canhaveadminpasswordreset,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS userstatusname,
+           COALESCE(j5.isactive AND j5.dbuserstatusid NOT IN (1, 2), false) AS canhaveadminpasswordreset,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN j5.dbuserstatusid IN (1, 2) THEN 2 ELSE 1 END)::int AS trafficlightid,
+           CASE j5.dbuserstatusid WHEN 1 THEN 'Verify Email Pending' WHEN 2 THEN 'Not Verified' WHEN 3 THEN 'Password Reset Email Pending'
+               WHEN 4 THEN 'Two Factor Email Pending' WHEN 7 THEN 'Valid' WHEN 8 THEN 'Locked' END::varchar AS userstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           false AS canhavetwofactorauthenticatoremail
+           COALESCE(j5.isactive AND t.hastwofactor, false) AS canhavetwofactorauthenticatoremail
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
     LEFT JOIN affiliation j2 ON j2.affiliationid = t.affiliationid
     LEFT JOIN dbuser j3 ON j3.dbuserid = t.salespersonuid
     LEFT JOIN dbuser j4 ON j4.dbuserid = t.taxcontactuid
     LEFT JOIN dbuser j5 ON j5.dbuserid = t.dbuserid
-    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.phoneno, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
+    LEFT JOIN office o ON o.officeid = t.officeid
+    WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.phoneno, t.emailaddress, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
       AND (p_adminuid IS NULL OR t.adminuid = p_adminuid)
       AND (p_affiliationid IS NULL OR t.affiliationid = p_affiliationid)
       AND (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -472,6 +493,7 @@ $$;
 CREATE FUNCTION usp_getclient_readytosendtocch()
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar)
 LANGUAGE sql STABLE AS $$
+    -- the clients marked ready to send and not yet sent to CCH
     SELECT t.clientid::int AS clientid,
            concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref
@@ -482,19 +504,22 @@ $$;
 
 -- usp_GetClient_Search (get-list)
 CREATE FUNCTION usp_getclient_search(
-    p_clientid int DEFAULT NULL)
+    p_clientid int DEFAULT NULL,
+    p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, clientref varchar, emailaddress varchar, isactive boolean, officename varchar, taxcontactuserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
            t.emailaddress::varchar AS emailaddress,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            j1.displayname::varchar AS taxcontactuserdisplayname
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.taxcontactuid
+    LEFT JOIN office o ON o.officeid = t.officeid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.emailaddress) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientid
 $$;
 
@@ -503,20 +528,26 @@ CREATE FUNCTION usp_getclient_taxreturnreminderlist(
     p_clientid int DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
+    -- the active web clients due a tax return reminder, under their office's workflow (company)
+    -- and mail server
     SELECT t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
-           j1.companyname::varchar AS companyname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
+           COALESCE(j1.companyname, cf.appnamespace)::varchar AS companyname,
            t.emailaddress::varchar AS emailaddress,
-           t.emailremoteserverid::int AS emailremoteserverid,
+           COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
-           false AS iseustserviceline,
-           NULL::varchar AS officephoneno,
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
+           COALESCE(o.iseust, false) AS iseustserviceline,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
            j1.workflowtypename::varchar AS workflowtypename
     FROM client t
-    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = t.workflowtypeid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN workflowtype j1 ON j1.workflowtypeid = COALESCE(t.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
+    WHERE t.hastaxreturnreminder AND t.isactive AND NULLIF(t.emailaddress, '') IS NOT NULL
+      AND (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;
 
@@ -528,20 +559,23 @@ CREATE FUNCTION usp_getclient_teammemberlist(
     p_newtaxcontactuid int DEFAULT NULL)
 RETURNS TABLE (adminuserdisplayname varchar, clientid int, clientname varchar, salespersonuserdisplayname varchar, taxcontactuserdisplayname varchar, teammemberuid int, isselected boolean, newadminuid int, newsalespersonuid int, newtaxcontactuid int)
 LANGUAGE sql STABLE AS $$
+    -- the clients whose admin, salesperson or tax contact is the team member, with the
+    -- replacements the screen is about to hand them to
     SELECT j1.displayname::varchar AS adminuserdisplayname,
            t.clientid::int AS clientid,
-           NULL::varchar AS clientname,
+           concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            j2.displayname::varchar AS salespersonuserdisplayname,
            j3.displayname::varchar AS taxcontactuserdisplayname,
-           NULL::int AS teammemberuid,
+           p_teammemberuid AS teammemberuid,
            false AS isselected,
-           NULL::int AS newadminuid,
-           NULL::int AS newsalespersonuid,
-           NULL::int AS newtaxcontactuid
+           p_newadminuid AS newadminuid,
+           p_newsalespersonuid AS newsalespersonuid,
+           p_newtaxcontactuid AS newtaxcontactuid
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.adminuid
     LEFT JOIN dbuser j2 ON j2.dbuserid = t.salespersonuid
     LEFT JOIN dbuser j3 ON j3.dbuserid = t.taxcontactuid
+    WHERE p_teammemberuid IN (t.adminuid, t.salespersonuid, t.taxcontactuid)
     ORDER BY t.clientid
 $$;
 
@@ -578,15 +612,17 @@ LANGUAGE sql STABLE AS $$
            j2.extensiontypename::varchar AS extensiontypename,
            j3.taxauthorityname::varchar AS taxauthorityname,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
-           NULL::int AS filterprojectid,
-           NULL::varchar AS projecttypecode,
+           (CASE WHEN t.isfiled THEN 4 WHEN t.extensiondate < current_date THEN 3 ELSE 1 END)::int AS trafficlightid,
+           (p_filterprojectid)::int AS filterprojectid,
+           ((SELECT pt.projecttypecode FROM project p JOIN projecttype pt ON pt.projecttypeid = p.projecttypeid WHERE p.projectid = p_filterprojectid))::varchar AS projecttypecode,
            concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname
     FROM clientextensiontype t
     LEFT JOIN extensionstatus j1 ON j1.extensionstatusid = t.extensionstatusid
     LEFT JOIN extensiontype j2 ON j2.extensiontypeid = t.extensiontypeid
     LEFT JOIN taxauthority j3 ON j3.taxauthorityid = t.taxauthorityid
     LEFT JOIN client j4 ON j4.clientid = t.clientid
+    WHERE p_filterprojectid IS NULL OR EXISTS (SELECT FROM project p WHERE p.projectid = p_filterprojectid AND p.clientid = t.clientid
+          AND t.taxyear BETWEEN p.taxyearfrom AND COALESCE(p.taxyearto, p.taxyearfrom))
     ORDER BY t.clientextensiontypeid
 $$;
 
@@ -612,11 +648,11 @@ LANGUAGE sql STABLE AS $$
            j3.extensionstatusname::varchar AS extensionstatusname,
            j4.extensiontypename::varchar AS extensiontypename,
            j2.taxcontactuid::int AS taxcontactuid,
-           NULL::int AS trafficlightid,
+           (CASE WHEN t.isfiled THEN 4 WHEN t.extensiondate < current_date THEN 3 ELSE 1 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
            concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientname,
-           NULL::varchar AS addedtext,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            j2.clientref::varchar AS clientref
     FROM clientextensiontype t
     LEFT JOIN taxauthority j1 ON j1.taxauthorityid = t.taxauthorityid
@@ -629,6 +665,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
       AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j2.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
     ORDER BY t.clientextensiontypeid
 $$;
 
@@ -637,6 +675,8 @@ CREATE FUNCTION usp_getclientprice(
     p_clientpriceid int DEFAULT NULL)
 RETURNS TABLE (calendaryear int, clientid int, clientprice numeric, clientpriceid int, currencyid int, formqty int, projectcomplexityid int, projecttypeid int, clientpricepercent numeric, standardprice numeric, clientfullpricetext varchar, prevyearclientfullpricetext varchar, standardfullpricetext varchar, prevyearclientpricetext varchar, prevyearclientprice numeric, prevyearcurrencyid int, taxyearfrom int, taxyearto int, clientpricefullname varchar, engagementletterid int, currencycode varchar)
 LANGUAGE sql STABLE AS $$
+    -- a price in full is the price for each form times the forms; the previous year's is the
+    -- client's price for the same project type and complexity in the calendar year before
     SELECT t.calendaryear::int AS calendaryear,
            t.clientid::int AS clientid,
            t.clientprice::numeric AS clientprice,
@@ -645,21 +685,26 @@ LANGUAGE sql STABLE AS $$
            t.formqty::int AS formqty,
            t.projectcomplexityid::int AS projectcomplexityid,
            t.projecttypeid::int AS projecttypeid,
-           NULL::numeric AS clientpricepercent,
+           (CASE WHEN t.standardprice > 0 THEN round(100 * t.clientprice / t.standardprice, 2) END)::numeric AS clientpricepercent,
            t.standardprice::numeric AS standardprice,
-           NULL::varchar AS clientfullpricetext,
-           NULL::varchar AS prevyearclientfullpricetext,
-           NULL::varchar AS standardfullpricetext,
-           NULL::varchar AS prevyearclientpricetext,
-           NULL::numeric AS prevyearclientprice,
-           t.prevyearcurrencyid::int AS prevyearcurrencyid,
+           (j1.currencycode || ' ' || to_char(t.clientprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS clientfullpricetext,
+           (py.currencycode || ' ' || to_char(py.clientprice * COALESCE(py.formqty, 1), 'FM999,999,990.00'))::varchar AS prevyearclientfullpricetext,
+           (j1.currencycode || ' ' || to_char(t.standardprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS standardfullpricetext,
+           (py.currencycode || ' ' || to_char(py.clientprice, 'FM999,999,990.00'))::varchar AS prevyearclientpricetext,
+           py.clientprice::numeric AS prevyearclientprice,
+           COALESCE(t.prevyearcurrencyid, py.currencyid)::int AS prevyearcurrencyid,
            t.taxyearfrom::int AS taxyearfrom,
            t.taxyearto::int AS taxyearto,
-           NULL::varchar AS clientpricefullname,
+           concat_ws(' - ', pt.projecttypecode, pc.projectcomplexityname, t.calendaryear::varchar)::varchar AS clientpricefullname,
            t.engagementletterid::int AS engagementletterid,
            j1.currencycode::varchar AS currencycode
     FROM clientprice t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN LATERAL (SELECT p.clientprice, p.formqty, p.currencyid, c.currencycode FROM clientprice p LEFT JOIN currency c ON c.currencyid = p.currencyid
+                       WHERE p.clientid = t.clientid AND p.projecttypeid = t.projecttypeid AND p.projectcomplexityid IS NOT DISTINCT FROM t.projectcomplexityid
+                         AND p.calendaryear = t.calendaryear - 1 ORDER BY p.clientpriceid DESC LIMIT 1) py ON true
     WHERE (p_clientpriceid IS NULL OR t.clientpriceid = p_clientpriceid)
     ORDER BY t.clientpriceid
 $$;
@@ -676,43 +721,50 @@ CREATE FUNCTION usp_getclientprice_list(
 RETURNS TABLE (calendaryear int, clientfullpricetext varchar, clientid int, clientname varchar, clientpriceid int, clientpricepercent numeric, clientpricetext varchar, clientref varchar, formqty int, hasprice boolean, officeid int, officename varchar, prevyearclientfullpricetext varchar, prevyearclientpricetext varchar, projectcomplexityname varchar, projecttypecode varchar, projecttypeid int, standardfullpricetext varchar, standardpricetext varchar, taxcontactuid int, taxcontactuserdisplayname varchar, trafficlightid int, clientprice numeric, projecttypename varchar, taxyeartext varchar, itemqty int, engagementletterstatusname varchar, engagementletterid int, prevtaxyearfrom varchar, taxyearfrom int)
 LANGUAGE sql STABLE AS $$
     SELECT t.calendaryear::int AS calendaryear,
-           NULL::varchar AS clientfullpricetext,
+           p.clientfullpricetext::varchar AS clientfullpricetext,
            t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
+           concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            t.clientpriceid::int AS clientpriceid,
-           NULL::numeric AS clientpricepercent,
-           NULL::varchar AS clientpricetext,
+           p.clientpricepercent::numeric AS clientpricepercent,
+           (p.currencycode || ' ' || to_char(t.clientprice, 'FM999,999,990.00'))::varchar AS clientpricetext,
            j2.clientref::varchar AS clientref,
            t.formqty::int AS formqty,
-           COALESCE(t.clientprice IS NOT NULL, false) AS hasprice,
+           (t.clientprice IS NOT NULL) AS hasprice,
            j2.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::varchar AS prevyearclientfullpricetext,
-           NULL::varchar AS prevyearclientpricetext,
+           o.officename::varchar AS officename,
+           p.prevyearclientfullpricetext::varchar AS prevyearclientfullpricetext,
+           p.prevyearclientpricetext::varchar AS prevyearclientpricetext,
            j3.projectcomplexityname::varchar AS projectcomplexityname,
            j4.projecttypecode::varchar AS projecttypecode,
            t.projecttypeid::int AS projecttypeid,
-           NULL::varchar AS standardfullpricetext,
-           NULL::varchar AS standardpricetext,
+           p.standardfullpricetext::varchar AS standardfullpricetext,
+           (p.currencycode || ' ' || to_char(t.standardprice, 'FM999,999,990.00'))::varchar AS standardpricetext,
            j2.taxcontactuid::int AS taxcontactuid,
-           NULL::varchar AS taxcontactuserdisplayname,
-           NULL::int AS trafficlightid,
+           u.displayname::varchar AS taxcontactuserdisplayname,
+           (CASE WHEN t.clientprice IS NULL THEN 3 WHEN t.clientprice < t.standardprice THEN 2 ELSE 1 END)::int AS trafficlightid,
            t.clientprice::numeric AS clientprice,
            j4.projecttypename::varchar AS projecttypename,
-           NULL::varchar AS taxyeartext,
-           0::int AS itemqty,
-           NULL::varchar AS engagementletterstatusname,
+           (t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END)::varchar AS taxyeartext,
+           COALESCE(t.formqty, 1)::int AS itemqty,
+           (SELECT s.engagementletterstatusname FROM engagementletterstatus s WHERE s.engagementletterstatusid = CASE WHEN e.isnotrequired THEN 1 WHEN e.isaccepted THEN 5
+                WHEN e.isdeclined THEN 6 WHEN e.issent THEN 4 WHEN e.isreadytosend THEN 3 ELSE 2 END)::varchar AS engagementletterstatusname,
            t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS prevtaxyearfrom,
+           (t.taxyearfrom - 1)::varchar AS prevtaxyearfrom,
            t.taxyearfrom::int AS taxyearfrom
     FROM clientprice t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
+    JOIN usp_getclientprice() p ON p.clientpriceid = t.clientpriceid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = j2.officeid
+    LEFT JOIN dbuser u ON u.dbuserid = j2.taxcontactuid
     LEFT JOIN projectcomplexity j3 ON j3.projectcomplexityid = t.projectcomplexityid
     LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
+    LEFT JOIN engagementletter e ON e.engagementletterid = t.engagementletterid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_hasprice IS NULL OR (t.clientprice IS NOT NULL) = p_hasprice)
+      AND (p_officeid IS NULL OR j2.officeid = p_officeid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
       AND (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
     ORDER BY t.clientpriceid
 $$;
@@ -724,15 +776,19 @@ CREATE FUNCTION usp_getclientprice_prevyear(
     p_engagementletterid int DEFAULT NULL)
 RETURNS TABLE (clientfullpricetext varchar, clientprice numeric, clientpricetext varchar, currencyid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientfullpricetext,
+    -- the price the letter's client had for the type and complexity in the year before the letter's
+    SELECT (c.currencycode || ' ' || to_char(t.clientprice * COALESCE(t.formqty, 1), 'FM999,999,990.00'))::varchar AS clientfullpricetext,
            t.clientprice::numeric AS clientprice,
-           NULL::varchar AS clientpricetext,
+           (c.currencycode || ' ' || to_char(t.clientprice, 'FM999,999,990.00'))::varchar AS clientpricetext,
            t.currencyid::int AS currencyid
     FROM clientprice t
-    WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
+    JOIN engagementletter e ON e.engagementletterid = p_engagementletterid
+    LEFT JOIN currency c ON c.currencyid = t.currencyid
+    WHERE t.clientid = e.clientid AND t.calendaryear = e.calendaryear - 1
+      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-      AND (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
-    ORDER BY t.clientpriceid
+    ORDER BY t.clientpriceid DESC
+    LIMIT 1
 $$;
 
 -- usp_GetClientStatus (get-lookup)
@@ -787,6 +843,9 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isstandardcountry, false) AS isstandardcountry
     FROM country t
     WHERE (p_countryid IS NULL OR t.countryid = p_countryid)
+      AND (p_isnotus IS NOT TRUE OR t.isnotus)
+      AND (p_isiso3166country IS NOT TRUE OR t.isiso3166country)
+      AND (p_isstandardcountry IS NOT TRUE OR t.isstandardcountry)
     ORDER BY t.countryid
 $$;
 
@@ -795,8 +854,9 @@ CREATE FUNCTION usp_getcountry_phonecode(
     p_countryid int DEFAULT NULL)
 RETURNS TABLE (countryid int, displayphonecode varchar)
 LANGUAGE sql STABLE AS $$
+    -- the database holds no dialling codes (no screen or seed gives them): the country's name
     SELECT t.countryid::int AS countryid,
-           NULL::varchar AS displayphonecode
+           t.countryname::varchar AS displayphonecode
     FROM country t
     WHERE (p_countryid IS NULL OR t.countryid = p_countryid)
     ORDER BY t.countryid
@@ -816,6 +876,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotusd, false) AS isnotusd
     FROM currency t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_isclientprice IS NOT TRUE OR t.isclientprice)
+      AND (p_isnotusd IS NOT TRUE OR t.isnotusd)
     ORDER BY t.currencyid
 $$;
 
@@ -826,17 +888,19 @@ CREATE FUNCTION usp_getdbfragmentfield(
     p_screencontrolid int DEFAULT NULL)
 RETURNS TABLE (businesslogictext varchar, controlcaption varchar, fragmentfieldfullname varchar, fragmentfieldid int, fragmentid int, iscomplete boolean, screencaption varchar, screencontrolid int, shortbusinesslogictext varchar, sortorder int, trafficlightid int, worksheetname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the screen of a control is not held (no table joins a screen control to its screen): its
+    -- id and caption stay empty
     SELECT t.businesslogictext::varchar AS businesslogictext,
-           NULL::varchar AS controlcaption,
-           NULL::varchar AS fragmentfieldfullname,
+           ((SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS controlcaption,
+           (concat_ws(' - ', j1.worksheetname, (SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1)))::varchar AS fragmentfieldfullname,
            t.fragmentfieldid::int AS fragmentfieldid,
            t.fragmentid::int AS fragmentid,
            COALESCE(t.iscomplete, false) AS iscomplete,
            NULL::varchar AS screencaption,
            t.screencontrolid::int AS screencontrolid,
-           NULL::varchar AS shortbusinesslogictext,
+           (CASE WHEN length(t.businesslogictext) > 100 THEN left(t.businesslogictext, 97) || '...' ELSE t.businesslogictext END)::varchar AS shortbusinesslogictext,
            t.sortorder::int AS sortorder,
-           NULL::int AS trafficlightid,
+           (CASE WHEN t.iscomplete THEN 1 ELSE 2 END)::int AS trafficlightid,
            j1.worksheetname::varchar AS worksheetname
     FROM dbfragmentfield t
     LEFT JOIN fragment j1 ON j1.fragmentid = t.fragmentid
@@ -898,6 +962,7 @@ LANGUAGE sql STABLE AS $$
     FROM expensetype t
     WHERE (p_expensetypeid IS NULL OR t.expensetypeid = p_expensetypeid)
       AND (p_expensecategoryid IS NULL OR t.expensecategoryid = p_expensecategoryid)
+      AND (p_isalltaxselfemployment IS NOT TRUE OR t.isalltaxselfemployment)
     ORDER BY t.expensetypeid
 $$;
 
@@ -908,7 +973,7 @@ RETURNS TABLE (expensetypeid int, expensetypename varchar, taxpropertyid int, is
 LANGUAGE sql STABLE AS $$
     SELECT t.expensetypeid::int AS expensetypeid,
            t.expensetypename::varchar AS expensetypename,
-           NULL::int AS taxpropertyid,
+           (p_taxpropertyid)::int AS taxpropertyid,
            COALESCE(t.isother, false) AS isother
     FROM expensetype t
     ORDER BY t.expensetypeid
@@ -940,12 +1005,13 @@ LANGUAGE sql STABLE AS $$
            t.extensiontypename::varchar AS extensiontypename,
            t.taxauthorityid::int AS taxauthorityid,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::int AS filterprojecttypeid,
+           (p_filterprojecttypeid)::int AS filterprojecttypeid,
            t.extensiondueyearoffset::int AS extensiondueyearoffset,
            false AS hasextensiondueday
     FROM extensiontype t
     WHERE (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
       AND (p_isactive IS NOT TRUE OR t.isactive)
+      AND (p_filterprojecttypeid IS NULL OR EXISTS (SELECT FROM projecttypeextensiontype x WHERE x.extensiontypeid = t.extensiontypeid AND x.projecttypeid = p_filterprojecttypeid))
     ORDER BY t.extensiontypeid
 $$;
 
@@ -955,9 +1021,12 @@ CREATE FUNCTION usp_getextensiontype_extensiondate(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (extensiondate date, extensiontypeid int, taxyear int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.extensiondate::date AS extensiondate,
+    -- the type's date, else its day and month in the year after the tax year (its year offset)
+    SELECT COALESCE(t.extensiondate, CASE WHEN t.extensionduemonthid BETWEEN 1 AND 12 AND t.extensiondueday > 0 AND p_taxyear IS NOT NULL
+               THEN make_date(p_taxyear + COALESCE(t.extensiondueyearoffset, 1), t.extensionduemonthid, least(t.extensiondueday,
+                    extract(day FROM make_date(p_taxyear + COALESCE(t.extensiondueyearoffset, 1), t.extensionduemonthid, 1) + interval '1 month - 1 day')::int)) END)::date AS extensiondate,
            t.extensiontypeid::int AS extensiontypeid,
-           0::int AS taxyear
+           (p_taxyear)::int AS taxyear
     FROM extensiontype t
     WHERE (p_extensiontypeid IS NULL OR t.extensiontypeid = p_extensiontypeid)
     ORDER BY t.extensiontypeid
@@ -1005,13 +1074,14 @@ $$;
 -- usp_GetFileRef_FileStorageList (get-list)
 CREATE FUNCTION usp_getfileref_filestoragelist(
     p_filerefid int DEFAULT NULL)
-RETURNS TABLE (filerefid int, filereffullname varchar, fileextension varchar, filename varchar, filestoragename varchar, filesubtypeadminname varchar)
+RETURNS TABLE (filerefid int, filestoragename varchar, filereffullname varchar, fileextension varchar, filename varchar, filesubtypeadminname varchar)
 LANGUAGE sql STABLE AS $$
+    -- Jobs/FileChecker reads the storage name second and takes the last row's as the highest id
     SELECT t.filerefid::int AS filerefid,
+           COALESCE(t.filestoragename, t.filerefid::varchar)::varchar AS filestoragename,
            t.filereffullname::varchar AS filereffullname,
            t.fileextension::varchar AS fileextension,
            t.filename::varchar AS filename,
-           t.filestoragename::varchar AS filestoragename,
            t.filesubtypeadminname::varchar AS filesubtypeadminname
     FROM fileref t
     WHERE (p_filerefid IS NULL OR t.filerefid = p_filerefid)
@@ -1032,6 +1102,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.istaxreturnfile, false) AS istaxreturnfile
     FROM filesubtype t
     WHERE (p_filesubtypeid IS NULL OR t.filesubtypeid = p_filesubtypeid)
+      AND (p_istaxreturnfile IS NOT TRUE OR t.istaxreturnfile)
     ORDER BY t.filesubtypeid
 $$;
 
@@ -1155,23 +1226,26 @@ CREATE FUNCTION usp_gethelptext_all(
     p_hashelptext boolean DEFAULT NULL)
 RETURNS TABLE (captionid int, columnname varchar, filerefid int, hasfilerefid boolean, helptext varchar, helptextid int, isactive boolean, screenfullcaption varchar, screenid int, shorthelptext varchar, videourl varchar, columnfullname varchar, hashelptext boolean, filereffullname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the screen of a control is not held (no table joins a screen control to its screen): its
+    -- id and caption stay empty
     SELECT t.captionid::int AS captionid,
-           NULL::varchar AS columnname,
+           ((SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS columnname,
            t.filerefid::int AS filerefid,
-           false AS hasfilerefid,
+           (t.filerefid IS NOT NULL)::boolean AS hasfilerefid,
            t.helptext::varchar AS helptext,
            t.helptextid::int AS helptextid,
            COALESCE(t.isactive, false) AS isactive,
            NULL::varchar AS screenfullcaption,
            NULL::int AS screenid,
-           NULL::varchar AS shorthelptext,
+           (CASE WHEN length(t.helptext) > 100 THEN left(t.helptext, 97) || '...' ELSE t.helptext END)::varchar AS shorthelptext,
            t.videourl::varchar AS videourl,
-           NULL::varchar AS columnfullname,
+           (concat_ws(' - ', (SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1), left(t.helptext, 50)))::varchar AS columnfullname,
            COALESCE(COALESCE(t.helptext, '') <> '', false) AS hashelptext,
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
     WHERE (p_helptextid IS NULL OR t.helptextid = p_helptextid)
+      AND (p_hashelptext IS NOT TRUE OR COALESCE(t.helptext, '') <> '')
     ORDER BY t.helptextid
 $$;
 
@@ -1294,6 +1368,7 @@ LANGUAGE sql STABLE AS $$
            t.kpistatusname::varchar AS kpistatusname,
            COALESCE(t.isrole, false) AS isrole
     FROM kpistatus t
+    WHERE (p_isrole IS NOT TRUE OR t.isrole)
     ORDER BY t.kpistatusid
 $$;
 
@@ -1432,7 +1507,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.iseust, false) AS iseust,
            COALESCE(t.iseustdubai, false) AS iseustdubai,
            COALESCE(t.iseustmelbourne, false) AS iseustmelbourne,
-           NULL::varchar AS officename,
+           t.officename::varchar AS officename,
            t.phoneno::varchar AS phoneno
     FROM office t
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
@@ -1529,16 +1604,17 @@ LANGUAGE sql STABLE AS $$
            t.projecttypeid::int AS projecttypeid,
            t.projecttypename::varchar AS projecttypename,
            t.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS defaultduemonthname,
-           NULL::varchar AS defaultfilingmethodname,
+           (to_char(make_date(2000, t.defaultduemonthid, 1), 'FMMonth'))::varchar AS defaultduemonthname,
+           ((SELECT f.filingmethodname FROM filingmethod f WHERE f.filingmethodid = t.defaultfilingmethodid))::varchar AS defaultfilingmethodname,
            j1.taxauthorityname::varchar AS taxauthorityname,
-           NULL::int AS filterextensiontypeid,
+           (p_filterextensiontypeid)::int AS filterextensiontypeid,
            t.defaultdueyearoffset::int AS defaultdueyearoffset
     FROM projecttype t
     LEFT JOIN taxauthority j1 ON j1.taxauthorityid = t.taxauthorityid
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
+      AND (p_filterextensiontypeid IS NULL OR EXISTS (SELECT FROM projecttypeextensiontype x WHERE x.projecttypeid = t.projecttypeid AND x.extensiontypeid = p_filterextensiontypeid))
     ORDER BY t.projecttypeid
 $$;
 
@@ -1655,6 +1731,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.ispass, false) AS ispass
     FROM reviewstatus t
     WHERE (p_reviewstatusid IS NULL OR t.reviewstatusid = p_reviewstatusid)
+      AND (p_ispass IS NOT TRUE OR t.ispass)
     ORDER BY t.reviewstatusid
 $$;
 
@@ -1687,8 +1764,9 @@ RETURNS TABLE (inhousekpidays int, servicelineid int, servicelinename varchar)
 LANGUAGE sql STABLE AS $$
     SELECT t.inhousekpidays::int AS inhousekpidays,
            t.servicelineid::int AS servicelineid,
-           NULL::varchar AS servicelinename
+           t.servicelinename::varchar AS servicelinename
     FROM serviceline t
+    WHERE (p_hasoffice IS NOT TRUE OR EXISTS (SELECT FROM office o WHERE o.servicelineid = t.servicelineid))
     ORDER BY t.servicelineid
 $$;
 
@@ -1812,6 +1890,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotspouse, false) AS isnotspouse
     FROM taxrelationship t
     WHERE (p_taxrelationshipid IS NULL OR t.taxrelationshipid = p_taxrelationshipid)
+      AND (p_isnotspouse IS NOT TRUE OR t.isnotspouse)
     ORDER BY t.taxrelationshipid
 $$;
 
@@ -1833,8 +1912,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypename::varchar AS taxreturntypename,
            COALESCE(t.ismaster, false) AS ismaster,
            COALESCE(t.isnotmaster, false) AS isnotmaster,
-           NULL::varchar AS taxreturntypefullname,
-           NULL::int AS versionno
+           (concat_ws(' - ', t.taxreturntypename, CASE WHEN t.ismaster THEN 'Master' END))::varchar AS taxreturntypefullname,
+           (rank() OVER (ORDER BY t.taxreturntypeid))::int AS versionno
     FROM taxreturntype t
     ORDER BY t.taxreturntypeid
 $$;
@@ -1873,8 +1952,8 @@ $$;
 CREATE FUNCTION usp_getteamleavetype()
 RETURNS TABLE (leavetypeid int, leavetypename varchar, ispublicholiday boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT t.leavetypeid::int AS leavetypeid,
-           t.leavetypename::varchar AS leavetypename,
+    SELECT t.teamleavetypeid::int AS leavetypeid,
+           t.teamleavetypename::varchar AS leavetypename,
            COALESCE(t.ispublicholiday, false) AS ispublicholiday
     FROM teamleavetype t
     ORDER BY t.teamleavetypeid
@@ -1899,11 +1978,11 @@ RETURNS TABLE (filename varchar, filerefid int, lastupdatedtext varchar, templat
 LANGUAGE sql STABLE AS $$
     SELECT j1.filename::varchar AS filename,
            t.filerefid::int AS filerefid,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.templatedesc::varchar AS templatedesc,
            t.templatefileid::int AS templatefileid,
            t.templatename::varchar AS templatename,
-           NULL::varchar AS addedtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = t.addedbyuid), ''))::varchar AS addedtext,
            j1.filereffullname::varchar AS filereffullname
     FROM templatefile t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
@@ -1964,13 +2043,20 @@ CREATE FUNCTION usp_gettsjtype_usage(
     p_taxreturnid int DEFAULT NULL,
     p_isnottaxpayer boolean DEFAULT NULL)
 RETURNS TABLE (taxreturnid int, isnottaxpayer boolean, clientid int)
-LANGUAGE sql STABLE AS $$
-    SELECT 0::int AS taxreturnid,
-           false AS isnottaxpayer,
-           NULL::int AS clientid
-    FROM tsjtype t
-    ORDER BY t.tsjtypeid
-$$;
+LANGUAGE plpgsql STABLE AS $$
+DECLARE
+    v_table record;
+BEGIN
+    -- the tax return's items held for someone other than the taxpayer (spouse or joint): every table
+    -- with a tax return and a TSJ type is asked, one row an item
+    FOR v_table IN SELECT c.table_name FROM information_schema.columns c
+                   JOIN information_schema.columns r ON r.table_schema = c.table_schema AND r.table_name = c.table_name AND r.column_name = 'taxreturnid'
+                   WHERE c.table_schema = current_schema() AND c.column_name = 'tsjtypeid' LOOP
+        RETURN QUERY EXECUTE format('SELECT x.taxreturnid::int, (x.tsjtypeid IS DISTINCT FROM 1), r.clientid::int FROM %I x JOIN taxreturn r ON r.taxreturnid = x.taxreturnid
+            WHERE x.taxreturnid = $1 AND ($2 IS NOT TRUE OR x.tsjtypeid IS DISTINCT FROM 1)', v_table.table_name)
+            USING p_taxreturnid, p_isnottaxpayer;
+    END LOOP;
+END $$;
 
 -- usp_GetUserGroup (get-lookup)
 CREATE FUNCTION usp_getusergroup(
@@ -1996,6 +2082,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasstatefiling, false) AS hasstatefiling
     FROM usstate t
     WHERE (p_usstateid IS NULL OR t.usstateid = p_usstateid)
+      AND (p_hasstatefiling IS NOT TRUE OR t.hasstatefiling)
     ORDER BY t.usstateid
 $$;
 
@@ -2038,11 +2125,11 @@ LANGUAGE sql STABLE AS $$
            t.workflowstatusid::int AS workflowstatusid,
            t.workflowstatusname::varchar AS workflowstatusname,
            t.sortorder::int AS sortorder,
-           0::int AS workflowactionstatuscount,
+           (SELECT count(*) FROM workflowaction a WHERE a.workflowstatusid = t.workflowstatusid)::int AS workflowactionstatuscount,
            COALESCE(t.isinitial, false) AS isinitial,
-           NULL::int AS trafficlightid,
+           (CASE WHEN NOT t.isactive THEN 7 WHEN t.iscomplete THEN 4 ELSE 1 END)::int AS trafficlightid,
            COALESCE(t.isactive, false) AS isactive,
-           0::int AS workflowactionassigntostatuscount,
+           (SELECT count(*) FROM workflowaction a WHERE a.assigntoworkflowstatusid = t.workflowstatusid)::int AS workflowactionassigntostatuscount,
            COALESCE(t.isworkable, false) AS isworkable
     FROM workflowstatus t
     WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
@@ -2098,6 +2185,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotyes, false) AS isnotyes
     FROM ynanswer t
     WHERE (p_ynanswerid IS NULL OR t.ynanswerid = p_ynanswerid)
+      AND (p_isyes IS NOT TRUE OR t.isyes)
+      AND (p_isnotunsure IS NOT TRUE OR t.isnotunsure)
     ORDER BY t.ynanswerid
 $$;
 

@@ -1,6 +1,91 @@
 -- Procedures of part P4-practice-cch-fx: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- Every figure and name the project Gets read, computed once from the project, its client, office,
+-- type and actions: the days in house (since the first action into an in-house status) and with
+-- the current team role (since the last action) against the service line's KPIs, the workflow
+-- status and team role the project is assigned to, and the users who worked each team role.
+CREATE VIEW telrarel_project AS
+SELECT p.*,
+       CASE WHEN p.inhousekpidays IS NULL OR p.inhousedays IS NULL THEN 1
+            WHEN p.inhousedays > p.inhousekpidays THEN 4
+            WHEN p.inhousedays > 0.8 * p.inhousekpidays THEN 3 ELSE 2 END AS inhousekpistatusid,
+       CASE WHEN p.rolekpidays IS NULL OR p.iscomplete THEN NULL WHEN p.teamroledays > p.rolekpidays THEN 4 ELSE 2 END AS rolekpistatusid
+FROM (
+    SELECT t.projectid, t.cchformid, t.filingmethodid, t.formqty, t.originalduedate, t.parentprojectid, t.projectcomplexityid,
+           t.projectname, t.projecttypeid, t.taxyearfrom, t.taxyearto, t.clientid, t.projectcomplexitynotes, t.kpideliverydate,
+           t.rolekpitrafficlightid, t.inhousekpitrafficlightid, t.assignedtouid, t.assignedtoteamroleid, t.compositeduedate,
+           t.isurgent, t.notes, t.legacyprojectid, t.iscomplete, NOT t.iscomplete AS isnotcomplete, t.completeddate, t.officeid,
+           t.teammemberuid, t.assignedtoworkflowstatusid, t.workflowtypeid, t.frontloaderuid,
+           fm.filingmethodname, o.officename, pc.projectcomplexityname, ta.taxauthorityname, pt.taxauthorityid,
+           (t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END) AS taxyeartext,
+           COALESCE(t.taxyearto, t.taxyearfrom) AS compositetaxyearto,
+           wt.workflowtypename, co.countryname AS currentcountryname,
+           concat_ws(' ', c.firstname, c.lastname) AS clientname, c.clientref, c.emailaddress AS clientemailaddress,
+           concat_ws(' - ', concat_ws(' ', c.firstname, c.lastname), COALESCE(pt.projecttypecode, t.projectname),
+               t.taxyearfrom::varchar || CASE WHEN t.taxyearto IS DISTINCT FROM t.taxyearfrom AND t.taxyearto IS NOT NULL THEN '-' || t.taxyearto ELSE '' END) AS projectfullname,
+           concat_ws(' - ', pt.projecttypecode, pt.projecttypename) AS projecttypefullname, pt.projecttypecode,
+           COALESCE(pt.hasparentproject, false) AS hasparentproject,
+           tr.teamrolename AS assignedtoteamrolename, ws.workflowstatusname AS assignedtoworkflowstatusname,
+           COALESCE(ws.isworkable, false) AS isworkable,
+           CASE WHEN t.iscomplete THEN 2 ELSE 1 END AS projectstatusid,
+           c.adminuid, c.taxcontactuid, c.isactive,
+           ua.displayname AS adminuserdisplayname, ut.displayname AS taxcontactuserdisplayname, us.displayname AS salespersonuserdisplayname,
+           u.displayname AS assignedtouserdisplayname, u.nextworkingdate,
+           sl.inhousekpidays, slr.rolekpidays,
+           (SELECT (COALESCE(t.completeddate, current_date) - min(a.addeddatetime)::date)::numeric FROM projectaction a
+            JOIN workflowaction wa ON wa.workflowactionid = a.workflowactionid
+            JOIN workflowstatus s ON s.workflowstatusid = wa.assigntoworkflowstatusid WHERE a.projectid = t.projectid AND s.isinhouse) AS inhousedays,
+           (current_date - COALESCE((SELECT max(a.addeddatetime) FROM projectaction a WHERE a.projectid = t.projectid), t.addeddatetime)::date)::numeric AS teamroledays,
+           (SELECT count(*) FROM clientextensiontype e WHERE e.clientid = t.clientid AND e.taxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom))::int AS clientextensiontypecount,
+           (SELECT count(*) FROM project r WHERE r.clientid = t.clientid AND r.projectid <> t.projectid)::int AS relatedprojectcount,
+           (SELECT count(*) FROM projectaction a WHERE a.projectid = t.projectid)::int AS projectactioncount,
+           EXISTS (SELECT FROM taxreturn r WHERE r.clientid = t.clientid AND r.taxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom)) AS hastaxreturn,
+           pp.projectname AS parentprojectshortname,
+           CASE WHEN pp.projectid IS NOT NULL THEN concat_ws(' - ', pp.projectname, pp.taxyearfrom::varchar) END AS parentprojectfullname,
+           EXISTS (SELECT FROM legacyproject l WHERE l.projectid = t.projectid) AS haslegacyproject,
+           (SELECT count(*) FROM project r WHERE r.parentprojectid = t.projectid)::int AS childprojectcount,
+           (SELECT count(*) FROM legacyproject l WHERE l.clientid = t.clientid)::int AS relatedlegacyprojectcount,
+           (SELECT count(*) FROM projectquality q WHERE q.projectid = t.projectid)::int AS projectqualitycount,
+           af.affiliationname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 2 ORDER BY a.projectactionid DESC LIMIT 1) AS frontloaderuserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 3 ORDER BY a.projectactionid DESC LIMIT 1) AS prepareruserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 4 ORDER BY a.projectactionid DESC LIMIT 1) AS revieweruserdisplayname,
+           (SELECT d.displayname FROM projectaction a JOIN dbuser d ON d.dbuserid = a.assigntouid WHERE a.projectid = t.projectid AND a.assigntoteamroleid = 5 ORDER BY a.projectactionid DESC LIMIT 1) AS signeruserdisplayname
+    FROM project t
+    LEFT JOIN client c ON c.clientid = t.clientid
+    LEFT JOIN affiliation af ON af.affiliationid = c.affiliationid
+    LEFT JOIN office o ON o.officeid = t.officeid
+    LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
+    LEFT JOIN servicelinerole slr ON slr.servicelineid = o.servicelineid AND slr.teamroleid = t.assignedtoteamroleid
+    LEFT JOIN filingmethod fm ON fm.filingmethodid = t.filingmethodid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = t.projectcomplexityid
+    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
+    LEFT JOIN taxauthority ta ON ta.taxauthorityid = pt.taxauthorityid
+    LEFT JOIN workflowtype wt ON wt.workflowtypeid = t.workflowtypeid
+    LEFT JOIN workflowstatus ws ON ws.workflowstatusid = t.assignedtoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assignedtoteamroleid
+    LEFT JOIN country co ON co.countryid = c.currentcountryid
+    LEFT JOIN dbuser u ON u.dbuserid = t.assignedtouid
+    LEFT JOIN dbuser ua ON ua.dbuserid = c.adminuid
+    LEFT JOIN dbuser ut ON ut.dbuserid = c.taxcontactuid
+    LEFT JOIN dbuser us ON us.dbuserid = c.salespersonuid
+    LEFT JOIN project pp ON pp.projectid = t.parentprojectid
+) p;
+
+-- The working days of a member from one date to another: the days of the member's work pattern
+-- (Sun to Thu, else Mon to Fri) that are not public holidays of the member's location.
+CREATE FUNCTION telrarel_workingdaycount(p_dbuserid int, p_fromdate date, p_todate date)
+RETURNS int
+LANGUAGE sql STABLE AS $$
+    SELECT count(*)::int
+    FROM dbuser u
+    CROSS JOIN generate_series(p_fromdate, p_todate, interval '1 day') d (day)
+    WHERE u.dbuserid = p_dbuserid
+      AND CASE WHEN u.workpatternid = 2 THEN extract(dow FROM d.day) BETWEEN 0 AND 4 ELSE extract(isodow FROM d.day) BETWEEN 1 AND 5 END
+      AND NOT EXISTS (SELECT FROM teamholiday h WHERE h.locationid = u.locationid AND h.holidaydate = d.day::date)
+$$;
+
 -- usp_DeleteCCHTaxReturnField (delete)
 CREATE FUNCTION usp_deletecchtaxreturnfield(
     p_taxreturnfieldid int DEFAULT NULL)
@@ -191,22 +276,26 @@ CREATE FUNCTION usp_getcchclientexportlog(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (addeddatetime timestamp, clientexportlogid int, clientexportstatusid int, clientexportstatusname varchar, clientid int, clientname varchar, clientref varchar, readytosendtocchtext varchar, trafficlightid int, haserrormessage boolean, errormessage varchar, shorterrormessage varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::timestamp AS addeddatetime,
+    SELECT t.addeddatetime::timestamp AS addeddatetime,
            t.clientexportlogid::int AS clientexportlogid,
            t.clientexportstatusid::int AS clientexportstatusid,
-           NULL::varchar AS clientexportstatusname,
+           s.cchclientexportstatusname::varchar AS clientexportstatusname,
            t.clientid::int AS clientid,
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS readytosendtocchtext,
-           NULL::int AS trafficlightid,
-           false AS haserrormessage,
-           NULL::varchar AS errormessage,
-           NULL::varchar AS shorterrormessage
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || u.displayname, ''))::varchar AS readytosendtocchtext,
+           (CASE t.clientexportstatusid WHEN 1 THEN 1 WHEN 4 THEN 3 WHEN 6 THEN 3 WHEN 7 THEN 3 ELSE 2 END)::int AS trafficlightid,
+           (t.errormessage IS NOT NULL) AS haserrormessage,
+           t.errormessage::varchar AS errormessage,
+           (CASE WHEN length(t.errormessage) > 100 THEN left(t.errormessage, 97) || '...' ELSE t.errormessage END)::varchar AS shorterrormessage
     FROM cchclientexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN cchclientexportstatus s ON s.cchclientexportstatusid = t.clientexportstatusid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     WHERE (p_clientexportstatusid IS NULL OR t.clientexportstatusid = p_clientexportstatusid)
-      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, j1.firstname, j1.lastname) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientexportlogid
 $$;
 
@@ -214,17 +303,21 @@ $$;
 CREATE FUNCTION usp_getcchclientexportlog_emailnotificationlist()
 RETURNS TABLE (clientexportstatusid int, clientid int, clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, clientexportstatusname varchar, htmlerrormessage varchar)
 LANGUAGE sql STABLE AS $$
+    -- the exports that ended (sent or failed) and whose requester has not yet been told
     SELECT t.clientexportstatusid::int AS clientexportstatusid,
            t.clientid::int AS clientid,
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
-           NULL::varchar AS exportrecipentemailaddress,
-           NULL::varchar AS exportrecipientname,
+           u.emailaddress::varchar AS exportrecipentemailaddress,
+           u.displayname::varchar AS exportrecipientname,
            t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
-           NULL::varchar AS clientexportstatusname,
-           NULL::varchar AS htmlerrormessage
+           s.cchclientexportstatusname::varchar AS clientexportstatusname,
+           replace(replace(replace(t.errormessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlerrormessage
     FROM cchclientexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
+    LEFT JOIN cchclientexportstatus s ON s.cchclientexportstatusid = t.clientexportstatusid
+    WHERE t.notificationemailsentdatetime IS NULL AND t.clientexportstatusid IN (1, 4) AND t.readytosendtocchbyuid IS NOT NULL
     ORDER BY t.clientexportlogid
 $$;
 
@@ -237,28 +330,31 @@ CREATE FUNCTION usp_getcchtaxreturnexportlog(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (addeddatetime timestamp, cchexportstatusid int, cchexportstatusname varchar, cchreturnid varchar, clientname varchar, readytosendtocchtext varchar, taxreturnexportlogid int, taxreturnid int, trafficlightid int, clientid int, haserrororwarningmessage boolean, errormessage varchar, warningmessage varchar, shorterrormessage varchar, shortwarningmessage varchar, haserrormessage boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::timestamp AS addeddatetime,
+    SELECT t.addeddatetime::timestamp AS addeddatetime,
            t.cchexportstatusid::int AS cchexportstatusid,
            j1.cchexportstatusname::varchar AS cchexportstatusname,
            t.cchreturnid::varchar AS cchreturnid,
            concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
-           NULL::varchar AS readytosendtocchtext,
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || u.displayname, ''))::varchar AS readytosendtocchtext,
            t.taxreturnexportlogid::int AS taxreturnexportlogid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
+           (CASE t.cchexportstatusid WHEN 12 THEN 1 WHEN 11 THEN 2 WHEN 10 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
-           false AS haserrororwarningmessage,
-           NULL::varchar AS errormessage,
-           NULL::varchar AS warningmessage,
-           NULL::varchar AS shorterrormessage,
-           NULL::varchar AS shortwarningmessage,
-           false AS haserrormessage
+           (t.errormessage IS NOT NULL OR t.warningmessage IS NOT NULL) AS haserrororwarningmessage,
+           t.errormessage::varchar AS errormessage,
+           t.warningmessage::varchar AS warningmessage,
+           (CASE WHEN length(t.errormessage) > 100 THEN left(t.errormessage, 97) || '...' ELSE t.errormessage END)::varchar AS shorterrormessage,
+           (CASE WHEN length(t.warningmessage) > 100 THEN left(t.warningmessage, 97) || '...' ELSE t.warningmessage END)::varchar AS shortwarningmessage,
+           (t.errormessage IS NOT NULL) AS haserrormessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN cchexportstatus j1 ON j1.cchexportstatusid = t.cchexportstatusid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     WHERE (p_cchexportstatusid IS NULL OR t.cchexportstatusid = p_cchexportstatusid)
       AND (p_taxreturnexportlogid IS NULL OR t.taxreturnexportlogid = p_taxreturnexportlogid)
-      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid, j2.clientref, j2.firstname, j2.lastname) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.taxreturnexportlogid
 $$;
 
@@ -266,20 +362,22 @@ $$;
 CREATE FUNCTION usp_getcchtaxreturnexportlog_emailnotificationlist()
 RETURNS TABLE (clientname varchar, clientref varchar, exportrecipentemailaddress varchar, exportrecipientname varchar, readytosendtocchbyuid int, cchreturnid varchar, cchexportstatusid int, cchexportstatusname varchar, htmlerrormessage varchar, htmlwarningmessage varchar)
 LANGUAGE sql STABLE AS $$
+    -- the exports that ended (failed, with warning or succeeded) whose requester has not yet been told
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           j2.clientref::varchar AS clientref,
-           NULL::varchar AS exportrecipentemailaddress,
-           NULL::varchar AS exportrecipientname,
+           j1.clientref::varchar AS clientref,
+           u.emailaddress::varchar AS exportrecipentemailaddress,
+           u.displayname::varchar AS exportrecipientname,
            t.readytosendtocchbyuid::int AS readytosendtocchbyuid,
            t.cchreturnid::varchar AS cchreturnid,
            t.cchexportstatusid::int AS cchexportstatusid,
            j3.cchexportstatusname::varchar AS cchexportstatusname,
-           NULL::varchar AS htmlerrormessage,
-           NULL::varchar AS htmlwarningmessage
+           replace(replace(replace(t.errormessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlerrormessage,
+           replace(replace(replace(t.warningmessage, '&', '&amp;'), '<', '&lt;'), E'\n', '<br/>')::varchar AS htmlwarningmessage
     FROM cchtaxreturnexportlog t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN dbuser u ON u.dbuserid = t.readytosendtocchbyuid
     LEFT JOIN cchexportstatus j3 ON j3.cchexportstatusid = t.cchexportstatusid
+    WHERE t.notificationemailsentdatetime IS NULL AND t.cchexportstatusid IN (10, 11, 12) AND t.readytosendtocchbyuid IS NOT NULL
     ORDER BY t.taxreturnexportlogid
 $$;
 
@@ -313,26 +411,29 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog(
     p_issuppressed boolean DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, clientid int, clientref varchar, taxreturnimportlogid int, taxyear int, hasclientid boolean, haserrormessage boolean, trafficlightid int, cchimportstatusname varchar, addeddatetime timestamp, cchimportstatusid int, shortusererrormessage varchar, usererrormessage varchar, errormessage varchar, issuppressed boolean, canbesuppressed boolean)
 LANGUAGE sql STABLE AS $$
+    -- the user's error message is the error less the server's detail after its first line
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
            t.taxreturnimportlogid::int AS taxreturnimportlogid,
            t.taxyear::int AS taxyear,
-           false AS hasclientid,
-           false AS haserrormessage,
-           NULL::int AS trafficlightid,
+           (t.clientid IS NOT NULL) AS hasclientid,
+           (t.errormessage IS NOT NULL) AS haserrormessage,
+           (CASE WHEN t.issuppressed THEN 7 WHEN t.errormessage IS NOT NULL THEN 3 ELSE 1 END)::int AS trafficlightid,
            j1.cchimportstatusname::varchar AS cchimportstatusname,
-           NULL::timestamp AS addeddatetime,
+           t.addeddatetime::timestamp AS addeddatetime,
            t.cchimportstatusid::int AS cchimportstatusid,
-           NULL::varchar AS shortusererrormessage,
-           NULL::varchar AS usererrormessage,
-           NULL::varchar AS errormessage,
+           (CASE WHEN length(split_part(t.errormessage, E'\n', 1)) > 100 THEN left(split_part(t.errormessage, E'\n', 1), 97) || '...' ELSE split_part(t.errormessage, E'\n', 1) END)::varchar AS shortusererrormessage,
+           NULLIF(split_part(t.errormessage, E'\n', 1), '')::varchar AS usererrormessage,
+           t.errormessage::varchar AS errormessage,
            COALESCE(t.issuppressed, false) AS issuppressed,
-           false AS canbesuppressed
+           (t.errormessage IS NOT NULL AND NOT t.issuppressed) AS canbesuppressed
     FROM cchtaxreturnimportlog t
     LEFT JOIN cchimportstatus j1 ON j1.cchimportstatusid = t.cchimportstatusid
     WHERE (p_taxreturnimportlogid IS NULL OR t.taxreturnimportlogid = p_taxreturnimportlogid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.cchreturnid, t.clientref) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
+      AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
       AND (p_cchimportstatusid IS NULL OR t.cchimportstatusid = p_cchimportstatusid)
       AND (p_issuppressed IS NOT TRUE OR t.issuppressed)
     ORDER BY t.taxreturnimportlogid
@@ -343,10 +444,12 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog_hastaxreturn(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, taxyear int)
 LANGUAGE sql STABLE AS $$
+    -- the CCH returns of the year already imported or already held as a TDO submission
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.taxyear::int AS taxyear
     FROM cchtaxreturnimportlog t
-    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    WHERE t.cchimportstatusid IN (1, 3)
+      AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
     ORDER BY t.taxreturnimportlogid
 $$;
 
@@ -355,10 +458,12 @@ CREATE FUNCTION usp_getcchtaxreturnimportlog_issuppressed(
     p_taxyear int DEFAULT NULL)
 RETURNS TABLE (cchreturnid varchar, taxyear int)
 LANGUAGE sql STABLE AS $$
+    -- the CCH returns of the year whose import is suppressed
     SELECT t.cchreturnid::varchar AS cchreturnid,
            t.taxyear::int AS taxyear
     FROM cchtaxreturnimportlog t
-    WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
+    WHERE t.issuppressed
+      AND (p_taxyear IS NULL OR t.taxyear = p_taxyear)
     ORDER BY t.taxreturnimportlogid
 $$;
 
@@ -371,16 +476,20 @@ CREATE FUNCTION usp_getclient_projectefficienylist(
     p_teammemberuid int DEFAULT NULL)
 RETURNS TABLE (clientfullname varchar, clientid int, isnotcomplete boolean, locationid int, officeid int, officeid_servicelineid int, teammemberuid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS clientfullname,
+    SELECT (concat_ws(' - ', concat_ws(' ', t.firstname, t.lastname), t.clientref))::varchar AS clientfullname,
            t.clientid::int AS clientid,
            false AS isnotcomplete,
            j1.locationid::int AS locationid,
            t.officeid::int AS officeid,
-           NULL::int AS officeid_servicelineid,
-           NULL::int AS teammemberuid
+           ((SELECT o.servicelineid FROM office o WHERE o.officeid = t.officeid))::int AS officeid_servicelineid,
+           (p_teammemberuid)::int AS teammemberuid
     FROM client t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.dbuserid
     WHERE (p_officeid IS NULL OR t.officeid = p_officeid)
+      AND (p_isnotcomplete IS NOT TRUE OR EXISTS (SELECT FROM project p WHERE p.clientid = t.clientid AND NOT p.iscomplete))
+      AND (p_locationid IS NULL OR j1.locationid = p_locationid)
+      AND (p_officeid_servicelineid IS NULL OR EXISTS (SELECT FROM office o WHERE o.officeid = t.officeid AND o.servicelineid = p_officeid_servicelineid))
+      AND (p_teammemberuid IS NULL OR EXISTS (SELECT FROM project p WHERE p.clientid = t.clientid AND p.teammemberuid = p_teammemberuid))
     ORDER BY t.clientid
 $$;
 
@@ -405,7 +514,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.currencyid::int AS currencyid,
            t.currencyseriesid::int AS currencyseriesid,
            t.currencyseriesname::varchar AS currencyseriesname,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.exchangeratesourceid::int AS exchangeratesourceid
     FROM currencyseries t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
@@ -423,7 +532,7 @@ LANGUAGE sql STABLE AS $$
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.engagementletterid::int AS engagementletterid,
            t.currencyid::int AS currencyid,
-           NULL::varchar AS engagementlettername
+           (concat_ws(' - ', concat_ws(' ', j1.firstname, j1.lastname), t.calendaryear::varchar))::varchar AS engagementlettername
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
@@ -434,24 +543,29 @@ $$;
 CREATE FUNCTION usp_getengagementletter_istermsemailrequired()
 RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, engagementletterid int, firstname varchar, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar, officename varchar, officeid int, engagementlettertermsemailtext varchar, engagementlettertermsinfotext varchar, engagementlettertermstext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           NULL::varchar AS companyname,
-           j2.emailaddress::varchar AS emailaddress,
+    -- the letters whose terms e-mail has not been sent, to clients with an e-mail address, sent
+    -- under the office's workflow (company) and mail server
+    SELECT concat_ws(' ', c.firstname, c.lastname)::varchar AS clientname,
+           COALESCE(w.companyname, cf.appnamespace)::varchar AS companyname,
+           c.emailaddress::varchar AS emailaddress,
            t.engagementletterid::int AS engagementletterid,
-           j2.firstname::varchar AS firstname,
-           NULL::varchar AS officephoneno,
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
-           NULL::varchar AS workflowtypename,
-           NULL::varchar AS officename,
+           c.firstname::varchar AS firstname,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
+           w.workflowtypename::varchar AS workflowtypename,
+           o.officename::varchar AS officename,
            t.officeid::int AS officeid,
-           j3.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
-           j3.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
-           j3.engagementlettertermstext::varchar AS engagementlettertermstext
+           o.engagementlettertermsemailtext::varchar AS engagementlettertermsemailtext,
+           o.engagementlettertermsinfotext::varchar AS engagementlettertermsinfotext,
+           o.engagementlettertermstext::varchar AS engagementlettertermstext
     FROM engagementletter t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN office j3 ON j3.officeid = t.officeid
+    JOIN client c ON c.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = COALESCE(t.officeid, c.officeid)
+    LEFT JOIN workflowtype w ON w.workflowtypeid = COALESCE(c.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(o.emailremoteserverid, 6)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
+    WHERE t.termssentdatetime IS NULL AND NULLIF(c.emailaddress, '') IS NOT NULL
     ORDER BY t.engagementletterid
 $$;
 
@@ -465,34 +579,34 @@ CREATE FUNCTION usp_getengagementletter_list(
 RETURNS TABLE (adminuid int, adminuserdisplayname varchar, calendaryear int, clientemailaddress varchar, clientid int, clientname varchar, clientref varchar, engagementletterid int, engagementletterstatusname varchar, filterengagementletterstatusid int, isnotreadytosend boolean, isnotrequired boolean, isreadytosend boolean, isrequired boolean, issendable boolean, officeid int, readytosendtext varchar, senttext varchar, taxcontactemailaddress varchar, taxcontactisactive varchar, taxcontactuid int, taxcontactuserdisplayname varchar, totalclientfullpricetext varchar, trafficlightid int, validclientpricetext varchar, currencycode varchar, issent boolean, isacceptable boolean, istermssent boolean, termssentdatetime timestamp)
 LANGUAGE sql STABLE AS $$
     SELECT j1.adminuid::int AS adminuid,
-           NULL::varchar AS adminuserdisplayname,
+           ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = j1.adminuid))::varchar AS adminuserdisplayname,
            t.calendaryear::int AS calendaryear,
-           NULL::varchar AS clientemailaddress,
+           (COALESCE(j1.emailaddress, j1.compositeemailaddress))::varchar AS clientemailaddress,
            t.clientid::int AS clientid,
            concat_ws(' ', j2.firstname, j2.lastname)::varchar AS clientname,
            j1.clientref::varchar AS clientref,
            t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS engagementletterstatusname,
-           NULL::int AS filterengagementletterstatusid,
-           false AS isnotreadytosend,
-           false AS isnotrequired,
-           false AS isreadytosend,
-           false AS isrequired,
-           false AS issendable,
+           ((SELECT s.engagementletterstatusname FROM engagementletterstatus s WHERE s.engagementletterstatusid = CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END))::varchar AS engagementletterstatusname,
+           (CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END)::int AS filterengagementletterstatusid,
+           (NOT t.isreadytosend)::boolean AS isnotreadytosend,
+           (t.isnotrequired)::boolean AS isnotrequired,
+           (t.isreadytosend)::boolean AS isreadytosend,
+           (NOT t.isnotrequired)::boolean AS isrequired,
+           (t.isreadytosend AND NOT t.issent AND NOT t.isnotrequired AND NULLIF(COALESCE(j1.emailaddress, j1.compositeemailaddress), '') IS NOT NULL)::boolean AS issendable,
            t.officeid::int AS officeid,
-           NULL::varchar AS readytosendtext,
-           NULL::varchar AS senttext,
-           NULL::varchar AS taxcontactemailaddress,
-           NULL::varchar AS taxcontactisactive,
+           (CASE WHEN t.isreadytosend THEN to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') END)::varchar AS readytosendtext,
+           (to_char(t.sentdatetime, 'DD/MM/YYYY HH24:MI'))::varchar AS senttext,
+           ((SELECT u.emailaddress FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactemailaddress,
+           ((SELECT CASE WHEN u.isactive THEN 'Yes' ELSE 'No' END FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactisactive,
            j1.taxcontactuid::int AS taxcontactuid,
-           NULL::varchar AS taxcontactuserdisplayname,
-           NULL::varchar AS totalclientfullpricetext,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS validclientpricetext,
+           ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid))::varchar AS taxcontactuserdisplayname,
+           (j3.currencycode || ' ' || to_char((SELECT sum(p.clientprice * COALESCE(p.formqty, 1)) FROM clientprice p WHERE p.engagementletterid = t.engagementletterid), 'FM999,999,990.00'))::varchar AS totalclientfullpricetext,
+           (CASE WHEN t.isnotrequired THEN 7 WHEN t.isaccepted THEN 1 WHEN t.isdeclined THEN 3 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 5 ELSE 2 END)::int AS trafficlightid,
+           (CASE WHEN EXISTS (SELECT FROM clientprice p WHERE p.engagementletterid = t.engagementletterid AND p.clientprice IS NULL) THEN 'Missing price(s)' WHEN EXISTS (SELECT FROM clientprice p WHERE p.engagementletterid = t.engagementletterid) THEN 'Valid' ELSE 'No prices' END)::varchar AS validclientpricetext,
            j3.currencycode::varchar AS currencycode,
-           false AS issent,
-           false AS isacceptable,
-           false AS istermssent,
+           (t.issent)::boolean AS issent,
+           (t.issent AND NOT t.isaccepted AND NOT t.isdeclined)::boolean AS isacceptable,
+           (t.istermssent OR t.termssentdatetime IS NOT NULL)::boolean AS istermssent,
            t.termssentdatetime::timestamp AS termssentdatetime
     FROM engagementletter t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
@@ -500,6 +614,9 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN currency j3 ON j3.currencyid = t.currencyid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j1.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_filterengagementletterstatusid IS NULL OR CASE WHEN t.isnotrequired THEN 1 WHEN t.isaccepted THEN 5 WHEN t.isdeclined THEN 6 WHEN t.issent THEN 4 WHEN t.isreadytosend THEN 3 ELSE 2 END = p_filterengagementletterstatusid)
     ORDER BY t.engagementletterid
 $$;
 
@@ -509,7 +626,7 @@ CREATE FUNCTION usp_getengagementletter_simplelist(
 RETURNS TABLE (engagementletterid int, engagementlettername varchar, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.engagementletterid::int AS engagementletterid,
-           NULL::varchar AS engagementlettername,
+           ((SELECT concat_ws(' - ', concat_ws(' ', c.firstname, c.lastname), t.calendaryear::varchar) FROM client c WHERE c.clientid = t.clientid))::varchar AS engagementlettername,
            t.clientid::int AS clientid
     FROM engagementletter t
     WHERE (p_engagementletterid IS NULL OR t.engagementletterid = p_engagementletterid)
@@ -531,13 +648,15 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotusd, false) AS isnotusd,
            t.treasuryexchangerate::numeric AS treasuryexchangerate,
            t.exchangeratesourceid::int AS exchangeratesourceid,
-           NULL::varchar AS lastupdatedtext,
-           NULL::varchar AS lastupdateddatefrom,
-           NULL::int AS filterexchangeratesourceid,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
+           (to_char(p_lastupdateddatefrom, 'DD/MM/YYYY'))::varchar AS lastupdateddatefrom,
+           (COALESCE(p_filterexchangeratesourceid, t.exchangeratesourceid))::int AS filterexchangeratesourceid,
            t.treasuryexchangeratesourceid::int AS treasuryexchangeratesourceid
     FROM exchangerate t
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
+      AND (p_lastupdateddatefrom IS NULL OR COALESCE(t.updateddatetime, t.addeddatetime)::date >= p_lastupdateddatefrom)
+      AND (p_filterexchangeratesourceid IS NULL OR p_filterexchangeratesourceid IN (t.exchangeratesourceid, t.treasuryexchangeratesourceid))
     ORDER BY t.exchangerateid
 $$;
 
@@ -553,12 +672,14 @@ LANGUAGE sql STABLE AS $$
            t.exchangerate::numeric AS exchangerate,
            t.exchangeratedate::date AS exchangeratedate,
            t.exchangeratedateid::int AS exchangeratedateid,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            t.exchangeratesourceid::int AS exchangeratesourceid,
            COALESCE(t.isfileimport, false) AS isfileimport
     FROM exchangeratedate t
     WHERE (p_currencyid IS NULL OR t.currencyid = p_currencyid)
       AND (p_exchangeratesourceid IS NULL OR t.exchangeratesourceid = p_exchangeratesourceid)
+      AND (p_datefrom IS NULL OR t.exchangeratedate >= p_datefrom)
+      AND (p_dateto IS NULL OR t.exchangeratedate <= p_dateto)
     ORDER BY t.exchangeratedateid
 $$;
 
@@ -569,7 +690,7 @@ RETURNS TABLE (exchangeratesourceid int, exchangeratesourcename varchar, lastupd
 LANGUAGE sql STABLE AS $$
     SELECT t.exchangeratesourceid::int AS exchangeratesourceid,
            t.exchangeratesourcename::varchar AS exchangeratesourcename,
-           NULL::varchar AS lastupdatedtext,
+           (to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = COALESCE(t.updatedbyuid, t.addedbyuid)), ''))::varchar AS lastupdatedtext,
            COALESCE(t.isfileimport, false) AS isfileimport
     FROM exchangeratesource t
     WHERE (p_isfileimport IS NOT TRUE OR t.isfileimport)
@@ -652,7 +773,7 @@ CREATE FUNCTION usp_getlegacyproject_list(
 RETURNS TABLE (adminuid int, fileholderuid int, isnotcomplete boolean, legacyprojectid int, officename varchar, projectcomplexityid int, projectname varchar, projectstatus varchar, projecttypeid int, taxcontactuid int, filtertaxyear int, clientid int, officeid int, endpointtext varchar, adminuserdisplayname varchar, clientref varchar, fileholderuserdisplayname varchar, projectcomplexityname varchar, taxcontactuserdisplayname varchar, taxyeartext varchar, clientname varchar, projecttypecode varchar, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, legacyprojectstatusid int, hasproject boolean, projectid int, isconvertible boolean, teammemberuid int, taxauthorityname varchar)
 LANGUAGE sql STABLE AS $$
     SELECT j1.adminuid::int AS adminuid,
-           NULL::int AS fileholderuid,
+           ((SELECT p.assignedtouid FROM project p WHERE p.projectid = t.projectid))::int AS fileholderuid,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            t.legacyprojectid::int AS legacyprojectid,
            t.officename::varchar AS officename,
@@ -661,7 +782,7 @@ LANGUAGE sql STABLE AS $$
            t.projectstatus::varchar AS projectstatus,
            t.projecttypeid::int AS projecttypeid,
            j1.taxcontactuid::int AS taxcontactuid,
-           NULL::int AS filtertaxyear,
+           (COALESCE(p_filtertaxyear, t.taxyearfrom))::int AS filtertaxyear,
            t.clientid::int AS clientid,
            j1.officeid::int AS officeid,
            t.endpointtext::varchar AS endpointtext,
@@ -677,18 +798,26 @@ LANGUAGE sql STABLE AS $$
            t.prepareruserdisplayname::varchar AS prepareruserdisplayname,
            t.revieweruserdisplayname::varchar AS revieweruserdisplayname,
            t.signeruserdisplayname::varchar AS signeruserdisplayname,
-           NULL::int AS legacyprojectstatusid,
+           ((SELECT s.legacyprojectstatusid FROM legacyprojectstatus s WHERE s.projectstatusname = t.projectstatus))::int AS legacyprojectstatusid,
            COALESCE(t.hasproject, false) AS hasproject,
            t.projectid::int AS projectid,
            COALESCE(t.isconvertible, false) AS isconvertible,
            j2.teammemberuid::int AS teammemberuid,
-           NULL::varchar AS taxauthorityname
+           ((SELECT a.taxauthorityname FROM projecttype pt JOIN taxauthority a ON a.taxauthorityid = pt.taxauthorityid WHERE pt.projecttypeid = t.projecttypeid))::varchar AS taxauthorityname
     FROM legacyproject t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN project j2 ON j2.projectid = t.projectid
     WHERE (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_adminuid IS NULL OR j1.adminuid = p_adminuid)
+      AND (p_fileholderuid IS NULL OR j2.assignedtouid = p_fileholderuid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
+      AND (p_filtertaxyear IS NULL OR p_filtertaxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom))
+      AND (p_legacyprojectstatusid IS NULL OR EXISTS (SELECT FROM legacyprojectstatus s WHERE s.legacyprojectstatusid = p_legacyprojectstatusid AND s.projectstatusname = t.projectstatus))
+      AND (p_isconvertible IS NOT TRUE OR t.isconvertible)
+      AND (p_teammemberuid IS NULL OR j2.teammemberuid = p_teammemberuid)
     ORDER BY t.legacyprojectid
 $$;
 
@@ -697,16 +826,21 @@ CREATE FUNCTION usp_getoffice_list(
     p_iscchtaxreturnimport boolean DEFAULT NULL)
 RETURNS TABLE (cchofficename varchar, currencycode varchar, emailremoteserverusername varchar, iscchtaxreturnimport boolean, officeid int, officename varchar, servicelinename varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchofficename,
+    -- an office takes part in the CCH tax return import when it has a CCH office name
+    SELECT t.cchofficename::varchar AS cchofficename,
            j1.currencycode::varchar AS currencycode,
-           NULL::varchar AS emailremoteserverusername,
-           false AS iscchtaxreturnimport,
+           rs.username::varchar AS emailremoteserverusername,
+           (t.cchofficename IS NOT NULL) AS iscchtaxreturnimport,
            t.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::varchar AS servicelinename,
-           NULL::varchar AS workflowtypename
+           t.officename::varchar AS officename,
+           sl.servicelinename::varchar AS servicelinename,
+           w.workflowtypename::varchar AS workflowtypename
     FROM office t
     LEFT JOIN currency j1 ON j1.currencyid = t.currencyid
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = t.emailremoteserverid
+    LEFT JOIN serviceline sl ON sl.servicelineid = t.servicelineid
+    LEFT JOIN workflowtype w ON w.workflowtypeid = t.workflowtypeid
+    WHERE (p_iscchtaxreturnimport IS NOT TRUE OR t.cchofficename IS NOT NULL)
     ORDER BY t.officeid
 $$;
 
@@ -716,10 +850,11 @@ CREATE FUNCTION usp_getoffice_simplelist(
 RETURNS TABLE (officeid int, officename varchar, servicelineid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.officeid::int AS officeid,
-           NULL::varchar AS officename,
-           NULL::int AS servicelineid
+           t.officename::varchar AS officename,
+           t.servicelineid::int AS servicelineid
     FROM office t
-    ORDER BY t.officeid
+    WHERE (p_servicelineid IS NULL OR t.servicelineid = p_servicelineid)
+    ORDER BY t.officename, t.officeid
 $$;
 
 -- usp_GetProject (get-entity)
@@ -727,75 +862,72 @@ CREATE FUNCTION usp_getproject(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (cchformid int, filingmethodid int, formqty int, originalduedate date, parentprojectid int, projectcomplexityid int, projectid int, projectname varchar, projecttypeid int, taxyearfrom int, taxyearto int, clientid int, filingmethodname varchar, officename varchar, projectcomplexityname varchar, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, currentcountryname varchar, projectfullname varchar, clientname varchar, projecttypefullname varchar, assignedtoteamrolename varchar, assignedtoworkflowstatusname varchar, projectcomplexitynotes varchar, hasparentproject boolean, inhousedays numeric, inhousekpidays int, inhousekpistatusname varchar, rolekpidays int, rolekpistatusname varchar, teamroledays numeric, kpideliverydate date, clientextensiontypecount int, rolekpitrafficlightid int, trafficlightid int, hasrelatedproject boolean, relatedprojectcount int, inhousekpitrafficlightid int, projectstatusname varchar, projectactioncount int, assignedtouid int, assignedtoteamroleid int, compositeduedate date, isurgent boolean, notes varchar, compositetaxyearto int, hastaxreturn boolean, parentprojectshortname varchar, clientref varchar, legacyprojectid int, isnotcomplete boolean, iscomplete boolean, haslegacyproject boolean, childprojectcount int, haschildproject boolean, relatedlegacyprojectcount int, hasrelatedlegacyproject boolean, projectqualitycount int, projectandaffliationfullname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.cchformid::int AS cchformid,
-           t.filingmethodid::int AS filingmethodid,
-           t.formqty::int AS formqty,
-           t.originalduedate::date AS originalduedate,
-           t.parentprojectid::int AS parentprojectid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           t.projecttypeid::int AS projecttypeid,
-           t.taxyearfrom::int AS taxyearfrom,
-           t.taxyearto::int AS taxyearto,
-           t.clientid::int AS clientid,
-           j1.filingmethodname::varchar AS filingmethodname,
-           j2.officename::varchar AS officename,
-           j2.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS taxauthorityname,
-           j2.taxyeartext::varchar AS taxyeartext,
-           j3.workflowtypename::varchar AS workflowtypename,
-           NULL::varchar AS currentcountryname,
-           NULL::varchar AS projectfullname,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
-           NULL::varchar AS projecttypefullname,
-           NULL::varchar AS assignedtoteamrolename,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           t.projectcomplexitynotes::varchar AS projectcomplexitynotes,
-           COALESCE(j5.hasparentproject, false) AS hasparentproject,
-           NULL::numeric AS inhousedays,
-           NULL::int AS inhousekpidays,
-           NULL::varchar AS inhousekpistatusname,
-           NULL::int AS rolekpidays,
-           NULL::varchar AS rolekpistatusname,
-           NULL::numeric AS teamroledays,
-           t.kpideliverydate::date AS kpideliverydate,
-           0::int AS clientextensiontypecount,
-           t.rolekpitrafficlightid::int AS rolekpitrafficlightid,
-           NULL::int AS trafficlightid,
-           false AS hasrelatedproject,
-           0::int AS relatedprojectcount,
-           t.inhousekpitrafficlightid::int AS inhousekpitrafficlightid,
-           NULL::varchar AS projectstatusname,
-           (SELECT count(*) FROM projectaction c WHERE c.projectid = t.projectid)::int AS projectactioncount,
-           t.assignedtouid::int AS assignedtouid,
-           t.assignedtoteamroleid::int AS assignedtoteamroleid,
-           t.compositeduedate::date AS compositeduedate,
-           COALESCE(t.isurgent, false) AS isurgent,
-           t.notes::varchar AS notes,
-           NULL::int AS compositetaxyearto,
-           false AS hastaxreturn,
-           NULL::varchar AS parentprojectshortname,
-           j6.clientref::varchar AS clientref,
-           t.legacyprojectid::int AS legacyprojectid,
-           COALESCE(t.isnotcomplete, false) AS isnotcomplete,
-           COALESCE(t.iscomplete, false) AS iscomplete,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           0::int AS childprojectcount,
-           false AS haschildproject,
-           0::int AS relatedlegacyprojectcount,
-           false AS hasrelatedlegacyproject,
-           (SELECT count(*) FROM projectquality c WHERE c.projectid = t.projectid)::int AS projectqualitycount,
-           NULL::varchar AS projectandaffliationfullname
-    FROM project t
-    LEFT JOIN filingmethod j1 ON j1.filingmethodid = t.filingmethodid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
-    LEFT JOIN projecttype j5 ON j5.projecttypeid = t.projecttypeid
-    LEFT JOIN client j6 ON j6.clientid = t.clientid
-    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
-    ORDER BY t.projectid
+    SELECT v.cchformid::int AS cchformid,
+           v.filingmethodid::int AS filingmethodid,
+           v.formqty::int AS formqty,
+           v.originalduedate::date AS originalduedate,
+           v.parentprojectid::int AS parentprojectid,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxyearfrom::int AS taxyearfrom,
+           v.taxyearto::int AS taxyearto,
+           v.clientid::int AS clientid,
+           v.filingmethodname::varchar AS filingmethodname,
+           v.officename::varchar AS officename,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           v.workflowtypename::varchar AS workflowtypename,
+           v.currentcountryname::varchar AS currentcountryname,
+           v.projectfullname::varchar AS projectfullname,
+           v.clientname::varchar AS clientname,
+           v.projecttypefullname::varchar AS projecttypefullname,
+           v.assignedtoteamrolename::varchar AS assignedtoteamrolename,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.projectcomplexitynotes::varchar AS projectcomplexitynotes,
+           v.hasparentproject::boolean AS hasparentproject,
+           v.inhousedays::numeric AS inhousedays,
+           v.inhousekpidays::int AS inhousekpidays,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           v.rolekpidays::int AS rolekpidays,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           v.teamroledays::numeric AS teamroledays,
+           v.kpideliverydate::date AS kpideliverydate,
+           v.clientextensiontypecount::int AS clientextensiontypecount,
+           (CASE v.rolekpistatusid WHEN 4 THEN 3 WHEN 2 THEN 1 END)::int AS rolekpitrafficlightid,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (v.relatedprojectcount > 0)::boolean AS hasrelatedproject,
+           v.relatedprojectcount::int AS relatedprojectcount,
+           (CASE v.inhousekpistatusid WHEN 4 THEN 3 WHEN 3 THEN 2 WHEN 2 THEN 1 END)::int AS inhousekpitrafficlightid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projectactioncount::int AS projectactioncount,
+           v.assignedtouid::int AS assignedtouid,
+           v.assignedtoteamroleid::int AS assignedtoteamroleid,
+           v.compositeduedate::date AS compositeduedate,
+           v.isurgent::boolean AS isurgent,
+           v.notes::varchar AS notes,
+           v.compositetaxyearto::int AS compositetaxyearto,
+           v.hastaxreturn::boolean AS hastaxreturn,
+           v.parentprojectshortname::varchar AS parentprojectshortname,
+           v.clientref::varchar AS clientref,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.isnotcomplete::boolean AS isnotcomplete,
+           v.iscomplete::boolean AS iscomplete,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.childprojectcount::int AS childprojectcount,
+           (v.childprojectcount > 0)::boolean AS haschildproject,
+           v.relatedlegacyprojectcount::int AS relatedlegacyprojectcount,
+           (v.relatedlegacyprojectcount > 0)::boolean AS hasrelatedlegacyproject,
+           v.projectqualitycount::int AS projectqualitycount,
+           (concat_ws(' - ', v.projectfullname, v.affiliationname))::varchar AS projectandaffliationfullname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_projectid IS NULL OR v.projectid = p_projectid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_AtRiskList (get-list)
@@ -805,36 +937,38 @@ CREATE FUNCTION usp_getproject_atrisklist(
     p_projecttypeid int DEFAULT NULL,
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, atrisktext varchar, inhousedays numeric, inhousekpistatusname varchar, nextworkingdate date, projectname varchar, rolekpistatusname varchar, teamroledays numeric, projectid int, clientname varchar, projecttypecode varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, projectstatusname varchar, assignedtouid int, clientid int, projecttypeid int, taxauthorityid int, parentprojectshortname varchar)
-LANGUAGE plpgsql STABLE AS $$
-BEGIN
-    RETURN QUERY
-    -- At risk: an open project in house for 80% or more of its KPI days (kpistatus 2 or 3, see
-    -- 44_p5_reports_kpi.sql), or longer than its present team role's KPI days (6), as of today;
-    -- plpgsql, as those rows are defined after this file.
-    SELECT u.displayname::varchar, r.workflowstatusname, concat_ws('; ',
-               CASE WHEN r.inhousekpistatusid IN (2, 3) THEN 'In house ' || r.inhousedays || ' of ' || r.inhousekpidays || ' days' END,
-               CASE WHEN r.rolekpistatusid = 6 THEN r.teamrolename || ' ' || r.teamroledays || ' of ' || r.rolekpidays || ' days' END)::varchar,
-           r.inhousedays, k1.kpistatusname, t.nextworkingdate, t.projectname, k2.kpistatusname, r.teamroledays, t.projectid,
-           r.clientname, pt.projecttypecode, ta.taxauthorityname,
-           (CASE WHEN t.taxyearto IS NOT NULL AND t.taxyearto <> t.taxyearfrom THEN t.taxyearfrom || '-' || t.taxyearto
-                 ELSE t.taxyearfrom::text END)::varchar,
-           r.trafficlightid, r.workflowstatusname, COALESCE(r.teammemberuid, t.assignedtouid), t.clientid, t.projecttypeid,
-           pt.taxauthorityid, pp.projectname::varchar
-    FROM telrarel_projectrow() r
-    JOIN project t ON t.projectid = r.projectid
-    LEFT JOIN dbuser u ON u.dbuserid = COALESCE(r.teammemberuid, t.assignedtouid)
-    LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid
-    LEFT JOIN taxauthority ta ON ta.taxauthorityid = pt.taxauthorityid
-    LEFT JOIN project pp ON pp.projectid = t.parentprojectid
-    LEFT JOIN kpistatus k1 ON k1.kpistatusid = r.inhousekpistatusid
-    LEFT JOIN kpistatus k2 ON k2.kpistatusid = r.rolekpistatusid
-    WHERE r.completeddate IS NULL AND (r.inhousekpistatusid IN (2, 3) OR r.rolekpistatusid = 6)
-      AND (p_assignedtouid IS NULL OR COALESCE(r.teammemberuid, t.assignedtouid) = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-      AND (p_taxauthorityid IS NULL OR pt.taxauthorityid = p_taxauthorityid)
-    ORDER BY r.inhousedays DESC NULLS LAST, t.projectid;
-END
+LANGUAGE sql STABLE AS $$
+    SELECT v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           (CASE WHEN v.inhousekpistatusid = 4 THEN 'In house KPI exceeded' WHEN v.inhousekpistatusid = 3 THEN 'In house KPI at risk' WHEN v.rolekpistatusid = 4 THEN 'Team role KPI exceeded' END)::varchar AS atrisktext,
+           v.inhousedays::numeric AS inhousedays,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           v.nextworkingdate::date AS nextworkingdate,
+           v.projectname::varchar AS projectname,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           v.teamroledays::numeric AS teamroledays,
+           v.projectid::int AS projectid,
+           v.clientname::varchar AS clientname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.assignedtouid::int AS assignedtouid,
+           v.clientid::int AS clientid,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.parentprojectshortname::varchar AS parentprojectshortname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE NOT v.iscomplete AND (v.inhousekpistatusid IN (3, 4) OR v.rolekpistatusid = 4)
+      AND (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_ChildList (get-list)
@@ -842,21 +976,21 @@ CREATE FUNCTION usp_getproject_childlist(
     p_parentprojectid int DEFAULT NULL)
 RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, parentprojectid int, projectid int, projectname varchar, projectstatusname varchar, projecttypecode varchar, taxyeartext varchar, trafficlightid int)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           t.parentprojectid::int AS parentprojectid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS projectstatusname,
-           j2.projecttypecode::varchar AS projecttypecode,
-           j3.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid
-    FROM project t
-    LEFT JOIN dbuser j1 ON j1.dbuserid = t.assignedtouid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
-    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
-    WHERE (p_parentprojectid IS NULL OR t.parentprojectid = p_parentprojectid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.parentprojectid::int AS parentprojectid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_parentprojectid IS NULL OR v.parentprojectid = p_parentprojectid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_CurrentSimpleList (get-list)
@@ -864,12 +998,15 @@ CREATE FUNCTION usp_getproject_currentsimplelist(
     p_clientid int DEFAULT NULL)
 RETURNS TABLE (clientid int, projectfullname varchar, projectid int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           NULL::varchar AS projectfullname,
-           t.projectid::int AS projectid
-    FROM project t
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.clientid::int AS clientid,
+           v.projectfullname::varchar AS projectfullname,
+           v.projectid::int AS projectid
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE NOT v.iscomplete AND (p_clientid IS NULL OR v.clientid = p_clientid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_FileholderList (get-list)
@@ -882,39 +1019,42 @@ CREATE FUNCTION usp_getproject_fileholderlist(
     p_taxauthorityid int DEFAULT NULL)
 RETURNS TABLE (assignedtouid int, assignedtoworkflowstatusname varchar, childprojectcount int, clientid int, clientname varchar, clientref varchar, compositeduedate date, filterworkflowstatusid int, formqty int, haslegacyproject boolean, isurgent boolean, legacyprojectid int, officename varchar, projectcomplexityname varchar, projectid int, projectstatusid int, projectstatusname varchar, projecttypecode varchar, projecttypeid int, taxauthorityid int, taxyeartext varchar, trafficlightid int, projectname varchar, teamroledays numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT t.assignedtouid::int AS assignedtouid,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           0::int AS childprojectcount,
-           t.clientid::int AS clientid,
-           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           j2.clientref::varchar AS clientref,
-           t.compositeduedate::date AS compositeduedate,
-           NULL::int AS filterworkflowstatusid,
-           t.formqty::int AS formqty,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           COALESCE(t.isurgent, false) AS isurgent,
-           t.legacyprojectid::int AS legacyprojectid,
-           j3.officename::varchar AS officename,
-           j3.projectcomplexityname::varchar AS projectcomplexityname,
-           t.projectid::int AS projectid,
-           NULL::int AS projectstatusid,
-           NULL::varchar AS projectstatusname,
-           j4.projecttypecode::varchar AS projecttypecode,
-           t.projecttypeid::int AS projecttypeid,
-           j4.taxauthorityid::int AS taxauthorityid,
-           j3.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           t.projectname::varchar AS projectname,
-           NULL::numeric AS teamroledays
-    FROM project t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
-    LEFT JOIN legacyproject j3 ON j3.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j4 ON j4.projecttypeid = t.projecttypeid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouid::int AS assignedtouid,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.childprojectcount::int AS childprojectcount,
+           v.clientid::int AS clientid,
+           v.clientname::varchar AS clientname,
+           v.clientref::varchar AS clientref,
+           v.compositeduedate::date AS compositeduedate,
+           (v.assignedtoworkflowstatusid)::int AS filterworkflowstatusid,
+           v.formqty::int AS formqty,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.isurgent::boolean AS isurgent,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.officename::varchar AS officename,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.projectid::int AS projectid,
+           v.projectstatusid::int AS projectstatusid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           v.projectname::varchar AS projectname,
+           v.teamroledays::numeric AS teamroledays
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filterworkflowstatusid IS NULL OR (p_filterworkflowstatusid = -2 AND NOT v.iscomplete)
+           OR (p_filterworkflowstatusid = -1 AND v.isworkable AND NOT v.iscomplete) OR v.assignedtoworkflowstatusid = p_filterworkflowstatusid)
+      AND (p_projectstatusid IS NULL OR v.projectstatusid = p_projectstatusid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_List (get-list)
@@ -936,68 +1076,74 @@ CREATE FUNCTION usp_getproject_list(
     p_completeddateto date DEFAULT NULL)
 RETURNS TABLE (assignedtouid int, clientid int, filtertaxyear int, formqty int, officeid int, officename varchar, projectcomplexityid int, projectcomplexityname varchar, projectid int, projectname varchar, projecttypeid int, taxauthorityid int, taxauthorityname varchar, taxyeartext varchar, workflowtypename varchar, clientname varchar, assignedtoworkflowstatusname varchar, assignedtouserdisplayname varchar, inhousekpistatusname varchar, rolekpistatusname varchar, trafficlightid int, adminuid int, adminuserdisplayname varchar, taxcontactuid int, taxcontactuserdisplayname varchar, filterworkflowstatusid int, projectstatusid int, projectstatusname varchar, compositeduedate date, isurgent boolean, projecttypecode varchar, clientref varchar, hasnoparentproject boolean, inhousedays numeric, teamroledays numeric, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar, haslegacyproject boolean, legacyprojectid int, childprojectcount int, parentprojectfullname varchar, teammemberuid int, completeddate date, clientemailaddress varchar, salespersonuserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.assignedtouid::int AS assignedtouid,
-           t.clientid::int AS clientid,
-           NULL::int AS filtertaxyear,
-           t.formqty::int AS formqty,
-           t.officeid::int AS officeid,
-           j1.officename::varchar AS officename,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           j1.projectcomplexityname::varchar AS projectcomplexityname,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           t.projecttypeid::int AS projecttypeid,
-           j2.taxauthorityid::int AS taxauthorityid,
-           NULL::varchar AS taxauthorityname,
-           j1.taxyeartext::varchar AS taxyeartext,
-           j3.workflowtypename::varchar AS workflowtypename,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           j5.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS inhousekpistatusname,
-           NULL::varchar AS rolekpistatusname,
-           NULL::int AS trafficlightid,
-           j6.adminuid::int AS adminuid,
-           j1.adminuserdisplayname::varchar AS adminuserdisplayname,
-           j6.taxcontactuid::int AS taxcontactuid,
-           j1.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
-           NULL::int AS filterworkflowstatusid,
-           NULL::int AS projectstatusid,
-           NULL::varchar AS projectstatusname,
-           t.compositeduedate::date AS compositeduedate,
-           COALESCE(t.isurgent, false) AS isurgent,
-           j2.projecttypecode::varchar AS projecttypecode,
-           j6.clientref::varchar AS clientref,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           NULL::numeric AS inhousedays,
-           NULL::numeric AS teamroledays,
-           j7.displayname::varchar AS frontloaderuserdisplayname,
-           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
-           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
-           j1.signeruserdisplayname::varchar AS signeruserdisplayname,
-           COALESCE(EXISTS (SELECT FROM legacyproject c WHERE c.projectid = t.projectid), false) AS haslegacyproject,
-           t.legacyprojectid::int AS legacyprojectid,
-           0::int AS childprojectcount,
-           NULL::varchar AS parentprojectfullname,
-           t.teammemberuid::int AS teammemberuid,
-           t.completeddate::date AS completeddate,
-           NULL::varchar AS clientemailaddress,
-           j1.salespersonuserdisplayname::varchar AS salespersonuserdisplayname
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN projecttype j2 ON j2.projecttypeid = t.projecttypeid
-    LEFT JOIN workflowtype j3 ON j3.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
-    LEFT JOIN dbuser j5 ON j5.dbuserid = t.assignedtouid
-    LEFT JOIN client j6 ON j6.clientid = t.clientid
-    LEFT JOIN dbuser j7 ON j7.dbuserid = t.frontloaderuid
-    WHERE (p_assignedtouid IS NULL OR t.assignedtouid = p_assignedtouid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_officeid IS NULL OR t.officeid = p_officeid)
-      AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
-      AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
-      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
-    ORDER BY t.projectid
+    SELECT v.assignedtouid::int AS assignedtouid,
+           v.clientid::int AS clientid,
+           (COALESCE(p_filtertaxyear, v.taxyearfrom))::int AS filtertaxyear,
+           v.formqty::int AS formqty,
+           v.officeid::int AS officeid,
+           v.officename::varchar AS officename,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.projecttypeid::int AS projecttypeid,
+           v.taxauthorityid::int AS taxauthorityid,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           v.workflowtypename::varchar AS workflowtypename,
+           v.clientname::varchar AS clientname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           (ki.kpistatusname)::varchar AS inhousekpistatusname,
+           (kr.kpistatusname)::varchar AS rolekpistatusname,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           v.adminuid::int AS adminuid,
+           v.adminuserdisplayname::varchar AS adminuserdisplayname,
+           v.taxcontactuid::int AS taxcontactuid,
+           v.taxcontactuserdisplayname::varchar AS taxcontactuserdisplayname,
+           (v.assignedtoworkflowstatusid)::int AS filterworkflowstatusid,
+           v.projectstatusid::int AS projectstatusid,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.compositeduedate::date AS compositeduedate,
+           v.isurgent::boolean AS isurgent,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.clientref::varchar AS clientref,
+           (v.parentprojectid IS NULL)::boolean AS hasnoparentproject,
+           v.inhousedays::numeric AS inhousedays,
+           v.teamroledays::numeric AS teamroledays,
+           v.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           v.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           v.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           v.signeruserdisplayname::varchar AS signeruserdisplayname,
+           v.haslegacyproject::boolean AS haslegacyproject,
+           v.legacyprojectid::int AS legacyprojectid,
+           v.childprojectcount::int AS childprojectcount,
+           v.parentprojectfullname::varchar AS parentprojectfullname,
+           v.teammemberuid::int AS teammemberuid,
+           v.completeddate::date AS completeddate,
+           v.clientemailaddress::varchar AS clientemailaddress,
+           v.salespersonuserdisplayname::varchar AS salespersonuserdisplayname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_assignedtouid IS NULL OR v.assignedtouid = p_assignedtouid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filtertaxyear IS NULL OR p_filtertaxyear BETWEEN v.taxyearfrom AND v.compositetaxyearto)
+      AND (p_officeid IS NULL OR v.officeid = p_officeid)
+      AND (p_projectcomplexityid IS NULL OR v.projectcomplexityid = p_projectcomplexityid)
+      AND (p_projecttypeid IS NULL OR v.projecttypeid = p_projecttypeid)
+      AND (p_taxauthorityid IS NULL OR v.taxauthorityid = p_taxauthorityid)
+      AND (p_adminuid IS NULL OR v.adminuid = p_adminuid)
+      AND (p_taxcontactuid IS NULL OR v.taxcontactuid = p_taxcontactuid)
+      AND (p_filterworkflowstatusid IS NULL OR (p_filterworkflowstatusid = -2 AND NOT v.iscomplete)
+           OR (p_filterworkflowstatusid = -1 AND v.isworkable AND NOT v.iscomplete) OR v.assignedtoworkflowstatusid = p_filterworkflowstatusid)
+      AND (p_projectstatusid IS NULL OR v.projectstatusid = p_projectstatusid)
+      AND (p_hasnoparentproject IS NOT TRUE OR v.parentprojectid IS NULL)
+      AND (p_teammemberuid IS NULL OR v.teammemberuid = p_teammemberuid)
+      AND (p_completeddatefrom IS NULL OR v.completeddate >= p_completeddatefrom)
+      AND (p_completeddateto IS NULL OR v.completeddate <= p_completeddateto)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_RelatedList (get-list)
@@ -1006,31 +1152,32 @@ CREATE FUNCTION usp_getproject_relatedlist(
     p_filterprojectid int DEFAULT NULL)
 RETURNS TABLE (clientid int, projectid int, projectname varchar, taxauthorityname varchar, taxyeartext varchar, trafficlightid int, filterprojectid int, assignedtouserdisplayname varchar, assignedtoworkflowstatusname varchar, projectstatusname varchar, childprojectcount int, projecttypecode varchar, parentprojectfullname varchar, completeddate date, frontloaderuserdisplayname varchar, prepareruserdisplayname varchar, revieweruserdisplayname varchar, signeruserdisplayname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.clientid::int AS clientid,
-           t.projectid::int AS projectid,
-           t.projectname::varchar AS projectname,
-           NULL::varchar AS taxauthorityname,
-           j1.taxyeartext::varchar AS taxyeartext,
-           NULL::int AS trafficlightid,
-           NULL::int AS filterprojectid,
-           j2.displayname::varchar AS assignedtouserdisplayname,
-           NULL::varchar AS assignedtoworkflowstatusname,
-           NULL::varchar AS projectstatusname,
-           0::int AS childprojectcount,
-           j3.projecttypecode::varchar AS projecttypecode,
-           NULL::varchar AS parentprojectfullname,
-           t.completeddate::date AS completeddate,
-           j4.displayname::varchar AS frontloaderuserdisplayname,
-           j1.prepareruserdisplayname::varchar AS prepareruserdisplayname,
-           j1.revieweruserdisplayname::varchar AS revieweruserdisplayname,
-           j1.signeruserdisplayname::varchar AS signeruserdisplayname
-    FROM project t
-    LEFT JOIN legacyproject j1 ON j1.legacyprojectid = t.legacyprojectid
-    LEFT JOIN dbuser j2 ON j2.dbuserid = t.assignedtouid
-    LEFT JOIN projecttype j3 ON j3.projecttypeid = t.projecttypeid
-    LEFT JOIN dbuser j4 ON j4.dbuserid = t.frontloaderuid
-    WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.clientid::int AS clientid,
+           v.projectid::int AS projectid,
+           v.projectname::varchar AS projectname,
+           v.taxauthorityname::varchar AS taxauthorityname,
+           v.taxyeartext::varchar AS taxyeartext,
+           (CASE WHEN v.iscomplete THEN 4 WHEN v.inhousekpistatusid = 4 OR v.rolekpistatusid = 4 THEN 3 WHEN v.inhousekpistatusid = 3 THEN 2 ELSE 1 END)::int AS trafficlightid,
+           (p_filterprojectid)::int AS filterprojectid,
+           v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
+           v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
+           (ps.projectstatusname)::varchar AS projectstatusname,
+           v.childprojectcount::int AS childprojectcount,
+           v.projecttypecode::varchar AS projecttypecode,
+           v.parentprojectfullname::varchar AS parentprojectfullname,
+           v.completeddate::date AS completeddate,
+           v.frontloaderuserdisplayname::varchar AS frontloaderuserdisplayname,
+           v.prepareruserdisplayname::varchar AS prepareruserdisplayname,
+           v.revieweruserdisplayname::varchar AS revieweruserdisplayname,
+           v.signeruserdisplayname::varchar AS signeruserdisplayname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_filterprojectid IS NULL OR (v.projectid <> p_filterprojectid
+           AND v.clientid = (SELECT f.clientid FROM project f WHERE f.projectid = p_filterprojectid)))
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProject_SimpleList (get-list)
@@ -1041,22 +1188,25 @@ CREATE FUNCTION usp_getproject_simplelist(
     p_isactive boolean DEFAULT NULL)
 RETURNS TABLE (projectid int, projectfullname varchar, assignedtoworkflowstatusid int, workflowtypeid int, projectcomplexityid int, clientid int, hasnoparentproject boolean, isactive boolean, frontloaderuid int, projectcomplexityname varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT t.projectid::int AS projectid,
-           NULL::varchar AS projectfullname,
-           t.assignedtoworkflowstatusid::int AS assignedtoworkflowstatusid,
-           t.workflowtypeid::int AS workflowtypeid,
-           t.projectcomplexityid::int AS projectcomplexityid,
-           t.clientid::int AS clientid,
-           COALESCE(t.parentprojectid IS NULL, false) AS hasnoparentproject,
-           COALESCE(j1.isactive, false) AS isactive,
-           t.frontloaderuid::int AS frontloaderuid,
-           j2.projectcomplexityname::varchar AS projectcomplexityname
-    FROM project t
-    LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN legacyproject j2 ON j2.legacyprojectid = t.legacyprojectid
-    WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    ORDER BY t.projectid
+    SELECT v.projectid::int AS projectid,
+           v.projectfullname::varchar AS projectfullname,
+           v.assignedtoworkflowstatusid::int AS assignedtoworkflowstatusid,
+           v.workflowtypeid::int AS workflowtypeid,
+           v.projectcomplexityid::int AS projectcomplexityid,
+           v.clientid::int AS clientid,
+           (v.parentprojectid IS NULL)::boolean AS hasnoparentproject,
+           v.isactive::boolean AS isactive,
+           v.frontloaderuid::int AS frontloaderuid,
+           v.projectcomplexityname::varchar AS projectcomplexityname
+    FROM telrarel_project v
+    LEFT JOIN kpistatus ki ON ki.kpistatusid = v.inhousekpistatusid
+    LEFT JOIN kpistatus kr ON kr.kpistatusid = v.rolekpistatusid
+    LEFT JOIN projectstatus ps ON ps.projectstatusid = v.projectstatusid
+    WHERE (p_projectid IS NULL OR v.projectid = p_projectid)
+      AND (p_clientid IS NULL OR v.clientid = p_clientid)
+      AND (p_hasnoparentproject IS NOT TRUE OR v.parentprojectid IS NULL)
+      AND (p_isactive IS NOT TRUE OR v.isactive)
+    ORDER BY v.projectid
 $$;
 
 -- usp_GetProjectAction (get-entity)
@@ -1072,19 +1222,23 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid,
            j2.workflowtypename::varchar AS workflowtypename,
            t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoteamrolename,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            t.assigntouid::int AS assigntouid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isoverrideaddedby, false) AS isoverrideaddedby,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            t.overrideaddedbyuid::int AS overrideaddedbyuid,
            t.overrideaddeddatetime::timestamp AS overrideaddeddatetime,
            t.frontloaderuid::int AS frontloaderuid,
-           NULL::varchar AS projectcomplexityname,
-           NULL::varchar AS projectandaffiliationfullname
+           v.projectcomplexityname::varchar AS projectcomplexityname,
+           concat_ws(' - ', v.projectfullname, v.affiliationname)::varchar AS projectandaffiliationfullname
     FROM projectaction t
     LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
     LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
+    LEFT JOIN workflowaction wa ON wa.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = wa.assigntoworkflowstatusid
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
     WHERE (p_projectactionid IS NULL OR t.projectactionid = p_projectactionid)
     ORDER BY t.projectactionid
 $$;
@@ -1094,24 +1248,29 @@ CREATE FUNCTION usp_getprojectaction_list(
     p_projectid int DEFAULT NULL)
 RETURNS TABLE (addedtext varchar, assigntoteamrolename varchar, assigntouserdisplayname varchar, assigntoworkflowstatusname varchar, durationdays int, isinhouse boolean, projectactionid int, projectid int, workflowactionname varchar, workflowtypename varchar, assigntouid int, inhousedays numeric)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS addedtext,
-           NULL::varchar AS assigntoteamrolename,
+    -- each action lasts until the project's next action (or today); its days count in house when
+    -- the status it moved the project to is in house
+    SELECT (to_char(COALESCE(t.overrideaddeddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || ub.displayname, ''))::varchar AS addedtext,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            j1.displayname::varchar AS assigntouserdisplayname,
-           NULL::varchar AS assigntoworkflowstatusname,
-           NULL::int AS durationdays,
-           COALESCE(j2.isinhouse, false) AS isinhouse,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
+           (COALESCE(lead(COALESCE(t.overrideaddeddatetime, t.addeddatetime)) OVER w, localtimestamp)::date - COALESCE(t.overrideaddeddatetime, t.addeddatetime)::date)::int AS durationdays,
+           COALESCE(ts.isinhouse, false) AS isinhouse,
            t.projectactionid::int AS projectactionid,
            t.projectid::int AS projectid,
            j3.workflowactionname::varchar AS workflowactionname,
            j4.workflowtypename::varchar AS workflowtypename,
            t.assigntouid::int AS assigntouid,
-           NULL::numeric AS inhousedays
+           (CASE WHEN ts.isinhouse THEN COALESCE(lead(COALESCE(t.overrideaddeddatetime, t.addeddatetime)) OVER w, localtimestamp)::date - COALESCE(t.overrideaddeddatetime, t.addeddatetime)::date ELSE 0 END)::numeric AS inhousedays
     FROM projectaction t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.assigntouid
-    LEFT JOIN workflowstatus j2 ON j2.workflowstatusid = t.workflowstatusid
+    LEFT JOIN dbuser ub ON ub.dbuserid = CASE WHEN t.isoverrideaddedby THEN t.overrideaddedbyuid ELSE t.addedbyuid END
     LEFT JOIN workflowaction j3 ON j3.workflowactionid = t.workflowactionid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = j3.assigntoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
     LEFT JOIN workflowtype j4 ON j4.workflowtypeid = t.workflowtypeid
     WHERE (p_projectid IS NULL OR t.projectid = p_projectid)
+    WINDOW w AS (PARTITION BY t.projectid ORDER BY t.projectactionid)
     ORDER BY t.projectactionid
 $$;
 
@@ -1169,6 +1328,7 @@ LANGUAGE sql STABLE AS $$
       AND (p_currencyid IS NULL OR t.currencyid = p_currencyid)
       AND (p_projectcomplexityid IS NULL OR t.projectcomplexityid = p_projectcomplexityid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
+      AND (p_hasprice IS NOT TRUE OR t.standardprice IS NOT NULL)
     ORDER BY t.projectpriceid
 $$;
 
@@ -1177,6 +1337,9 @@ CREATE FUNCTION usp_getprojectquality(
     p_projectqualityid int DEFAULT NULL)
 RETURNS TABLE (assessmentnotes varchar, commsqualityratingid int, paperqualityratingid int, projectqualityid int, workqualityratingid int, teammemberuserdisplayname varchar, teamrolename varchar, qualityteamrolename varchar, projectfullname varchar, commsqualitydesc varchar, paperqualitydesc varchar, workqualitydesc varchar, isprojectcomplete boolean, cannoteditprojectquality boolean, completeddatetime timestamp, completeduserdisplayname varchar, projectcomplexityname varchar)
 LANGUAGE sql STABLE AS $$
+    -- the assessed member's work is rated by the next team role (a Frontloader's and a
+    -- Preparer's by the Reviewer, a Reviewer's by the Signer), against the descriptions for the
+    -- member's role and job title group
     SELECT t.assessmentnotes::varchar AS assessmentnotes,
            t.commsqualityratingid::int AS commsqualityratingid,
            t.paperqualityratingid::int AS paperqualityratingid,
@@ -1184,19 +1347,25 @@ LANGUAGE sql STABLE AS $$
            t.workqualityratingid::int AS workqualityratingid,
            j1.displayname::varchar AS teammemberuserdisplayname,
            j2.teamrolename::varchar AS teamrolename,
-           NULL::varchar AS qualityteamrolename,
-           NULL::varchar AS projectfullname,
-           NULL::varchar AS commsqualitydesc,
-           NULL::varchar AS paperqualitydesc,
-           NULL::varchar AS workqualitydesc,
+           qr.teamrolename::varchar AS qualityteamrolename,
+           v.projectfullname::varchar AS projectfullname,
+           d.commsqualitydesc::varchar AS commsqualitydesc,
+           d.paperqualitydesc::varchar AS paperqualitydesc,
+           d.workqualitydesc::varchar AS workqualitydesc,
            COALESCE(t.isprojectcomplete, false) AS isprojectcomplete,
-           false AS cannoteditprojectquality,
+           (t.completeddatetime IS NOT NULL AND t.completeddatetime < localtimestamp - interval '30 days') AS cannoteditprojectquality,
            t.completeddatetime::timestamp AS completeddatetime,
-           NULL::varchar AS completeduserdisplayname,
-           NULL::varchar AS projectcomplexityname
+           j3.displayname::varchar AS completeduserdisplayname,
+           v.projectcomplexityname::varchar AS projectcomplexityname
     FROM projectquality t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
     LEFT JOIN teamrole j2 ON j2.teamroleid = t.teamroleid
+    LEFT JOIN teamrole qr ON qr.teamroleid = CASE WHEN t.teamroleid IN (2, 3) THEN 4 WHEN t.teamroleid = 4 THEN 5 END
+    LEFT JOIN dbuser j3 ON j3.dbuserid = t.completedbyuid
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
+    LEFT JOIN jobtitle jt ON jt.jobtitleid = j1.jobtitleid
+    LEFT JOIN LATERAL (SELECT q.* FROM qualitydesc q WHERE q.teamroleid = t.teamroleid
+                       ORDER BY (q.jobtitlegroupid IS NOT DISTINCT FROM jt.jobtitlegroupid) DESC, q.qualitydescid LIMIT 1) d ON true
     WHERE (p_projectqualityid IS NULL OR t.projectqualityid = p_projectqualityid)
     ORDER BY t.projectqualityid
 $$;
@@ -1221,6 +1390,7 @@ LANGUAGE sql STABLE AS $$
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxauthorityid IS NULL OR t.taxauthorityid = p_taxauthorityid)
+      AND (p_hasnoparentproject IS NOT TRUE OR NOT t.hasparentproject)
     ORDER BY t.projecttypeid
 $$;
 
@@ -1238,9 +1408,9 @@ LANGUAGE sql STABLE AS $$
            j2.jobtitlegroupname::varchar AS jobtitlegroupname,
            t.commsqualitydesc::varchar AS commsqualitydesc,
            t.paperqualitydesc::varchar AS paperqualitydesc,
-           NULL::varchar AS shortcommsqualitydesc,
-           NULL::varchar AS shortpaperqualitydesc,
-           NULL::varchar AS shortworkqualitydesc,
+           (CASE WHEN length(t.commsqualitydesc) > 100 THEN left(t.commsqualitydesc, 97) || '...' ELSE t.commsqualitydesc END)::varchar AS shortcommsqualitydesc,
+           (CASE WHEN length(t.paperqualitydesc) > 100 THEN left(t.paperqualitydesc, 97) || '...' ELSE t.paperqualitydesc END)::varchar AS shortpaperqualitydesc,
+           (CASE WHEN length(t.workqualitydesc) > 100 THEN left(t.workqualitydesc, 97) || '...' ELSE t.workqualitydesc END)::varchar AS shortworkqualitydesc,
            t.workqualitydesc::varchar AS workqualitydesc
     FROM qualitydesc t
     LEFT JOIN teamrole j1 ON j1.teamroleid = t.teamroleid
@@ -1259,7 +1429,7 @@ RETURNS TABLE (rolekpidays int, servicelineid int, servicelinename varchar, serv
 LANGUAGE sql STABLE AS $$
     SELECT t.rolekpidays::int AS rolekpidays,
            t.servicelineid::int AS servicelineid,
-           NULL::varchar AS servicelinename,
+           ((SELECT s.servicelinename FROM serviceline s WHERE s.servicelineid = t.servicelineid))::varchar AS servicelinename,
            t.servicelineroleid::int AS servicelineroleid,
            t.teamroleid::int AS teamroleid,
            j1.teamrolename::varchar AS teamrolename
@@ -1292,15 +1462,16 @@ RETURNS TABLE (holidaydate date, holidayname varchar, holidayyear int, isblackou
 LANGUAGE sql STABLE AS $$
     SELECT t.holidaydate::date AS holidaydate,
            t.holidayname::varchar AS holidayname,
-           NULL::int AS holidayyear,
-           false AS isblackout,
+           extract(year FROM t.holidaydate)::int AS holidayyear,
+           EXISTS (SELECT FROM teamleaveblackout b WHERE t.holidaydate BETWEEN b.fromdate AND b.todate) AS isblackout,
            t.locationid::int AS locationid,
            t.teamholidayid::int AS teamholidayid,
-           NULL::int AS trafficlightid,
-           NULL::varchar AS holidayfullname
+           (CASE WHEN t.holidaydate < current_date THEN 7 ELSE 1 END)::int AS trafficlightid,
+           concat_ws(' - ', to_char(t.holidaydate, 'DD Mon YYYY'), t.holidayname)::varchar AS holidayfullname
     FROM teamholiday t
     WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
-    ORDER BY t.teamholidayid
+      AND (p_holidayyear IS NULL OR extract(year FROM t.holidaydate) = p_holidayyear)
+    ORDER BY t.holidaydate, t.teamholidayid
 $$;
 
 -- usp_GetTeamLeave (get-entity)
@@ -1338,43 +1509,55 @@ CREATE FUNCTION usp_getteamleave_list(
     p_leaveapproveruid int DEFAULT NULL)
 RETURNS TABLE (approveddatetime timestamp, fromdate date, leavetypeid int, locationid int, requestdate date, teamleaveid int, teammemberuid int, todate date, leavetypename varchar, teammemberuserdisplayname varchar, approvedbyuserdisplayname varchar, isapproved boolean, isnotapproved boolean, trafficlightid int, holidayname varchar, workingdaycount int, leaveyear int, locationname varchar, jobtitleid int, jobtitlename varchar, isblackout boolean, filterfromdate date, filtertodate date, leaveapproveruserdisplayname varchar, leaveapproveruid int, alternativeleaveapproveruid int, noofhours numeric)
 LANGUAGE sql STABLE AS $$
+    -- a leave is listed for its member's leave approver (or alternative); it is a blackout leave
+    -- when it overlaps a blackout period; the filter dates select the leave that overlaps them
     SELECT t.approveddatetime::timestamp AS approveddatetime,
            t.fromdate::date AS fromdate,
            t.leavetypeid::int AS leavetypeid,
-           t.locationid::int AS locationid,
+           COALESCE(t.locationid, j1.locationid)::int AS locationid,
            t.requestdate::date AS requestdate,
            t.teamleaveid::int AS teamleaveid,
            t.teammemberuid::int AS teammemberuid,
            t.todate::date AS todate,
-           NULL::varchar AS leavetypename,
+           lt.teamleavetypename::varchar AS leavetypename,
            j1.displayname::varchar AS teammemberuserdisplayname,
            j2.displayname::varchar AS approvedbyuserdisplayname,
-           COALESCE(t.approveddatetime IS NOT NULL, false) AS isapproved,
-           COALESCE(t.approveddatetime IS NULL, false) AS isnotapproved,
-           NULL::int AS trafficlightid,
+           (t.approveddatetime IS NOT NULL) AS isapproved,
+           (t.approveddatetime IS NULL) AS isnotapproved,
+           (CASE WHEN t.approveddatetime IS NOT NULL THEN 1 WHEN bo.isblackout THEN 3 ELSE 2 END)::int AS trafficlightid,
            j3.holidayname::varchar AS holidayname,
-           0::int AS workingdaycount,
+           telrarel_workingdaycount(t.teammemberuid, t.fromdate, t.todate)::int AS workingdaycount,
            t.leaveyear::int AS leaveyear,
            j4.locationname::varchar AS locationname,
-           NULL::int AS jobtitleid,
-           NULL::varchar AS jobtitlename,
-           false AS isblackout,
-           NULL::date AS filterfromdate,
-           NULL::date AS filtertodate,
-           NULL::varchar AS leaveapproveruserdisplayname,
-           NULL::int AS leaveapproveruid,
-           t.alternativeleaveapproveruid::int AS alternativeleaveapproveruid,
+           j1.jobtitleid::int AS jobtitleid,
+           jt.jobtitlename::varchar AS jobtitlename,
+           bo.isblackout AS isblackout,
+           p_filterfromdate AS filterfromdate,
+           p_filtertodate AS filtertodate,
+           la.displayname::varchar AS leaveapproveruserdisplayname,
+           j1.leaveapproveruid::int AS leaveapproveruid,
+           COALESCE(t.alternativeleaveapproveruid, j1.alternativeleaveapproveruid)::int AS alternativeleaveapproveruid,
            t.noofhours::numeric AS noofhours
     FROM teamleave t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
     LEFT JOIN dbuser j2 ON j2.dbuserid = t.approvedbyuid
+    LEFT JOIN dbuser la ON la.dbuserid = j1.leaveapproveruid
     LEFT JOIN teamholiday j3 ON j3.teamholidayid = t.teamholidayid
-    LEFT JOIN location j4 ON j4.locationid = t.locationid
+    LEFT JOIN location j4 ON j4.locationid = COALESCE(t.locationid, j1.locationid)
+    LEFT JOIN jobtitle jt ON jt.jobtitleid = j1.jobtitleid
+    LEFT JOIN teamleavetype lt ON lt.teamleavetypeid = t.leavetypeid
+    CROSS JOIN LATERAL (SELECT EXISTS (SELECT FROM teamleaveblackout b WHERE b.fromdate <= t.todate AND b.todate >= t.fromdate) AS isblackout) bo
     WHERE (p_leavetypeid IS NULL OR t.leavetypeid = p_leavetypeid)
-      AND (p_locationid IS NULL OR t.locationid = p_locationid)
+      AND (p_locationid IS NULL OR COALESCE(t.locationid, j1.locationid) = p_locationid)
       AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+      AND (p_isapproved IS NOT TRUE OR t.approveddatetime IS NOT NULL)
+      AND (p_isnotapproved IS NOT TRUE OR t.approveddatetime IS NULL)
       AND (p_leaveyear IS NULL OR t.leaveyear = p_leaveyear)
-    ORDER BY t.teamleaveid
+      AND (p_jobtitleid IS NULL OR j1.jobtitleid = p_jobtitleid)
+      AND (p_filterfromdate IS NULL OR t.todate >= p_filterfromdate)
+      AND (p_filtertodate IS NULL OR t.fromdate <= p_filtertodate)
+      AND (p_leaveapproveruid IS NULL OR p_leaveapproveruid IN (j1.leaveapproveruid, COALESCE(t.alternativeleaveapproveruid, j1.alternativeleaveapproveruid)))
+    ORDER BY t.fromdate, t.teamleaveid
 $$;
 
 -- usp_GetTeamLeaveAllowance (get-entity)
@@ -1383,45 +1566,66 @@ CREATE FUNCTION usp_getteamleaveallowance(
     p_teamleaveid int DEFAULT NULL)
 RETURNS TABLE (approvedleavedays int, approvedsickdays int, dbuserid int, leaveallowance int, leaveyear int, locationid int, remainingleaveallowance int, remainingsickleaveallowance int, sickleaveallowance int, teamholidayallowance int, totalleaveallowance int, approvedleavetodatedays int, remainingleavetodateallowance int, teamleaveid int, teamleaveallowanceid int, leavetypename varchar, teammemberuserdisplayname varchar, trafficlightid int, totalleavetodateallowance int, workingdaycount int, warningtext varchar, teamleavetext varchar)
 LANGUAGE sql STABLE AS $$
-    -- Leave is counted in working days (Monday to Friday) of the allowance's leave year: approved
-    -- annual leave (type 1) and sick leave (2), taken to date, and the days of the leave asked about.
-    WITH l AS (SELECT x.*, (SELECT count(*) FROM generate_series(x.fromdate, COALESCE(x.todate, x.fromdate), interval '1 day') d
-                            WHERE extract(isodow FROM d) < 6)::int AS days
-               FROM teamleave x),
-    k AS (SELECT * FROM l WHERE l.teamleaveid = p_teamleaveid),
-    a AS (SELECT t.*,
-                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
-                    AND l.leavetypeid = 1 AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS approvedleave,
-                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
-                    AND l.leavetypeid = 2 AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS approvedsick,
-                 (SELECT COALESCE(sum(l.days), 0) FROM l WHERE l.teammemberuid = t.dbuserid AND l.approvedbyuid IS NOT NULL
-                    AND l.leavetypeid = 1 AND l.fromdate <= current_date
-                    AND COALESCE(l.leaveyear, extract(year FROM l.fromdate)::int) = t.leaveyear)::int AS takenleave,
-                 (SELECT count(*) FROM teamholiday h WHERE h.locationid = COALESCE(t.locationid, u.locationid)
-                    AND extract(year FROM h.holidaydate) = t.leaveyear)::int AS holidays,
-                 COALESCE(t.leaveallowance * LEAST(GREATEST(current_date - make_date(t.leaveyear, 1, 1) + 1, 0), 365) / 365, 0)::int AS todate,
-                 u.displayname
-          FROM teamleaveallowance t
-          LEFT JOIN dbuser u ON u.dbuserid = t.dbuserid)
-    SELECT a.approvedleave, a.approvedsick, a.dbuserid, a.leaveallowance, a.leaveyear, a.locationid,
-           a.leaveallowance - a.approvedleave, a.sickleaveallowance - a.approvedsick, a.sickleaveallowance, a.holidays,
-           a.leaveallowance, a.takenleave, a.todate - a.takenleave, COALESCE(k.teamleaveid, a.teamleaveid),
-           a.teamleaveallowanceid, lt.teamleavetypename::varchar, a.displayname::varchar,
-           CASE WHEN k.days IS NULL THEN NULL
-                WHEN k.leavetypeid = 1 AND k.approvedbyuid IS NULL AND k.days > a.leaveallowance - a.approvedleave THEN 3
-                ELSE 1 END,
-           a.todate, COALESCE(k.days, 0),
-           (CASE WHEN k.leavetypeid = 1 AND k.approvedbyuid IS NULL AND k.days > a.leaveallowance - a.approvedleave
-                 THEN 'This leave is more than the ' || (a.leaveallowance - a.approvedleave) || ' day(s) of allowance remaining' END)::varchar,
-           (CASE WHEN k.fromdate IS NOT NULL THEN lt.teamleavetypename || ' ' || to_char(k.fromdate, 'DD Mon YYYY')
-                 || ' to ' || to_char(COALESCE(k.todate, k.fromdate), 'DD Mon YYYY') || ', ' || k.days || ' working day(s)' END)::varchar
-    FROM a
-    LEFT JOIN k ON true
-    LEFT JOIN teamleavetype lt ON lt.teamleavetypeid = k.leavetypeid
-    WHERE (p_dbuserid IS NULL OR a.dbuserid = p_dbuserid)
-      AND (p_teamleaveid IS NULL OR (a.dbuserid = k.teammemberuid
-           AND a.leaveyear = COALESCE(k.leaveyear, extract(year FROM k.fromdate)::int)))
-    ORDER BY a.leaveyear DESC, a.teamleaveallowanceid
+    -- A member's year: the allowance set for it (else the location's defaults), the public holidays
+    -- on working days, and the approved annual and sick leave in working days, in all and up to
+    -- today (the allowance to date is the year's share so far). With a leave, its days are
+    -- weighed against what remains.
+    WITH lv AS (SELECT v.* FROM teamleave v WHERE v.teamleaveid = p_teamleaveid),
+    k AS (
+        SELECT a.dbuserid, a.leaveyear FROM teamleaveallowance a
+        WHERE (p_dbuserid IS NULL OR a.dbuserid = p_dbuserid)
+          AND (p_teamleaveid IS NULL OR (a.dbuserid, a.leaveyear) IN (SELECT lv.teammemberuid, lv.leaveyear FROM lv))
+        UNION
+        SELECT u.dbuserid, COALESCE((SELECT lv.leaveyear FROM lv), extract(year FROM current_date)::int)
+        FROM dbuser u WHERE u.dbuserid = COALESCE(p_dbuserid, (SELECT lv.teammemberuid FROM lv))
+    ), f AS (
+        SELECT k.dbuserid, k.leaveyear, a.teamleaveallowanceid, u.displayname, COALESCE(a.locationid, u.locationid) AS locationid,
+               COALESCE(a.leaveallowance, l.defaultleaveallowance, 0) AS leaveallowance,
+               COALESCE(a.sickleaveallowance, l.defaultsickleaveallowance, 0) AS sickleaveallowance,
+               (SELECT count(*) FROM teamholiday h WHERE h.locationid = COALESCE(a.locationid, u.locationid) AND extract(year FROM h.holidaydate) = k.leaveyear
+                  AND telrarel_workingdaycount(k.dbuserid, h.holidaydate, h.holidaydate) = 1) AS holidays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, v.todate)) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 1) AS leavedays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, least(v.todate, current_date))) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 1 AND v.fromdate <= current_date) AS leavetodatedays,
+               (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, v.todate)) FROM teamleave v
+                WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 2) AS sickdays,
+               (SELECT telrarel_workingdaycount(lv.teammemberuid, lv.fromdate, lv.todate) FROM lv) AS leavecount,
+               (SELECT lt.teamleavetypename FROM lv JOIN teamleavetype lt ON lt.teamleavetypeid = lv.leavetypeid) AS leavetypename,
+               (SELECT lv.leavetypeid FROM lv) AS leavetypeid,
+               (SELECT to_char(lv.fromdate, 'DD Mon YYYY') || ' to ' || to_char(lv.todate, 'DD Mon YYYY') FROM lv) AS leavedates,
+               least(1.0, greatest(0.0, (current_date - make_date(k.leaveyear, 1, 1) + 1) / 365.0)) AS yearshare
+        FROM k
+        JOIN dbuser u ON u.dbuserid = k.dbuserid
+        LEFT JOIN teamleaveallowance a ON a.dbuserid = k.dbuserid AND a.leaveyear = k.leaveyear
+        LEFT JOIN location l ON l.locationid = COALESCE(a.locationid, u.locationid)
+    )
+    SELECT COALESCE(f.leavedays, 0)::int AS approvedleavedays,
+           COALESCE(f.sickdays, 0)::int AS approvedsickdays,
+           f.dbuserid::int AS dbuserid,
+           f.leaveallowance::int AS leaveallowance,
+           f.leaveyear::int AS leaveyear,
+           f.locationid::int AS locationid,
+           (f.leaveallowance - COALESCE(f.leavedays, 0))::int AS remainingleaveallowance,
+           (f.sickleaveallowance - COALESCE(f.sickdays, 0))::int AS remainingsickleaveallowance,
+           f.sickleaveallowance::int AS sickleaveallowance,
+           f.holidays::int AS teamholidayallowance,
+           f.leaveallowance::int AS totalleaveallowance,
+           COALESCE(f.leavetodatedays, 0)::int AS approvedleavetodatedays,
+           (round(f.leaveallowance * f.yearshare) - COALESCE(f.leavetodatedays, 0))::int AS remainingleavetodateallowance,
+           p_teamleaveid AS teamleaveid,
+           f.teamleaveallowanceid::int AS teamleaveallowanceid,
+           f.leavetypename::varchar AS leavetypename,
+           f.displayname::varchar AS teammemberuserdisplayname,
+           (CASE WHEN f.leaveallowance - COALESCE(f.leavedays, 0) < 0 THEN 3
+                 WHEN f.leavetypeid = 1 AND f.leavecount > f.leaveallowance - COALESCE(f.leavedays, 0) THEN 2 ELSE 1 END)::int AS trafficlightid,
+           round(f.leaveallowance * f.yearshare)::int AS totalleavetodateallowance,
+           COALESCE(f.leavecount, 0)::int AS workingdaycount,
+           CASE WHEN f.leavetypeid = 1 AND f.leavecount > f.leaveallowance - COALESCE(f.leavedays, 0)
+                THEN 'This leave is ' || (f.leavecount - (f.leaveallowance - COALESCE(f.leavedays, 0))) || ' day(s) more than the remaining allowance' END::varchar AS warningtext,
+           CASE WHEN f.leavedates IS NOT NULL THEN f.leavetypename || ': ' || f.leavecount || ' working day(s), ' || f.leavedates END::varchar AS teamleavetext
+    FROM f
+    ORDER BY f.dbuserid, f.leaveyear
 $$;
 
 -- usp_GetTeamLeaveBlackout (get-entity)
@@ -1435,12 +1639,15 @@ LANGUAGE sql STABLE AS $$
     SELECT t.fromdate::date AS fromdate,
            t.teamleaveblackoutid::int AS teamleaveblackoutid,
            t.todate::date AS todate,
-           NULL::date AS filterfromdate,
-           NULL::int AS filterleaveyear,
-           NULL::date AS filtertodate
+           p_filterfromdate AS filterfromdate,
+           p_filterleaveyear AS filterleaveyear,
+           p_filtertodate AS filtertodate
     FROM teamleaveblackout t
     WHERE (p_teamleaveblackoutid IS NULL OR t.teamleaveblackoutid = p_teamleaveblackoutid)
-    ORDER BY t.teamleaveblackoutid
+      AND (p_filterfromdate IS NULL OR t.todate >= p_filterfromdate)
+      AND (p_filtertodate IS NULL OR t.fromdate <= p_filtertodate)
+      AND (p_filterleaveyear IS NULL OR p_filterleaveyear BETWEEN extract(year FROM t.fromdate) AND extract(year FROM t.todate))
+    ORDER BY t.fromdate, t.teamleaveblackoutid
 $$;
 
 -- usp_GetTeamRole (get-entity)
@@ -1456,6 +1663,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.hasqualityrating, false) AS hasqualityrating
     FROM teamrole t
     WHERE (p_teamroleid IS NULL OR t.teamroleid = p_teamroleid)
+      AND (p_hasrolekpi IS NOT TRUE OR t.hasrolekpi)
+      AND (p_hasqualityrating IS NOT TRUE OR t.hasqualityrating)
     ORDER BY t.teamroleid
 $$;
 
@@ -1495,8 +1704,12 @@ CREATE FUNCTION usp_gettimesheet_list(
     p_timesheetsubtypeid int DEFAULT NULL)
 RETURNS TABLE (locationid int, locationname varchar, teammemberuid int, teammemberuserdisplayname varchar, timesheetdate date, timesheethours numeric, timesheetid int, timesheettypename varchar, costcentreid int, projectid int, timesheettypeid int, timesheetyear int, timesheetitemname varchar, officeid int, isnotmissing boolean, trafficlightid int, clientid int, clientname varchar, costcentrename varchar, officename varchar, timesheetsubtypeid int, timesheetsubtypename varchar, localaddedtext varchar, locallastupdatedtext varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::int AS locationid,
-           NULL::varchar AS locationname,
+    -- the timesheets entered (isnotmissing; the item is the project, else the cost centre, else
+    -- the subtype) and, for a date range, each working day of an active member (by the work
+    -- pattern, from the start date, not on leave) whose hours fall short of the working hours, as
+    -- a Missing row of the hours short
+    (SELECT j1.locationid::int AS locationid,
+           l.locationname::varchar AS locationname,
            t.teammemberuid::int AS teammemberuid,
            j1.displayname::varchar AS teammemberuserdisplayname,
            t.timesheetdate::date AS timesheetdate,
@@ -1506,33 +1719,62 @@ LANGUAGE sql STABLE AS $$
            t.costcentreid::int AS costcentreid,
            t.projectid::int AS projectid,
            t.timesheettypeid::int AS timesheettypeid,
-           NULL::int AS timesheetyear,
-           NULL::varchar AS timesheetitemname,
+           extract(year FROM t.timesheetdate)::int AS timesheetyear,
+           COALESCE(v.projectfullname, j5.costcentrename, j6.timesheetsubtypename)::varchar AS timesheetitemname,
            j3.officeid::int AS officeid,
-           false AS isnotmissing,
-           NULL::int AS trafficlightid,
+           true AS isnotmissing,
+           (CASE WHEN t.timesheethours > COALESCE(j1.workinghours, 24) THEN 2 ELSE 1 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
-           concat_ws(' ', j4.firstname, j4.lastname)::varchar AS clientname,
+           concat_ws(' ', j3.firstname, j3.lastname)::varchar AS clientname,
            j5.costcentrename::varchar AS costcentrename,
-           NULL::varchar AS officename,
+           o.officename::varchar AS officename,
            t.timesheetsubtypeid::int AS timesheetsubtypeid,
            j6.timesheetsubtypename::varchar AS timesheetsubtypename,
-           NULL::varchar AS localaddedtext,
-           NULL::varchar AS locallastupdatedtext
+           (to_char(t.addeddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || ua.displayname, ''))::varchar AS localaddedtext,
+           (to_char(t.updateddatetime, 'DD/MM/YYYY HH24:MI') || COALESCE(' by ' || uu.displayname, ''))::varchar AS locallastupdatedtext
     FROM timesheet t
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.teammemberuid
+    LEFT JOIN location l ON l.locationid = j1.locationid
     LEFT JOIN timesheettype j2 ON j2.timesheettypeid = t.timesheettypeid
-    LEFT JOIN client j3 ON j3.clientid = t.clientid
-    LEFT JOIN client j4 ON j4.clientid = t.clientid
+    LEFT JOIN client j3 ON j3.clientid = COALESCE(t.clientid, (SELECT p.clientid FROM project p WHERE p.projectid = t.projectid))
+    LEFT JOIN office o ON o.officeid = j3.officeid
     LEFT JOIN costcentre j5 ON j5.costcentreid = t.costcentreid
     LEFT JOIN timesheetsubtype j6 ON j6.timesheetsubtypeid = t.timesheetsubtypeid
-    WHERE (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
+    LEFT JOIN telrarel_project v ON v.projectid = t.projectid
+    LEFT JOIN dbuser ua ON ua.dbuserid = t.addedbyuid
+    LEFT JOIN dbuser uu ON uu.dbuserid = t.updatedbyuid
+    WHERE (p_locationid IS NULL OR j1.locationid = p_locationid)
+      AND (p_teammemberuid IS NULL OR t.teammemberuid = p_teammemberuid)
       AND (p_costcentreid IS NULL OR t.costcentreid = p_costcentreid)
       AND (p_projectid IS NULL OR t.projectid = p_projectid)
       AND (p_timesheettypeid IS NULL OR t.timesheettypeid = p_timesheettypeid)
-      AND (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_timesheetyear IS NULL OR extract(year FROM t.timesheetdate) = p_timesheetyear)
+      AND (p_datefrom IS NULL OR t.timesheetdate >= p_datefrom)
+      AND (p_dateto IS NULL OR t.timesheetdate <= p_dateto)
+      AND (p_officeid IS NULL OR j3.officeid = p_officeid)
+      AND (p_clientid IS NULL OR j3.clientid = p_clientid)
       AND (p_timesheetsubtypeid IS NULL OR t.timesheetsubtypeid = p_timesheetsubtypeid)
-    ORDER BY t.timesheetid
+    ) UNION ALL
+    SELECT u.locationid::int, l.locationname::varchar, u.dbuserid::int, u.displayname::varchar, d.day::date,
+           (u.workinghours - COALESCE((SELECT sum(x.timesheethours) FROM timesheet x WHERE x.teammemberuid = u.dbuserid AND x.timesheetdate = d.day), 0))::numeric,
+           NULL::int, tt.timesheettypename::varchar, NULL::int, NULL::int, 3, extract(year FROM d.day)::int, tt.timesheettypename::varchar,
+           NULL::int, false, 3, NULL::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::varchar, NULL::varchar
+    FROM dbuser u
+    CROSS JOIN generate_series(p_datefrom, p_dateto, interval '1 day') d (day)
+    LEFT JOIN location l ON l.locationid = u.locationid
+    LEFT JOIN timesheettype tt ON tt.timesheettypeid = 3
+    WHERE p_datefrom IS NOT NULL AND p_dateto IS NOT NULL AND u.isactive AND u.isnotsystem AND u.workinghours > 0
+      AND p_costcentreid IS NULL AND p_projectid IS NULL AND p_clientid IS NULL AND p_officeid IS NULL AND p_timesheetsubtypeid IS NULL
+      AND (p_timesheettypeid IS NULL OR p_timesheettypeid = 3)
+      AND (p_locationid IS NULL OR u.locationid = p_locationid)
+      AND (p_teammemberuid IS NULL OR u.dbuserid = p_teammemberuid)
+      AND (p_timesheetyear IS NULL OR extract(year FROM d.day) = p_timesheetyear)
+      AND d.day >= COALESCE(u.startdate, d.day) AND (u.enddate IS NULL OR d.day <= u.enddate)
+      AND CASE WHEN u.workpatternid = 2 THEN extract(dow FROM d.day) BETWEEN 0 AND 4 ELSE extract(isodow FROM d.day) BETWEEN 1 AND 5 END
+      AND NOT EXISTS (SELECT FROM teamleave v WHERE v.teammemberuid = u.dbuserid AND d.day BETWEEN v.fromdate AND v.todate AND v.approvedbyuid IS NOT NULL)
+      AND u.workinghours > COALESCE((SELECT sum(x.timesheethours) FROM timesheet x WHERE x.teammemberuid = u.dbuserid AND x.timesheetdate = d.day), 0)
+    ORDER BY 5, 7
+
 $$;
 
 -- usp_GetWorkflowAction (get-entity)
@@ -1544,9 +1786,9 @@ CREATE FUNCTION usp_getworkflowaction(
 RETURNS TABLE (assigntoteamroleid int, assigntoteamrolename varchar, assigntoworkflowstatusid int, assigntoworkflowstatusname varchar, isactive boolean, isnotuniversal boolean, isreviewerqualityreq boolean, issignerqualityreq boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowstatusname varchar, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoteamrolename,
+           tr.teamrolename::varchar AS assigntoteamrolename,
            t.assigntoworkflowstatusid::int AS assigntoworkflowstatusid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isactive, false) AS isactive,
            COALESCE(t.isnotuniversal, false) AS isnotuniversal,
            COALESCE(t.isreviewerqualityreq, false) AS isreviewerqualityreq,
@@ -1558,6 +1800,8 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid
     FROM workflowaction t
     LEFT JOIN workflowstatus j1 ON j1.workflowstatusid = t.workflowstatusid
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = t.assigntoworkflowstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = t.assigntoteamroleid
     WHERE (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
       AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
       AND (p_isactive IS NOT TRUE OR t.isactive)
@@ -1574,14 +1818,15 @@ CREATE FUNCTION usp_getworkflowaction_simplelist(
 RETURNS TABLE (assigntoteamroleid int, assigntoworkflowstatusname varchar, isactive boolean, isnotcomplete boolean, workflowactionid int, workflowactionname varchar, workflowstatusid int, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.assigntoteamroleid::int AS assigntoteamroleid,
-           NULL::varchar AS assigntoworkflowstatusname,
+           ts.workflowstatusname::varchar AS assigntoworkflowstatusname,
            COALESCE(t.isactive, false) AS isactive,
-           false AS isnotcomplete,
+           NOT COALESCE(ts.iscomplete, false) AS isnotcomplete,
            t.workflowactionid::int AS workflowactionid,
            t.workflowactionname::varchar AS workflowactionname,
            t.workflowstatusid::int AS workflowstatusid,
            t.workflowtypeid::int AS workflowtypeid
     FROM workflowaction t
+    LEFT JOIN workflowstatus ts ON ts.workflowstatusid = t.assigntoworkflowstatusid
     WHERE (p_isactive IS NOT TRUE OR t.isactive)
       AND (p_workflowactionid IS NULL OR t.workflowactionid = p_workflowactionid)
       AND (p_workflowstatusid IS NULL OR t.workflowstatusid = p_workflowstatusid)
@@ -1609,10 +1854,10 @@ CREATE FUNCTION usp_savecchclientexportlog(
 RETURNS TABLE (clientexportlogid int)
 LANGUAGE plpgsql AS $$
 BEGIN
-    -- The export's own row is the one "Export To CCH" queued for the client (status 9, not sent).
+    -- The export's own row is the one "Export To CCH" queued for the client (status 2, not sent).
     IF p_clientexportlogid IS NULL THEN
         SELECT l.clientexportlogid INTO p_clientexportlogid FROM cchclientexportlog l
-        WHERE l.clientid = p_clientid AND l.clientexportstatusid = 9 ORDER BY l.clientexportlogid DESC LIMIT 1;
+        WHERE l.clientid = p_clientid AND l.clientexportstatusid = 2 ORDER BY l.clientexportlogid DESC LIMIT 1;
     END IF;
     IF p_clientexportlogid IS NULL THEN
         INSERT INTO cchclientexportlog (clientid, clientref, addedbyuid)
@@ -2056,13 +2301,15 @@ CREATE FUNCTION usp_saveoffice(
     p_currencyid int DEFAULT NULL,
     p_emailremoteserverid int DEFAULT NULL,
     p_engagementlettertermsinfotext varchar DEFAULT NULL,
-    p_engagementlettertermsemailtext varchar DEFAULT NULL)
+    p_engagementlettertermsemailtext varchar DEFAULT NULL,
+    p_officename varchar DEFAULT NULL)
 RETURNS TABLE (officeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- the Office screen shows the name read only: a save without one keeps the office's name
     IF p_officeid IS NULL THEN
-        INSERT INTO office (emailsignature, engagementletteracceptancetext, engagementletteracceptanceurl, engagementletterinformationtext, engagementletterinformationurl, engagementlettertermstext, engagementlettertermsurl, phoneno, currencyid, emailremoteserverid, engagementlettertermsinfotext, engagementlettertermsemailtext, addedbyuid)
-        VALUES (p_emailsignature, p_engagementletteracceptancetext, p_engagementletteracceptanceurl, p_engagementletterinformationtext, p_engagementletterinformationurl, p_engagementlettertermstext, p_engagementlettertermsurl, p_phoneno, p_currencyid, p_emailremoteserverid, p_engagementlettertermsinfotext, p_engagementlettertermsemailtext, NULL)
+        INSERT INTO office (emailsignature, engagementletteracceptancetext, engagementletteracceptanceurl, engagementletterinformationtext, engagementletterinformationurl, engagementlettertermstext, engagementlettertermsurl, phoneno, currencyid, emailremoteserverid, engagementlettertermsinfotext, engagementlettertermsemailtext, officename, addedbyuid)
+        VALUES (p_emailsignature, p_engagementletteracceptancetext, p_engagementletteracceptanceurl, p_engagementletterinformationtext, p_engagementletterinformationurl, p_engagementlettertermstext, p_engagementlettertermsurl, p_phoneno, p_currencyid, p_emailremoteserverid, p_engagementlettertermsinfotext, p_engagementlettertermsemailtext, p_officename, NULL)
         RETURNING office.officeid INTO p_officeid;
     ELSE
         UPDATE office SET emailsignature = p_emailsignature,
@@ -2077,6 +2324,7 @@ BEGIN
             emailremoteserverid = p_emailremoteserverid,
             engagementlettertermsinfotext = p_engagementlettertermsinfotext,
             engagementlettertermsemailtext = p_engagementlettertermsemailtext,
+            officename = COALESCE(p_officename, office.officename),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE office.officeid = p_officeid;
@@ -2106,6 +2354,8 @@ CREATE FUNCTION usp_saveproject(
     p_legacyprojectid int DEFAULT NULL)
 RETURNS TABLE (projectid int)
 LANGUAGE plpgsql AS $$
+DECLARE
+    v_duedate date;
 BEGIN
     IF COALESCE(trim(p_projectname), '') = '' THEN
         RAISE EXCEPTION '* The Project name is required';
@@ -2114,9 +2364,25 @@ BEGIN
                AND x.projectid IS DISTINCT FROM p_projectid AND x.clientid IS NOT DISTINCT FROM p_clientid) THEN
         RAISE EXCEPTION '* A Project named ''%'' already exists', trim(p_projectname);
     END IF;
+    -- the due date the project type gives for the last tax year (its day and month, the years after)
+    SELECT make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid,
+                     least(pt.defaultdueday, extract(day FROM (make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid, 1) + interval '1 month - 1 day'))::int))
+    INTO v_duedate
+    FROM projecttype pt
+    WHERE pt.projecttypeid = p_projecttypeid AND pt.defaultduemonthid BETWEEN 1 AND 12 AND pt.defaultdueday > 0
+      AND COALESCE(p_taxyearto, p_taxyearfrom) IS NOT NULL;
     IF p_projectid IS NULL THEN
-        INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid, addedbyuid)
-        VALUES (p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, COALESCE(p_isurgent, false), p_notes, p_legacyprojectid, NULL)
+        -- a new project takes its client's office and workflow type, starts at the workflow's
+        -- initial status with the client's tax contact (as Tax Contact Coordinator)
+        INSERT INTO project (cchformid, filingmethodid, formqty, parentprojectid, projectcomplexityid, projectname, projecttypeid, taxyearfrom, taxyearto, projectcomplexitynotes, clientid, isurgent, notes, legacyprojectid,
+            officeid, workflowtypeid, assignedtoworkflowstatusid, assignedtoteamroleid, assignedtouid, originalduedate, compositeduedate, isnotcomplete, addedbyuid)
+        SELECT p_cchformid, p_filingmethodid, p_formqty, p_parentprojectid, p_projectcomplexityid, p_projectname, p_projecttypeid, p_taxyearfrom, p_taxyearto, p_projectcomplexitynotes, p_clientid, COALESCE(p_isurgent, false), p_notes, p_legacyprojectid,
+            c.officeid, COALESCE(c.workflowtypeid, o.workflowtypeid),
+            (SELECT s.workflowstatusid FROM workflowstatus s WHERE s.isinitial AND s.isactive ORDER BY s.sortorder, s.workflowstatusid LIMIT 1),
+            1, c.taxcontactuid, v_duedate, v_duedate, true, NULL
+        FROM (SELECT 1) x
+        LEFT JOIN client c ON c.clientid = p_clientid
+        LEFT JOIN office o ON o.officeid = c.officeid
         RETURNING project.projectid INTO p_projectid;
     ELSE
         UPDATE project SET cchformid = p_cchformid,
@@ -2133,6 +2399,9 @@ BEGIN
             isurgent = COALESCE(p_isurgent, false),
             notes = p_notes,
             legacyprojectid = p_legacyprojectid,
+            originalduedate = COALESCE(v_duedate, project.originalduedate),
+            compositeduedate = CASE WHEN project.compositeduedate IS NOT DISTINCT FROM project.originalduedate
+                                    THEN COALESCE(v_duedate, project.originalduedate) ELSE project.compositeduedate END,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE project.projectid = p_projectid;
@@ -2177,11 +2446,41 @@ CREATE FUNCTION usp_saveprojectaction(
     p_overrideaddeddatetime timestamp DEFAULT NULL)
 RETURNS TABLE (projectactionid int)
 LANGUAGE plpgsql AS $$
+DECLARE
+    v_action workflowaction%ROWTYPE;
+    v_project project%ROWTYPE;
+    v_iscomplete boolean;
 BEGIN
     IF p_projectactionid IS NULL THEN
-        INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime, addedbyuid)
-        VALUES (p_projectid, p_workflowactionid, p_assigntouid, COALESCE(p_isoverrideaddedby, false), p_overrideaddedbyuid, p_overrideaddeddatetime, NULL)
+        SELECT * INTO v_action FROM workflowaction a WHERE a.workflowactionid = p_workflowactionid;
+        SELECT * INTO v_project FROM project p WHERE p.projectid = p_projectid;
+        SELECT COALESCE(s.iscomplete, false) INTO v_iscomplete FROM workflowstatus s WHERE s.workflowstatusid = v_action.assigntoworkflowstatusid;
+        INSERT INTO projectaction (projectid, workflowactionid, assigntouid, isoverrideaddedby, overrideaddedbyuid, overrideaddeddatetime,
+            workflowstatusid, workflowtypeid, assigntoteamroleid, isnotcomplete, frontloaderuid, addedbyuid)
+        VALUES (p_projectid, p_workflowactionid, p_assigntouid, COALESCE(p_isoverrideaddedby, false), p_overrideaddedbyuid, p_overrideaddeddatetime,
+            v_project.assignedtoworkflowstatusid, v_project.workflowtypeid, v_action.assigntoteamroleid, NOT COALESCE(v_iscomplete, false),
+            CASE WHEN v_action.assigntoteamroleid = 2 THEN p_assigntouid ELSE v_project.frontloaderuid END, NULL)
         RETURNING projectaction.projectactionid INTO p_projectactionid;
+        -- the work of a quality-rated team role (Frontloader, Preparer, Reviewer) that is handed on
+        -- is to be assessed: one Project Quality to do for the member who held the role
+        INSERT INTO projectquality (projectid, clientid, teammemberuid, teamroleid)
+        SELECT v_project.projectid, v_project.clientid, v_project.assignedtouid, v_project.assignedtoteamroleid
+        FROM teamrole r
+        WHERE r.teamroleid = v_project.assignedtoteamroleid AND r.hasqualityrating AND v_project.assignedtouid IS NOT NULL
+          AND v_project.assignedtoteamroleid IS DISTINCT FROM v_action.assigntoteamroleid
+          AND NOT EXISTS (SELECT FROM projectquality q WHERE q.projectid = v_project.projectid AND q.teamroleid = r.teamroleid
+                          AND q.teammemberuid = v_project.assignedtouid);
+        -- the project moves to the action's status, team role and assignee
+        UPDATE project p SET assignedtoworkflowstatusid = COALESCE(v_action.assigntoworkflowstatusid, p.assignedtoworkflowstatusid),
+            assignedtoteamroleid = COALESCE(v_action.assigntoteamroleid, p.assignedtoteamroleid),
+            assignedtouid = CASE WHEN v_iscomplete THEN NULL ELSE p_assigntouid END,
+            teammemberuid = COALESCE(p_assigntouid, p.teammemberuid),
+            teamroleid = COALESCE(v_action.assigntoteamroleid, p.teamroleid),
+            frontloaderuid = CASE WHEN v_action.assigntoteamroleid = 2 THEN p_assigntouid ELSE p.frontloaderuid END,
+            iscomplete = COALESCE(v_iscomplete, false), isnotcomplete = NOT COALESCE(v_iscomplete, false),
+            completeddate = CASE WHEN v_iscomplete THEN current_date END,
+            updateddatetime = localtimestamp
+        WHERE p.projectid = p_projectid;
     ELSE
         UPDATE projectaction SET projectid = p_projectid,
             workflowactionid = p_workflowactionid,
@@ -2195,6 +2494,10 @@ BEGIN
         IF NOT FOUND THEN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Action';
         END IF;
+        -- a change to the project's last action changes whom the project is assigned to
+        UPDATE project p SET assignedtouid = p_assigntouid, updateddatetime = localtimestamp
+        WHERE p.projectid = p_projectid AND NOT p.iscomplete
+          AND p_projectactionid = (SELECT max(a.projectactionid) FROM projectaction a WHERE a.projectid = p_projectid);
     END IF;
     RETURN QUERY SELECT p_projectactionid;
 END $$;
@@ -2269,22 +2572,33 @@ CREATE FUNCTION usp_saveprojectquality(
 RETURNS TABLE (projectqualityid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- An assessment with all three ratings is complete. Its assessor is the member who took the
+    -- project over from the assessed one (the project's assignee when it is rated): the database
+    -- is reached under one login, so the signed-in user is not known here.
     IF p_projectqualityid IS NULL THEN
         INSERT INTO projectquality (assessmentnotes, commsqualityratingid, paperqualityratingid, workqualityratingid, addedbyuid)
         VALUES (p_assessmentnotes, p_commsqualityratingid, p_paperqualityratingid, p_workqualityratingid, NULL)
         RETURNING projectquality.projectqualityid INTO p_projectqualityid;
     ELSE
-        UPDATE projectquality SET assessmentnotes = p_assessmentnotes,
+        UPDATE projectquality q SET assessmentnotes = p_assessmentnotes,
             commsqualityratingid = p_commsqualityratingid,
             paperqualityratingid = p_paperqualityratingid,
             workqualityratingid = p_workqualityratingid,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
-        WHERE projectquality.projectqualityid = p_projectqualityid;
+        WHERE q.projectqualityid = p_projectqualityid;
         IF NOT FOUND THEN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Project Quality';
         END IF;
     END IF;
+    UPDATE projectquality q SET
+        isprojectcomplete = (p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL),
+        completeddatetime = CASE WHEN p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL
+                                 THEN COALESCE(q.completeddatetime, localtimestamp) END,
+        completedbyuid = CASE WHEN p_commsqualityratingid IS NOT NULL AND p_paperqualityratingid IS NOT NULL AND p_workqualityratingid IS NOT NULL
+                              THEN COALESCE(q.completedbyuid, (SELECT p.assignedtouid FROM project p WHERE p.projectid = q.projectid)) END,
+        projectcompleteddate = (SELECT p.completeddate FROM project p WHERE p.projectid = q.projectid)
+    WHERE q.projectqualityid = p_projectqualityid;
     RETURN QUERY SELECT p_projectqualityid;
 END $$;
 
