@@ -95,7 +95,7 @@ Public Class CCHJobTests
         Assert.NotNull(held)
         Assert.Equal("Export", held("Individual").Value(Of String)("LastName"))
         Assert.Equal("Main Office", held("Individual").Value(Of String)("OfficeName"))
-        Assert.Equal(12, CInt(CCHAxcessFixture.Sql("SELECT clientexportstatusid FROM cchclientexportlog WHERE clientid = @p0 ORDER BY clientexportlogid DESC LIMIT 1", clientID)))
+        Assert.Equal(CInt(TELRAREL.Common.DAL.Constants.Enums.CCHClientExportStatus.Sent), CInt(CCHAxcessFixture.Sql("SELECT clientexportstatusid FROM cchclientexportlog WHERE clientid = @p0 ORDER BY clientexportlogid DESC LIMIT 1", clientID)))
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT isreadytosendtocch FROM client WHERE clientid = @p0", clientID)))
     End Sub
 
