@@ -125,6 +125,49 @@ LANGUAGE sql STABLE AS $$
     ORDER BY t.affiliationid
 $$;
 
+-- usp_SaveAffiliation (save)
+CREATE FUNCTION usp_saveaffiliation(
+    p_affiliationid int DEFAULT NULL,
+    p_affiliationname varchar DEFAULT NULL,
+    p_isactive boolean DEFAULT NULL,
+    p_webuid int DEFAULT NULL)
+RETURNS TABLE (affiliationid int)
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF COALESCE(trim(p_affiliationname), '') = '' THEN
+        RAISE EXCEPTION '* The Affiliation name is required';
+    END IF;
+    IF EXISTS (SELECT FROM affiliation x WHERE lower(x.affiliationname) = lower(trim(p_affiliationname))
+               AND x.affiliationid IS DISTINCT FROM p_affiliationid) THEN
+        RAISE EXCEPTION '* An Affiliation named ''%'' already exists', trim(p_affiliationname);
+    END IF;
+    IF p_affiliationid IS NULL THEN
+        INSERT INTO affiliation (affiliationname, isactive)
+        VALUES (trim(p_affiliationname), COALESCE(p_isactive, false))
+        RETURNING affiliation.affiliationid INTO p_affiliationid;
+    ELSE
+        UPDATE affiliation SET affiliationname = trim(p_affiliationname),
+            isactive = COALESCE(p_isactive, affiliation.isactive)
+        WHERE affiliation.affiliationid = p_affiliationid;
+        IF NOT FOUND THEN
+            RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Affiliation';
+        END IF;
+    END IF;
+    RETURN QUERY SELECT p_affiliationid;
+END $$;
+
+-- usp_DeleteAffiliation (delete)
+CREATE FUNCTION usp_deleteaffiliation(
+    p_affiliationid int DEFAULT NULL)
+RETURNS void
+LANGUAGE plpgsql AS $$
+BEGIN
+    IF EXISTS (SELECT FROM client c WHERE c.affiliationid = p_affiliationid) THEN
+        RAISE EXCEPTION '* The Affiliation is held by clients and cannot be deleted';
+    END IF;
+    DELETE FROM affiliation WHERE affiliation.affiliationid = p_affiliationid;
+END $$;
+
 -- usp_GetBankAccountType (get-lookup)
 CREATE FUNCTION usp_getbankaccounttype(
     p_bankaccounttypeid int DEFAULT NULL)

@@ -91,6 +91,7 @@ Namespace DBUser.List
         FILTER_PANEL_DATA.UserRoleID_CACHEITEM = RENNONOR.DataLayer.DBUserRole.Get(True)
         If Not FILTER_PANEL_DATA.UserRoleID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.UserRoleID_CACHEITEM)
         .UserRoleIDFilterComboBox.Initialize(FILTER_PANEL_DATA.UserRoleID_CACHEITEM.Data, DAL.Silos.DBUserRole.Fields.USERROLEID, DAL.Silos.DBUserRole.Fields.USERROLENAME)
+        If _cfg.SpawnParameters.UserRoleID.HasValue Then .UserRoleIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.UserRoleID
 
         FILTER_PANEL_DATA.FilterTeamRoleID_CACHEITEM = RENNONOR.DataLayer.TeamRole.Get(Nothing, False, False)
         If Not FILTER_PANEL_DATA.FilterTeamRoleID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.FilterTeamRoleID_CACHEITEM)

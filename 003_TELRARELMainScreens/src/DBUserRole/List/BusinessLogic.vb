@@ -24,6 +24,15 @@ Namespace DBUserRole.List
                         Return
                     End If
 
+                    ' Alt+S saves at once, but only when Save is enabled.
+                    If (e.Alt And e.KeyCode = Keys.S) Then
+                        If .Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
+                            .Fields.GridSaveButton.Select()
+                            GridSaveButton_Click(Nothing, Nothing)
+                        End If
+                        Return
+                    End If
+
                     If (e.Alt And e.KeyCode = Keys.C) Then
 
                         'run default action
@@ -67,6 +76,10 @@ Namespace DBUserRole.List
             With _cfg.Fields
 
                 Select Case buttonName
+                    Case GRID_VIEWDBUSERBUTTON
+                        If row.Value(.Grid_Columns.UserRoleID) IsNot Nothing Then
+                            RalnoRo.WinForms.Base.App.MainForm.OpenScreen(GetType(DBUser.List.Configuration), New DBUser.List.SpawnParameters With {.UserRoleID = CType(row.Value(Fields.Grid_Columns.UserRoleID), Integer?)})
+                        End If
                     Case GRID_DELETEBUTTON
                         ' A role still held by users is refused by the procedure; its message is
                         ' shown and the list stays as it was.
@@ -82,6 +95,60 @@ Namespace DBUserRole.List
 
             End With
 
+        End Sub
+
+        Public Sub Grid_GridChanged(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+            If row IsNot Nothing Then row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
+            Grid_RefreshControlPermissions()
+        End Sub
+
+        ''' <summary>
+        ''' Save needs pending edits and a valid grid; Cancel needs only pending edits. Unsaved edits
+        ''' make the screen modal.
+        ''' </summary>
+        Public Sub Grid_RefreshControlPermissions()
+            With _cfg.Fields
+                Dim isModal As Boolean = .Grid.IsDirty
+                RalnoRo.WinForms.Base.App.MainForm.IsModal = isModal
+                .GridSaveButton.ControlPermissions.ModalPermissionType = If(isModal AndAlso Grid_IsValid(), RalnoRo.WinForms.Security.PermissionType.Enabled, RalnoRo.WinForms.Security.PermissionType.Disabled)
+                .GridCancelButton.ControlPermissions.ModalPermissionType = If(isModal, RalnoRo.WinForms.Security.PermissionType.Enabled, RalnoRo.WinForms.Security.PermissionType.Disabled)
+                .Grid.ApplyPermissionType()
+            End With
+        End Sub
+
+        Public Function Grid_IsValid() As Boolean
+            With _cfg.Fields
+                If .Grid.Data Is Nothing Then Return True
+                Return Not .Grid.Data.AsEnumerable.Any(Function(r) Not r.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName))
+            End With
+        End Function
+
+        ''' <summary>
+        ''' A role needs a name.
+        ''' </summary>
+        Public Function Grid_RowIsValid(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
+            If row Is Nothing Then Return False
+            If row.ValidationValue(Fields.Grid_Columns.UserRoleName) Is Nothing Then Return False
+            Return True
+        End Function
+
+        Public Sub GridSaveButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+            With _cfg.Fields
+                If .GridSaveButton.ControlPermissions.CurrentPermissionType <> RalnoRo.WinForms.Security.PermissionType.Enabled Then Exit Sub
+                Dim success As Boolean = _cfg.DataBinder.Grid_Save()
+                ' After a failure only the grid is reloaded, so rows keep their error icons.
+                If success Then
+                    _cfg.Refresh()
+                Else
+                    _cfg.DataBinder.Refresh_Grid()
+                    Grid_RefreshControlPermissions()
+                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("{0} record(s) could not be saved. Please click the red error icon(s) to view details then amend and save, or cancel your changes.", .Grid.ErrorCount), False)
+                End If
+            End With
+        End Sub
+
+        Public Sub CancelButton_Click(sender As Object, e As EventArgs)
+            _cfg.Refresh()
         End Sub
 
 #End Region

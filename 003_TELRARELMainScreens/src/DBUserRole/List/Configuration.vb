@@ -127,6 +127,7 @@ Namespace DBUserRole.List
         Public Overrides Sub ApplyInitialPermissions()
 
             Fields.GridTab.ControlPermissions.ApplyPermissionType()
+            Fields.GridSaveButton.ControlPermissions.ApplyPermissionType()
 
         End Sub
 
@@ -167,6 +168,7 @@ Namespace DBUserRole.List
                         ' If the reload aborted, stop before focusing a control or refreshing
                         ' menus.
                         If IsAbortAndClose Then Return
+                        _businessLogic.Grid_RefreshControlPermissions()
 
                 End Select
 

@@ -94,10 +94,12 @@ Namespace DBUserRole.List
 
                         ' The grid is marked dirty whenever error data existed, so the next
                         ' RefreshGrids_GridTab reloads.
+                        .Grid.IsInsertable = False
                         .Grid.IsDirty = True
                     Else
                         .Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
 
+                        .Grid.IsInsertable = True
                         .Grid.IsDirty = False
                     End If
                     ' Error data is cleared so it is merged only once.
@@ -123,6 +125,47 @@ Namespace DBUserRole.List
             End With
 
         End Sub
+
+        ' =============================================================================
+        ' SAVE
+        ' =============================================================================
+
+        ''' <summary>
+        ''' Saves the new and renamed roles one row at a time; a failed row keeps its error text and
+        ''' is merged back by Refresh_Grid. Returns Grid.IsSuccess.
+        ''' </summary>
+        Public Function Grid_Save() As Boolean
+
+            With _cfg.Fields
+
+                If Not .Grid.IsDirty Then Return .Grid.IsSuccess
+
+                .Grid.ResetCounts()
+
+                For Each changedRow As DataRow In From cr In .Grid.Data Where cr.Field(Of Boolean?)(.Grid_Columns.COLUMN_HASCHANGED.ColumnName) AndAlso Not cr.Field(Of Boolean?)(.Grid_Columns.COLUMN_ISDELETED.ColumnName)
+
+                    Dim procResult = RENNONOR.DataLayer.DBUserRole.Save(changedRow.Field(Of Integer?)(DAL.Silos.DBUserRole.Fields.USERROLEID),
+                                                                          changedRow.Field(Of String)(DAL.Silos.DBUserRole.Fields.USERROLENAME),
+                                                                          If(changedRow.Field(Of Boolean?)(DAL.Silos.DBUserRole.Fields.ISCLIENT), False))
+
+                    If Not procResult.Success Then
+                        If procResult.IsNotValidation Then MainForm.LogScreenProcResultError(procResult)
+                        changedRow.SetField(.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, procResult.UserErrorMessage(Nothing, Nothing))
+                        changedRow.SetField(.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+                        If .Grid.ErrorData Is Nothing Then .Grid.ErrorData = .Grid.Data.Clone
+                        .Grid.ErrorData.ImportRow(changedRow)
+                        .Grid.ErrorCount += 1
+                    Else
+                        .Grid.SuccessCount += 1
+                    End If
+
+                Next
+
+                Return .Grid.IsSuccess
+
+            End With
+
+        End Function
 
     End Class
 End Namespace

@@ -30,6 +30,8 @@ Namespace DBUserRole.List
 
 		
 		Public Property Tabs As TabStrip
+		Public Property GridSaveButton As Button
+		Public Property GridCancelButton As Button
 
 
 #Region " Grid "
@@ -51,6 +53,7 @@ Namespace DBUserRole.List
 			Public Shared Property UserRoleName As GridColumn
 			Public Shared Property IsClient As GridColumn
 			Public Shared Property UserCount As GridColumn
+			Public Shared Property ViewDBUserButton As GridColumn
 			Public Shared Property DeleteButton As GridColumn
 		End Structure
 #End Region
@@ -92,6 +95,11 @@ Namespace DBUserRole.List
 			' copies identical when renaming it.
 			GridTab.ControlPermissions.SecurityGroup = "Admin"
 
+			' A new role is typed on the grid's new row and kept by Save.
+			GridCancelButton = New Button With {.Name = "CancelButton", .Caption = "&Cancel", .Height = 29, .DefaultTabStop = False}
+			GridSaveButton = New Button With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
+			GridSaveButton.ControlPermissions.SecurityGroup = "Admin"
+
 #End Region
 
 #Region " Grid "
@@ -105,15 +113,17 @@ Namespace DBUserRole.List
 			' This is the key column. Its field name must match the key field passed to the grid
 			' below.
 			Grid_Columns.UserRoleID = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLEID, ColumnType.GridKeyColumn)
-			Grid_Columns.UserRoleName = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLENAME, ColumnType.GridColumn, "Role", , , PermissionType.ReadOnly, , , , , 60, , , "Admin")
+			Grid_Columns.UserRoleName = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLENAME, ColumnType.GridColumn, "Role", , , PermissionType.EditAndView, , , , , 60, , , "Admin")
 			Grid_Columns.IsClient = New GridColumn(DAL.Silos.DBUserRole.Fields.ISCLIENT, ColumnType.GridColumn, "Client", , , PermissionType.ReadOnly, , , , , 15, , , "Admin")
 			Grid_Columns.UserCount = New GridColumn(DAL.Silos.DBUserRole.Fields.USERCOUNT, ColumnType.GridColumn, "Users", , , PermissionType.ReadOnly, , , , , 25, , , "Admin")
 			' The button column has no data field behind it, so its name is the GRID_ constant. It
 			' is the only column with full permission, while all data columns are read-only.
+			' Opens the Users list filtered by this row's role.
+			Grid_Columns.ViewDBUserButton = New GridColumn(GRID_VIEWDBUSERBUTTON, ColumnType.ButtonColumn, "View Users", 85, PinnedColumnPosition.Right, PermissionType.Full, False, , , , , , , "Admin")
 			Grid_Columns.DeleteButton = New GridColumn(GRID_DELETEBUTTON, ColumnType.GridButtonColumn, "X", 29, PinnedColumnPosition.Right, PermissionType.Full, True, , , , , , , "Admin")
 
 			Grid = New Grid("Grid", GetType(Grid_Columns),
-							DAL.Silos.DBUserRole.Fields.USERROLEID, PermissionType.Full, , , , , , , "Admin")
+							DAL.Silos.DBUserRole.Fields.USERROLEID, PermissionType.Full, , , , , , , "Admin", True)
 #End Region
 
 			Tabs = New TabStrip(New List(Of Tab)({GridTab}), TAB_GRID)

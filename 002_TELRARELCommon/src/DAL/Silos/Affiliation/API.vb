@@ -149,5 +149,115 @@ Public Class API
 
     End Function
 
+#Region "Save"
+
+    ''' <summary>
+    ''' Saves one affiliation and returns its AffiliationID; the affiliation caches are cleared on
+    ''' every outcome, as in the sibling Saves.
+    ''' </summary>
+    Public Function Save(AffiliationID As Integer?, AffiliationName As String, IsActive As Boolean, Optional WebUID As Integer? = Nothing) As ProcResult
+
+        Dim parameters As New List(Of SqlParameter)
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            ' InputOutput so the procedure can write the saved row's ID back into this parameter.
+            parameters.Add(ParameterHelper.CreateParameter("AffiliationID", SqlDbType.Int, ParameterDirection.InputOutput, AffiliationID))
+            parameters.Add(ParameterHelper.CreateParameter("AffiliationName", SqlDbType.VarChar, ParameterDirection.Input, AffiliationName))
+            parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+            Dim result As New ProcResult With {.ProcName = "usp_SaveAffiliation",
+                                               .RootName = "Affiliation",
+                                               .Parameters = parameters,
+                                               .ProcType = Enums.ProcType.SAVE}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection()
+            Dim enterDateTime = Date.Now.Ticks
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server,
+                                   _appDbCredentials.Database,
+                                   _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+                Dim cmd As New SqlCommand With {.Connection = cn.Conn,
+                                                .CommandType = CommandType.StoredProcedure,
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17807),
+                                                .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@AffiliationID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for AffiliationID")
+                End If
+                result.ReturnValue = cmd.Parameters("@AffiliationID").Value
+                result.Finalise(Nothing, enterDateTime)
+            Catch sqlException As SqlException
+                result.Finalise(Nothing, enterDateTime, Nothing, Nothing, sqlException)
+            Catch ex As Exception
+                result.Finalise(Nothing, enterDateTime, Nothing, ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
+#Region "Delete"
+
+    ''' <summary>
+    ''' Deletes one affiliation; the affiliation caches are cleared on every outcome, as in the
+    ''' sibling Deletes.
+    ''' </summary>
+    Public Function Delete(AffiliationID As Integer?) As ProcResult
+
+        Dim parameters As New List(Of SqlParameter)
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            parameters.Add(ParameterHelper.CreateParameter("AffiliationID", SqlDbType.Int, ParameterDirection.Input, AffiliationID))
+            Dim result As New ProcResult With {.ProcName = "usp_DeleteAffiliation",
+                                               .RootName = "Affiliation",
+                                               .Parameters = parameters,
+                                               .ProcType = Enums.ProcType.DELETE}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection()
+            Dim enterDateTime = Date.Now.Ticks
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server,
+                                   _appDbCredentials.Database,
+                                   _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+                Dim cmd As New SqlCommand With {.Connection = cn.Conn,
+                                                .CommandType = CommandType.StoredProcedure,
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17780),
+                                                .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                result.Finalise(Nothing, enterDateTime)
+            Catch sqlException As SqlException
+                result.Finalise(Nothing, enterDateTime, Nothing, Nothing, sqlException)
+            Catch ex As Exception
+                result.Finalise(Nothing, enterDateTime, Nothing, ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
 End Class
 End Namespace

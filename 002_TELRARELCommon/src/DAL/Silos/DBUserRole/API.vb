@@ -126,6 +126,66 @@ Public Class API
 
     End Function
 
+#Region "Save"
+
+    ''' <summary>
+    ''' Saves one user role and returns its UserRoleID; the role caches are cleared on every
+    ''' outcome, as in the sibling Saves.
+    ''' </summary>
+    Public Function Save(UserRoleID As Integer?, UserRoleName As String, IsClient As Boolean, Optional UserRoleTypeID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As ProcResult
+
+        Dim parameters As New List(Of SqlParameter)
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            ' InputOutput so the procedure can write the saved row's ID back into this parameter.
+            parameters.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleID))
+            parameters.Add(ParameterHelper.CreateParameter("UserRoleName", SqlDbType.VarChar, ParameterDirection.Input, UserRoleName))
+            parameters.Add(ParameterHelper.CreateParameter("UserRoleTypeID", SqlDbType.Int, ParameterDirection.Input, UserRoleTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("IsClient", SqlDbType.Bit, ParameterDirection.Input, IsClient))
+            parameters.Add(ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+            Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRole",
+                                               .RootName = "DBUserRole",
+                                               .Parameters = parameters,
+                                               .ProcType = Enums.ProcType.SAVE}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection()
+            Dim enterDateTime = Date.Now.Ticks
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server,
+                                   _appDbCredentials.Database,
+                                   _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+                Dim cmd As New SqlCommand With {.Connection = cn.Conn,
+                                                .CommandType = CommandType.StoredProcedure,
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16504),
+                                                .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@UserRoleID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for UserRoleID")
+                End If
+                result.ReturnValue = cmd.Parameters("@UserRoleID").Value
+                result.Finalise(Nothing, enterDateTime)
+            Catch sqlException As SqlException
+                result.Finalise(Nothing, enterDateTime, Nothing, Nothing, sqlException)
+            Catch ex As Exception
+                result.Finalise(Nothing, enterDateTime, Nothing, ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+#End Region
+
 #Region "Delete"
 
     ''' <summary>
