@@ -49,6 +49,12 @@ Namespace DBUserRoleSecurity.Editor
           .SecurityGroupNameTextBox.Value = Nothing
           .PermissionTypeIDComboBox.SelectedValue = Nothing
           .DBUserRoleSecurityID = _cfg.SpawnParameters.DBUserRoleSecurityID
+          If .DBUserRoleSecurityID Is Nothing AndAlso _cfg.SpawnParameters.DataRow IsNot Nothing Then
+            .UserRoleID = _cfg.SpawnParameters.DataRow.Field(Of Integer?)(Common.DAL.Silos.DBUserRoleSecurity.Fields.USERROLEID)
+            .SecurityGroupID = _cfg.SpawnParameters.DataRow.Field(Of Integer?)(Common.DAL.Silos.DBUserRoleSecurity.Fields.SECURITYGROUPID)
+            .UserRoleNameTextBox.Value = _cfg.SpawnParameters.DataRow.Field(Of String)(Common.DAL.Silos.DBUserRoleSecurity.Fields.USERROLENAME)
+            .SecurityGroupNameTextBox.Value = _cfg.SpawnParameters.DataRow.Field(Of String)(Common.DAL.Silos.DBUserRoleSecurity.Fields.SECURITYGROUPNAME)
+          End If
         End If
 
         'load screen data

@@ -22,5 +22,11 @@ Public Class SpawnParameters
         End Set
     End Property
 
+    ''' <summary>
+    ''' The list row of a role and security group pair that has no permission row yet; its role,
+    ''' group and names fill the new permission.
+    ''' </summary>
+    Public Property DataRow As DataRow
+
 End Class
 End Namespace

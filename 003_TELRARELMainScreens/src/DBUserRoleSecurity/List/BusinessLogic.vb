@@ -68,10 +68,10 @@ Namespace DBUserRoleSecurity.List
 
                 Select Case buttonName
                     Case GRID_EDITDBUSERROLESECURITYBUTTON
-                        ' Rows with no DBUserRoleSecurityID, such as error rows for records that are not
-                        ' saved yet, do not open the editor.
-                        If row.Value(.Grid_Columns.DBUserRoleSecurityID) IsNot Nothing Then
-                            Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.DBUserRoleSecurity.Editor.Configuration), New Screens.DBUserRoleSecurity.Editor.SpawnParameters With {.DBUserRoleSecurityID = CType(row.Value(Fields.Grid_Columns.DBUserRoleSecurityID), Integer?)})
+                        ' A role and security group pair with no row yet opens the editor for a new
+                        ' permission on that pair.
+                        If row.Value(.Grid_Columns.DBUserRoleSecurityID) IsNot Nothing OrElse row.DataRow IsNot Nothing Then
+                            Dim returnValue As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.DBUserRoleSecurity.Editor.Configuration), New Screens.DBUserRoleSecurity.Editor.SpawnParameters With {.DBUserRoleSecurityID = CType(row.Value(Fields.Grid_Columns.DBUserRoleSecurityID), Integer?), .DataRow = row.DataRow})
                             If returnValue.Result <> DialogResult.Cancel OrElse returnValue.HasRowVersionValidation Then _cfg.Refresh()
                         End If
                 End Select
