@@ -80,6 +80,10 @@ Namespace TemplateFile.List
             With _cfg.Fields
 
                 Select Case buttonName
+                    Case GRID_DOWNLOADFILEBUTTON
+                        DownloadFile(row.DataRow?.Field(Of Integer?)(Common.DAL.Silos.TemplateFile.Fields.FILEREFID))
+                    Case GRID_VIEWFILEBUTTON
+                        MainFormHelpers.ViewItem(row.DataRow?.Field(Of Integer?)(Common.DAL.Silos.TemplateFile.Fields.FILEREFID))
                     Case GRID_EDITTEMPLATEFILEBUTTON
                         ' Rows with no TemplateFileID, such as error rows for records that are not
                         ' saved yet, do not open the editor.
@@ -91,6 +95,27 @@ Namespace TemplateFile.List
 
             End With
 
+        End Sub
+
+        ''' <summary>
+        ''' Saves the template's stored file, under its own name, in the folder the user chooses and
+        ''' opens that folder. A cancelled choice does nothing.
+        ''' </summary>
+        Private Sub DownloadFile(fileRefID As Integer?)
+            If Not fileRefID.HasValue Then Exit Sub
+            Dim fileRef = RENNONOR.DataLayer.FileRef.Get(fileRefID)
+            If Not fileRef.Success Then Throw New Common.Structures.ScreenDataException(fileRef, False)
+            If Not fileRef.IsSingleRow Then Throw New Common.Structures.ScreenDataException(fileRef, True)
+            Dim folder As String = MainFormHelpers.ShowFolderBrowserDialog("Please select the location where the file will be downloaded to:")
+            If folder Is Nothing Then Exit Sub
+            With fileRef.Data.Rows(0)
+                Dim result = New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output).DownloadFile(.Field(Of String)(Common.DAL.Silos.FileRef.Fields.FILESTORAGENAME), .Field(Of String)(Common.DAL.Silos.FileRef.Fields.FILENAME), .Field(Of String)(Common.DAL.Silos.FileRef.Fields.FILEEXTENSION), folder)
+                If result.IsCriticalError Then
+                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(result.CriticalErrorMessage)
+                    Exit Sub
+                End If
+            End With
+            MainFormHelpers.ViewFolder(folder)
         End Sub
 
         Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)

@@ -53,6 +53,8 @@ Namespace TemplateFile.List
 			Public Shared Property TemplateDesc As GridColumn
 			Public Shared Property FileName As GridColumn
 			Public Shared Property LastUpdatedText As GridColumn
+			Public Shared Property DownloadFileButton As GridColumn
+			Public Shared Property ViewFileButton As GridColumn
 			Public Shared Property EditTemplateFileButton As GridColumn
 		End Structure
 #End Region
@@ -121,6 +123,8 @@ Namespace TemplateFile.List
 			Grid_Columns.LastUpdatedText = New GridColumn(DAL.Silos.TemplateFile.Fields.LASTUPDATEDTEXT, ColumnType.GridColumn, "Last Updated", , , PermissionType.ReadOnly, , , , , 15, , , "Admin")
 			' The button column has no data field behind it, so its name is the GRID_ constant. It
 			' is the only column with full permission, while all data columns are read-only.
+			Grid_Columns.DownloadFileButton = New GridColumn(GRID_DOWNLOADFILEBUTTON, ColumnType.ButtonColumn, "Download", 75, PinnedColumnPosition.Right, PermissionType.Full, False, , , , , , , "Admin")
+			Grid_Columns.ViewFileButton = New GridColumn(GRID_VIEWFILEBUTTON, ColumnType.ButtonColumn, "View File", 75, PinnedColumnPosition.Right, PermissionType.Full, False, , , , , , , "Admin")
 			Grid_Columns.EditTemplateFileButton = New GridColumn(GRID_EDITTEMPLATEFILEBUTTON, ColumnType.GridButtonColumn, ">>", 29, PinnedColumnPosition.Right, PermissionType.Full, True, , , , , , , "Admin")
 
 			Grid = New Grid("Grid", GetType(Grid_Columns),
