@@ -159,6 +159,9 @@ Namespace ProjectEfficiency.Editor
                 End If
                 ' Cancel stays enabled in every state, so the dialog can always be left.
                 Me._cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Modal
+                ' Save shows once an edit makes the binder dirty.
+                .MainSaveButton.ControlPermissions.ApplyPermissionType()
+                .MainCancelButton.ControlPermissions.ApplyPermissionType()
             End With
         End Sub
 
