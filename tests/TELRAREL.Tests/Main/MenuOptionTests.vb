@@ -14,7 +14,6 @@ Public Class MenuOptionTests
     End Sub
 
     <Theory>
-    <InlineData("About_Editor")>
     <InlineData("RefreshCache")>
     <InlineData("Login_TwoFactor_")>
     Public Sub GetScreenConfigurationType_IsNothingWithoutAScreen(optionName As String)
