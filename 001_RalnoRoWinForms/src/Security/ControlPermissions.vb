@@ -2,17 +2,24 @@ Namespace Security
 ''' <summary>
 ''' The permission of one control, kept in layers: Design (the baseline set in Fields), the user's
 ''' right for SecurityGroup, State (the screen's rules), Modal (the screen's edit or lock mode),
-''' Dependency and Runtime. The current permission is the most restrictive layer that is set
-''' (None takes no part; with nothing set the control has full access). Nothing reaches the control
-''' until ApplyPermissionType runs.
-''' The Design layer gives the baseline edit right (ReadOnly, Disabled) but a Design Hidden or
-''' AccessDenied does not hide: in the screens' Fields 527 controls get a Design value that means
-''' hidden, 442 of them are never lifted by a later layer, and among them are required inputs
-''' (TaxCapitalGainProperty.Editor's CurrencyIDComboBox, IsRequired with Design Invisible) and the
-''' required filters of ProjectPrice/ClientPrice/EngagementLetter.List; screens that do show such a
-''' control lift it with a later layer (Location.List's grid: Runtime Enabled). Hiding comes from the
-''' security group (AccessDenied), State, Modal, Dependency and Runtime. A grid column's declared
-''' Hidden does hide (IsDesignHiding): those are the data and state columns a grid carries.
+''' Dependency and Runtime. The screens set Design as the look a control has until the screen's own
+''' rules speak for it, and lift it with a later layer (TaxReturn_Start's inputs, VisibleOnly until
+''' the client is chosen; TeamLeave's inputs, ReadOnly until RefreshState runs; a grid's Hidden data
+''' columns, until the grid gets a State, Dependency or Runtime permission). So:
+''' - the base is the most restrictive of State and Dependency that is set (State speaks once the
+'''   screen's rules have run for the control: ResetState); else Runtime, which the data binders set
+'''   while they load (ExchangeRateSource.List's grid: Runtime ReadOnly, then Dependency Enabled
+'''   once loaded); else Design;
+''' - Modal (the edit or lock mode, which the screens set to Enabled while Save is offered and to
+'''   None, Disabled or Hidden while it is not) restricts the base and lifts nothing; once set, its
+'''   None means not offered (disabled);
+''' - the user's right for SecurityGroup caps everything (a denied group hides).
+''' A Design Hidden or AccessDenied does not hide a control (442 controls in the screens' Fields get
+''' one that no later layer lifts, among them required inputs); on a grid column it does
+''' (IsDesignHiding). Once ApplyPermissionType has run, a change of the Design, Modal, Dependency or
+''' Runtime layer reaches the control at once (the screens set Save's Modal in
+''' Main_RefreshControlPermissions and apply nothing); State changes wait for the screen's
+''' RefreshState, which applies them.
 ''' </summary>
 Public Class ControlPermissions : Implements IControlPermissions
 
@@ -23,16 +30,62 @@ Public Class ControlPermissions : Implements IControlPermissions
     End Sub
 
 #Region "Layers"
+    Private _designPermissionType As PermissionType
+    Private _modalPermissionType As PermissionType
+    Private _dependencyPermissionType As PermissionType
+    Private _runtimePermissionType As PermissionType
+    ' True once ApplyPermissionType has run: later layer changes are pushed at once.
+    Private _isApplied As Boolean
+    ' True once the screen's rules have run for the control (ResetState).
+    Private _isStateSet As Boolean
+    ' True while the screen drives the Modal layer (set since the last ResetModalPermissionType).
+    Private _isModalSet As Boolean
+
     Public Property SecurityGroup As String Implements IControlPermissions.SecurityGroup
     Public Property DesignPermissionType As PermissionType Implements IControlPermissions.DesignPermissionType
+        Get
+            Return _designPermissionType
+        End Get
+        Set(value As PermissionType)
+            _designPermissionType = value
+            Changed()
+        End Set
+    End Property
     ''' <summary>Set by the screen's RefreshState rules; cleared by ResetState.</summary>
     Public Property StatePermissionType As PermissionType Implements IControlPermissions.StatePermissionType
     ''' <summary>The screen's edit or lock mode, kept apart from StatePermissionType.</summary>
     Public Property ModalPermissionType As PermissionType Implements IControlPermissions.ModalPermissionType
+        Get
+            Return _modalPermissionType
+        End Get
+        Set(value As PermissionType)
+            _modalPermissionType = value
+            _isModalSet = True
+            Changed()
+        End Set
+    End Property
     Public Property DependencyPermissionType As PermissionType Implements IControlPermissions.DependencyPermissionType
+        Get
+            Return _dependencyPermissionType
+        End Get
+        Set(value As PermissionType)
+            _dependencyPermissionType = value
+            Changed()
+        End Set
+    End Property
     Public Property RuntimePermissionType As PermissionType Implements IControlPermissions.RuntimePermissionType
+        Get
+            Return _runtimePermissionType
+        End Get
+        Set(value As PermissionType)
+            _runtimePermissionType = value
+            Changed()
+        End Set
+    End Property
     ''' <summary>True where a Design Hidden or AccessDenied hides (grid columns).</summary>
     Friend Property IsDesignHiding As Boolean
+    ''' <summary>A grid column's grid: the grid's State, Dependency or Runtime also lifts the column's Design.</summary>
+    Friend Property Parent As ControlPermissions
 #End Region
 
 #Region "Current permission"
@@ -50,10 +103,16 @@ Public Class ControlPermissions : Implements IControlPermissions
     End Property
     Public ReadOnly Property CurrentPermissionType As PermissionType Implements IControlPermissions.CurrentPermissionType
         Get
-            Dim current As PermissionType = PermissionType.Enabled
-            Dim design As PermissionType = DesignPermissionType
-            If Not IsDesignHiding AndAlso (design = PermissionType.Hidden OrElse design = PermissionType.AccessDenied) Then design = PermissionType.None
-            For Each layer In {design, SecurityPermissionType, StatePermissionType, ModalPermissionType, DependencyPermissionType, RuntimePermissionType}
+            Dim current As PermissionType = LaterPermissionType()
+            If current = PermissionType.None Then current = RuntimePermissionType
+            If current = PermissionType.None Then
+                current = DesignPermissionType
+                If Not IsDesignHiding AndAlso (current = PermissionType.Hidden OrElse current = PermissionType.AccessDenied) Then current = PermissionType.None
+                If Parent IsNot Nothing AndAlso (Parent.LaterPermissionType() <> PermissionType.None OrElse Parent.RuntimePermissionType <> PermissionType.None) Then current = PermissionType.None
+            End If
+            If current = PermissionType.None Then current = PermissionType.Enabled
+            Dim modal As PermissionType = If(_isModalSet AndAlso ModalPermissionType = PermissionType.None, PermissionType.Disabled, ModalPermissionType)
+            For Each layer In {modal, SecurityPermissionType}
                 If layer <> PermissionType.None AndAlso layer < current Then
                     current = layer
                 End If
@@ -61,6 +120,15 @@ Public Class ControlPermissions : Implements IControlPermissions
             Return current
         End Get
     End Property
+    ''' <summary>The most restrictive of State and Dependency that is set; None when none is.</summary>
+    Private Function LaterPermissionType() As PermissionType
+        Dim later As PermissionType = PermissionType.None
+        Dim state As PermissionType = If(_isStateSet AndAlso StatePermissionType = PermissionType.None, PermissionType.Enabled, StatePermissionType)
+        For Each layer In {state, DependencyPermissionType}
+            If layer <> PermissionType.None AndAlso (later = PermissionType.None OrElse layer < later) Then later = layer
+        Next
+        Return later
+    End Function
     ''' <summary>True while the screen holds the control in a modal mode.</summary>
     Public ReadOnly Property IsModal As Boolean Implements IControlPermissions.IsModal
         Get
@@ -80,6 +148,7 @@ Public Class ControlPermissions : Implements IControlPermissions
     ''' </summary>
     Public Sub ApplyPermissionType() Implements IControlPermissions.ApplyPermissionType
         If _owner Is Nothing Then Exit Sub
+        _isApplied = True
         Select Case CurrentPermissionType
             Case PermissionType.AccessDenied, PermissionType.Hidden
                 _owner.ApplyHidden()
@@ -91,9 +160,14 @@ Public Class ControlPermissions : Implements IControlPermissions
                 _owner.ApplyFullAccess()
         End Select
     End Sub
-    ''' <summary>Clears StatePermissionType before the screen's rules run again.</summary>
+    ''' <summary>Pushes a layer change once the control has been applied.</summary>
+    Private Sub Changed()
+        If _isApplied Then ApplyPermissionType()
+    End Sub
+    ''' <summary>Clears StatePermissionType before the screen's rules run again; from then on the state layer speaks for the control.</summary>
     Public Sub ResetState() Implements IControlPermissions.ResetState
         StatePermissionType = PermissionType.None
+        _isStateSet = True
     End Sub
     Public Sub SetDesignPermissionType(permissionType As PermissionType)
         DesignPermissionType = permissionType
@@ -102,7 +176,9 @@ Public Class ControlPermissions : Implements IControlPermissions
         ModalPermissionType = permissionType
     End Sub
     Public Sub ResetModalPermissionType()
-        ModalPermissionType = PermissionType.None
+        _modalPermissionType = PermissionType.None
+        _isModalSet = False
+        Changed()
     End Sub
     ''' <summary>
     ''' A grid's permissions pass this on to each column; on any other control it sets the runtime

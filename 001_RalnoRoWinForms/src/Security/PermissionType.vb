@@ -1,7 +1,7 @@
 Namespace Security
 ''' <summary>
-''' A control's permission. ControlPermissions takes the most restrictive of its layers (the lower
-''' value wins, None takes no part): AccessDenied, Hidden, Disabled, ReadOnly, Enabled.
+''' A control's permission, from the most restrictive (the lower value) up: AccessDenied, Hidden,
+''' Disabled, ReadOnly, Enabled; None takes no part. ControlPermissions says how its layers combine.
 ''' Callers name the values in many ways; each name below is an alias of one of the six values,
 ''' grouped by meaning.
 ''' </summary>
@@ -69,7 +69,6 @@ Public Enum PermissionType
     HideControl = Hidden
     HideControlAndDescriptor = Hidden
     HideOnError = Hidden
-    HideParent = Hidden
     HideScreenDesignElementsMode = Hidden
     DESIGN_TIME_HIDDEN = Hidden
     Designed_Invisible = Hidden
@@ -133,6 +132,11 @@ Public Enum PermissionType
     LockPosition = Disabled
     ConditionallyEnabled = Disabled
     NoInput = Disabled
+    ' The lock a screen puts on the rest while it is modal (dirty): ProjectType.Details and
+    ' ClientExtensionType.List set Modal, Location and CurrencySeries lists HideParent, on the other
+    ' windows, the menus and the filter buttons until the edit is saved or cancelled.
+    Modal = Disabled
+    HideParent = Disabled
 #End Region
 #Region "ReadOnly: the value is shown and can be selected but not changed"
     [ReadOnly] = 4
@@ -182,7 +186,7 @@ Public Enum PermissionType
     DenyEditable = [ReadOnly]
     NoEdit = [ReadOnly]
 #End Region
-#Region "Enabled: full access: the control can be used (Modal: available while the screen is modal, e.g. Save while dirty)"
+#Region "Enabled: full access: the control can be used"
     Enabled = 5
     Access = Enabled
     Accessible = Enabled
@@ -268,7 +272,6 @@ Public Enum PermissionType
     LoadData = Enabled
     LookupStarred = Enabled
     Mandatory = Enabled
-    Modal = Enabled
     ModalButClickable = Enabled
     ModalCheck = Enabled
     ModalEnabled = Enabled

@@ -36,7 +36,7 @@ Namespace Controls.Grids
 
 #Region "Fields"
 
-		Private WithEvents _view As New DataGridView With {
+		Private WithEvents _view As New View With {
 			.Dock = DockStyle.Fill,
 			.AutoGenerateColumns = False,
 			.AllowUserToAddRows = False,
@@ -62,6 +62,8 @@ Namespace Controls.Grids
 		Private _isRaising As Boolean
 		' Rows added through the new-row line since the last RefreshGrid.
 		Private ReadOnly _addedRows As New HashSet(Of DataRow)
+		' True from entering the new-row line until its data row is added.
+		Private _isAddingRow As Boolean
 
 #End Region
 
@@ -194,6 +196,7 @@ Namespace Controls.Grids
 			For Each column In _columns
 				_view.Columns.Add(CreateViewColumn(column))
 				AddHandler column.AccessChanged, AddressOf Column_AccessChanged
+				column.ControlPermissions.Parent = ControlPermissions
 			Next
 			' Left-pinned columns come first and stay in view; right-pinned ones go last.
 			Dim ordered = _columns.OrderBy(Function(c) If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Left, 0, If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Right, 2, 1))).ToList
@@ -203,7 +206,8 @@ Namespace Controls.Grids
 			For Each column In ordered.Where(Function(c) c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Left)
 				_view.Columns(column.ColumnName).Frozen = True
 			Next
-			UpdateColumns()
+			' The columns show their permissions (and later changes of the grid's) from now on.
+			ControlPermissions.ApplyPermissionType()
 		End Sub
 
 		''' <summary>Binds data, keeping the current row (or the row of selectKey) selected.</summary>
@@ -229,6 +233,7 @@ Namespace Controls.Grids
 			End Try
 			_addedRows.Clear()
 			UpdateSummary()
+			UpdateColumns()
 		End Sub
 
 		''' <summary>Unbinds and empties the grid.</summary>
@@ -435,10 +440,26 @@ Namespace Controls.Grids
 		Private Sub UpdateColumn(column As GridColumn)
 			If Not _view.Columns.Contains(column.ColumnName) Then Return
 			Dim viewColumn = _view.Columns(column.ColumnName)
-			viewColumn.Visible = column.Access <> GridAccess.Hidden AndAlso column.ColumnType <> ColumnType.Hidden
+			Select Case column.ColumnName
+				Case COLUMN_ISVALID, COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
+					' The grid's own state of each row, not data to show.
+					viewColumn.Visible = False
+				Case COLUMN_ERRORBUTTON
+					' The red mark shows while a row has an error.
+					viewColumn.Visible = column.Access <> GridAccess.Hidden AndAlso HasErrorRow()
+				Case Else
+					' A data column with no caption (a key) is carried, not shown.
+					viewColumn.Visible = column.Access <> GridAccess.Hidden AndAlso column.ColumnType <> ColumnType.Hidden AndAlso
+						(column.Caption IsNot Nothing OrElse column.ColumnType = ColumnType.Button OrElse column.ColumnType = ColumnType.DropDownButton OrElse column.ColumnType = ColumnType.Separator)
+			End Select
 			viewColumn.ReadOnly = Not IsEditable(column)
 			viewColumn.DefaultCellStyle.ForeColor = If(column.Access = GridAccess.Disabled, SystemColors.GrayText, Color.Empty)
 		End Sub
+
+		Private Function HasErrorRow() As Boolean
+			If _data Is Nothing OrElse Not _data.Columns.Contains(COLUMN_ERRORFLAG) Then Return False
+			Return _data.Rows.Cast(Of DataRow).Any(Function(r) r.RowState <> DataRowState.Deleted AndAlso Not r.IsNull(COLUMN_ERRORFLAG) AndAlso CBool(r(COLUMN_ERRORFLAG)))
+		End Function
 
 		Private Function IsEditable(column As GridColumn) As Boolean
 			Select Case column.ColumnType
@@ -643,12 +664,78 @@ Namespace Controls.Grids
 			Next
 		End Sub
 
+		''' <summary>
+		''' The view. Mono's DataGridView, on entering the new-row line of a bound list, asks the list
+		''' for new items twice and leaves rows bound to nothing (a cell written there throws): here
+		''' the line is handed to the grid, which adds the data row itself.
+		''' </summary>
+		Private Class View
+			Inherits DataGridView
+			Public Event NewRowEntered(columnIndex As Integer)
+			Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
+				Dim columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
+				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
+			End Sub
+		End Class
+
+		Private Sub View_NewRowEntered(columnIndex As Integer) Handles _view.NewRowEntered
+			If _isBinding OrElse _isAddingRow OrElse _data Is Nothing Then Return
+			' Once the view has finished moving into the line.
+			_isAddingRow = True
+			If _view.IsHandleCreated Then _view.BeginInvoke(New Action(Of Integer)(AddressOf AddDataRow), columnIndex) Else AddDataRow(columnIndex)
+		End Sub
+
 		Private Sub View_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles _view.UserAddedRow
 			' The row being typed into is the one above the new-row line.
 			Dim row = RowAt(e.Row.Index - 1)
 			If row Is Nothing Then Return
 			EndCurrentEdit()
 			If row.DataRow IsNot Nothing Then _addedRows.Add(row.DataRow)
+			RaiseAddedRow(row)
+		End Sub
+
+		''' <summary>
+		''' Adds the data row of the new-row line (column defaults, next SORTORDER), binds it, moves
+		''' into it at columnIndex and raises AddedRow and GridChanged.
+		''' </summary>
+		Private Sub AddDataRow(columnIndex As Integer)
+			Try
+				AddDataRowCore(columnIndex)
+			Finally
+				_isAddingRow = False
+			End Try
+		End Sub
+
+		Private Sub AddDataRowCore(columnIndex As Integer)
+			If _data Is Nothing Then Return
+			Dim dataRow = _data.NewRow
+			For Each column In _columns.Where(Function(c) c.DefaultValue IsNot Nothing AndAlso _data.Columns.Contains(c.ColumnName))
+				dataRow(column.ColumnName) = column.DefaultValue
+			Next
+			If _data.Columns.Contains(COLUMN_SORTORDER) Then
+				Dim orders = _data.Rows.Cast(Of DataRow).Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso Not r.IsNull(COLUMN_SORTORDER)).Select(Function(r) Convert.ToInt32(r(COLUMN_SORTORDER)))
+				dataRow(COLUMN_SORTORDER) = If(orders.Any, orders.Max + 1, 1)
+			End If
+			_isBinding = True
+			Try
+				' Binding again drops the rows Mono left bound to nothing.
+				_data.Rows.Add(dataRow)
+				_view.DataSource = Nothing
+				Dim view As New DataView(_data)
+				If _data.Columns.Contains(COLUMN_SORTORDER) Then view.Sort = $"[{COLUMN_SORTORDER}]"
+				_view.DataSource = view
+			Finally
+				_isBinding = False
+			End Try
+			_addedRows.Add(dataRow)
+			Dim viewRow = _view.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) TryCast(r.DataBoundItem, DataRowView)?.Row Is dataRow)
+			If viewRow Is Nothing Then Return
+			_view.CurrentCell = viewRow.Cells(columnIndex)
+			If Not _view.Columns(columnIndex).ReadOnly Then _view.BeginEdit(True)
+			RaiseAddedRow(New GridRow(Me, viewRow))
+		End Sub
+
+		Private Sub RaiseAddedRow(row As GridRow)
 			MarkChanged(row)
 			If IsRaisingEvents() Then
 				_isRaising = True
