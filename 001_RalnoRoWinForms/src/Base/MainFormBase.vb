@@ -91,11 +91,12 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
     End Function
     ''' <summary>
     ''' Opens a screen as a tab in the screen dock. Unless multiple instances are allowed, a screen
-    ''' of the same type that is already open is shown instead.
+    ''' of the same type that is already open with the same spawn parameters (the same record) is
+    ''' shown instead; one open for another record stays, and the new one opens beside it.
     ''' </summary>
     Public Sub OpenScreen(configurationType As Type, spawnParameters As ISpawnParameters, Optional allowMultipleInstances As Boolean = True)
         If Not allowMultipleInstances Then
-            Dim existing As ScreenWindow = ScreenDock.FindScreen(configurationType)
+            Dim existing As ScreenWindow = ScreenDock.Screens.FirstOrDefault(Function(w) w.Configuration IsNot Nothing AndAlso w.Configuration.GetType Is configurationType AndAlso IsSameSpawn(w.SpawnParameters, spawnParameters))
             If existing IsNot Nothing Then
                 ScreenDock.SelectScreen(existing)
                 Exit Sub
@@ -107,7 +108,7 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
             ShowAccessDenied(cfg)
             Exit Sub
         End If
-        Dim window As New ScreenWindow(cfg, cfg.GetScreenView())
+        Dim window As New ScreenWindow(cfg, cfg.GetScreenView()) With {.SpawnParameters = spawnParameters}
         cfg.ScreenWindow = window
         ScreenDock.AddScreen(window, If(cfg.ScreenTitle, cfg.FullName))
         cfg.ApplyInitialPermissions()
@@ -158,6 +159,13 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
         ScreenDock.SetFilterPanelCollapsed(False)
     End Sub
 
+    ''' <summary>True when both are Nothing, or of one type with equal public property values.</summary>
+    Private Shared Function IsSameSpawn(opened As ISpawnParameters, wanted As ISpawnParameters) As Boolean
+        If opened Is Nothing OrElse wanted Is Nothing Then Return opened Is wanted
+        If opened.GetType IsNot wanted.GetType Then Return False
+        Return opened.GetType.GetProperties.Where(Function(p) p.CanRead AndAlso p.GetIndexParameters.Length = 0).
+            All(Function(p) Equals(p.GetValue(opened), p.GetValue(wanted)))
+    End Function
     Private Function CreateConfiguration(configurationType As Type, spawnParameters As ISpawnParameters) As Configuration
         Dim cfg = CType(Activator.CreateInstance(configurationType), Configuration)
         cfg.Initialise(spawnParameters)

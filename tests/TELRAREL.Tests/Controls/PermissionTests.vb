@@ -10,7 +10,7 @@ Public Class PermissionTests
             box.ControlPermissions.StatePermissionType = PermissionType.Hidden
             box.ControlPermissions.ApplyPermissionType()
             Assert.False(box.Visible)
-            box.ControlPermissions.ResetState()
+            box.ControlPermissions.StatePermissionType = PermissionType.None
 
             box.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             box.ControlPermissions.ApplyPermissionType()

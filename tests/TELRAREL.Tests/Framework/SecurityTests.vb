@@ -40,7 +40,7 @@ Namespace Framework
             Assert.Equal(PermissionType.Disabled, p.CurrentPermissionType)
             Assert.Equal("Disabled", owner.Applied)
 
-            p.ModalPermissionType = PermissionType.None
+            p.ResetModalPermissionType()
             p.ResetState()
             p.ApplyPermissionType()
             Assert.Equal("FullAccess", owner.Applied)

@@ -6,6 +6,8 @@ Namespace Layout.Screens
 Public Class ScreenWindow : Inherits UserControl
     Public ScreenPanel As Panels.LayoutPanel
     Public Configuration As WinForms.Base.Configuration
+    ''' <summary>What the screen was opened with (OpenScreen compares it).</summary>
+    Public SpawnParameters As Interfaces.ISpawnParameters
     Public Sub New(configuration As WinForms.Base.Configuration, screenPanel As Panels.LayoutPanel)
         Me.Configuration = configuration
         Me.ScreenPanel = screenPanel
