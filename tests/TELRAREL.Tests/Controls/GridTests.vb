@@ -17,7 +17,7 @@ Public Class GridTests
         Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.AlwaysHidden)
         Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.AlwaysHidden)
         Grid_Columns.ItemID = New GridColumn("ITEMID", ColumnType.Key)
-        Grid_Columns.ItemName = New GridColumn("ITEMNAME", ColumnType.Text, "Name", 90, PinnedColumnPosition.None, PermissionType.Edit)
+        Grid_Columns.ItemName = New GridColumn("ITEMNAME", ColumnType.Text, "Name", 90, PinnedColumnPosition.None, PermissionType.Edit, False, False, True)
         Grid_Columns.EditButton = New GridColumn("GRID_EDITBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Edit, True)
         Dim grid As New Grid("Grid", GetType(Grid_Columns), "ITEMID", PermissionType.Edit)
         Dim table As New DataTable

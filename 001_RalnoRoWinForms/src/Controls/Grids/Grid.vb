@@ -464,7 +464,9 @@ Namespace Controls.Grids
 		Private Function IsEditable(column As GridColumn) As Boolean
 			Select Case column.ColumnType
 				Case ColumnType.Text, ColumnType.Numeric, ColumnType.CheckBox, ColumnType.ComboBox
-					Return _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
+					' Only the columns a screen declares editable take typing; in the others a
+					' double-click is the row's (RowDoubleClick).
+					Return column.IsEditable AndAlso _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
 				Case Else
 					Return False
 			End Select
@@ -649,6 +651,8 @@ Namespace Controls.Grids
 			' Check boxes and combo boxes take their value at once, not when the cell is left.
 			If _view.IsCurrentCellDirty AndAlso (TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell OrElse TypeOf _view.CurrentCell Is DataGridViewComboBoxCell) Then
 				_view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+				' Into the data row too: Mono's view drops a row's pending edit when the row is left.
+				EndCurrentEdit()
 			End If
 		End Sub
 
@@ -783,6 +787,16 @@ Namespace Controls.Grids
 				e.FormattingApplied = True
 			ElseIf _useDisabledCellColor AndAlso Not IsEditable(column) Then
 				e.CellStyle.BackColor = DisabledCellColor
+			End If
+			Dim combo = TryCast(_view.Columns(e.ColumnIndex), DataGridViewComboBoxColumn)
+			Dim list = TryCast(combo?.DataSource, DataTable)
+			If list IsNot Nothing AndAlso e.Value IsNot Nothing AndAlso Not IsDBNull(e.Value) AndAlso list.Columns.Contains(combo.ValueMember) AndAlso list.Columns.Contains(combo.DisplayMember) Then
+				' Mono's combo cell shows the value itself: the grid shows the item's text.
+				Dim item = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) String.Equals(r(combo.ValueMember).ToString, e.Value.ToString))
+				If item IsNot Nothing Then
+					e.Value = item(combo.DisplayMember).ToString
+					e.FormattingApplied = True
+				End If
 			End If
 		End Sub
 

@@ -45,7 +45,7 @@ Namespace TaxReturn_Start.Editor
       Dim mySections As New List(Of ViewSection)
       ' 9 field rows of 29 plus 10 top and 10 bottom padding.
       mySections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 281})
-      mySections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 550, .Padding = New Padding(10, 10, 10, 10)})
+      mySections(0).AddViewColumn(New ViewColumn() With {.Padding = New Padding(10, 10, 10, 10)})
       mySections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
       mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ClientIDSelector_Label, .WidthSizeType = SizeType.Absolute, .Width = 165, .Padding = New Padding(0, 0, 0, 6)})
       mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ClientIDSelector, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
