@@ -677,7 +677,9 @@ Namespace Controls.Grids
 			Inherits DataGridView
 			Public Event NewRowEntered(columnIndex As Integer)
 			Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
-				Dim columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
+				' The column clicked into, else the current one, else the first shown.
+				Dim columnIndex = HitTest(PointToClient(MousePosition).X, PointToClient(MousePosition).Y).ColumnIndex
+				If columnIndex < 0 Then columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
 				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
 			End Sub
 		End Class
