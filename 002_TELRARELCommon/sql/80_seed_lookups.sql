@@ -2132,6 +2132,8 @@ INSERT INTO workflowtype (workflowtypeid, workflowtypename) VALUES
     (10, 'Tax Briefing'),
     (11, 'Training');
 SELECT setval(pg_get_serial_sequence('workflowtype', 'workflowtypeid'), 11);
+-- the company the practice's mail goes out under, per workflow (subject, signature, web address)
+UPDATE workflowtype SET companyname = 'Telrarel Tax';
 
 INSERT INTO workpattern (workpatternid, workpatternname) VALUES
     (1, 'Mon Fri'),

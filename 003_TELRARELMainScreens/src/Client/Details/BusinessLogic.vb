@@ -991,7 +991,7 @@ Namespace Client.Details
 
 				' The button is hidden for a new client, so ClientID is expected to have a value
 				' here.
-				screenProcResult = TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(.ClientID)
+				screenProcResult = TELRAREL.Common.Helpers.RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(.ClientID, WFSV.CurrentUser.UserID)
 				If Not screenProcResult.Success Then
 					refreshAfterResponseWhenValid = False
 					' Validation failures are shown to the user but not logged. Other failures are

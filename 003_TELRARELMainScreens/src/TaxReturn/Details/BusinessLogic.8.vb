@@ -339,7 +339,7 @@ Partial Public Class BusinessLogic ' TaxReturn.Details
             Dim allowContinue As Boolean = True
             Dim callResult As ProcResult
 
-            callResult = RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.Execute(.TaxReturnID, Nothing)
+            callResult = RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.Execute(.TaxReturnID, Nothing, WFSV.CurrentUser.UserID)
             If Not callResult.Success Then
                 allowContinue = False
                 If callResult.IsNotValidation Then MainForm.LogScreenProcResultError(callResult)
@@ -350,7 +350,7 @@ Partial Public Class BusinessLogic ' TaxReturn.Details
 
             ' The tax return is marked ready before the client. If this call fails, the tax return
             ' step has already gone through, and only a refresh follows here.
-            callResult = RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(.ClientID)
+            callResult = RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(.ClientID, WFSV.CurrentUser.UserID)
             If Not callResult.Success Then
                 allowContinue = False
                 If callResult.IsNotValidation Then MainForm.LogScreenProcResultError(callResult)

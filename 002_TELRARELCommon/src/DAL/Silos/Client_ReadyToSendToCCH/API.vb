@@ -162,7 +162,7 @@ Public Class API
     ''' Runs the process proc for one client. Errors are recorded through Finalise rather than
     ''' thrown, and the server's messages are returned in Information.
     ''' </summary>
-    Public Function Execute(Optional ClientID? As Integer = Nothing) As DAL.Framework.ProcResult
+    Public Function Execute(Optional ClientID? As Integer = Nothing, Optional WebUID? As Integer = Nothing) As DAL.Framework.ProcResult
 
         Dim pList As New List(Of SqlClient.SqlParameter)
         Dim SourceString As String = Nothing
@@ -171,6 +171,7 @@ Public Class API
         Try
             ' set Params for proc
             pList.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            pList.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
 
             ' create result item
             Dim result As New DAL.Framework.ProcResult With {.ProcName = "usp_ProcessClient_ReadyToSendToCCH", .RootName = "Client_ReadyToSendToCCH",

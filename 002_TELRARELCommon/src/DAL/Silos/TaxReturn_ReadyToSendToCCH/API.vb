@@ -173,7 +173,7 @@ Namespace DAL.Silos.TaxReturn_ReadyToSendToCCH
 		''' </summary>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Function Execute(Optional TaxReturnID As Integer? = Nothing, Optional ClientID As Integer? = Nothing) As ProcResult
+		Public Function Execute(Optional TaxReturnID As Integer? = Nothing, Optional ClientID As Integer? = Nothing, Optional WebUID As Integer? = Nothing) As ProcResult
 			Dim parameters As New List(Of SqlParameter)
 			Dim newItem As String = Nothing
 
@@ -181,6 +181,7 @@ Namespace DAL.Silos.TaxReturn_ReadyToSendToCCH
 			Try
 				'Specify the parameters
 				parameters.Add(Helpers.ParameterHelper.CreateParameter("TaxReturnID", SqlDbType.Int, ParameterDirection.Input, TaxReturnID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
 
 				' Returns a result object describing the run; failures are recorded through
 				' Finalise instead of being thrown.
