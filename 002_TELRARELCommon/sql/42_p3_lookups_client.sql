@@ -528,12 +528,13 @@ CREATE FUNCTION usp_getclient_taxreturnreminderlist(
     p_clientid int DEFAULT NULL)
 RETURNS TABLE (clientid int, clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
-    -- the active web clients due a tax return reminder, under their office's workflow (company)
-    -- and mail server
+    -- the active clients taking reminders whose tax questionnaire is still open (Open or Proforma
+    -- Pending) and who have not been reminded since it was added, under their office's workflow
+    -- (company) and mail server
     SELECT t.clientid::int AS clientid,
            concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            COALESCE(j1.companyname, cf.appnamespace)::varchar AS companyname,
-           t.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(t.emailaddress, ''), t.compositeemailaddress)::varchar AS emailaddress,
            COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
            COALESCE(o.iseust, false) AS iseustserviceline,
@@ -546,7 +547,9 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN workflowtype j1 ON j1.workflowtypeid = COALESCE(t.workflowtypeid, o.workflowtypeid)
     LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, o.emailremoteserverid, 1)
     CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
-    WHERE t.hastaxreturnreminder AND t.isactive AND NULLIF(t.emailaddress, '') IS NOT NULL
+    WHERE t.hastaxreturnreminder AND t.isactive AND COALESCE(NULLIF(t.emailaddress, ''), t.compositeemailaddress) <> ''
+      AND EXISTS (SELECT FROM taxreturn r WHERE r.clientid = t.clientid AND r.taxreturnstatusid IN (1, 9)
+                  AND (t.taxreturnremindersentdatetime IS NULL OR t.taxreturnremindersentdatetime < r.addeddatetime))
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
     ORDER BY t.clientid
 $$;

@@ -547,7 +547,7 @@ LANGUAGE sql STABLE AS $$
     -- under the office's workflow (company) and mail server
     SELECT concat_ws(' ', c.firstname, c.lastname)::varchar AS clientname,
            COALESCE(w.companyname, cf.appnamespace)::varchar AS companyname,
-           c.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(c.emailaddress, ''), c.compositeemailaddress)::varchar AS emailaddress,
            t.engagementletterid::int AS engagementletterid,
            c.firstname::varchar AS firstname,
            o.phoneno::varchar AS officephoneno,
@@ -565,7 +565,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN workflowtype w ON w.workflowtypeid = COALESCE(c.workflowtypeid, o.workflowtypeid)
     LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(o.emailremoteserverid, 6)
     CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
-    WHERE t.termssentdatetime IS NULL AND NULLIF(c.emailaddress, '') IS NOT NULL
+    WHERE t.termssentdatetime IS NULL AND COALESCE(NULLIF(c.emailaddress, ''), c.compositeemailaddress) <> ''
     ORDER BY t.engagementletterid
 $$;
 
