@@ -1,0 +1,48 @@
+Imports TELRAREL.Common.DAL
+Imports TELRAREL.Common.DAL.Constants
+Imports TELRAREL.Common.Helpers
+Imports TELRAREL.Common.Jobs
+Imports Xunit
+
+''' <summary>
+''' The mailing jobs' rules, run through JobManager.Execute against the mail server .ci/run starts on
+''' 127.0.0.1:8025 (each mail a file in /tmp/telrarel-mail/new).
+''' </summary>
+Public Class MailerJobTests
+
+    Private Const MailFolder As String = "/tmp/telrarel-mail/new"
+    Private Const SecurityRefreshJobID As Integer = 1144
+    Private Const PlainUserID As Integer = 2
+
+    Public Sub New()
+        Dim service As New AppDBService()
+        RENNONOR.DataLayer = service
+        Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
+    End Sub
+
+    ''' <summary>The mails received since the given time, as text.</summary>
+    Private Shared Function MailsSince(start As Date) As List(Of String)
+        Return (From f In New IO.DirectoryInfo(MailFolder).GetFiles() Where f.LastWriteTime >= start.AddSeconds(-1) Select IO.File.ReadAllText(f.FullName)).ToList
+    End Function
+
+    Private Shared Sub AssertRan(result As Models.JobExecutionResult)
+        Assert.True(result.Result = Enums.EventStatus.Completed OrElse result.Result = Enums.EventStatus.CompletedWithWarnings, result.ResultText)
+    End Sub
+
+    <Fact>
+    Public Sub SecurityRefresh_MailsATemporaryPasswordOnlyToTheUserWhoseResetIsPending()
+        ' A first run settles every user (one with no login yet is sent a password too).
+        AssertRan(JobManager.Execute(jobID:=SecurityRefreshJobID))
+        ' As the Users list's Reset Password does.
+        Dim reset = RENNONOR.DataLayer.DBUser_AdminPasswordResetRequest.Execute(PlainUserID, False)
+        Assert.True(reset.Success, reset.ExtendedErrorMessage)
+        Dim start As Date = Date.Now
+
+        AssertRan(JobManager.Execute(jobID:=SecurityRefreshJobID))
+
+        Dim sent = MailsSince(start).Where(Function(m) m.Contains("Subject: Your Total Tax login details")).ToList
+        Assert.Contains(sent, Function(m) m.Contains("X-RcptTo: user@127.0.0.1"))
+        Assert.DoesNotContain(sent, Function(m) m.Contains("X-RcptTo: admin@127.0.0.1"))
+    End Sub
+
+End Class
