@@ -179,7 +179,9 @@ CREATE FUNCTION usp_getdbuser_webemailverify(
 RETURNS TABLE (companyname varchar, compositeusername varchar, displayname varchar, emailaddress varchar, emailremoteserverid int, isadminsignup boolean, isemailaddresschanged boolean, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, validationcode varchar, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
     -- a web user is a client's user: the mail goes out under the client's office and workflow
-    -- (company), replying to the office's mail server
+    -- (company), replying to the office's mail server. The database keeps no record of whether an
+    -- administrator signed the user up or the address was changed (the web site knows), so
+    -- isadminsignup and isemailaddresschanged are false: the plain sign-up text.
     SELECT COALESCE(w.companyname, cf.appnamespace)::varchar AS companyname,
            t.username::varchar AS compositeusername,
            t.displayname::varchar AS displayname,

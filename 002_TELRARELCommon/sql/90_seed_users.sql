@@ -98,6 +98,7 @@ INSERT INTO dbscheduler (schedulerid, schedulername) VALUES (1, 'Main');
 SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);
 INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 1934, '02:00');
 
--- The server's date and time are read on every call: they are never cached.
+-- The server's date and time are read on every call: they are never cached. Nor is the one user a
+-- verification e-mail is sent to.
 UPDATE dbprocdata SET cacheexpirymins = 0
-WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime');
+WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime', 'usp_GetDBUser_WebEmailVerify');

@@ -69,8 +69,8 @@ Public Class API
             ' wins. A truncated item serves only identical parameters.
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
-                ' The procedure takes no parameters, so every cached item holds all rows and
-                ' ApplyLinq filters them.
+                ' The procedure returns the one user asked for; its rows are seeded never to be
+                ' cached (cache expiry 0), so no item for another user is left here.
                 result = item
                 Exit For
             Next

@@ -19,7 +19,7 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {}
+            Return New List(Of SqlParameter) From {ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, UserID)}
         End Get
     End Property
 
