@@ -179,6 +179,7 @@ CREATE TABLE client (
     hasuser boolean NOT NULL DEFAULT false,
     phonecodecountryid int,
     hastaxreturnreminder boolean NOT NULL DEFAULT false,
+    taxreturnremindersentdatetime timestamp,
     compositeemailaddress varchar,
     compositesocialsecurityno varchar,
     hastwofactor boolean NOT NULL DEFAULT false,
