@@ -1,16 +1,129 @@
 -- Procedures of part P4-practice-cch-fx: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- A project's days and KPI statuses are computed once, when read, from its workflow actions
+-- (telrarel_projectrow, as of a report date): the project Gets, To Do list and Projects At Risk
+-- read them through the view telrarel_project, the reports (44_p5) from the function.
+-- KPI statuses (kpistatus): in house 1 Not Yet In House, 2 Within KPI, 3 At Risk (more than 80%
+-- of the KPI days), 4 Exceeded KPI; a team role 2 Within KPI or 4 Exceeded KPI (isrole, the
+-- role filters' list). Report statuses (kpireportstatus, Enums.KPIReportStatus) compare the days with
+-- the KPI days as the screens head them: exceeded by more than 50% (large margin), by more than
+-- 10% (small margin), within +/-10% (met), within by more than 10% (large margin).
+CREATE FUNCTION telrarel_kpireportstatus(p_days numeric, p_kpidays int)
+RETURNS int LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE WHEN p_days IS NULL OR COALESCE(p_kpidays, 0) <= 0 THEN NULL
+                WHEN p_days > p_kpidays * 1.5 THEN 1
+                WHEN p_days > p_kpidays * 1.1 THEN 2
+                WHEN p_days >= p_kpidays * 0.9 THEN 3
+                ELSE 4 END
+$$;
+
+-- Each workflow action of a project, up to the report date, as a span from its date to the next
+-- action's date (or the report date), with the status, team role and team member it moved to.
+CREATE FUNCTION telrarel_projectspan(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, projectactionid int, spanfrom date, spanto date, workflowstatusid int,
+    isinhouse boolean, iscomplete boolean, isworkable boolean, teamroleid int, teammemberuid int)
+LANGUAGE sql STABLE AS $$
+    SELECT a.projectid, a.projectactionid, a.actiondate,
+           COALESCE(lead(a.actiondate) OVER w, COALESCE(p_reportdate, current_date)),
+           a.workflowstatusid, COALESCE(s.isinhouse, false), COALESCE(s.iscomplete, false),
+           COALESCE(s.isworkable, false), a.teamroleid, a.assigntouid
+    FROM (SELECT pa.projectid, pa.projectactionid, pa.assigntouid,
+                 (CASE WHEN pa.isoverrideaddedby THEN COALESCE(pa.overrideaddeddatetime, pa.addeddatetime)
+                       ELSE pa.addeddatetime END)::date AS actiondate,
+                 COALESCE(wa.assigntoworkflowstatusid, pa.workflowstatusid) AS workflowstatusid,
+                 COALESCE(pa.assigntoteamroleid, wa.assigntoteamroleid) AS teamroleid
+          FROM projectaction pa
+          LEFT JOIN workflowaction wa ON wa.workflowactionid = pa.workflowactionid) a
+    LEFT JOIN workflowstatus s ON s.workflowstatusid = a.workflowstatusid
+    WHERE p_reportdate IS NULL OR a.actiondate <= p_reportdate
+    WINDOW w AS (PARTITION BY a.projectid ORDER BY a.actiondate, a.projectactionid)
+$$;
+
+-- Days each team member held each team role on a project (complete spans aside), with the role's
+-- KPI days from the service line of the project's office.
+CREATE FUNCTION telrarel_projectroledays(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, teamroleid int, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpireportstatusid int)
+LANGUAGE sql STABLE AS $$
+    SELECT d.projectid, d.teamroleid, d.teammemberuid, d.days, r.rolekpidays,
+           telrarel_kpireportstatus(d.days, r.rolekpidays)
+    FROM (SELECT s.projectid, s.teamroleid, s.teammemberuid, sum(s.spanto - s.spanfrom)::numeric AS days
+          FROM telrarel_projectspan(p_reportdate) s
+          WHERE NOT s.iscomplete AND s.teamroleid IS NOT NULL
+          GROUP BY s.projectid, s.teamroleid, s.teammemberuid) d
+    JOIN project p ON p.projectid = d.projectid
+    LEFT JOIN office o ON o.officeid = p.officeid
+    LEFT JOIN servicelinerole r ON r.servicelineid = o.servicelineid AND r.teamroleid = d.teamroleid
+$$;
+
+-- One row a project as of the report date: its names, days in house and in its present role, KPI
+-- days and KPI statuses. Projects added after the report date are left out.
+CREATE FUNCTION telrarel_projectrow(p_reportdate date DEFAULT NULL)
+RETURNS TABLE (projectid int, projectfullname varchar, clientid int, clientname varchar, officeid int, officename varchar,
+    servicelineid int, servicelinename varchar, workflowtypeid int, workflowtypename varchar, projectcomplexityid int,
+    projectcomplexityname varchar, projecttypeid int, hasparentproject boolean, hasnoparentproject boolean, formqty int,
+    taxyearcount int, isurgent boolean, inhousedate date, completeddate date, inhousedays numeric, inhousekpidays int,
+    inhousekpistatusid int, inhousekpireportstatusid int, workflowstatusid int, workflowstatusname varchar, isworkable boolean,
+    teamroleid int, teamrolename varchar, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpistatusid int,
+    trafficlightid int)
+LANGUAGE sql STABLE AS $$
+    WITH s AS (SELECT * FROM telrarel_projectspan(p_reportdate)),
+    f AS (SELECT s.projectid, min(s.spanfrom) FILTER (WHERE s.isinhouse) AS inhousedate,
+                 min(s.spanfrom) FILTER (WHERE s.iscomplete) AS completeddate
+          FROM s GROUP BY s.projectid),
+    c AS (SELECT DISTINCT ON (s.projectid) s.* FROM s ORDER BY s.projectid, s.spanfrom DESC, s.projectactionid DESC),
+    rd AS (SELECT * FROM telrarel_projectroledays(p_reportdate)),
+    k AS (SELECT p.*, cl.firstname, cl.lastname, pt.projecttypename, pt.hasparentproject AS typehasparent,
+                 o.officename, o.servicelineid, sl.servicelinename, sl.inhousekpidays AS slkpidays,
+                 f.inhousedate, COALESCE(f.completeddate, CASE WHEN p_reportdate IS NULL OR p.completeddate <= p_reportdate THEN p.completeddate END) AS donedate,
+                 c.workflowstatusid AS curstatusid, c.isworkable AS curworkable, c.teamroleid AS curroleid, c.teammemberuid AS curuid,
+                 c.iscomplete AS curcomplete
+          FROM project p
+          LEFT JOIN client cl ON cl.clientid = p.clientid
+          LEFT JOIN projecttype pt ON pt.projecttypeid = p.projecttypeid
+          LEFT JOIN office o ON o.officeid = p.officeid
+          LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
+          LEFT JOIN f ON f.projectid = p.projectid
+          LEFT JOIN c ON c.projectid = p.projectid
+          WHERE p_reportdate IS NULL OR p.addeddatetime::date <= p_reportdate),
+    d AS (SELECT k.*, CASE WHEN k.inhousedate IS NOT NULL
+                           THEN (COALESCE(k.donedate, p_reportdate, current_date) - k.inhousedate)::numeric END AS ihdays,
+                 rd.teamroledays AS trdays, rd.rolekpidays AS rkdays
+          FROM k
+          LEFT JOIN LATERAL (SELECT sum(r.teamroledays) AS teamroledays, max(r.rolekpidays) AS rolekpidays
+                             FROM rd r
+                             WHERE r.projectid = k.projectid AND r.teamroleid = k.curroleid AND NOT COALESCE(k.curcomplete, false)) rd ON true),
+    e AS (SELECT d.*, CASE WHEN d.ihdays IS NULL THEN 1
+                           WHEN d.ihdays > d.slkpidays THEN 4
+                           WHEN d.ihdays > d.slkpidays * 0.8 THEN 3
+                           ELSE 2 END AS ihstatus
+          FROM d)
+    SELECT e.projectid,
+           concat_ws(' - ', NULLIF(concat_ws(' ', e.firstname, e.lastname), ''), COALESCE(e.projectname, e.projecttypename),
+                     CASE WHEN e.taxyearto IS NOT NULL AND e.taxyearto <> e.taxyearfrom THEN e.taxyearfrom || '-' || e.taxyearto
+                          ELSE e.taxyearfrom::text END)::varchar,
+           e.clientid, concat_ws(' ', e.firstname, e.lastname)::varchar, e.officeid, e.officename, e.servicelineid, e.servicelinename,
+           e.workflowtypeid, wt.workflowtypename, e.projectcomplexityid, pc.projectcomplexityname, e.projecttypeid,
+           COALESCE(e.typehasparent, false), e.parentprojectid IS NULL, e.formqty,
+           COALESCE(e.taxyearto - e.taxyearfrom + 1, 1), e.isurgent, e.inhousedate, e.donedate, e.ihdays, e.slkpidays,
+           e.ihstatus, CASE WHEN e.donedate IS NOT NULL THEN telrarel_kpireportstatus(e.ihdays, e.slkpidays) END,
+           e.curstatusid, ws.workflowstatusname, COALESCE(e.curworkable, false),
+           e.curroleid, tr.teamrolename, e.curuid, e.trdays, e.rkdays,
+           CASE WHEN e.trdays IS NULL OR e.rkdays IS NULL THEN NULL WHEN e.trdays > e.rkdays THEN 4 ELSE 2 END,
+           CASE e.ihstatus WHEN 2 THEN 1 WHEN 3 THEN 2 WHEN 4 THEN 3 ELSE 7 END
+    FROM e
+    LEFT JOIN workflowtype wt ON wt.workflowtypeid = e.workflowtypeid
+    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = e.projectcomplexityid
+    LEFT JOIN workflowstatus ws ON ws.workflowstatusid = e.curstatusid
+    LEFT JOIN teamrole tr ON tr.teamroleid = e.curroleid
+$$;
+
 -- Every figure and name the project Gets read, computed once from the project, its client, office,
--- type and actions: the days in house (since the first action into an in-house status) and with
--- the current team role (since the last action) against the service line's KPIs, the workflow
--- status and team role the project is assigned to, and the users who worked each team role.
+-- type and actions: the days in house and in the current team role, their KPI days and statuses
+-- as of today (telrarel_projectrow), the workflow status and team role the project is assigned
+-- to, and the users who worked each team role.
 CREATE VIEW telrarel_project AS
-SELECT p.*,
-       CASE WHEN p.inhousekpidays IS NULL OR p.inhousedays IS NULL THEN 1
-            WHEN p.inhousedays > p.inhousekpidays THEN 4
-            WHEN p.inhousedays > 0.8 * p.inhousekpidays THEN 3 ELSE 2 END AS inhousekpistatusid,
-       CASE WHEN p.rolekpidays IS NULL OR p.iscomplete THEN NULL WHEN p.teamroledays > p.rolekpidays THEN 4 ELSE 2 END AS rolekpistatusid
+SELECT p.*
 FROM (
     SELECT t.projectid, t.cchformid, t.filingmethodid, t.formqty, t.originalduedate, t.parentprojectid, t.projectcomplexityid,
            t.projectname, t.projecttypeid, t.taxyearfrom, t.taxyearto, t.clientid, t.projectcomplexitynotes, t.kpideliverydate,
@@ -32,11 +145,7 @@ FROM (
            c.adminuid, c.taxcontactuid, c.isactive,
            ua.displayname AS adminuserdisplayname, ut.displayname AS taxcontactuserdisplayname, us.displayname AS salespersonuserdisplayname,
            u.displayname AS assignedtouserdisplayname, u.nextworkingdate,
-           sl.inhousekpidays, slr.rolekpidays,
-           (SELECT (COALESCE(t.completeddate, current_date) - min(a.addeddatetime)::date)::numeric FROM projectaction a
-            JOIN workflowaction wa ON wa.workflowactionid = a.workflowactionid
-            JOIN workflowstatus s ON s.workflowstatusid = wa.assigntoworkflowstatusid WHERE a.projectid = t.projectid AND s.isinhouse) AS inhousedays,
-           (current_date - COALESCE((SELECT max(a.addeddatetime) FROM projectaction a WHERE a.projectid = t.projectid), t.addeddatetime)::date)::numeric AS teamroledays,
+           k.inhousekpidays, k.rolekpidays, k.inhousedays, k.teamroledays, k.inhousekpistatusid, k.rolekpistatusid,
            (SELECT count(*) FROM clientextensiontype e WHERE e.clientid = t.clientid AND e.taxyear BETWEEN t.taxyearfrom AND COALESCE(t.taxyearto, t.taxyearfrom))::int AS clientextensiontypecount,
            (SELECT count(*) FROM project r WHERE r.clientid = t.clientid AND r.projectid <> t.projectid)::int AS relatedprojectcount,
            (SELECT count(*) FROM projectaction a WHERE a.projectid = t.projectid)::int AS projectactioncount,
@@ -56,8 +165,7 @@ FROM (
     LEFT JOIN client c ON c.clientid = t.clientid
     LEFT JOIN affiliation af ON af.affiliationid = c.affiliationid
     LEFT JOIN office o ON o.officeid = t.officeid
-    LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
-    LEFT JOIN servicelinerole slr ON slr.servicelineid = o.servicelineid AND slr.teamroleid = t.assignedtoteamroleid
+    LEFT JOIN telrarel_projectrow() k ON k.projectid = t.projectid
     LEFT JOIN filingmethod fm ON fm.filingmethodid = t.filingmethodid
     LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = t.projectcomplexityid
     LEFT JOIN projecttype pt ON pt.projecttypeid = t.projecttypeid

@@ -2,125 +2,14 @@
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
 -- Report figures are computed when read, from the projects' workflow actions, timesheets and
--- assessments. KPI statuses (kpistatus): 1 Within KPI, 2 At Risk (in house 80% or more of the
--- KPI days), 3 Exceeded KPI, 4 Not Yet In House; 5 and 6 are the role statuses Within KPI and
--- Exceeded KPI. Report statuses (kpireportstatus, Enums.KPIReportStatus) compare the days with
--- the KPI days as the screens head them: exceeded by more than 50% (large margin), by more than
--- 10% (small margin), within +/-10% (met), within by more than 10% (large margin).
-CREATE FUNCTION telrarel_kpireportstatus(p_days numeric, p_kpidays int)
-RETURNS int LANGUAGE sql IMMUTABLE AS $$
-    SELECT CASE WHEN p_days IS NULL OR COALESCE(p_kpidays, 0) <= 0 THEN NULL
-                WHEN p_days > p_kpidays * 1.5 THEN 1
-                WHEN p_days > p_kpidays * 1.1 THEN 2
-                WHEN p_days >= p_kpidays * 0.9 THEN 3
-                ELSE 4 END
-$$;
+-- assessments; a project's days and KPI statuses (ids as kpistatus) from telrarel_projectrow
+-- (43_p4), as the project screens read them.
 
 -- A quality rating as a number: its text when that is a number, else its id.
 CREATE FUNCTION telrarel_ratingvalue(p_qualityratingid int)
 RETURNS numeric LANGUAGE sql STABLE AS $$
     SELECT COALESCE(NULLIF(substring(r.rating FROM '^\s*([0-9]+(\.[0-9]+)?)'), '')::numeric, r.qualityratingid::numeric)
     FROM qualityrating r WHERE r.qualityratingid = p_qualityratingid
-$$;
-
--- Each workflow action of a project, up to the report date, as a span from its date to the next
--- action's date (or the report date), with the status, team role and team member it moved to.
-CREATE FUNCTION telrarel_projectspan(p_reportdate date DEFAULT NULL)
-RETURNS TABLE (projectid int, projectactionid int, spanfrom date, spanto date, workflowstatusid int,
-    isinhouse boolean, iscomplete boolean, isworkable boolean, teamroleid int, teammemberuid int)
-LANGUAGE sql STABLE AS $$
-    SELECT a.projectid, a.projectactionid, a.actiondate,
-           COALESCE(lead(a.actiondate) OVER w, COALESCE(p_reportdate, current_date)),
-           a.workflowstatusid, COALESCE(s.isinhouse, false), COALESCE(s.iscomplete, false),
-           COALESCE(s.isworkable, false), a.teamroleid, a.assigntouid
-    FROM (SELECT pa.projectid, pa.projectactionid, pa.assigntouid,
-                 (CASE WHEN pa.isoverrideaddedby THEN COALESCE(pa.overrideaddeddatetime, pa.addeddatetime)
-                       ELSE pa.addeddatetime END)::date AS actiondate,
-                 COALESCE(wa.assigntoworkflowstatusid, pa.workflowstatusid) AS workflowstatusid,
-                 COALESCE(pa.assigntoteamroleid, wa.assigntoteamroleid) AS teamroleid
-          FROM projectaction pa
-          LEFT JOIN workflowaction wa ON wa.workflowactionid = pa.workflowactionid) a
-    LEFT JOIN workflowstatus s ON s.workflowstatusid = a.workflowstatusid
-    WHERE p_reportdate IS NULL OR a.actiondate <= p_reportdate
-    WINDOW w AS (PARTITION BY a.projectid ORDER BY a.actiondate, a.projectactionid)
-$$;
-
--- Days each team member held each team role on a project (complete spans aside), with the role's
--- KPI days from the service line of the project's office.
-CREATE FUNCTION telrarel_projectroledays(p_reportdate date DEFAULT NULL)
-RETURNS TABLE (projectid int, teamroleid int, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpireportstatusid int)
-LANGUAGE sql STABLE AS $$
-    SELECT d.projectid, d.teamroleid, d.teammemberuid, d.days, r.rolekpidays,
-           telrarel_kpireportstatus(d.days, r.rolekpidays)
-    FROM (SELECT s.projectid, s.teamroleid, s.teammemberuid, sum(s.spanto - s.spanfrom)::numeric AS days
-          FROM telrarel_projectspan(p_reportdate) s
-          WHERE NOT s.iscomplete AND s.teamroleid IS NOT NULL
-          GROUP BY s.projectid, s.teamroleid, s.teammemberuid) d
-    JOIN project p ON p.projectid = d.projectid
-    LEFT JOIN office o ON o.officeid = p.officeid
-    LEFT JOIN servicelinerole r ON r.servicelineid = o.servicelineid AND r.teamroleid = d.teamroleid
-$$;
-
--- One row a project as of the report date: its names, days in house and in its present role, KPI
--- days and KPI statuses. Projects added after the report date are left out.
-CREATE FUNCTION telrarel_projectrow(p_reportdate date DEFAULT NULL)
-RETURNS TABLE (projectid int, projectfullname varchar, clientid int, clientname varchar, officeid int, officename varchar,
-    servicelineid int, servicelinename varchar, workflowtypeid int, workflowtypename varchar, projectcomplexityid int,
-    projectcomplexityname varchar, projecttypeid int, hasparentproject boolean, hasnoparentproject boolean, formqty int,
-    taxyearcount int, isurgent boolean, inhousedate date, completeddate date, inhousedays numeric, inhousekpidays int,
-    inhousekpistatusid int, inhousekpireportstatusid int, workflowstatusid int, workflowstatusname varchar, isworkable boolean,
-    teamroleid int, teamrolename varchar, teammemberuid int, teamroledays numeric, rolekpidays int, rolekpistatusid int,
-    trafficlightid int)
-LANGUAGE sql STABLE AS $$
-    WITH s AS (SELECT * FROM telrarel_projectspan(p_reportdate)),
-    f AS (SELECT s.projectid, min(s.spanfrom) FILTER (WHERE s.isinhouse) AS inhousedate,
-                 min(s.spanfrom) FILTER (WHERE s.iscomplete) AS completeddate
-          FROM s GROUP BY s.projectid),
-    c AS (SELECT DISTINCT ON (s.projectid) s.* FROM s ORDER BY s.projectid, s.spanfrom DESC, s.projectactionid DESC),
-    rd AS (SELECT * FROM telrarel_projectroledays(p_reportdate)),
-    k AS (SELECT p.*, cl.firstname, cl.lastname, pt.projecttypename, pt.hasparentproject AS typehasparent,
-                 o.officename, o.servicelineid, sl.servicelinename, sl.inhousekpidays AS slkpidays,
-                 f.inhousedate, COALESCE(f.completeddate, CASE WHEN p_reportdate IS NULL OR p.completeddate <= p_reportdate THEN p.completeddate END) AS donedate,
-                 c.workflowstatusid AS curstatusid, c.isworkable AS curworkable, c.teamroleid AS curroleid, c.teammemberuid AS curuid,
-                 c.iscomplete AS curcomplete
-          FROM project p
-          LEFT JOIN client cl ON cl.clientid = p.clientid
-          LEFT JOIN projecttype pt ON pt.projecttypeid = p.projecttypeid
-          LEFT JOIN office o ON o.officeid = p.officeid
-          LEFT JOIN serviceline sl ON sl.servicelineid = o.servicelineid
-          LEFT JOIN f ON f.projectid = p.projectid
-          LEFT JOIN c ON c.projectid = p.projectid
-          WHERE p_reportdate IS NULL OR p.addeddatetime::date <= p_reportdate),
-    d AS (SELECT k.*, CASE WHEN k.inhousedate IS NOT NULL
-                           THEN (COALESCE(k.donedate, p_reportdate, current_date) - k.inhousedate)::numeric END AS ihdays,
-                 rd.teamroledays AS trdays, rd.rolekpidays AS rkdays
-          FROM k
-          LEFT JOIN LATERAL (SELECT sum(r.teamroledays) AS teamroledays, max(r.rolekpidays) AS rolekpidays
-                             FROM rd r
-                             WHERE r.projectid = k.projectid AND r.teamroleid = k.curroleid AND NOT COALESCE(k.curcomplete, false)) rd ON true),
-    e AS (SELECT d.*, CASE WHEN d.ihdays IS NULL THEN 4
-                           WHEN d.ihdays > d.slkpidays THEN 3
-                           WHEN d.ihdays >= d.slkpidays * 0.8 THEN 2
-                           ELSE 1 END AS ihstatus
-          FROM d)
-    SELECT e.projectid,
-           concat_ws(' - ', NULLIF(concat_ws(' ', e.firstname, e.lastname), ''), COALESCE(e.projectname, e.projecttypename),
-                     CASE WHEN e.taxyearto IS NOT NULL AND e.taxyearto <> e.taxyearfrom THEN e.taxyearfrom || '-' || e.taxyearto
-                          ELSE e.taxyearfrom::text END)::varchar,
-           e.clientid, concat_ws(' ', e.firstname, e.lastname)::varchar, e.officeid, e.officename, e.servicelineid, e.servicelinename,
-           e.workflowtypeid, wt.workflowtypename, e.projectcomplexityid, pc.projectcomplexityname, e.projecttypeid,
-           COALESCE(e.typehasparent, false), e.parentprojectid IS NULL, e.formqty,
-           COALESCE(e.taxyearto - e.taxyearfrom + 1, 1), e.isurgent, e.inhousedate, e.donedate, e.ihdays, e.slkpidays,
-           e.ihstatus, CASE WHEN e.donedate IS NOT NULL THEN telrarel_kpireportstatus(e.ihdays, e.slkpidays) END,
-           e.curstatusid, ws.workflowstatusname, COALESCE(e.curworkable, false),
-           e.curroleid, tr.teamrolename, e.curuid, e.trdays, e.rkdays,
-           CASE WHEN e.trdays IS NULL THEN NULL WHEN e.trdays > e.rkdays THEN 6 ELSE 5 END,
-           CASE e.ihstatus WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 7 END
-    FROM e
-    LEFT JOIN workflowtype wt ON wt.workflowtypeid = e.workflowtypeid
-    LEFT JOIN projectcomplexity pc ON pc.projectcomplexityid = e.projectcomplexityid
-    LEFT JOIN workflowstatus ws ON ws.workflowstatusid = e.curstatusid
-    LEFT JOIN teamrole tr ON tr.teamroleid = e.curroleid
 $$;
 
 -- A team member's job title, its group, user group and location.
@@ -490,9 +379,9 @@ LANGUAGE sql STABLE AS $$
            g.n::int, g.notyet::int, COALESCE(p_hasnoparentproject, false), g.hours,
            round(1.0 * g.hours / NULLIF(sum(g.hours) OVER (), 0), 4)
     FROM (SELECT r.teamroleid, r.teamrolename, count(*) AS n,
-                 count(*) FILTER (WHERE r.inhousekpistatusid = 1) AS within, count(*) FILTER (WHERE r.inhousekpistatusid = 2) AS atrisk,
-                 count(*) FILTER (WHERE r.inhousekpistatusid = 3) AS exceeded, count(*) FILTER (WHERE r.inhousekpistatusid = 4) AS notyet,
-                 count(*) FILTER (WHERE r.rolekpistatusid = 5) AS rolewithin, count(*) FILTER (WHERE r.rolekpistatusid = 6) AS roleexceeded,
+                 count(*) FILTER (WHERE r.inhousekpistatusid = 2) AS within, count(*) FILTER (WHERE r.inhousekpistatusid = 3) AS atrisk,
+                 count(*) FILTER (WHERE r.inhousekpistatusid = 4) AS exceeded, count(*) FILTER (WHERE r.inhousekpistatusid = 1) AS notyet,
+                 count(*) FILTER (WHERE r.rolekpistatusid = 2) AS rolewithin, count(*) FILTER (WHERE r.rolekpistatusid = 4) AS roleexceeded,
                  COALESCE(sum((SELECT sum(x.efficiencyhours) FROM projecttypeefficiency x
                                 WHERE x.projecttypeid = r.projecttypeid AND x.projectcomplexityid = r.projectcomplexityid
                                   AND x.teamroleid = r.teamroleid)), 0) AS hours

@@ -449,7 +449,7 @@ BEGIN
         assignedtouid = r.teammemberuid, completeddate = r.completeddate, iscomplete = r.completeddate IS NOT NULL,
         isnotcomplete = r.completeddate IS NULL, kpistatusid = r.inhousekpistatusid,
         inhousekpireportstatusid = r.inhousekpireportstatusid, inhousekpitrafficlightid = r.trafficlightid,
-        rolekpitrafficlightid = CASE r.rolekpistatusid WHEN 5 THEN 1 WHEN 6 THEN 3 END
+        rolekpitrafficlightid = CASE r.rolekpistatusid WHEN 2 THEN 1 WHEN 4 THEN 3 END
     FROM telrarel_projectrow() r
     WHERE r.projectid = p.projectid AND r.workflowstatusid IS NOT NULL
       AND (p.assignedtoworkflowstatusid, p.assignedtoteamroleid, p.assignedtouid, p.completeddate, p.kpistatusid,
