@@ -85,6 +85,10 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
         Assert.Equal(20, row.Field(Of Integer?)("INHOUSEKPIDAYS"))
         Assert.Equal(Constants.Enums.KPIReportStatus.WithinKPIByLargeMargin, CType(row.Field(Of Integer?)("INHOUSEKPIREPORTSTATUSID"), Constants.Enums.KPIReportStatus))
         Assert.Equal("Test Office", row.Field(Of String)("OFFICENAME"))
+        ' Project Details reads the same days, from the same override dates, as the report.
+        Dim details = DataLayer().Project.Get(9701)
+        Assert.True(details.Success, details.ExtendedErrorMessage)
+        Assert.Equal(15D, details.GetSingleValue(Of Decimal?)(Silos.Project.Fields.INHOUSEDAYS))
     End Sub
 
     <Fact>
