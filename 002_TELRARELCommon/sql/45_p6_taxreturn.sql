@@ -1,6 +1,94 @@
 -- Procedures of part P6-taxreturn: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- A section's state (QuestionStatus) on a tax return, read from the answers its editor saves: the
+-- section's own Y/N answer column (<section>ynanswerid), or the columns named below where the
+-- section keeps its answers under other names. Not Started while none is given, In Progress while
+-- some are, Complete once all are.
+CREATE FUNCTION telrarel_sectionstatusid(p_taxreturnid int, p_screenname varchar)
+RETURNS int
+LANGUAGE sql STABLE AS $$
+    SELECT CASE WHEN count(*) FILTER (WHERE j.r ->> k.k IS NOT NULL) = 0 THEN 1
+                WHEN count(*) FILTER (WHERE j.r ->> k.k IS NULL) = 0 THEN 3
+                ELSE 2 END
+    FROM (SELECT to_jsonb(t) AS r FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
+    CROSS JOIN LATERAL unnest(CASE lower(substr(p_screenname, 11))
+        WHEN 'start' THEN ARRAY['taxyear', 'countryid']
+        WHEN 'client' THEN ARRAY['firstname', 'lastname', 'birthdate']
+        WHEN 'nationality' THEN ARRAY['nationalitytypeid']
+        WHEN 'bankaccount' THEN ARRAY['usbankynanswerid']
+        WHEN 'residentialaddress' THEN ARRAY['residentialstreetaddress', 'residentialcountryid']
+        WHEN 'maritalstatus' THEN ARRAY['maritalstatusid']
+        WHEN 'nonusemploymentincome' THEN ARRAY['nonusemploymentynanswerid']
+        WHEN 'usemploymentincome' THEN ARRAY['usemploymentynanswerid']
+        WHEN 'dateleftus' THEN ARRAY['livedinusynanswerid']
+        WHEN 'lasttaxfileyear' THEN ARRAY['lasttaxfileyeartypeid']
+        WHEN 'gift' THEN ARRAY['receivedgiftynanswerid', 'receivedcorporategiftynanswerid', 'givengiftynanswerid']
+        WHEN 'expenses' THEN ARRAY['usexpenseynanswerid', 'nonusexpenseynanswerid']
+        WHEN 'nonustaxpaid' THEN ARRAY['nonustaxynanswerid']
+        WHEN 'ustaxpaid' THEN ARRAY['ustaxynanswerid']
+        WHEN 'propertyexpense' THEN ARRAY['propertyincomeynanswerid']
+        WHEN 'propertyimprovement' THEN ARRAY['propertyincomeynanswerid']
+        WHEN 'capitalgainpropertyimprovement' THEN ARRAY['capitalgainpropertyynanswerid']
+        WHEN 'capitalgainpropertyrentalperiod' THEN ARRAY['capitalgainpropertyynanswerid']
+        WHEN 'nonusselfemploymentexpense' THEN ARRAY['nonusselfemploymentynanswerid']
+        WHEN 'nonusselfemploymentvehicle' THEN ARRAY['nonusselfemploymentynanswerid']
+        WHEN 'usselfemploymentexpense' THEN ARRAY['usselfemploymentynanswerid']
+        WHEN 'usselfemploymentvehicle' THEN ARRAY['usselfemploymentynanswerid']
+        WHEN 'uscharitycontribution' THEN ARRAY['usexpenseynanswerid']
+        WHEN 'pficsale' THEN ARRAY['pficynanswerid']
+        WHEN 'statefilingidentity' THEN ARRAY['identitytypeid']
+        WHEN 'homehistory' THEN ARRAY['residencetypeid']
+        ELSE ARRAY[lower(substr(p_screenname, 11)) || 'ynanswerid'] END) AS k(k)
+$$;
+
+CREATE FUNCTION telrarel_questionstatusname(p_questionstatusid int)
+RETURNS varchar
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT (ARRAY['Not Started', 'In Progress', 'Complete', 'File Upload Req'])[p_questionstatusid]::varchar
+$$;
+
+-- The traffic light of a section's state: Red while not started, Amber in progress, Green complete.
+CREATE FUNCTION telrarel_questionstatustrafficlightid(p_questionstatusid int)
+RETURNS int
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT (ARRAY[3, 2, 1, 2])[p_questionstatusid]
+$$;
+
+-- A tax return's traffic light by its status: Green complete, Grey cancelled, Red rejected, Blue
+-- proforma pending, Amber while it is being worked on.
+CREATE FUNCTION telrarel_taxreturntrafficlightid(p_taxreturnstatusid int)
+RETURNS int
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE p_taxreturnstatusid WHEN 3 THEN 1 WHEN 2 THEN 7 WHEN 4 THEN 3 WHEN 9 THEN 4 ELSE 2 END
+$$;
+
+-- A TDO version's full name: its name and version number.
+CREATE FUNCTION telrarel_taxreturntypefullname(p_taxreturntypeid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT concat_ws(' ', tt.taxreturntypename, 'v' || tt.versionno)::varchar FROM taxreturntype tt WHERE tt.taxreturntypeid = p_taxreturntypeid
+$$;
+
+CREATE FUNCTION telrarel_ynanswername(p_ynanswerid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT y.ynanswername::varchar FROM ynanswer y WHERE y.ynanswerid = p_ynanswerid
+$$;
+
+-- An office's name (the office table holds it once its admin screen saves it).
+CREATE FUNCTION telrarel_officename(p_officeid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT (to_jsonb(o) ->> 'officename')::varchar FROM office o WHERE o.officeid = p_officeid
+$$;
+
+CREATE FUNCTION telrarel_userdisplayname(p_dbuserid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT u.displayname::varchar FROM dbuser u WHERE u.dbuserid = p_dbuserid
+$$;
+
 -- usp_DeleteTaxReturn (delete)
 CREATE FUNCTION usp_deletetaxreturn(
     p_taxreturnid int DEFAULT NULL)
@@ -44,60 +132,60 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.usdeparturedate::date AS usdeparturedate,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::varchar AS calcfilingstatusname,
-           NULL::varchar AS calcforeigntaxstatusname,
-           NULL::varchar AS calcresidencestatusname,
+           (SELECT x.filingstatusname FROM filingstatus x WHERE x.filingstatusid = t.filingstatusid)::varchar AS calcfilingstatusname,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.foreigntaxstatusid)::varchar AS calcforeigntaxstatusname,
+           (SELECT x.residencestatusname FROM residencestatus x WHERE x.residencestatusid = t.residencestatusid)::varchar AS calcresidencestatusname,
            t.filingstatusid::int AS filingstatusid,
            t.foreigntaxstatusid::int AS foreigntaxstatusid,
            t.residencestatusid::int AS residencestatusid,
            j1.taxreturnstatusname::varchar AS taxreturnstatusname,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.childtaxcreditnotes::varchar AS childtaxcreditnotes,
            t.filingnotes::varchar AS filingnotes,
            t.foreigntaxnotes::varchar AS foreigntaxnotes,
            t.residencenotes::varchar AS residencenotes,
-           NULL::varchar AS bfr_ynanswername,
-           NULL::varchar AS compositemaritalstatustext,
-           NULL::varchar AS greencard_ynanswername,
-           NULL::varchar AS haschildtaxcreditqualifyingdependent_ynanswername,
-           NULL::varchar AS inclspouse_ynanswername,
-           NULL::varchar AS nationalityisbfrapproved_ynanswername,
-           NULL::varchar AS nationalityfullname,
+           telrarel_ynanswername(t.bfrynanswerid) AS bfr_ynanswername,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.maritalstatustext, x.maritalstatusname) ELSE x.maritalstatusname END FROM maritalstatus x WHERE x.maritalstatusid = t.maritalstatusid)::varchar AS compositemaritalstatustext,
+           telrarel_ynanswername(t.greencardynanswerid) AS greencard_ynanswername,
+           telrarel_ynanswername(CASE WHEN EXISTS (SELECT FROM taxdependent d WHERE d.taxreturnid = t.taxreturnid AND d.ischildtaxcreditqualifyingdependent) THEN 1 ELSE 2 END) AS haschildtaxcreditqualifyingdependent_ynanswername,
+           telrarel_ynanswername(t.inclspouseynanswerid) AS inclspouse_ynanswername,
+           telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.nationalitycountry1id) THEN 1 ELSE 2 END) AS nationalityisbfrapproved_ynanswername,
+           concat_ws(': ', (SELECT x.nationalitytypename FROM nationalitytype x WHERE x.nationalitytypeid = t.nationalitytypeid), (SELECT string_agg(x.countryname, ', ' ORDER BY x.countryname) FROM country x WHERE x.countryid IN (t.nationalitycountry1id, t.nationalitycountry2id, t.nationalitycountry3id)))::varchar AS nationalityfullname,
            NULL::numeric AS nonususdtaxamt,
            COALESCE(t.iscomplete, false) AS iscomplete,
            COALESCE(t.isconfirmed, false) AS isconfirmed,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
-           NULL::varchar AS hasheadofhouseholdqualifyingdependent_ynanswername,
+           telrarel_ynanswername(CASE WHEN EXISTS (SELECT FROM taxdependent d WHERE d.taxreturnid = t.taxreturnid AND d.isheadofhouseholdqualifyingdependent) THEN 1 ELSE 2 END) AS hasheadofhouseholdqualifyingdependent_ynanswername,
            t.clientid::int AS clientid,
            (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotcancelled, false) AS isnotcancelled,
            t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
-           NULL::varchar AS calcfrontloadreviewstatusname,
+           (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.frontloadreviewstatusid)::varchar AS calcfrontloadreviewstatusname,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
-           NULL::varchar AS usr_ynanswername,
-           NULL::varchar AS nonusemployment_ynanswername,
-           NULL::varchar AS nonusselfemployment_ynanswername,
-           NULL::varchar AS usemployment_ynanswername,
-           NULL::varchar AS usretirement_ynanswername,
-           NULL::varchar AS usselfemployment_ynanswername,
+           telrarel_ynanswername(t.usreturnynanswerid) AS usr_ynanswername,
+           telrarel_ynanswername(t.nonusemploymentynanswerid) AS nonusemployment_ynanswername,
+           telrarel_ynanswername(t.nonusselfemploymentynanswerid) AS nonusselfemployment_ynanswername,
+           telrarel_ynanswername(t.usemploymentynanswerid) AS usemployment_ynanswername,
+           telrarel_ynanswername(t.usretirementynanswerid) AS usretirement_ynanswername,
+           telrarel_ynanswername(t.usselfemploymentynanswerid) AS usselfemployment_ynanswername,
            COALESCE(t.isnotreadytosendtocch, false) AS isnotreadytosendtocch,
-           NULL::varchar AS cchresponsetext,
-           NULL::varchar AS cchreturnid,
-           t.cchreturnversion::int AS cchreturnversion,
+           (to_jsonb(lg) ->> 'errormessage')::varchar AS cchresponsetext,
+           lg.cchreturnid::varchar AS cchreturnid,
+           COALESCE(t.cchreturnversion, 1)::int AS cchreturnversion,
            t.frontloaderuid::int AS frontloaderuid,
-           COALESCE(t.isclientsenttocch, false) AS isclientsenttocch,
-           NULL::varchar AS calcffeligibilityreviewstatusname,
+           COALESCE(j2.issenttocch OR t.isclientsenttocch, false) AS isclientsenttocch,
+           (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.ffeligibilityreviewstatusid)::varchar AS calcffeligibilityreviewstatusname,
            t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
-           NULL::varchar AS senttocchtext,
+           CASE WHEN lg.cchexportstatusid IN (11, 12) THEN 'Sent to CCH ' || to_char(lg.updateddatetime, 'DD/MM/YYYY HH24:MI') END::varchar AS senttocchtext,
            NULL::varchar AS cchbusinessunitname,
            NULL::varchar AS cchconfigurationsetname,
-           NULL::varchar AS cchofficename,
+           (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)::varchar AS cchofficename,
            NULL::varchar AS cchreturngroupname,
-           NULL::varchar AS spouseamericanorgreencard_ynanswername,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_ynanswername(t.spouseamericanorgreencardynanswerid) AS spouseamericanorgreencard_ynanswername,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            j2.clientref::varchar AS clientref,
            COALESCE(t.taxreturnstatusid = 2, false) AS taxreturnstatusid_iscancelled,
            COALESCE(t.taxreturnstatusid = 3, false) AS taxreturnstatusid_iscomplete,
@@ -109,7 +197,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.istrainingoffice, false) AS istrainingoffice,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            j3.countryname::varchar AS countryname,
-           NULL::timestamp AS addeddatetime,
+           t.addeddatetime::timestamp AS addeddatetime,
            t.capitalgainqty::int AS capitalgainqty,
            t.capitalgainynanswerid::int AS capitalgainynanswerid,
            t.fbarqty::int AS fbarqty,
@@ -137,48 +225,49 @@ LANGUAGE sql STABLE AS $$
            t.rentalpropertyynanswerid::int AS rentalpropertyynanswerid,
            t.selfemploymentqty::int AS selfemploymentqty,
            t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
-           NULL::varchar AS adminuserdisplayname,
-           NULL::varchar AS officename,
+           telrarel_userdisplayname(j2.adminuid) AS adminuserdisplayname,
+           telrarel_officename(j2.officeid) AS officename,
            NULL::varchar AS signeruserdisplayname,
-           NULL::varchar AS taxcontactuserdisplayname,
+           telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j4.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS calcchildtaxcreditstatusname,
+           (SELECT x.taxcreditstatusname FROM taxcreditstatus x WHERE x.taxcreditstatusid = t.childtaxcreditstatusid)::varchar AS calcchildtaxcreditstatusname,
            t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
-           NULL::varchar AS salespersonuserdisplayname,
-           false AS cchexportstatusid_isexportfailed,
-           false AS cchexportstatusid_isexportsuccess,
-           false AS cchexportstatusid_isreadytosendtocch,
-           NULL::varchar AS cchexportstatusname,
+           telrarel_userdisplayname(j2.salespersonuid) AS salespersonuserdisplayname,
+           COALESCE(lg.cchexportstatusid = 10, false) AS cchexportstatusid_isexportfailed,
+           COALESCE(lg.cchexportstatusid = 12, false) AS cchexportstatusid_isexportsuccess,
+           COALESCE(lg.cchexportstatusid IN (3, 9), false) AS cchexportstatusid_isreadytosendtocch,
+           (SELECT x.cchexportstatusname FROM cchexportstatus x WHERE x.cchexportstatusid = lg.cchexportstatusid)::varchar AS cchexportstatusname,
            t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
            COALESCE(t.taxreturnstatusid = 9, false) AS taxreturnstatusid_isproformapending,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
-           false AS cchexportstatusid_hasnoerror,
-           false AS cchexportstatusid_isexportwithwarning,
-           NULL::varchar AS calcspouseforeigntaxstatusname,
-           NULL::varchar AS calcspouseresidencestatusname,
+           COALESCE(lg.cchexportstatusid <> 10, true) AS cchexportstatusid_hasnoerror,
+           COALESCE(lg.cchexportstatusid = 11, false) AS cchexportstatusid_isexportwithwarning,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.spouseforeigntaxstatusid)::varchar AS calcspouseforeigntaxstatusname,
+           (SELECT x.residencestatusname FROM residencestatus x WHERE x.residencestatusid = t.spouseresidencestatusid)::varchar AS calcspouseresidencestatusname,
            t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
            t.spouseresidencestatusid::int AS spouseresidencestatusid,
            NULL::varchar AS nonusdaysfulltext,
            NULL::varchar AS spousenonusdaysfulltext,
-           NULL::varchar AS sbfr_ynanswername,
+           telrarel_ynanswername(t.spousebfrynanswerid) AS sbfr_ynanswername,
            t.spousefeieyear::int AS spousefeieyear,
            NULL::numeric AS spousenonususdtaxamt,
            t.spouseusdeparturedate::date AS spouseusdeparturedate,
-           NULL::varchar AS susr_ynanswername,
-           NULL::varchar AS spousenationalityisbfrapproved_ynanswername,
+           telrarel_ynanswername(t.spouseusreturnynanswerid) AS susr_ynanswername,
+           telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.spousenationalitycountry1id) THEN 1 ELSE 2 END) AS spousenationalityisbfrapproved_ynanswername,
            false AS hasproformadata,
            false AS hasnotexportprojectlastyear,
            concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientfullname,
-           false AS hasnomaritalstatus,
-           NULL::varchar AS taxreturnshortname,
-           false AS cchexportstatusid_isallexportsuccess,
-           NULL::varchar AS irsconsent2_ynanswername
+           (t.maritalstatusid IS NULL) AS hasnomaritalstatus,
+           concat_ws(' ', t.taxyear, (SELECT tt.taxreturntypename FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid))::varchar AS taxreturnshortname,
+           COALESCE(lg.cchexportstatusid IN (11, 12), false) AS cchexportstatusid_isallexportsuccess,
+           telrarel_ynanswername(t.irsconsent2ynanswerid) AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
     LEFT JOIN country j3 ON j3.countryid = t.countryid
     LEFT JOIN projectcomplexity j4 ON j4.projectcomplexityid = t.projectcomplexityid
     LEFT JOIN client j5 ON j5.clientid = t.clientid
+    LEFT JOIN LATERAL (SELECT l.* FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid ORDER BY l.taxreturnexportlogid DESC LIMIT 1) lg ON true
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -197,7 +286,7 @@ LANGUAGE sql STABLE AS $$
            false AS hastaxreturnfile_advancechildtaxcredit,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -286,7 +375,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -490,7 +579,7 @@ LANGUAGE sql STABLE AS $$
            t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
            false AS isproformalivedinus,
            false AS isproformaspouselivedinus,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -649,7 +738,7 @@ LANGUAGE sql STABLE AS $$
            t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
            t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
            false AS hastaxreturnfile_fincen114,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            NULL::numeric AS usdtotalhighestpeakbalance,
            NULL::numeric AS usdtotalyearendbalance
     FROM taxreturn t
@@ -675,7 +764,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            false AS isproformafeie,
            false AS isproformaspousefeie
@@ -968,7 +1057,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -990,7 +1079,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
            t.irsconsent2datetime::timestamp AS irsconsent2datetime
     FROM taxreturn t
@@ -1039,7 +1128,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1133,7 +1222,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1216,7 +1305,7 @@ LANGUAGE sql STABLE AS $$
            t.spousevisatypeid::int AS spousevisatypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1254,7 +1343,7 @@ LANGUAGE sql STABLE AS $$
            t.livedusenddate::date AS livedusenddate,
            t.livedusstartdate::date AS livedusstartdate,
            t.livedusynanswerid::int AS livedusynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            t.userdependentynanswerid::int AS userdependentynanswerid,
@@ -1310,7 +1399,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid
     FROM taxreturn t
@@ -1352,7 +1441,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1416,7 +1505,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
@@ -1440,7 +1529,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1504,7 +1593,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1592,7 +1681,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1655,7 +1744,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.otherfileynanswerid::int AS otherfileynanswerid,
            false AS hastaxreturnfile_otherinfo,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1682,7 +1771,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxpfic c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpfic,
            t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
            t.pficstatementynanswerid::int AS pficstatementynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            false AS hastaxreturnfile_pficstatement,
            false AS hastaxreturnfile_qefstatement
     FROM taxreturn t
@@ -1919,7 +2008,7 @@ LANGUAGE sql STABLE AS $$
            t.residencetypeid::int AS residencetypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1963,7 +2052,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS isversion2orgreater,
            false AS isversion1,
@@ -1993,7 +2082,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -2019,7 +2108,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.proformaynanswerid::int AS proformaynanswerid,
            COALESCE(t.proformaynanswerid = 1, false) AS proforma_isyes,
@@ -2043,7 +2132,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxstatefiling c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxstatefiling,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -2075,7 +2164,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            false AS hasstatefilingidentity_isallspouse,
            false AS hasstatefilingidentity_isalltaxpayer
@@ -2112,7 +2201,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2156,7 +2245,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2175,7 +2264,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2200,7 +2289,7 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
            t.usemploymentynanswerid::int AS usemploymentynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS hastaxemploymentstockoption_us,
@@ -2221,7 +2310,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            false AS hastaxreturnfile_employmentstockoption,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2266,7 +2355,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS hastaxinterest_us,
@@ -2293,7 +2382,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2557,101 +2646,104 @@ CREATE FUNCTION usp_gettaxreturn_winscreenlist(
     p_questionid int DEFAULT NULL)
 RETURNS TABLE (caption varchar, isbankaccount boolean, isbfr boolean, iscapitalgainproperty boolean, isclient boolean, iscorrespondenceaddress boolean, isdateleftus boolean, isdependent boolean, isexpenses boolean, isfeie boolean, isflagged boolean, isgift boolean, ishealth boolean, ishousehold boolean, isiraaccount boolean, isirsstimuluspayment boolean, isisa boolean, islasttaxfileyear boolean, islifeinsurance boolean, ismaritalstatus boolean, isnationality boolean, isnonuscapitalgainnonproperty boolean, isnonusdividend boolean, isnonusemployerpension boolean, isnonusemployment boolean, isnonusfund boolean, isnonusinterest boolean, isnonuspartnership boolean, isnonusprivatepension boolean, isnonusselfemploymentexpense boolean, isnonustaxpaid boolean, isnonustrust boolean, isotherinfo boolean, ispropertyexpense boolean, ispropertyincome boolean, isresidentialaddress boolean, issipp boolean, isstatefiling boolean, isuscapitalgainnonproperty boolean, isusdividend boolean, isusinterest boolean, isuspartnership boolean, isusproperty boolean, isusretirement boolean, isusselfemployment boolean, isusselfemploymentexpense boolean, isusstudentloan boolean, isustaxpaid boolean, isustravel boolean, isvirtualcurrency boolean, questionstatusname varchar, taxreturnid int, trafficlightid int, winscreenid int, questiontext varchar, questionid int, isadvancechildtaxcredit boolean, isdependentexpense boolean, iseducationexpense boolean, ishsacontribution boolean, ishsadistribution boolean, isnonuscompany boolean, isnonusselfemployment boolean, isnonusunemploymentbenefit boolean, ispfic boolean, isusgovtpayment boolean, isusunemploymentbenefit boolean, isfbar boolean, isnonusemploymentincome boolean, isusemploymentincome boolean, isnonusemploymentstockoption boolean, isfatcaasset boolean, isfbarasset boolean, isnonusselfemploymentvehicle boolean, isusselfemploymentvehicle boolean, isalimonypaid boolean, isalimonyreceived boolean, isuscharitycontribution boolean, isfeieexpense boolean, ispficsale boolean, isirsconsent1 boolean, isirsconsent2 boolean, istermsconsent boolean, isstart boolean, ispropertyimprovement boolean, iscapitalgainpropertyimprovement boolean, iscapitalgainpropertyrentalperiod boolean, isstatefilingidentity boolean, ishomehistory boolean, isippin boolean, isqualifiedhealthplan boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.caption::varchar AS caption,
-           false AS isbankaccount,
-           false AS isbfr,
-           false AS iscapitalgainproperty,
-           false AS isclient,
-           false AS iscorrespondenceaddress,
-           false AS isdateleftus,
-           false AS isdependent,
-           false AS isexpenses,
-           false AS isfeie,
+    SELECT ws.caption::varchar AS caption,
+           COALESCE(lower(ws.screenname) = 'taxreturn_bankaccount', false) AS isbankaccount,
+           COALESCE(lower(ws.screenname) = 'taxreturn_bfr', false) AS isbfr,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainproperty', false) AS iscapitalgainproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_client', false) AS isclient,
+           COALESCE(lower(ws.screenname) = 'taxreturn_correspondenceaddress', false) AS iscorrespondenceaddress,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dateleftus', false) AS isdateleftus,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dependent', false) AS isdependent,
+           COALESCE(lower(ws.screenname) = 'taxreturn_expenses', false) AS isexpenses,
+           COALESCE(lower(ws.screenname) = 'taxreturn_feie', false) AS isfeie,
            false AS isflagged,
-           false AS isgift,
-           false AS ishealth,
-           false AS ishousehold,
-           false AS isiraaccount,
-           false AS isirsstimuluspayment,
-           false AS isisa,
-           false AS islasttaxfileyear,
-           false AS islifeinsurance,
-           false AS ismaritalstatus,
-           false AS isnationality,
-           false AS isnonuscapitalgainnonproperty,
-           false AS isnonusdividend,
-           false AS isnonusemployerpension,
-           false AS isnonusemployment,
-           false AS isnonusfund,
-           false AS isnonusinterest,
-           false AS isnonuspartnership,
-           false AS isnonusprivatepension,
-           false AS isnonusselfemploymentexpense,
-           false AS isnonustaxpaid,
-           false AS isnonustrust,
-           false AS isotherinfo,
-           false AS ispropertyexpense,
-           false AS ispropertyincome,
-           false AS isresidentialaddress,
-           false AS issipp,
-           false AS isstatefiling,
-           false AS isuscapitalgainnonproperty,
-           false AS isusdividend,
-           false AS isusinterest,
+           COALESCE(lower(ws.screenname) = 'taxreturn_gift', false) AS isgift,
+           COALESCE(lower(ws.screenname) = 'taxreturn_health', false) AS ishealth,
+           COALESCE(lower(ws.screenname) = 'taxreturn_household', false) AS ishousehold,
+           COALESCE(lower(ws.screenname) = 'taxreturn_iraaccount', false) AS isiraaccount,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsstimuluspayment', false) AS isirsstimuluspayment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_isa', false) AS isisa,
+           COALESCE(lower(ws.screenname) = 'taxreturn_lasttaxfileyear', false) AS islasttaxfileyear,
+           COALESCE(lower(ws.screenname) = 'taxreturn_lifeinsurance', false) AS islifeinsurance,
+           COALESCE(lower(ws.screenname) = 'taxreturn_maritalstatus', false) AS ismaritalstatus,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nationality', false) AS isnationality,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuscapitalgainnonproperty', false) AS isnonuscapitalgainnonproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusdividend', false) AS isnonusdividend,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemployerpension', false) AS isnonusemployerpension,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemployment', false) AS isnonusemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusfund', false) AS isnonusfund,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusinterest', false) AS isnonusinterest,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuspartnership', false) AS isnonuspartnership,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusprivatepension', false) AS isnonusprivatepension,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemploymentexpense', false) AS isnonusselfemploymentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonustaxpaid', false) AS isnonustaxpaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonustrust', false) AS isnonustrust,
+           COALESCE(lower(ws.screenname) = 'taxreturn_otherinfo', false) AS isotherinfo,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyexpense', false) AS ispropertyexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyincome', false) AS ispropertyincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_residentialaddress', false) AS isresidentialaddress,
+           COALESCE(lower(ws.screenname) = 'taxreturn_sipp', false) AS issipp,
+           COALESCE(lower(ws.screenname) = 'taxreturn_statefiling', false) AS isstatefiling,
+           COALESCE(lower(ws.screenname) = 'taxreturn_uscapitalgainnonproperty', false) AS isuscapitalgainnonproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usdividend', false) AS isusdividend,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usinterest', false) AS isusinterest,
            false AS isuspartnership,
-           false AS isusproperty,
-           false AS isusretirement,
-           false AS isusselfemployment,
-           false AS isusselfemploymentexpense,
-           false AS isusstudentloan,
-           false AS isustaxpaid,
-           false AS isustravel,
-           false AS isvirtualcurrency,
-           NULL::varchar AS questionstatusname,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usproperty', false) AS isusproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usretirement', false) AS isusretirement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemployment', false) AS isusselfemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemploymentexpense', false) AS isusselfemploymentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usstudentloan', false) AS isusstudentloan,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ustaxpaid', false) AS isustaxpaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ustravel', false) AS isustravel,
+           COALESCE(lower(ws.screenname) = 'taxreturn_virtualcurrency', false) AS isvirtualcurrency,
+           telrarel_questionstatusname(s.questionstatusid) AS questionstatusname,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
-           t.winscreenid::int AS winscreenid,
-           NULL::varchar AS questiontext,
-           j1.questionid::int AS questionid,
-           false AS isadvancechildtaxcredit,
-           false AS isdependentexpense,
-           false AS iseducationexpense,
-           false AS ishsacontribution,
-           false AS ishsadistribution,
-           false AS isnonuscompany,
-           false AS isnonusselfemployment,
-           false AS isnonusunemploymentbenefit,
-           false AS ispfic,
-           false AS isusgovtpayment,
-           false AS isusunemploymentbenefit,
-           false AS isfbar,
-           false AS isnonusemploymentincome,
-           false AS isusemploymentincome,
-           false AS isnonusemploymentstockoption,
-           false AS isfatcaasset,
-           false AS isfbarasset,
-           false AS isnonusselfemploymentvehicle,
-           false AS isusselfemploymentvehicle,
-           false AS isalimonypaid,
-           false AS isalimonyreceived,
-           false AS isuscharitycontribution,
-           false AS isfeieexpense,
-           false AS ispficsale,
-           false AS isirsconsent1,
-           false AS isirsconsent2,
-           false AS istermsconsent,
-           false AS isstart,
-           false AS ispropertyimprovement,
-           false AS iscapitalgainpropertyimprovement,
-           false AS iscapitalgainpropertyrentalperiod,
-           false AS isstatefilingidentity,
-           false AS ishomehistory,
-           false AS isippin,
-           false AS isqualifiedhealthplan
+           telrarel_questionstatustrafficlightid(s.questionstatusid) AS trafficlightid,
+           ws.winscreenid::int AS winscreenid,
+           j1.questiontext::varchar AS questiontext,
+           ws.questionid::int AS questionid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_advancechildtaxcredit', false) AS isadvancechildtaxcredit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dependentexpense', false) AS isdependentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_educationexpense', false) AS iseducationexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_hsacontribution', false) AS ishsacontribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_hsadistribution', false) AS ishsadistribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuscompany', false) AS isnonuscompany,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemployment', false) AS isnonusselfemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusunemploymentbenefit', false) AS isnonusunemploymentbenefit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_pfic', false) AS ispfic,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usgovtpayment', false) AS isusgovtpayment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usunemploymentbenefit', false) AS isusunemploymentbenefit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fbar', false) AS isfbar,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemploymentincome', false) AS isnonusemploymentincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usemploymentincome', false) AS isusemploymentincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemploymentstockoption', false) AS isnonusemploymentstockoption,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fatcaasset', false) AS isfatcaasset,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fbarasset', false) AS isfbarasset,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemploymentvehicle', false) AS isnonusselfemploymentvehicle,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemploymentvehicle', false) AS isusselfemploymentvehicle,
+           COALESCE(lower(ws.screenname) = 'taxreturn_alimonypaid', false) AS isalimonypaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_alimonyreceived', false) AS isalimonyreceived,
+           COALESCE(lower(ws.screenname) = 'taxreturn_uscharitycontribution', false) AS isuscharitycontribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_feieexpense', false) AS isfeieexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_pficsale', false) AS ispficsale,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsconsent1', false) AS isirsconsent1,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsconsent2', false) AS isirsconsent2,
+           COALESCE(lower(ws.screenname) = 'taxreturn_termsconsent', false) AS istermsconsent,
+           COALESCE(lower(ws.screenname) = 'taxreturn_start', false) AS isstart,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyimprovement', false) AS ispropertyimprovement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainpropertyimprovement', false) AS iscapitalgainpropertyimprovement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainpropertyrentalperiod', false) AS iscapitalgainpropertyrentalperiod,
+           COALESCE(lower(ws.screenname) = 'taxreturn_statefilingidentity', false) AS isstatefilingidentity,
+           COALESCE(lower(ws.screenname) = 'taxreturn_homehistory', false) AS ishomehistory,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ippin', false) AS isippin,
+           COALESCE(lower(ws.screenname) = 'taxreturn_qualifiedhealthplan', false) AS isqualifiedhealthplan
     FROM taxreturn t
-    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    JOIN winscreen ws ON t.taxreturntypeid IS NOT NULL
+    LEFT JOIN question j1 ON j1.questionid = ws.questionid
+    CROSS JOIN LATERAL (SELECT telrarel_sectionstatusid(t.taxreturnid, ws.screenname) AS questionstatusid) s
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
-    ORDER BY t.taxreturnid
+      AND (p_questionid IS NULL OR ws.questionid = p_questionid)
+    ORDER BY t.taxreturnid, j1.sortorder, ws.sortorder
 $$;
 
 -- usp_GetTaxReturnComplexity (get-entity)
@@ -4660,8 +4752,15 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid)
-        VALUES (p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid)
+        -- A new tax return starts open, under the TDO version set up for its country (else the default one), as the first
+        -- version of its CCH return, not yet ready to send to CCH, with its client's details.
+        INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid,
+            taxreturntypeid, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed, isnotreadytosendtocch, cchreturnversion, starteddate,
+            firstname, middlename, lastname, birthdate, compositesocialsecurityno, phonecodecountryid, phoneno)
+        SELECT p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid,
+            COALESCE((SELECT ttc.taxreturntypeid FROM taxreturntypecountry ttc WHERE ttc.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
+            c.firstname, c.middlename, c.lastname, c.birthdate, c.compositesocialsecurityno, c.phonecodecountryid, c.phoneno
+        FROM (SELECT) x LEFT JOIN client c ON c.clientid = p_clientid
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
         UPDATE taxreturn SET clientid = p_clientid,
