@@ -483,7 +483,7 @@ CREATE FUNCTION usp_gettaxreturn_copyfromlist(
 RETURNS TABLE (taxreturnid int, taxyearfullname varchar, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxyearfullname,
+           concat_ws(' ', t.taxyear, telrarel_taxreturntypefullname(t.taxreturntypeid))::varchar AS taxyearfullname,
            t.clientid::int AS clientid
     FROM taxreturn t
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -530,11 +530,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.workflowtypeid::int AS workflowtypeid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
            j2.emailaddress::varchar AS emailaddress,
-           NULL::varchar AS phonenotext,
-           NULL::varchar AS clientsortname
+           j2.phoneno::varchar AS phonenotext,
+           concat_ws(', ', j1.lastname, j1.firstname)::varchar AS clientsortname
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -1013,7 +1013,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::varchar AS taxreturntypefullname
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1144,7 +1144,7 @@ LANGUAGE sql STABLE AS $$
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
            j2.emailaddress::varchar AS emailaddress,
-           NULL::varchar AS officename,
+           telrarel_officename(j1.officeid) AS officename,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j3.taxreturnstatusname::varchar AS taxreturnstatusname,
@@ -1244,24 +1244,24 @@ RETURNS TABLE (emailaddress varchar, taxreturnid int, displayname varchar, taxye
 LANGUAGE sql STABLE AS $$
     SELECT j1.emailaddress::varchar AS emailaddress,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS displayname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS displayname,
            t.taxyear::int AS taxyear,
            j2.taxreturnstatusname::varchar AS taxreturnstatusname,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.clientid::int AS clientid,
            (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            j1.clientref::varchar AS clientref,
            t.frontloaderuid::int AS frontloaderuid,
            t.taxreturntypeid::int AS taxreturntypeid,
-           NULL::int AS filtertaxreturnstatusid,
+           t.taxreturnstatusid::int AS filtertaxreturnstatusid,
            j3.displayname::varchar AS frontloaderuserdisplayname,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            j1.salespersonuid::int AS salespersonuid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
            t.starteddate::date AS starteddate,
-           false AS hasproformadata,
+           COALESCE(t.proformaynanswerid = 1, false) AS hasproformadata,
            j1.officeid::int AS officeid,
-           NULL::varchar AS officename
+           telrarel_officename(j1.officeid) AS officename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
@@ -1270,6 +1270,10 @@ LANGUAGE sql STABLE AS $$
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_frontloaderuid IS NULL OR t.frontloaderuid = p_frontloaderuid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+      AND (p_filtertaxreturnstatusid IS NULL OR t.taxreturnstatusid = p_filtertaxreturnstatusid
+           OR (p_filtertaxreturnstatusid = -1 AND COALESCE(t.taxreturnstatusid, 1) <> 3))
+      AND (p_salespersonuid IS NULL OR j1.salespersonuid = p_salespersonuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
     ORDER BY t.taxreturnid
 $$;
 
@@ -1809,21 +1813,25 @@ RETURNS TABLE (clientid int, clientref varchar, clientstatusname varchar, displa
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            j1.clientref::varchar AS clientref,
-           NULL::varchar AS clientstatusname,
-           NULL::varchar AS displayname,
+           (SELECT x.clientstatusname FROM clientstatus x WHERE x.clientstatusid = CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END)::varchar AS clientstatusname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS displayname,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
-           NULL::timestamp AS addeddatetime,
-           NULL::int AS clientstatusid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
+           t.addeddatetime::timestamp AS addeddatetime,
+           CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END AS clientstatusid,
            j1.taxcontactuid::int AS taxcontactuid,
            j1.emailaddress::varchar AS emailaddress,
            j1.officeid::int AS officeid,
-           NULL::varchar AS officename
+           telrarel_officename(j1.officeid) AS officename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.usbankaccountno, t.usbankroutingno, t.firstname, t.middlename, t.lastname, t.compositesocialsecurityno) ILIKE '%' || p_dbsearchtext || '%')
+      AND t.taxreturnstatusid = 9
+      AND (p_clientstatusid IS NULL OR CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END = p_clientstatusid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
     ORDER BY t.taxreturnid
 $$;
 
@@ -2025,12 +2033,12 @@ CREATE FUNCTION usp_gettaxreturn_search(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (displayname varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxyear int, trafficlightid int, emailaddress varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS displayname,
+    SELECT concat_ws(' ', j2.firstname, j2.lastname)::varchar AS displayname,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j1.taxreturnstatusname::varchar AS taxreturnstatusname,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            j2.emailaddress::varchar AS emailaddress
     FROM taxreturn t
     LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
@@ -2623,7 +2631,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnstatusid::int AS taxreturnstatusid,
            j1.taxreturntypename::varchar AS taxreturntypename,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.consentynanswerid::int AS consentynanswerid,
            t.clientid::int AS clientid,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
@@ -2633,10 +2641,11 @@ LANGUAGE sql STABLE AS $$
            t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
            t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
-           NULL::varchar AS webtaxreturnstatusname
+           (SELECT x.taxreturnstatusname FROM taxreturnstatus x WHERE x.taxreturnstatusid = t.taxreturnstatusid)::varchar AS webtaxreturnstatusname
     FROM taxreturn t
     LEFT JOIN taxreturntype j1 ON j1.taxreturntypeid = t.taxreturntypeid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_taxreturnstatusid_isopen IS NULL OR COALESCE(t.taxreturnstatusid = 1, false) = p_taxreturnstatusid_isopen)
     ORDER BY t.taxreturnid
 $$;
 
@@ -2777,8 +2786,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotdatasubmission, false) AS isnotdatasubmission,
            t.filerefid::int AS filerefid,
            NULL::varchar AS filesizemb,
-           NULL::varchar AS lastupdatedtext,
-           NULL::varchar AS filenameandextension,
+           to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI')::varchar AS lastupdatedtext,
+           concat(j2.filename, j2.fileextension)::varchar AS filenameandextension,
            j2.filereffullname::varchar AS filereffullname
     FROM taxreturnfile t
     LEFT JOIN filesubtype j1 ON j1.filesubtypeid = t.filesubtypeid
