@@ -1443,6 +1443,7 @@ CREATE TABLE taxreturn (
     spouseidentityissuedate date,
     spouseidentityexpirydate date,
     termsconsentynanswerid int,
+    uscapitalgainnonpropertyynanswerid int,
     usdividendynanswerid int,
     usdividendform1099answertypeid int,
     usemploymentstockoptionynanswerid int,

@@ -815,7 +815,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            t.taxyear::int AS taxyear,
-           NULL::varchar AS adminuserdisplayname,
+           telrarel_userdisplayname(j2.adminuid) AS adminuserdisplayname,
            t.capitalgainqty::int AS capitalgainqty,
            t.fbarqty::int AS fbarqty,
            t.form3520qty::int AS form3520qty,
@@ -827,29 +827,29 @@ LANGUAGE sql STABLE AS $$
            j7.ftcpaymenttypename::varchar AS ftcpaymenttypename,
            COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
            COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
-           NULL::varchar AS officename,
+           telrarel_officename(j2.officeid) AS officename,
            j8.projectcomplexityname::varchar AS projectcomplexityname,
            t.rentalpropertyqty::int AS rentalpropertyqty,
            t.selfemploymentqty::int AS selfemploymentqty,
            NULL::varchar AS signeruserdisplayname,
-           NULL::varchar AS taxcontactuserdisplayname,
+           telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j9.taxreturntypename::varchar AS taxreturntypename,
            t.missinginfonotes::varchar AS missinginfonotes,
-           NULL::varchar AS capitalgain_ynanswername,
-           NULL::varchar AS fbar_ynanswername,
-           NULL::varchar AS form3520_ynanswername,
-           NULL::varchar AS form5471_ynanswername,
-           NULL::varchar AS form8621_ynanswername,
-           NULL::varchar AS form8858_ynanswername,
-           NULL::varchar AS form8865_ynanswername,
-           NULL::varchar AS form8938_ynanswername,
-           NULL::varchar AS otherfile_ynanswername,
-           NULL::varchar AS rentalpropert_ynanswername,
-           NULL::varchar AS selfemployment_ynanswername,
-           NULL::varchar AS statefiling_ynanswername,
-           NULL::varchar AS childtaxcreditstatusname,
+           telrarel_ynanswername(t.capitalgainynanswerid) AS capitalgain_ynanswername,
+           telrarel_ynanswername(t.fbarynanswerid) AS fbar_ynanswername,
+           telrarel_ynanswername(t.form3520ynanswerid) AS form3520_ynanswername,
+           telrarel_ynanswername(t.form5471ynanswerid) AS form5471_ynanswername,
+           telrarel_ynanswername(t.form8621ynanswerid) AS form8621_ynanswername,
+           telrarel_ynanswername(t.form8858ynanswerid) AS form8858_ynanswername,
+           telrarel_ynanswername(t.form8865ynanswerid) AS form8865_ynanswername,
+           telrarel_ynanswername(t.form8938ynanswerid) AS form8938_ynanswername,
+           telrarel_ynanswername(t.otherfileynanswerid) AS otherfile_ynanswername,
+           telrarel_ynanswername(t.rentalpropertyynanswerid) AS rentalpropert_ynanswername,
+           telrarel_ynanswername(t.selfemploymentynanswerid) AS selfemployment_ynanswername,
+           telrarel_ynanswername(t.statefilingynanswerid) AS statefiling_ynanswername,
+           (SELECT x.taxcreditstatusname FROM taxcreditstatus x WHERE x.taxcreditstatusid = t.childtaxcreditstatusid)::varchar AS childtaxcreditstatusname,
            t.workflowtypeid::int AS workflowtypeid,
-           NULL::varchar AS irsconsent2_ynanswername
+           telrarel_ynanswername(t.irsconsent2ynanswerid) AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -989,7 +989,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS hsadistributionprioryearexpenseamt
+           (SELECT p.hsadistributionexpenseamt FROM taxreturn p WHERE p.clientid = t.clientid AND p.taxyear = t.taxyear - 1 ORDER BY p.taxreturnid DESC LIMIT 1)::numeric AS hsadistributionprioryearexpenseamt
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1170,7 +1170,7 @@ LANGUAGE sql STABLE AS $$
            t.emailremoteserverid::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
            false AS iseustserviceline,
-           NULL::varchar AS officephoneno,
+           (SELECT o.phoneno FROM office o WHERE o.officeid = j1.officeid)::varchar AS officephoneno,
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
            t.taxreturnid::int AS taxreturnid,
@@ -1925,11 +1925,11 @@ CREATE FUNCTION usp_gettaxreturn_questionscreen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (screenfullname varchar, taxreturnid int, questionscreenid int, clientid int, trafficlightid int, caption varchar, questionstatusid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS screenfullname,
+    SELECT concat_ws('.', (SELECT ws.screenname FROM winscreen ws WHERE ws.winscreenid = j1.winscreenid), j1.screenname)::varchar AS screenfullname,
            t.taxreturnid::int AS taxreturnid,
            t.questionscreenid::int AS questionscreenid,
            t.clientid::int AS clientid,
-           NULL::int AS trafficlightid,
+           telrarel_questionstatustrafficlightid(COALESCE(t.questionstatusid, 1)) AS trafficlightid,
            j1.caption::varchar AS caption,
            t.questionstatusid::int AS questionstatusid
     FROM taxreturn t
@@ -1947,17 +1947,17 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.nationalitytypeid::int AS nationalitytypeid,
-           0::int AS taxreturncount,
+           (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid)::int AS taxreturncount,
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           false AS isquestionscreencomplete,
-           NULL::numeric AS questionscreencompletepercent,
+           COALESCE((SELECT round(100.0 * count(*) FILTER (WHERE telrarel_sectionstatusid(t.taxreturnid, ws.screenname) = 3) / NULLIF(count(*), 0), 2) FROM winscreen ws WHERE t.taxreturntypeid IS NOT NULL) = 100, false) AS isquestionscreencomplete,
+           (SELECT round(100.0 * count(*) FILTER (WHERE telrarel_sectionstatusid(t.taxreturnid, ws.screenname) = 3) / NULLIF(count(*), 0), 2) FROM winscreen ws WHERE t.taxreturntypeid IS NOT NULL)::numeric AS questionscreencompletepercent,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
-           false AS isdatasubmissionreportrequired,
+           COALESCE((SELECT cf.isdatasubmissionreportrequired FROM config cf ORDER BY cf.configid LIMIT 1) AND t.datasubmissionreportfilerefid IS NULL, false) AS isdatasubmissionreportrequired,
            t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
-           0::int AS taxreturnopencount
+           (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid AND COALESCE(c.taxreturnstatusid, 1) = 1)::int AS taxreturnopencount
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1972,30 +1972,39 @@ CREATE FUNCTION usp_gettaxreturn_questionset(
     p_reportsectionid int DEFAULT NULL)
 RETURNS TABLE (questionid int, questiontext varchar, taxreturnid int, trafficlightid int, sortorder int, isflagged boolean, clientid int, menuitemscreenfullname varchar, isvalid boolean, reportsectionid int)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.questionid::int AS questionid,
-           NULL::varchar AS questiontext,
+    SELECT q.questionid::int AS questionid,
+           q.questiontext::varchar AS questiontext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
-           j1.sortorder::int AS sortorder,
+           telrarel_questionstatustrafficlightid(s.questionstatusid) AS trafficlightid,
+           q.sortorder::int AS sortorder,
            false AS isflagged,
            t.clientid::int AS clientid,
-           NULL::varchar AS menuitemscreenfullname,
-           false AS isvalid,
-           NULL::int AS reportsectionid
+           (SELECT concat_ws('.', ws.screenname, qs.screenname) FROM winscreen ws JOIN questionscreen qs ON qs.winscreenid = ws.winscreenid AND qs.ismenuitem
+            WHERE ws.questionid = q.questionid ORDER BY ws.sortorder, qs.sortorder LIMIT 1)::varchar AS menuitemscreenfullname,
+           (s.questionstatusid IS NOT NULL) AS isvalid,
+           q.reportsectionid::int AS reportsectionid
     FROM taxreturn t
-    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    CROSS JOIN question q
+    CROSS JOIN LATERAL (SELECT min(telrarel_sectionstatusid(t.taxreturnid, ws.screenname)) AS questionstatusid
+                        FROM winscreen ws WHERE ws.questionid = q.questionid AND t.taxreturntypeid IS NOT NULL) s
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
-    ORDER BY t.taxreturnid
+      AND (p_questionid IS NULL OR q.questionid = p_questionid)
+      -- nothing flags a question set (no screen or procedure stores a flag), so none is flagged
+      AND (p_isflagged IS NULL OR p_isflagged = false)
+      AND (p_isvalid IS NULL OR (s.questionstatusid IS NOT NULL) = p_isvalid)
+      AND (p_reportsectionid IS NULL OR q.reportsectionid = p_reportsectionid)
+    ORDER BY t.taxreturnid, q.sortorder
 $$;
 
 -- usp_GetTaxReturn_ReadyToSendToCCH (get-report)
 CREATE FUNCTION usp_gettaxreturn_readytosendtocch()
 RETURNS TABLE (cchreturnid varchar, taxreturnid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS cchreturnid,
+    SELECT lg.cchreturnid::varchar AS cchreturnid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
     FROM taxreturn t
+    JOIN LATERAL (SELECT l.* FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid ORDER BY l.taxreturnexportlogid DESC LIMIT 1) lg ON lg.cchexportstatusid = 9
     ORDER BY t.taxreturnid
 $$;
 
@@ -2225,7 +2234,7 @@ RETURNS TABLE (clientid int, taxreturnid int, uscapitalgainnonpropertyynanswerid
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS uscapitalgainnonpropertyynanswerid,
+           t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
            false AS hastaxreturnfile_uscapitalgainnonproperty,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
@@ -2525,8 +2534,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
            t.ustaxynanswerid::int AS ustaxynanswerid,
-           false AS hastaxpayment_irs,
-           false AS hastaxpayment_usstate,
+           EXISTS (SELECT FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.usstateid IS NULL AND p.countryid IS NOT DISTINCT FROM 2) AS hastaxpayment_irs,
+           EXISTS (SELECT FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.usstateid IS NOT NULL) AS hastaxpayment_usstate,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
@@ -2534,7 +2543,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS ustaxprioryearoverpaymentamt,
+           (SELECT sum(p.taxamt) FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.taxpaymenttypeid = 2 AND p.taxdate < make_date(t.taxyear, 1, 1))::numeric AS ustaxprioryearoverpaymentamt,
            false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2589,7 +2598,7 @@ CREATE FUNCTION usp_gettaxreturn_validquestionset(
     p_winscreenid int DEFAULT NULL)
 RETURNS TABLE (menuitemscreenfullname varchar, taxreturnid int, winscreenid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS menuitemscreenfullname,
+    SELECT (SELECT concat_ws('.', ws.screenname, qs.screenname) FROM winscreen ws JOIN questionscreen qs ON qs.winscreenid = ws.winscreenid AND qs.ismenuitem WHERE ws.winscreenid = COALESCE(p_winscreenid, t.winscreenid) ORDER BY qs.sortorder LIMIT 1)::varchar AS menuitemscreenfullname,
            t.taxreturnid::int AS taxreturnid,
            t.winscreenid::int AS winscreenid,
            t.clientid::int AS clientid
@@ -4890,11 +4899,12 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        INSERT INTO taxreturn (addedbyuid)
-        VALUES (p_webuid)
+        INSERT INTO taxreturn (uscapitalgainnonpropertyynanswerid, addedbyuid)
+        VALUES (p_uscapitalgainnonpropertyynanswerid, p_webuid)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
-        UPDATE taxreturn SET updatedbyuid = p_webuid,
+        UPDATE taxreturn SET uscapitalgainnonpropertyynanswerid = p_uscapitalgainnonpropertyynanswerid,
+            updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
         IF NOT FOUND THEN
