@@ -6,7 +6,7 @@ Imports Xunit
 ''' The tax return procedures (45_p6_taxreturn.sql) through the silos the TDO submission screens
 ''' call: a new tax return lists the sections of its TDO version, each row naming the editor the
 ''' Sections grid opens, and a section saved from its editor shows as complete, its Get reading the
-''' TDO version's number.
+''' TDO version's number, and a return marked ready to send to CCH joins the export queue once.
 ''' </summary>
 Public Class TaxReturnProcedureTests
 
@@ -76,6 +76,26 @@ Public Class TaxReturnProcedureTests
         Assert.Equal(Of Integer?)(2, section.GetSingleValue(Of Integer?)(Silos.TaxReturn_MaritalStatus.Fields.MARITALSTATUSID))
         Assert.Equal(Of Integer?)(2, section.GetSingleValue(Of Integer?)(Silos.TaxReturn_MaritalStatus.Fields.VERSIONNO))
         Assert.Equal("Complete", SectionRow(taxReturnID, "Marital Status").Field(Of String)(Silos.TaxReturn_WinScreenList.Fields.QUESTIONSTATUSNAME))
+    End Sub
+
+    <Fact>
+    Public Sub ReadyToSendToCCH_AddsTheExportLogRow_AndIsNotOfferedAgain()
+        Dim taxReturnID = NewTaxReturn()
+        Dim before = DataLayer().TaxReturn.Get(taxReturnID)
+        Assert.True(before.Success, before.ExtendedErrorMessage)
+        Assert.True(before.GetSingleValue(Of Boolean)(Silos.TaxReturn.Fields.ISNOTREADYTOSENDTOCCH))
+        Assert.Equal(Of Integer?)(1, before.GetSingleValue(Of Integer?)(Silos.TaxReturn.Fields.CCHRETURNVERSION))
+
+        Dim result = DataLayer().TaxReturn_ReadyToSendToCCH.Execute(taxReturnID, Nothing)
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+
+        Dim queue = DataLayer().TaxReturn_ReadyToSendToCCH.Get()
+        Assert.True(queue.Success, queue.ExtendedErrorMessage)
+        Assert.Single(queue.Data.AsEnumerable().Where(Function(r As DataRow) r.Field(Of Integer)(Silos.TaxReturn_ReadyToSendToCCH.Fields.TAXRETURNID) = taxReturnID))
+        Dim after = DataLayer().TaxReturn.Get(taxReturnID)
+        Assert.False(after.GetSingleValue(Of Boolean)(Silos.TaxReturn.Fields.ISNOTREADYTOSENDTOCCH))
+        Assert.True(after.GetSingleValue(Of Boolean)(Silos.TaxReturn.Fields.CCHEXPORTSTATUSID_ISREADYTOSENDTOCCH))
+        Assert.False(DataLayer().TaxReturn_ReadyToSendToCCH.Execute(taxReturnID, Nothing).Success)
     End Sub
 
 End Class
