@@ -89,6 +89,36 @@ LANGUAGE sql STABLE AS $$
     SELECT u.displayname::varchar FROM dbuser u WHERE u.dbuserid = p_dbuserid
 $$;
 
+-- The sum of a column of one of a tax return's tax-entity lists (46_p7_tax_entities.sql, loaded
+-- after this file, works out their US$ figures), as the section Gets total them.
+CREATE FUNCTION telrarel_taxentitysum(p_list varchar, p_column varchar, p_taxreturnid int, p_tsjtypename varchar DEFAULT NULL, p_nottsjtypename varchar DEFAULT NULL)
+RETURNS numeric
+LANGUAGE plpgsql STABLE AS $$
+DECLARE
+    v numeric;
+BEGIN
+    EXECUTE format('SELECT sum(l.%I) FROM %I(p_taxreturnid => $1) l', p_column, p_list)
+        || CASE WHEN p_tsjtypename IS NULL AND p_nottsjtypename IS NULL THEN ''
+                ELSE ' WHERE ($2 IS NULL OR l.tsjtypename = $2) AND ($3 IS NULL OR l.tsjtypename IS DISTINCT FROM $3)' END
+        INTO v USING p_taxreturnid, p_tsjtypename, p_nottsjtypename;
+    RETURN v;
+END $$;
+
+-- Days of the tax year spent outside the US by the taxpayer (or spouse): the year less the days
+-- between arrival and departure of the trips to the US.
+CREATE FUNCTION telrarel_nonusdaysfulltext(p_taxreturnid int, p_isspouse boolean)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT ((make_date(t.taxyear + 1, 1, 1) - make_date(t.taxyear, 1, 1))
+            - COALESCE(sum(LEAST(tr.departuredate, make_date(t.taxyear, 12, 31)) - GREATEST(tr.arrivaldate, make_date(t.taxyear, 1, 1)) + 1)
+                       FILTER (WHERE tr.arrivaldate <= make_date(t.taxyear, 12, 31) AND tr.departuredate >= make_date(t.taxyear, 1, 1)), 0)
+           || ' days outside the US')::varchar
+    FROM taxreturn t
+    LEFT JOIN taxtrip tr ON tr.taxreturnid = t.taxreturnid AND (tr.tsjtypeid = 3 OR tr.tsjtypeid = CASE WHEN p_isspouse THEN 2 ELSE 1 END)
+    WHERE t.taxreturnid = p_taxreturnid AND t.taxyear IS NOT NULL
+    GROUP BY t.taxyear
+$$;
+
 -- usp_DeleteTaxReturn (delete)
 CREATE FUNCTION usp_deletetaxreturn(
     p_taxreturnid int DEFAULT NULL)
@@ -151,7 +181,7 @@ LANGUAGE sql STABLE AS $$
            telrarel_ynanswername(t.inclspouseynanswerid) AS inclspouse_ynanswername,
            telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.nationalitycountry1id) THEN 1 ELSE 2 END) AS nationalityisbfrapproved_ynanswername,
            concat_ws(': ', (SELECT x.nationalitytypename FROM nationalitytype x WHERE x.nationalitytypeid = t.nationalitytypeid), (SELECT string_agg(x.countryname, ', ' ORDER BY x.countryname) FROM country x WHERE x.countryid IN (t.nationalitycountry1id, t.nationalitycountry2id, t.nationalitycountry3id)))::varchar AS nationalityfullname,
-           NULL::numeric AS nonususdtaxamt,
+           telrarel_taxentitysum('usp_gettaxpayment_nonuslist', 'usdtaxamt', t.taxreturnid, NULL, 'Spouse') AS nonususdtaxamt,
            COALESCE(t.iscomplete, false) AS iscomplete,
            COALESCE(t.isconfirmed, false) AS isconfirmed,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
@@ -227,7 +257,7 @@ LANGUAGE sql STABLE AS $$
            t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
            telrarel_userdisplayname(j2.adminuid) AS adminuserdisplayname,
            telrarel_officename(j2.officeid) AS officename,
-           NULL::varchar AS signeruserdisplayname,
+           (SELECT telrarel_userdisplayname(p.teammemberuid) FROM project p WHERE p.clientid = t.clientid AND p.teamroleid = 5 AND t.taxyear BETWEEN COALESCE(p.taxyearfrom, t.taxyear) AND COALESCE(p.taxyearto, t.taxyear) ORDER BY p.projectid DESC LIMIT 1) AS signeruserdisplayname,
            telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j4.projectcomplexityname::varchar AS projectcomplexityname,
            (SELECT x.taxcreditstatusname FROM taxcreditstatus x WHERE x.taxcreditstatusid = t.childtaxcreditstatusid)::varchar AS calcchildtaxcreditstatusname,
@@ -246,11 +276,11 @@ LANGUAGE sql STABLE AS $$
            (SELECT x.residencestatusname FROM residencestatus x WHERE x.residencestatusid = t.spouseresidencestatusid)::varchar AS calcspouseresidencestatusname,
            t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
            t.spouseresidencestatusid::int AS spouseresidencestatusid,
-           NULL::varchar AS nonusdaysfulltext,
-           NULL::varchar AS spousenonusdaysfulltext,
+           telrarel_nonusdaysfulltext(t.taxreturnid, false) AS nonusdaysfulltext,
+           telrarel_nonusdaysfulltext(t.taxreturnid, true) AS spousenonusdaysfulltext,
            telrarel_ynanswername(t.spousebfrynanswerid) AS sbfr_ynanswername,
            t.spousefeieyear::int AS spousefeieyear,
-           NULL::numeric AS spousenonususdtaxamt,
+           telrarel_taxentitysum('usp_gettaxpayment_nonuslist', 'usdtaxamt', t.taxreturnid, 'Spouse') AS spousenonususdtaxamt,
            t.spouseusdeparturedate::date AS spouseusdeparturedate,
            telrarel_ynanswername(t.spouseusreturnynanswerid) AS susr_ynanswername,
            telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.spousenationalitycountry1id) THEN 1 ELSE 2 END) AS spousenationalityisbfrapproved_ynanswername,
@@ -739,8 +769,8 @@ LANGUAGE sql STABLE AS $$
            t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
            false AS hastaxreturnfile_fincen114,
            (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
-           NULL::numeric AS usdtotalhighestpeakbalance,
-           NULL::numeric AS usdtotalyearendbalance
+           telrarel_taxentitysum('usp_gettaxfbar_list', 'usdhighestpeakbalance', t.taxreturnid) AS usdtotalhighestpeakbalance,
+           telrarel_taxentitysum('usp_gettaxfbar_list', 'usdyearendbalance', t.taxreturnid) AS usdtotalyearendbalance
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -831,7 +861,7 @@ LANGUAGE sql STABLE AS $$
            j8.projectcomplexityname::varchar AS projectcomplexityname,
            t.rentalpropertyqty::int AS rentalpropertyqty,
            t.selfemploymentqty::int AS selfemploymentqty,
-           NULL::varchar AS signeruserdisplayname,
+           (SELECT telrarel_userdisplayname(p.teammemberuid) FROM project p WHERE p.clientid = t.clientid AND p.teamroleid = 5 AND t.taxyear BETWEEN COALESCE(p.taxyearfrom, t.taxyear) AND COALESCE(p.taxyearto, t.taxyear) ORDER BY p.projectid DESC LIMIT 1) AS signeruserdisplayname,
            telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j9.taxreturntypename::varchar AS taxreturntypename,
            t.missinginfonotes::varchar AS missinginfonotes,
@@ -1471,8 +1501,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxemployer c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxemployer,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS usdtotalincomeamt,
-           NULL::numeric AS usdtotaltaxamt,
+           telrarel_taxentitysum('usp_gettaxemployment_list', 'usdincomeamt', t.taxreturnid) AS usdtotalincomeamt,
+           telrarel_taxentitysum('usp_gettaxemployment_list', 'usdtaxamt', t.taxreturnid) AS usdtotaltaxamt,
            t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
            t.nonusemploymentstockoptionynanswerid::int AS nonusemploymentstockoptionynanswerid
     FROM taxreturn t
@@ -2769,13 +2799,14 @@ CREATE FUNCTION usp_gettaxreturncomplexity(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (calcprojectcomplexityname varchar, complexityvalue numeric, overrideprojectcomplexityid int, projectcomplexitytypename varchar, taxreturncomplexityid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS calcprojectcomplexityname,
-           NULL::numeric AS complexityvalue,
+    SELECT (SELECT x.projectcomplexityname FROM projectcomplexity x WHERE x.projectcomplexityid = COALESCE(t.overrideprojectcomplexityid, j.projectcomplexityid))::varchar AS calcprojectcomplexityname,
+           COALESCE(t.overrideprojectcomplexityid, j.projectcomplexityid)::numeric AS complexityvalue,
            t.overrideprojectcomplexityid::int AS overrideprojectcomplexityid,
-           NULL::varchar AS projectcomplexitytypename,
+           (SELECT x.projectcomplexityname FROM projectcomplexity x WHERE x.projectcomplexityid = j.projectcomplexityid)::varchar AS projectcomplexitytypename,
            t.taxreturncomplexityid::int AS taxreturncomplexityid,
            t.taxreturnid::int AS taxreturnid
     FROM taxreturncomplexity t
+    LEFT JOIN taxreturn j ON j.taxreturnid = t.taxreturnid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturncomplexityid
 $$;
@@ -2826,27 +2857,27 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            NULL::varchar AS columnname,
            NULL::int AS screenid,
-           NULL::int AS trafficlightid,
+           CASE WHEN t.caption IS DISTINCT FROM (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1) THEN 2 ELSE 1 END AS trafficlightid,
            NULL::varchar AS screenfullcaption,
-           NULL::varchar AS shortcaption,
-           false AS isnotextralabel,
+           left(t.caption, 50)::varchar AS shortcaption,
+           (t.screencontrolid IS NOT NULL) AS isnotextralabel,
            t.caption::varchar AS caption,
-           NULL::varchar AS taxreturntypefullname,
-           NULL::varchar AS mastercaption,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
+           (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1)::varchar AS mastercaption,
            NULL::int AS questionid,
            NULL::varchar AS questiontext,
            t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
            t.cchimportquestioninfostatusid::int AS cchimportquestioninfostatusid,
            t.copyquestioninfostatusid::int AS copyquestioninfostatusid,
            t.internalnotes::varchar AS internalnotes,
-           NULL::varchar AS cchexportquestioninfostatusname,
-           NULL::varchar AS cchimportquestioninfostatusname,
-           NULL::varchar AS copyquestioninfostatusname,
-           NULL::varchar AS shortinternalnotes,
-           false AS isnotmastercaption,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.cchexportquestioninfostatusid)::varchar AS cchexportquestioninfostatusname,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.cchimportquestioninfostatusid)::varchar AS cchimportquestioninfostatusname,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.copyquestioninfostatusid)::varchar AS copyquestioninfostatusname,
+           left(t.internalnotes, 50)::varchar AS shortinternalnotes,
+           NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) AS isnotmastercaption,
            t.helptextid::int AS helptextid,
-           false AS hasscreencontrolid,
-           false AS hashelptextid
+           (t.screencontrolid IS NOT NULL) AS hasscreencontrolid,
+           (t.helptextid IS NOT NULL) AS hashelptextid
     FROM taxreturntypecaption t
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
@@ -2854,6 +2885,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
       AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.caption, t.internalnotes) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_isnotmastercaption IS NULL OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) = p_isnotmastercaption)
+      AND (p_isnotextralabel IS NULL OR (t.screencontrolid IS NOT NULL) = p_isnotextralabel)
     ORDER BY t.taxreturntypecaptionid
 $$;
 
