@@ -210,6 +210,7 @@ LANGUAGE sql STABLE AS $$
            (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.ffeligibilityreviewstatusid)::varchar AS calcffeligibilityreviewstatusname,
            t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
            CASE WHEN lg.cchexportstatusid IN (11, 12) THEN 'Sent to CCH ' || to_char(lg.updateddatetime, 'DD/MM/YYYY HH24:MI') END::varchar AS senttocchtext,
+           -- no table or setting holds the CCH business unit, configuration set or return group: none
            NULL::varchar AS cchbusinessunitname,
            NULL::varchar AS cchconfigurationsetname,
            (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)::varchar AS cchofficename,
@@ -1201,6 +1202,7 @@ LANGUAGE sql STABLE AS $$
            t.firstname::varchar AS firstname,
            false AS iseustserviceline,
            (SELECT o.phoneno FROM office o WHERE o.officeid = j1.officeid)::varchar AS officephoneno,
+           -- no table holds the email servers' reply-to names and addresses: none
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
            t.taxreturnid::int AS taxreturnid,
@@ -2825,6 +2827,7 @@ LANGUAGE sql STABLE AS $$
            t.filesubtypeid::int AS filesubtypeid,
            COALESCE(t.isnotdatasubmission, false) AS isnotdatasubmission,
            t.filerefid::int AS filerefid,
+           -- the file reference holds no size: none
            NULL::varchar AS filesizemb,
            to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI')::varchar AS lastupdatedtext,
            concat(j2.filename, j2.fileextension)::varchar AS filenameandextension,
@@ -2855,6 +2858,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.captionid::int AS captionid,
            t.taxreturntypecaptionid::int AS taxreturntypecaptionid,
            t.taxreturntypeid::int AS taxreturntypeid,
+           -- no table holds the screen controls a caption labels (screen, column, question): none
            NULL::varchar AS columnname,
            NULL::int AS screenid,
            CASE WHEN t.caption IS DISTINCT FROM (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1) THEN 2 ELSE 1 END AS trafficlightid,
