@@ -104,3 +104,12 @@ INSERT INTO winscreen (winscreenid, caption, questionid, screenname, sortorder) 
     (81, 'IRS Consent 1', 8, 'TaxReturn_IRSConsent1', 81),
     (82, 'IRS Consent 2', 8, 'TaxReturn_IRSConsent2', 82);
 SELECT setval(pg_get_serial_sequence('winscreen', 'winscreenid'), 82);
+
+-- The types of living quarters the Residential Address section asks for (those of the IRS foreign
+-- earned income form), which nothing else seeds.
+INSERT INTO residencetype (residencetypeid, residencetypename) VALUES
+    (1, 'Purchased house'),
+    (2, 'Rented house or apartment'),
+    (3, 'Rented room'),
+    (4, 'Quarters furnished by employer');
+SELECT setval(pg_get_serial_sequence('residencetype', 'residencetypeid'), 4);
