@@ -1,6 +1,124 @@
 -- Procedures of part P6-taxreturn: plain Gets (a select with the filters as parameters), Saves
 -- (insert or update, handing the key back as the InputOutput column) and Deletes.
 
+-- A section's state (QuestionStatus) on a tax return, read from the answers its editor saves: the
+-- section's own Y/N answer column (<section>ynanswerid), or the columns named below where the
+-- section keeps its answers under other names. Not Started while none is given, In Progress while
+-- some are, Complete once all are.
+CREATE FUNCTION telrarel_sectionstatusid(p_taxreturnid int, p_screenname varchar)
+RETURNS int
+LANGUAGE sql STABLE AS $$
+    SELECT CASE WHEN count(*) FILTER (WHERE j.r ->> k.k IS NOT NULL) = 0 THEN 1
+                WHEN count(*) FILTER (WHERE j.r ->> k.k IS NULL) = 0 THEN 3
+                ELSE 2 END
+    FROM (SELECT to_jsonb(t) AS r FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
+    CROSS JOIN LATERAL unnest(CASE lower(substr(p_screenname, 11))
+        WHEN 'start' THEN ARRAY['taxyear', 'countryid']
+        WHEN 'client' THEN ARRAY['firstname', 'lastname', 'birthdate']
+        WHEN 'nationality' THEN ARRAY['nationalitytypeid']
+        WHEN 'bankaccount' THEN ARRAY['usbankynanswerid']
+        WHEN 'residentialaddress' THEN ARRAY['residentialstreetaddress', 'residentialcountryid']
+        WHEN 'maritalstatus' THEN ARRAY['maritalstatusid']
+        WHEN 'nonusemploymentincome' THEN ARRAY['nonusemploymentynanswerid']
+        WHEN 'usemploymentincome' THEN ARRAY['usemploymentynanswerid']
+        WHEN 'dateleftus' THEN ARRAY['livedinusynanswerid']
+        WHEN 'lasttaxfileyear' THEN ARRAY['lasttaxfileyeartypeid']
+        WHEN 'gift' THEN ARRAY['receivedgiftynanswerid', 'receivedcorporategiftynanswerid', 'givengiftynanswerid']
+        WHEN 'expenses' THEN ARRAY['usexpenseynanswerid', 'nonusexpenseynanswerid']
+        WHEN 'nonustaxpaid' THEN ARRAY['nonustaxynanswerid']
+        WHEN 'ustaxpaid' THEN ARRAY['ustaxynanswerid']
+        WHEN 'propertyexpense' THEN ARRAY['propertyincomeynanswerid']
+        WHEN 'propertyimprovement' THEN ARRAY['propertyincomeynanswerid']
+        WHEN 'capitalgainpropertyimprovement' THEN ARRAY['capitalgainpropertyynanswerid']
+        WHEN 'capitalgainpropertyrentalperiod' THEN ARRAY['capitalgainpropertyynanswerid']
+        WHEN 'nonusselfemploymentexpense' THEN ARRAY['nonusselfemploymentynanswerid']
+        WHEN 'nonusselfemploymentvehicle' THEN ARRAY['nonusselfemploymentynanswerid']
+        WHEN 'usselfemploymentexpense' THEN ARRAY['usselfemploymentynanswerid']
+        WHEN 'usselfemploymentvehicle' THEN ARRAY['usselfemploymentynanswerid']
+        WHEN 'uscharitycontribution' THEN ARRAY['usexpenseynanswerid']
+        WHEN 'pficsale' THEN ARRAY['pficynanswerid']
+        WHEN 'statefilingidentity' THEN ARRAY['identitytypeid']
+        WHEN 'homehistory' THEN ARRAY['residencetypeid']
+        ELSE ARRAY[lower(substr(p_screenname, 11)) || 'ynanswerid'] END) AS k(k)
+$$;
+
+CREATE FUNCTION telrarel_questionstatusname(p_questionstatusid int)
+RETURNS varchar
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT (ARRAY['Not Started', 'In Progress', 'Complete', 'File Upload Req'])[p_questionstatusid]::varchar
+$$;
+
+-- The traffic light of a section's state: Red while not started, Amber in progress, Green complete.
+CREATE FUNCTION telrarel_questionstatustrafficlightid(p_questionstatusid int)
+RETURNS int
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT (ARRAY[3, 2, 1, 2])[p_questionstatusid]
+$$;
+
+-- A tax return's traffic light by its status: Green complete, Grey cancelled, Red rejected, Blue
+-- proforma pending, Amber while it is being worked on.
+CREATE FUNCTION telrarel_taxreturntrafficlightid(p_taxreturnstatusid int)
+RETURNS int
+LANGUAGE sql IMMUTABLE AS $$
+    SELECT CASE p_taxreturnstatusid WHEN 3 THEN 1 WHEN 2 THEN 7 WHEN 4 THEN 3 WHEN 9 THEN 4 ELSE 2 END
+$$;
+
+-- A TDO version's full name: its name and version number.
+CREATE FUNCTION telrarel_taxreturntypefullname(p_taxreturntypeid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT concat_ws(' ', tt.taxreturntypename, 'v' || tt.versionno)::varchar FROM taxreturntype tt WHERE tt.taxreturntypeid = p_taxreturntypeid
+$$;
+
+CREATE FUNCTION telrarel_ynanswername(p_ynanswerid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT y.ynanswername::varchar FROM ynanswer y WHERE y.ynanswerid = p_ynanswerid
+$$;
+
+-- An office's name (the office table holds it once its admin screen saves it).
+CREATE FUNCTION telrarel_officename(p_officeid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT (to_jsonb(o) ->> 'officename')::varchar FROM office o WHERE o.officeid = p_officeid
+$$;
+
+CREATE FUNCTION telrarel_userdisplayname(p_dbuserid int)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT u.displayname::varchar FROM dbuser u WHERE u.dbuserid = p_dbuserid
+$$;
+
+-- The sum of a column of one of a tax return's tax-entity lists (46_p7_tax_entities.sql, loaded
+-- after this file, works out their US$ figures), as the section Gets total them.
+CREATE FUNCTION telrarel_taxentitysum(p_list varchar, p_column varchar, p_taxreturnid int, p_tsjtypename varchar DEFAULT NULL, p_nottsjtypename varchar DEFAULT NULL)
+RETURNS numeric
+LANGUAGE plpgsql STABLE AS $$
+DECLARE
+    v numeric;
+BEGIN
+    EXECUTE format('SELECT sum(l.%I) FROM %I(p_taxreturnid => $1) l', p_column, p_list)
+        || CASE WHEN p_tsjtypename IS NULL AND p_nottsjtypename IS NULL THEN ''
+                ELSE ' WHERE ($2 IS NULL OR l.tsjtypename = $2) AND ($3 IS NULL OR l.tsjtypename IS DISTINCT FROM $3)' END
+        INTO v USING p_taxreturnid, p_tsjtypename, p_nottsjtypename;
+    RETURN v;
+END $$;
+
+-- Days of the tax year spent outside the US by the taxpayer (or spouse): the year less the days
+-- between arrival and departure of the trips to the US.
+CREATE FUNCTION telrarel_nonusdaysfulltext(p_taxreturnid int, p_isspouse boolean)
+RETURNS varchar
+LANGUAGE sql STABLE AS $$
+    SELECT ((make_date(t.taxyear + 1, 1, 1) - make_date(t.taxyear, 1, 1))
+            - COALESCE(sum(LEAST(tr.departuredate, make_date(t.taxyear, 12, 31)) - GREATEST(tr.arrivaldate, make_date(t.taxyear, 1, 1)) + 1)
+                       FILTER (WHERE tr.arrivaldate <= make_date(t.taxyear, 12, 31) AND tr.departuredate >= make_date(t.taxyear, 1, 1)), 0)
+           || ' days outside the US')::varchar
+    FROM taxreturn t
+    LEFT JOIN taxtrip tr ON tr.taxreturnid = t.taxreturnid AND (tr.tsjtypeid = 3 OR tr.tsjtypeid = CASE WHEN p_isspouse THEN 2 ELSE 1 END)
+    WHERE t.taxreturnid = p_taxreturnid AND t.taxyear IS NOT NULL
+    GROUP BY t.taxyear
+$$;
+
 -- usp_DeleteTaxReturn (delete)
 CREATE FUNCTION usp_deletetaxreturn(
     p_taxreturnid int DEFAULT NULL)
@@ -44,60 +162,61 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.usdeparturedate::date AS usdeparturedate,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::varchar AS calcfilingstatusname,
-           NULL::varchar AS calcforeigntaxstatusname,
-           NULL::varchar AS calcresidencestatusname,
+           (SELECT x.filingstatusname FROM filingstatus x WHERE x.filingstatusid = t.filingstatusid)::varchar AS calcfilingstatusname,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.foreigntaxstatusid)::varchar AS calcforeigntaxstatusname,
+           (SELECT x.residencestatusname FROM residencestatus x WHERE x.residencestatusid = t.residencestatusid)::varchar AS calcresidencestatusname,
            t.filingstatusid::int AS filingstatusid,
            t.foreigntaxstatusid::int AS foreigntaxstatusid,
            t.residencestatusid::int AS residencestatusid,
            j1.taxreturnstatusname::varchar AS taxreturnstatusname,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.childtaxcreditnotes::varchar AS childtaxcreditnotes,
            t.filingnotes::varchar AS filingnotes,
            t.foreigntaxnotes::varchar AS foreigntaxnotes,
            t.residencenotes::varchar AS residencenotes,
-           NULL::varchar AS bfr_ynanswername,
-           NULL::varchar AS compositemaritalstatustext,
-           NULL::varchar AS greencard_ynanswername,
-           NULL::varchar AS haschildtaxcreditqualifyingdependent_ynanswername,
-           NULL::varchar AS inclspouse_ynanswername,
-           NULL::varchar AS nationalityisbfrapproved_ynanswername,
-           NULL::varchar AS nationalityfullname,
-           NULL::numeric AS nonususdtaxamt,
+           telrarel_ynanswername(t.bfrynanswerid) AS bfr_ynanswername,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.maritalstatustext, x.maritalstatusname) ELSE x.maritalstatusname END FROM maritalstatus x WHERE x.maritalstatusid = t.maritalstatusid)::varchar AS compositemaritalstatustext,
+           telrarel_ynanswername(t.greencardynanswerid) AS greencard_ynanswername,
+           telrarel_ynanswername(CASE WHEN EXISTS (SELECT FROM taxdependent d WHERE d.taxreturnid = t.taxreturnid AND d.ischildtaxcreditqualifyingdependent) THEN 1 ELSE 2 END) AS haschildtaxcreditqualifyingdependent_ynanswername,
+           telrarel_ynanswername(t.inclspouseynanswerid) AS inclspouse_ynanswername,
+           telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.nationalitycountry1id) THEN 1 ELSE 2 END) AS nationalityisbfrapproved_ynanswername,
+           concat_ws(': ', (SELECT x.nationalitytypename FROM nationalitytype x WHERE x.nationalitytypeid = t.nationalitytypeid), (SELECT string_agg(x.countryname, ', ' ORDER BY x.countryname) FROM country x WHERE x.countryid IN (t.nationalitycountry1id, t.nationalitycountry2id, t.nationalitycountry3id)))::varchar AS nationalityfullname,
+           telrarel_taxentitysum('usp_gettaxpayment_nonuslist', 'usdtaxamt', t.taxreturnid, NULL, 'Spouse') AS nonususdtaxamt,
            COALESCE(t.iscomplete, false) AS iscomplete,
            COALESCE(t.isconfirmed, false) AS isconfirmed,
            COALESCE(t.isnotcomplete, false) AS isnotcomplete,
            COALESCE(t.isnotconfirmed, false) AS isnotconfirmed,
-           NULL::varchar AS hasheadofhouseholdqualifyingdependent_ynanswername,
+           telrarel_ynanswername(CASE WHEN EXISTS (SELECT FROM taxdependent d WHERE d.taxreturnid = t.taxreturnid AND d.isheadofhouseholdqualifyingdependent) THEN 1 ELSE 2 END) AS hasheadofhouseholdqualifyingdependent_ynanswername,
            t.clientid::int AS clientid,
            (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotcancelled, false) AS isnotcancelled,
            t.frontloadreviewstatusid::int AS frontloadreviewstatusid,
-           NULL::varchar AS calcfrontloadreviewstatusname,
+           (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.frontloadreviewstatusid)::varchar AS calcfrontloadreviewstatusname,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
-           NULL::varchar AS usr_ynanswername,
-           NULL::varchar AS nonusemployment_ynanswername,
-           NULL::varchar AS nonusselfemployment_ynanswername,
-           NULL::varchar AS usemployment_ynanswername,
-           NULL::varchar AS usretirement_ynanswername,
-           NULL::varchar AS usselfemployment_ynanswername,
+           telrarel_ynanswername(t.usreturnynanswerid) AS usr_ynanswername,
+           telrarel_ynanswername(t.nonusemploymentynanswerid) AS nonusemployment_ynanswername,
+           telrarel_ynanswername(t.nonusselfemploymentynanswerid) AS nonusselfemployment_ynanswername,
+           telrarel_ynanswername(t.usemploymentynanswerid) AS usemployment_ynanswername,
+           telrarel_ynanswername(t.usretirementynanswerid) AS usretirement_ynanswername,
+           telrarel_ynanswername(t.usselfemploymentynanswerid) AS usselfemployment_ynanswername,
            COALESCE(t.isnotreadytosendtocch, false) AS isnotreadytosendtocch,
-           NULL::varchar AS cchresponsetext,
-           NULL::varchar AS cchreturnid,
-           t.cchreturnversion::int AS cchreturnversion,
+           (to_jsonb(lg) ->> 'errormessage')::varchar AS cchresponsetext,
+           lg.cchreturnid::varchar AS cchreturnid,
+           COALESCE(t.cchreturnversion, 1)::int AS cchreturnversion,
            t.frontloaderuid::int AS frontloaderuid,
-           COALESCE(t.isclientsenttocch, false) AS isclientsenttocch,
-           NULL::varchar AS calcffeligibilityreviewstatusname,
+           COALESCE(j2.issenttocch OR t.isclientsenttocch, false) AS isclientsenttocch,
+           (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.ffeligibilityreviewstatusid)::varchar AS calcffeligibilityreviewstatusname,
            t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
-           NULL::varchar AS senttocchtext,
+           CASE WHEN lg.cchexportstatusid IN (11, 12) THEN 'Sent to CCH ' || to_char(lg.updateddatetime, 'DD/MM/YYYY HH24:MI') END::varchar AS senttocchtext,
+           -- no table or setting holds the CCH business unit, configuration set or return group: none
            NULL::varchar AS cchbusinessunitname,
            NULL::varchar AS cchconfigurationsetname,
-           NULL::varchar AS cchofficename,
+           (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)::varchar AS cchofficename,
            NULL::varchar AS cchreturngroupname,
-           NULL::varchar AS spouseamericanorgreencard_ynanswername,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_ynanswername(t.spouseamericanorgreencardynanswerid) AS spouseamericanorgreencard_ynanswername,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            j2.clientref::varchar AS clientref,
            COALESCE(t.taxreturnstatusid = 2, false) AS taxreturnstatusid_iscancelled,
            COALESCE(t.taxreturnstatusid = 3, false) AS taxreturnstatusid_iscomplete,
@@ -109,7 +228,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.istrainingoffice, false) AS istrainingoffice,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            j3.countryname::varchar AS countryname,
-           NULL::timestamp AS addeddatetime,
+           t.addeddatetime::timestamp AS addeddatetime,
            t.capitalgainqty::int AS capitalgainqty,
            t.capitalgainynanswerid::int AS capitalgainynanswerid,
            t.fbarqty::int AS fbarqty,
@@ -137,48 +256,49 @@ LANGUAGE sql STABLE AS $$
            t.rentalpropertyynanswerid::int AS rentalpropertyynanswerid,
            t.selfemploymentqty::int AS selfemploymentqty,
            t.selfemploymentynanswerid::int AS selfemploymentynanswerid,
-           NULL::varchar AS adminuserdisplayname,
-           NULL::varchar AS officename,
-           NULL::varchar AS signeruserdisplayname,
-           NULL::varchar AS taxcontactuserdisplayname,
+           telrarel_userdisplayname(j2.adminuid) AS adminuserdisplayname,
+           telrarel_officename(j2.officeid) AS officename,
+           (SELECT telrarel_userdisplayname(p.teammemberuid) FROM project p WHERE p.clientid = t.clientid AND p.teamroleid = 5 AND t.taxyear BETWEEN COALESCE(p.taxyearfrom, t.taxyear) AND COALESCE(p.taxyearto, t.taxyear) ORDER BY p.projectid DESC LIMIT 1) AS signeruserdisplayname,
+           telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j4.projectcomplexityname::varchar AS projectcomplexityname,
-           NULL::varchar AS calcchildtaxcreditstatusname,
+           (SELECT x.taxcreditstatusname FROM taxcreditstatus x WHERE x.taxcreditstatusid = t.childtaxcreditstatusid)::varchar AS calcchildtaxcreditstatusname,
            t.childtaxcreditstatusid::int AS childtaxcreditstatusid,
-           NULL::varchar AS salespersonuserdisplayname,
-           false AS cchexportstatusid_isexportfailed,
-           false AS cchexportstatusid_isexportsuccess,
-           false AS cchexportstatusid_isreadytosendtocch,
-           NULL::varchar AS cchexportstatusname,
+           telrarel_userdisplayname(j2.salespersonuid) AS salespersonuserdisplayname,
+           COALESCE(lg.cchexportstatusid = 10, false) AS cchexportstatusid_isexportfailed,
+           COALESCE(lg.cchexportstatusid = 12, false) AS cchexportstatusid_isexportsuccess,
+           COALESCE(lg.cchexportstatusid IN (3, 9), false) AS cchexportstatusid_isreadytosendtocch,
+           (SELECT x.cchexportstatusname FROM cchexportstatus x WHERE x.cchexportstatusid = lg.cchexportstatusid)::varchar AS cchexportstatusname,
            t.cchexporttrafficlightid::int AS cchexporttrafficlightid,
            COALESCE(t.taxreturnstatusid = 9, false) AS taxreturnstatusid_isproformapending,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
-           false AS cchexportstatusid_hasnoerror,
-           false AS cchexportstatusid_isexportwithwarning,
-           NULL::varchar AS calcspouseforeigntaxstatusname,
-           NULL::varchar AS calcspouseresidencestatusname,
+           COALESCE(lg.cchexportstatusid <> 10, true) AS cchexportstatusid_hasnoerror,
+           COALESCE(lg.cchexportstatusid = 11, false) AS cchexportstatusid_isexportwithwarning,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.spouseforeigntaxstatusid)::varchar AS calcspouseforeigntaxstatusname,
+           (SELECT x.residencestatusname FROM residencestatus x WHERE x.residencestatusid = t.spouseresidencestatusid)::varchar AS calcspouseresidencestatusname,
            t.spouseforeigntaxstatusid::int AS spouseforeigntaxstatusid,
            t.spouseresidencestatusid::int AS spouseresidencestatusid,
-           NULL::varchar AS nonusdaysfulltext,
-           NULL::varchar AS spousenonusdaysfulltext,
-           NULL::varchar AS sbfr_ynanswername,
+           telrarel_nonusdaysfulltext(t.taxreturnid, false) AS nonusdaysfulltext,
+           telrarel_nonusdaysfulltext(t.taxreturnid, true) AS spousenonusdaysfulltext,
+           telrarel_ynanswername(t.spousebfrynanswerid) AS sbfr_ynanswername,
            t.spousefeieyear::int AS spousefeieyear,
-           NULL::numeric AS spousenonususdtaxamt,
+           telrarel_taxentitysum('usp_gettaxpayment_nonuslist', 'usdtaxamt', t.taxreturnid, 'Spouse') AS spousenonususdtaxamt,
            t.spouseusdeparturedate::date AS spouseusdeparturedate,
-           NULL::varchar AS susr_ynanswername,
-           NULL::varchar AS spousenationalityisbfrapproved_ynanswername,
+           telrarel_ynanswername(t.spouseusreturnynanswerid) AS susr_ynanswername,
+           telrarel_ynanswername(CASE WHEN (SELECT x.isbfrapproved FROM country x WHERE x.countryid = t.spousenationalitycountry1id) THEN 1 ELSE 2 END) AS spousenationalityisbfrapproved_ynanswername,
            false AS hasproformadata,
            false AS hasnotexportprojectlastyear,
            concat_ws(' ', j5.firstname, j5.lastname)::varchar AS clientfullname,
-           false AS hasnomaritalstatus,
-           NULL::varchar AS taxreturnshortname,
-           false AS cchexportstatusid_isallexportsuccess,
-           NULL::varchar AS irsconsent2_ynanswername
+           (t.maritalstatusid IS NULL) AS hasnomaritalstatus,
+           concat_ws(' ', t.taxyear, (SELECT tt.taxreturntypename FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid))::varchar AS taxreturnshortname,
+           COALESCE(lg.cchexportstatusid IN (11, 12), false) AS cchexportstatusid_isallexportsuccess,
+           telrarel_ynanswername(t.irsconsent2ynanswerid) AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
     LEFT JOIN country j3 ON j3.countryid = t.countryid
     LEFT JOIN projectcomplexity j4 ON j4.projectcomplexityid = t.projectcomplexityid
     LEFT JOIN client j5 ON j5.clientid = t.clientid
+    LEFT JOIN LATERAL (SELECT l.* FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid ORDER BY l.taxreturnexportlogid DESC LIMIT 1) lg ON true
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -197,7 +317,7 @@ LANGUAGE sql STABLE AS $$
            false AS hastaxreturnfile_advancechildtaxcredit,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -286,7 +406,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -394,7 +514,7 @@ CREATE FUNCTION usp_gettaxreturn_copyfromlist(
 RETURNS TABLE (taxreturnid int, taxyearfullname varchar, clientid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS taxyearfullname,
+           concat_ws(' ', t.taxyear, telrarel_taxreturntypefullname(t.taxreturntypeid))::varchar AS taxyearfullname,
            t.clientid::int AS clientid
     FROM taxreturn t
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -441,11 +561,11 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.workflowtypeid::int AS workflowtypeid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
            j2.emailaddress::varchar AS emailaddress,
-           NULL::varchar AS phonenotext,
-           NULL::varchar AS clientsortname
+           j2.phoneno::varchar AS phonenotext,
+           concat_ws(', ', j1.lastname, j1.firstname)::varchar AS clientsortname
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -490,7 +610,7 @@ LANGUAGE sql STABLE AS $$
            t.spouselivedinusynanswerid::int AS spouselivedinusynanswerid,
            false AS isproformalivedinus,
            false AS isproformaspouselivedinus,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -649,9 +769,9 @@ LANGUAGE sql STABLE AS $$
            t.fbarfiledynanswerid::int AS fbarfiledynanswerid,
            t.fbarfilingreqynanswerid::int AS fbarfilingreqynanswerid,
            false AS hastaxreturnfile_fincen114,
-           NULL::int AS versionno,
-           NULL::numeric AS usdtotalhighestpeakbalance,
-           NULL::numeric AS usdtotalyearendbalance
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
+           telrarel_taxentitysum('usp_gettaxfbar_list', 'usdhighestpeakbalance', t.taxreturnid) AS usdtotalhighestpeakbalance,
+           telrarel_taxentitysum('usp_gettaxfbar_list', 'usdyearendbalance', t.taxreturnid) AS usdtotalyearendbalance
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -675,7 +795,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            false AS isproformafeie,
            false AS isproformaspousefeie
@@ -726,7 +846,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturnnotes::varchar AS taxreturnnotes,
            t.taxyear::int AS taxyear,
-           NULL::varchar AS adminuserdisplayname,
+           telrarel_userdisplayname(j2.adminuid) AS adminuserdisplayname,
            t.capitalgainqty::int AS capitalgainqty,
            t.fbarqty::int AS fbarqty,
            t.form3520qty::int AS form3520qty,
@@ -738,29 +858,29 @@ LANGUAGE sql STABLE AS $$
            j7.ftcpaymenttypename::varchar AS ftcpaymenttypename,
            COALESCE(t.isstreamlineprocess, false) AS isstreamlineprocess,
            COALESCE(t.istreatyresourcing, false) AS istreatyresourcing,
-           NULL::varchar AS officename,
+           telrarel_officename(j2.officeid) AS officename,
            j8.projectcomplexityname::varchar AS projectcomplexityname,
            t.rentalpropertyqty::int AS rentalpropertyqty,
            t.selfemploymentqty::int AS selfemploymentqty,
-           NULL::varchar AS signeruserdisplayname,
-           NULL::varchar AS taxcontactuserdisplayname,
+           (SELECT telrarel_userdisplayname(p.teammemberuid) FROM project p WHERE p.clientid = t.clientid AND p.teamroleid = 5 AND t.taxyear BETWEEN COALESCE(p.taxyearfrom, t.taxyear) AND COALESCE(p.taxyearto, t.taxyear) ORDER BY p.projectid DESC LIMIT 1) AS signeruserdisplayname,
+           telrarel_userdisplayname(j2.taxcontactuid) AS taxcontactuserdisplayname,
            j9.taxreturntypename::varchar AS taxreturntypename,
            t.missinginfonotes::varchar AS missinginfonotes,
-           NULL::varchar AS capitalgain_ynanswername,
-           NULL::varchar AS fbar_ynanswername,
-           NULL::varchar AS form3520_ynanswername,
-           NULL::varchar AS form5471_ynanswername,
-           NULL::varchar AS form8621_ynanswername,
-           NULL::varchar AS form8858_ynanswername,
-           NULL::varchar AS form8865_ynanswername,
-           NULL::varchar AS form8938_ynanswername,
-           NULL::varchar AS otherfile_ynanswername,
-           NULL::varchar AS rentalpropert_ynanswername,
-           NULL::varchar AS selfemployment_ynanswername,
-           NULL::varchar AS statefiling_ynanswername,
-           NULL::varchar AS childtaxcreditstatusname,
+           telrarel_ynanswername(t.capitalgainynanswerid) AS capitalgain_ynanswername,
+           telrarel_ynanswername(t.fbarynanswerid) AS fbar_ynanswername,
+           telrarel_ynanswername(t.form3520ynanswerid) AS form3520_ynanswername,
+           telrarel_ynanswername(t.form5471ynanswerid) AS form5471_ynanswername,
+           telrarel_ynanswername(t.form8621ynanswerid) AS form8621_ynanswername,
+           telrarel_ynanswername(t.form8858ynanswerid) AS form8858_ynanswername,
+           telrarel_ynanswername(t.form8865ynanswerid) AS form8865_ynanswername,
+           telrarel_ynanswername(t.form8938ynanswerid) AS form8938_ynanswername,
+           telrarel_ynanswername(t.otherfileynanswerid) AS otherfile_ynanswername,
+           telrarel_ynanswername(t.rentalpropertyynanswerid) AS rentalpropert_ynanswername,
+           telrarel_ynanswername(t.selfemploymentynanswerid) AS selfemployment_ynanswername,
+           telrarel_ynanswername(t.statefilingynanswerid) AS statefiling_ynanswername,
+           (SELECT x.taxcreditstatusname FROM taxcreditstatus x WHERE x.taxcreditstatusid = t.childtaxcreditstatusid)::varchar AS childtaxcreditstatusname,
            t.workflowtypeid::int AS workflowtypeid,
-           NULL::varchar AS irsconsent2_ynanswername
+           telrarel_ynanswername(t.irsconsent2ynanswerid) AS irsconsent2_ynanswername
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN client j2 ON j2.clientid = t.clientid
@@ -900,7 +1020,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS hsadistributionprioryearexpenseamt
+           (SELECT p.hsadistributionexpenseamt FROM taxreturn p WHERE p.clientid = t.clientid AND p.taxyear = t.taxyear - 1 ORDER BY p.taxreturnid DESC LIMIT 1)::numeric AS hsadistributionprioryearexpenseamt
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -924,7 +1044,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::varchar AS taxreturntypefullname
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -968,7 +1088,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -990,7 +1110,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
            t.irsconsent2datetime::timestamp AS irsconsent2datetime
     FROM taxreturn t
@@ -1039,7 +1159,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1055,7 +1175,7 @@ LANGUAGE sql STABLE AS $$
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
            t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
            j2.emailaddress::varchar AS emailaddress,
-           NULL::varchar AS officename,
+           telrarel_officename(j1.officeid) AS officename,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j3.taxreturnstatusname::varchar AS taxreturnstatusname,
@@ -1081,7 +1201,8 @@ LANGUAGE sql STABLE AS $$
            t.emailremoteserverid::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
            false AS iseustserviceline,
-           NULL::varchar AS officephoneno,
+           (SELECT o.phoneno FROM office o WHERE o.officeid = j1.officeid)::varchar AS officephoneno,
+           -- no table holds the email servers' reply-to names and addresses: none
            NULL::varchar AS replytodisplayname,
            NULL::varchar AS replytoemailaddress,
            t.taxreturnid::int AS taxreturnid,
@@ -1133,7 +1254,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1155,24 +1276,24 @@ RETURNS TABLE (emailaddress varchar, taxreturnid int, displayname varchar, taxye
 LANGUAGE sql STABLE AS $$
     SELECT j1.emailaddress::varchar AS emailaddress,
            t.taxreturnid::int AS taxreturnid,
-           NULL::varchar AS displayname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS displayname,
            t.taxyear::int AS taxyear,
            j2.taxreturnstatusname::varchar AS taxreturnstatusname,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.clientid::int AS clientid,
            (SELECT count(*) FROM taxreturnfile c WHERE c.taxreturnid = t.taxreturnid)::int AS taxreturnfilecount,
            j1.clientref::varchar AS clientref,
            t.frontloaderuid::int AS frontloaderuid,
            t.taxreturntypeid::int AS taxreturntypeid,
-           NULL::int AS filtertaxreturnstatusid,
+           t.taxreturnstatusid::int AS filtertaxreturnstatusid,
            j3.displayname::varchar AS frontloaderuserdisplayname,
-           NULL::varchar AS taxreturntypefullname,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            j1.salespersonuid::int AS salespersonuid,
            t.confirmeddatetime::timestamp AS confirmeddatetime,
            t.starteddate::date AS starteddate,
-           false AS hasproformadata,
+           COALESCE(t.proformaynanswerid = 1, false) AS hasproformadata,
            j1.officeid::int AS officeid,
-           NULL::varchar AS officename
+           telrarel_officename(j1.officeid) AS officename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN taxreturnstatus j2 ON j2.taxreturnstatusid = t.taxreturnstatusid
@@ -1181,6 +1302,10 @@ LANGUAGE sql STABLE AS $$
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
       AND (p_frontloaderuid IS NULL OR t.frontloaderuid = p_frontloaderuid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+      AND (p_filtertaxreturnstatusid IS NULL OR t.taxreturnstatusid = p_filtertaxreturnstatusid
+           OR (p_filtertaxreturnstatusid = -1 AND COALESCE(t.taxreturnstatusid, 1) <> 3))
+      AND (p_salespersonuid IS NULL OR j1.salespersonuid = p_salespersonuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
     ORDER BY t.taxreturnid
 $$;
 
@@ -1216,7 +1341,7 @@ LANGUAGE sql STABLE AS $$
            t.spousevisatypeid::int AS spousevisatypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1254,7 +1379,7 @@ LANGUAGE sql STABLE AS $$
            t.livedusenddate::date AS livedusenddate,
            t.livedusstartdate::date AS livedusstartdate,
            t.livedusynanswerid::int AS livedusynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            t.userdependentynanswerid::int AS userdependentynanswerid,
@@ -1310,7 +1435,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonuscompanyquestionnaireynanswerid::int AS nonuscompanyquestionnaireynanswerid
     FROM taxreturn t
@@ -1352,7 +1477,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1378,8 +1503,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxemployer c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxemployer,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS usdtotalincomeamt,
-           NULL::numeric AS usdtotaltaxamt,
+           telrarel_taxentitysum('usp_gettaxemployment_list', 'usdincomeamt', t.taxreturnid) AS usdtotalincomeamt,
+           telrarel_taxentitysum('usp_gettaxemployment_list', 'usdtaxamt', t.taxreturnid) AS usdtotaltaxamt,
            t.nonusemploymentstockoptionfileynanswerid::int AS nonusemploymentstockoptionfileynanswerid,
            t.nonusemploymentstockoptionynanswerid::int AS nonusemploymentstockoptionynanswerid
     FROM taxreturn t
@@ -1416,7 +1541,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
@@ -1440,7 +1565,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1504,7 +1629,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1592,7 +1717,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.nonustaxreturnfileynanswerid::int AS nonustaxreturnfileynanswerid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1655,7 +1780,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.otherfileynanswerid::int AS otherfileynanswerid,
            false AS hastaxreturnfile_otherinfo,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -1682,7 +1807,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxpfic c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxpfic,
            t.pficcriteriaynanswerid::int AS pficcriteriaynanswerid,
            t.pficstatementynanswerid::int AS pficstatementynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            false AS hastaxreturnfile_pficstatement,
            false AS hastaxreturnfile_qefstatement
     FROM taxreturn t
@@ -1720,21 +1845,25 @@ RETURNS TABLE (clientid int, clientref varchar, clientstatusname varchar, displa
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            j1.clientref::varchar AS clientref,
-           NULL::varchar AS clientstatusname,
-           NULL::varchar AS displayname,
+           (SELECT x.clientstatusname FROM clientstatus x WHERE x.clientstatusid = CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END)::varchar AS clientstatusname,
+           concat_ws(' ', j1.firstname, j1.lastname)::varchar AS displayname,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
-           NULL::timestamp AS addeddatetime,
-           NULL::int AS clientstatusid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
+           t.addeddatetime::timestamp AS addeddatetime,
+           CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END AS clientstatusid,
            j1.taxcontactuid::int AS taxcontactuid,
            j1.emailaddress::varchar AS emailaddress,
            j1.officeid::int AS officeid,
-           NULL::varchar AS officename
+           telrarel_officename(j1.officeid) AS officename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     WHERE (p_taxyear IS NULL OR t.taxyear = p_taxyear)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.usbankaccountno, t.usbankroutingno, t.firstname, t.middlename, t.lastname, t.compositesocialsecurityno) ILIKE '%' || p_dbsearchtext || '%')
+      AND t.taxreturnstatusid = 9
+      AND (p_clientstatusid IS NULL OR CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END = p_clientstatusid)
+      AND (p_taxcontactuid IS NULL OR j1.taxcontactuid = p_taxcontactuid)
+      AND (p_officeid IS NULL OR j1.officeid = p_officeid)
     ORDER BY t.taxreturnid
 $$;
 
@@ -1828,11 +1957,11 @@ CREATE FUNCTION usp_gettaxreturn_questionscreen(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (screenfullname varchar, taxreturnid int, questionscreenid int, clientid int, trafficlightid int, caption varchar, questionstatusid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS screenfullname,
+    SELECT concat_ws('.', (SELECT ws.screenname FROM winscreen ws WHERE ws.winscreenid = j1.winscreenid), j1.screenname)::varchar AS screenfullname,
            t.taxreturnid::int AS taxreturnid,
            t.questionscreenid::int AS questionscreenid,
            t.clientid::int AS clientid,
-           NULL::int AS trafficlightid,
+           telrarel_questionstatustrafficlightid(COALESCE(t.questionstatusid, 1)) AS trafficlightid,
            j1.caption::varchar AS caption,
            t.questionstatusid::int AS questionstatusid
     FROM taxreturn t
@@ -1850,17 +1979,17 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.iscancelled, false) AS iscancelled,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.nationalitytypeid::int AS nationalitytypeid,
-           0::int AS taxreturncount,
+           (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid)::int AS taxreturncount,
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           false AS isquestionscreencomplete,
-           NULL::numeric AS questionscreencompletepercent,
+           COALESCE((SELECT round(100.0 * count(*) FILTER (WHERE telrarel_sectionstatusid(t.taxreturnid, ws.screenname) = 3) / NULLIF(count(*), 0), 2) FROM winscreen ws WHERE t.taxreturntypeid IS NOT NULL) = 100, false) AS isquestionscreencomplete,
+           (SELECT round(100.0 * count(*) FILTER (WHERE telrarel_sectionstatusid(t.taxreturnid, ws.screenname) = 3) / NULLIF(count(*), 0), 2) FROM winscreen ws WHERE t.taxreturntypeid IS NOT NULL)::numeric AS questionscreencompletepercent,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
-           false AS isdatasubmissionreportrequired,
+           COALESCE((SELECT cf.isdatasubmissionreportrequired FROM config cf ORDER BY cf.configid LIMIT 1) AND t.datasubmissionreportfilerefid IS NULL, false) AS isdatasubmissionreportrequired,
            t.datasubmissionreportfilerefid::int AS datasubmissionreportfilerefid,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent,
-           0::int AS taxreturnopencount
+           (SELECT count(*) FROM taxreturn c WHERE c.clientid = t.clientid AND COALESCE(c.taxreturnstatusid, 1) = 1)::int AS taxreturnopencount
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1875,33 +2004,41 @@ CREATE FUNCTION usp_gettaxreturn_questionset(
     p_reportsectionid int DEFAULT NULL)
 RETURNS TABLE (questionid int, questiontext varchar, taxreturnid int, trafficlightid int, sortorder int, isflagged boolean, clientid int, menuitemscreenfullname varchar, isvalid boolean, reportsectionid int)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.questionid::int AS questionid,
-           NULL::varchar AS questiontext,
+    SELECT q.questionid::int AS questionid,
+           q.questiontext::varchar AS questiontext,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
-           j1.sortorder::int AS sortorder,
+           telrarel_questionstatustrafficlightid(s.questionstatusid) AS trafficlightid,
+           q.sortorder::int AS sortorder,
            false AS isflagged,
            t.clientid::int AS clientid,
-           NULL::varchar AS menuitemscreenfullname,
-           false AS isvalid,
-           NULL::int AS reportsectionid
+           (SELECT concat_ws('.', ws.screenname, qs.screenname) FROM winscreen ws JOIN questionscreen qs ON qs.winscreenid = ws.winscreenid AND qs.ismenuitem
+            WHERE ws.questionid = q.questionid ORDER BY ws.sortorder, qs.sortorder LIMIT 1)::varchar AS menuitemscreenfullname,
+           (s.questionstatusid IS NOT NULL) AS isvalid,
+           q.reportsectionid::int AS reportsectionid
     FROM taxreturn t
-    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    CROSS JOIN question q
+    CROSS JOIN LATERAL (SELECT min(telrarel_sectionstatusid(t.taxreturnid, ws.screenname)) AS questionstatusid
+                        FROM winscreen ws WHERE ws.questionid = q.questionid AND t.taxreturntypeid IS NOT NULL) s
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
-    ORDER BY t.taxreturnid
+      AND (p_questionid IS NULL OR q.questionid = p_questionid)
+      -- nothing flags a question set (no screen or procedure stores a flag), so none is flagged
+      AND (p_isflagged IS NULL OR p_isflagged = false)
+      AND (p_isvalid IS NULL OR (s.questionstatusid IS NOT NULL) = p_isvalid)
+      AND (p_reportsectionid IS NULL OR q.reportsectionid = p_reportsectionid)
+    ORDER BY t.taxreturnid, q.sortorder
 $$;
 
 -- usp_GetTaxReturn_ReadyToSendToCCH (get-report)
 CREATE FUNCTION usp_gettaxreturn_readytosendtocch()
 RETURNS TABLE (cchreturnid varchar, taxreturnid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT COALESCE((SELECT i.cchreturnid FROM cchtaxreturnimportlog i WHERE i.clientid = t.clientid AND i.taxyear = t.taxyear ORDER BY i.taxreturnimportlogid DESC LIMIT 1),
+    SELECT COALESCE(lg.cchreturnid, (SELECT i.cchreturnid FROM cchtaxreturnimportlog i WHERE i.clientid = t.clientid AND i.taxyear = t.taxyear ORDER BY i.taxreturnimportlogid DESC LIMIT 1),
                t.taxyear || 'I:' || j1.clientref || ':V' || COALESCE(t.cchreturnversion, 1))::varchar AS cchreturnid,
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    WHERE EXISTS (SELECT FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid AND l.cchexportstatusid = 9)
+    JOIN LATERAL (SELECT l.* FROM cchtaxreturnexportlog l WHERE l.taxreturnid = t.taxreturnid ORDER BY l.taxreturnexportlogid DESC LIMIT 1) lg ON lg.cchexportstatusid = 9
     ORDER BY t.taxreturnid
 $$;
 
@@ -1922,7 +2059,7 @@ LANGUAGE sql STABLE AS $$
            t.residencetypeid::int AS residencetypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
@@ -1939,12 +2076,12 @@ CREATE FUNCTION usp_gettaxreturn_search(
     p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE (displayname varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxyear int, trafficlightid int, emailaddress varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS displayname,
+    SELECT concat_ws(' ', j2.firstname, j2.lastname)::varchar AS displayname,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j1.taxreturnstatusname::varchar AS taxreturnstatusname,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            j2.emailaddress::varchar AS emailaddress
     FROM taxreturn t
     LEFT JOIN taxreturnstatus j1 ON j1.taxreturnstatusid = t.taxreturnstatusid
@@ -1966,7 +2103,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.inclspouseynanswerid = 2, false) AS inclspouse_isno,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS isversion2orgreater,
            false AS isversion1,
@@ -1996,7 +2133,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -2022,7 +2159,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.proformaynanswerid::int AS proformaynanswerid,
            COALESCE(t.proformaynanswerid = 1, false) AS proforma_isyes,
@@ -2046,7 +2183,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxstatefiling c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxstatefiling,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
@@ -2078,7 +2215,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            false AS hasstatefilingidentity_isallspouse,
            false AS hasstatefilingidentity_isalltaxpayer
@@ -2115,7 +2252,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            COALESCE(t.consentynanswerid = 1, false) AS hasconsent
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2131,7 +2268,7 @@ RETURNS TABLE (clientid int, taxreturnid int, uscapitalgainnonpropertyynanswerid
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS uscapitalgainnonpropertyynanswerid,
+           t.uscapitalgainnonpropertyynanswerid::int AS uscapitalgainnonpropertyynanswerid,
            false AS hastaxreturnfile_uscapitalgainnonproperty,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
@@ -2159,7 +2296,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2178,7 +2315,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2203,7 +2340,7 @@ LANGUAGE sql STABLE AS $$
            t.taxyear::int AS taxyear,
            t.usemploymentstockoptionynanswerid::int AS usemploymentstockoptionynanswerid,
            t.usemploymentynanswerid::int AS usemploymentynanswerid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS hastaxemploymentstockoption_us,
@@ -2224,7 +2361,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            false AS hastaxreturnfile_employmentstockoption,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
@@ -2269,7 +2406,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
-           NULL::int AS versionno,
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            false AS hastaxinterest_us,
@@ -2296,7 +2433,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.uspartnershipschedulek1availabilitytypeid::int AS uspartnershipschedulek1availabilitytypeid,
-           NULL::int AS versionno
+           (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2431,8 +2568,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.usstatetaxynanswerid::int AS usstatetaxynanswerid,
            t.ustaxynanswerid::int AS ustaxynanswerid,
-           false AS hastaxpayment_irs,
-           false AS hastaxpayment_usstate,
+           EXISTS (SELECT FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.usstateid IS NULL AND p.countryid IS NOT DISTINCT FROM 2) AS hastaxpayment_irs,
+           EXISTS (SELECT FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.usstateid IS NOT NULL) AS hastaxpayment_usstate,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
@@ -2440,7 +2577,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           NULL::numeric AS ustaxprioryearoverpaymentamt,
+           (SELECT sum(p.taxamt) FROM taxpayment p WHERE p.taxreturnid = t.taxreturnid AND p.taxpaymenttypeid = 2 AND p.taxdate < make_date(t.taxyear, 1, 1))::numeric AS ustaxprioryearoverpaymentamt,
            false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2495,7 +2632,7 @@ CREATE FUNCTION usp_gettaxreturn_validquestionset(
     p_winscreenid int DEFAULT NULL)
 RETURNS TABLE (menuitemscreenfullname varchar, taxreturnid int, winscreenid int, clientid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS menuitemscreenfullname,
+    SELECT (SELECT concat_ws('.', ws.screenname, qs.screenname) FROM winscreen ws JOIN questionscreen qs ON qs.winscreenid = ws.winscreenid AND qs.ismenuitem WHERE ws.winscreenid = COALESCE(p_winscreenid, t.winscreenid) ORDER BY qs.sortorder LIMIT 1)::varchar AS menuitemscreenfullname,
            t.taxreturnid::int AS taxreturnid,
            t.winscreenid::int AS winscreenid,
            t.clientid::int AS clientid
@@ -2537,7 +2674,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnstatusid::int AS taxreturnstatusid,
            j1.taxreturntypename::varchar AS taxreturntypename,
            t.taxyear::int AS taxyear,
-           NULL::int AS trafficlightid,
+           telrarel_taxreturntrafficlightid(t.taxreturnstatusid) AS trafficlightid,
            t.consentynanswerid::int AS consentynanswerid,
            t.clientid::int AS clientid,
            COALESCE(t.taxreturnstatusid = 1, false) AS taxreturnstatusid_isopen,
@@ -2547,10 +2684,11 @@ LANGUAGE sql STABLE AS $$
            t.irsconsent1ynanswerid::int AS irsconsent1ynanswerid,
            t.irsconsent2ynanswerid::int AS irsconsent2ynanswerid,
            t.termsconsentynanswerid::int AS termsconsentynanswerid,
-           NULL::varchar AS webtaxreturnstatusname
+           (SELECT x.taxreturnstatusname FROM taxreturnstatus x WHERE x.taxreturnstatusid = t.taxreturnstatusid)::varchar AS webtaxreturnstatusname
     FROM taxreturn t
     LEFT JOIN taxreturntype j1 ON j1.taxreturntypeid = t.taxreturntypeid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+      AND (p_taxreturnstatusid_isopen IS NULL OR COALESCE(t.taxreturnstatusid = 1, false) = p_taxreturnstatusid_isopen)
     ORDER BY t.taxreturnid
 $$;
 
@@ -2560,101 +2698,104 @@ CREATE FUNCTION usp_gettaxreturn_winscreenlist(
     p_questionid int DEFAULT NULL)
 RETURNS TABLE (caption varchar, isbankaccount boolean, isbfr boolean, iscapitalgainproperty boolean, isclient boolean, iscorrespondenceaddress boolean, isdateleftus boolean, isdependent boolean, isexpenses boolean, isfeie boolean, isflagged boolean, isgift boolean, ishealth boolean, ishousehold boolean, isiraaccount boolean, isirsstimuluspayment boolean, isisa boolean, islasttaxfileyear boolean, islifeinsurance boolean, ismaritalstatus boolean, isnationality boolean, isnonuscapitalgainnonproperty boolean, isnonusdividend boolean, isnonusemployerpension boolean, isnonusemployment boolean, isnonusfund boolean, isnonusinterest boolean, isnonuspartnership boolean, isnonusprivatepension boolean, isnonusselfemploymentexpense boolean, isnonustaxpaid boolean, isnonustrust boolean, isotherinfo boolean, ispropertyexpense boolean, ispropertyincome boolean, isresidentialaddress boolean, issipp boolean, isstatefiling boolean, isuscapitalgainnonproperty boolean, isusdividend boolean, isusinterest boolean, isuspartnership boolean, isusproperty boolean, isusretirement boolean, isusselfemployment boolean, isusselfemploymentexpense boolean, isusstudentloan boolean, isustaxpaid boolean, isustravel boolean, isvirtualcurrency boolean, questionstatusname varchar, taxreturnid int, trafficlightid int, winscreenid int, questiontext varchar, questionid int, isadvancechildtaxcredit boolean, isdependentexpense boolean, iseducationexpense boolean, ishsacontribution boolean, ishsadistribution boolean, isnonuscompany boolean, isnonusselfemployment boolean, isnonusunemploymentbenefit boolean, ispfic boolean, isusgovtpayment boolean, isusunemploymentbenefit boolean, isfbar boolean, isnonusemploymentincome boolean, isusemploymentincome boolean, isnonusemploymentstockoption boolean, isfatcaasset boolean, isfbarasset boolean, isnonusselfemploymentvehicle boolean, isusselfemploymentvehicle boolean, isalimonypaid boolean, isalimonyreceived boolean, isuscharitycontribution boolean, isfeieexpense boolean, ispficsale boolean, isirsconsent1 boolean, isirsconsent2 boolean, istermsconsent boolean, isstart boolean, ispropertyimprovement boolean, iscapitalgainpropertyimprovement boolean, iscapitalgainpropertyrentalperiod boolean, isstatefilingidentity boolean, ishomehistory boolean, isippin boolean, isqualifiedhealthplan boolean)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.caption::varchar AS caption,
-           false AS isbankaccount,
-           false AS isbfr,
-           false AS iscapitalgainproperty,
-           false AS isclient,
-           false AS iscorrespondenceaddress,
-           false AS isdateleftus,
-           false AS isdependent,
-           false AS isexpenses,
-           false AS isfeie,
+    SELECT ws.caption::varchar AS caption,
+           COALESCE(lower(ws.screenname) = 'taxreturn_bankaccount', false) AS isbankaccount,
+           COALESCE(lower(ws.screenname) = 'taxreturn_bfr', false) AS isbfr,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainproperty', false) AS iscapitalgainproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_client', false) AS isclient,
+           COALESCE(lower(ws.screenname) = 'taxreturn_correspondenceaddress', false) AS iscorrespondenceaddress,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dateleftus', false) AS isdateleftus,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dependent', false) AS isdependent,
+           COALESCE(lower(ws.screenname) = 'taxreturn_expenses', false) AS isexpenses,
+           COALESCE(lower(ws.screenname) = 'taxreturn_feie', false) AS isfeie,
            false AS isflagged,
-           false AS isgift,
-           false AS ishealth,
-           false AS ishousehold,
-           false AS isiraaccount,
-           false AS isirsstimuluspayment,
-           false AS isisa,
-           false AS islasttaxfileyear,
-           false AS islifeinsurance,
-           false AS ismaritalstatus,
-           false AS isnationality,
-           false AS isnonuscapitalgainnonproperty,
-           false AS isnonusdividend,
-           false AS isnonusemployerpension,
-           false AS isnonusemployment,
-           false AS isnonusfund,
-           false AS isnonusinterest,
-           false AS isnonuspartnership,
-           false AS isnonusprivatepension,
-           false AS isnonusselfemploymentexpense,
-           false AS isnonustaxpaid,
-           false AS isnonustrust,
-           false AS isotherinfo,
-           false AS ispropertyexpense,
-           false AS ispropertyincome,
-           false AS isresidentialaddress,
-           false AS issipp,
-           false AS isstatefiling,
-           false AS isuscapitalgainnonproperty,
-           false AS isusdividend,
-           false AS isusinterest,
+           COALESCE(lower(ws.screenname) = 'taxreturn_gift', false) AS isgift,
+           COALESCE(lower(ws.screenname) = 'taxreturn_health', false) AS ishealth,
+           COALESCE(lower(ws.screenname) = 'taxreturn_household', false) AS ishousehold,
+           COALESCE(lower(ws.screenname) = 'taxreturn_iraaccount', false) AS isiraaccount,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsstimuluspayment', false) AS isirsstimuluspayment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_isa', false) AS isisa,
+           COALESCE(lower(ws.screenname) = 'taxreturn_lasttaxfileyear', false) AS islasttaxfileyear,
+           COALESCE(lower(ws.screenname) = 'taxreturn_lifeinsurance', false) AS islifeinsurance,
+           COALESCE(lower(ws.screenname) = 'taxreturn_maritalstatus', false) AS ismaritalstatus,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nationality', false) AS isnationality,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuscapitalgainnonproperty', false) AS isnonuscapitalgainnonproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusdividend', false) AS isnonusdividend,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemployerpension', false) AS isnonusemployerpension,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemployment', false) AS isnonusemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusfund', false) AS isnonusfund,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusinterest', false) AS isnonusinterest,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuspartnership', false) AS isnonuspartnership,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusprivatepension', false) AS isnonusprivatepension,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemploymentexpense', false) AS isnonusselfemploymentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonustaxpaid', false) AS isnonustaxpaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonustrust', false) AS isnonustrust,
+           COALESCE(lower(ws.screenname) = 'taxreturn_otherinfo', false) AS isotherinfo,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyexpense', false) AS ispropertyexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyincome', false) AS ispropertyincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_residentialaddress', false) AS isresidentialaddress,
+           COALESCE(lower(ws.screenname) = 'taxreturn_sipp', false) AS issipp,
+           COALESCE(lower(ws.screenname) = 'taxreturn_statefiling', false) AS isstatefiling,
+           COALESCE(lower(ws.screenname) = 'taxreturn_uscapitalgainnonproperty', false) AS isuscapitalgainnonproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usdividend', false) AS isusdividend,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usinterest', false) AS isusinterest,
            false AS isuspartnership,
-           false AS isusproperty,
-           false AS isusretirement,
-           false AS isusselfemployment,
-           false AS isusselfemploymentexpense,
-           false AS isusstudentloan,
-           false AS isustaxpaid,
-           false AS isustravel,
-           false AS isvirtualcurrency,
-           NULL::varchar AS questionstatusname,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usproperty', false) AS isusproperty,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usretirement', false) AS isusretirement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemployment', false) AS isusselfemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemploymentexpense', false) AS isusselfemploymentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usstudentloan', false) AS isusstudentloan,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ustaxpaid', false) AS isustaxpaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ustravel', false) AS isustravel,
+           COALESCE(lower(ws.screenname) = 'taxreturn_virtualcurrency', false) AS isvirtualcurrency,
+           telrarel_questionstatusname(s.questionstatusid) AS questionstatusname,
            t.taxreturnid::int AS taxreturnid,
-           NULL::int AS trafficlightid,
-           t.winscreenid::int AS winscreenid,
-           NULL::varchar AS questiontext,
-           j1.questionid::int AS questionid,
-           false AS isadvancechildtaxcredit,
-           false AS isdependentexpense,
-           false AS iseducationexpense,
-           false AS ishsacontribution,
-           false AS ishsadistribution,
-           false AS isnonuscompany,
-           false AS isnonusselfemployment,
-           false AS isnonusunemploymentbenefit,
-           false AS ispfic,
-           false AS isusgovtpayment,
-           false AS isusunemploymentbenefit,
-           false AS isfbar,
-           false AS isnonusemploymentincome,
-           false AS isusemploymentincome,
-           false AS isnonusemploymentstockoption,
-           false AS isfatcaasset,
-           false AS isfbarasset,
-           false AS isnonusselfemploymentvehicle,
-           false AS isusselfemploymentvehicle,
-           false AS isalimonypaid,
-           false AS isalimonyreceived,
-           false AS isuscharitycontribution,
-           false AS isfeieexpense,
-           false AS ispficsale,
-           false AS isirsconsent1,
-           false AS isirsconsent2,
-           false AS istermsconsent,
-           false AS isstart,
-           false AS ispropertyimprovement,
-           false AS iscapitalgainpropertyimprovement,
-           false AS iscapitalgainpropertyrentalperiod,
-           false AS isstatefilingidentity,
-           false AS ishomehistory,
-           false AS isippin,
-           false AS isqualifiedhealthplan
+           telrarel_questionstatustrafficlightid(s.questionstatusid) AS trafficlightid,
+           ws.winscreenid::int AS winscreenid,
+           j1.questiontext::varchar AS questiontext,
+           ws.questionid::int AS questionid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_advancechildtaxcredit', false) AS isadvancechildtaxcredit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_dependentexpense', false) AS isdependentexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_educationexpense', false) AS iseducationexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_hsacontribution', false) AS ishsacontribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_hsadistribution', false) AS ishsadistribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonuscompany', false) AS isnonuscompany,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemployment', false) AS isnonusselfemployment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusunemploymentbenefit', false) AS isnonusunemploymentbenefit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_pfic', false) AS ispfic,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usgovtpayment', false) AS isusgovtpayment,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usunemploymentbenefit', false) AS isusunemploymentbenefit,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fbar', false) AS isfbar,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemploymentincome', false) AS isnonusemploymentincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usemploymentincome', false) AS isusemploymentincome,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusemploymentstockoption', false) AS isnonusemploymentstockoption,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fatcaasset', false) AS isfatcaasset,
+           COALESCE(lower(ws.screenname) = 'taxreturn_fbarasset', false) AS isfbarasset,
+           COALESCE(lower(ws.screenname) = 'taxreturn_nonusselfemploymentvehicle', false) AS isnonusselfemploymentvehicle,
+           COALESCE(lower(ws.screenname) = 'taxreturn_usselfemploymentvehicle', false) AS isusselfemploymentvehicle,
+           COALESCE(lower(ws.screenname) = 'taxreturn_alimonypaid', false) AS isalimonypaid,
+           COALESCE(lower(ws.screenname) = 'taxreturn_alimonyreceived', false) AS isalimonyreceived,
+           COALESCE(lower(ws.screenname) = 'taxreturn_uscharitycontribution', false) AS isuscharitycontribution,
+           COALESCE(lower(ws.screenname) = 'taxreturn_feieexpense', false) AS isfeieexpense,
+           COALESCE(lower(ws.screenname) = 'taxreturn_pficsale', false) AS ispficsale,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsconsent1', false) AS isirsconsent1,
+           COALESCE(lower(ws.screenname) = 'taxreturn_irsconsent2', false) AS isirsconsent2,
+           COALESCE(lower(ws.screenname) = 'taxreturn_termsconsent', false) AS istermsconsent,
+           COALESCE(lower(ws.screenname) = 'taxreturn_start', false) AS isstart,
+           COALESCE(lower(ws.screenname) = 'taxreturn_propertyimprovement', false) AS ispropertyimprovement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainpropertyimprovement', false) AS iscapitalgainpropertyimprovement,
+           COALESCE(lower(ws.screenname) = 'taxreturn_capitalgainpropertyrentalperiod', false) AS iscapitalgainpropertyrentalperiod,
+           COALESCE(lower(ws.screenname) = 'taxreturn_statefilingidentity', false) AS isstatefilingidentity,
+           COALESCE(lower(ws.screenname) = 'taxreturn_homehistory', false) AS ishomehistory,
+           COALESCE(lower(ws.screenname) = 'taxreturn_ippin', false) AS isippin,
+           COALESCE(lower(ws.screenname) = 'taxreturn_qualifiedhealthplan', false) AS isqualifiedhealthplan
     FROM taxreturn t
-    LEFT JOIN questionscreen j1 ON j1.questionscreenid = t.questionscreenid
+    JOIN winscreen ws ON t.taxreturntypeid IS NOT NULL
+    LEFT JOIN question j1 ON j1.questionid = ws.questionid
+    CROSS JOIN LATERAL (SELECT telrarel_sectionstatusid(t.taxreturnid, ws.screenname) AS questionstatusid) s
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
-    ORDER BY t.taxreturnid
+      AND (p_questionid IS NULL OR ws.questionid = p_questionid)
+    ORDER BY t.taxreturnid, j1.sortorder, ws.sortorder
 $$;
 
 -- usp_GetTaxReturnComplexity (get-entity)
@@ -2662,13 +2803,14 @@ CREATE FUNCTION usp_gettaxreturncomplexity(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (calcprojectcomplexityname varchar, complexityvalue numeric, overrideprojectcomplexityid int, projectcomplexitytypename varchar, taxreturncomplexityid int, taxreturnid int)
 LANGUAGE sql STABLE AS $$
-    SELECT NULL::varchar AS calcprojectcomplexityname,
-           NULL::numeric AS complexityvalue,
+    SELECT (SELECT x.projectcomplexityname FROM projectcomplexity x WHERE x.projectcomplexityid = COALESCE(t.overrideprojectcomplexityid, j.projectcomplexityid))::varchar AS calcprojectcomplexityname,
+           COALESCE(t.overrideprojectcomplexityid, j.projectcomplexityid)::numeric AS complexityvalue,
            t.overrideprojectcomplexityid::int AS overrideprojectcomplexityid,
-           NULL::varchar AS projectcomplexitytypename,
+           (SELECT x.projectcomplexityname FROM projectcomplexity x WHERE x.projectcomplexityid = j.projectcomplexityid)::varchar AS projectcomplexitytypename,
            t.taxreturncomplexityid::int AS taxreturncomplexityid,
            t.taxreturnid::int AS taxreturnid
     FROM taxreturncomplexity t
+    LEFT JOIN taxreturn j ON j.taxreturnid = t.taxreturnid
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturncomplexityid
 $$;
@@ -2687,9 +2829,10 @@ LANGUAGE sql STABLE AS $$
            t.filesubtypeid::int AS filesubtypeid,
            COALESCE(t.isnotdatasubmission, false) AS isnotdatasubmission,
            t.filerefid::int AS filerefid,
+           -- the file reference holds no size: none
            NULL::varchar AS filesizemb,
-           NULL::varchar AS lastupdatedtext,
-           NULL::varchar AS filenameandextension,
+           to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI')::varchar AS lastupdatedtext,
+           concat(j2.filename, j2.fileextension)::varchar AS filenameandextension,
            j2.filereffullname::varchar AS filereffullname
     FROM taxreturnfile t
     LEFT JOIN filesubtype j1 ON j1.filesubtypeid = t.filesubtypeid
@@ -2717,29 +2860,30 @@ LANGUAGE sql STABLE AS $$
     SELECT t.captionid::int AS captionid,
            t.taxreturntypecaptionid::int AS taxreturntypecaptionid,
            t.taxreturntypeid::int AS taxreturntypeid,
+           -- no table holds the screen controls a caption labels (screen, column, question): none
            NULL::varchar AS columnname,
            NULL::int AS screenid,
-           NULL::int AS trafficlightid,
+           CASE WHEN t.caption IS DISTINCT FROM (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1) THEN 2 ELSE 1 END AS trafficlightid,
            NULL::varchar AS screenfullcaption,
-           NULL::varchar AS shortcaption,
-           false AS isnotextralabel,
+           left(t.caption, 50)::varchar AS shortcaption,
+           (t.screencontrolid IS NOT NULL) AS isnotextralabel,
            t.caption::varchar AS caption,
-           NULL::varchar AS taxreturntypefullname,
-           NULL::varchar AS mastercaption,
+           telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
+           (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1)::varchar AS mastercaption,
            NULL::int AS questionid,
            NULL::varchar AS questiontext,
            t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
            t.cchimportquestioninfostatusid::int AS cchimportquestioninfostatusid,
            t.copyquestioninfostatusid::int AS copyquestioninfostatusid,
            t.internalnotes::varchar AS internalnotes,
-           NULL::varchar AS cchexportquestioninfostatusname,
-           NULL::varchar AS cchimportquestioninfostatusname,
-           NULL::varchar AS copyquestioninfostatusname,
-           NULL::varchar AS shortinternalnotes,
-           false AS isnotmastercaption,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.cchexportquestioninfostatusid)::varchar AS cchexportquestioninfostatusname,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.cchimportquestioninfostatusid)::varchar AS cchimportquestioninfostatusname,
+           (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.copyquestioninfostatusid)::varchar AS copyquestioninfostatusname,
+           left(t.internalnotes, 50)::varchar AS shortinternalnotes,
+           NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) AS isnotmastercaption,
            t.helptextid::int AS helptextid,
-           false AS hasscreencontrolid,
-           false AS hashelptextid
+           (t.screencontrolid IS NOT NULL) AS hasscreencontrolid,
+           (t.helptextid IS NOT NULL) AS hashelptextid
     FROM taxreturntypecaption t
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
@@ -2747,6 +2891,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
       AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.caption, t.internalnotes) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_isnotmastercaption IS NULL OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) = p_isnotmastercaption)
+      AND (p_isnotextralabel IS NULL OR (t.screencontrolid IS NOT NULL) = p_isnotextralabel)
     ORDER BY t.taxreturntypecaptionid
 $$;
 
@@ -2800,46 +2946,46 @@ LANGUAGE sql STABLE AS $$
            NULL::varchar AS topkey_name,
            t.usbankaccountno::varchar AS usbankaccountno,
            t.usbankroutingno::varchar AS usbankroutingno,
-           NULL::varchar AS compositecorrespondencecounty,
-           NULL::varchar AS compositecorrespondencepostcode,
-           NULL::varchar AS compositecorrespondencetown,
+           (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencecounty ELSE t.residentialcounty END)::varchar AS compositecorrespondencecounty,
+           (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencepostcode ELSE t.residentialpostcode END)::varchar AS compositecorrespondencepostcode,
+           (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencetown ELSE t.residentialtown END)::varchar AS compositecorrespondencetown,
            NULL::varchar AS cchbusinessunitname,
            CASE WHEN j1.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
            NULL::varchar AS cchreturngroupname,
            COALESCE(EXISTS (SELECT FROM taxcapitalgain c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgain,
            COALESCE(EXISTS (SELECT FROM taxproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxproperty,
            false AS iscompositecorrespondenceus,
-           NULL::varchar AS cchbankaccounttypename,
-           NULL::varchar AS cchfilingstatusname,
-           NULL::varchar AS feiecounty,
-           NULL::varchar AS feiepostcode,
-           NULL::varchar AS feietown,
-           NULL::varchar AS presencetestenddateustext,
-           NULL::varchar AS presenceteststartdateustext,
+           (SELECT x.bankaccounttypename FROM bankaccounttype x WHERE x.bankaccounttypeid = t.usbankaccounttypeid)::varchar AS cchbankaccounttypename,
+           j2.filingstatusname::varchar AS cchfilingstatusname,
+           (SELECT a.county FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feiecounty,
+           (SELECT a.postcode FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feiepostcode,
+           (SELECT a.town FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feietown,
+           (CASE WHEN t.residencestatusid = 2 THEN to_char(make_date(COALESCE(t.feieyear, t.taxyear), 12, 31), 'MM/DD/YYYY') END)::varchar AS presencetestenddateustext,
+           (CASE WHEN t.residencestatusid = 2 THEN to_char(make_date(COALESCE(t.feieyear, t.taxyear), 1, 1), 'MM/DD/YYYY') END)::varchar AS presenceteststartdateustext,
            t.residentialcounty::varchar AS residentialcounty,
            t.residentialpostcode::varchar AS residentialpostcode,
            t.residentialtown::varchar AS residentialtown,
-           NULL::varchar AS usdeparturedateustext,
+           to_char(t.usdeparturedate, 'MM/DD/YYYY')::varchar AS usdeparturedateustext,
            t.feieyear::int AS feieyear,
            false AS isallfeie,
-           NULL::varchar AS citizenrycchtaxcountrycode,
-           NULL::varchar AS compositecorrespondencecchtaxcountrycode,
-           NULL::varchar AS feiecchtaxcountrycode,
-           NULL::varchar AS residentialcchtaxcountrycode,
-           NULL::varchar AS bonafidepostcode,
-           NULL::varchar AS bonafidetown,
+           (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = t.nationalitycountry1id)::varchar AS citizenrycchtaxcountrycode,
+           (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencecountryid ELSE t.residentialcountryid END)::varchar AS compositecorrespondencecchtaxcountrycode,
+           (SELECT (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = a.countryid) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feiecchtaxcountrycode,
+           (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = t.residentialcountryid)::varchar AS residentialcchtaxcountrycode,
+           (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN t.residentialpostcode END)::varchar AS bonafidepostcode,
+           (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN t.residentialtown END)::varchar AS bonafidetown,
            false AS hasbonafidebeenrentedtext,
            false AS hastaxpayment_us,
            NULL::numeric AS feie_usdamt,
            COALESCE(t.residencestatusid = 1, false) AS residencestatusid_isbfr,
            NULL::numeric AS usornonus_medical_usdamt,
-           NULL::varchar AS bonafidestreetaddress,
-           NULL::varchar AS compositecorrespondencestreetaddress,
+           (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN concat_ws(', ', t.residentialapartmentno, t.residentialstreetaddress) END)::varchar AS bonafidestreetaddress,
+           (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencestreetaddress ELSE t.residentialstreetaddress END)::varchar AS compositecorrespondencestreetaddress,
            t.residentialstreetaddress::varchar AS residentialstreetaddress,
-           NULL::varchar AS bonafideusstatecode,
-           NULL::varchar AS compositecorrespondenceusstatecode,
-           NULL::varchar AS virtualcurrency_ynanswername,
-           NULL::varchar AS spousebirthdateustext,
+           (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN (SELECT x.usstatecode FROM usstate x WHERE x.usstateid = t.residentialusstateid) END)::varchar AS bonafideusstatecode,
+           (SELECT x.usstatecode FROM usstate x WHERE x.usstateid = CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondenceusstateid ELSE t.residentialusstateid END)::varchar AS compositecorrespondenceusstatecode,
+           telrarel_ynanswername(t.virtualcurrencyynanswerid) AS virtualcurrency_ynanswername,
+           to_char(t.spousebirthdate, 'MM/DD/YYYY')::varchar AS spousebirthdateustext,
            t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
            t.spousefirstname::varchar AS spousefirstname,
            t.spouselastname::varchar AS spouselastname,
@@ -2847,52 +2993,52 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.fbarassetynanswerid = 1, false) AS fbarasset_isyes,
            COALESCE(t.foreignaccountynanswerid = 1, false) AS foreignaccount_isyes,
            false AS hasselfemploymenttaxexemption,
-           NULL::varchar AS usreturndateustext,
-           NULL::varchar AS feieemployername,
+           to_char(t.usreturndate, 'MM/DD/YYYY')::varchar AS usreturndateustext,
+           (SELECT e.employername FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feieemployername,
            false AS feie_isus,
            false AS residential_isus,
            COALESCE(t.cchreturnversion, 1)::int AS cchreturnversion,
            COALESCE(t.irsstimulus2ndpaymentynanswerid = 1, false) AS irsstimulus2ndpayment_isyes,
            COALESCE(t.irsstimuluspaymentynanswerid = 1, false) AS irsstimuluspayment_isyes,
-           NULL::varchar AS is2019orlater,
-           NULL::varchar AS is2020orlater,
-           NULL::varchar AS clientformattedname,
-           NULL::varchar AS is2018orearlier,
-           NULL::varchar AS birthdateustext,
+           (CASE WHEN t.taxyear >= 2019 THEN 'True' ELSE 'False' END)::varchar AS is2019orlater,
+           (CASE WHEN t.taxyear >= 2020 THEN 'True' ELSE 'False' END)::varchar AS is2020orlater,
+           concat_ws(' ', t.lastname || ',', t.firstname, left(t.middlename, 1))::varchar AS clientformattedname,
+           (CASE WHEN t.taxyear <= 2018 THEN 'True' ELSE 'False' END)::varchar AS is2018orearlier,
+           to_char(t.birthdate, 'MM/DD/YYYY')::varchar AS birthdateustext,
            t.occupation::varchar AS occupation,
            NULL::varchar AS cchconfigurationsetname,
            (SELECT c.cchcountry FROM config c LIMIT 1)::varchar AS cchcountry,
            false AS hasnonusselfemploymentorpropertyincome,
            t.irsstimulus2ndpaymentamt::numeric AS irsstimulus2ndpaymentamt,
            t.irsstimuluspaymentamt::numeric AS irsstimuluspaymentamt,
-           NULL::varchar AS nonusselfemploymentcountrytext,
-           NULL::varchar AS is2020orearlier,
+           (SELECT string_agg(DISTINCT x.countryname, ', ') FROM taxselfemployment s JOIN address a ON a.addressid = s.addressid JOIN country x ON x.countryid = a.countryid WHERE s.taxreturnid = t.taxreturnid AND NOT x.isus)::varchar AS nonusselfemploymentcountrytext,
+           (CASE WHEN t.taxyear <= 2020 THEN 'True' ELSE 'False' END)::varchar AS is2020orearlier,
            COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
            NULL::numeric AS usornonus_charitycontributioncash_usdamt,
            NULL::numeric AS usornonus_nonusmortgageinterest_usdamt,
            NULL::numeric AS usornonus_personalpropertytax_usdamt,
            NULL::numeric AS usornonus_usmortgageinterest_usdamt,
-           NULL::varchar AS compositecorrespondenceapartmentno,
-           NULL::varchar AS compositevisatypetext,
-           NULL::varchar AS middleinitial,
+           (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondenceapartmentno ELSE t.residentialapartmentno END)::varchar AS compositecorrespondenceapartmentno,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.visatypetext, x.visatypename) ELSE x.visatypename END FROM visatype x WHERE x.visatypeid = t.visatypeid)::varchar AS compositevisatypetext,
+           left(t.middlename, 1)::varchar AS middleinitial,
            t.spouseemailaddress::varchar AS spouseemailaddress,
-           NULL::varchar AS spousemiddleinitial,
+           left(t.spousemiddlename, 1)::varchar AS spousemiddleinitial,
            t.spouseoccupation::varchar AS spouseoccupation,
            t.deletetemplateid::int AS deletetemplateid,
            false AS hastaxdependent_matchanddelete,
            false AS hastaxdependent_matchandupdate,
            false AS ismatchanddeletereq,
            false AS hasusbankaccountno_matchanddelete,
-           NULL::varchar AS prevusbankaccountno,
+           (SELECT p.usbankaccountno FROM taxreturn p WHERE p.clientid = t.clientid AND p.taxyear = t.taxyear - 1 ORDER BY p.taxreturnid DESC LIMIT 1)::varchar AS prevusbankaccountno,
            false AS hasfeieemployment,
-           NULL::varchar AS cchresidencetypename,
+           (SELECT x.residencetypename FROM residencetype x WHERE x.residencetypeid = t.residencetypeid)::varchar AS cchresidencetypename,
            false AS hastaxdividend_matchandupdate,
            false AS hastaxinterest_matchandupdate,
-           NULL::varchar AS cchidentitytypename,
-           NULL::varchar AS identityissuingusstatecode,
+           (SELECT x.identitytypename FROM identitytype x WHERE x.identitytypeid = t.identitytypeid)::varchar AS cchidentitytypename,
+           (SELECT x.usstatecode FROM usstate x WHERE x.usstateid = t.identityissuingusstateid)::varchar AS identityissuingusstatecode,
            t.identityno::varchar AS identityno,
-           NULL::varchar AS spousecchidentitytypename,
-           NULL::varchar AS spouseidentityissuingusstatecode,
+           (SELECT x.identitytypename FROM identitytype x WHERE x.identitytypeid = t.spouseidentitytypeid)::varchar AS spousecchidentitytypename,
+           (SELECT x.usstatecode FROM usstate x WHERE x.usstateid = t.spouseidentityissuingusstateid)::varchar AS spouseidentityissuingusstatecode,
            t.spouseidentityno::varchar AS spouseidentityno,
            false AS hastaxalimony_paid_matchanddelete,
            false AS hastaxalimony_paid_matchandupdate,
@@ -2905,26 +3051,26 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.spousedependentynanswerid = 1, false) AS spousedependent_isyes,
            false AS spouse_isallfeie,
            false AS spousefeie_isus,
-           NULL::varchar AS spousefeiecchtaxcountrycode,
-           NULL::varchar AS spousefeiecounty,
-           NULL::varchar AS spousefeiepostcode,
-           NULL::varchar AS spousefeietown,
-           NULL::varchar AS spousefeieemployername,
-           NULL::varchar AS compositespousevisatypetext,
+           (SELECT (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = a.countryid) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeiecchtaxcountrycode,
+           (SELECT a.county FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeiecounty,
+           (SELECT a.postcode FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeiepostcode,
+           (SELECT a.town FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeietown,
+           (SELECT e.employername FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeieemployername,
+           (SELECT CASE WHEN x.isother THEN COALESCE(t.spousevisatypetext, x.visatypename) ELSE x.visatypename END FROM visatype x WHERE x.visatypeid = t.spousevisatypeid)::varchar AS compositespousevisatypetext,
            false AS hasspousebonafidebeenrentedtext,
            COALESCE(t.irsstimulus3rdpaymentynanswerid = 1, false) AS irsstimulus3rdpayment_isyes,
            t.irsstimulus3rdpaymentamt::numeric AS irsstimulus3rdpaymentamt,
-           NULL::varchar AS is2021orearlier,
-           NULL::varchar AS is2021orlater,
-           NULL::varchar AS spousebonafidepostcode,
-           NULL::varchar AS spousebonafidestreetaddress,
-           NULL::varchar AS spousebonafidetown,
-           NULL::varchar AS spousebonafideusstatecode,
-           NULL::varchar AS spousecitizenrycchtaxcountrycode,
-           NULL::varchar AS spousepresencetestenddateustext,
-           NULL::varchar AS spousepresenceteststartdateustext,
-           NULL::varchar AS spouseusdeparturedateustext,
-           NULL::varchar AS spouseusreturndateustext,
+           (CASE WHEN t.taxyear <= 2021 THEN 'True' ELSE 'False' END)::varchar AS is2021orearlier,
+           (CASE WHEN t.taxyear >= 2021 THEN 'True' ELSE 'False' END)::varchar AS is2021orlater,
+           (CASE WHEN COALESCE(t.spouseresidencestatusid = 1, false) THEN t.residentialpostcode END)::varchar AS spousebonafidepostcode,
+           (CASE WHEN COALESCE(t.spouseresidencestatusid = 1, false) THEN concat_ws(', ', t.residentialapartmentno, t.residentialstreetaddress) END)::varchar AS spousebonafidestreetaddress,
+           (CASE WHEN COALESCE(t.spouseresidencestatusid = 1, false) THEN t.residentialtown END)::varchar AS spousebonafidetown,
+           (CASE WHEN COALESCE(t.spouseresidencestatusid = 1, false) THEN (SELECT x.usstatecode FROM usstate x WHERE x.usstateid = t.residentialusstateid) END)::varchar AS spousebonafideusstatecode,
+           (SELECT x.cchtaxcountrycode FROM country x WHERE x.countryid = t.spousenationalitycountry1id)::varchar AS spousecitizenrycchtaxcountrycode,
+           (CASE WHEN t.spouseresidencestatusid = 2 THEN to_char(make_date(COALESCE(t.spousefeieyear, t.taxyear), 12, 31), 'MM/DD/YYYY') END)::varchar AS spousepresencetestenddateustext,
+           (CASE WHEN t.spouseresidencestatusid = 2 THEN to_char(make_date(COALESCE(t.spousefeieyear, t.taxyear), 1, 1), 'MM/DD/YYYY') END)::varchar AS spousepresenceteststartdateustext,
+           to_char(t.spouseusdeparturedate, 'MM/DD/YYYY')::varchar AS spouseusdeparturedateustext,
+           to_char(t.spouseusreturndate, 'MM/DD/YYYY')::varchar AS spouseusreturndateustext,
            false AS hastaxfbar_matchandupdate,
            false AS hastaxselfemployment_matchanddelete,
            false AS hastaxselfemployment_matchandupdate,
@@ -2936,21 +3082,21 @@ LANGUAGE sql STABLE AS $$
            COALESCE(j2.ismarriedfilingjointly, false) AS ismarriedfilingjointly,
            false AS hastaxdependentprovider_matchanddelete,
            false AS hastaxdependentprovider_matchandupdate,
-           NULL::varchar AS feie_cchemployertypename,
+           (SELECT (SELECT x.employertypename FROM employertype x WHERE x.employertypeid = e.employertypeid) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feie_cchemployertypename,
            false AS hasspousefeieemployment,
-           NULL::varchar AS spousefeie_cchemployertypename,
+           (SELECT (SELECT x.employertypename FROM employertype x WHERE x.employertypeid = e.employertypeid) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeie_cchemployertypename,
            false AS hastaxpayment_prioryearbalance,
-           NULL::varchar AS identityexpirydateustext,
-           NULL::varchar AS identityissuedateustext,
-           NULL::varchar AS spouseidentityexpirydateustext,
-           NULL::varchar AS spouseidentityissuedateustext,
-           NULL::varchar AS cchhsacoveragetypename,
-           NULL::varchar AS is2022orlater,
-           NULL::varchar AS cchtsjtypename_scha,
+           to_char(t.identityexpirydate, 'MM/DD/YYYY')::varchar AS identityexpirydateustext,
+           to_char(t.identityissuedate, 'MM/DD/YYYY')::varchar AS identityissuedateustext,
+           to_char(t.spouseidentityexpirydate, 'MM/DD/YYYY')::varchar AS spouseidentityexpirydateustext,
+           to_char(t.spouseidentityissuedate, 'MM/DD/YYYY')::varchar AS spouseidentityissuedateustext,
+           (SELECT x.hsacoveragetypename FROM hsacoveragetype x WHERE x.hsacoveragetypeid = t.hsacoveragetypeid)::varchar AS cchhsacoveragetypename,
+           (CASE WHEN t.taxyear >= 2022 THEN 'True' ELSE 'False' END)::varchar AS is2022orlater,
+           (CASE WHEN COALESCE(j2.ismarriedfilingjointly, false) THEN 'Joint' ELSE 'Taxpayer' END)::varchar AS cchtsjtypename_scha,
            false AS hasspouseselfemploymenttaxexemption,
            NULL::varchar AS spouse_cchoptimizationname,
-           NULL::varchar AS feiefullstreetaddress,
-           NULL::varchar AS spousefeiefullstreetaddress,
+           (SELECT concat_ws(', ', a.apartmentno, a.streetaddress) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feiefullstreetaddress,
+           (SELECT concat_ws(', ', a.apartmentno, a.streetaddress) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeiefullstreetaddress,
            false AS hastaxproperty_matchanddelete,
            false AS hastaxproperty_matchandupdate,
            false AS hasgeneraldata_matchanddelete,
@@ -2961,9 +3107,9 @@ LANGUAGE sql STABLE AS $$
            false AS hasselfemployment_notus,
            false AS hastaxemployer_matchanddelete,
            false AS hastaxemployer_matchandupdate,
-           NULL::varchar AS phonecodeandno,
-           NULL::varchar AS feie_otheremployertypename,
-           NULL::varchar AS spousefeie_otheremployertypename,
+           t.phoneno::varchar AS phonecodeandno,
+           (SELECT e.otheremployertypename FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feie_otheremployertypename,
+           (SELECT e.otheremployertypename FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeie_otheremployertypename,
            false AS hasotherincome_matchandupdate,
            COALESCE(t.livedinusynanswerid = 1, false) AS livedinus_isyes,
            COALESCE(t.spouselivedinusynanswerid = 1, false) AS spouselivedinus_isyes,
@@ -2971,7 +3117,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxdividend,
            COALESCE(EXISTS (SELECT FROM taxinterest c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxinterest,
            false AS iseustserviceline,
-           NULL::varchar AS taxcontactuserinitials,
+           (SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = j1.taxcontactuid)::varchar AS taxcontactuserinitials,
            false AS hasproformataxhomehistory_spouse,
            false AS hasproformataxhomehistory_taxpayer,
            t.ippin::varchar AS ippin,
@@ -2979,8 +3125,8 @@ LANGUAGE sql STABLE AS $$
            false AS isversion5orgreater,
            false AS istaxfbar_suppressprinting,
            false AS hastaxfbar_matchanddelete,
-           NULL::varchar AS compositecorrespondencecch3166countrycode,
-           NULL::varchar AS compositefbarassetcountrytext
+           (SELECT x.cchclientcountrycode FROM country x WHERE x.countryid = CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencecountryid ELSE t.residentialcountryid END)::varchar AS compositecorrespondencecch3166countrycode,
+           t.fbarassetcountrytext::varchar AS compositefbarassetcountrytext
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
     LEFT JOIN filingstatus j2 ON j2.filingstatusid = t.filingstatusid
@@ -4663,8 +4809,15 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid)
-        VALUES (p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid)
+        -- A new tax return starts open, under the TDO version set up for its country (else the default one), as the first
+        -- version of its CCH return, not yet ready to send to CCH, with its client's details.
+        INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid,
+            taxreturntypeid, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed, isnotreadytosendtocch, cchreturnversion, starteddate,
+            firstname, middlename, lastname, birthdate, compositesocialsecurityno, phonecodecountryid, phoneno)
+        SELECT p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid,
+            COALESCE((SELECT ttc.taxreturntypeid FROM taxreturntypecountry ttc WHERE ttc.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
+            c.firstname, c.middlename, c.lastname, c.birthdate, c.compositesocialsecurityno, c.phonecodecountryid, c.phoneno
+        FROM (SELECT) x LEFT JOIN client c ON c.clientid = p_clientid
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
         UPDATE taxreturn SET clientid = p_clientid,
@@ -4785,11 +4938,12 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        INSERT INTO taxreturn (addedbyuid)
-        VALUES (p_webuid)
+        INSERT INTO taxreturn (uscapitalgainnonpropertyynanswerid, addedbyuid)
+        VALUES (p_uscapitalgainnonpropertyynanswerid, p_webuid)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
-        UPDATE taxreturn SET updatedbyuid = p_webuid,
+        UPDATE taxreturn SET uscapitalgainnonpropertyynanswerid = p_uscapitalgainnonpropertyynanswerid,
+            updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
         IF NOT FOUND THEN
