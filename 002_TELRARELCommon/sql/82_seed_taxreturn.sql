@@ -3,10 +3,8 @@
 -- a tax return's details filters by) and one win screen for each TaxReturn_* section editor that
 -- the grid's ">>" button opens (the screen name tells the grid which editor a row opens).
 
--- The enum's two masters (80_seed_lookups.sql): Master V2 is the version a new tax return starts under.
+-- The enum's two masters (80_seed_lookups.sql); Master V2 is the Config's default (90_seed_users.sql).
 UPDATE taxreturntype SET versionno = CASE taxreturntypeid WHEN 4 THEN 2 ELSE 1 END, isnotmaster = false;
-
-UPDATE config SET defaulttaxreturntypeid = 4;
 
 INSERT INTO question (questionid, questiontext, sortorder) VALUES
     (1, 'Start and Personal Details', 1),

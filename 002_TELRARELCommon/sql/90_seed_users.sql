@@ -21,7 +21,7 @@ VALUES (1, 1, 1, 'TELRAREL', 1, false,
     3, 5, 5,
     5, 5, 5,
     'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/', 'http://127.0.0.1:5081/download', 'US', 'Main Office',
-    1, localtimestamp, 'telrarel-integrator', 'Generator');
+    4, localtimestamp, 'telrarel-integrator', 'Generator');
 INSERT INTO template (templateid, templatefullname) VALUES (1, 'CCH Tax Return Export');
 
 INSERT INTO dbuserrole (userroleid, userrolename, userroletypeid, isclient) VALUES

@@ -47,7 +47,7 @@ INSERT INTO projecttype (projecttypeid, projecttypename) VALUES (9701, 'Test 104
 INSERT INTO projecttypeefficiency (projecttypeid, projectcomplexityid, teamroleid, efficiencyhours) VALUES (9701, 9701, 9701, 4.5);
 INSERT INTO jobtitlegroup (jobtitlegroupid, jobtitlegroupname) VALUES (9701, 'Test Seniors');
 INSERT INTO jobtitle (jobtitleid, jobtitlename, jobtitlegroupid) VALUES (9701, 'Test Senior', 9701);
-INSERT INTO dbuser (dbuserid, username, displayname, isactive, jobtitleid) VALUES (9701, 'test.pat', 'Pat Preparer', true, 9701), (9702, 'test.rae', 'Rae Reviewer', true, 9701);
+INSERT INTO dbuser (dbuserid, username, displayname, isactive, jobtitleid, emailaddress) VALUES (9701, 'test.pat', 'Pat Preparer', true, 9701, 'pat@127.0.0.1'), (9702, 'test.rae', 'Rae Reviewer', true, 9701, 'rae@127.0.0.1');
 INSERT INTO client (clientid, firstname, lastname, officeid) VALUES (9701, 'Ann', 'Report', 9701);
 INSERT INTO project (projectid, clientid, projecttypeid, projectcomplexityid, officeid, taxyearfrom, taxyearto, addeddatetime) VALUES
     (9701, 9701, 9701, 9701, 9701, 2025, 2025, '2026-01-01'), (9702, 9701, 9701, 9701, 9701, 2024, 2024, '2026-01-01');
