@@ -44,11 +44,16 @@ Public Class GridNewRowTests
             Dim rowCount = grid.Data.Rows.Count
             GetType(DataGridView).GetMethod("OnUserAddedRow", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
                 Invoke(v, {New DataGridViewRowEventArgs(v.Rows(v.NewRowIndex))})
+            ' The grid adds the data row once the view has finished moving into the line.
+            Application.DoEvents()
             Assert.Equal(rowCount + 1, grid.Data.Rows.Count)
             Assert.NotEqual(PermissionType.Enabled, fields.GridSaveButton.ControlPermissions.CurrentPermissionType)
 
             Dim name = "Source " & Guid.NewGuid.ToString("N").Substring(0, 8)
-            v.CurrentRow.Cells(nameColumn.Index).Value = name
+            ' Typed into the cell's editor, then the cell is left.
+            Assert.True(v.IsCurrentCellInEditMode)
+            v.EditingControl.Text = name
+            v.EndEdit()
             Assert.Equal(PermissionType.Enabled, fields.GridSaveButton.ControlPermissions.CurrentPermissionType)
             ' The screen is not on show, so the click is raised as the button raises it.
             GetType(System.Windows.Forms.Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).

@@ -737,8 +737,9 @@ Namespace Controls.Grids
 			Dim viewRow = _view.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) TryCast(r.DataBoundItem, DataRowView)?.Row Is dataRow)
 			If viewRow Is Nothing Then Return
 			_view.CurrentCell = viewRow.Cells(columnIndex)
-			If Not _view.Columns(columnIndex).ReadOnly Then _view.BeginEdit(True)
+			' The screen's handlers (which may end an edit or set permissions) run before the typing.
 			RaiseAddedRow(New GridRow(Me, viewRow))
+			If _view.CurrentCell IsNot Nothing AndAlso Not _view.CurrentCell.ReadOnly Then _view.BeginEdit(True)
 		End Sub
 
 		Private Sub RaiseAddedRow(row As GridRow)
