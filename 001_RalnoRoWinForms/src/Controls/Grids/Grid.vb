@@ -234,6 +234,7 @@ Namespace Controls.Grids
 			_addedRows.Clear()
 			UpdateSummary()
 			UpdateColumns()
+			SettleCurrentCell()
 		End Sub
 
 		''' <summary>Unbinds and empties the grid.</summary>
@@ -503,6 +504,18 @@ Namespace Controls.Grids
 			Next
 		End Sub
 
+		''' <summary>
+		''' After a bind: Mono's view opens the editor of its new current cell before the row's values
+		''' arrive, so that editor is closed unsaved (else leaving it writes its stale text into the row
+		''' and marks the grid changed); a hidden column (the grid's state) is never the current cell.
+		''' </summary>
+		Private Sub SettleCurrentCell()
+			Dim cell = _view.CurrentCell
+			If cell Is Nothing OrElse cell.RowIndex = _view.NewRowIndex Then Return
+			If _view.IsCurrentCellInEditMode Then _view.CancelEdit()
+			If Not cell.Visible Then _view.CurrentCell = _view.Rows(cell.RowIndex).Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
+		End Sub
+
 		''' <summary>Commits the current row's pending edit, so that filter and sort see it.</summary>
 		Private Sub EndCurrentEdit()
 			If _view.DataSource IsNot Nothing Then CType(_view.BindingContext(_view.DataSource), CurrencyManager).EndCurrentEdit()
@@ -730,6 +743,7 @@ Namespace Controls.Grids
 				Dim view As New DataView(_data)
 				If _data.Columns.Contains(COLUMN_SORTORDER) Then view.Sort = $"[{COLUMN_SORTORDER}]"
 				_view.DataSource = view
+				SettleCurrentCell()
 			Finally
 				_isBinding = False
 			End Try
