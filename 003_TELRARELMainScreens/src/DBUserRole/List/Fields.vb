@@ -113,7 +113,7 @@ Namespace DBUserRole.List
 			' This is the key column. Its field name must match the key field passed to the grid
 			' below.
 			Grid_Columns.UserRoleID = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLEID, ColumnType.GridKeyColumn)
-			Grid_Columns.UserRoleName = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLENAME, ColumnType.GridColumn, "Role", , , PermissionType.EditAndView, , , , , 60, , , "Admin")
+			Grid_Columns.UserRoleName = New GridColumn(DAL.Silos.DBUserRole.Fields.USERROLENAME, ColumnType.GridColumn, "Role", , , PermissionType.EditAndView, , , True, , 60, , , "Admin")
 			Grid_Columns.IsClient = New GridColumn(DAL.Silos.DBUserRole.Fields.ISCLIENT, ColumnType.GridColumn, "Client", , , PermissionType.ReadOnly, , , , , 15, , , "Admin")
 			Grid_Columns.UserCount = New GridColumn(DAL.Silos.DBUserRole.Fields.USERCOUNT, ColumnType.GridColumn, "Users", , , PermissionType.ReadOnly, , , , , 25, , , "Admin")
 			' The button column has no data field behind it, so its name is the GRID_ constant. It
