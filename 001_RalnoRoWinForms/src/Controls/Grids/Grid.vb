@@ -672,6 +672,17 @@ Namespace Controls.Grids
 		Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles _view.EditingControlShowing
 			Dim column = ColumnAt(_view.CurrentCell.ColumnIndex)
 			Dim row = RowAt(_view.CurrentCell.RowIndex)
+			Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
+			Dim value = _view.CurrentCell.Value
+			If combo IsNot Nothing AndAlso value IsNot Nothing AndAlso Not IsDBNull(value) Then
+				' Mono's combo editor opens on its list's first item: it takes the cell's own item.
+				_isBinding = True
+				Try
+					combo.SelectedValue = value
+				Finally
+					_isBinding = False
+				End Try
+			End If
 			If column IsNot Nothing AndAlso row IsNot Nothing AndAlso IsRaisingEvents() Then RaiseEvent CellEditorInitialised(Me, column, row)
 		End Sub
 
