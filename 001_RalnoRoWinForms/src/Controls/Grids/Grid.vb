@@ -234,6 +234,7 @@ Namespace Controls.Grids
 			_addedRows.Clear()
 			UpdateSummary()
 			UpdateColumns()
+			SettleCurrentCell()
 		End Sub
 
 		''' <summary>Unbinds and empties the grid.</summary>
@@ -503,6 +504,18 @@ Namespace Controls.Grids
 			Next
 		End Sub
 
+		''' <summary>
+		''' After a bind: Mono's view opens the editor of its new current cell before the row's values
+		''' arrive, so that editor is closed unsaved (else leaving it writes its stale text into the row
+		''' and marks the grid changed); a hidden column (the grid's state) is never the current cell.
+		''' </summary>
+		Private Sub SettleCurrentCell()
+			Dim cell = _view.CurrentCell
+			If cell Is Nothing OrElse cell.RowIndex = _view.NewRowIndex Then Return
+			If _view.IsCurrentCellInEditMode Then _view.CancelEdit()
+			If Not cell.Visible Then _view.CurrentCell = _view.Rows(cell.RowIndex).Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
+		End Sub
+
 		''' <summary>Commits the current row's pending edit, so that filter and sort see it.</summary>
 		Private Sub EndCurrentEdit()
 			If _view.DataSource IsNot Nothing Then CType(_view.BindingContext(_view.DataSource), CurrencyManager).EndCurrentEdit()
@@ -659,6 +672,17 @@ Namespace Controls.Grids
 		Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles _view.EditingControlShowing
 			Dim column = ColumnAt(_view.CurrentCell.ColumnIndex)
 			Dim row = RowAt(_view.CurrentCell.RowIndex)
+			Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
+			Dim value = _view.CurrentCell.Value
+			If combo IsNot Nothing AndAlso value IsNot Nothing AndAlso Not IsDBNull(value) Then
+				' Mono's combo editor opens on its list's first item: it takes the cell's own item.
+				_isBinding = True
+				Try
+					combo.SelectedValue = value
+				Finally
+					_isBinding = False
+				End Try
+			End If
 			If column IsNot Nothing AndAlso row IsNot Nothing AndAlso IsRaisingEvents() Then RaiseEvent CellEditorInitialised(Me, column, row)
 		End Sub
 
@@ -730,6 +754,7 @@ Namespace Controls.Grids
 				Dim view As New DataView(_data)
 				If _data.Columns.Contains(COLUMN_SORTORDER) Then view.Sort = $"[{COLUMN_SORTORDER}]"
 				_view.DataSource = view
+				SettleCurrentCell()
 			Finally
 				_isBinding = False
 			End Try
@@ -737,8 +762,9 @@ Namespace Controls.Grids
 			Dim viewRow = _view.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) TryCast(r.DataBoundItem, DataRowView)?.Row Is dataRow)
 			If viewRow Is Nothing Then Return
 			_view.CurrentCell = viewRow.Cells(columnIndex)
-			If Not _view.Columns(columnIndex).ReadOnly Then _view.BeginEdit(True)
+			' The screen's handlers (which may end an edit or set permissions) run before the typing.
 			RaiseAddedRow(New GridRow(Me, viewRow))
+			If _view.CurrentCell IsNot Nothing AndAlso Not _view.CurrentCell.ReadOnly Then _view.BeginEdit(True)
 		End Sub
 
 		Private Sub RaiseAddedRow(row As GridRow)
