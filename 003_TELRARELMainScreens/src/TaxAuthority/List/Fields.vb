@@ -182,7 +182,7 @@ Public Class Fields
                                                                                    System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Grid_Columns.TaxAuthorityName = New RalnoRo.WinForms.Controls.Grids.GridColumn(TAXAUTHORITYNAME, RalnoRo.WinForms.Controls.Grids.ColumnType.TextBox, "Tax Authority", Nothing,
                                                                                      Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.None,
-                                                                                     False, False, False, True, 50, Nothing, Nothing, "Project Data Admin",
+                                                                                     False, False, True, True, 50, Nothing, Nothing, "Project Data Admin",
                                                                                      RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                      System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -190,7 +190,7 @@ Public Class Fields
         ' columns.
         Grid_Columns.IsActive = New RalnoRo.WinForms.Controls.Grids.GridColumn(ISACTIVE, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, "Active?", 60,
                                                                                  Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.None,
-                                                                                 False, False, False, False, Nothing, Nothing, Nothing, "Project Data Admin",
+                                                                                 False, False, True, False, Nothing, Nothing, Nothing, "Project Data Admin",
                                                                                  RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, True,
                                                                                  System.Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
