@@ -2465,9 +2465,7 @@ LANGUAGE plpgsql AS $$
 DECLARE
     v_duedate date;
 BEGIN
-    IF COALESCE(trim(p_projectname), '') = '' THEN
-        RAISE EXCEPTION '* The Project name is required';
-    END IF;
+    -- the name is optional (the editor asks none); a name given is unique for the client
     IF EXISTS (SELECT FROM project x WHERE lower(x.projectname) = lower(trim(p_projectname))
                AND x.projectid IS DISTINCT FROM p_projectid AND x.clientid IS NOT DISTINCT FROM p_clientid) THEN
         RAISE EXCEPTION '* A Project named ''%'' already exists', trim(p_projectname);
