@@ -141,7 +141,10 @@ FROM (
            COALESCE(pt.hasparentproject, false) AS hasparentproject,
            tr.teamrolename AS assignedtoteamrolename, ws.workflowstatusname AS assignedtoworkflowstatusname,
            COALESCE(ws.isworkable, false) AS isworkable,
-           CASE WHEN t.iscomplete THEN 2 ELSE 1 END AS projectstatusid,
+           -- The project's KPI status, which the lists show and filter as "KPI Status": complete, else
+           -- the worse of its in-house and team-role KPI statuses (as the traffic light).
+           CASE WHEN t.iscomplete THEN 4 WHEN k.inhousekpistatusid = 4 OR k.rolekpistatusid = 4 THEN 3
+                WHEN k.inhousekpistatusid = 3 THEN 2 ELSE 1 END AS projectstatusid,
            c.adminuid, c.taxcontactuid, c.isactive,
            ua.displayname AS adminuserdisplayname, ut.displayname AS taxcontactuserdisplayname, us.displayname AS salespersonuserdisplayname,
            u.displayname AS assignedtouserdisplayname, u.nextworkingdate,

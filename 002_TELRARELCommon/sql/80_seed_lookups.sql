@@ -2457,10 +2457,13 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES
     (5, '5 - Excellent');
 SELECT setval(pg_get_serial_sequence('qualityrating', 'qualityratingid'), 5);
 
+-- A project's KPI status (the lists' "KPI Status"), as telrarel_project computes it
 INSERT INTO projectstatus (projectstatusid, projectstatusname) VALUES
-    (1, 'Not Complete'),
-    (2, 'Complete');
-SELECT setval(pg_get_serial_sequence('projectstatus', 'projectstatusid'), 2);
+    (1, 'Within KPI'),
+    (2, 'At Risk'),
+    (3, 'Exceeded KPI'),
+    (4, 'Complete');
+SELECT setval(pg_get_serial_sequence('projectstatus', 'projectstatusid'), 4);
 
 INSERT INTO engagementletterstatus (engagementletterstatusid, engagementletterstatusname) VALUES
     (1, 'Not Required'),
