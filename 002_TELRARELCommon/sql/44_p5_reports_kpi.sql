@@ -236,12 +236,14 @@ $$;
 
 -- usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList (get-report)
 CREATE FUNCTION usp_getproject_dirkpiperformancebyteammembersummarylist(
-    p_projectid int DEFAULT NULL)
+    p_projectid int DEFAULT NULL,
+    p_datefrom date DEFAULT NULL,
+    p_dateto date DEFAULT NULL)
 RETURNS TABLE (exceededkpibylargemargincount int, exceededkpibylargemarginpeergrouppercent numeric, exceededkpibylargemarginpercent numeric, exceededkpibysmallmargincount int, exceededkpibysmallmarginpeergrouppercent numeric, exceededkpibysmallmarginpercent numeric, hasnoparentproject boolean, isteammemberactive boolean, jobtitlegroupid int, jobtitlegroupname varchar, jobtitlename varchar, metkpicount int, metkpipeergrouppercent numeric, metkpipercent numeric, officeid int, parentusergroupid int, teammemberuid int, teammemberuserdiplayname varchar, teamroleid int, teamrolename varchar, usergroupname varchar, withinkpibylargemargincount int, withinkpibylargemarginpeergrouppercent numeric, withinkpibylargemarginpercent numeric, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
-    -- The screen's filters are applied to these rows by the cache (ApplyLinq), so the counts are
-    -- grouped by each filtered column; a peer group is the team members of the same job title
-    -- group in the same team role.
+    -- Projects completed in the date range; the screen's other filters are applied to these rows
+    -- by the cache (ApplyLinq), so the counts are grouped by each filtered column; a peer group is
+    -- the team members of the same job title group in the same team role.
     WITH g AS (
         SELECT d.teammemberuid, d.teamroleid, r.officeid, r.workflowtypeid, r.hasnoparentproject,
                count(*) FILTER (WHERE d.rolekpireportstatusid = 1) AS n1, count(*) FILTER (WHERE d.rolekpireportstatusid = 2) AS n2,
@@ -250,6 +252,7 @@ LANGUAGE sql STABLE AS $$
         FROM telrarel_projectroledays() d
         JOIN telrarel_projectrow() r ON r.projectid = d.projectid
         WHERE r.completeddate IS NOT NULL AND d.teammemberuid IS NOT NULL AND (p_projectid IS NULL OR d.projectid = p_projectid)
+          AND (p_datefrom IS NULL OR r.completeddate >= p_datefrom) AND (p_dateto IS NULL OR r.completeddate <= p_dateto)
         GROUP BY d.teammemberuid, d.teamroleid, r.officeid, r.workflowtypeid, r.hasnoparentproject),
     p AS (SELECT g.*, m.teammemberuserdisplayname, m.isteammemberactive, m.jobtitlename, m.jobtitlegroupid, m.jobtitlegroupname,
                  m.parentusergroupid, m.usergroupname, sum(g.n1) OVER pg AS p1, sum(g.n2) OVER pg AS p2, sum(g.n3) OVER pg AS p3, sum(g.n4) OVER pg AS p4,

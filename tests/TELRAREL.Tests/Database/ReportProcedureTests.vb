@@ -59,7 +59,7 @@ INSERT INTO qualityrating (qualityratingid, rating) VALUES (9701, '3'), (9702, '
 
     Private Shared _ready As Boolean
 
-    Private Shared Function DataLayer() As AppDBService
+    Friend Shared Function DataLayer() As AppDBService
         If Not _ready Then
             Using conn As New SqlConnection(SqlClientTests.ConnectionString)
                 conn.Open()

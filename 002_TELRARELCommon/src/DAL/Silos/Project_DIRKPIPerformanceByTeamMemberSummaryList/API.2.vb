@@ -69,10 +69,12 @@ Public Class API
             ' wins. A truncated item serves only identical parameters.
             For Each item In (From ci In CacheItemList
                                 Order By ci.ExpiryDateTime Descending)
-                ' The procedure takes no parameters, so every cached item holds all rows and
-                ' ApplyLinq filters them.
-                result = item
-                Exit For
+                ' The procedure takes only the date range, so a cached item of the same dates
+                ' holds all their rows and ApplyLinq filters them.
+                If GeneralHelpers.ExactMatch(item.ID1, ID1) AndAlso GeneralHelpers.ExactMatch(item.ID2, ID2) Then
+                    result = item
+                    Exit For
+                End If
             Next
 
             If result.MasterData Is Nothing Then

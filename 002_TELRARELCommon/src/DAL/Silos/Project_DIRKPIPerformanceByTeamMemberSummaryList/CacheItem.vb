@@ -28,7 +28,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Return New List(Of SqlParameter) From {}
+            Return New List(Of SqlParameter) From {
+                ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, ID1),
+                ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, ID2)}
         End Get
     End Property
 
