@@ -135,7 +135,16 @@ Public Class TabStrip
             Dim index As Integer = _tabs.Where(Function(t) t IsNot tab AndAlso _tabs.IndexOf(t) < _tabs.IndexOf(tab) AndAlso _tabDock.TabPages.Contains(_pages(t))).Count
             _tabDock.TabPages.Insert(index, page)
         ElseIf Not isVisible AndAlso isShown Then
+            ' Mono keeps the index of a removed selected page and shows no page, so the selection
+            ' first moves to the first other page; the screen loads it once its refresh is done.
+            Dim isSelected As Boolean = _tabDock.SelectedTab Is page AndAlso _tabDock.TabPages.Count > 1
+            If isSelected Then
+                _isRaiseTabChanged = False
+                _tabDock.SelectedIndex = If(_tabDock.TabPages.IndexOf(page) = 0, 1, 0)
+                _isRaiseTabChanged = True
+            End If
             _tabDock.TabPages.Remove(page)
+            If isSelected AndAlso _tabDock.IsHandleCreated Then _tabDock.BeginInvoke(New Action(AddressOf OnTabChanged))
         End If
     End Sub
     Private Function GetPage(tabName As String) As TabPage
