@@ -499,6 +499,10 @@ RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
     UPDATE taxreturn t SET isconfirmed = NOT COALESCE(p_undo, false), isnotconfirmed = COALESCE(p_undo, false),
         confirmeddatetime = CASE WHEN p_undo THEN NULL ELSE localtimestamp END,
+        -- a submitted questionnaire goes to FF eligibility review and its office is notified;
+        -- re-opened, it is open again
+        taxreturnstatusid = CASE WHEN p_undo THEN 1 WHEN t.taxreturnstatusid IN (1, 9) THEN 5 ELSE t.taxreturnstatusid END,
+        isconfirmnotification = NOT COALESCE(p_undo, false),
         updatedbyuid = p_webuid, updateddatetime = localtimestamp
     WHERE t.taxreturnid = p_taxreturnid;
     IF NOT FOUND THEN
