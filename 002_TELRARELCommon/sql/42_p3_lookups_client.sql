@@ -1959,7 +1959,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.ismaster, false) AS ismaster,
            COALESCE(t.isnotmaster, false) AS isnotmaster,
            (concat_ws(' - ', t.taxreturntypename, CASE WHEN t.ismaster THEN 'Master' END))::varchar AS taxreturntypefullname,
-           (rank() OVER (ORDER BY t.taxreturntypeid))::int AS versionno
+           t.versionno::int AS versionno
     FROM taxreturntype t
     ORDER BY t.taxreturntypeid
 $$;

@@ -1172,21 +1172,24 @@ $$;
 CREATE FUNCTION usp_gettaxreturn_isconfirmnotification()
 RETURNS TABLE (clientname varchar, compositeemailremoteserverid int, emailaddress varchar, officename varchar, taxreturnfullname varchar, taxreturnid int, taxreturnstatusname varchar, taxreturntypename varchar, taxyear int, workflowtypeid int)
 LANGUAGE sql STABLE AS $$
+    -- the submitted returns whose office has not yet been told, each under its client's or
+    -- office's mail server, as the other mailers send
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           t.compositeemailremoteserverid::int AS compositeemailremoteserverid,
-           j2.emailaddress::varchar AS emailaddress,
+           COALESCE(t.compositeemailremoteserverid, t.emailremoteserverid, j1.emailremoteserverid, o.emailremoteserverid, 1)::int AS compositeemailremoteserverid,
+           COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
            telrarel_officename(j1.officeid) AS officename,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
            j3.taxreturnstatusname::varchar AS taxreturnstatusname,
            j4.taxreturntypename::varchar AS taxreturntypename,
            t.taxyear::int AS taxyear,
-           t.workflowtypeid::int AS workflowtypeid
+           COALESCE(t.workflowtypeid, j1.workflowtypeid, o.workflowtypeid)::int AS workflowtypeid
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN client j2 ON j2.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = j1.officeid
     LEFT JOIN taxreturnstatus j3 ON j3.taxreturnstatusid = t.taxreturnstatusid
     LEFT JOIN taxreturntype j4 ON j4.taxreturntypeid = t.taxreturntypeid
+    WHERE t.isconfirmnotification
     ORDER BY t.taxreturnid
 $$;
 
@@ -1195,23 +1198,26 @@ CREATE FUNCTION usp_gettaxreturn_isconsentemailrequired(
     p_taxreturnid int DEFAULT NULL)
 RETURNS TABLE (clientname varchar, companyname varchar, emailaddress varchar, emailremoteserverid int, firstname varchar, iseustserviceline boolean, officephoneno varchar, replytodisplayname varchar, replytoemailaddress varchar, taxreturnid int, taxyear int, workflowtypename varchar)
 LANGUAGE sql STABLE AS $$
+    -- each return under its client's office workflow (company) and mail server, replying to that
+    -- server's sender, as the tax return reminder does
     SELECT concat_ws(' ', j1.firstname, j1.lastname)::varchar AS clientname,
-           j2.companyname::varchar AS companyname,
-           j3.emailaddress::varchar AS emailaddress,
-           t.emailremoteserverid::int AS emailremoteserverid,
+           COALESCE(j2.companyname, cf.appnamespace)::varchar AS companyname,
+           COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
+           rs.remoteserverid::int AS emailremoteserverid,
            t.firstname::varchar AS firstname,
-           false AS iseustserviceline,
-           (SELECT o.phoneno FROM office o WHERE o.officeid = j1.officeid)::varchar AS officephoneno,
-           -- no table holds the email servers' reply-to names and addresses: none
-           NULL::varchar AS replytodisplayname,
-           NULL::varchar AS replytoemailaddress,
+           COALESCE(o.iseust, false) AS iseustserviceline,
+           o.phoneno::varchar AS officephoneno,
+           COALESCE(rs.displayname, cf.appnamespace)::varchar AS replytodisplayname,
+           rs.username::varchar AS replytoemailaddress,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            j2.workflowtypename::varchar AS workflowtypename
     FROM taxreturn t
     LEFT JOIN client j1 ON j1.clientid = t.clientid
-    LEFT JOIN workflowtype j2 ON j2.workflowtypeid = t.workflowtypeid
-    LEFT JOIN client j3 ON j3.clientid = t.clientid
+    LEFT JOIN office o ON o.officeid = j1.officeid
+    LEFT JOIN workflowtype j2 ON j2.workflowtypeid = COALESCE(t.workflowtypeid, j1.workflowtypeid, o.workflowtypeid)
+    LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, j1.emailremoteserverid, o.emailremoteserverid, 1)
+    CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
 $$;
@@ -5351,12 +5357,13 @@ BEGIN
         RAISE EXCEPTION '* The Tax Return Type name is required';
     END IF;
     IF EXISTS (SELECT FROM taxreturntype x WHERE lower(x.taxreturntypename) = lower(trim(p_taxreturntypename))
-               AND x.taxreturntypeid IS DISTINCT FROM p_taxreturntypeid AND x.taxreturntypeid IS NOT DISTINCT FROM p_taxreturntypeid) THEN
+               AND x.taxreturntypeid IS DISTINCT FROM p_taxreturntypeid) THEN
         RAISE EXCEPTION '* A Tax Return Type named ''%'' already exists', trim(p_taxreturntypename);
     END IF;
     IF p_taxreturntypeid IS NULL THEN
-        INSERT INTO taxreturntype (taxreturntypename, addedbyuid)
-        VALUES (p_taxreturntypename, NULL)
+        -- a new TDO version takes the next version number
+        INSERT INTO taxreturntype (taxreturntypename, versionno, addedbyuid)
+        VALUES (p_taxreturntypename, (SELECT COALESCE(max(x.versionno), 0) + 1 FROM taxreturntype x), NULL)
         RETURNING taxreturntype.taxreturntypeid INTO p_taxreturntypeid;
     ELSE
         UPDATE taxreturntype SET taxreturntypename = p_taxreturntypename,
