@@ -99,6 +99,7 @@ SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);
 INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 1934, '02:00');
 
 -- The server's date and time are read on every call: they are never cached. Nor is the one user a
--- verification e-mail is sent to.
+-- verification e-mail is sent to, nor the server's roles that the security refresh makes and drops.
 UPDATE dbprocdata SET cacheexpirymins = 0
-WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime', 'usp_GetDBUser_WebEmailVerify');
+WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime', 'usp_GetDBUser_WebEmailVerify',
+    'usp_Permissions_GetDBUserRole_InvalidSQLRole', 'usp_Permissions_GetDBUserRole_MissingSQLRole');
