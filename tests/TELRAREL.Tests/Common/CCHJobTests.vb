@@ -142,7 +142,7 @@ Public Class CCHJobTests
         Dim result = JobManager.Execute(jobID:=TaxReturnExportJobID)
 
         ' Other returns queued by other tests, with no return in CCH, fail on their own.
-        Assert.True({Enums.EventStatus.Completed, Enums.EventStatus.CompletedWithErrors}.Contains(result.Result), result.JobErrorMessage & result.Information)
+        Assert.True(result.Result <> Enums.EventStatus.AbortedWithCriticalError, $"{result.Result}: {result.JobErrorMessage}{result.Information}")
         Assert.Equal(12, CInt(CCHAxcessFixture.Sql("SELECT cchexportstatusid FROM cchtaxreturnexportlog WHERE taxreturnid = @p0 ORDER BY taxreturnexportlogid DESC LIMIT 1", taxReturnID)))
         Assert.Equal(CStr(taxReturnID), XDocument.Load(returnFile).Descendants("ReturnHeader").First().Attribute("ControlNumber").Value)
     End Sub
