@@ -151,6 +151,7 @@ Public Class Configuration
 
       ' Apply screen permissions that are known at initialisation (db roundtrips)
       .GridTab.ControlPermissions.ApplyPermissionType()
+      .GridCancelButton.ControlPermissions.ApplyPermissionType()
       .GridSaveButton.ControlPermissions.ApplyPermissionType()
 
     End With

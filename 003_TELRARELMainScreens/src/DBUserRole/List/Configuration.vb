@@ -127,6 +127,7 @@ Namespace DBUserRole.List
         Public Overrides Sub ApplyInitialPermissions()
 
             Fields.GridTab.ControlPermissions.ApplyPermissionType()
+            Fields.GridCancelButton.ControlPermissions.ApplyPermissionType()
             Fields.GridSaveButton.ControlPermissions.ApplyPermissionType()
 
         End Sub
