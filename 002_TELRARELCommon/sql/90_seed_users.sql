@@ -99,6 +99,9 @@ SELECT setval(pg_get_serial_sequence('dbscheduler', 'schedulerid'), 100);
 INSERT INTO dbschedule (schedulename, schedulerid, jobid, dailytime) VALUES ('Overnight', 1, 1934, '02:00');
 
 -- The server's date and time are read on every call: they are never cached. Nor is the one user a
--- verification e-mail is sent to.
+-- verification e-mail is sent to, nor the staged rows of an exchange-rate import (their summary,
+-- read before a file is chosen, says after it whether Commit shows).
 UPDATE dbprocdata SET cacheexpirymins = 0
-WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime', 'usp_GetDBUser_WebEmailVerify');
+WHERE procname IN ('usp_System_GetSysDate', 'usp_System_GetSysDateTime', 'usp_System_GetLocalDateTime', 'usp_GetDBUser_WebEmailVerify',
+    'usp_GetExchangeRateDate_Import', 'usp_GetExchangeRateDate_ValidImport', 'usp_GetExchangeRateDate_InvalidImport',
+    'usp_GetExchangeRate_Import', 'usp_GetExchangeRate_ValidImport', 'usp_GetExchangeRate_InvalidImport');
