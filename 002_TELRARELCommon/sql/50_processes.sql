@@ -691,8 +691,9 @@ BEGIN
     DELETE FROM exchangeratedate r USING telrarel_dateimport d
     WHERE r.currencyid = d.currencyid AND r.exchangeratedate = d.exchangeratedate
       AND r.exchangeratesourceid IS NOT DISTINCT FROM d.exchangeratesourceid;
-    INSERT INTO exchangeratedate (currencyid, exchangerate, exchangeratedate, exchangeratesourceid, addedbyuid)
-    SELECT d.currencyid, d.exchangeratetousd, d.exchangeratedate, d.exchangeratesourceid, p_webuid FROM telrarel_dateimport d;
+    -- rows from a file are marked so (the list's File Import? column)
+    INSERT INTO exchangeratedate (currencyid, exchangerate, exchangeratedate, exchangeratesourceid, isfileimport, addedbyuid)
+    SELECT d.currencyid, d.exchangeratetousd, d.exchangeratedate, d.exchangeratesourceid, true, p_webuid FROM telrarel_dateimport d;
     GET DIAGNOSTICS v_count = ROW_COUNT;
     DROP TABLE telrarel_dateimport;
     DELETE FROM exchangeratedateimport;
