@@ -2419,9 +2419,13 @@ CREATE FUNCTION usp_saveclientextensiontype(
 RETURNS TABLE (clientextensiontypeid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- the extension is for its type's tax authority, and filed when its status says so (the lists
+    -- filter and colour by both)
     IF p_clientextensiontypeid IS NULL THEN
-        INSERT INTO clientextensiontype (extensiondate, extensionstatusid, extensiontypeid, taxyear, clientid, addedbyuid)
-        VALUES (p_extensiondate, p_extensionstatusid, p_extensiontypeid, p_taxyear, p_clientid, NULL)
+        INSERT INTO clientextensiontype (extensiondate, extensionstatusid, extensiontypeid, taxyear, clientid, taxauthorityid, isfiled, addedbyuid)
+        VALUES (p_extensiondate, p_extensionstatusid, p_extensiontypeid, p_taxyear, p_clientid,
+            (SELECT x.taxauthorityid FROM extensiontype x WHERE x.extensiontypeid = p_extensiontypeid),
+            COALESCE((SELECT x.isfiled FROM extensionstatus x WHERE x.extensionstatusid = p_extensionstatusid), false), NULL)
         RETURNING clientextensiontype.clientextensiontypeid INTO p_clientextensiontypeid;
     ELSE
         UPDATE clientextensiontype SET extensiondate = p_extensiondate,
@@ -2429,6 +2433,8 @@ BEGIN
             extensiontypeid = p_extensiontypeid,
             taxyear = p_taxyear,
             clientid = p_clientid,
+            taxauthorityid = (SELECT x.taxauthorityid FROM extensiontype x WHERE x.extensiontypeid = p_extensiontypeid),
+            isfiled = COALESCE((SELECT x.isfiled FROM extensionstatus x WHERE x.extensionstatusid = p_extensionstatusid), false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE clientextensiontype.clientextensiontypeid = p_clientextensiontypeid;

@@ -63,4 +63,22 @@ Public Class Walk1Tests
         Assert.Equal(2, rates.Data.Rows.Count)
         Assert.All(rates.Data.AsEnumerable(), Sub(r) Assert.True(r.Field(Of Boolean)(Silos.ExchangeRateDate.Fields.ISFILEIMPORT)))
     End Sub
+
+    ''' <summary>
+    ''' Project Details > Add Extension saves the type, date and status the editor holds; the
+    ''' extension is for its type's tax authority and filed when its status is.
+    ''' </summary>
+    <Fact>
+    Public Sub AddExtension_TakesItsTypesTaxAuthorityAndIsFiledByItsStatus()
+        Dim authority = RENNONOR.DataLayer.TaxAuthority.Save(True, Nothing, "Walk " & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Assert.True(authority.Success, authority.ExtendedErrorMessage)
+        Dim extensionType = RENNONOR.DataLayer.ExtensionType.Save(15, 10, Nothing, "4868 " & Guid.NewGuid().ToString("N").Substring(0, 8), True, authority.ReturnValue, 1)
+        Assert.True(extensionType.Success, extensionType.ExtendedErrorMessage)
+
+        Dim saved = RENNONOR.DataLayer.ClientExtensionType.Save(Nothing, #2026-10-15#, 2, extensionType.ReturnValue, 2025, 1)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+        Dim row = RENNONOR.DataLayer.ClientExtensionType.Get(saved.ReturnValue).Data.Rows(0)
+        Assert.Equal(CInt(authority.ReturnValue), row.Field(Of Integer?)(Silos.ClientExtensionType.Fields.TAXAUTHORITYID))
+        Assert.True(row.Field(Of Boolean)(Silos.ClientExtensionType.Fields.ISFILED))
+    End Sub
 End Class
