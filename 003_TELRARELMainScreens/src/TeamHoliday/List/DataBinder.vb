@@ -21,19 +21,12 @@ Namespace TeamHoliday.List
     Public Sub Refresh_Grid()
       Dim screenFields As Fields = _cfg.Fields
       Try
+        ' The list procedure takes the year and location filters and returns each holiday's year.
         With screenFields
-          Grid_DATA.CacheItem = RENNONOR.DataLayer.TeamHoliday.[Get]()
+          Grid_DATA.CacheItem = RENNONOR.DataLayer.TeamHoliday_List.[Get](.HolidayYearFilterComboBox.SelectedValue, .LocationIDFilterComboBox.SelectedValue)
         End With
         If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False)
-        Dim data As DataTable = Grid_DATA.CacheItem.Data
-        ' The data layer returns every holiday; the year and location filters are applied here.
-        With screenFields
-          Dim year As Integer? = .HolidayYearFilterComboBox.SelectedValue
-          Dim locationID As Integer? = .LocationIDFilterComboBox.SelectedValue
-          Dim rows = data.AsEnumerable.Where(Function(r) (Not year.HasValue OrElse r.Field(Of Integer?)(Fields.Grid_Columns.HolidayYear.ColumnName) = year) AndAlso
-                                                         (Not locationID.HasValue OrElse r.Field(Of Integer?)(Fields.Grid_Columns.LocationID.ColumnName) = locationID)).ToList()
-          data = If(rows.Count > 0, rows.CopyToDataTable(), data.Clone())
-        End With
+        Dim data As DataTable = Grid_DATA.CacheItem.Data.Copy()
         data.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
         data.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
         data.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})

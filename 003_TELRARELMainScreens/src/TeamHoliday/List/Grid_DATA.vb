@@ -15,7 +15,7 @@ Namespace TeamHoliday.List
     ''' </summary>
     Public Function IsValid() As Boolean
       If CacheItem Is Nothing OrElse
-        Not RENNONOR.DataLayer.TeamHoliday.CacheExists(CacheItem.CacheItemID) OrElse
+        Not RENNONOR.DataLayer.TeamHoliday_List.CacheExists(CacheItem.CacheItemID) OrElse
         CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
