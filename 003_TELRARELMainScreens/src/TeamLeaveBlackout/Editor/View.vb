@@ -45,12 +45,12 @@ Namespace TeamLeaveBlackout.Editor
       Dim mySections As New List(Of ViewSection)
       ' 2 field rows of 29 plus 10 top and 10 bottom padding.
       mySections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 78})
-      mySections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 550, .Padding = New Padding(10, 10, 10, 10)})
+      mySections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
       mySections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-      mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.FromDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 165, .Padding = New Padding(0, 0, 0, 6)})
+      mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.FromDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 110, .Padding = New Padding(0, 0, 0, 6)})
       mySections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.FromDateDatePicker, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
       mySections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-      mySections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ToDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 165, .Padding = New Padding(0, 0, 0, 6)})
+      mySections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ToDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 110, .Padding = New Padding(0, 0, 0, 6)})
       mySections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.ToDateDatePicker, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
       ' The footer is the 5 separator row plus the 40 button row plus 10 bottom padding.
