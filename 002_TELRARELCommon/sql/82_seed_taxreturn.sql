@@ -4,7 +4,9 @@
 -- the grid's ">>" button opens (the screen name tells the grid which editor a row opens).
 
 -- The enum's two masters (80_seed_lookups.sql); Master V2 is the Config's default (90_seed_users.sql).
-UPDATE taxreturntype SET versionno = CASE taxreturntypeid WHEN 4 THEN 2 ELSE 1 END, isnotmaster = false;
+-- Its version number is 4, the latest the section editors know short of the one that protects the
+-- US departure dates: terms consent takes input from version 3, the spouse's lived-with dates from 4.
+UPDATE taxreturntype SET versionno = CASE taxreturntypeid WHEN 4 THEN 4 ELSE 1 END, isnotmaster = false;
 
 INSERT INTO question (questionid, questiontext, sortorder) VALUES
     (1, 'Start and Personal Details', 1),

@@ -74,7 +74,7 @@ Public Class TaxReturnProcedureTests
         Dim section = DataLayer().TaxReturn_MaritalStatus.Get(taxReturnID)
         Assert.True(section.Success, section.ExtendedErrorMessage)
         Assert.Equal(Of Integer?)(2, section.GetSingleValue(Of Integer?)(Silos.TaxReturn_MaritalStatus.Fields.MARITALSTATUSID))
-        Assert.Equal(Of Integer?)(2, section.GetSingleValue(Of Integer?)(Silos.TaxReturn_MaritalStatus.Fields.VERSIONNO))
+        Assert.Equal(Of Integer?)(4, section.GetSingleValue(Of Integer?)(Silos.TaxReturn_MaritalStatus.Fields.VERSIONNO))
         Assert.Equal("Complete", SectionRow(taxReturnID, "Marital Status").Field(Of String)(Silos.TaxReturn_WinScreenList.Fields.QUESTIONSTATUSNAME))
     End Sub
 
