@@ -1097,7 +1097,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isemployerpension, false) AS isemployerpension
     FROM fbaraccounttype t
     WHERE (p_fbaraccounttypeid IS NULL OR t.fbaraccounttypeid = p_fbaraccounttypeid)
-      AND (p_accountownershiptypeid IS NULL OR t.accountownershiptypeid = p_accountownershiptypeid)
+      -- a type tied to no ownership type is open to every ownership
+      AND (p_accountownershiptypeid IS NULL OR t.accountownershiptypeid IS NULL OR t.accountownershiptypeid = p_accountownershiptypeid)
     ORDER BY t.fbaraccounttypeid
 $$;
 
