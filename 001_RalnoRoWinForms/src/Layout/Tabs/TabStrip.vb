@@ -133,7 +133,15 @@ Public Class TabStrip
         Dim isShown As Boolean = _tabDock.TabPages.Contains(page)
         If isVisible AndAlso Not isShown Then
             Dim index As Integer = _tabs.Where(Function(t) t IsNot tab AndAlso _tabs.IndexOf(t) < _tabs.IndexOf(tab) AndAlso _tabDock.TabPages.Contains(_pages(t))).Count
+            ' Mono keeps the selected index when a page goes in before it, so the page shown stays
+            ' the selected one only when it is selected again.
+            Dim selected As TabPage = _tabDock.SelectedTab
             _tabDock.TabPages.Insert(index, page)
+            If selected IsNot Nothing AndAlso _tabDock.SelectedTab IsNot selected Then
+                _isRaiseTabChanged = False
+                _tabDock.SelectedTab = selected
+                _isRaiseTabChanged = True
+            End If
         ElseIf Not isVisible AndAlso isShown Then
             ' Mono keeps the index of a removed selected page and shows no page, so the selection
             ' first moves to the first other page; the screen loads it once its refresh is done.
