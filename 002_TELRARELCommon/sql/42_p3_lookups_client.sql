@@ -493,7 +493,7 @@ LANGUAGE sql STABLE AS $$
            j2.affiliationname::varchar AS affiliationname,
            t.clientid::int AS clientid,
            t.clientref::varchar AS clientref,
-           t.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(t.emailaddress, ''), t.compositeemailaddress)::varchar AS emailaddress,
            COALESCE(j5.dbuserstatusid IN (1, 2), false) AS isnotverified,
            t.officeid::int AS officeid,
            o.officename::varchar AS officename,
@@ -554,7 +554,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            concat_ws(' ', t.firstname, t.lastname)::varchar AS clientname,
            t.clientref::varchar AS clientref,
-           t.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(t.emailaddress, ''), t.compositeemailaddress)::varchar AS emailaddress,
            COALESCE(t.isactive, false) AS isactive,
            o.officename::varchar AS officename,
            j1.displayname::varchar AS taxcontactuserdisplayname
@@ -562,7 +562,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN dbuser j1 ON j1.dbuserid = t.taxcontactuid
     LEFT JOIN office o ON o.officeid = t.officeid
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.emailaddress) ILIKE '%' || p_dbsearchtext || '%')
+      AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.clientref, t.firstname, t.lastname, t.middlename, t.emailaddress, t.compositeemailaddress) ILIKE '%' || p_dbsearchtext || '%')
     ORDER BY t.clientid
 $$;
 

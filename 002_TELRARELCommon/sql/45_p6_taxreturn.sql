@@ -1280,7 +1280,7 @@ CREATE FUNCTION usp_gettaxreturn_list(
     p_officeid int DEFAULT NULL)
 RETURNS TABLE (emailaddress varchar, taxreturnid int, displayname varchar, taxyear int, taxreturnstatusname varchar, trafficlightid int, clientid int, taxreturnfilecount int, clientref varchar, frontloaderuid int, taxreturntypeid int, filtertaxreturnstatusid int, frontloaderuserdisplayname varchar, taxreturntypefullname varchar, salespersonuid int, confirmeddatetime timestamp, starteddate date, hasproformadata boolean, officeid int, officename varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT j1.emailaddress::varchar AS emailaddress,
+    SELECT COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
            t.taxreturnid::int AS taxreturnid,
            concat_ws(' ', j1.firstname, j1.lastname)::varchar AS displayname,
            t.taxyear::int AS taxyear,
@@ -1859,7 +1859,7 @@ LANGUAGE sql STABLE AS $$
            t.addeddatetime::timestamp AS addeddatetime,
            CASE WHEN NOT COALESCE(j1.hasuser, false) THEN 3 WHEN j1.dbuserid IS NOT NULL AND (SELECT u.isactive FROM dbuser u WHERE u.dbuserid = j1.dbuserid) THEN 1 ELSE 2 END AS clientstatusid,
            j1.taxcontactuid::int AS taxcontactuid,
-           j1.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
            j1.officeid::int AS officeid,
            telrarel_officename(j1.officeid) AS officename
     FROM taxreturn t
