@@ -333,6 +333,11 @@ Public Class BusinessLogic
         .CountyTextBox.ControlPermissions.ResetState()
         .USStateIDComboBox.ControlPermissions.ResetState()
         .Main_ExtPostcodeMapButton.ControlPermissions.ResetState()
+        ' The other inputs have no rule, so their state lifts their read-only design look.
+        .CountryIDComboBox.ControlPermissions.ResetState()
+        .PostCodeTextBox.ControlPermissions.ResetState()
+        .StreetAddressTextBox.ControlPermissions.ResetState()
+        .TownTextBox.ControlPermissions.ResetState()
 
         'Adjust permissions based on state
         If _currentState.CountryID_IsUS Then .CountyTextBox.ControlPermissions.StatePermissionType = PermissionType.Disabled
@@ -348,6 +353,10 @@ Public Class BusinessLogic
         End If
 
         'apply permissions for potentially changed state
+        .CountryIDComboBox.ControlPermissions.ApplyPermissionType()
+        .PostCodeTextBox.ControlPermissions.ApplyPermissionType()
+        .StreetAddressTextBox.ControlPermissions.ApplyPermissionType()
+        .TownTextBox.ControlPermissions.ApplyPermissionType()
         .CountyTextBox.ControlPermissions.ApplyPermissionType()
         .USStateIDComboBox.ControlPermissions.ApplyPermissionType()
         .Main_ExtPostcodeMapButton.ControlPermissions.ApplyPermissionType()
