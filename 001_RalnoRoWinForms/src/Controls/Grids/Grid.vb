@@ -52,6 +52,8 @@ Namespace Controls.Grids
 		Private ReadOnly _summary As New System.Windows.Forms.Label With {.Dock = DockStyle.Bottom, .Height = 20, .Visible = False, .TextAlign = ContentAlignment.MiddleRight, .Padding = New Padding(0, 0, 6, 0)}
 		Private ReadOnly _columnsType As Type
 		Private ReadOnly _columns As New List(Of GridColumn)
+		' A list edited in its cells (isEditable): each of its data columns takes typing.
+		Private ReadOnly _isEditable As Boolean
 		Private _data As DataTable
 		Private _isInitialised As Boolean
 		' True while the grid itself writes rows or binds, so no events are raised.
@@ -102,6 +104,7 @@ Namespace Controls.Grids
 			Me.KeyColumnName = If(keyColumnName, defaultSortColumnName)
 			ControlPermissions.DesignPermissionType = defaultControlType
 			ControlPermissions.SecurityGroup = If(securityGroup, editPermissionGroup)
+			_isEditable = isEditable
 			_isStretchy = True
 			' A binding context of its own lets the grid bind before it is placed on a form.
 			_view.BindingContext = New BindingContext()
@@ -465,9 +468,9 @@ Namespace Controls.Grids
 		Private Function IsEditable(column As GridColumn) As Boolean
 			Select Case column.ColumnType
 				Case ColumnType.Text, ColumnType.Numeric, ColumnType.CheckBox, ColumnType.ComboBox
-					' Only the columns a screen declares editable take typing; in the others a
-					' double-click is the row's (RowDoubleClick).
-					Return column.IsEditable AndAlso _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
+					' Only the columns of a grid or column a screen declares editable take typing; in
+					' the others a double-click is the row's (RowDoubleClick).
+					Return (column.IsEditable OrElse _isEditable) AndAlso _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
 				Case Else
 					Return False
 			End Select
