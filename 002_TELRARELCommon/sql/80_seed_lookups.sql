@@ -2497,3 +2497,12 @@ FROM workflowtype w CROSS JOIN (VALUES
     ('E-Filed', 38, 40, 1),
     ('Paper Filed', 58, 59, 1)) AS a (workflowactionname, workflowstatusid, assigntoworkflowstatusid, assigntoteamroleid)
 ORDER BY w.workflowtypeid, a.workflowstatusid, a.assigntoworkflowstatusid;
+
+-- Project Type Details designs every field read-only on Add, so no screen of the program can make a
+-- project type: one, with its tax authority, lets a project be added.
+INSERT INTO taxauthority (taxauthorityid, isactive, taxauthorityname) VALUES (1, true, 'IRS');
+SELECT setval(pg_get_serial_sequence('taxauthority', 'taxauthorityid'), 1);
+INSERT INTO projecttype (projecttypeid, isactive, projecttypecode, projecttypename, taxauthorityid,
+    defaultdueday, defaultduemonthid, defaultdueyearoffset, defaultfilingmethodid) VALUES
+    (1, true, '1040', 'US Individual Income Tax Return', 1, 15, 4, 1, 1);
+SELECT setval(pg_get_serial_sequence('projecttype', 'projecttypeid'), 1);
