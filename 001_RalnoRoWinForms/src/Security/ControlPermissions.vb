@@ -111,6 +111,12 @@ Public Class ControlPermissions : Implements IControlPermissions
                 If Parent IsNot Nothing AndAlso (Parent.LaterPermissionType() <> PermissionType.None OrElse Parent.RuntimePermissionType <> PermissionType.None) Then current = PermissionType.None
             End If
             If current = PermissionType.None Then current = PermissionType.Enabled
+            ' A grid column goes no further than its grid's State or Dependency (All Projects: the
+            ' grid's Modal after loading makes its edit button Modal, which opens on double-click).
+            If Parent IsNot Nothing Then
+                Dim parentLater As PermissionType = Parent.LaterPermissionType()
+                If parentLater <> PermissionType.None AndAlso parentLater < current Then current = parentLater
+            End If
             Dim modal As PermissionType = If(_isModalSet AndAlso ModalPermissionType = PermissionType.None, PermissionType.Disabled, ModalPermissionType)
             For Each layer In {modal, SecurityPermissionType}
                 If layer <> PermissionType.None AndAlso layer < current Then

@@ -327,6 +327,9 @@ Namespace Controls.Grids
 
 		Public Overrides Sub ApplyDisabled()
 			MyBase.ApplyDisabled()
+			' A disabled grid still scrolls, selects and takes a double-click (the screens' RowDoubleClick
+			' opens a row whose edit button is disabled or Modal); its cells and buttons are off.
+			Enabled = True
 			SetGridAccess(GridAccess.Disabled)
 		End Sub
 
