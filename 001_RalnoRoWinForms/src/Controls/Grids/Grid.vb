@@ -193,13 +193,16 @@ Namespace Controls.Grids
 					If column IsNot Nothing AndAlso Not _columns.Contains(column) Then _columns.Add(column)
 				Next
 			End If
-			For Each column In _columns
+			' Left-pinned columns come first and stay in view; right-pinned ones go last, and after
+			' them the columns never shown. They are added in that order, as Mono's DataGridView
+			' scrolls by column index and counts hidden columns: a hidden column before shown ones
+			' kept the right-hand columns (All Projects' ">>") out of reach.
+			Dim ordered = _columns.OrderBy(Function(c) If(IsNeverShown(c), 3, If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Left, 0, If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Right, 2, 1)))).ToList
+			For Each column In ordered
 				_view.Columns.Add(CreateViewColumn(column))
 				AddHandler column.AccessChanged, AddressOf Column_AccessChanged
 				column.ControlPermissions.Parent = ControlPermissions
 			Next
-			' Left-pinned columns come first and stay in view; right-pinned ones go last.
-			Dim ordered = _columns.OrderBy(Function(c) If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Left, 0, If(c.PinnedPosition = Telerik.WinControls.UI.PinnedColumnPosition.Right, 2, 1))).ToList
 			For i = 0 To ordered.Count - 1
 				_view.Columns(ordered(i).ColumnName).DisplayIndex = i
 			Next
@@ -459,6 +462,16 @@ Namespace Controls.Grids
 			viewColumn.ReadOnly = Not IsEditable(column)
 			viewColumn.DefaultCellStyle.ForeColor = If(column.Access = GridAccess.Disabled, SystemColors.GrayText, Color.Empty)
 		End Sub
+
+		''' <summary>The grid's state columns and the data columns it carries without showing.</summary>
+		Private Function IsNeverShown(column As GridColumn) As Boolean
+			Select Case column.ColumnName
+				Case COLUMN_ISVALID, COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
+					Return True
+			End Select
+			Return column.ColumnType = ColumnType.Hidden OrElse (column.Caption Is Nothing AndAlso column.ColumnName <> COLUMN_ERRORBUTTON AndAlso
+				column.ColumnType <> ColumnType.Button AndAlso column.ColumnType <> ColumnType.DropDownButton AndAlso column.ColumnType <> ColumnType.Separator)
+		End Function
 
 		Private Function HasErrorRow() As Boolean
 			If _data Is Nothing OrElse Not _data.Columns.Contains(COLUMN_ERRORFLAG) Then Return False
