@@ -45,12 +45,13 @@ Public Class GridTests
     Public Sub Initialise_BuildsColumnsFromGridColumnsType()
         Using grid = NewGrid()
             Dim columns = View(grid).Columns
-            ' The grid's columns are the Grid_Columns instances, in declaration order.
-            Assert.Equal({Grid_Columns.COLUMN_ISDELETED, Grid_Columns.COLUMN_HASCHANGED, Grid_Columns.ItemID, Grid_Columns.ItemName, Grid_Columns.EditButton},
+            ' The grid's columns are the Grid_Columns instances, in display order: the right-pinned
+            ' button after the shown ones, the never-shown ones last (Mono scrolls by index).
+            Assert.Equal({Grid_Columns.ItemName, Grid_Columns.EditButton, Grid_Columns.COLUMN_ISDELETED, Grid_Columns.COLUMN_HASCHANGED, Grid_Columns.ItemID},
                          columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Tag))
             Assert.False(columns("ITEMID").Visible)
             Assert.False(columns("ITEMNAME").ReadOnly)
-            Assert.Equal(columns.Count - 1, columns("GRID_EDITBUTTON").DisplayIndex)
+            Assert.Equal(1, columns("GRID_EDITBUTTON").DisplayIndex)
             Assert.Equal(2, View(grid).Rows.Count)
         End Using
     End Sub
