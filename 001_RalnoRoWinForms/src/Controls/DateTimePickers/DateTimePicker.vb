@@ -11,10 +11,12 @@ Namespace Controls.DateTimePickers
 		Public Event EnterKeyPressed(sender As Object, e As KeyEventArgs)
 		Public Shadows Event Validated(sender As Object, e As EventArgs)
 
-		Private WithEvents _picker As New System.Windows.Forms.DateTimePicker With {.Dock = DockStyle.Fill, .Format = DateTimePickerFormat.Custom}
+		Private WithEvents _picker As New Picker With {.Dock = DockStyle.Fill, .Format = DateTimePickerFormat.Custom}
 		Private _value As Date?
 		Private _formatString As String = "dd MMM yyyy HH:mm"
 		Private _isShowing As Boolean
+		' True while the calendar is down.
+		Private _isDroppedDown As Boolean
 
 #Region "Public Properties"
 
@@ -126,10 +128,12 @@ Namespace Controls.DateTimePickers
 		End Sub
 
 		Private Sub Picker_ValueChanged(sender As Object, e As EventArgs) Handles _picker.ValueChanged
-			If Not _isShowing AndAlso _value.HasValue Then Value = _picker.Value
+			' A day picked from the calendar gives an empty box its value too.
+			If Not _isShowing AndAlso (_value.HasValue OrElse _isDroppedDown) Then Value = _picker.Value
 		End Sub
 
 		Private Sub Picker_CloseUp(sender As Object, e As EventArgs) Handles _picker.CloseUp
+			_isDroppedDown = False
 			' Picking from the calendar gives an empty box its first value.
 			If Not _value.HasValue Then Value = _picker.Value
 		End Sub
@@ -143,10 +147,27 @@ Namespace Controls.DateTimePickers
 			ElseIf e.KeyCode = Keys.Enter AndAlso IsRaisingEvents() Then
 				RaiseEvent EnterKeyPressed(Me, e)
 			ElseIf Not _value.HasValue AndAlso (e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down OrElse (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9)) Then
-				' Typing into an empty box starts from today.
+				' Typing into an empty box starts from today, the key going to its first part.
 				Value = Date.Today
+				_picker.SelectFirstPart()
 			End If
 		End Sub
+
+		Private Sub Picker_DropDown(sender As Object, e As EventArgs) Handles _picker.DropDown
+			' Mono sizes the calendar's day rows below the line height of the picker's DejaVu Sans,
+			' so the drop-down showed no day to pick; Nimbus Sans fits them.
+			If _picker.CalendarFont.Name <> "Nimbus Sans" Then _picker.CalendarFont = New Font("Nimbus Sans", _picker.Font.Size)
+			_isDroppedDown = True
+		End Sub
+
+		''' <summary>Mono's picker, which takes typing into a selected part only.</summary>
+		Private Class Picker
+			Inherits System.Windows.Forms.DateTimePicker
+			''' <summary>Selects the first part, as Right does when none is selected.</summary>
+			Public Sub SelectFirstPart()
+				OnKeyDown(New KeyEventArgs(Keys.Right))
+			End Sub
+		End Class
 
 		Private Sub Picker_Leave(sender As Object, e As EventArgs) Handles _picker.Leave
 			RaiseEvent Validated(Me, EventArgs.Empty)
