@@ -96,12 +96,17 @@ Public Class ScreenDock : Inherits TabControl
         Dim expanded = GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL)
         If window Is Nothing OrElse expanded Is Nothing Then Exit Sub
         Dim collapsed = GetColumnByLayoutPanel(Constants.View.COLLAPSED_FILTER_PANEL)
+        ' The hidden column's panel is hidden too: under Mono a panel shrunk to nothing before it
+        ' was first shown stays unpainted when its width comes back.
+        Dim expandedPanel As LayoutPanel = GetLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL)
         If isCollapsed Then
             If expanded.Width > 0 Then _expandedFilterWidths(window) = expanded.Width
             expanded.Width = 0
+            expandedPanel.Visible = False
             If collapsed IsNot Nothing Then collapsed.Width = COLLAPSED_FILTER_PANEL_WIDTH
         Else
             If expanded.Width = 0 AndAlso _expandedFilterWidths.ContainsKey(window) Then expanded.Width = _expandedFilterWidths(window)
+            expandedPanel.Visible = True
             If collapsed IsNot Nothing Then collapsed.Width = 0
         End If
     End Sub
