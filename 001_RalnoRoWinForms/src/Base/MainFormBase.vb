@@ -28,6 +28,9 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
         Me.MainMenuStrip = TopMenu.MenuStrip
         AddHandler LeftMenu.MenuOptionClicked, AddressOf Menu_MenuOptionClicked
         AddHandler TopMenu.MenuOptionClicked, AddressOf Menu_MenuOptionClicked
+        ' Applied once, so the lock a screen with unsaved changes puts on the menus shows on them.
+        LeftMenu.ControlPermissions.ApplyPermissionType()
+        TopMenu.ControlPermissions.ApplyPermissionType()
     End Sub
 
 #Region "Parts"
