@@ -11,8 +11,6 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
 
     Private ReadOnly _openDialogs As New List(Of DialogForm)
     Private _isModal As Boolean
-    ''' <summary>The Fields of a dialog just confirmed, kept until its caller's handler returns.</summary>
-    Private _confirmedDialogFields As Object
 
     ''' <summary>A menu option was chosen; e.Name is the option's Name (the screen key).</summary>
     Public Event MenuOptionClicked(sender As Object, e As Menu.MenuOptionClickedEventArgs)
@@ -92,11 +90,6 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
         ShowAccessDenied(cfg)
         result.HasRowVersionValidation = cfg.HasRowVersionValidation
         result.Fields = cfg.Fields
-        If result.Result <> DialogResult.Cancel Then
-            ' A caller that opens a screen for the record just saved reads it in the same handler.
-            _confirmedDialogFields = cfg.Fields
-            If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() _confirmedDialogFields = Nothing))
-        End If
         Return result
     End Function
     ''' <summary>
@@ -105,7 +98,6 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
     ''' shown instead; one open for another record stays, and the new one opens beside it.
     ''' </summary>
     Public Sub OpenScreen(configurationType As Type, spawnParameters As ISpawnParameters, Optional allowMultipleInstances As Boolean = True)
-        TakeConfirmedDialogValues(spawnParameters)
         If Not allowMultipleInstances Then
             Dim existing As ScreenWindow = ScreenDock.Screens.FirstOrDefault(Function(w) w.Configuration IsNot Nothing AndAlso w.Configuration.GetType Is configurationType AndAlso IsSameSpawn(w.SpawnParameters, spawnParameters))
             If existing IsNot Nothing Then
@@ -177,22 +169,6 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
         Return opened.GetType.GetProperties.Where(Function(p) p.CanRead AndAlso p.GetIndexParameters.Length = 0).
             All(Function(p) Equals(p.GetValue(opened), p.GetValue(wanted)))
     End Function
-    ''' <summary>
-    ''' Spawn parameters left empty right after a dialog was confirmed (a caller's
-    ''' "With {.ProjectID = .ProjectID}" reads the new object, not the dialog's Fields) take the
-    ''' dialog's values of the same names, so the record the dialog saved opens.
-    ''' </summary>
-    Private Sub TakeConfirmedDialogValues(spawnParameters As ISpawnParameters)
-        Dim source As Object = _confirmedDialogFields
-        _confirmedDialogFields = Nothing
-        If source Is Nothing OrElse spawnParameters Is Nothing OrElse spawnParameters.HasSpawnCallValue Then Exit Sub
-        For Each p In spawnParameters.GetType.GetProperties.Where(Function(x) x.CanRead AndAlso x.CanWrite AndAlso x.GetIndexParameters.Length = 0)
-            Dim sp = source.GetType.GetProperty(p.Name, p.PropertyType)
-            If sp Is Nothing OrElse Not sp.CanRead OrElse p.GetValue(spawnParameters) IsNot Nothing Then Continue For
-            Dim value As Object = sp.GetValue(source)
-            If value IsNot Nothing Then p.SetValue(spawnParameters, value)
-        Next
-    End Sub
     Private Function CreateConfiguration(configurationType As Type, spawnParameters As ISpawnParameters) As Configuration
         Dim cfg = CType(Activator.CreateInstance(configurationType), Configuration)
         cfg.Initialise(spawnParameters)
