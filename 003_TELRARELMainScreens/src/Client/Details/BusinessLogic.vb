@@ -57,7 +57,7 @@ Namespace Client.Details
 					' produced a ProjectID.
 					If screenResult.Result <> DialogResult.Cancel Then
 						If .ProjectID IsNot Nothing Then
-							MainForm.OpenScreen(GetType(Project.Details.Configuration), New Screens.Project.Details.SpawnParameters With {.ProjectID = .ProjectID}, False)
+							MainForm.OpenScreen(GetType(Project.Details.Configuration), New Screens.Project.Details.SpawnParameters With {.ProjectID = DirectCast(screenResult.Fields, Screens.Project.Editor.Fields).ProjectID}, False)
 						End If
 					End If
 

@@ -44,7 +44,7 @@ Namespace Project.List
                     If dialogResult.Result <> Windows.Forms.DialogResult.Cancel Then
                         If .ProjectID.HasValue Then
                             My.Forms.MainForm.OpenScreen(GetType(Screens.Project.Details.Configuration), _
-                                    New Screens.Project.Details.SpawnParameters With {.ProjectID = .ProjectID}, False)
+                                    New Screens.Project.Details.SpawnParameters With {.ProjectID = DirectCast(dialogResult.Fields, Screens.Project.Editor.Fields).ProjectID}, False)
                         End If
                     End If
                 End With

@@ -67,7 +67,7 @@ Namespace TaxReturn_USCharityContribution.Editor
             Try
                 With _cfg.Fields
                     ' A new record of the section belongs to this return; the grid is reloaded afterwards.
-                    RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.TaxCharityContribution.Editor.Configuration), New Screens.TaxCharityContribution.Editor.SpawnParameters With {.TaxReturnID = .TaxReturnID})
+                    RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.TaxCharityContribution.Editor.Configuration), New Screens.TaxCharityContribution.Editor.SpawnParameters With {.TaxReturnID = _cfg.Fields.TaxReturnID})
                     _cfg.Refresh()
                 End With
             Catch sdx As ScreenDataException

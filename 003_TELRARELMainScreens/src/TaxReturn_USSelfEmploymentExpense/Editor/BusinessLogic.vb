@@ -73,7 +73,7 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
             Try
                 With _cfg.Fields
                     ' A new record of the section belongs to this return; the grid is reloaded afterwards.
-                    RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.TaxSelfEmploymentExpense_US.Editor.Configuration), New Screens.TaxSelfEmploymentExpense_US.Editor.SpawnParameters With {.TaxReturnID = .TaxReturnID})
+                    RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Screens.TaxSelfEmploymentExpense_US.Editor.Configuration), New Screens.TaxSelfEmploymentExpense_US.Editor.SpawnParameters With {.TaxReturnID = _cfg.Fields.TaxReturnID})
                     _cfg.Refresh()
                 End With
             Catch sdx As ScreenDataException
