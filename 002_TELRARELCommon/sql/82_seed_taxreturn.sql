@@ -112,3 +112,10 @@ INSERT INTO residencetype (residencetypeid, residencetypename) VALUES
     (3, 'Rented room'),
     (4, 'Quarters furnished by employer');
 SELECT setval(pg_get_serial_sequence('residencetype', 'residencetypeid'), 4);
+
+-- The income types and tax periods a TDO version offers in the Non-US Employment Income editor
+-- (TaxEmployment): every one, for each version, as no screen sets them.
+INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid)
+    SELECT i.incometypeid, true, tt.taxreturntypeid FROM incometype i CROSS JOIN taxreturntype tt ORDER BY tt.taxreturntypeid, i.incometypeid;
+INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
+    SELECT p.taxperiodid, true, tt.taxreturntypeid FROM taxperiod p CROSS JOIN taxreturntype tt ORDER BY tt.taxreturntypeid, p.taxperiodid;
