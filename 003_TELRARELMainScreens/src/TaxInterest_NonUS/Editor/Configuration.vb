@@ -120,7 +120,7 @@ Namespace TaxInterest_NonUS.Editor
 
         ' A failed permission check below leaves every part unbuilt, so nothing may rely on Fields
         ' or BusinessLogic existing after an early exit.
-        SpawnParameters = DirectCast(spawnParameters, SpawnParameters)
+        Me.SpawnParameters = DirectCast(spawnParameters, SpawnParameters)
 
         ' Cleared first so a repeated Initialise starts with no earlier abort state and runs
         ' PostInitialise again on the next Refresh.
