@@ -905,9 +905,9 @@ LANGUAGE sql STABLE AS $$
            t.receivedcorporategiftynanswerid::int AS receivedcorporategiftynanswerid,
            t.receivedgiftynanswerid::int AS receivedgiftynanswerid,
            t.taxreturnid::int AS taxreturnid,
-           false AS hastaxgift_fromcorp,
-           false AS hastaxgift_fromperson,
-           false AS hastaxgift_toperson,
+           EXISTS (SELECT FROM taxgift c WHERE c.taxreturnid = t.taxreturnid AND c.isfromcorp) AS hastaxgift_fromcorp,
+           EXISTS (SELECT FROM taxgift c WHERE c.taxreturnid = t.taxreturnid AND NOT c.isfromcorp AND NOT c.istoperson) AS hastaxgift_fromperson,
+           EXISTS (SELECT FROM taxgift c WHERE c.taxreturnid = t.taxreturnid AND c.istoperson) AS hastaxgift_toperson,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
@@ -1594,7 +1594,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxinterest_nonus,
+           EXISTS (SELECT FROM taxinterest c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL) AS hastaxinterest_nonus,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2415,7 +2415,7 @@ LANGUAGE sql STABLE AS $$
            (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.usinterestform1099answertypeid::int AS usinterestform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxinterest_us,
+           EXISTS (SELECT FROM taxinterest c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL) AS hastaxinterest_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
