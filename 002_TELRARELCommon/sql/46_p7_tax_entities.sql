@@ -5151,8 +5151,8 @@ RETURNS TABLE (taxgiftid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxgiftid IS NULL THEN
-        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid, istoperson)
-        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid, true)
+        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid)
+        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid)
         RETURNING taxgift.taxgiftid INTO p_taxgiftid;
     ELSE
         UPDATE taxgift SET taxreturnid = p_taxreturnid,
@@ -5195,8 +5195,8 @@ RETURNS TABLE (taxgiftid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxgiftid IS NULL THEN
-        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid)
-        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid)
+        INSERT INTO taxgift (taxreturnid, tsjtypeid, currencyid, giftamt, giftdate, giftdesc, gifttofromtext, taxrelationshipid, otherrelationshiptext, giftreasontext, addedbyuid, istoperson)
+        VALUES (p_taxreturnid, p_tsjtypeid, p_currencyid, p_giftamt, p_giftdate, p_giftdesc, p_gifttofromtext, p_taxrelationshipid, p_otherrelationshiptext, p_giftreasontext, p_webuid, true)
         RETURNING taxgift.taxgiftid INTO p_taxgiftid;
     ELSE
         UPDATE taxgift SET taxreturnid = p_taxreturnid,
