@@ -109,7 +109,7 @@ Namespace TeamLeave_Approval.Editor
 
       ' This cast runs before the Try, so a spawn parameter of another type throws here instead of
       ' going through SetAbortAndClose.
-      SpawnParameters = CType(spawnParameters, SpawnParameters)
+      Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
 
       ' With IsInitialised False, the next Refresh reloads the data, and RefreshControls clears
       ' every field and takes the ID from the spawn parameters again.
