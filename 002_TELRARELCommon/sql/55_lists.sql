@@ -143,7 +143,7 @@ LANGUAGE sql STABLE AS $$
             greatest(COALESCE(u.workinghours, 0) - COALESCE(sum(t.timesheethours), 0), 0) AS missinghours,
             COALESCE(sum(t.timesheethours), 0) < COALESCE(u.workinghours, 0) AS ismissinghours,
             jt.jobtitlegroupid, jg.jobtitlegroupname, jt.jobtitlename, u.locationid, l.locationname,
-            NULL::int AS parentusergroupid, ug.usergroupname
+            u.usergroupid AS parentusergroupid, ug.usergroupname
         FROM dbuser u
         CROSS JOIN generate_series(COALESCE(p_datefrom, current_date - 7), COALESCE(p_dateto, current_date - 1), interval '1 day') d
         LEFT JOIN timesheet t ON t.teammemberuid = u.dbuserid AND t.timesheetdate = d::date
@@ -155,8 +155,9 @@ LANGUAGE sql STABLE AS $$
           AND (p_teammemberuid IS NULL OR u.dbuserid = p_teammemberuid)
           AND (p_locationid IS NULL OR u.locationid = p_locationid)
           AND (p_jobtitlegroupid IS NULL OR jt.jobtitlegroupid = p_jobtitlegroupid)
+          AND (p_parentusergroupid IS NULL OR u.usergroupid = p_parentusergroupid)
         GROUP BY u.dbuserid, u.displayname, d, u.workinghours, jt.jobtitlegroupid, jg.jobtitlegroupname,
-            jt.jobtitlename, u.locationid, l.locationname, ug.usergroupname) k
+            jt.jobtitlename, u.locationid, l.locationname, u.usergroupid, ug.usergroupname) k
     WHERE p_ismissinghours IS NOT TRUE OR k.ismissinghours
     ORDER BY 2, 3
 $$;
