@@ -104,6 +104,19 @@ BEGIN
     RETURN v;
 END $$;
 
+-- The US$ sum of a tax return's expenses (taxexpense) of the given categories (Enums.ExpenseCategory:
+-- 1 US, 2 Non US, 3 FEIE), of one expense type by name or of all; each row's US$ amount as its
+-- editor's list shows it (taxentity_usd, in 46_p7_tax_entities.sql, loaded after this file).
+CREATE FUNCTION telrarel_taxexpenseusdsum(p_taxreturnid int, p_expensecategoryids int[], p_expensetypename varchar DEFAULT NULL)
+RETURNS numeric
+LANGUAGE plpgsql STABLE AS $$
+BEGIN
+    RETURN (SELECT sum(taxentity_usd(e.expenseamt, e.currencyid, e.taxreturnid)) FROM taxexpense e
+            LEFT JOIN expensetype x ON x.expensetypeid = e.expensetypeid
+            WHERE e.taxreturnid = p_taxreturnid AND e.expensecategoryid = ANY (p_expensecategoryids)
+              AND (p_expensetypename IS NULL OR x.expensetypename = p_expensetypename));
+END $$;
+
 -- Days of the tax year spent outside the US by the taxpayer (or spouse): the year less the days
 -- between arrival and departure of the trips to the US.
 CREATE FUNCTION telrarel_nonusdaysfulltext(p_taxreturnid int, p_isspouse boolean)
@@ -210,11 +223,11 @@ LANGUAGE sql STABLE AS $$
            (SELECT x.reviewstatusname FROM reviewstatus x WHERE x.reviewstatusid = t.ffeligibilityreviewstatusid)::varchar AS calcffeligibilityreviewstatusname,
            t.ffeligibilityreviewstatusid::int AS ffeligibilityreviewstatusid,
            CASE WHEN lg.cchexportstatusid IN (11, 12) THEN 'Sent to CCH ' || to_char(lg.updateddatetime, 'DD/MM/YYYY HH24:MI') END::varchar AS senttocchtext,
-           -- no table or setting holds the CCH business unit, configuration set or return group: none
+           -- no table or setting holds the CCH business unit or configuration set (CCH's own lists): none
            NULL::varchar AS cchbusinessunitname,
            NULL::varchar AS cchconfigurationsetname,
            (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)::varchar AS cchofficename,
-           NULL::varchar AS cchreturngroupname,
+           (SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, j2.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = j2.officeid)))::varchar AS cchreturngroupname,
            telrarel_ynanswername(t.spouseamericanorgreencardynanswerid) AS spouseamericanorgreencard_ynanswername,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            j2.clientref::varchar AS clientref,
@@ -2835,8 +2848,7 @@ LANGUAGE sql STABLE AS $$
            t.filesubtypeid::int AS filesubtypeid,
            COALESCE(t.isnotdatasubmission, false) AS isnotdatasubmission,
            t.filerefid::int AS filerefid,
-           -- the file reference holds no size: none
-           NULL::varchar AS filesizemb,
+           round(j2.filesize / 1048576.0, 2)::varchar AS filesizemb,
            to_char(COALESCE(t.updateddatetime, t.addeddatetime), 'DD/MM/YYYY HH24:MI')::varchar AS lastupdatedtext,
            concat(j2.filename, j2.fileextension)::varchar AS filenameandextension,
            j2.filereffullname::varchar AS filereffullname
@@ -2866,16 +2878,16 @@ LANGUAGE sql STABLE AS $$
     SELECT t.captionid::int AS captionid,
            t.taxreturntypecaptionid::int AS taxreturntypecaptionid,
            t.taxreturntypeid::int AS taxreturntypeid,
-           -- no table holds the screen controls a caption labels (screen, column, question): none
-           NULL::varchar AS columnname,
-           NULL::int AS screenid,
+           sc.controlname::varchar AS columnname,
+           sc.screenid::int AS screenid,
            CASE WHEN t.caption IS DISTINCT FROM (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1) THEN 2 ELSE 1 END AS trafficlightid,
-           NULL::varchar AS screenfullcaption,
+           s.screenfullcaption::varchar AS screenfullcaption,
            left(t.caption, 50)::varchar AS shortcaption,
            (t.screencontrolid IS NOT NULL) AS isnotextralabel,
            t.caption::varchar AS caption,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1)::varchar AS mastercaption,
+           -- no table gives a screen of the screen controls (dbscreen) its question set: none
            NULL::int AS questionid,
            NULL::varchar AS questiontext,
            t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
@@ -2891,8 +2903,11 @@ LANGUAGE sql STABLE AS $$
            (t.screencontrolid IS NOT NULL) AS hasscreencontrolid,
            (t.helptextid IS NOT NULL) AS hashelptextid
     FROM taxreturntypecaption t
+    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
+    LEFT JOIN dbscreen s ON s.screenid = sc.screenid
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
+      AND (p_screenid IS NULL OR sc.screenid = p_screenid)
       AND (p_cchexportquestioninfostatusid IS NULL OR t.cchexportquestioninfostatusid = p_cchexportquestioninfostatusid)
       AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
       AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
@@ -2948,6 +2963,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            COALESCE(t.templateid, (SELECT min(tp.templateid) FROM template tp))::int AS templateid,
+           -- no code reads these (the first commit's generator that named the top row's id and key is not in it): none
            NULL::varchar AS topid_name,
            NULL::varchar AS topkey_name,
            t.usbankaccountno::varchar AS usbankaccountno,
@@ -2955,9 +2971,10 @@ LANGUAGE sql STABLE AS $$
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencecounty ELSE t.residentialcounty END)::varchar AS compositecorrespondencecounty,
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencepostcode ELSE t.residentialpostcode END)::varchar AS compositecorrespondencepostcode,
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencetown ELSE t.residentialtown END)::varchar AS compositecorrespondencetown,
+           -- no table or setting holds the CCH business unit (CCH's own list): none
            NULL::varchar AS cchbusinessunitname,
            CASE WHEN j1.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
-           NULL::varchar AS cchreturngroupname,
+           (SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, j1.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = j1.officeid)))::varchar AS cchreturngroupname,
            COALESCE(EXISTS (SELECT FROM taxcapitalgain c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgain,
            COALESCE(EXISTS (SELECT FROM taxproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxproperty,
            false AS iscompositecorrespondenceus,
@@ -2982,9 +2999,9 @@ LANGUAGE sql STABLE AS $$
            (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN t.residentialtown END)::varchar AS bonafidetown,
            false AS hasbonafidebeenrentedtext,
            false AS hastaxpayment_us,
-           NULL::numeric AS feie_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[3]) AS feie_usdamt,
            COALESCE(t.residencestatusid = 1, false) AS residencestatusid_isbfr,
-           NULL::numeric AS usornonus_medical_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[1, 2], 'Medical') AS usornonus_medical_usdamt,
            (CASE WHEN COALESCE(t.residencestatusid = 1, false) THEN concat_ws(', ', t.residentialapartmentno, t.residentialstreetaddress) END)::varchar AS bonafidestreetaddress,
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencestreetaddress ELSE t.residentialstreetaddress END)::varchar AS compositecorrespondencestreetaddress,
            t.residentialstreetaddress::varchar AS residentialstreetaddress,
@@ -2995,7 +3012,7 @@ LANGUAGE sql STABLE AS $$
            t.compositespousesocialsecurityno::varchar AS compositespousesocialsecurityno,
            t.spousefirstname::varchar AS spousefirstname,
            t.spouselastname::varchar AS spouselastname,
-           NULL::varchar AS cchoptimizationname,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.foreigntaxstatusid)::varchar AS cchoptimizationname,
            COALESCE(t.fbarassetynanswerid = 1, false) AS fbarasset_isyes,
            COALESCE(t.foreignaccountynanswerid = 1, false) AS foreignaccount_isyes,
            false AS hasselfemploymenttaxexemption,
@@ -3012,6 +3029,7 @@ LANGUAGE sql STABLE AS $$
            (CASE WHEN t.taxyear <= 2018 THEN 'True' ELSE 'False' END)::varchar AS is2018orearlier,
            to_char(t.birthdate, 'MM/DD/YYYY')::varchar AS birthdateustext,
            t.occupation::varchar AS occupation,
+           -- no table or setting holds the CCH configuration set (CCH's own list): none
            NULL::varchar AS cchconfigurationsetname,
            (SELECT c.cchcountry FROM config c LIMIT 1)::varchar AS cchcountry,
            false AS hasnonusselfemploymentorpropertyincome,
@@ -3020,10 +3038,10 @@ LANGUAGE sql STABLE AS $$
            (SELECT string_agg(DISTINCT x.countryname, ', ') FROM taxselfemployment s JOIN address a ON a.addressid = s.addressid JOIN country x ON x.countryid = a.countryid WHERE s.taxreturnid = t.taxreturnid AND NOT x.isus)::varchar AS nonusselfemploymentcountrytext,
            (CASE WHEN t.taxyear <= 2020 THEN 'True' ELSE 'False' END)::varchar AS is2020orearlier,
            COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
-           NULL::numeric AS usornonus_charitycontributioncash_usdamt,
-           NULL::numeric AS usornonus_nonusmortgageinterest_usdamt,
-           NULL::numeric AS usornonus_personalpropertytax_usdamt,
-           NULL::numeric AS usornonus_usmortgageinterest_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[1, 2], 'Charity Contribution (Cash)') AS usornonus_charitycontributioncash_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[1, 2], 'Non US Mortgage Interest') AS usornonus_nonusmortgageinterest_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[1, 2], 'Personal Property Tax') AS usornonus_personalpropertytax_usdamt,
+           telrarel_taxexpenseusdsum(t.taxreturnid, ARRAY[1, 2], 'US Mortgage Interest') AS usornonus_usmortgageinterest_usdamt,
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondenceapartmentno ELSE t.residentialapartmentno END)::varchar AS compositecorrespondenceapartmentno,
            (SELECT CASE WHEN x.isother THEN COALESCE(t.visatypetext, x.visatypename) ELSE x.visatypename END FROM visatype x WHERE x.visatypeid = t.visatypeid)::varchar AS compositevisatypetext,
            left(t.middlename, 1)::varchar AS middleinitial,
@@ -3100,7 +3118,7 @@ LANGUAGE sql STABLE AS $$
            (CASE WHEN t.taxyear >= 2022 THEN 'True' ELSE 'False' END)::varchar AS is2022orlater,
            (CASE WHEN COALESCE(j2.ismarriedfilingjointly, false) THEN 'Joint' ELSE 'Taxpayer' END)::varchar AS cchtsjtypename_scha,
            false AS hasspouseselfemploymenttaxexemption,
-           NULL::varchar AS spouse_cchoptimizationname,
+           (SELECT x.foreigntaxstatusname FROM foreigntaxstatus x WHERE x.foreigntaxstatusid = t.spouseforeigntaxstatusid)::varchar AS spouse_cchoptimizationname,
            (SELECT concat_ws(', ', a.apartmentno, a.streetaddress) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 1 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS feiefullstreetaddress,
            (SELECT concat_ws(', ', a.apartmentno, a.streetaddress) FROM taxemployer e LEFT JOIN address a ON a.addressid = e.employeraddressid WHERE e.taxreturnid = t.taxreturnid AND e.tsjtypeid = 2 ORDER BY e.employmentstartdate NULLS LAST, e.taxemployerid LIMIT 1)::varchar AS spousefeiefullstreetaddress,
            false AS hastaxproperty_matchanddelete,

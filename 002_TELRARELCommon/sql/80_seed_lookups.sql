@@ -1611,6 +1611,24 @@ INSERT INTO expensecategory (expensecategoryid, expensecategoryname) VALUES
     (3, 'FEIE Expense');
 SELECT setval(pg_get_serial_sequence('expensecategory', 'expensecategoryid'), 3);
 
+-- The expense types of each category's editor (US, Non US, FEIE); usp_GetTopData_TaxReturn totals
+-- the US and Non US ones by the names of its USORNONUS_* figures.
+INSERT INTO expensetype (expensetypeid, expensetypename, expensecategoryid, isother) VALUES
+    (1, 'Medical', 1, false),
+    (2, 'Charity Contribution (Cash)', 1, false),
+    (3, 'US Mortgage Interest', 1, false),
+    (4, 'Personal Property Tax', 1, false),
+    (5, 'Other', 1, true),
+    (6, 'Medical', 2, false),
+    (7, 'Charity Contribution (Cash)', 2, false),
+    (8, 'Non US Mortgage Interest', 2, false),
+    (9, 'Personal Property Tax', 2, false),
+    (10, 'Other', 2, true),
+    (11, 'Rent', 3, false),
+    (12, 'Utilities', 3, false),
+    (13, 'Other', 3, true);
+SELECT setval(pg_get_serial_sequence('expensetype', 'expensetypeid'), 13);
+
 INSERT INTO extensionstatus (extensionstatusid, extensionstatusname) VALUES
     (1, 'Required'),
     (2, 'Filed');
