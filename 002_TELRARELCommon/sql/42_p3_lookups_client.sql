@@ -934,15 +934,13 @@ CREATE FUNCTION usp_getdbfragmentfield(
     p_screencontrolid int DEFAULT NULL)
 RETURNS TABLE (businesslogictext varchar, controlcaption varchar, fragmentfieldfullname varchar, fragmentfieldid int, fragmentid int, iscomplete boolean, screencaption varchar, screencontrolid int, shortbusinesslogictext varchar, sortorder int, trafficlightid int, worksheetname varchar)
 LANGUAGE sql STABLE AS $$
-    -- the screen of a control is not held (no table joins a screen control to its screen): its
-    -- id and caption stay empty
     SELECT t.businesslogictext::varchar AS businesslogictext,
            ((SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS controlcaption,
            (concat_ws(' - ', j1.worksheetname, (SELECT c.caption FROM taxreturntypecaption c WHERE c.screencontrolid = t.screencontrolid ORDER BY c.taxreturntypeid DESC LIMIT 1)))::varchar AS fragmentfieldfullname,
            t.fragmentfieldid::int AS fragmentfieldid,
            t.fragmentid::int AS fragmentid,
            COALESCE(t.iscomplete, false) AS iscomplete,
-           NULL::varchar AS screencaption,
+           s.screenfullcaption::varchar AS screencaption,
            t.screencontrolid::int AS screencontrolid,
            (CASE WHEN length(t.businesslogictext) > 100 THEN left(t.businesslogictext, 97) || '...' ELSE t.businesslogictext END)::varchar AS shortbusinesslogictext,
            t.sortorder::int AS sortorder,
@@ -950,6 +948,8 @@ LANGUAGE sql STABLE AS $$
            j1.worksheetname::varchar AS worksheetname
     FROM dbfragmentfield t
     LEFT JOIN fragment j1 ON j1.fragmentid = t.fragmentid
+    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
+    LEFT JOIN dbscreen s ON s.screenid = sc.screenid
     WHERE (p_fragmentfieldid IS NULL OR t.fragmentfieldid = p_fragmentfieldid)
       AND (p_fragmentid IS NULL OR t.fragmentid = p_fragmentid)
       AND (p_screencontrolid IS NULL OR t.screencontrolid = p_screencontrolid)
@@ -1273,8 +1273,6 @@ CREATE FUNCTION usp_gethelptext_all(
     p_hashelptext boolean DEFAULT NULL)
 RETURNS TABLE (captionid int, columnname varchar, filerefid int, hasfilerefid boolean, helptext varchar, helptextid int, isactive boolean, screenfullcaption varchar, screenid int, shorthelptext varchar, videourl varchar, columnfullname varchar, hashelptext boolean, filereffullname varchar)
 LANGUAGE sql STABLE AS $$
-    -- the screen of a control is not held (no table joins a screen control to its screen): its
-    -- id and caption stay empty
     SELECT t.captionid::int AS captionid,
            ((SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1))::varchar AS columnname,
            t.filerefid::int AS filerefid,
@@ -1282,8 +1280,8 @@ LANGUAGE sql STABLE AS $$
            t.helptext::varchar AS helptext,
            t.helptextid::int AS helptextid,
            COALESCE(t.isactive, false) AS isactive,
-           NULL::varchar AS screenfullcaption,
-           NULL::int AS screenid,
+           s.screenfullcaption::varchar AS screenfullcaption,
+           sc.screenid::int AS screenid,
            (CASE WHEN length(t.helptext) > 100 THEN left(t.helptext, 97) || '...' ELSE t.helptext END)::varchar AS shorthelptext,
            t.videourl::varchar AS videourl,
            (concat_ws(' - ', (SELECT c.caption FROM taxreturntypecaption c WHERE c.captionid = t.captionid ORDER BY c.taxreturntypeid DESC LIMIT 1), left(t.helptext, 50)))::varchar AS columnfullname,
@@ -1291,7 +1289,10 @@ LANGUAGE sql STABLE AS $$
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
+    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
+    LEFT JOIN dbscreen s ON s.screenid = sc.screenid
     WHERE (p_helptextid IS NULL OR t.helptextid = p_helptextid)
+      AND (p_screenid IS NULL OR sc.screenid = p_screenid)
       AND (p_hashelptext IS NOT TRUE OR COALESCE(t.helptext, '') <> '')
     ORDER BY t.helptextid
 $$;

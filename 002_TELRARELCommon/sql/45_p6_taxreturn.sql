@@ -5348,8 +5348,10 @@ RETURNS TABLE (taxreturnfileid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnfileid IS NULL THEN
-        INSERT INTO taxreturnfile (taxreturnid, filerefid, addedbyuid)
-        VALUES (p_taxreturnid, p_filerefid, p_webuid)
+        -- the file's type is its file reference's (FileUploadHelper sets it there); 16 = Data Submission
+        INSERT INTO taxreturnfile (taxreturnid, filerefid, filesubtypeid, isnotdatasubmission, addedbyuid)
+        SELECT p_taxreturnid, p_filerefid, f.filesubtypeid, f.filesubtypeid IS DISTINCT FROM 16, p_webuid
+        FROM (SELECT (SELECT r.filesubtypeid FROM fileref r WHERE r.filerefid = p_filerefid) AS filesubtypeid) f
         RETURNING taxreturnfile.taxreturnfileid INTO p_taxreturnfileid;
     ELSE
         UPDATE taxreturnfile SET taxreturnid = p_taxreturnid,
