@@ -333,7 +333,7 @@ RETURNS TABLE (alimonypaidynanswerid int, clientid int, hastaxalimony_paid boole
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
            t.clientid::int AS clientid,
-           false AS hastaxalimony_paid,
+           COALESCE(EXISTS (SELECT FROM taxalimony c WHERE c.taxreturnid = t.taxreturnid AND c.ispaid), false) AS hastaxalimony_paid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -354,7 +354,7 @@ RETURNS TABLE (alimonyreceivedynanswerid int, clientid int, hastaxalimony_receiv
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
            t.clientid::int AS clientid,
-           false AS hastaxalimony_received,
+           COALESCE(EXISTS (SELECT FROM taxalimony c WHERE c.taxreturnid = t.taxreturnid AND NOT c.ispaid), false) AS hastaxalimony_received,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,

@@ -63,7 +63,7 @@ Namespace Client.Details
         TaxContactUIDComboBox_CACHEITEM = Nothing
         Return False
       End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.Client.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

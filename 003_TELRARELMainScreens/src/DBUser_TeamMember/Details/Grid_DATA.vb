@@ -14,7 +14,7 @@ Namespace DBUser_TeamMember.Details
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
     ''' </summary>
     Public Function IsValid() As Boolean
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.DBUser_TeamMemberList.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

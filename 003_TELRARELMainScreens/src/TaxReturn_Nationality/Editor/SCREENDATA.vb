@@ -84,7 +84,7 @@ Namespace TaxReturn_Nationality.Editor
         VisaTypeIDComboBox_CACHEITEM = Nothing
         Return False
       End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.TaxReturn_Nationality.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

@@ -21,7 +21,7 @@ Namespace TaxReturn_USCapitalGainNonProperty.Editor
         USCapitalGainNonPropertyYNAnswerIDComboBox_CACHEITEM = Nothing
         Return False
       End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.TaxReturn_USCapitalGainNonProperty.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

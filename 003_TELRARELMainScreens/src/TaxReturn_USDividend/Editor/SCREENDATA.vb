@@ -29,7 +29,7 @@ Namespace TaxReturn_USDividend.Editor
         USDividendYNAnswerIDComboBox_CACHEITEM = Nothing
         Return False
       End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.TaxReturn_USDividend.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

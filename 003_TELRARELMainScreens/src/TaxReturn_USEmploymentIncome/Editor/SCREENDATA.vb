@@ -35,7 +35,7 @@ Namespace TaxReturn_USEmploymentIncome.Editor
         USEmploymentYNAnswerIDComboBox_CACHEITEM = Nothing
         Return False
       End If
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.TaxReturn_USEmploymentIncome.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If

@@ -14,7 +14,7 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
     ''' Clears the first missing or expired item and returns False, so the next refresh fetches it again.
     ''' </summary>
     Public Function IsValid() As Boolean
-      If CacheItem Is Nothing OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      If CacheItem Is Nothing OrElse Not RENNONOR.DataLayer.TaxSelfEmploymentExpense_USList.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If
