@@ -464,7 +464,7 @@ CREATE FUNCTION usp_gettaxreturn_capitalgainpropertyrentalperiod(
 RETURNS TABLE (clientid int, hastaxcapitalgainpropertyrental boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           false AS hastaxcapitalgainpropertyrental,
+           COALESCE(EXISTS (SELECT FROM taxcapitalgainpropertyrentalperiod c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgainpropertyrental,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -700,8 +700,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxexpense_nonus,
-           false AS hastaxexpense_us,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 2), false) AS hastaxexpense_nonus,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 1), false) AS hastaxexpense_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -811,7 +811,7 @@ RETURNS TABLE (clientid int, feieexpenseynanswerid int, hastaxexpense_feie boole
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
-           false AS hastaxexpense_feie,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 3), false) AS hastaxexpense_feie,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
@@ -1463,7 +1463,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxdividend_nonus,
+           COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxdividend_nonus,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1552,7 +1552,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxemploymentstockoption_nonus
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NOT NULL), false) AS hastaxemploymentstockoption_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1654,7 +1654,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           false AS hastaxselfemployment_nonus,
+           COALESCE(EXISTS (SELECT FROM taxselfemployment c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxselfemployment_nonus,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -1678,7 +1678,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxselfemploymentexpense_nonus,
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentexpense c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxselfemploymentexpense_nonus,
            false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1698,7 +1698,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxselfemploymentvehicle_nonus
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentvehicle c WHERE c.taxreturnid = t.taxreturnid AND EXISTS (SELECT FROM taxselfemployment s WHERE s.taxselfemploymentid = c.taxselfemploymentid AND s.currencyid IS NOT NULL)), false) AS hastaxselfemploymentvehicle_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1712,7 +1712,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.nonustaxynanswerid::int AS nonustaxynanswerid,
-           false AS hastaxpayment_nonus,
+           COALESCE(EXISTS (SELECT FROM taxpayment c WHERE c.taxreturnid = t.taxreturnid AND c.countryid IS NOT NULL), false) AS hastaxpayment_nonus,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
@@ -2325,7 +2325,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxdividend_us,
+           COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxdividend_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2349,7 +2349,7 @@ LANGUAGE sql STABLE AS $$
            (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxemploymentstockoption_us,
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NULL), false) AS hastaxemploymentstockoption_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid
     FROM taxreturn t
@@ -2371,7 +2371,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            false AS hastaxreturnfile_employmentstockoption,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxemploymentstockoption_us
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NULL), false) AS hastaxemploymentstockoption_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2497,7 +2497,7 @@ LANGUAGE sql STABLE AS $$
            false AS hastaxreturnfile_usselfemployment,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           false AS hastaxselfemployment_us,
+           COALESCE(EXISTS (SELECT FROM taxselfemployment c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxselfemployment_us,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -2515,7 +2515,7 @@ RETURNS TABLE (taxreturnid int, hasproformadata boolean, hastaxselfemploymentexp
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
            false AS hasproformadata,
-           false AS hastaxselfemploymentexpense_us,
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentexpense c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxselfemploymentexpense_us,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal
     FROM taxreturn t
@@ -2536,7 +2536,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxselfemploymentvehicle_us
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentvehicle c WHERE c.taxreturnid = t.taxreturnid AND EXISTS (SELECT FROM taxselfemployment s WHERE s.taxselfemploymentid = c.taxselfemploymentid AND s.currencyid IS NULL)), false) AS hastaxselfemploymentvehicle_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
