@@ -346,7 +346,7 @@ RETURNS TABLE (alimonypaidynanswerid int, clientid int, hastaxalimony_paid boole
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonypaidynanswerid::int AS alimonypaidynanswerid,
            t.clientid::int AS clientid,
-           false AS hastaxalimony_paid,
+           COALESCE(EXISTS (SELECT FROM taxalimony c WHERE c.taxreturnid = t.taxreturnid AND c.ispaid), false) AS hastaxalimony_paid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -367,7 +367,7 @@ RETURNS TABLE (alimonyreceivedynanswerid int, clientid int, hastaxalimony_receiv
 LANGUAGE sql STABLE AS $$
     SELECT t.alimonyreceivedynanswerid::int AS alimonyreceivedynanswerid,
            t.clientid::int AS clientid,
-           false AS hastaxalimony_received,
+           COALESCE(EXISTS (SELECT FROM taxalimony c WHERE c.taxreturnid = t.taxreturnid AND NOT c.ispaid), false) AS hastaxalimony_received,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -477,7 +477,7 @@ CREATE FUNCTION usp_gettaxreturn_capitalgainpropertyrentalperiod(
 RETURNS TABLE (clientid int, hastaxcapitalgainpropertyrental boolean, isnotvalidnationality boolean, taxreturnid int, taxreturnstatusid_isfinal boolean, taxreturnstatusid_isnotopen boolean, taxreturntypeid int, taxyear int, winscreenid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
-           false AS hastaxcapitalgainpropertyrental,
+           COALESCE(EXISTS (SELECT FROM taxcapitalgainpropertyrentalperiod c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgainpropertyrental,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            t.taxreturnid::int AS taxreturnid,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -713,8 +713,8 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxexpense_nonus,
-           false AS hastaxexpense_us,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 2), false) AS hastaxexpense_nonus,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 1), false) AS hastaxexpense_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -824,7 +824,7 @@ RETURNS TABLE (clientid int, feieexpenseynanswerid int, hastaxexpense_feie boole
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.feieexpenseynanswerid::int AS feieexpenseynanswerid,
-           false AS hastaxexpense_feie,
+           COALESCE(EXISTS (SELECT FROM taxexpense c WHERE c.taxreturnid = t.taxreturnid AND c.expensecategoryid = 3), false) AS hastaxexpense_feie,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.taxreturnid::int AS taxreturnid,
@@ -1476,7 +1476,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxdividend_nonus,
+           COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxdividend_nonus,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1565,7 +1565,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxemploymentstockoption_nonus
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NOT NULL), false) AS hastaxemploymentstockoption_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1667,7 +1667,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           false AS hastaxselfemployment_nonus,
+           COALESCE(EXISTS (SELECT FROM taxselfemployment c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxselfemployment_nonus,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -1691,7 +1691,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxselfemploymentexpense_nonus,
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentexpense c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false) AS hastaxselfemploymentexpense_nonus,
            false AS hasproformadata
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -1711,7 +1711,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxselfemploymentvehicle_nonus
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentvehicle c WHERE c.taxreturnid = t.taxreturnid AND EXISTS (SELECT FROM taxselfemployment s WHERE s.taxselfemploymentid = c.taxselfemploymentid AND s.currencyid IS NOT NULL)), false) AS hastaxselfemploymentvehicle_nonus
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -1725,7 +1725,7 @@ LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
            t.nonustaxynanswerid::int AS nonustaxynanswerid,
-           false AS hastaxpayment_nonus,
+           COALESCE(EXISTS (SELECT FROM taxpayment c WHERE c.taxreturnid = t.taxreturnid AND c.countryid IS NOT NULL), false) AS hastaxpayment_nonus,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
            t.nonustaxreturnynanswerid::int AS nonustaxreturnynanswerid,
@@ -2338,7 +2338,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            t.usdividendform1099answertypeid::int AS usdividendform1099answertypeid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxdividend_us,
+           COALESCE(EXISTS (SELECT FROM taxdividend c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxdividend_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
@@ -2362,7 +2362,7 @@ LANGUAGE sql STABLE AS $$
            (SELECT tt.versionno FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid)::int AS versionno,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxemploymentstockoption_us,
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NULL), false) AS hastaxemploymentstockoption_us,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
            t.usemploymentstockoptionfileynanswerid::int AS usemploymentstockoptionfileynanswerid
     FROM taxreturn t
@@ -2384,7 +2384,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            false AS hastaxreturnfile_employmentstockoption,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           false AS hastaxemploymentstockoption_us
+           COALESCE(EXISTS (SELECT FROM taxemploymentstockoption c WHERE c.taxreturnid = t.taxreturnid AND c.taxemployerid IS NULL), false) AS hastaxemploymentstockoption_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
@@ -2510,7 +2510,7 @@ LANGUAGE sql STABLE AS $$
            false AS hastaxreturnfile_usselfemployment,
            t.taxyear::int AS taxyear,
            t.taxreturntypeid::int AS taxreturntypeid,
-           false AS hastaxselfemployment_us,
+           COALESCE(EXISTS (SELECT FROM taxselfemployment c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxselfemployment_us,
            t.winscreenid::int AS winscreenid,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
@@ -2528,7 +2528,7 @@ RETURNS TABLE (taxreturnid int, hasproformadata boolean, hastaxselfemploymentexp
 LANGUAGE sql STABLE AS $$
     SELECT t.taxreturnid::int AS taxreturnid,
            false AS hasproformadata,
-           false AS hastaxselfemploymentexpense_us,
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentexpense c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NULL), false) AS hastaxselfemploymentexpense_us,
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal
     FROM taxreturn t
@@ -2549,7 +2549,7 @@ LANGUAGE sql STABLE AS $$
            t.taxreturntypeid::int AS taxreturntypeid,
            t.taxyear::int AS taxyear,
            t.winscreenid::int AS winscreenid,
-           false AS hastaxselfemploymentvehicle_us
+           COALESCE(EXISTS (SELECT FROM taxselfemploymentvehicle c WHERE c.taxreturnid = t.taxreturnid AND EXISTS (SELECT FROM taxselfemployment s WHERE s.taxselfemploymentid = c.taxselfemploymentid AND s.currencyid IS NULL)), false) AS hastaxselfemploymentvehicle_us
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
