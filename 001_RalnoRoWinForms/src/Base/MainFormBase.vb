@@ -74,6 +74,7 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
                 cfg.DialogForm = dialog
                 dialog.ScreenPanel = cfg.GetScreenView()
                 If dialog.ScreenPanel IsNot Nothing Then dialog.Controls.Add(dialog.ScreenPanel)
+                dialog.FitToView()
                 cfg.ApplyInitialPermissions()
                 cfg.ShowScreen()
                 If Not cfg.IsAbortAndClose Then

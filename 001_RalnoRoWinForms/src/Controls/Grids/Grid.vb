@@ -71,6 +71,10 @@ Namespace Controls.Grids
 
 #Region "Constructor"
 
+		Shared Sub New()
+			Application.AddMessageFilter(New WheelFilter)
+		End Sub
+
 		''' <summary>
 		''' Positional parameters as the screens pass them; the trailing Optional parameters take the
 		''' other names two screens give in named arguments.
@@ -725,6 +729,33 @@ Namespace Controls.Grids
 				If columnIndex < 0 Then columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
 				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
 			End Sub
+		End Class
+
+		''' <summary>
+		''' Mono hands the mouse wheel to the window it last focused, which is none of the grid's
+		''' until it is clicked and is lost once a dialog has closed: the wheel over a grid goes to it.
+		''' </summary>
+		Private Class WheelFilter
+			Implements IMessageFilter
+			Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+				If m.Msg <> &H20A OrElse WinForms.Base.App.MainForm Is Nothing Then Return False
+				Dim target As Control = WinForms.Base.App.MainForm.CurrentForm
+				Dim child As Control = target
+				Do While child IsNot Nothing
+					target = child
+					child = target.GetChildAtPoint(target.PointToClient(Cursor.Position), GetChildAtPointSkip.Invisible)
+				Loop
+				Do Until target Is Nothing OrElse TypeOf target Is View
+					target = target.Parent
+				Loop
+				If target Is Nothing OrElse target.Handle = m.HWnd Then Return False
+				' A window under the pointer that has the wheel (an open list, a cell's editor) keeps it.
+				Dim focused As Control = Control.FromHandle(m.HWnd)
+				If focused IsNot Nothing AndAlso Not focused.Contains(target) AndAlso focused.RectangleToScreen(focused.ClientRectangle).Contains(Cursor.Position) Then Return False
+				m.HWnd = target.Handle
+				target.WindowTarget.OnMessage(m)
+				Return True
+			End Function
 		End Class
 
 		Private Sub View_NewRowEntered(columnIndex As Integer) Handles _view.NewRowEntered

@@ -31,6 +31,32 @@ Public Class DialogForm : Inherits BaseForm
         Me.MaximumSize = Me.Size
         Me.MinimumSize = Me.Size
     End Sub
+    ''' <summary>
+    ''' Grows the dialog by what its view lacks, so that no field or button of a view laid out
+    ''' wider or taller than the dialog's size falls outside it. A view that fits keeps the size.
+    ''' </summary>
+    Public Sub FitToView()
+        Dim lack As Size = ViewLack(ScreenPanel)
+        If lack.Width <= 0 AndAlso lack.Height <= 0 Then Exit Sub
+        Me.MaximumSize = Size.Empty
+        Me.MinimumSize = Size.Empty
+        Me.Size += New Size(Math.Max(lack.Width, 0), Math.Max(lack.Height, 0))
+        Me.MaximumSize = Me.Size
+        Me.MinimumSize = Me.Size
+    End Sub
+    ''' <summary>How far the layout panels under the control reach past the panels that hold them.</summary>
+    Private Shared Function ViewLack(parent As Control) As Size
+        Dim lack As Size = Size.Empty
+        If parent Is Nothing Then Return lack
+        For Each child As Control In parent.Controls
+            If TypeOf child Is Panels.LayoutPanel OrElse TypeOf child Is Panels.Panel Then
+                Dim childLack As Size = ViewLack(child)
+                lack = New Size(Math.Max(lack.Width, Math.Max(childLack.Width, child.Right + parent.Padding.Right - parent.ClientSize.Width)),
+                                Math.Max(lack.Height, Math.Max(childLack.Height, child.Bottom + parent.Padding.Bottom - parent.ClientSize.Height)))
+            End If
+        Next
+        Return lack
+    End Function
     Protected Sub Form_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
         If Configuration IsNot Nothing Then
             Configuration.SelectInitialControl()
