@@ -163,10 +163,41 @@ Namespace Controls.DateTimePickers
 		''' <summary>Mono's picker, which takes typing into a selected part only.</summary>
 		Private Class Picker
 			Inherits System.Windows.Forms.DateTimePicker
+			' A 1 typed into the month part, which a second digit makes 10, 11 or 12.
+			Private _isMonthTen As Boolean
 			''' <summary>Selects the first part, as Right does when none is selected.</summary>
 			Public Sub SelectFirstPart()
 				OnKeyDown(New KeyEventArgs(Keys.Right))
 			End Sub
+			''' <summary>
+			''' Mono's picker takes the month shown by name (MMM) for no part of the date: neither Up
+			''' and Down nor a typed month number reach it, so both are done here.
+			''' </summary>
+			Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+				Dim isMonth = IsMonthNameSelected()
+				If isMonth AndAlso (e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down) Then
+					SetMonth(Value.AddMonths(If(e.KeyCode = Keys.Up, 1, -1)))
+				ElseIf isMonth AndAlso e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9 Then
+					Dim month = If(_isMonthTen AndAlso e.KeyCode <= Keys.D2, 10, 0) + (e.KeyCode - Keys.D0)
+					If month >= 1 Then SetMonth(New Date(Value.Year, month, Math.Min(Value.Day, Date.DaysInMonth(Value.Year, month))).Add(Value.TimeOfDay))
+					_isMonthTen = (month = 1)
+					Return
+				End If
+				_isMonthTen = False
+				MyBase.OnKeyDown(e)
+			End Sub
+			Private Sub SetMonth(value As Date)
+				If value >= MinDate AndAlso value <= MaxDate Then Me.Value = value
+			End Sub
+			Private Function IsMonthNameSelected() As Boolean
+				Const flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+				Dim parts = TryCast(GetType(System.Windows.Forms.DateTimePicker).GetField("part_data", flags)?.GetValue(Me), Array)
+				If parts Is Nothing Then Return False
+				For Each part In parts
+					If CBool(part.GetType.GetProperty("Selected", flags).GetValue(part)) Then Return CStr(part.GetType.GetField("value", flags).GetValue(part)) = "MMM"
+				Next
+				Return False
+			End Function
 		End Class
 
 		Private Sub Picker_Leave(sender As Object, e As EventArgs) Handles _picker.Leave
