@@ -36,6 +36,9 @@ Public Class DialogForm : Inherits BaseForm
     ''' wider or taller than the dialog's size falls outside it. A view that fits keeps the size.
     ''' </summary>
     Public Sub FitToView()
+        ' The window's borders are known once it has a handle.
+        If Not IsHandleCreated Then CreateHandle()
+        PerformLayout()
         Dim lack As Size = ViewLack(ScreenPanel)
         If lack.Width <= 0 AndAlso lack.Height <= 0 Then Exit Sub
         Me.MaximumSize = Size.Empty
