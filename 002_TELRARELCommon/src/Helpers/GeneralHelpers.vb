@@ -83,6 +83,10 @@ Public Module GeneralHelpers
     Public Function GreaterThan(a As Decimal?, b As Decimal?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value > b.Value
     End Function
+    ' A control's Value (Object) compares as a number; late bound it matched both overloads above.
+    Public Function GreaterThan(a As Object, b As Object) As Boolean
+        Return a IsNot Nothing AndAlso a IsNot DBNull.Value AndAlso b IsNot Nothing AndAlso b IsNot DBNull.Value AndAlso CDec(a) > CDec(b)
+    End Function
     <Extension>
     Public Function GreaterThanOrEqual(a As Integer?, b As Integer?) As Boolean
         Return a.HasValue AndAlso b.HasValue AndAlso a.Value >= b.Value
