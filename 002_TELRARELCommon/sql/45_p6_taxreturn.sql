@@ -3,15 +3,16 @@
 
 -- A section's state (QuestionStatus) on a tax return, read from the answers its editor saves: the
 -- section's own Y/N answer column (<section>ynanswerid), or the columns named below where the
--- section keeps its answers under other names. Not Started while none is given, In Progress while
--- some are, Complete once all are.
+-- section keeps its answers under other names (FBAR asks nothing: its accounts, taxfbar, are its
+-- answers). Not Started while none is given, In Progress while some are, Complete once all are.
 CREATE FUNCTION telrarel_sectionstatusid(p_taxreturnid int, p_screenname varchar)
 RETURNS int
 LANGUAGE sql STABLE AS $$
     SELECT CASE WHEN count(*) FILTER (WHERE j.r ->> k.k IS NOT NULL) = 0 THEN 1
                 WHEN count(*) FILTER (WHERE j.r ->> k.k IS NULL) = 0 THEN 3
                 ELSE 2 END
-    FROM (SELECT to_jsonb(t) AS r FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
+    FROM (SELECT to_jsonb(t) || jsonb_build_object('taxfbarid', (SELECT min(f.taxfbarid) FROM taxfbar f WHERE f.taxreturnid = t.taxreturnid)) AS r
+          FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
     CROSS JOIN LATERAL unnest(CASE lower(substr(p_screenname, 11))
         WHEN 'start' THEN ARRAY['taxyear', 'countryid']
         WHEN 'client' THEN ARRAY['firstname', 'lastname', 'birthdate']
@@ -39,6 +40,7 @@ LANGUAGE sql STABLE AS $$
         WHEN 'pficsale' THEN ARRAY['pficynanswerid']
         WHEN 'statefilingidentity' THEN ARRAY['identitytypeid']
         WHEN 'homehistory' THEN ARRAY['residencetypeid']
+        WHEN 'fbar' THEN ARRAY['taxfbarid']
         ELSE ARRAY[lower(substr(p_screenname, 11)) || 'ynanswerid'] END) AS k(k)
 $$;
 
@@ -499,7 +501,7 @@ LANGUAGE sql STABLE AS $$
            false AS hasproformadata,
            false AS isplaceholdersocialsecurityno,
            t.compositesocialsecurityno::varchar AS compositesocialsecurityno,
-           j1.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
            t.phonecodecountryid::int AS phonecodecountryid,
            t.phoneno::varchar AS phoneno
     FROM taxreturn t
