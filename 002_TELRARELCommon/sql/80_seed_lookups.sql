@@ -2140,6 +2140,12 @@ INSERT INTO usstate (usstateid, usstatename, usstatecode) VALUES
     (61, 'VI', 'VI');
 SELECT setval(pg_get_serial_sequence('usstate', 'usstateid'), 61);
 
+-- No screen adds visa types: one "Other" row, whose visa the Marital Status and Nationality editors
+-- take as text (VisaTypeText).
+INSERT INTO visatype (visatypeid, visatypename, isother) VALUES
+    (1, 'Other', true);
+SELECT setval(pg_get_serial_sequence('visatype', 'visatypeid'), 1);
+
 INSERT INTO workflowtype (workflowtypeid, workflowtypename) VALUES
     (1, 'EUST'),
     (2, 'ETO'),

@@ -110,9 +110,6 @@ Public Module GeneralHelpers
     Public Function LessThan(Of T)(a As T, b As T) As Boolean
         Return a IsNot Nothing AndAlso b IsNot Nothing AndAlso Comparer(Of T).Default.Compare(a, b) < 0
     End Function
-    Public Function GreaterThan(Of T)(a As T, b As T) As Boolean
-        Return a IsNot Nothing AndAlso b IsNot Nothing AndAlso Comparer(Of T).Default.Compare(a, b) > 0
-    End Function
     Public Function GreaterThanOrEqual(Of T)(a As T, b As T) As Boolean
         Return a IsNot Nothing AndAlso b IsNot Nothing AndAlso Comparer(Of T).Default.Compare(a, b) >= 0
     End Function
