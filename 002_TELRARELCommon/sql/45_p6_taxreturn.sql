@@ -3,15 +3,16 @@
 
 -- A section's state (QuestionStatus) on a tax return, read from the answers its editor saves: the
 -- section's own Y/N answer column (<section>ynanswerid), or the columns named below where the
--- section keeps its answers under other names. Not Started while none is given, In Progress while
--- some are, Complete once all are.
+-- section keeps its answers under other names (Home History: the tax homes it lists). Not Started
+-- while none is given, In Progress while some are, Complete once all are.
 CREATE FUNCTION telrarel_sectionstatusid(p_taxreturnid int, p_screenname varchar)
 RETURNS int
 LANGUAGE sql STABLE AS $$
     SELECT CASE WHEN count(*) FILTER (WHERE j.r ->> k.k IS NOT NULL) = 0 THEN 1
                 WHEN count(*) FILTER (WHERE j.r ->> k.k IS NULL) = 0 THEN 3
                 ELSE 2 END
-    FROM (SELECT to_jsonb(t) AS r FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
+    FROM (SELECT to_jsonb(t) || jsonb_build_object('hastaxhomehistory', NULLIF(EXISTS (SELECT FROM taxhomehistory h WHERE h.taxreturnid = t.taxreturnid), false)) AS r
+          FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
     CROSS JOIN LATERAL unnest(CASE lower(substr(p_screenname, 11))
         WHEN 'start' THEN ARRAY['taxyear', 'countryid']
         WHEN 'client' THEN ARRAY['firstname', 'lastname', 'birthdate']
@@ -38,7 +39,7 @@ LANGUAGE sql STABLE AS $$
         WHEN 'uscharitycontribution' THEN ARRAY['usexpenseynanswerid']
         WHEN 'pficsale' THEN ARRAY['pficynanswerid']
         WHEN 'statefilingidentity' THEN ARRAY['identitytypeid']
-        WHEN 'homehistory' THEN ARRAY['residencetypeid']
+        WHEN 'homehistory' THEN ARRAY['hastaxhomehistory']
         ELSE ARRAY[lower(substr(p_screenname, 11)) || 'ynanswerid'] END) AS k(k)
 $$;
 
@@ -1253,7 +1254,7 @@ LANGUAGE sql STABLE AS $$
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
            concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
-           t.workflowtypeid::int AS workflowtypeid
+           COALESCE(t.workflowtypeid, (SELECT COALESCE(c.workflowtypeid, o.workflowtypeid) FROM client c LEFT JOIN office o ON o.officeid = c.officeid WHERE c.clientid = t.clientid))::int AS workflowtypeid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid

@@ -2094,7 +2094,7 @@ LANGUAGE sql STABLE AS $$
     ORDER BY t.taxfbarid
 $$;
 
--- usp_GetTaxFileBy (get-entity)
+-- usp_GetTaxFileBy (get-entity): a filer of no workflow type is offered under every one
 CREATE FUNCTION usp_gettaxfileby(
     p_taxfilebyid int DEFAULT NULL,
     p_workflowtypeid int DEFAULT NULL)
@@ -2105,7 +2105,7 @@ LANGUAGE sql STABLE AS $$
            t.workflowtypeid::int AS workflowtypeid
     FROM taxfileby t
     WHERE (p_taxfilebyid IS NULL OR t.taxfilebyid = p_taxfilebyid)
-      AND (p_workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
+      AND (p_workflowtypeid IS NULL OR t.workflowtypeid IS NULL OR t.workflowtypeid = p_workflowtypeid)
     ORDER BY t.taxfilebyid
 $$;
 

@@ -51,7 +51,7 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
                     ElseIf e.KeyCode = Keys.F12 Then
                         _cfg.Fields.MainSaveButton.Highlight()
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Modal Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             ' Focus moves to the button before the click handler runs, as it would
                             ' for a mouse click. Both handlers ignore sender and e, so passing
                             ' Nothing is enough.
@@ -476,7 +476,7 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
                 End If
 
                 If isDirty AndAlso isModal Then
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Modal
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 
                 Else
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
@@ -705,7 +705,7 @@ Namespace TaxReturn_CorrespondenceAddress.Editor
 
             With _cfg.Fields
 
-                If .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Modal Then
+                If .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
 
                     If _cfg.DataBinder.Main_PreSave() Then
 
