@@ -133,8 +133,8 @@ Public Class DataBinder
             End If
 
 
-            ' The dates and address are read only for an existing period. A new record keeps the
-            ' empty defaults set on the first call.
+            ' The dates and address are read for an existing period. A new record keeps the empty
+            ' dates set on the first call.
             If .TaxCapitalGainPropertyRentalPeriodID IsNot Nothing Then
                 .EndDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(Common.DAL.Silos.TaxCapitalGainPropertyRentalPeriod.Fields.ENDDATE, True)
             End If
@@ -142,6 +142,11 @@ Public Class DataBinder
 
             If .TaxCapitalGainPropertyRentalPeriodID IsNot Nothing Then
                 .PropertyShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.TaxCapitalGainPropertyRentalPeriod.Fields.PROPERTYSHORTADDRESS, True)
+            End If
+
+            ' A new period has no stored row, so the address is read from the parent property.
+            If .TaxCapitalGainPropertyRentalPeriodID Is Nothing AndAlso .TaxCapitalGainPropertyID IsNot Nothing Then
+                .PropertyShortAddressTextBox.Value = RENNONOR.DataLayer.TaxCapitalGainProperty_SimpleList.Get(.TaxCapitalGainPropertyID, Nothing, False, False, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.TaxCapitalGainProperty_SimpleList.Fields.PROPERTYSHORTADDRESS)
             End If
 
 
