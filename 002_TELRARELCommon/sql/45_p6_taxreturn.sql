@@ -3962,6 +3962,8 @@ BEGIN
         UPDATE taxreturn SET irsconsent1firstname = p_irsconsent1firstname,
             irsconsent1lastname = p_irsconsent1lastname,
             irsconsent1ynanswerid = p_irsconsent1ynanswerid,
+            -- the consent's date and time: when it was first answered Yes
+            irsconsent1datetime = CASE WHEN p_irsconsent1ynanswerid = 1 THEN COALESCE(taxreturn.irsconsent1datetime, localtimestamp) END,
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
@@ -3990,6 +3992,8 @@ BEGIN
         UPDATE taxreturn SET irsconsent2firstname = p_irsconsent2firstname,
             irsconsent2lastname = p_irsconsent2lastname,
             irsconsent2ynanswerid = p_irsconsent2ynanswerid,
+            -- the consent's date and time: when it was first answered Yes
+            irsconsent2datetime = CASE WHEN p_irsconsent2ynanswerid = 1 THEN COALESCE(taxreturn.irsconsent2datetime, localtimestamp) END,
             updatedbyuid = p_webuid,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
