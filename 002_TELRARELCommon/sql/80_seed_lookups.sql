@@ -1878,6 +1878,22 @@ INSERT INTO remoteservertype (remoteservertypeid, remoteservertypename) VALUES
     (9, 'SFTP');
 SELECT setval(pg_get_serial_sequence('remoteservertype', 'remoteservertypeid'), 9);
 
+-- The report sections the DataSubmission report groups question sets under, by the id and heading
+-- each group section of the report names.
+INSERT INTO reportsection (reportsectionid, reportsectionname) VALUES
+    (1, 'Personal Information'),
+    (2, 'Income'),
+    (3, 'Adjustments & Deductions'),
+    (4, 'Foreign Earned Income & Housing Exclusion'),
+    (5, 'Foreign Tax Credit'),
+    (6, 'Other Tax Credits And Payments'),
+    (7, 'Ownership Interest'),
+    (8, 'FBAR and 8938'),
+    (9, 'Wrap Up'),
+    (10, 'Tax Year & Country'),
+    (11, 'Consent');
+SELECT setval(pg_get_serial_sequence('reportsection', 'reportsectionid'), 11);
+
 INSERT INTO residencestatus (residencestatusid, residencestatusname) VALUES
     (1, 'BFR'),
     (2, 'PPT'),

@@ -391,7 +391,7 @@ Namespace Controls.Grids
 				Case ColumnType.CheckBox
 					viewColumn = New DataGridViewCheckBoxColumn
 				Case ColumnType.ComboBox
-					viewColumn = New DataGridViewComboBoxColumn With {.ValueMember = column.ValueMember, .DisplayMember = column.DisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
+					viewColumn = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboCell, .ValueMember = column.ValueMember, .DisplayMember = column.DisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
 				Case ColumnType.Button, ColumnType.DropDownButton
 					viewColumn = New DataGridViewButtonColumn With {.Text = If(column.ColumnType = ColumnType.DropDownButton AndAlso String.IsNullOrEmpty(column.Caption), "...", column.Caption), .UseColumnTextForButtonValue = True}
 				Case Else
@@ -729,6 +729,23 @@ Namespace Controls.Grids
 				If columnIndex < 0 Then columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
 				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
 			End Sub
+		End Class
+
+		''' <summary>
+		''' A combo cell. Mono's parses the item's text as the cell's value: here the value is that of
+		''' the item picked in the editor, else of the item with that text.
+		''' </summary>
+		Private Class ComboCell
+			Inherits DataGridViewComboBoxCell
+			Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+				Dim column = TryCast(OwningColumn, DataGridViewComboBoxColumn)
+				Dim list = TryCast(column?.DataSource, DataTable)
+				If list Is Nothing OrElse Not list.Columns.Contains(column.ValueMember) OrElse Not list.Columns.Contains(column.DisplayMember) Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+				Dim editor = TryCast(DataGridView?.EditingControl, DataGridViewComboBoxEditingControl)
+				If editor IsNot Nothing AndAlso DataGridView.CurrentCell Is Me AndAlso editor.SelectedIndex >= 0 Then Return If(editor.SelectedValue, DBNull.Value)
+				Dim item = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) String.Equals(r(column.DisplayMember).ToString, If(formattedValue, "").ToString))
+				Return If(item Is Nothing, DBNull.Value, item(column.ValueMember))
+			End Function
 		End Class
 
 		''' <summary>
