@@ -114,7 +114,7 @@ Public Class Fields
     Grid_Columns.TaxReturnTypeID.RuleColumn = Grid_Columns.IsNotUS
 
     ' The key field must match the ColumnType.Key column, CountryID.
-    Grid = New Grid("Grid", GetType(Grid_Columns), Silos.Country.Fields.CountryID, PermissionType.FullControl, , , , , , , "TDO Data Admin")
+    Grid = New Grid("Grid", GetType(Grid_Columns), Silos.Country.Fields.CountryID, PermissionType.FullControl, , , , , , , "TDO Data Admin", True)
     ' The selected tab name "Grid" must match GridTab.Name.
     Tabs = New TabStrip(New List(Of Tab) From {GridTab}, "Grid")
     ' This uses _cfg, so it relies on the assignment at the start of the constructor.
