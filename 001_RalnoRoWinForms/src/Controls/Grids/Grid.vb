@@ -66,6 +66,8 @@ Namespace Controls.Grids
 		Private ReadOnly _addedRows As New HashSet(Of DataRow)
 		' True from entering the new-row line until its data row is added.
 		Private _isAddingRow As Boolean
+		' The value of the cell being edited when its edit began.
+		Private _editStartValue As Object
 
 #End Region
 
@@ -651,8 +653,15 @@ Namespace Controls.Grids
 			If IsRaisingEvents() Then RaiseEvent RowDoubleClick(Me, row)
 		End Sub
 
+		Private Sub View_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs) Handles _view.CellBeginEdit
+			_editStartValue = _view.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+		End Sub
+
 		Private Sub View_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellValueChanged
 			If _isBinding OrElse _isRaising Then Return
+			' Mono writes a cell back when its edit ends, changed or not: an unchanged cell is no change.
+			Dim current = _view.CurrentCell
+			If current IsNot Nothing AndAlso current.RowIndex = e.RowIndex AndAlso current.ColumnIndex = e.ColumnIndex AndAlso Object.Equals(current.Value, _editStartValue) Then Return
 			Dim column = ColumnAt(e.ColumnIndex)
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing Then Return
@@ -697,11 +706,12 @@ Namespace Controls.Grids
 			Dim row = RowAt(_view.CurrentCell.RowIndex)
 			Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
 			Dim value = _view.CurrentCell.Value
-			If combo IsNot Nothing AndAlso value IsNot Nothing AndAlso Not IsDBNull(value) Then
-				' Mono's combo editor opens on its list's first item: it takes the cell's own item.
+			If combo IsNot Nothing Then
+				' Mono's combo editor opens on its list's first item: it takes the cell's own item, or
+				' none for an empty cell.
 				_isBinding = True
 				Try
-					combo.SelectedValue = value
+					If value IsNot Nothing AndAlso Not IsDBNull(value) Then combo.SelectedValue = value Else combo.SelectedIndex = -1
 				Finally
 					_isBinding = False
 				End Try
