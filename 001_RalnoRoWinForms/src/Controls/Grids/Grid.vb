@@ -661,7 +661,10 @@ Namespace Controls.Grids
 			If _isBinding OrElse _isRaising Then Return
 			' Mono writes a cell back when its edit ends, changed or not: an unchanged cell is no change.
 			Dim current = _view.CurrentCell
-			If current IsNot Nothing AndAlso current.RowIndex = e.RowIndex AndAlso current.ColumnIndex = e.ColumnIndex AndAlso Object.Equals(current.Value, _editStartValue) Then Return
+			If current IsNot Nothing AndAlso current.RowIndex = e.RowIndex AndAlso current.ColumnIndex = e.ColumnIndex Then
+				If Object.Equals(current.Value, _editStartValue) Then Return
+				_editStartValue = current.Value
+			End If
 			Dim column = ColumnAt(e.ColumnIndex)
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing Then Return
