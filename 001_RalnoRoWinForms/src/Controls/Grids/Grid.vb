@@ -66,6 +66,8 @@ Namespace Controls.Grids
 		Private ReadOnly _addedRows As New HashSet(Of DataRow)
 		' True from entering the new-row line until its data row is added.
 		Private _isAddingRow As Boolean
+		' The value of the cell being edited when its edit began.
+		Private _editStartValue As Object
 
 #End Region
 
@@ -391,7 +393,7 @@ Namespace Controls.Grids
 				Case ColumnType.CheckBox
 					viewColumn = New DataGridViewCheckBoxColumn
 				Case ColumnType.ComboBox
-					viewColumn = New DataGridViewComboBoxColumn With {.ValueMember = column.ValueMember, .DisplayMember = column.DisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
+					viewColumn = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboCell, .ValueMember = column.ValueMember, .DisplayMember = column.DisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
 				Case ColumnType.Button, ColumnType.DropDownButton
 					viewColumn = New DataGridViewButtonColumn With {.Text = If(column.ColumnType = ColumnType.DropDownButton AndAlso String.IsNullOrEmpty(column.Caption), "...", column.Caption), .UseColumnTextForButtonValue = True}
 				Case Else
@@ -651,8 +653,18 @@ Namespace Controls.Grids
 			If IsRaisingEvents() Then RaiseEvent RowDoubleClick(Me, row)
 		End Sub
 
+		Private Sub View_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs) Handles _view.CellBeginEdit
+			_editStartValue = _view.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+		End Sub
+
 		Private Sub View_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellValueChanged
 			If _isBinding OrElse _isRaising Then Return
+			' Mono writes a cell back when its edit ends, changed or not: an unchanged cell is no change.
+			Dim current = _view.CurrentCell
+			If current IsNot Nothing AndAlso current.RowIndex = e.RowIndex AndAlso current.ColumnIndex = e.ColumnIndex Then
+				If Object.Equals(current.Value, _editStartValue) Then Return
+				_editStartValue = current.Value
+			End If
 			Dim column = ColumnAt(e.ColumnIndex)
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing Then Return
@@ -697,11 +709,12 @@ Namespace Controls.Grids
 			Dim row = RowAt(_view.CurrentCell.RowIndex)
 			Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
 			Dim value = _view.CurrentCell.Value
-			If combo IsNot Nothing AndAlso value IsNot Nothing AndAlso Not IsDBNull(value) Then
-				' Mono's combo editor opens on its list's first item: it takes the cell's own item.
+			If combo IsNot Nothing Then
+				' Mono's combo editor opens on its list's first item: it takes the cell's own item, or
+				' none for an empty cell.
 				_isBinding = True
 				Try
-					combo.SelectedValue = value
+					If value IsNot Nothing AndAlso Not IsDBNull(value) Then combo.SelectedValue = value Else combo.SelectedIndex = -1
 				Finally
 					_isBinding = False
 				End Try
@@ -729,6 +742,23 @@ Namespace Controls.Grids
 				If columnIndex < 0 Then columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
 				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
 			End Sub
+		End Class
+
+		''' <summary>
+		''' A combo cell. Mono's parses the item's text as the cell's value: here the value is that of
+		''' the item picked in the editor, else of the item with that text.
+		''' </summary>
+		Private Class ComboCell
+			Inherits DataGridViewComboBoxCell
+			Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+				Dim column = TryCast(OwningColumn, DataGridViewComboBoxColumn)
+				Dim list = TryCast(column?.DataSource, DataTable)
+				If list Is Nothing OrElse Not list.Columns.Contains(column.ValueMember) OrElse Not list.Columns.Contains(column.DisplayMember) Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+				Dim editor = TryCast(DataGridView?.EditingControl, DataGridViewComboBoxEditingControl)
+				If editor IsNot Nothing AndAlso DataGridView.CurrentCell Is Me AndAlso editor.SelectedIndex >= 0 Then Return If(editor.SelectedValue, DBNull.Value)
+				Dim item = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) String.Equals(r(column.DisplayMember).ToString, If(formattedValue, "").ToString))
+				Return If(item Is Nothing, DBNull.Value, item(column.ValueMember))
+			End Function
 		End Class
 
 		''' <summary>
