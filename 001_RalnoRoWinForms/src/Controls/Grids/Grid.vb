@@ -66,6 +66,9 @@ Namespace Controls.Grids
 		Private ReadOnly _addedRows As New HashSet(Of DataRow)
 		' True from entering the new-row line until its data row is added.
 		Private _isAddingRow As Boolean
+		' The row added from the new-row line until something is typed into it, and IsDirty before it.
+		Private _untouchedRow As DataRow
+		Private _wasDirty As Boolean
 		' The value of the cell being edited when its edit began.
 		Private _editStartValue As Object
 
@@ -244,6 +247,7 @@ Namespace Controls.Grids
 				_isBinding = False
 			End Try
 			_addedRows.Clear()
+			_untouchedRow = Nothing
 			UpdateSummary()
 			UpdateColumns()
 			SettleCurrentCell()
@@ -669,6 +673,7 @@ Namespace Controls.Grids
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing Then Return
 			MarkChanged(row)
+			If row.DataRow Is _untouchedRow Then _untouchedRow = Nothing
 			UpdateSummary()
 			If IsRaisingEvents() Then
 				_isRaising = True
@@ -818,6 +823,7 @@ Namespace Controls.Grids
 
 		Private Sub AddDataRowCore(columnIndex As Integer)
 			If _data Is Nothing Then Return
+			DropUntouchedRow()
 			Dim dataRow = _data.NewRow
 			For Each column In _columns.Where(Function(c) c.DefaultValue IsNot Nothing AndAlso _data.Columns.Contains(c.ColumnName))
 				dataRow(column.ColumnName) = column.DefaultValue
@@ -839,12 +845,36 @@ Namespace Controls.Grids
 				_isBinding = False
 			End Try
 			_addedRows.Add(dataRow)
+			_untouchedRow = dataRow
+			_wasDirty = IsDirty
 			Dim viewRow = _view.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) TryCast(r.DataBoundItem, DataRowView)?.Row Is dataRow)
 			If viewRow Is Nothing Then Return
 			_view.CurrentCell = viewRow.Cells(columnIndex)
 			' The screen's handlers (which may end an edit or set permissions) run before the typing.
 			RaiseAddedRow(New GridRow(Me, viewRow))
 			If _view.CurrentCell IsNot Nothing AndAlso Not _view.CurrentCell.ReadOnly Then _view.BeginEdit(True)
+		End Sub
+
+		Private Sub View_CurrentCellChanged(sender As Object, e As EventArgs) Handles _view.CurrentCellChanged
+			' Once the view has finished moving out of the row.
+			If _untouchedRow IsNot Nothing AndAlso Not _isBinding AndAlso _view.IsHandleCreated Then _view.BeginInvoke(New Action(AddressOf DropUntouchedRow))
+		End Sub
+
+		''' <summary>
+		''' Drops the row added from the new-row line once it is left with nothing typed into it (as a
+		''' new row left untouched is never committed) and gives back the grid's changed state.
+		''' </summary>
+		Private Sub DropUntouchedRow()
+			Dim dataRow = _untouchedRow
+			If dataRow Is Nothing OrElse CurrentRow?.DataRow Is dataRow Then Return
+			_untouchedRow = Nothing
+			' One removed with X is gone already.
+			If dataRow.RowState = DataRowState.Detached Then Return
+			_addedRows.Remove(dataRow)
+			dataRow.Table.Rows.Remove(dataRow)
+			IsDirty = _wasDirty
+			UpdateSummary()
+			If IsRaisingEvents() Then RaiseEvent GridChanged(Me, Nothing)
 		End Sub
 
 		Private Sub RaiseAddedRow(row As GridRow)
