@@ -122,7 +122,6 @@ Public Enum PermissionType
     Invalid = Disabled
     Off = Disabled
     RecordUnselected = Disabled
-    NO_VALUE_SELECTED = Disabled
     DEPENDENCY_NOT_VALID = Disabled
     Disallow = Disabled
     Locked = Disabled
@@ -188,6 +187,8 @@ Public Enum PermissionType
 #End Region
 #Region "Enabled: full access: the control can be used"
     Enabled = 5
+    ' The employer combo of a stock option once its tax return's list is loaded, before one is picked.
+    NO_VALUE_SELECTED = Enabled
     Access = Enabled
     Accessible = Enabled
     Active = Enabled

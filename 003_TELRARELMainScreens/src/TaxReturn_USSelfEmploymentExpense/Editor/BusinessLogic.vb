@@ -55,9 +55,10 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
         End Sub
 
         Public Sub RefreshGrids_MainTab(sender As Object, e As EventArgs)
+            ' Returns while Refresh rebuilds the filters; Refresh loads the grid once they settle.
+            If _cfg.IsScreenTabFilterRefreshInProgress Then Return
             With _cfg.Fields
                 If Not .Grid.IsInitialised Then .Grid.Initialise()
-                If Not _cfg.IsInitialised Then _cfg.DataBinder.RefreshTabFilters_MainTab()
                 If Not _cfg.IsInitialised OrElse .Grid.IsDirty OrElse Not Grid_DATA.IsValid() Then
                     ' The grid lists the records of the self-employment chosen in the tab filter.
                     If _cfg.DataBinder.MainTabFilters_IsValid() Then
