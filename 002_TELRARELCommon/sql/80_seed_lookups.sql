@@ -1629,6 +1629,34 @@ INSERT INTO expensetype (expensetypeid, expensetypename, expensecategoryid, isot
     (13, 'Other', 3, true);
 SELECT setval(pg_get_serial_sequence('expensetype', 'expensetypeid'), 13);
 
+-- The self-employment expense types (in no category, so only the self-employment expense editors
+-- list them), one for each figure usp_GetTaxSelfEmployment_CodeGen totals by name; Car and Truck
+-- is what opens a business to the self-employment vehicle sections.
+INSERT INTO expensetype (expensetypeid, expensetypename, expensecategoryid, isother, isalltaxselfemployment) VALUES
+    (14, 'Advertising', NULL, false, true),
+    (15, 'Car and Truck', NULL, false, true),
+    (16, 'Commissions and Fees', NULL, false, true),
+    (17, 'Contract Labor', NULL, false, true),
+    (18, 'Depletion', NULL, false, true),
+    (19, 'Employee Benefit Programs', NULL, false, true),
+    (20, 'Insurance', NULL, false, true),
+    (21, 'Legal and Professional Fees', NULL, false, true),
+    (22, 'Meals and Entertainment', NULL, false, true),
+    (23, 'Non US Mortgage Interest', NULL, false, true),
+    (24, 'Office', NULL, false, true),
+    (25, 'Other Interest', NULL, false, true),
+    (26, 'Pension and Profit Sharing', NULL, false, true),
+    (27, 'Rent Other', NULL, false, true),
+    (28, 'Rent Vehicle', NULL, false, true),
+    (29, 'Repair and Maintenance', NULL, false, true),
+    (30, 'Supplies', NULL, false, true),
+    (31, 'Taxes and Licenses', NULL, false, true),
+    (32, 'Travel', NULL, false, true),
+    (33, 'Utilities', NULL, false, true),
+    (34, 'Wages Paid', NULL, false, true),
+    (35, 'Other', NULL, true, true);
+SELECT setval(pg_get_serial_sequence('expensetype', 'expensetypeid'), 35);
+
 INSERT INTO extensionstatus (extensionstatusid, extensionstatusname) VALUES
     (1, 'Required'),
     (2, 'Filed');

@@ -178,7 +178,6 @@ Public Enum PermissionType
     AllowRead = [ReadOnly]
     AllUsersViewOnly = [ReadOnly]
     AllowAllUsersToView = [ReadOnly]
-    DesignByReadAccess = [ReadOnly]
     ReadData = [ReadOnly]
     ReadKey = [ReadOnly]
     EnabledRead = [ReadOnly]
@@ -285,6 +284,8 @@ Public Enum PermissionType
     OK = Enabled
     Open = Enabled
     [Optional] = Enabled
+    ' The Non-US self-employment vehicle's fields, as the US one's are Optional: the user's group decides.
+    DesignByReadAccess = Enabled
     OptionalAccess = Enabled
     PassOKControlsEnabled = Enabled
     Permitted = Enabled
