@@ -1975,6 +1975,14 @@ INSERT INTO taxpaymenttype (taxpaymenttypeid, taxpaymenttypename) VALUES
     (2, 'Refund');
 SELECT setval(pg_get_serial_sequence('taxpaymenttype', 'taxpaymenttypeid'), 2);
 
+-- The kinds of tax a Non-US tax payment or refund is for (its editor requires one).
+INSERT INTO taxtype (taxtypeid, taxtypename) VALUES
+    (1, 'Income Tax'),
+    (2, 'Social Security'),
+    (3, 'Capital Gains Tax'),
+    (4, 'Other');
+SELECT setval(pg_get_serial_sequence('taxtype', 'taxtypeid'), 4);
+
 INSERT INTO taxperiod (taxperiodid, taxperiodname) VALUES
     (1, 'Jan'),
     (2, 'Feb'),
