@@ -121,7 +121,7 @@ Public Class DataBinder
 			End If
 			If Not .Fields.TaxSelfEmploymentExpenseID Is Nothing Then .Fields.ExpenseAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.TaxSelfEmploymentExpense.Fields.EXPENSEAMT)
 
-			SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ExpenseType.Get()
+			SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ExpenseType.Get(Nothing, Nothing, True, Nothing)
 			If Not SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM)
 			.Fields.ExpenseTypeIDComboBox.Initialize(SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM.Data, Silos.ExpenseType.Fields.EXPENSETYPEID, Silos.ExpenseType.Fields.EXPENSETYPENAME)
 			If Not .Fields.TaxSelfEmploymentExpenseID Is Nothing Then .Fields.ExpenseTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxSelfEmploymentExpense.Fields.EXPENSETYPEID)
