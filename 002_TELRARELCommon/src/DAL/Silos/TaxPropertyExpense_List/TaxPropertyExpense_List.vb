@@ -59,8 +59,8 @@ Namespace DAL.Silos.TaxPropertyExpense_List
         ''' <returns></returns>
         Public Function ApplyLinq(ByVal TaxPropertyID As Nullable(Of Integer)) As CacheItem
 
-            ' The result keeps the stored item's TaxPropertyID and TaxReturnID. Only the metadata
-            ' below is copied across.
+            ' The result keeps the stored item's TaxPropertyID and TaxReturnID. Its metadata and
+            ' rows are copied across below.
             Dim cached As New CacheItem(Me.TaxPropertyID, Me.TaxReturnID)
             With cached
                 .CacheItemID = Me.CacheItemID
@@ -70,6 +70,7 @@ Namespace DAL.Silos.TaxPropertyExpense_List
                 .RootName = Me.RootName
                 .RootDisplayName = Me.RootDisplayName
                 .IsMaxRows = Me.IsMaxRows
+                .MasterData = Me.MasterData ' the procedure already filtered on TaxPropertyID
             End With
 
 
