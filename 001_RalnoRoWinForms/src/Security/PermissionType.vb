@@ -122,7 +122,6 @@ Public Enum PermissionType
     Invalid = Disabled
     Off = Disabled
     RecordUnselected = Disabled
-    NO_VALUE_SELECTED = Disabled
     DEPENDENCY_NOT_VALID = Disabled
     Disallow = Disabled
     Locked = Disabled
@@ -179,7 +178,6 @@ Public Enum PermissionType
     AllowRead = [ReadOnly]
     AllUsersViewOnly = [ReadOnly]
     AllowAllUsersToView = [ReadOnly]
-    DesignByReadAccess = [ReadOnly]
     ReadData = [ReadOnly]
     ReadKey = [ReadOnly]
     EnabledRead = [ReadOnly]
@@ -188,6 +186,8 @@ Public Enum PermissionType
 #End Region
 #Region "Enabled: full access: the control can be used"
     Enabled = 5
+    ' The employer combo of a stock option once its tax return's list is loaded, before one is picked.
+    NO_VALUE_SELECTED = Enabled
     Access = Enabled
     Accessible = Enabled
     Active = Enabled
@@ -284,6 +284,8 @@ Public Enum PermissionType
     OK = Enabled
     Open = Enabled
     [Optional] = Enabled
+    ' The Non-US self-employment vehicle's fields, as the US one's are Optional: the user's group decides.
+    DesignByReadAccess = Enabled
     OptionalAccess = Enabled
     PassOKControlsEnabled = Enabled
     Permitted = Enabled
