@@ -2762,7 +2762,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(lower(ws.screenname) = 'taxreturn_uscapitalgainnonproperty', false) AS isuscapitalgainnonproperty,
            COALESCE(lower(ws.screenname) = 'taxreturn_usdividend', false) AS isusdividend,
            COALESCE(lower(ws.screenname) = 'taxreturn_usinterest', false) AS isusinterest,
-           false AS isuspartnership,
+           COALESCE(lower(ws.screenname) = 'taxreturn_uspartnership', false) AS isuspartnership,
            COALESCE(lower(ws.screenname) = 'taxreturn_usproperty', false) AS isusproperty,
            COALESCE(lower(ws.screenname) = 'taxreturn_usretirement', false) AS isusretirement,
            COALESCE(lower(ws.screenname) = 'taxreturn_usselfemployment', false) AS isusselfemployment,

@@ -101,8 +101,9 @@ INSERT INTO winscreen (winscreenid, caption, questionid, screenname, sortorder) 
     (79, 'Other Info', 8, 'TaxReturn_OtherInfo', 79),
     (80, 'Terms Consent', 8, 'TaxReturn_TermsConsent', 80),
     (81, 'IRS Consent 1', 8, 'TaxReturn_IRSConsent1', 81),
-    (82, 'IRS Consent 2', 8, 'TaxReturn_IRSConsent2', 82);
-SELECT setval(pg_get_serial_sequence('winscreen', 'winscreenid'), 82);
+    (82, 'IRS Consent 2', 8, 'TaxReturn_IRSConsent2', 82),
+    (83, 'US Partnership', 4, 'TaxReturn_USPartnership', 49);
+SELECT setval(pg_get_serial_sequence('winscreen', 'winscreenid'), 83);
 
 -- The types of living quarters the Residential Address section asks for (those of the IRS foreign
 -- earned income form), which nothing else seeds.
