@@ -267,7 +267,7 @@ Public Class BusinessLogic
       If isDirty AndAlso isValid Then
         .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
       Else
-        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
       End If
 
       If Not isDirty Then
