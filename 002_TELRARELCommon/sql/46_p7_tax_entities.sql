@@ -5822,8 +5822,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Property Expense';
         END IF;
     END IF;
-    -- The row's tax return and client are its property's (the editor sends neither)
-    UPDATE taxpropertyexpense SET taxreturnid = p.taxreturnid, clientid = p.clientid FROM taxproperty p WHERE taxpropertyexpense.taxpropertyexpenseid = p_taxpropertyexpenseid AND p.taxpropertyid = taxpropertyexpense.taxpropertyid;
+    -- The row's tax return and client are its property's, its other flag its expense type's (the editor sends none)
+    UPDATE taxpropertyexpense SET taxreturnid = p.taxreturnid, clientid = p.clientid, isother = COALESCE((SELECT x.isother FROM expensetype x WHERE x.expensetypeid = taxpropertyexpense.expensetypeid), false) FROM taxproperty p WHERE taxpropertyexpense.taxpropertyexpenseid = p_taxpropertyexpenseid AND p.taxpropertyid = taxpropertyexpense.taxpropertyid;
     RETURN QUERY SELECT p_taxpropertyexpenseid;
 END $$;
 
