@@ -4939,8 +4939,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Expense';
         END IF;
     END IF;
-    -- The row's client is its tax return's (the editor sends no client)
-    UPDATE taxexpense SET clientid = r.clientid FROM taxreturn r WHERE taxexpense.taxexpenseid = p_taxexpenseid AND r.taxreturnid = taxexpense.taxreturnid;
+    -- The row's client is its tax return's, its other flag its expense type's (the editor sends neither)
+    UPDATE taxexpense SET clientid = r.clientid, isother = COALESCE((SELECT x.isother FROM expensetype x WHERE x.expensetypeid = taxexpense.expensetypeid), false) FROM taxreturn r WHERE taxexpense.taxexpenseid = p_taxexpenseid AND r.taxreturnid = taxexpense.taxreturnid;
     RETURN QUERY SELECT p_taxexpenseid;
 END $$;
 
@@ -6006,8 +6006,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment Expense';
         END IF;
     END IF;
-    -- The row's client is its tax return's (the editor sends no client)
-    UPDATE taxselfemploymentexpense SET clientid = r.clientid FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
+    -- The row's client is its tax return's, its other flag its expense type's (the editor sends neither)
+    UPDATE taxselfemploymentexpense SET clientid = r.clientid, isother = COALESCE((SELECT x.isother FROM expensetype x WHERE x.expensetypeid = taxselfemploymentexpense.expensetypeid), false) FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentexpenseid;
 END $$;
 
@@ -6040,8 +6040,8 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Tax Self Employment Expense';
         END IF;
     END IF;
-    -- The row's client is its tax return's (the editor sends no client)
-    UPDATE taxselfemploymentexpense SET clientid = r.clientid FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
+    -- The row's client is its tax return's, its other flag its expense type's (the editor sends neither)
+    UPDATE taxselfemploymentexpense SET clientid = r.clientid, isother = COALESCE((SELECT x.isother FROM expensetype x WHERE x.expensetypeid = taxselfemploymentexpense.expensetypeid), false) FROM taxreturn r WHERE taxselfemploymentexpense.taxselfemploymentexpenseid = p_taxselfemploymentexpenseid AND r.taxreturnid = taxselfemploymentexpense.taxreturnid;
     RETURN QUERY SELECT p_taxselfemploymentexpenseid;
 END $$;
 
