@@ -98,8 +98,9 @@ LANGUAGE sql STABLE AS $$
            t.county::varchar AS county,
            concat_ws(', ', NULLIF(t.apartmentno, ''), NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.county, ''),
                      s.usstatecode, NULLIF(t.postcode, ''), c.countryname)::varchar AS fulladdress,
-           COALESCE(t.isuk, false) AS isuk,
-           COALESCE(t.isus, false) AS isus,
+           -- UK / US as the address's country is (the save sets no flag of its own)
+           COALESCE(t.isuk OR c.isuk, false) AS isuk,
+           COALESCE(t.isus OR c.isus, false) AS isus,
            t.postcode::varchar AS postcode,
            CASE WHEN NULLIF(t.postcode, '') IS NOT NULL THEN 'https://www.google.com/maps/search/?api=1&query=' || replace(t.postcode, ' ', '+') END::varchar AS postcodeurl,
            concat_ws(', ', NULLIF(t.streetaddress, ''), NULLIF(t.town, ''), NULLIF(t.postcode, ''))::varchar AS shortaddress,
