@@ -145,7 +145,11 @@ Namespace Controls.TextBoxes
 		Protected Overridable Function Format(value As Object) As String
 			If value Is Nothing OrElse IsDBNull(value) Then Return ""
 			Dim formattable = TryCast(value, IFormattable)
-			If formattable IsNot Nothing AndAlso Not String.IsNullOrEmpty(_formatString) Then Return formattable.ToString(_formatString, Globalization.CultureInfo.CurrentCulture)
+			If formattable IsNot Nothing AndAlso Not String.IsNullOrEmpty(_formatString) Then
+				' The value is read back from the text, so text it can't be read from ("g3" shows 1002500 as 1e+06) shows the plain number.
+				Dim shown = formattable.ToString(_formatString, Globalization.CultureInfo.CurrentCulture)
+				If Parse(shown) IsNot Nothing Then Return shown
+			End If
 			Return value.ToString
 		End Function
 
