@@ -723,8 +723,16 @@ Namespace Controls.Grids
 				Finally
 					_isBinding = False
 				End Try
+				' Mono's editor never marks the cell dirty on a pick: the pick is committed to the row at once.
+				RemoveHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
+				AddHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
 			End If
 			If column IsNot Nothing AndAlso row IsNot Nothing AndAlso IsRaisingEvents() Then RaiseEvent CellEditorInitialised(Me, column, row)
+		End Sub
+
+		Private Sub Combo_SelectionChangeCommitted(sender As Object, e As EventArgs)
+			_view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+			EndCurrentEdit()
 		End Sub
 
 		Private Sub View_DefaultValuesNeeded(sender As Object, e As DataGridViewRowEventArgs) Handles _view.DefaultValuesNeeded
