@@ -749,10 +749,12 @@ Namespace Controls.Grids
 		Private Class View
 			Inherits DataGridView
 			Public Event NewRowEntered(columnIndex As Integer)
+			Public Clicked As Boolean
 			Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
 				' The column clicked into, else the current one, else the first shown.
 				Dim columnIndex = HitTest(PointToClient(MousePosition).X, PointToClient(MousePosition).Y).ColumnIndex
 				If columnIndex < 0 Then columnIndex = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
+				Clicked = CInt(MouseButtons) <> 0
 				If DataSource Is Nothing Then MyBase.OnUserAddedRow(e) Else RaiseEvent NewRowEntered(columnIndex)
 			End Sub
 		End Class
@@ -860,6 +862,11 @@ Namespace Controls.Grids
 			_view.CurrentCell = viewRow.Cells(columnIndex)
 			' The screen's handlers (which may end an edit or set permissions) run before the typing.
 			RaiseAddedRow(New GridRow(Me, viewRow))
+			' A click into the line on a check box ticks it, as on any other row (binding again lost the tick).
+			If _view.Clicked AndAlso TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell AndAlso Not _view.CurrentCell.ReadOnly Then
+				_view.CurrentCell.Value = Not (TypeOf _view.CurrentCell.Value Is Boolean AndAlso CBool(_view.CurrentCell.Value))
+				EndCurrentEdit()
+			End If
 			If _view.CurrentCell IsNot Nothing AndAlso Not _view.CurrentCell.ReadOnly Then _view.BeginEdit(True)
 		End Sub
 
