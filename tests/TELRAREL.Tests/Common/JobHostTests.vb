@@ -18,14 +18,19 @@ Public Class JobHostTests
         Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
     End Sub
 
-    ''' <summary>The mails received since the given time, as text.</summary>
-    Private Shared Function MailsSince(start As Date) As List(Of String)
-        Return (From f In New IO.DirectoryInfo(MailFolder).GetFiles() Where f.LastWriteTime >= start.AddSeconds(-1) Select IO.File.ReadAllText(f.FullName)).ToList
+    ''' <summary>The mail files there are now, to tell the mails of a run from those before it.</summary>
+    Private Shared Function MailFiles() As HashSet(Of String)
+        Return New HashSet(Of String)(IO.Directory.GetFiles(MailFolder))
+    End Function
+
+    ''' <summary>The mails received since the given mail files, as text.</summary>
+    Private Shared Function MailsSince(before As HashSet(Of String)) As List(Of String)
+        Return (From f In IO.Directory.GetFiles(MailFolder) Where Not before.Contains(f) Select IO.File.ReadAllText(f)).ToList
     End Function
 
     <Fact>
     Public Sub WebsiteActionNotification_MailsTheAlertAddress()
-        Dim start As Date = Date.Now
+        Dim start = MailFiles()
         Dim result = JobManager.Execute(jobID:=1370)
         Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
         Assert.Contains(MailsSince(start), Function(m) m.Contains($"X-RcptTo: {RENNONOR.AlertEmailAddress}") AndAlso m.Contains("Subject: Total Tax Website Online"))

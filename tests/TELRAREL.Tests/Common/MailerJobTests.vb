@@ -20,9 +20,14 @@ Public Class MailerJobTests
         Assert.True(service.OpenConn("127.0.0.1,5432", "telrarel", "telrarel", "telrarel"), service.DBConnection.ConnectionError)
     End Sub
 
-    ''' <summary>The mails received since the given time, as text.</summary>
-    Private Shared Function MailsSince(start As Date) As List(Of String)
-        Return (From f In New IO.DirectoryInfo(MailFolder).GetFiles() Where f.LastWriteTime >= start.AddSeconds(-1) Select IO.File.ReadAllText(f.FullName)).ToList
+    ''' <summary>The mail files there are now, to tell the mails of a run from those before it.</summary>
+    Private Shared Function MailFiles() As HashSet(Of String)
+        Return New HashSet(Of String)(IO.Directory.GetFiles(MailFolder))
+    End Function
+
+    ''' <summary>The mails received since the given mail files, as text.</summary>
+    Private Shared Function MailsSince(before As HashSet(Of String)) As List(Of String)
+        Return (From f In IO.Directory.GetFiles(MailFolder) Where Not before.Contains(f) Select IO.File.ReadAllText(f)).ToList
     End Function
 
     Private Shared Sub AssertRan(result As Models.JobExecutionResult)
@@ -36,7 +41,7 @@ Public Class MailerJobTests
         ' As the Users list's Reset Password does.
         Dim reset = RENNONOR.DataLayer.DBUser_AdminPasswordResetRequest.Execute(PlainUserID, False)
         Assert.True(reset.Success, reset.ExtendedErrorMessage)
-        Dim start As Date = Date.Now
+        Dim start = MailFiles()
 
         AssertRan(JobManager.Execute(jobID:=SecurityRefreshJobID))
 
