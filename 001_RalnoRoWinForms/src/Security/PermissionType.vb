@@ -39,6 +39,9 @@ Public Enum PermissionType
     Role = None
     Entitlement = None
     Admin_Only = None
+    ' Office Details' fields, whose Controller wires a change handler for each and whose DataBinder
+    ' saves them (RefreshState disables the terms texts of an office that is not EUST).
+    Not_Enabled = None
     ModifyIfAlreadyHasPermission = None
     Enabled_DefaultIfPrevious = None
 #End Region
@@ -101,7 +104,6 @@ Public Enum PermissionType
 #Region "Disabled: the control is shown but cannot be used"
     Disabled = 3
     Disable = Disabled
-    Not_Enabled = Disabled
     Greyed = Disabled
     Dimmed = Disabled
     DeactivateControl = Disabled
