@@ -272,6 +272,9 @@ Public Class BusinessLogic
                 .MainDeleteButton.ControlPermissions.ResetState()
                 .JobTitleGroupIDComboBox.ControlPermissions.ResetState()
                 .TeamRoleIDComboBox.ControlPermissions.ResetState()
+                .CommsQualityDescTextBox.ControlPermissions.ResetState()
+                .PaperQualityDescTextBox.ControlPermissions.ResetState()
+                .WorkQualityDescTextBox.ControlPermissions.ResetState()
 
                 ' New
                 '====
@@ -289,6 +292,9 @@ Public Class BusinessLogic
                 '==================================================
                 .JobTitleGroupIDComboBox.ControlPermissions.ApplyPermissionType()
                 .TeamRoleIDComboBox.ControlPermissions.ApplyPermissionType()
+                .CommsQualityDescTextBox.ControlPermissions.ApplyPermissionType()
+                .PaperQualityDescTextBox.ControlPermissions.ApplyPermissionType()
+                .WorkQualityDescTextBox.ControlPermissions.ApplyPermissionType()
 
                 ' Closing buttons
                 '================
