@@ -134,6 +134,13 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
         End If
         Dim window As ScreenWindow = ScreenDock.FindScreen(configuration)
         If window Is Nothing Then Exit Sub
+        If window Is ScreenDock.CurrentScreen AndAlso IsModal Then
+            ' Closed with its changes unsaved (Ctrl+W): the lock it put on the other screens and
+            ' the menus goes with it.
+            SetNonActiveWindows(PermissionType.Enabled)
+            LeftMenu.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            TopMenu.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        End If
         If window Is ScreenDock.CurrentScreen Then IsModal = False
         ScreenDock.RemoveScreen(window)
         Settings.WFSV.LogUserActivity.Invoke(String.Format("{0} Screen Closed", configuration.FullName))
