@@ -62,11 +62,12 @@ Namespace TeamHoliday.Editor
     End Sub
 
     ''' <summary>
-    ''' Save is granted only while there are unsaved changes; Cancel is always granted.
+    ''' Save is granted only while there are unsaved changes and every required (*) value is given;
+    ''' Cancel is always granted.
     ''' </summary>
     Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As WinForms.Constants.UserInteractionType = WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       With _cfg.Fields
-        If _cfg.DataBinder.IsDirty Then
+        If _cfg.DataBinder.IsDirty AndAlso Main_IsValid() Then
           .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Granted
           .MainCancelButton.Caption = "&Cancel"
         Else
@@ -76,6 +77,15 @@ Namespace TeamHoliday.Editor
         .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Granted
       End With
     End Sub
+
+    Public Function Main_IsValid() As Boolean
+      With _cfg.Fields
+        If Not .HolidayDateDatePicker.Value.HasValue Then Return False
+        If .HolidayNameTextBox.Value Is Nothing Then Return False
+        If Not .LocationIDComboBox.SelectedValue.HasValue Then Return False
+        Return True
+      End With
+    End Function
 
     Protected Function GetState() As State
       With _cfg.Fields
