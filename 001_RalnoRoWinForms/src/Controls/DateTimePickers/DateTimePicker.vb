@@ -184,7 +184,12 @@ Namespace Controls.DateTimePickers
 					Return
 				End If
 				_isMonthTen = False
-				MyBase.OnKeyDown(e)
+				Try
+					MyBase.OnKeyDown(e)
+				Catch ex As ArgumentOutOfRangeException
+					' Mono's Up or Down past MaxDate or MinDate throws; the date is held at the limit.
+					SetMonth(If(e.KeyCode = Keys.Down, MinDate, MaxDate))
+				End Try
 			End Sub
 			Private Sub SetMonth(value As Date)
 				If value >= MinDate AndAlso value <= MaxDate Then Me.Value = value
