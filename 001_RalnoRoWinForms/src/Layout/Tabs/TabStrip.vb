@@ -75,7 +75,8 @@ Public Class TabStrip
     End Sub
     ''' <summary>
     ''' Selects the default tab; with False (under any of its argument names) TabChanged is not
-    ''' raised, so the tab's content is not loaded.
+    ''' raised at once: a strip in a window loads the default tab's content once the screen's
+    ''' refresh is done (Daily Exchange Rates import, after its invalid rows are discarded).
     ''' </summary>
     Public Sub SelectDefaultTab(Optional resetTabIndex As Boolean = True, Optional makeVisible As Boolean? = Nothing, Optional shouldSelect As Boolean? = Nothing, Optional selectIfPrevious As Boolean? = Nothing)
         Dim isRaise As Boolean = If(makeVisible, If(shouldSelect, If(selectIfPrevious, resetTabIndex)))
@@ -86,6 +87,7 @@ Public Class TabStrip
             ' own Refresh, which TabChanged runs).
             If page IsNot Nothing AndAlso _tabDock.TabPages.Contains(page) AndAlso _tabDock.SelectedTab IsNot page Then
                 _tabDock.SelectedTab = page
+                If Not isRaise AndAlso _tabDock.IsHandleCreated Then _tabDock.BeginInvoke(New Action(AddressOf OnTabChanged))
             End If
         Finally
             _isRaiseTabChanged = True
