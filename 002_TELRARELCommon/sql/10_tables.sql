@@ -1515,6 +1515,7 @@ CREATE TABLE taxreturn (
     workflowtypeid int,
     irsconsent1datetime timestamp,
     irsconsent2datetime timestamp,
+    consentemailsentdatetime timestamp,
     compositeemailremoteserverid int,
     emailremoteserverid int,
     starteddate date,

@@ -455,7 +455,7 @@ LANGUAGE sql STABLE AS $$
            (r.correspondencestreetaddress)::varchar AS correspondencestreetaddress,
            (r.correspondencetown)::varchar AS correspondencetown,
            ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.correspondenceusstateid))::varchar AS correspondenceusstatecode,
-           t.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(t.emailaddress, ''), t.compositeemailaddress)::varchar AS emailaddress,
            t.firstname::varchar AS firstname,
            (COALESCE(r.correspondencestreetaddress, '') <> '')::boolean AS hascorrespondenceaddress,
            (COALESCE(r.residentialstreetaddress, '') <> '')::boolean AS hasresidentialaddress,
@@ -470,7 +470,7 @@ LANGUAGE sql STABLE AS $$
            (r.residentialstreetaddress)::varchar AS residentialstreetaddress,
            (r.residentialtown)::varchar AS residentialtown,
            ((SELECT s.usstatecode FROM usstate s WHERE s.usstateid = r.residentialusstateid))::varchar AS residentialusstatecode,
-           t.socialsecurityno::varchar AS socialsecurityno
+           COALESCE(NULLIF(t.socialsecurityno, ''), t.compositesocialsecurityno)::varchar AS socialsecurityno
     FROM client t
     LEFT JOIN LATERAL (SELECT x.* FROM taxreturn x WHERE x.clientid = t.clientid ORDER BY x.taxyear DESC, x.taxreturnid DESC LIMIT 1) r ON true
     WHERE (p_clientid IS NULL OR t.clientid = p_clientid)

@@ -580,7 +580,7 @@ LANGUAGE sql STABLE AS $$
            t.confirmeddatetime::timestamp AS confirmeddatetime,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            COALESCE(t.inclspouseynanswerid = 1, false) AS inclspouse_isyes,
-           j2.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(j2.emailaddress, ''), j2.compositeemailaddress)::varchar AS emailaddress,
            j2.phoneno::varchar AS phonenotext,
            concat_ws(', ', j1.lastname, j1.firstname)::varchar AS clientsortname
     FROM taxreturn t
@@ -598,6 +598,8 @@ LANGUAGE sql STABLE AS $$
            t.taxreturnid::int AS taxreturnid,
            t.clientid::int AS clientid
     FROM taxreturn t
+    -- the submitted returns with no data submission report yet
+    WHERE t.isconfirmed AND t.datasubmissionreportfilerefid IS NULL
     ORDER BY t.taxreturnid
 $$;
 
@@ -1236,6 +1238,8 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN remoteserver rs ON rs.remoteserverid = COALESCE(t.emailremoteserverid, j1.emailremoteserverid, o.emailremoteserverid, 1)
     CROSS JOIN (SELECT x.appnamespace FROM config x ORDER BY x.configid LIMIT 1) cf
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
+      -- the returns whose terms consent is Yes and whose consent email has not been sent
+      AND t.termsconsentynanswerid = 1 AND t.consentemailsentdatetime IS NULL
     ORDER BY t.taxreturnid
 $$;
 
@@ -2957,13 +2961,13 @@ CREATE FUNCTION usp_gettopdata_taxreturn(
 RETURNS TABLE (clientref varchar, emailaddress varchar, firstname varchar, hasusbankaccount boolean, lastname varchar, outputfilename varchar, outputfilepath varchar, socialsecurityno varchar, taxreturnid int, taxyear int, templateid int, topid_name varchar, topkey_name varchar, usbankaccountno varchar, usbankroutingno varchar, compositecorrespondencecounty varchar, compositecorrespondencepostcode varchar, compositecorrespondencetown varchar, cchbusinessunitname varchar, cchofficename varchar, cchreturngroupname varchar, hastaxcapitalgain boolean, hastaxproperty boolean, iscompositecorrespondenceus boolean, cchbankaccounttypename varchar, cchfilingstatusname varchar, feiecounty varchar, feiepostcode varchar, feietown varchar, presencetestenddateustext varchar, presenceteststartdateustext varchar, residentialcounty varchar, residentialpostcode varchar, residentialtown varchar, usdeparturedateustext varchar, feieyear int, isallfeie boolean, citizenrycchtaxcountrycode varchar, compositecorrespondencecchtaxcountrycode varchar, feiecchtaxcountrycode varchar, residentialcchtaxcountrycode varchar, bonafidepostcode varchar, bonafidetown varchar, hasbonafidebeenrentedtext boolean, hastaxpayment_us boolean, feie_usdamt numeric, residencestatusid_isbfr boolean, usornonus_medical_usdamt numeric, bonafidestreetaddress varchar, compositecorrespondencestreetaddress varchar, residentialstreetaddress varchar, bonafideusstatecode varchar, compositecorrespondenceusstatecode varchar, virtualcurrency_ynanswername varchar, spousebirthdateustext varchar, compositespousesocialsecurityno varchar, spousefirstname varchar, spouselastname varchar, cchoptimizationname varchar, fbarasset_isyes boolean, foreignaccount_isyes boolean, hasselfemploymenttaxexemption boolean, usreturndateustext varchar, feieemployername varchar, feie_isus boolean, residential_isus boolean, cchreturnversion int, irsstimulus2ndpayment_isyes boolean, irsstimuluspayment_isyes boolean, is2019orlater varchar, is2020orlater varchar, clientformattedname varchar, is2018orearlier varchar, birthdateustext varchar, occupation varchar, cchconfigurationsetname varchar, cchcountry varchar, hasnonusselfemploymentorpropertyincome boolean, irsstimulus2ndpaymentamt numeric, irsstimuluspaymentamt numeric, nonusselfemploymentcountrytext varchar, is2020orearlier varchar, inclspouse_isyes boolean, usornonus_charitycontributioncash_usdamt numeric, usornonus_nonusmortgageinterest_usdamt numeric, usornonus_personalpropertytax_usdamt numeric, usornonus_usmortgageinterest_usdamt numeric, compositecorrespondenceapartmentno varchar, compositevisatypetext varchar, middleinitial varchar, spouseemailaddress varchar, spousemiddleinitial varchar, spouseoccupation varchar, deletetemplateid int, hastaxdependent_matchanddelete boolean, hastaxdependent_matchandupdate boolean, ismatchanddeletereq boolean, hasusbankaccountno_matchanddelete boolean, prevusbankaccountno varchar, hasfeieemployment boolean, cchresidencetypename varchar, hastaxdividend_matchandupdate boolean, hastaxinterest_matchandupdate boolean, cchidentitytypename varchar, identityissuingusstatecode varchar, identityno varchar, spousecchidentitytypename varchar, spouseidentityissuingusstatecode varchar, spouseidentityno varchar, hastaxalimony_paid_matchanddelete boolean, hastaxalimony_paid_matchandupdate boolean, hastaxalimony_received_matchanddelete boolean, hsacontribution_isyes boolean, hsacontributionamt numeric, hastaxiracontribution_matchanddelete boolean, hastaxiracontribution_matchandupdate boolean, hsadistributionexpenseamt numeric, spousedependent_isyes boolean, spouse_isallfeie boolean, spousefeie_isus boolean, spousefeiecchtaxcountrycode varchar, spousefeiecounty varchar, spousefeiepostcode varchar, spousefeietown varchar, spousefeieemployername varchar, compositespousevisatypetext varchar, hasspousebonafidebeenrentedtext boolean, irsstimulus3rdpayment_isyes boolean, irsstimulus3rdpaymentamt numeric, is2021orearlier varchar, is2021orlater varchar, spousebonafidepostcode varchar, spousebonafidestreetaddress varchar, spousebonafidetown varchar, spousebonafideusstatecode varchar, spousecitizenrycchtaxcountrycode varchar, spousepresencetestenddateustext varchar, spousepresenceteststartdateustext varchar, spouseusdeparturedateustext varchar, spouseusreturndateustext varchar, hastaxfbar_matchandupdate boolean, hastaxselfemployment_matchanddelete boolean, hastaxselfemployment_matchandupdate boolean, hastaxpayment_usstateestimatetaxes boolean, hastaxpayment_usstateextensionpayment boolean, hastaxcharitycontribution boolean, hastaxcharitycontribution_fairmarketvalue5000orless boolean, hastaxcharitycontribution_fairmarketvaluegreatthan5000 boolean, ismarriedfilingjointly boolean, hastaxdependentprovider_matchanddelete boolean, hastaxdependentprovider_matchandupdate boolean, feie_cchemployertypename varchar, hasspousefeieemployment boolean, spousefeie_cchemployertypename varchar, hastaxpayment_prioryearbalance boolean, identityexpirydateustext varchar, identityissuedateustext varchar, spouseidentityexpirydateustext varchar, spouseidentityissuedateustext varchar, cchhsacoveragetypename varchar, is2022orlater varchar, cchtsjtypename_scha varchar, hasspouseselfemploymenttaxexemption boolean, spouse_cchoptimizationname varchar, feiefullstreetaddress varchar, spousefeiefullstreetaddress varchar, hastaxproperty_matchanddelete boolean, hastaxproperty_matchandupdate boolean, hasgeneraldata_matchanddelete boolean, hasinterest1099_matchanddelete boolean, hasinterest1099_matchandupdate boolean, hasrecoveryrebatecredit_matchandupdate boolean, hasschaitemizeddeductions_matchandupdate boolean, hasselfemployment_notus boolean, hastaxemployer_matchanddelete boolean, hastaxemployer_matchandupdate boolean, phonecodeandno varchar, feie_otheremployertypename varchar, spousefeie_otheremployertypename varchar, hasotherincome_matchandupdate boolean, livedinus_isyes boolean, spouselivedinus_isyes boolean, hasproforma boolean, hastaxdividend boolean, hastaxinterest boolean, iseustserviceline boolean, taxcontactuserinitials varchar, hasproformataxhomehistory_spouse boolean, hasproformataxhomehistory_taxpayer boolean, ippin varchar, spouseippin varchar, isversion5orgreater boolean, istaxfbar_suppressprinting boolean, hastaxfbar_matchanddelete boolean, compositecorrespondencecch3166countrycode varchar, compositefbarassetcountrytext varchar)
 LANGUAGE sql STABLE AS $$
     SELECT j1.clientref::varchar AS clientref,
-           j1.emailaddress::varchar AS emailaddress,
+           COALESCE(NULLIF(j1.emailaddress, ''), j1.compositeemailaddress)::varchar AS emailaddress,
            t.firstname::varchar AS firstname,
            false AS hasusbankaccount,
            t.lastname::varchar AS lastname,
            ('TaxReturn' || t.taxreturnid || '.xml')::varchar AS outputfilename,
            (SELECT c.generatorroot || '/Output' FROM config c LIMIT 1)::varchar AS outputfilepath,
-           j1.socialsecurityno::varchar AS socialsecurityno,
+           COALESCE(NULLIF(j1.socialsecurityno, ''), j1.compositesocialsecurityno)::varchar AS socialsecurityno,
            t.taxreturnid::int AS taxreturnid,
            t.taxyear::int AS taxyear,
            COALESCE(t.templateid, (SELECT min(tp.templateid) FROM template tp))::int AS templateid,
@@ -3365,7 +3369,8 @@ BEGIN
         VALUES (NULL)
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
     ELSE
-        UPDATE taxreturn SET updatedbyuid = NULL,
+        UPDATE taxreturn SET consentemailsentdatetime = localtimestamp,
+            updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE taxreturn.taxreturnid = p_taxreturnid;
         IF NOT FOUND THEN
@@ -5361,6 +5366,9 @@ BEGIN
         SELECT p_taxreturnid, p_filerefid, f.filesubtypeid, f.filesubtypeid IS DISTINCT FROM 16, p_webuid
         FROM (SELECT (SELECT r.filesubtypeid FROM fileref r WHERE r.filerefid = p_filerefid) AS filesubtypeid) f
         RETURNING taxreturnfile.taxreturnfileid INTO p_taxreturnfileid;
+        -- a Data Submission file is the return's data submission report
+        UPDATE taxreturn t SET datasubmissionreportfilerefid = p_filerefid
+        WHERE t.taxreturnid = p_taxreturnid AND EXISTS (SELECT FROM fileref r WHERE r.filerefid = p_filerefid AND r.filesubtypeid = 16);
     ELSE
         UPDATE taxreturnfile SET taxreturnid = p_taxreturnid,
             filerefid = p_filerefid,

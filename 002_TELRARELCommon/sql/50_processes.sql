@@ -60,7 +60,10 @@ CREATE TABLE exchangeratedateimport (
 CREATE FUNCTION usp_processcchclientexportlog_failure(p_clientexportlogid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL)
 RETURNS void LANGUAGE sql AS $$
     UPDATE cchclientexportlog l SET clientexportstatusid = 4, errormessage = p_errormessage, updateddatetime = localtimestamp
-    WHERE l.clientexportlogid = p_clientexportlogid
+    WHERE l.clientexportlogid = p_clientexportlogid;
+    -- a failed client is no longer ready to send: Export To CCH queues it again
+    UPDATE client c SET isreadytosendtocch = false
+    FROM cchclientexportlog l WHERE l.clientexportlogid = p_clientexportlogid AND c.clientid = l.clientid
 $$;
 
 CREATE FUNCTION usp_processcchclientexportlog_sent(p_clientexportlogid int DEFAULT NULL)
@@ -81,6 +84,9 @@ $$;
 CREATE FUNCTION usp_processcchtaxreturnexportlog_failure(p_taxreturnexportlogid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL)
 RETURNS TABLE (taxreturnexportlogid int)
 LANGUAGE sql AS $$
+    -- a failed return can be marked Ready To Send To CCH again
+    UPDATE taxreturn t SET isnotreadytosendtocch = true
+    FROM cchtaxreturnexportlog l WHERE l.taxreturnexportlogid = p_taxreturnexportlogid AND t.taxreturnid = l.taxreturnid;
     UPDATE cchtaxreturnexportlog l SET cchexportstatusid = 10, errormessage = p_errormessage, updateddatetime = localtimestamp
     WHERE l.taxreturnexportlogid = p_taxreturnexportlogid
     RETURNING l.taxreturnexportlogid
@@ -127,6 +133,8 @@ BEGIN
     END IF;
     INSERT INTO cchclientexportlog (clientid, clientref, clientexportstatusid, readytosendtocchbyuid, addedbyuid)
     SELECT c.clientid, c.clientref, 2, p_webuid, p_webuid FROM client c WHERE c.clientid = p_clientid;
+    -- the client export (job definition 257) and its notification (262) run in the next jobs run
+    UPDATE dbschedulejob j SET isimmediate = true, requestedbyuid = p_webuid WHERE j.jobdefid IN (257, 262) AND j.isactive;
 END $$;
 
 -- usp_ProcessClient_TeamMember: hands the team member's admin, salesperson and tax contact roles
@@ -525,6 +533,8 @@ BEGIN
     UPDATE taxreturn t SET isnotreadytosendtocch = false WHERE t.taxreturnid = p_taxreturnid;
     INSERT INTO cchtaxreturnexportlog (taxreturnid, clientid, cchexportstatusid, readytosendtocchbyuid, addedbyuid)
     SELECT t.taxreturnid, t.clientid, 9, p_webuid, p_webuid FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid;
+    -- the return export (job definition 256) and its notification (263) run in the next jobs run
+    UPDATE dbschedulejob j SET isimmediate = true, requestedbyuid = p_webuid WHERE j.jobdefid IN (256, 263) AND j.isactive;
 END $$;
 
 CREATE FUNCTION usp_processtaxreturn_resetcchexport(p_taxreturnid int DEFAULT NULL)
