@@ -563,8 +563,14 @@ BEGIN
         WHERE t.clientid = v_log.clientid AND t.taxyear = v_log.taxyear ORDER BY t.taxreturnid LIMIT 1;
     END IF;
     IF p_taxreturnid IS NULL THEN
-        INSERT INTO taxreturn (clientid, taxyear, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed)
-        VALUES (v_log.clientid, v_log.taxyear, 9, true, true, true)
+        -- as a started return: under the default TDO version, not yet ready to send to CCH, with its client's details
+        INSERT INTO taxreturn (clientid, taxyear, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed,
+            taxreturntypeid, isnotreadytosendtocch, cchreturnversion, starteddate,
+            firstname, middlename, lastname, birthdate, compositesocialsecurityno, phonecodecountryid, phoneno)
+        SELECT v_log.clientid, v_log.taxyear, 9, true, true, true,
+            (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1), true, 1, current_date,
+            c.firstname, c.middlename, c.lastname, c.birthdate, c.compositesocialsecurityno, c.phonecodecountryid, c.phoneno
+        FROM client c WHERE c.clientid = v_log.clientid
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
         UPDATE cchtaxreturnimportlog l SET cchimportstatusid = 1 WHERE l.taxreturnimportlogid = p_taxreturnimportlogid;
     ELSE
