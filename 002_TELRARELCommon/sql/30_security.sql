@@ -687,16 +687,17 @@ CREATE FUNCTION usp_permissions_getsqluser_missing()
 RETURNS TABLE (username varchar)
 LANGUAGE sql STABLE AS $$
     SELECT u.username FROM dbuser u
-    WHERE u.isactive AND u.dbusertypeid = 1 AND u.isnotsystem
+    WHERE u.isactive AND u.dbusertypeid = 1 AND u.isnotsystem AND NOT u.iswebuser
       AND NOT EXISTS (SELECT FROM pg_roles r WHERE r.rolname = telrarel_loginname(u.username))
     ORDER BY u.username
 $$;
 
+-- a login role is its own database user: the ones that can still log in with no active user
 CREATE FUNCTION usp_permissions_getsqluser_invalid()
 RETURNS TABLE (username varchar)
 LANGUAGE sql STABLE AS $$
-    SELECT substr(r.rolname, length(telrarel_loginname('')) + 1)::varchar FROM pg_roles r
-    WHERE r.rolname LIKE telrarel_loginname('') || '%'
+    SELECT r.rolname::varchar FROM pg_roles r
+    WHERE r.rolname LIKE telrarel_loginname('') || '%' AND r.rolcanlogin
       AND NOT EXISTS (SELECT FROM dbuser u WHERE u.isactive AND telrarel_loginname(u.username) = r.rolname)
     ORDER BY r.rolname
 $$;

@@ -326,9 +326,12 @@ LANGUAGE sql STABLE AS $$
     SELECT t.dbuserid::int AS dbuserid,
            COALESCE(t.isnotsystem, false) AS isnotsystem,
            t.username::varchar AS username,
-           false AS isallpasswordresetemailpending
+           -- a reset, verification or two-factor e-mail still to go: a missing login waits for it
+           COALESCE(t.dbuserstatusid IN (1, 3, 4, 5, 9, 13), false) AS isallpasswordresetemailpending
     FROM dbuser t
+    -- the active users who sign in with a SQL login (a web user signs in through the web site)
     WHERE (p_isnotsystem IS NOT TRUE OR t.isnotsystem)
+      AND t.isactive AND t.dbusertypeid = 1 AND NOT t.iswebuser
     ORDER BY t.dbuserid
 $$;
 

@@ -1014,7 +1014,7 @@ Namespace Microsoft.Data.SqlClient
     ''' <summary>
     ''' The T-SQL that the code sends as text, in its plainest PostgreSQL form: the edition query,
     ''' EXEC of a procedure, BACKUP DATABASE (a pg_dump) and the SQL login statements (a login is a PostgreSQL login role, which is
-    ''' its own database user, so CREATE/DROP USER have nothing left to do).
+    ''' its own database user, so CREATE USER has nothing left to do and DROP USER takes the role's login away).
     ''' </summary>
     Friend Module TSql
         Private Const NoOp As String = "SELECT 1 WHERE false"
@@ -1047,6 +1047,8 @@ Namespace Microsoft.Data.SqlClient
             If m.Success Then Return $"ALTER ROLE {m.Groups(1).Value} NOLOGIN"
             m = Regex.Match(s, "^DROP\s+LOGIN\s+(""[^""]*""|\w+)", RegexOptions.IgnoreCase)
             If m.Success Then Return $"DROP ROLE IF EXISTS {m.Groups(1).Value}"
+            m = Regex.Match(s, "^DROP\s+USER\s+(""[^""]*""|\w+)\s*$", RegexOptions.IgnoreCase)
+            If m.Success Then Return $"ALTER ROLE {m.Groups(1).Value} NOLOGIN"
             If Regex.IsMatch(s, "^(CREATE|DROP)\s+USER\s", RegexOptions.IgnoreCase) Then Return NoOp
             Return s
         End Function
