@@ -164,6 +164,7 @@ Public Class JobRepeatTests
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT rolcanlogin FROM pg_roles WHERE rolname = @p0", login)))
         Dim result = JobManager.Execute(jobID:=1144)
         Assert.DoesNotContain($"'{login}'", result.Information & result.ResultText)
+        CCHAxcessFixture.Sql($"DROP ROLE ""{login}""")
     End Sub
 
 End Class
