@@ -2482,6 +2482,9 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Client Price';
         END IF;
     END IF;
+    -- a fee is its letter's client's, for its engagement year, in its currency (the lists read them from the fee)
+    UPDATE clientprice cp SET calendaryear = e.calendaryear, clientid = e.clientid, currencyid = e.currencyid
+    FROM engagementletter e WHERE e.engagementletterid = cp.engagementletterid AND cp.clientpriceid = p_clientpriceid;
     RETURN QUERY SELECT p_clientpriceid;
 END $$;
 
@@ -2598,14 +2601,17 @@ RETURNS TABLE (questionscreenid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_questionscreenid IS NULL THEN
-        INSERT INTO questionscreen (ismenuitem, screenname, sortorder, winscreenid, caption, iseditor, addedbyuid)
-        VALUES (COALESCE(p_ismenuitem, false), p_screenname, p_sortorder, p_winscreenid, p_caption, COALESCE(p_iseditor, false), NULL)
+        -- A web screen's question set follows from its win screen.
+        INSERT INTO questionscreen (ismenuitem, screenname, sortorder, winscreenid, caption, iseditor, addedbyuid, questionid)
+        VALUES (COALESCE(p_ismenuitem, false), p_screenname, p_sortorder, p_winscreenid, p_caption, COALESCE(p_iseditor, false), NULL,
+            (SELECT w.questionid FROM winscreen w WHERE w.winscreenid = p_winscreenid))
         RETURNING questionscreen.questionscreenid INTO p_questionscreenid;
     ELSE
         UPDATE questionscreen SET ismenuitem = COALESCE(p_ismenuitem, false),
             screenname = p_screenname,
             sortorder = p_sortorder,
             winscreenid = p_winscreenid,
+            questionid = (SELECT w.questionid FROM winscreen w WHERE w.winscreenid = p_winscreenid),
             caption = p_caption,
             iseditor = COALESCE(p_iseditor, false),
             updatedbyuid = NULL,

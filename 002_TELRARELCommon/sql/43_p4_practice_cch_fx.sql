@@ -2189,6 +2189,9 @@ BEGIN
         VALUES (p_currencyid, NULL)
         RETURNING engagementletter.engagementletterid INTO p_engagementletterid;
     ELSE
+        -- a new currency removes the prices on the letter's client service fees (the editor warns of it)
+        UPDATE clientprice cp SET clientprice = NULL, currencyid = p_currencyid
+        WHERE cp.engagementletterid = p_engagementletterid AND cp.currencyid IS DISTINCT FROM p_currencyid;
         UPDATE engagementletter SET currencyid = p_currencyid,
             updatedbyuid = NULL,
             updateddatetime = localtimestamp

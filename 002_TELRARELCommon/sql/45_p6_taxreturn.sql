@@ -4841,13 +4841,13 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        -- A new tax return starts open, under the TDO version set up for its country (else the default one), as the first
+        -- A new tax return starts open, under the TDO version set for its country on Countries (else the default one), as the first
         -- version of its CCH return, not yet ready to send to CCH, with its client's details.
         INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid,
             taxreturntypeid, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed, isnotreadytosendtocch, cchreturnversion, starteddate,
             firstname, middlename, lastname, birthdate, compositesocialsecurityno, phonecodecountryid, phoneno)
         SELECT p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid,
-            COALESCE((SELECT ttc.taxreturntypeid FROM taxreturntypecountry ttc WHERE ttc.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
+            COALESCE((SELECT co.taxreturntypeid FROM country co WHERE co.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
             c.firstname, c.middlename, c.lastname, c.birthdate, c.compositesocialsecurityno, c.phonecodecountryid, c.phoneno
         FROM (SELECT) x LEFT JOIN client c ON c.clientid = p_clientid
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
@@ -5393,6 +5393,11 @@ BEGIN
         INSERT INTO taxreturntype (taxreturntypename, versionno, addedbyuid)
         VALUES (p_taxreturntypename, (SELECT COALESCE(max(x.versionno), 0) + 1 FROM taxreturntype x), NULL)
         RETURNING taxreturntype.taxreturntypeid INTO p_taxreturntypeid;
+        -- and every tax period and income type, active, as the seeded versions (its Details tabs untick them)
+        INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
+            SELECT p.taxperiodid, true, p_taxreturntypeid FROM taxperiod p ORDER BY p.taxperiodid;
+        INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid)
+            SELECT i.incometypeid, true, p_taxreturntypeid FROM incometype i ORDER BY i.incometypeid;
     ELSE
         UPDATE taxreturntype SET taxreturntypename = p_taxreturntypename,
             updatedbyuid = NULL,

@@ -190,9 +190,16 @@ LANGUAGE plpgsql AS $$
 DECLARE
     v_count int;
 BEGIN
+    -- each client priced that year gets its engagement letter for the new year (Not Ready To Send), which its prices go on
+    INSERT INTO engagementletter (clientid, calendaryear, officeid, currencyid)
+    SELECT DISTINCT ON (p.clientid) p.clientid, p_calendaryear, e.officeid, e.currencyid
+    FROM clientprice p JOIN engagementletter e ON e.engagementletterid = p.engagementletterid
+    WHERE p.calendaryear = (SELECT max(x.calendaryear) FROM clientprice x WHERE x.calendaryear < p_calendaryear)
+      AND NOT EXISTS (SELECT FROM engagementletter y WHERE y.clientid = p.clientid AND y.calendaryear = p_calendaryear)
+    ORDER BY p.clientid, e.engagementletterid DESC;
     INSERT INTO clientprice (engagementletterid, projecttypeid, projectcomplexityid, taxyearfrom, taxyearto,
         formqty, clientprice, standardprice, calendaryear, clientid, currencyid, prevyearcurrencyid)
-    SELECT p.engagementletterid, p.projecttypeid, p.projectcomplexityid, p.taxyearfrom, p.taxyearto, p.formqty,
+    SELECT (SELECT max(y.engagementletterid) FROM engagementletter y WHERE y.clientid = p.clientid AND y.calendaryear = p_calendaryear), p.projecttypeid, p.projectcomplexityid, p.taxyearfrom, p.taxyearto, p.formqty,
         p.clientprice, p.standardprice, p_calendaryear, p.clientid, p.currencyid, p.currencyid
     FROM clientprice p
     WHERE p.calendaryear = (SELECT max(x.calendaryear) FROM clientprice x WHERE x.calendaryear < p_calendaryear)
