@@ -1290,7 +1290,8 @@ LANGUAGE sql STABLE AS $$
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
-    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
+    -- its screen is its caption's (a help text is saved under a caption id)
+    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = COALESCE(t.screencontrolid, (SELECT c.screencontrolid FROM taxreturntypecaption c WHERE c.captionid = t.captionid AND c.screencontrolid IS NOT NULL ORDER BY c.taxreturntypeid DESC LIMIT 1))
     LEFT JOIN dbscreen s ON s.screenid = sc.screenid
     WHERE (p_helptextid IS NULL OR t.helptextid = p_helptextid)
       AND (p_screenid IS NULL OR sc.screenid = p_screenid)

@@ -2891,9 +2891,9 @@ LANGUAGE sql STABLE AS $$
            t.caption::varchar AS caption,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1)::varchar AS mastercaption,
-           -- no table gives a screen of the screen controls (dbscreen) its question set: none
-           NULL::int AS questionid,
-           NULL::varchar AS questiontext,
+           -- a screen's question set is its win screen's (the same screen name)
+           ws.questionid::int AS questionid,
+           (SELECT q.questiontext FROM question q WHERE q.questionid = ws.questionid)::varchar AS questiontext,
            t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
            t.cchimportquestioninfostatusid::int AS cchimportquestioninfostatusid,
            t.copyquestioninfostatusid::int AS copyquestioninfostatusid,
@@ -2903,12 +2903,14 @@ LANGUAGE sql STABLE AS $$
            (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.copyquestioninfostatusid)::varchar AS copyquestioninfostatusname,
            left(t.internalnotes, 50)::varchar AS shortinternalnotes,
            NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) AS isnotmastercaption,
-           t.helptextid::int AS helptextid,
+           -- a caption's help text is the one saved under its caption id (Help Text >> saves it so)
+           (SELECT h.helptextid FROM helptext h WHERE h.captionid = t.captionid ORDER BY h.helptextid LIMIT 1)::int AS helptextid,
            (t.screencontrolid IS NOT NULL) AS hasscreencontrolid,
-           (t.helptextid IS NOT NULL) AS hashelptextid
+           EXISTS (SELECT FROM helptext h WHERE h.captionid = t.captionid) AS hashelptextid
     FROM taxreturntypecaption t
     LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
     LEFT JOIN dbscreen s ON s.screenid = sc.screenid
+    LEFT JOIN winscreen ws ON ws.screenname = s.screenname
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
       AND (p_screenid IS NULL OR sc.screenid = p_screenid)
@@ -2916,8 +2918,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
       AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.caption, t.internalnotes) ILIKE '%' || p_dbsearchtext || '%')
-      AND (p_isnotmastercaption IS NULL OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) = p_isnotmastercaption)
-      AND (p_isnotextralabel IS NULL OR (t.screencontrolid IS NOT NULL) = p_isnotextralabel)
+      AND (p_isnotmastercaption IS NOT TRUE OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false))
+      AND (p_isnotextralabel IS NOT TRUE OR t.screencontrolid IS NOT NULL)
     ORDER BY t.taxreturntypecaptionid
 $$;
 

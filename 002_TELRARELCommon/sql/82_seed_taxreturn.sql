@@ -120,3 +120,38 @@ INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid)
     SELECT i.incometypeid, true, tt.taxreturntypeid FROM incometype i CROSS JOIN taxreturntype tt ORDER BY tt.taxreturntypeid, i.incometypeid;
 INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
     SELECT p.taxperiodid, true, tt.taxreturntypeid FROM taxperiod p CROSS JOIN taxreturntype tt ORDER BY tt.taxreturntypeid, p.taxperiodid;
+
+-- Help Text, Web Captions and CCH Export / Import Info in their plainest working form (their lists
+-- have no Add): the section editors' screens (one a win screen), a few of their controls with their
+-- captions under the seeded TDO version, a help text on one of them, and one CCH worksheet whose
+-- export fields are those controls, with one import section.
+INSERT INTO dbscreen (screenid, screenname, screenfullcaption)
+    SELECT w.winscreenid, w.screenname, q.questiontext || ' - ' || w.caption FROM winscreen w JOIN question q ON q.questionid = w.questionid ORDER BY w.winscreenid;
+SELECT setval(pg_get_serial_sequence('dbscreen', 'screenid'), 83);
+INSERT INTO dbscreencontrol (screencontrolid, screenid, controlname, controlfullname) VALUES
+    (1, 7, 'USBankYNANswerIDComboBox', 'Bank Account - Bank Account Details?'),
+    (2, 7, 'USBankAccountNoTextBox', 'Bank Account - US Bank Account No'),
+    (3, 36, 'USInterestYNAnswerIDComboBox', 'US Interest - US Bank Interest?'),
+    (4, 36, 'USInterestForm1099AnswerTypeIDComboBox', 'US Interest - Form 1099-INT for Any Account?'),
+    (5, 37, 'NonUSInterestYNAnswerIDComboBox', 'Non-US Interest - Non-US Bank Interest?');
+SELECT setval(pg_get_serial_sequence('dbscreencontrol', 'screencontrolid'), 5);
+INSERT INTO taxreturntypecaption (taxreturntypecaptionid, caption, captionid, taxreturntypeid, screencontrolid) VALUES
+    (1, 'Bank Account Details?', 1, 4, 1),
+    (2, 'US Bank Account No', 2, 4, 2),
+    (3, 'US Bank Interest?', 3, 4, 3),
+    (4, 'Form 1099-INT for Any Account?', 4, 4, 4),
+    (5, 'Non-US Bank Interest?', 5, 4, 5);
+SELECT setval(pg_get_serial_sequence('taxreturntypecaption', 'taxreturntypecaptionid'), 5);
+INSERT INTO helptext (helptextid, captionid, helptext, isactive) VALUES
+    (1, 3, 'Answer Yes if a US bank or broker paid you interest during the tax year.', true);
+SELECT setval(pg_get_serial_sequence('helptext', 'helptextid'), 1);
+INSERT INTO fragment (fragmentid, worksheetname, formattedfragmenttext) VALUES
+    (1, 'Interest Income', '<InterestIncome><USInterest/><NonUSInterest/></InterestIncome>');
+SELECT setval(pg_get_serial_sequence('fragment', 'fragmentid'), 1);
+INSERT INTO dbfragmentfield (fragmentfieldid, fragmentid, screencontrolid, sortorder, businesslogictext, iscomplete) VALUES
+    (1, 1, 3, 1, 'Yes exports the US interest rows.', false),
+    (2, 1, 5, 2, 'Yes exports the Non-US interest rows.', false);
+SELECT setval(pg_get_serial_sequence('dbfragmentfield', 'fragmentfieldid'), 2);
+INSERT INTO cchtaxreturnworksheetsection (taxreturnworksheetsectionid, fragmentid, worksheetsectionname, sortorder) VALUES
+    (1, 1, 'Interest Income', 1);
+SELECT setval(pg_get_serial_sequence('cchtaxreturnworksheetsection', 'taxreturnworksheetsectionid'), 1);
