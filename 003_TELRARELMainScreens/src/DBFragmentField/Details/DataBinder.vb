@@ -57,7 +57,9 @@ Namespace DBFragmentField.Details
 
                 'Get the data table and add boolean columns required by the Grid
 
-                With FragmentGrid_DATA.CacheItem.Data
+                ' CacheItem.Data hands out a copy, so the state columns go on the one the grid shows
+                Dim dtResultSet As DataTable = FragmentGrid_DATA.CacheItem.Data
+                With dtResultSet
 
                     ' Error rows are copied in through ItemArray, which maps values by column
                     ' position. These helper columns must therefore be added before the merge
@@ -138,7 +140,7 @@ Namespace DBFragmentField.Details
 
 
                 'Refresh the data
-                cfg_Fields.FragmentGrid.RefreshGrid(FragmentGrid_DATA.CacheItem.Data, Nothing)
+                cfg_Fields.FragmentGrid.RefreshGrid(dtResultSet, Nothing)
                 
                 'Refresh the ReadOnly / Editable / Hidden permissions
                 cfg_Fields.FragmentGrid.ControlPermissions.ApplyPermissionType()
@@ -180,7 +182,9 @@ Namespace DBFragmentField.Details
 
                 'Get the data table and add boolean columns required by the Grid
 
-                With DBFragmentFieldGrid_DATA.CacheItem.Data
+                ' CacheItem.Data hands out a copy, so the state columns go on the one the grid shows
+                Dim dtResultSet As DataTable = DBFragmentFieldGrid_DATA.CacheItem.Data
+                With dtResultSet
 
                     ' Added before the error merge for the same reason as in the other grids: the
                     ' ItemArray copy is positional, so the column set and order must match the
@@ -262,7 +266,7 @@ Namespace DBFragmentField.Details
 
 
                 'Refresh the data
-                cfg_Fields.DBFragmentFieldGrid.RefreshGrid(DBFragmentFieldGrid_DATA.CacheItem.Data, Nothing)
+                cfg_Fields.DBFragmentFieldGrid.RefreshGrid(dtResultSet, Nothing)
 
                 'Refresh the ReadOnly / Editable / Hidden permissions
                 cfg_Fields.DBFragmentFieldGrid.ControlPermissions.ApplyPermissionType()
@@ -304,7 +308,9 @@ Namespace DBFragmentField.Details
 
                 'Get the data table and add boolean columns required by the Grid
 
-                With CCHTaxReturnWorksheetSectionGrid_DATA.CacheItem.Data
+                ' CacheItem.Data hands out a copy, so the state columns go on the one the grid shows
+                Dim dtResultSet As DataTable = CCHTaxReturnWorksheetSectionGrid_DATA.CacheItem.Data
+                With dtResultSet
 
                     ' These must exist before error rows are copied in by ItemArray, and in the
                     ' same order as in the error table, because the copy is positional.
@@ -383,7 +389,7 @@ Namespace DBFragmentField.Details
 
 
                 'Refresh the data
-                cfg_Fields.CCHTaxReturnWorksheetSectionGrid.RefreshGrid(CCHTaxReturnWorksheetSectionGrid_DATA.CacheItem.Data, Nothing)
+                cfg_Fields.CCHTaxReturnWorksheetSectionGrid.RefreshGrid(dtResultSet, Nothing)
 
                 'Refresh the ReadOnly / Editable / Hidden permissions
                 cfg_Fields.CCHTaxReturnWorksheetSectionGrid.ControlPermissions.ApplyPermissionType()
@@ -425,7 +431,9 @@ Namespace DBFragmentField.Details
 
                 'Get the data table and add boolean columns required by the Grid
 
-                With CCHTaxReturnFieldGrid_DATA.CacheItem.Data
+                ' CacheItem.Data hands out a copy, so the state columns go on the one the grid shows
+                Dim dtResultSet As DataTable = CCHTaxReturnFieldGrid_DATA.CacheItem.Data
+                With dtResultSet
 
                     ' Must be added before the error merge and in the same order as in the error
                     ' table, since the ItemArray copy below maps values by position.
@@ -499,7 +507,7 @@ Namespace DBFragmentField.Details
 
 
                 'Refresh the data
-                cfg_Fields.CCHTaxReturnFieldGrid.RefreshGrid(CCHTaxReturnFieldGrid_DATA.CacheItem.Data, Nothing)
+                cfg_Fields.CCHTaxReturnFieldGrid.RefreshGrid(dtResultSet, Nothing)
 
                 'Refresh the ReadOnly / Editable / Hidden permissions
                 cfg_Fields.CCHTaxReturnFieldGrid.ControlPermissions.ApplyPermissionType()
