@@ -808,7 +808,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN engagementletter e ON e.engagementletterid = t.engagementletterid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_hasprice IS NULL OR (t.clientprice IS NOT NULL) = p_hasprice)
+      AND (p_hasprice IS NOT TRUE OR t.clientprice IS NOT NULL)
       AND (p_officeid IS NULL OR j2.officeid = p_officeid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
