@@ -5395,7 +5395,7 @@ BEGIN
         INSERT INTO taxreturntype (taxreturntypename, versionno, addedbyuid)
         VALUES (p_taxreturntypename, (SELECT COALESCE(max(x.versionno), 0) + 1 FROM taxreturntype x), NULL)
         RETURNING taxreturntype.taxreturntypeid INTO p_taxreturntypeid;
-        -- and every tax period and income type, active, as the seeded versions (its Details tabs untick them)
+        -- and every tax period and income type, active, as the seeded versions
         INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
             SELECT p.taxperiodid, true, p_taxreturntypeid FROM taxperiod p ORDER BY p.taxperiodid;
         INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid)
