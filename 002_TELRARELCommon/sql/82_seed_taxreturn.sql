@@ -122,12 +122,12 @@ INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
     SELECT p.taxperiodid, true, tt.taxreturntypeid FROM taxperiod p CROSS JOIN taxreturntype tt ORDER BY tt.taxreturntypeid, p.taxperiodid;
 
 -- Help Text, Web Captions and CCH Export / Import Info in their plainest working form (their lists
--- have no Add): the section editors' screens (one a win screen), a few of their controls with their
+-- have no Add): the section editors' screens (one for each win screen), a few of their controls with their
 -- captions under the seeded TDO version, a help text on one of them, and one CCH worksheet whose
 -- export fields are those controls, with one import section.
 INSERT INTO dbscreen (screenid, screenname, screenfullcaption)
     SELECT w.winscreenid, w.screenname, q.questiontext || ' - ' || w.caption FROM winscreen w JOIN question q ON q.questionid = w.questionid ORDER BY w.winscreenid;
-SELECT setval(pg_get_serial_sequence('dbscreen', 'screenid'), 83);
+SELECT setval(pg_get_serial_sequence('dbscreen', 'screenid'), (SELECT max(screenid) FROM dbscreen));
 INSERT INTO dbscreencontrol (screencontrolid, screenid, controlname, controlfullname) VALUES
     (1, 7, 'USBankYNANswerIDComboBox', 'Bank Account - Bank Account Details?'),
     (2, 7, 'USBankAccountNoTextBox', 'Bank Account - US Bank Account No'),
