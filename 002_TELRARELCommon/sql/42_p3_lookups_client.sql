@@ -808,7 +808,7 @@ LANGUAGE sql STABLE AS $$
     LEFT JOIN engagementletter e ON e.engagementletterid = t.engagementletterid
     WHERE (p_calendaryear IS NULL OR t.calendaryear = p_calendaryear)
       AND (p_clientid IS NULL OR t.clientid = p_clientid)
-      AND (p_hasprice IS NULL OR (t.clientprice IS NOT NULL) = p_hasprice)
+      AND (p_hasprice IS NOT TRUE OR t.clientprice IS NOT NULL)
       AND (p_officeid IS NULL OR j2.officeid = p_officeid)
       AND (p_projecttypeid IS NULL OR t.projecttypeid = p_projecttypeid)
       AND (p_taxcontactuid IS NULL OR j2.taxcontactuid = p_taxcontactuid)
@@ -1290,7 +1290,8 @@ LANGUAGE sql STABLE AS $$
            j1.filereffullname::varchar AS filereffullname
     FROM helptext t
     LEFT JOIN fileref j1 ON j1.filerefid = t.filerefid
-    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
+    -- its screen is its caption's (a help text is saved under a caption id)
+    LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = COALESCE(t.screencontrolid, (SELECT c.screencontrolid FROM taxreturntypecaption c WHERE c.captionid = t.captionid AND c.screencontrolid IS NOT NULL ORDER BY c.taxreturntypeid DESC LIMIT 1))
     LEFT JOIN dbscreen s ON s.screenid = sc.screenid
     WHERE (p_helptextid IS NULL OR t.helptextid = p_helptextid)
       AND (p_screenid IS NULL OR sc.screenid = p_screenid)
@@ -2482,6 +2483,9 @@ BEGIN
             RAISE EXCEPTION '* The % record could not be found. It may have been deleted by another user.', 'Client Price';
         END IF;
     END IF;
+    -- a fee is its letter's client's, for its engagement year, in its currency (the lists read them from the fee)
+    UPDATE clientprice cp SET calendaryear = e.calendaryear, clientid = e.clientid, currencyid = e.currencyid
+    FROM engagementletter e WHERE e.engagementletterid = cp.engagementletterid AND cp.clientpriceid = p_clientpriceid;
     RETURN QUERY SELECT p_clientpriceid;
 END $$;
 
@@ -2598,14 +2602,17 @@ RETURNS TABLE (questionscreenid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_questionscreenid IS NULL THEN
-        INSERT INTO questionscreen (ismenuitem, screenname, sortorder, winscreenid, caption, iseditor, addedbyuid)
-        VALUES (COALESCE(p_ismenuitem, false), p_screenname, p_sortorder, p_winscreenid, p_caption, COALESCE(p_iseditor, false), NULL)
+        -- A web screen's question set follows from its win screen.
+        INSERT INTO questionscreen (ismenuitem, screenname, sortorder, winscreenid, caption, iseditor, addedbyuid, questionid)
+        VALUES (COALESCE(p_ismenuitem, false), p_screenname, p_sortorder, p_winscreenid, p_caption, COALESCE(p_iseditor, false), NULL,
+            (SELECT w.questionid FROM winscreen w WHERE w.winscreenid = p_winscreenid))
         RETURNING questionscreen.questionscreenid INTO p_questionscreenid;
     ELSE
         UPDATE questionscreen SET ismenuitem = COALESCE(p_ismenuitem, false),
             screenname = p_screenname,
             sortorder = p_sortorder,
             winscreenid = p_winscreenid,
+            questionid = (SELECT w.questionid FROM winscreen w WHERE w.winscreenid = p_winscreenid),
             caption = p_caption,
             iseditor = COALESCE(p_iseditor, false),
             updatedbyuid = NULL,

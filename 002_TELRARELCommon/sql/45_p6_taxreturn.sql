@@ -2895,9 +2895,9 @@ LANGUAGE sql STABLE AS $$
            t.caption::varchar AS caption,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
            (SELECT m.caption FROM taxreturntypecaption m JOIN taxreturntype mt ON mt.taxreturntypeid = m.taxreturntypeid AND mt.ismaster WHERE m.captionid = t.captionid ORDER BY m.taxreturntypecaptionid LIMIT 1)::varchar AS mastercaption,
-           -- no table gives a screen of the screen controls (dbscreen) its question set: none
-           NULL::int AS questionid,
-           NULL::varchar AS questiontext,
+           -- a screen's question set is its win screen's (the same screen name)
+           ws.questionid::int AS questionid,
+           (SELECT q.questiontext FROM question q WHERE q.questionid = ws.questionid)::varchar AS questiontext,
            t.cchexportquestioninfostatusid::int AS cchexportquestioninfostatusid,
            t.cchimportquestioninfostatusid::int AS cchimportquestioninfostatusid,
            t.copyquestioninfostatusid::int AS copyquestioninfostatusid,
@@ -2907,12 +2907,14 @@ LANGUAGE sql STABLE AS $$
            (SELECT x.questioninfostatusname FROM questioninfostatus x WHERE x.questioninfostatusid = t.copyquestioninfostatusid)::varchar AS copyquestioninfostatusname,
            left(t.internalnotes, 50)::varchar AS shortinternalnotes,
            NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) AS isnotmastercaption,
-           t.helptextid::int AS helptextid,
+           -- a caption's help text is the one saved under its caption id (Help Text >> saves it so)
+           (SELECT h.helptextid FROM helptext h WHERE h.captionid = t.captionid ORDER BY h.helptextid LIMIT 1)::int AS helptextid,
            (t.screencontrolid IS NOT NULL) AS hasscreencontrolid,
-           (t.helptextid IS NOT NULL) AS hashelptextid
+           EXISTS (SELECT FROM helptext h WHERE h.captionid = t.captionid) AS hashelptextid
     FROM taxreturntypecaption t
     LEFT JOIN dbscreencontrol sc ON sc.screencontrolid = t.screencontrolid
     LEFT JOIN dbscreen s ON s.screenid = sc.screenid
+    LEFT JOIN winscreen ws ON ws.screenname = s.screenname
     WHERE (p_taxreturntypecaptionid IS NULL OR t.taxreturntypecaptionid = p_taxreturntypecaptionid)
       AND (p_taxreturntypeid IS NULL OR t.taxreturntypeid = p_taxreturntypeid)
       AND (p_screenid IS NULL OR sc.screenid = p_screenid)
@@ -2920,8 +2922,8 @@ LANGUAGE sql STABLE AS $$
       AND (p_cchimportquestioninfostatusid IS NULL OR t.cchimportquestioninfostatusid = p_cchimportquestioninfostatusid)
       AND (p_copyquestioninfostatusid IS NULL OR t.copyquestioninfostatusid = p_copyquestioninfostatusid)
       AND (p_dbsearchtext IS NULL OR concat_ws(' ', t.caption, t.internalnotes) ILIKE '%' || p_dbsearchtext || '%')
-      AND (p_isnotmastercaption IS NULL OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false) = p_isnotmastercaption)
-      AND (p_isnotextralabel IS NULL OR (t.screencontrolid IS NOT NULL) = p_isnotextralabel)
+      AND (p_isnotmastercaption IS NOT TRUE OR NOT COALESCE((SELECT tt.ismaster FROM taxreturntype tt WHERE tt.taxreturntypeid = t.taxreturntypeid), false))
+      AND (p_isnotextralabel IS NOT TRUE OR t.screencontrolid IS NOT NULL)
     ORDER BY t.taxreturntypecaptionid
 $$;
 
@@ -4846,13 +4848,13 @@ RETURNS TABLE (taxreturnid int)
 LANGUAGE plpgsql AS $$
 BEGIN
     IF p_taxreturnid IS NULL THEN
-        -- A new tax return starts open, under the TDO version set up for its country (else the default one), as the first
+        -- A new tax return starts open, under the TDO version set for its country on Countries (else the default one), as the first
         -- version of its CCH return, not yet ready to send to CCH, with its client's details.
         INSERT INTO taxreturn (clientid, taxyear, proformaynanswerid, validatebirthdate, compositevalidatesocialsecurityno, copyfromynanswerid, fromtaxreturnid, countryid, consentynanswerid, addedbyuid,
             taxreturntypeid, taxreturnstatusid, isnotcomplete, isnotcancelled, isnotconfirmed, isnotreadytosendtocch, cchreturnversion, starteddate,
             firstname, middlename, lastname, birthdate, compositesocialsecurityno, phonecodecountryid, phoneno)
         SELECT p_clientid, p_taxyear, p_proformaynanswerid, p_validatebirthdate, p_compositevalidatesocialsecurityno, p_copyfromynanswerid, p_fromtaxreturnid, p_countryid, p_consentynanswerid, p_webuid,
-            COALESCE((SELECT ttc.taxreturntypeid FROM taxreturntypecountry ttc WHERE ttc.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
+            COALESCE((SELECT co.taxreturntypeid FROM country co WHERE co.countryid = p_countryid), (SELECT cf.defaulttaxreturntypeid FROM config cf ORDER BY cf.configid LIMIT 1)), 1, true, true, true, true, 1, current_date,
             c.firstname, c.middlename, c.lastname, c.birthdate, c.compositesocialsecurityno, c.phonecodecountryid, c.phoneno
         FROM (SELECT) x LEFT JOIN client c ON c.clientid = p_clientid
         RETURNING taxreturn.taxreturnid INTO p_taxreturnid;
@@ -5401,6 +5403,11 @@ BEGIN
         INSERT INTO taxreturntype (taxreturntypename, versionno, addedbyuid)
         VALUES (p_taxreturntypename, (SELECT COALESCE(max(x.versionno), 0) + 1 FROM taxreturntype x), NULL)
         RETURNING taxreturntype.taxreturntypeid INTO p_taxreturntypeid;
+        -- and every tax period and income type, active, as the seeded versions
+        INSERT INTO taxreturntypetaxperiod (taxperiodid, isactive, taxreturntypeid)
+            SELECT p.taxperiodid, true, p_taxreturntypeid FROM taxperiod p ORDER BY p.taxperiodid;
+        INSERT INTO taxreturntypeincometype (incometypeid, isactive, taxreturntypeid)
+            SELECT i.incometypeid, true, p_taxreturntypeid FROM incometype i ORDER BY i.incometypeid;
     ELSE
         UPDATE taxreturntype SET taxreturntypename = p_taxreturntypename,
             updatedbyuid = NULL,
