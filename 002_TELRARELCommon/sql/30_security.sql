@@ -356,7 +356,8 @@ $$;
 
 -- usp_Permissions_GetDBUser_List: the users screen's list. A user is active in full (composite)
 -- when active, neither locked nor inactive and not past their end date; the team role and tax
--- authority filters go through the user's team roles.
+-- authority filters go through the user's team roles. A row has the View Related drop-down when
+-- one of its items (admin password reset, two-factor setup email) applies.
 CREATE FUNCTION usp_permissions_getdbuser_list(
     p_dbsearchtext varchar DEFAULT NULL,
     p_userroleid int DEFAULT NULL,
@@ -370,7 +371,7 @@ LANGUAGE sql STABLE AS $$
         r.userrolename, t.isnotsystem, t.iswebuser, p_filtertaxauthorityid, p_filterteamroleid,
         j1.jobtitlename, j2.locationname, j3.usergroupname, 0, false, t.nextworkingdate, t.enddate,
         t.startdate, CASE WHEN a.iscompositeactive THEN 1 ELSE 3 END, t.hastwofactor, t.cafno,
-        t.cpano, t.ptinno, false, false, t.isactive AND t.isnotsystem,
+        t.cpano, t.ptinno, false, t.isactive AND (t.isnotsystem OR t.hastwofactor), t.isactive AND t.isnotsystem,
         t.dbuserstatusid IN (8, 9, 10), a.iscompositeactive, t.dbuserstatusid IN (1, 2),
         (CASE t.dbuserstatusid WHEN 1 THEN 'Verify Email Pending' WHEN 2 THEN 'Not Verified'
             WHEN 3 THEN 'Password Reset Email Pending' WHEN 4 THEN 'Two Factor Email Pending'

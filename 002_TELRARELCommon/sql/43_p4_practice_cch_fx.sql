@@ -1051,7 +1051,7 @@ RETURNS TABLE (assignedtouserdisplayname varchar, assignedtoworkflowstatusname v
 LANGUAGE sql STABLE AS $$
     SELECT v.assignedtouserdisplayname::varchar AS assignedtouserdisplayname,
            v.assignedtoworkflowstatusname::varchar AS assignedtoworkflowstatusname,
-           (CASE WHEN v.inhousekpistatusid = 4 THEN 'In house KPI exceeded' WHEN v.inhousekpistatusid = 3 THEN 'In house KPI at risk' WHEN v.rolekpistatusid = 4 THEN 'Team role KPI exceeded' END)::varchar AS atrisktext,
+           (CASE WHEN v.inhousekpistatusid = 4 THEN 'In house KPI exceeded' WHEN v.rolekpistatusid = 4 THEN 'Team role KPI exceeded' WHEN v.inhousekpistatusid = 3 THEN 'In house KPI at risk' END)::varchar AS atrisktext,
            v.inhousedays::numeric AS inhousedays,
            (ki.kpistatusname)::varchar AS inhousekpistatusname,
            v.nextworkingdate::date AS nextworkingdate,
@@ -1400,10 +1400,10 @@ $$;
 -- usp_GetProjectComplexityValue (get-entity)
 CREATE FUNCTION usp_getprojectcomplexityvalue(
     p_projectcomplexitytypeid int DEFAULT NULL)
-RETURNS TABLE (maxvalue numeric, minvalue numeric, projectcomplexityid int, projectcomplexitytypeid int, projectcomplexityvalueid int)
+RETURNS TABLE (maxvalue int, minvalue int, projectcomplexityid int, projectcomplexitytypeid int, projectcomplexityvalueid int)
 LANGUAGE sql STABLE AS $$
-    SELECT t.maxvalue::numeric AS maxvalue,
-           t.minvalue::numeric AS minvalue,
+    SELECT t.maxvalue::int AS maxvalue,
+           t.minvalue::int AS minvalue,
            t.projectcomplexityid::int AS projectcomplexityid,
            t.projectcomplexitytypeid::int AS projectcomplexitytypeid,
            t.projectcomplexityvalueid::int AS projectcomplexityvalueid
@@ -1694,7 +1694,7 @@ LANGUAGE sql STABLE AS $$
                COALESCE(a.leaveallowance, l.defaultleaveallowance, 0) AS leaveallowance,
                COALESCE(a.sickleaveallowance, l.defaultsickleaveallowance, 0) AS sickleaveallowance,
                (SELECT count(*) FROM teamholiday h WHERE h.locationid = COALESCE(a.locationid, u.locationid) AND extract(year FROM h.holidaydate) = k.leaveyear
-                  AND telrarel_workingdaycount(k.dbuserid, h.holidaydate, h.holidaydate) = 1) AS holidays,
+                  AND CASE WHEN u.workpatternid = 2 THEN extract(dow FROM h.holidaydate) BETWEEN 0 AND 4 ELSE extract(isodow FROM h.holidaydate) BETWEEN 1 AND 5 END) AS holidays,
                (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, v.todate)) FROM teamleave v
                 WHERE v.teammemberuid = k.dbuserid AND v.leaveyear = k.leaveyear AND v.approveddatetime IS NOT NULL AND v.leavetypeid = 1) AS leavedays,
                (SELECT sum(telrarel_workingdaycount(v.teammemberuid, v.fromdate, least(v.todate, current_date))) FROM teamleave v
@@ -2988,9 +2988,13 @@ CREATE FUNCTION usp_savetimesheet(
 RETURNS TABLE (timesheetid int)
 LANGUAGE plpgsql AS $$
 BEGIN
+    -- the entry keeps its project's client and its type's flags, which the editor reads back
     IF p_timesheetid IS NULL THEN
-        INSERT INTO timesheet (costcentreid, projectid, teammemberuid, timesheetdate, timesheethours, timesheettypeid, timesheetsubtypeid, addedbyuid)
-        VALUES (p_costcentreid, p_projectid, p_teammemberuid, p_timesheetdate, p_timesheethours, p_timesheettypeid, p_timesheetsubtypeid, NULL)
+        INSERT INTO timesheet (costcentreid, projectid, teammemberuid, timesheetdate, timesheethours, timesheettypeid, timesheetsubtypeid, clientid, isinternal, isproject, addedbyuid)
+        VALUES (p_costcentreid, p_projectid, p_teammemberuid, p_timesheetdate, p_timesheethours, p_timesheettypeid, p_timesheetsubtypeid,
+            (SELECT p.clientid FROM project p WHERE p.projectid = p_projectid),
+            COALESCE((SELECT tt.isinternal FROM timesheettype tt WHERE tt.timesheettypeid = p_timesheettypeid), false),
+            COALESCE((SELECT tt.isproject FROM timesheettype tt WHERE tt.timesheettypeid = p_timesheettypeid), false), NULL)
         RETURNING timesheet.timesheetid INTO p_timesheetid;
     ELSE
         UPDATE timesheet SET costcentreid = p_costcentreid,
@@ -3000,6 +3004,9 @@ BEGIN
             timesheethours = p_timesheethours,
             timesheettypeid = p_timesheettypeid,
             timesheetsubtypeid = p_timesheetsubtypeid,
+            clientid = (SELECT p.clientid FROM project p WHERE p.projectid = p_projectid),
+            isinternal = COALESCE((SELECT tt.isinternal FROM timesheettype tt WHERE tt.timesheettypeid = p_timesheettypeid), false),
+            isproject = COALESCE((SELECT tt.isproject FROM timesheettype tt WHERE tt.timesheettypeid = p_timesheettypeid), false),
             updatedbyuid = NULL,
             updateddatetime = localtimestamp
         WHERE timesheet.timesheetid = p_timesheetid;

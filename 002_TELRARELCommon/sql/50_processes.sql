@@ -289,25 +289,29 @@ RETURNS void LANGUAGE sql AS $$
     WHERE l.legacyprojectid = p_legacyprojectid
 $$;
 
--- usp_ProcessProject_Copy: the client's projects of one tax year are copied to another.
+-- usp_ProcessProject_Copy: the client's projects of one tax year are copied to another, each
+-- added as usp_SaveProject adds a project (status, file holder, team role, due date), its name
+-- with the new year for the old.
 CREATE FUNCTION usp_processproject_copy(p_clientid int DEFAULT NULL, p_copyfromtaxyear int DEFAULT NULL, p_copytotaxyear int DEFAULT NULL)
 RETURNS void
 LANGUAGE plpgsql AS $$
 DECLARE
-    v_count int;
+    v_count int := 0;
+    r project%ROWTYPE;
 BEGIN
     IF p_copyfromtaxyear = p_copytotaxyear THEN
         RAISE EXCEPTION '* The tax year to copy to must differ from the tax year to copy from';
     END IF;
-    INSERT INTO project (cchformid, filingmethodid, formqty, projectcomplexityid, projectname, projecttypeid,
-        taxyearfrom, taxyearto, clientid, officeid, workflowtypeid, isnotcomplete)
-    SELECT p.cchformid, p.filingmethodid, p.formqty, p.projectcomplexityid, p.projectname, p.projecttypeid,
-        p_copytotaxyear, p_copytotaxyear, p.clientid, p.officeid, p.workflowtypeid, true
-    FROM project p
+    FOR r IN SELECT * FROM project p
     WHERE p.clientid = p_clientid AND p.taxyearfrom = p_copyfromtaxyear AND p.parentprojectid IS NULL
       AND NOT EXISTS (SELECT FROM project q WHERE q.clientid = p.clientid AND q.taxyearfrom = p_copytotaxyear
-                      AND q.projecttypeid IS NOT DISTINCT FROM p.projecttypeid);
-    GET DIAGNOSTICS v_count = ROW_COUNT;
+                      AND q.projecttypeid IS NOT DISTINCT FROM p.projecttypeid)
+    LOOP
+        PERFORM usp_saveproject(p_cchformid => r.cchformid, p_filingmethodid => r.filingmethodid, p_formqty => r.formqty,
+            p_projectcomplexityid => r.projectcomplexityid, p_projectname => replace(r.projectname, p_copyfromtaxyear::text, p_copytotaxyear::text),
+            p_projecttypeid => r.projecttypeid, p_taxyearfrom => p_copytotaxyear, p_taxyearto => p_copytotaxyear, p_clientid => r.clientid);
+        v_count := v_count + 1;
+    END LOOP;
     RAISE NOTICE '% project(s) copied to %', v_count, p_copytotaxyear;
 END $$;
 

@@ -121,8 +121,9 @@ LANGUAGE sql AS $$
     UPDATE client c SET taxreturnremindersentdatetime = localtimestamp WHERE c.clientid = p_clientid RETURNING c.clientid
 $$;
 
--- Timesheet compliance: each working day (Monday to Friday) of each active user in the range,
--- with the hours booked against the user's working hours.
+-- Timesheet compliance: each working day (as the leave counts them: the work pattern's days that
+-- are not public holidays of the user's location) of each active user in the range, not on
+-- approved leave, with the hours booked against the user's working hours.
 CREATE FUNCTION usp_gettimesheetkpi_list(
     p_datefrom date DEFAULT NULL,
     p_dateto date DEFAULT NULL,
@@ -151,7 +152,9 @@ LANGUAGE sql STABLE AS $$
         LEFT JOIN jobtitlegroup jg ON jg.jobtitlegroupid = jt.jobtitlegroupid
         LEFT JOIN location l ON l.locationid = u.locationid
         LEFT JOIN usergroup ug ON ug.usergroupid = u.usergroupid
-        WHERE u.isactive AND extract(isodow FROM d) < 6
+        WHERE u.isactive AND telrarel_workingdaycount(u.dbuserid, d::date, d::date) = 1
+          AND NOT EXISTS (SELECT FROM teamleave v WHERE v.teammemberuid = u.dbuserid AND d::date BETWEEN v.fromdate AND v.todate
+                          AND v.approveddatetime IS NOT NULL)
           AND (p_teammemberuid IS NULL OR u.dbuserid = p_teammemberuid)
           AND (p_locationid IS NULL OR u.locationid = p_locationid)
           AND (p_jobtitlegroupid IS NULL OR jt.jobtitlegroupid = p_jobtitlegroupid)

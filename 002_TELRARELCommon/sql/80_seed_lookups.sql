@@ -1838,6 +1838,22 @@ INSERT INTO maritalstatus (maritalstatusid, maritalstatusname) VALUES
     (4, 'Other');
 SELECT setval(pg_get_serial_sequence('maritalstatus', 'maritalstatusid'), 4);
 
+-- Project types' default due month and extension types' due month pick from these.
+INSERT INTO monthofyear (monthofyearid, monthname) VALUES
+    (1, 'January'),
+    (2, 'February'),
+    (3, 'March'),
+    (4, 'April'),
+    (5, 'May'),
+    (6, 'June'),
+    (7, 'July'),
+    (8, 'August'),
+    (9, 'September'),
+    (10, 'October'),
+    (11, 'November'),
+    (12, 'December');
+SELECT setval(pg_get_serial_sequence('monthofyear', 'monthofyearid'), 12);
+
 INSERT INTO nationalitytype (nationalitytypeid, nationalitytypename) VALUES
     (1, 'American'),
     (2, 'American With Dual Nationality'),
@@ -2088,6 +2104,16 @@ INSERT INTO timesheettype (timesheettypeid, timesheettypename) VALUES
     (2, 'Internal Task'),
     (3, 'Missing');
 SELECT setval(pg_get_serial_sequence('timesheettype', 'timesheettypeid'), 3);
+
+-- Work Locations require one.
+INSERT INTO timezone (timezoneid, timezonename) VALUES
+    (1, 'GMT Standard Time'),
+    (2, 'Eastern Standard Time'),
+    (3, 'Central Standard Time'),
+    (4, 'Mountain Standard Time'),
+    (5, 'Pacific Standard Time'),
+    (6, 'W. Europe Standard Time');
+SELECT setval(pg_get_serial_sequence('timezone', 'timezoneid'), 6);
 
 INSERT INTO trafficlight (trafficlightid, trafficlightname) VALUES
     (1, 'Green'),
