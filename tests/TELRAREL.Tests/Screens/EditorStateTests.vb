@@ -98,13 +98,14 @@ Public Class EditorStateTests
 
         ' A letter awaiting its terms, to a client of that office.
         Dim email As String = Guid.NewGuid().ToString("N").Substring(0, 8) & "@127.0.0.1"
-        Execute("UPDATE config SET engagementlettertermsinfotext = COALESCE(engagementlettertermsinfotext, 'Information');" &
-                "INSERT INTO client (firstname, lastname, emailaddress, officeid, isactive) VALUES ('Ann', 'Client', @p0, 1, true);" &
+        ' The shared attachment text, as Engagement Letter & Info saves it (which expires the cached config).
+        Assert.True(RENNONOR.DataLayer.Config_EngagementLetter.Save(1, "Dear client", "Information").Success)
+        Execute("INSERT INTO client (firstname, lastname, emailaddress, officeid, isactive) VALUES ('Ann', 'Client', @p0, 1, true);" &
                 "INSERT INTO engagementletter (clientid, officeid, calendaryear) SELECT clientid, 1, 2026 FROM client WHERE emailaddress = @p0", email)
-        Dim start As Date = Date.Now
+        Dim before As New HashSet(Of String)(IO.Directory.GetFiles("/tmp/telrarel-mail/new"))
         Dim result = JobManager.Execute(jobID:=1530)
         Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
-        Dim mails = From file In New IO.DirectoryInfo("/tmp/telrarel-mail/new").GetFiles() Where file.LastWriteTime >= start.AddSeconds(-1) Select IO.File.ReadAllText(file.FullName)
+        Dim mails = From file In IO.Directory.GetFiles("/tmp/telrarel-mail/new") Where Not before.Contains(file) Select IO.File.ReadAllText(file)
         Assert.Contains(mails, Function(m) m.Contains(email) AndAlso m.Contains($"<p>{text}</p>"))
     End Sub
 
