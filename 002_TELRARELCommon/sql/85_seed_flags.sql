@@ -46,7 +46,7 @@ UPDATE lasttaxfileyeartype SET isneverorother = (lasttaxfileyeartypeid IN (2, 3)
 UPDATE lifeinsurancetype SET iswholelife = (lifeinsurancetypeid = 2);
 UPDATE livedwith SET ispartyear = (livedwithid = 2);
 UPDATE maritalstatus SET ismarried = (maritalstatusid = 1), isother = (maritalstatusid = 4);
-UPDATE nationalitytype SET isamerican = (nationalitytypeid IN (1, 2)), isother = (nationalitytypeid = 3);
+UPDATE nationalitytype SET isamerican = (nationalitytypeid = 1), isother = (nationalitytypeid = 3);
 UPDATE pensioncontributiontype SET ismorethanemployer = (pensioncontributiontypeid = 2),
     isnotmorethanemployer = (pensioncontributiontypeid <> 2);
 UPDATE pensiontype SET isdefinedcontribution = (pensiontypeid = 2);

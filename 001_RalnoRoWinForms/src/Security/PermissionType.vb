@@ -1,8 +1,8 @@
 Namespace Security
 ''' <summary>
 ''' A control's permission, from the most restrictive (the lower value) up: AccessDenied, Hidden,
-''' Disabled, ReadOnly, Enabled; None takes no part. ControlPermissions says how its layers combine.
-''' Callers name the values in many ways; each name below is an alias of one of the six values,
+''' Disabled, ReadOnly, Selectable, Enabled; None takes no part. ControlPermissions says how its layers combine.
+''' Callers name the values in many ways; each name below is an alias of one of the seven values,
 ''' grouped by meaning.
 ''' </summary>
 Public Enum PermissionType
@@ -184,8 +184,11 @@ Public Enum PermissionType
     DenyEditable = [ReadOnly]
     NoEdit = [ReadOnly]
 #End Region
+#Region "Selectable: the control can be used but is not Editable (Gift's Save while the gift is invalid: clicked, it saves nothing)"
+    Selectable = 5
+#End Region
 #Region "Enabled: full access: the control can be used"
-    Enabled = 5
+    Enabled = 6
     ' The employer combo of a stock option once its tax return's list is loaded, before one is picked.
     NO_VALUE_SELECTED = Enabled
     Access = Enabled
@@ -300,7 +303,6 @@ Public Enum PermissionType
     Save = Enabled
     SeeEnable = Enabled
     [Select] = Enabled
-    Selectable = Enabled
     SelectListAvailableValuesOnly = Enabled
     SetAllowedEnabled = Enabled
     Show = Enabled

@@ -62,7 +62,7 @@ Namespace Global.TELRAREL.Main
 
         ''' <summary>
         ''' Checks the user name and password with the Security web service and, when it asks for one,
-        ''' the two-factor access code; then makes the user WFSV.CurrentUser. A refusal is shown to the
+        ''' the two-factor access code; then makes the user WFSV.CurrentUser, with its change log option. A refusal is shown to the
         ''' user and gives False.
         ''' </summary>
         Public Shared Function Verify(userName As String, password As String) As Boolean
@@ -81,6 +81,9 @@ Namespace Global.TELRAREL.Main
 
             SignIn.UserName = userName
             WFSV.CurrentUser = LoadCurrentUser(dbUserID.Value)
+            ' The user's Change Log option (User Options), which the silos read to log their saves.
+            Dim security As CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(dbUserID.Value)
+            If security.Success AndAlso security.IsSingleRow Then RENNONOR.HasChangeLog = security.Data.Rows(0).Field(Of Boolean)(DAL.Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
             WFSV.LogUserActivity.Invoke($"{userName} logged in")
             Return True
         End Function
