@@ -1023,6 +1023,8 @@ LANGUAGE sql STABLE AS $$
            (p_taxpropertyid)::int AS taxpropertyid,
            COALESCE(t.isother, false) AS isother
     FROM expensetype t
+    -- The property expense types: in no category (US, Non US, FEIE) and not self-employment
+    WHERE t.expensecategoryid IS NULL AND NOT t.isalltaxselfemployment
     ORDER BY t.expensetypeid
 $$;
 

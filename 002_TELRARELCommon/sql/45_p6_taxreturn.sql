@@ -4,7 +4,8 @@
 -- A section's state (QuestionStatus) on a tax return, read from the answers its editor saves: the
 -- section's own Y/N answer column (<section>ynanswerid), or the columns named below where the
 -- section keeps its answers under other names (FBAR asks nothing: its accounts, taxfbar, are its
--- answers; Home History: the tax homes it lists). Not Started while none is given, In Progress
+-- answers; Home History, Property Expense and the Non-US self-employment expenses and vehicles:
+-- the rows they list). Not Started while none is given, In Progress
 -- while some are, Complete once all are.
 CREATE FUNCTION telrarel_sectionstatusid(p_taxreturnid int, p_screenname varchar)
 RETURNS int
@@ -13,7 +14,10 @@ LANGUAGE sql STABLE AS $$
                 WHEN count(*) FILTER (WHERE j.r ->> k.k IS NULL) = 0 THEN 3
                 ELSE 2 END
     FROM (SELECT to_jsonb(t) || jsonb_build_object('taxfbarid', (SELECT min(f.taxfbarid) FROM taxfbar f WHERE f.taxreturnid = t.taxreturnid),
-                 'hastaxhomehistory', NULLIF(EXISTS (SELECT FROM taxhomehistory h WHERE h.taxreturnid = t.taxreturnid), false)) AS r
+                 'hastaxhomehistory', NULLIF(EXISTS (SELECT FROM taxhomehistory h WHERE h.taxreturnid = t.taxreturnid), false),
+                 'hastaxpropertyexpense', NULLIF(EXISTS (SELECT FROM taxpropertyexpense c WHERE c.taxreturnid = t.taxreturnid), false),
+                 'hastaxselfemploymentexpense_nonus', NULLIF(EXISTS (SELECT FROM taxselfemploymentexpense c WHERE c.taxreturnid = t.taxreturnid AND c.currencyid IS NOT NULL), false),
+                 'hastaxselfemploymentvehicle_nonus', NULLIF(EXISTS (SELECT FROM taxselfemploymentvehicle c WHERE c.taxreturnid = t.taxreturnid AND EXISTS (SELECT FROM taxselfemployment s WHERE s.taxselfemploymentid = c.taxselfemploymentid AND s.currencyid IS NOT NULL)), false)) AS r
           FROM taxreturn t WHERE t.taxreturnid = p_taxreturnid) j
     CROSS JOIN LATERAL unnest(CASE lower(substr(p_screenname, 11))
         WHEN 'start' THEN ARRAY['taxyear', 'countryid']
@@ -30,12 +34,12 @@ LANGUAGE sql STABLE AS $$
         WHEN 'expenses' THEN ARRAY['usexpenseynanswerid', 'nonusexpenseynanswerid']
         WHEN 'nonustaxpaid' THEN ARRAY['nonustaxynanswerid']
         WHEN 'ustaxpaid' THEN ARRAY['ustaxynanswerid']
-        WHEN 'propertyexpense' THEN ARRAY['propertyincomeynanswerid']
+        WHEN 'propertyexpense' THEN ARRAY['hastaxpropertyexpense']
         WHEN 'propertyimprovement' THEN ARRAY['propertyincomeynanswerid']
         WHEN 'capitalgainpropertyimprovement' THEN ARRAY['capitalgainpropertyynanswerid']
         WHEN 'capitalgainpropertyrentalperiod' THEN ARRAY['capitalgainpropertyynanswerid']
-        WHEN 'nonusselfemploymentexpense' THEN ARRAY['nonusselfemploymentynanswerid']
-        WHEN 'nonusselfemploymentvehicle' THEN ARRAY['nonusselfemploymentynanswerid']
+        WHEN 'nonusselfemploymentexpense' THEN ARRAY['hastaxselfemploymentexpense_nonus']
+        WHEN 'nonusselfemploymentvehicle' THEN ARRAY['hastaxselfemploymentvehicle_nonus']
         WHEN 'usselfemploymentexpense' THEN ARRAY['usselfemploymentynanswerid']
         WHEN 'usselfemploymentvehicle' THEN ARRAY['usselfemploymentynanswerid']
         WHEN 'uscharitycontribution' THEN ARRAY['usexpenseynanswerid']

@@ -252,6 +252,10 @@ CREATE FUNCTION usp_deletetaxhomehistory(
     p_webuid int DEFAULT NULL)
 RETURNS void
 LANGUAGE sql AS $$
+    -- The home before the deleted one now ends where the next one starts (usp_savetaxhomehistory)
+    UPDATE taxhomehistory h SET enddate = (SELECT min(n.startdate) - 1 FROM taxhomehistory n
+        WHERE n.taxreturnid = h.taxreturnid AND n.tsjtypeid IS NOT DISTINCT FROM h.tsjtypeid AND n.startdate > h.startdate AND n.taxhomehistoryid <> p_taxhomehistoryid)
+    WHERE h.taxreturnid = (SELECT d.taxreturnid FROM taxhomehistory d WHERE d.taxhomehistoryid = p_taxhomehistoryid);
     DELETE FROM taxhomehistory WHERE taxhomehistory.taxhomehistoryid = p_taxhomehistoryid;
 $$;
 
@@ -5250,6 +5254,11 @@ BEGIN
     END IF;
     -- The row's client is its tax return's (the editor sends no client)
     UPDATE taxhomehistory SET clientid = r.clientid FROM taxreturn r WHERE taxhomehistory.taxhomehistoryid = p_taxhomehistoryid AND r.taxreturnid = taxhomehistory.taxreturnid;
+    -- The editor takes no end date: each of the taxpayer's or the spouse's homes ends the day
+    -- before their next home starts; the latest has none
+    UPDATE taxhomehistory h SET enddate = (SELECT min(n.startdate) - 1 FROM taxhomehistory n
+        WHERE n.taxreturnid = h.taxreturnid AND n.tsjtypeid IS NOT DISTINCT FROM h.tsjtypeid AND n.startdate > h.startdate)
+    WHERE h.taxreturnid = p_taxreturnid;
     RETURN QUERY SELECT p_taxhomehistoryid;
 END $$;
 

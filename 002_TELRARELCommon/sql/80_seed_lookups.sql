@@ -1655,7 +1655,27 @@ INSERT INTO expensetype (expensetypeid, expensetypename, expensecategoryid, isot
     (33, 'Utilities', NULL, false, true),
     (34, 'Wages Paid', NULL, false, true),
     (35, 'Other', NULL, true, true);
-SELECT setval(pg_get_serial_sequence('expensetype', 'expensetypeid'), 35);
+
+-- The property expense types (in no category and not self-employment, so only the Property
+-- Expense editor lists them, usp_GetExpenseType_ByTaxProperty), one for each figure
+-- usp_GetTaxProperty_CodeGen totals by name, plus Other.
+INSERT INTO expensetype (expensetypeid, expensetypename, expensecategoryid, isother, isalltaxselfemployment) VALUES
+    (36, 'Advertising', NULL, false, false),
+    (37, 'Automobile and Travel', NULL, false, false),
+    (38, 'Cleaning and Maintenance', NULL, false, false),
+    (39, 'Commissions', NULL, false, false),
+    (40, 'Insurance', NULL, false, false),
+    (41, 'Legal and Professional Fees', NULL, false, false),
+    (42, 'Management Fees', NULL, false, false),
+    (43, 'US Mortgage Interest', NULL, false, false),
+    (44, 'Non US Mortgage Interest', NULL, false, false),
+    (45, 'Other Interest', NULL, false, false),
+    (46, 'Repairs', NULL, false, false),
+    (47, 'Supplies', NULL, false, false),
+    (48, 'Taxes and Licenses', NULL, false, false),
+    (49, 'Utilities', NULL, false, false),
+    (50, 'Other', NULL, true, false);
+SELECT setval(pg_get_serial_sequence('expensetype', 'expensetypeid'), 50);
 
 INSERT INTO extensionstatus (extensionstatusid, extensionstatusname) VALUES
     (1, 'Required'),

@@ -97,7 +97,7 @@ Public Class Fields
 
         ' The client field, country and tax year are the only controls with IsRequired = True.
         ' Their captions end in "*" to match, so change the flag and the caption together.
-        Me.ClientIDSelector = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.IsRequired = True, .Name = "ClientIDSelector"}
+        Me.ClientIDSelector = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.IsRequired = True, .Name = "ClientIDSelector", .Height = 23}
         With Me.ClientIDSelector
             .ControlPermissions.SecurityGroup = "TDO Submissions"
             ' This is the only input given EnabledVisible. Every other input below is set to
