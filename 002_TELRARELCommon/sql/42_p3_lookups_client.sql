@@ -330,7 +330,10 @@ LANGUAGE sql STABLE AS $$
            (t.itemname)::varchar AS itemtypename,
            t.procrootid::int AS procrootid,
            (CASE WHEN length(t.changetext) > 100 THEN left(t.changetext, 97) || '...' ELSE t.changetext END)::varchar AS shortchangetext,
-           (CASE WHEN t.parentitemname ILIKE 'taxreturn%' THEN t.parentitemid END)::int AS taxreturnid,
+           -- The tax return a row logs: its parent, or the row's item where it logs a section of the
+           -- return itself (the silos log the return as the parent of its entities); Address and
+           -- Client Price rows log no return
+           (CASE WHEN COALESCE(t.procrootid, 0) NOT IN (9126, 10633) THEN COALESCE(t.parentitemid, t.itemid) END)::int AS taxreturnid,
            (CASE t.changelogtypeid WHEN 1 THEN 1 WHEN 2 THEN 2 WHEN 3 THEN 3 ELSE 4 END)::int AS trafficlightid,
            t.clientid::int AS clientid,
            t.filerefid::int AS filerefid,
@@ -342,7 +345,7 @@ LANGUAGE sql STABLE AS $$
       AND (p_datefrom IS NULL OR t.addeddatetime::date >= p_datefrom)
       AND (p_dateto IS NULL OR t.addeddatetime::date <= p_dateto)
       AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
-      AND (p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid))
+      AND (p_taxreturnid IS NULL OR (COALESCE(t.procrootid, 0) NOT IN (9126, 10633) AND COALESCE(t.parentitemid, t.itemid) = p_taxreturnid))
     ORDER BY t.changelogid
 $$;
 
@@ -359,7 +362,7 @@ LANGUAGE sql STABLE AS $$
            (p_taxreturnid)::int AS taxreturnid
     FROM changelog t
     LEFT JOIN changelogtype j1 ON j1.changelogtypeid = t.changelogtypeid
-    WHERE p_taxreturnid IS NULL OR (t.parentitemname ILIKE 'taxreturn%' AND t.parentitemid = p_taxreturnid)
+    WHERE p_taxreturnid IS NULL OR (COALESCE(t.procrootid, 0) NOT IN (9126, 10633) AND COALESCE(t.parentitemid, t.itemid) = p_taxreturnid)
     ORDER BY t.changelogid
 $$;
 

@@ -40,6 +40,9 @@ Public Class BusinessLogic
       .ClientID = _cfg.Fields.ClientID
     })
 
+    ' The list shows the new return at once, as the other lists do after their dialogs.
+    If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then _cfg.Refresh()
+
     Dim returnValues = CType(result.Fields, TaxReturn_Start.Editor.Fields)
     'Get the return value 
     'If the Result <> Cancel and we Actually have created something... Open the Details Screen
