@@ -20,7 +20,7 @@ Namespace TaxEmploymentStockOption_US.Editor
     Property SpawnParameters As SpawnParameters
     Friend Property CustomMethodResult As ICustomMethodResult
 
-    Friend Property IsCloseOnSave As Boolean = False
+    Friend Property IsCloseOnSave As Boolean = True
     Friend Property IsResetOnSave As Boolean = False
 
     Friend ReadOnly Property Screen As Object
