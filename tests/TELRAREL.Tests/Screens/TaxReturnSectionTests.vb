@@ -41,6 +41,9 @@ Public Class TaxReturnSectionTests
                                End Sub
         RENNONOR.HasChangeLog = False
         Try
+            ' The user's Change Log option ticked (User Options).
+            Dim options = RENNONOR.DataLayer.DBUser_Options.Save(1, True, 1)
+            Assert.True(options.Success, options.ExtendedErrorMessage)
             Assert.True(SignIn.Verify("admin", "telrarel1"))
             Assert.True(RENNONOR.HasChangeLog)
 
