@@ -2566,7 +2566,7 @@ $$;
 -- usp_GetTaxReturn_USStudentLoan (get-section)
 CREATE FUNCTION usp_gettaxreturn_usstudentloan(
     p_taxreturnid int DEFAULT NULL)
-RETURNS TABLE (clientid int, taxreturnid int, usstudentloanynanswerid int, hastaxreturnfile_usstudentloan boolean, taxyear int, taxreturntypeid int, hastaxreturnfile_usstudentloanexpense boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar)
+RETURNS TABLE (clientid int, taxreturnid int, usstudentloanynanswerid int, hastaxreturnfile_usstudentloan boolean, taxyear int, taxreturntypeid int, hastaxreturnfile_usstudentloanexpense boolean, isnotvalidnationality boolean, taxreturnstatusid_isfinal boolean, winscreenid int, taxreturnstatusid_isnotopen boolean, taxreturnfullname varchar, taxreturnstatusid int)
 LANGUAGE sql STABLE AS $$
     SELECT t.clientid::int AS clientid,
            t.taxreturnid::int AS taxreturnid,
@@ -2579,7 +2579,9 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid IN (2, 3), false) AS taxreturnstatusid_isfinal,
            t.winscreenid::int AS winscreenid,
            COALESCE(COALESCE(t.taxreturnstatusid, 1) <> 1, false) AS taxreturnstatusid_isnotopen,
-           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname
+           concat_ws(' ', t.firstname, t.lastname, '(' || t.taxyear || ')')::varchar AS taxreturnfullname,
+           -- the return's status, which the silo's change log reads
+           t.taxreturnstatusid::int AS taxreturnstatusid
     FROM taxreturn t
     WHERE (p_taxreturnid IS NULL OR t.taxreturnid = p_taxreturnid)
     ORDER BY t.taxreturnid
