@@ -38,8 +38,6 @@ Namespace Controls.Grids
 		UniqueIdentifier = Text
 		GridKeyColumn = Text
 		[Date] = Text
-		Link = Text
-		Hyperlink = Text
 
 		' Read-only text: shown, never edited.
 		[ReadOnly] = 1
@@ -110,6 +108,9 @@ Namespace Controls.Grids
 		LinkIcon = Button
 		Glyph = Button
 		Image = Button
+		' A link column with no data of its own (Projects At Risk's ">>") is its button.
+		Link = Button
+		Hyperlink = Button
 
 		' Drop-down button: a button whose menu items (DropDownButtonMenuItem) raise ButtonClick.
 		DropDownButton = 6

@@ -52,7 +52,7 @@ Namespace Controls.Grids
 		Private ReadOnly _summary As New System.Windows.Forms.Label With {.Dock = DockStyle.Bottom, .Height = 20, .Visible = False, .TextAlign = ContentAlignment.MiddleRight, .Padding = New Padding(0, 0, 6, 0)}
 		Private ReadOnly _columnsType As Type
 		Private ReadOnly _columns As New List(Of GridColumn)
-		' A list edited in its cells (isEditable): each of its data columns takes typing.
+		' A list edited in its cells (isEditable): each of its data columns takes typing, also where its double-click opens the row.
 		Private ReadOnly _isEditable As Boolean
 		Private _data As DataTable
 		Private _isInitialised As Boolean
@@ -494,9 +494,12 @@ Namespace Controls.Grids
 		Private Function IsEditable(column As GridColumn) As Boolean
 			Select Case column.ColumnType
 				Case ColumnType.Text, ColumnType.Numeric, ColumnType.CheckBox, ColumnType.ComboBox
-					' Only the columns of a grid or column a screen declares editable take typing; in
-					' the others a double-click is the row's (RowDoubleClick).
-					Return (column.IsEditable OrElse _isEditable) AndAlso _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
+					' A column takes typing where its and the grid's permissions give full access. In a
+					' grid whose double-click opens the row (a double-click column, or a screen handling
+					' RowDoubleClick) only the columns of a grid or column declared editable do, so the
+					' double-click reaches the row.
+					If Not (column.IsEditable OrElse _isEditable) AndAlso (RowDoubleClickEvent IsNot Nothing OrElse _columns.Any(Function(c) c.IsDoubleClickColumn)) Then Return False
+					Return _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
 				Case Else
 					Return False
 			End Select

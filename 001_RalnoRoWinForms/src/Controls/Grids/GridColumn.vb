@@ -66,6 +66,8 @@ Namespace Controls.Grids
 			_controlPermissions = New Security.ControlPermissions(Me) With {.IsDesignHiding = True}
 			ColumnName = name
 			Me.ColumnType = If(type, If(isButton, ColumnType.Button, columnType))
+			' A drop-down given menu items (Team Leave's "Related Actions >>") is a drop-down button.
+			If Me.ColumnType = ColumnType.ComboBox AndAlso dropDownButtonMenuItems?.Count > 0 Then Me.ColumnType = ColumnType.DropDownButton
 			Me.Caption = caption
 			Me.Width = If(width, columnWidth)
 			Me.PinnedPosition = If(isPinned, If(columnPin, If(pinnedColumnPosition, pinnedPosition)))
