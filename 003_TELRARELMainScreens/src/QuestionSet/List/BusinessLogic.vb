@@ -75,6 +75,13 @@ Namespace QuestionSet.List
             .Grid.RepaintCurrentRow()
             .Grid.IsDirty = True
             Grid_GridChanged(.Grid, .Grid.CurrentRow)
+          ' Reordering changes the grid, so validity and permissions are recomputed as for any other edit.
+          Case Fields.Grid_Columns.COLUMN_SORTORDERUPBUTTON.ColumnName
+            .Grid.SortUp()
+            Grid_GridChanged(sender, row)
+          Case Fields.Grid_Columns.COLUMN_SORTORDERDOWNBUTTON.ColumnName
+            .Grid.SortDown()
+            Grid_GridChanged(sender, row)
         End Select
       End With
     End Sub

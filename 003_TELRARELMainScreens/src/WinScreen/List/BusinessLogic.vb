@@ -295,7 +295,7 @@ Public Class BusinessLogic
             If _cfg.DataBinder.Filters_IsValid() Then
                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
             Else
-               .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Visible
+               .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
             End If
 
             '   Clear grid cache items
@@ -363,7 +363,7 @@ Public Class BusinessLogic
             ' filter controls cannot be used, so the user must save or cancel first.
             If isDirty = True Then
                nonActiveWindowsPermissionType = Security.PermissionType.ReadOnly
-               modalPermissionType = Security.PermissionType.Visible
+               modalPermissionType = Security.PermissionType.Disabled
             Else
                nonActiveWindowsPermissionType = Security.PermissionType.Enabled
                modalPermissionType = Security.PermissionType.Enabled
@@ -385,13 +385,13 @@ Public Class BusinessLogic
          If isDirty AndAlso gridIsValid <> False Then
             .GridSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
          Else
-            .GridSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Visible
+            .GridSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
          End If
 
          If isDirty Then
             .GridCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
          Else
-            .GridCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Visible
+            .GridCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
          End If
 
          .Grid.ApplyPermissionType()
@@ -409,7 +409,7 @@ Public Class BusinessLogic
       With _cfg.Fields
 
          '   If the grid is only visible or there is no data, return is valid
-         If .Grid.ControlPermissions.CurrentPermissionType = Security.PermissionType.Visible OrElse .Grid.Data Is Nothing Then
+         If .Grid.ControlPermissions.CurrentPermissionType = Security.PermissionType.Disabled OrElse .Grid.Data Is Nothing Then
             Return True
          End If
 

@@ -73,6 +73,10 @@ Namespace WorkflowAction.List
     End Sub
 
     Public Sub Grid_CellEditorInitialised(sender As Object, column As WinForms.Controls.Grids.GridColumn, row As WinForms.Controls.Grids.GridRow)
+      ' An unsaved row (no WorkflowActionID) takes the filtered workflow type, so it is saved under it.
+      If row.Value(Fields.Grid_Columns.WorkflowActionID) Is Nothing AndAlso row.Value(Fields.Grid_Columns.WorkflowTypeID) Is Nothing Then
+        row.Value(Fields.Grid_Columns.WorkflowTypeID) = _cfg.Fields.WorkflowTypeIDFilterComboBox.SelectedValue
+      End If
     End Sub
 
     Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As WinForms.Controls.Grids.GridRow)
