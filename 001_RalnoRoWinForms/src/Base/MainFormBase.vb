@@ -87,6 +87,13 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
                 _openDialogs.Remove(dialog)
                 dialog.Dispose()
             End Try
+            ' Under Mono the keyboard is nowhere once a dialog closes, and a click gives it to no
+            ' control its container holds active already: the active control below takes it back.
+            Dim active As Control = CurrentForm
+            Do While TryCast(active, ContainerControl)?.ActiveControl IsNot Nothing
+                active = CType(active, ContainerControl).ActiveControl
+            Loop
+            active.Focus()
         End If
         ShowAccessDenied(cfg)
         result.HasRowVersionValidation = cfg.HasRowVersionValidation
