@@ -37,7 +37,10 @@ Namespace Controls.Grids
 				Dim row = DataRow
 				If row IsNot Nothing AndAlso row.Table.Columns.Contains(column.ColumnName) Then
 					row(column.ColumnName) = If(value, DBNull.Value)
-				ElseIf ViewRow.DataGridView IsNot Nothing AndAlso ViewRow.DataGridView.Columns.Contains(column.ColumnName) Then
+				ElseIf ViewRow.DataGridView IsNot Nothing AndAlso ViewRow.DataGridView.Columns.Contains(column.ColumnName) AndAlso
+					Not (ViewRow.IsNewRow AndAlso ViewRow.DataGridView.DataSource IsNot Nothing) Then
+					' The new-row line of a bound grid holds nothing until its row is added (Mono throws
+					' on a write there: Extension Types' X on the last added row left it current).
 					ViewRow.Cells(column.ColumnName).Value = value
 				End If
 			End Set
