@@ -611,6 +611,11 @@ Namespace Controls.Grids
 		End Function
 
 		Private Sub View_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellContentClick
+			' A tick (click or Space) takes its value at once: Mono marks the cell dirty only once it is left.
+			If TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell AndAlso _view.IsCurrentCellInEditMode Then
+				_view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+				EndCurrentEdit()
+			End If
 			Dim column = ColumnAt(e.ColumnIndex)
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing OrElse row.IsNewRow Then Return
