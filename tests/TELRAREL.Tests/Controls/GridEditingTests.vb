@@ -82,6 +82,24 @@ Public Class GridEditingTests
     End Sub
 
     <Fact>
+    Public Sub CheckBox_TickTakesItsValueAtOnce()
+        Using grid = ListGrid()
+            Dim v = View(grid)
+            Dim changed As GridRow = Nothing
+            AddHandler grid.GridChanged, Sub(s, r) changed = r
+            ' A click on one row's "Selected?" box: the cell in edit, its box ticked, its content clicked.
+            Dim cell = v.Rows(1).Cells("ISACTIVE")
+            v.CurrentCell = cell
+            v.BeginEdit(False)
+            CType(cell, IDataGridViewEditingCell).EditingCellFormattedValue = True
+            GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                Invoke(v, {New DataGridViewCellEventArgs(cell.ColumnIndex, 1)})
+            Assert.True(CBool(grid.Data.Rows(1)("ISACTIVE")))
+            Assert.Equal(2, changed.Value(List_Columns.ItemID))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LinkAndDropDownColumns_AreButtons()
         Using grid = ListGrid()
             Dim clicked As String = Nothing
