@@ -64,8 +64,12 @@ Public Class GridEditingTests
             Assert.False(columns("DAYS").ReadOnly)
             Assert.False(columns("ISACTIVE").ReadOnly)
             Assert.True(columns("ITEMNAME").ReadOnly)
+            ' The grid's later permission, as the screens set it once loaded, lifts no read-only column.
+            grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+            Assert.True(columns("ITEMNAME").ReadOnly)
+            Assert.False(columns("DAYS").ReadOnly)
             ' A grid made read-only takes no typing.
-            grid.ControlPermissions.RuntimePermissionType = PermissionType.ReadOnly
+            grid.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
             Assert.True(columns("DAYS").ReadOnly)
         End Using
         Opening_Columns.ItemID = New GridColumn("ITEMID", ColumnType.Key)

@@ -497,8 +497,13 @@ Namespace Controls.Grids
 					' A column takes typing where its and the grid's permissions give full access. In a
 					' grid whose double-click opens the row (a double-click column, or a screen handling
 					' RowDoubleClick) only the columns of a grid or column declared editable do, so the
-					' double-click reaches the row.
-					If Not (column.IsEditable OrElse _isEditable) AndAlso (RowDoubleClickEvent IsNot Nothing OrElse _columns.Any(Function(c) c.IsDoubleClickColumn)) Then Return False
+					' double-click reaches the row; a column designed read-only stays so, though its
+					' grid's later permission lifts its design for showing.
+					If Not (column.IsEditable OrElse _isEditable) Then
+						If RowDoubleClickEvent IsNot Nothing OrElse _columns.Any(Function(c) c.IsDoubleClickColumn) Then Return False
+						Dim design = column.ControlPermissions.DesignPermissionType
+						If design <> Security.PermissionType.None AndAlso design < Security.PermissionType.Enabled Then Return False
+					End If
 					Return _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
 				Case Else
 					Return False
