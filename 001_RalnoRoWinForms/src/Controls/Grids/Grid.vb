@@ -52,7 +52,7 @@ Namespace Controls.Grids
 		Private ReadOnly _summary As New System.Windows.Forms.Label With {.Dock = DockStyle.Bottom, .Height = 20, .Visible = False, .TextAlign = ContentAlignment.MiddleRight, .Padding = New Padding(0, 0, 6, 0)}
 		Private ReadOnly _columnsType As Type
 		Private ReadOnly _columns As New List(Of GridColumn)
-		' A list edited in its cells (isEditable): each of its data columns takes typing.
+		' A list edited in its cells (isEditable): each of its data columns takes typing, also where its double-click opens the row.
 		Private ReadOnly _isEditable As Boolean
 		Private _data As DataTable
 		Private _isInitialised As Boolean
@@ -494,9 +494,17 @@ Namespace Controls.Grids
 		Private Function IsEditable(column As GridColumn) As Boolean
 			Select Case column.ColumnType
 				Case ColumnType.Text, ColumnType.Numeric, ColumnType.CheckBox, ColumnType.ComboBox
-					' Only the columns of a grid or column a screen declares editable take typing; in
-					' the others a double-click is the row's (RowDoubleClick).
-					Return (column.IsEditable OrElse _isEditable) AndAlso _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
+					' A column takes typing where its and the grid's permissions give full access. In a
+					' grid whose double-click opens the row (a double-click column, or a screen handling
+					' RowDoubleClick) only the columns of a grid or column declared editable do, so the
+					' double-click reaches the row; a column designed read-only stays so, though its
+					' grid's later permission lifts its design for showing.
+					If Not (column.IsEditable OrElse _isEditable) Then
+						If RowDoubleClickEvent IsNot Nothing OrElse _columns.Any(Function(c) c.IsDoubleClickColumn) Then Return False
+						Dim design = column.ControlPermissions.DesignPermissionType
+						If design <> Security.PermissionType.None AndAlso design < Security.PermissionType.Enabled Then Return False
+					End If
+					Return _gridAccess = GridAccess.Full AndAlso column.Access = GridAccess.Full
 				Case Else
 					Return False
 			End Select
@@ -608,6 +616,11 @@ Namespace Controls.Grids
 		End Function
 
 		Private Sub View_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellContentClick
+			' A tick (click or Space) takes its value at once: Mono marks the cell dirty only once it is left.
+			If TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell AndAlso _view.IsCurrentCellInEditMode Then
+				_view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+				EndCurrentEdit()
+			End If
 			Dim column = ColumnAt(e.ColumnIndex)
 			Dim row = RowAt(e.RowIndex)
 			If column Is Nothing OrElse row Is Nothing OrElse row.IsNewRow Then Return
