@@ -467,8 +467,8 @@ Namespace ProjectType.Details
 
                     ' Which controls get locked depends on where the edit came from. A grid edit
                     ' locks the other grid and every main field but leaves the edited grid usable.
-                    ' A field edit locks only the two grids. A button click, as from Cancel,
-                    ' applies the lock to everything.
+                    ' A field edit locks only the two grids. A button click, as from Cancel, and
+                    ' the reload after a Cancel or Save apply the lock, or lift it, on everything.
                     If userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.GridKeyDown Then
                         Main_SetScreenGridModalPermissionType(gridName, nonActivePermissionType)
                         .DefaultDueDayTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
@@ -484,7 +484,7 @@ Namespace ProjectType.Details
                     ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ControlValueChanged Then
                         .ProjectTypeEfficiencyGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .ProjectTypeExtensionTypeGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
-                    ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ButtonClick Then
+                    ElseIf userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.ButtonClick OrElse userInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.Retrieval Then
                         .ProjectTypeEfficiencyGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .ProjectTypeExtensionTypeGrid.ControlPermissions.ModalPermissionType = nonActivePermissionType
                         .DefaultDueDayTextBox.ControlPermissions.ModalPermissionType = nonActivePermissionType
