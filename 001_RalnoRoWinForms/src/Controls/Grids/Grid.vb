@@ -59,6 +59,7 @@ Namespace Controls.Grids
 		' True while the grid itself writes rows or binds, so no events are raised.
 		Private _isBinding As Boolean
 		Private _gridAccess As GridAccess = GridAccess.Full
+		Private _isInsertable As Boolean
 		Private _useDisabledCellColor As Boolean
 		' True while a handler of a grid event runs, so the values it writes raise no events.
 		Private _isRaising As Boolean
@@ -169,13 +170,14 @@ Namespace Controls.Grids
 			End Get
 		End Property
 
-		''' <summary>Shows the new-row line.</summary>
+		''' <summary>Shows the new-row line while the grid's cells take typing (a row added in a grid a screen has locked was saved blank).</summary>
 		Public Property IsInsertable As Boolean
 			Get
-				Return _view.AllowUserToAddRows
+				Return _isInsertable
 			End Get
 			Set(value As Boolean)
-				_view.AllowUserToAddRows = value
+				_isInsertable = value
+				_view.AllowUserToAddRows = value AndAlso _gridAccess = GridAccess.Full
 			End Set
 		End Property
 
@@ -436,6 +438,7 @@ Namespace Controls.Grids
 
 		Private Sub SetGridAccess(access As GridAccess)
 			_gridAccess = access
+			IsInsertable = _isInsertable
 			' The columns' own permissions are applied with the grid's.
 			For Each column In _columns
 				column.ControlPermissions.ApplyPermissionType()
