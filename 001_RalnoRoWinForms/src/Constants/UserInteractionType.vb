@@ -123,7 +123,6 @@ Public Enum UserInteractionType
     Leaving = ControlChanged
     GotFocus = ControlChanged
     MouseHover = ControlChanged
-    ComboBox = ControlChanged
     ComboBoxSelection = ControlChanged
     ComboSelection = ControlChanged
     SelectedValueChanged = ControlChanged
@@ -191,6 +190,9 @@ Public Enum UserInteractionType
     Modal = 5
     ModalControl = Modal
     ParentModalDependencies = Modal
+#End Region
+#Region "ComboBox: a combo box's choice changed (Dependents and Non-US Unemployment Benefit keep their combos open for it, unlike a typed change)"
+    ComboBox = 6
 #End Region
 End Enum
 End Namespace
