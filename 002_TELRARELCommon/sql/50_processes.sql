@@ -304,7 +304,7 @@ RETURNS void LANGUAGE sql AS $$
     WHERE l.legacyprojectid = p_legacyprojectid
 $$;
 
--- usp_ProcessProject_Copy: the client's projects of one tax year are copied to another, each
+-- usp_ProcessProject_Copy: the client's (no client: every client's) projects of one tax year are copied to another, each
 -- added as usp_SaveProject adds a project (status, file holder, team role, due date), its name
 -- with the new year for the old.
 CREATE FUNCTION usp_processproject_copy(p_clientid int DEFAULT NULL, p_copyfromtaxyear int DEFAULT NULL, p_copytotaxyear int DEFAULT NULL)
@@ -318,7 +318,7 @@ BEGIN
         RAISE EXCEPTION '* The tax year to copy to must differ from the tax year to copy from';
     END IF;
     FOR r IN SELECT * FROM project p
-    WHERE p.clientid = p_clientid AND p.taxyearfrom = p_copyfromtaxyear AND p.parentprojectid IS NULL
+    WHERE (p_clientid IS NULL OR p.clientid = p_clientid) AND p.taxyearfrom = p_copyfromtaxyear AND p.parentprojectid IS NULL
       AND NOT EXISTS (SELECT FROM project q WHERE q.clientid = p.clientid AND q.taxyearfrom = p_copytotaxyear
                       AND q.projecttypeid IS NOT DISTINCT FROM p.projecttypeid)
     LOOP

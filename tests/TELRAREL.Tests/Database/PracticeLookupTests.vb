@@ -113,6 +113,26 @@ Public Class PracticeLookupTests
     End Sub
 
     <Fact>
+    Public Sub ProjectRollover_NoClient_CopiesEveryClientsProjects_AClientOnlyItsOwn()
+        Dim clientA, clientB As Integer
+        AddProject(2019, clientA)
+        AddProject(2019, clientB)
+        Dim copied = Function(clientID As Integer)
+                         Using conn As New SqlConnection(SqlClientTests.ConnectionString)
+                             conn.Open()
+                             Return Convert.ToInt32(New SqlCommand($"SELECT count(*) FROM project WHERE clientid = {clientID} AND taxyearfrom = 2020 AND projectname = 'Return 2020'", conn).ExecuteScalar())
+                         End Using
+                     End Function
+        Assert.True(DataLayer().Project_Copy.Execute(clientA, 2019, 2020).Success)
+        Assert.Equal(1, copied(clientA))
+        Assert.Equal(0, copied(clientB))
+        ' The screen hands on an empty client as Nothing.
+        Assert.True(DataLayer().Project_Copy.Execute(Nothing, 2019, 2020).Success)
+        Assert.Equal(1, copied(clientA))
+        Assert.Equal(1, copied(clientB))
+    End Sub
+
+    <Fact>
     Public Sub ComplexityThresholds_ReadBack_AsTheIntegersGridSaveTakes()
         Dim saved = DataLayer().ProjectComplexityValue.Save(9, 3, 3, 2, Nothing)
         Assert.True(saved.Success, saved.ExtendedErrorMessage)
