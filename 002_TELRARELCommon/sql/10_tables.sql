@@ -1854,7 +1854,7 @@ CREATE TABLE workflowaction (
     workflowtypeid int,
     isreviewerqualityreq boolean NOT NULL DEFAULT false,
     issignerqualityreq boolean NOT NULL DEFAULT false,
-    isnotuniversal boolean NOT NULL DEFAULT false,
+    isnotuniversal boolean NOT NULL GENERATED ALWAYS AS (workflowtypeid IS NOT NULL) STORED,
     addedbyuid int,
     addeddatetime timestamp NOT NULL DEFAULT localtimestamp,
     updatedbyuid int,
