@@ -103,7 +103,9 @@ Namespace WorkflowAction.List
     End Sub
 
     Public Function Filters_IsValid() As Boolean
-      ' All filters are optional.
+      'REQUIRED CRITERIA
+      If Not _cfg.Fields.WorkflowTypeIDFilterComboBox.SelectedValue.HasValue Then Return False
+
       Return True
     End Function
 
