@@ -165,6 +165,21 @@ Namespace Controls.DateTimePickers
 			Inherits System.Windows.Forms.DateTimePicker
 			' A 1 typed into the month part, which a second digit makes 10, 11 or 12.
 			Private _isMonthTen As Boolean
+			''' <summary>
+			''' Mono's calendar sets the day picked as the value, which past MaxDate or MinDate throws
+			''' and leaves the calendar open; its handler is replaced by one that holds the day at the limit.
+			''' </summary>
+			Public Sub New()
+				Const flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+				Dim calendar = TryCast(GetType(System.Windows.Forms.DateTimePicker).GetField("month_calendar", flags)?.GetValue(Me), MonthCalendar)
+				If calendar Is Nothing Then Return
+				RemoveHandler calendar.DateChanged, CType([Delegate].CreateDelegate(GetType(DateRangeEventHandler), Me, GetType(System.Windows.Forms.DateTimePicker).GetMethod("MonthCalendarDateChangedHandler", flags)), DateRangeEventHandler)
+				AddHandler calendar.DateChanged, AddressOf Calendar_DateChanged
+			End Sub
+			Private Sub Calendar_DateChanged(sender As Object, e As DateRangeEventArgs)
+				Dim day = e.Start.Date.Add(Value.TimeOfDay)
+				If CType(sender, Control).Visible Then Value = If(day > MaxDate, MaxDate, If(day < MinDate, MinDate, day))
+			End Sub
 			''' <summary>Selects the first part, as Right does when none is selected.</summary>
 			Public Sub SelectFirstPart()
 				OnKeyDown(New KeyEventArgs(Keys.Right))
