@@ -366,8 +366,10 @@ Public Class DataBinder
       If result.Success Then
 
         ' A successful save returns the client's ID. Storing it turns a new client into an
-        ' existing one, so the next refresh loads it from the database.
+        ' existing one, so the next refresh loads it from the database; the spawn parameters name
+        ' it too, so Add Client opens an empty screen beside it and not this one.
         .ClientID = result.ReturnValue
+        _cfg.SpawnParameters.ClientID = .ClientID
         IsDirty = False
 
       ElseIf result.IsNotValidation Then

@@ -502,6 +502,9 @@ Namespace ProjectType.Details
                                                                                             )
                 If saveResult.Success Then
                     .ProjectTypeID = saveResult.ReturnValue
+                    ' The screen now holds this type, as Edit opens it, so Add opens an empty one beside it.
+                    _cfg.SpawnParameters.Mode = TELRAREL.Common.DAL.Constants.Enums.Action.EDIT
+                    _cfg.SpawnParameters.ProjectTypeID = .ProjectTypeID
                     Me.IsDirty = False
                 Else
                     If saveResult.IsNotValidation Then MainForm.LogScreenProcResultError(saveResult)
