@@ -53,6 +53,8 @@ Namespace Global.TELRAREL.Main
                 RENNONOR.DataLayer = previous
                 Return dataLayer.DBConnection.ConnectionError
             End If
+            ' The database's id in Config, which the signed-in user carries (the CCH helper reads the same).
+            credentials.DatabaseID = dataLayer.Config.Get(Nothing).GetSingleValue(Of Integer?)(DAL.Silos.Config.Fields.DATABASEID)
             Return Nothing
         End Function
 
