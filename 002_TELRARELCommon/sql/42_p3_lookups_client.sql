@@ -401,7 +401,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.isnotcchfailure, false) AS isnotcchfailure,
            COALESCE(t.isreadytosendtocch, false) AS isreadytosendtocch,
            COALESCE(t.issenttocch, false) AS issenttocch,
-           COALESCE(t.istrainingoffice, false) AS istrainingoffice,
+           (t.istrainingoffice OR COALESCE(o.cchofficename = 'Training', false)) AS istrainingoffice, -- or its office is CCH's Training office
            t.lastconfirmedtaxreturnid::int AS lastconfirmedtaxreturnid,
            (SELECT r.taxyear FROM taxreturn r WHERE r.taxreturnid = t.lastconfirmedtaxreturnid)::int AS lastconfirmedtaxyear,
            t.lastname::varchar AS lastname,

@@ -234,7 +234,7 @@ LANGUAGE sql STABLE AS $$
            -- no table or setting holds the CCH business unit or configuration set (CCH's own lists): none
            NULL::varchar AS cchbusinessunitname,
            NULL::varchar AS cchconfigurationsetname,
-           (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)::varchar AS cchofficename,
+           CASE WHEN t.istrainingoffice THEN 'Training' ELSE COALESCE((SELECT o.cchofficename FROM office o WHERE o.officeid = j2.officeid), (SELECT cf.cchofficename FROM config cf ORDER BY cf.configid LIMIT 1)) END::varchar AS cchofficename,
            (SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, j2.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = j2.officeid)))::varchar AS cchreturngroupname,
            telrarel_ynanswername(t.spouseamericanorgreencardynanswerid) AS spouseamericanorgreencard_ynanswername,
            telrarel_taxreturntypefullname(t.taxreturntypeid) AS taxreturntypefullname,
@@ -246,7 +246,7 @@ LANGUAGE sql STABLE AS $$
            COALESCE(t.taxreturnstatusid = 6, false) AS taxreturnstatusid_isfrontloadreviewrequired,
            COALESCE(t.taxreturnstatusid = 8, false) AS taxreturnstatusid_isinfrontloadreview,
            COALESCE(t.taxreturnstatusid = 4, false) AS taxreturnstatusid_isrejected,
-           COALESCE(t.istrainingoffice, false) AS istrainingoffice,
+           (t.istrainingoffice OR COALESCE((SELECT o.cchofficename = 'Training' FROM office o WHERE o.officeid = j2.officeid), false)) AS istrainingoffice, -- or its client's office is CCH's Training office
            COALESCE(t.isnotvalidnationality, false) AS isnotvalidnationality,
            j3.countryname::varchar AS countryname,
            t.addeddatetime::timestamp AS addeddatetime,
@@ -2989,7 +2989,7 @@ LANGUAGE sql STABLE AS $$
            (CASE WHEN COALESCE(t.correspondenceaddressynanswerid = 1, false) THEN t.correspondencetown ELSE t.residentialtown END)::varchar AS compositecorrespondencetown,
            -- no table or setting holds the CCH business unit (CCH's own list): none
            NULL::varchar AS cchbusinessunitname,
-           CASE WHEN j1.istrainingoffice THEN 'Training' ELSE (SELECT c.cchofficename FROM config c LIMIT 1) END::varchar AS cchofficename,
+           CASE WHEN j1.istrainingoffice THEN 'Training' ELSE COALESCE((SELECT o.cchofficename FROM office o WHERE o.officeid = j1.officeid), (SELECT c.cchofficename FROM config c LIMIT 1)) END::varchar AS cchofficename,
            (SELECT w.workflowtypename FROM workflowtype w WHERE w.workflowtypeid = COALESCE(t.workflowtypeid, j1.workflowtypeid, (SELECT o.workflowtypeid FROM office o WHERE o.officeid = j1.officeid)))::varchar AS cchreturngroupname,
            COALESCE(EXISTS (SELECT FROM taxcapitalgain c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxcapitalgain,
            COALESCE(EXISTS (SELECT FROM taxproperty c WHERE c.taxreturnid = t.taxreturnid), false) AS hastaxproperty,

@@ -2596,14 +2596,17 @@ INSERT INTO engagementletterstatus (engagementletterstatusid, engagementletterst
     (6, 'Declined');
 SELECT setval(pg_get_serial_sequence('engagementletterstatus', 'engagementletterstatusid'), 6);
 
--- One service line and one office (the Offices list has no Add), an EUST office on the EUST
--- workflow (Office Details offers the terms of business texts job 1530 mails to EUST offices only).
+-- One service line and two offices (the Offices list has no Add): Main Office, an EUST office on the
+-- EUST workflow (Office Details offers the terms of business texts job 1530 mails to EUST offices only),
+-- and Training, CCH's Training office: a test database (Config databaseid not the live 172) exports
+-- to CCH and updates there only the clients and returns of CCH's Training office.
 INSERT INTO serviceline (servicelineid, servicelinename, inhousekpidays) VALUES (1, 'Tax Compliance', 30);
 SELECT setval(pg_get_serial_sequence('serviceline', 'servicelineid'), 100);
 INSERT INTO servicelinerole (servicelineid, teamroleid, rolekpidays)
 SELECT 1, t.teamroleid, 5 FROM teamrole t WHERE t.teamroleid IN (2, 3, 4, 5);
 INSERT INTO office (officeid, officename, cchofficename, servicelineid, workflowtypeid, currencyid, emailremoteserverid, phoneno, iseust)
-VALUES (1, 'Main Office', 'Main Office', 1, 1, 1, 1, '+1 555 0100', true);
+VALUES (1, 'Main Office', 'Main Office', 1, 1, 1, 1, '+1 555 0100', true),
+    (2, 'Training', 'Training', 1, 11, 1, 1, '+1 555 0101', false);
 SELECT setval(pg_get_serial_sequence('office', 'officeid'), 100);
 
 -- Each workflow type's actions: from each status to the next, to the team role that works it.
