@@ -36,8 +36,9 @@ Public Class WorkflowActionListTests
     <Fact>
     Public Sub ExcludingUniversal_ListsTheTypesActions_AndOneJustSaved()
         OnScreen(Sub(screen, fields)
-                     ' Saved as the grid saves a row added under workflow type 1.
-                     Dim saved = RENNONOR.DataLayer.WorkflowAction.Save(Nothing, "Test Action " & Date.Now.Ticks, 2, True, 3, 3, 1, False, False)
+                     ' Saved as the grid saves a row added under workflow type 1, from a status (Paper Filed)
+                     ' that no other test moves a project on from.
+                     Dim saved = RENNONOR.DataLayer.WorkflowAction.Save(Nothing, "Test Action " & Date.Now.Ticks, 59, True, 3, 3, 1, False, False)
                      Assert.True(saved.Success, saved.ExtendedErrorMessage)
                      Assert.True(fields.IsNotUniversalFilterCheckBox.IsChecked)
                      fields.WorkflowTypeIDFilterComboBox.SelectedValue = 1
