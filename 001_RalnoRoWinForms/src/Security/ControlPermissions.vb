@@ -7,7 +7,8 @@ Namespace Security
 ''' the client is chosen; TeamLeave's inputs, ReadOnly until RefreshState runs; a grid's Hidden data
 ''' columns, until the grid gets a State, Dependency or Runtime permission). So:
 ''' - the base is the most restrictive of State and Dependency that is set (State speaks once the
-'''   screen's rules have run for the control: ResetState); else Runtime, which the data binders set
+'''   screen's rules have run for the control: ResetState clears it to Enabled, and a rule that
+'''   then sets None means not offered, hidden); else Runtime, which the data binders set
 '''   while they load (ExchangeRateSource.List's grid: Runtime ReadOnly, then Dependency Enabled
 '''   once loaded); else Design;
 ''' - Modal (the edit or lock mode, which the screens set to Enabled while Save is offered and to
@@ -38,6 +39,9 @@ Public Class ControlPermissions : Implements IControlPermissions
     Private _isApplied As Boolean
     ' True once the screen's rules have run for the control (ResetState).
     Private _isStateSet As Boolean
+    ' True once a rule has set StatePermissionType since the last ResetState.
+    Private _isStateRuleSet As Boolean
+    Private _statePermissionType As PermissionType
     ' True while the screen drives the Modal layer (set since the last ResetModalPermissionType).
     Private _isModalSet As Boolean
 
@@ -51,8 +55,16 @@ Public Class ControlPermissions : Implements IControlPermissions
             Changed()
         End Set
     End Property
-    ''' <summary>Set by the screen's RefreshState rules; cleared by ResetState.</summary>
+    ''' <summary>Set by the screen's RefreshState rules; cleared by ResetState. A rule's None means not offered (hidden).</summary>
     Public Property StatePermissionType As PermissionType Implements IControlPermissions.StatePermissionType
+        Get
+            Return _statePermissionType
+        End Get
+        Set(value As PermissionType)
+            _statePermissionType = value
+            _isStateRuleSet = True
+        End Set
+    End Property
     ''' <summary>The screen's edit or lock mode, kept apart from StatePermissionType.</summary>
     Public Property ModalPermissionType As PermissionType Implements IControlPermissions.ModalPermissionType
         Get
@@ -129,7 +141,8 @@ Public Class ControlPermissions : Implements IControlPermissions
     ''' <summary>The most restrictive of State and Dependency that is set; None when none is.</summary>
     Private Function LaterPermissionType() As PermissionType
         Dim later As PermissionType = PermissionType.None
-        Dim state As PermissionType = If(_isStateSet AndAlso StatePermissionType = PermissionType.None, PermissionType.Enabled, StatePermissionType)
+        Dim state As PermissionType = StatePermissionType
+        If _isStateSet AndAlso state = PermissionType.None Then state = If(_isStateRuleSet, PermissionType.Hidden, PermissionType.Enabled)
         For Each layer In {state, DependencyPermissionType}
             If layer <> PermissionType.None AndAlso (later = PermissionType.None OrElse layer < later) Then later = layer
         Next
@@ -172,8 +185,9 @@ Public Class ControlPermissions : Implements IControlPermissions
     End Sub
     ''' <summary>Clears StatePermissionType before the screen's rules run again; from then on the state layer speaks for the control.</summary>
     Public Sub ResetState() Implements IControlPermissions.ResetState
-        StatePermissionType = PermissionType.None
+        _statePermissionType = PermissionType.None
         _isStateSet = True
+        _isStateRuleSet = False
     End Sub
     Public Sub SetDesignPermissionType(permissionType As PermissionType)
         DesignPermissionType = permissionType

@@ -61,6 +61,11 @@ Namespace Framework
             Assert.Equal(PermissionType.ReadOnly, p.CurrentPermissionType)
             p.ResetState()
             Assert.Equal(PermissionType.Enabled, p.CurrentPermissionType)
+            ' A rule's None is "not offered" (DBUser.Details' tabs on Add); the next ResetState clears it.
+            p.StatePermissionType = PermissionType.None
+            Assert.Equal(PermissionType.Hidden, p.CurrentPermissionType)
+            p.ResetState()
+            Assert.Equal(PermissionType.Enabled, p.CurrentPermissionType)
             p.ModalPermissionType = PermissionType.Disabled
             Assert.Equal(PermissionType.Disabled, p.CurrentPermissionType)
             ' Once the screen drives Modal, its None is "not offered" (DBUser.Details' Save).
