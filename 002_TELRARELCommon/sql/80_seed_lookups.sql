@@ -2624,8 +2624,8 @@ FROM workflowtype w CROSS JOIN (VALUES
     ('Paper Filed', 58, 59, 1)) AS a (workflowactionname, workflowstatusid, assigntoworkflowstatusid, assigntoteamroleid)
 ORDER BY w.workflowtypeid, a.workflowstatusid, a.assigntoworkflowstatusid;
 
--- Project Type Details designs every field read-only on Add, so no screen of the program can make a
--- project type: one, with its tax authority, lets a project be added.
+-- One project type, with its tax authority, lets a project be added; an admin adds more on Project
+-- Types.
 INSERT INTO taxauthority (taxauthorityid, isactive, taxauthorityname) VALUES (1, true, 'IRS');
 SELECT setval(pg_get_serial_sequence('taxauthority', 'taxauthorityid'), 1);
 INSERT INTO projecttype (projecttypeid, isactive, projecttypecode, projecttypename, taxauthorityid,

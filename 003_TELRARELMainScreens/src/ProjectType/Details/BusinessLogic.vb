@@ -618,7 +618,7 @@ Namespace ProjectType.Details
         Protected Function GetState() As State
             With _cfg.Fields
                 ' A missing ProjectTypeID means the record has not been saved. RefreshState treats
-                ' that as add mode, where Delete is disabled.
+                ' that as add mode, where Delete is disabled and the main fields take input.
                 Return New State(Not .ProjectTypeID.HasValue, .ProjectTypeID.HasValue)
             End With
         End Function
@@ -628,17 +628,50 @@ Namespace ProjectType.Details
                 With _cfg.Fields
                     _currentState = GetState()
 
-                    ' Both controls are reset before the new state is applied, so a Disabled left
+                    ' The controls are reset before the new state is applied, so a Disabled left
                     ' over from add mode does not survive into edit mode.
                     .MainTab.ControlPermissions.ResetState()
                     .DeleteButton.ControlPermissions.ResetState()
+                    .DefaultDueDayTextBox.ControlPermissions.ResetState()
+                    .DefaultDueMonthIDComboBox.ControlPermissions.ResetState()
+                    .DefaultDueYearOffsetTextBox.ControlPermissions.ResetState()
+                    .DefaultFilingMethodIDComboBox.ControlPermissions.ResetState()
+                    .HasParentProjectCheckBox.ControlPermissions.ResetState()
+                    .IsActiveCheckBox.ControlPermissions.ResetState()
+                    .IsMultiYearCheckBox.ControlPermissions.ResetState()
+                    .ProjectTypeCodeTextBox.ControlPermissions.ResetState()
+                    .ProjectTypeNameTextBox.ControlPermissions.ResetState()
+                    .TaxAuthorityIDComboBox.ControlPermissions.ResetState()
 
                     If _currentState.Add Then
                         .DeleteButton.ControlPermissions.StatePermissionType = Security.PermissionType.Disabled
                     End If
 
+                    ' MT-318 The main fields take their values on Add (the reset above lifts their
+                    ' ReadOnly design) and cannot be changed once the type is added.
+                    If _currentState.Edit Then .DefaultDueDayTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .DefaultDueMonthIDComboBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .DefaultDueYearOffsetTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .DefaultFilingMethodIDComboBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .HasParentProjectCheckBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .IsActiveCheckBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .IsMultiYearCheckBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .ProjectTypeCodeTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .ProjectTypeNameTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+                    If _currentState.Edit Then .TaxAuthorityIDComboBox.ControlPermissions.StatePermissionType = Security.PermissionType.ReadOnly
+
                     .DeleteButton.ControlPermissions.ApplyPermissionType()
                     .MainTab.ControlPermissions.ApplyPermissionType()
+                    .DefaultDueDayTextBox.ControlPermissions.ApplyPermissionType()
+                    .DefaultDueMonthIDComboBox.ControlPermissions.ApplyPermissionType()
+                    .DefaultDueYearOffsetTextBox.ControlPermissions.ApplyPermissionType()
+                    .DefaultFilingMethodIDComboBox.ControlPermissions.ApplyPermissionType()
+                    .HasParentProjectCheckBox.ControlPermissions.ApplyPermissionType()
+                    .IsActiveCheckBox.ControlPermissions.ApplyPermissionType()
+                    .IsMultiYearCheckBox.ControlPermissions.ApplyPermissionType()
+                    .ProjectTypeCodeTextBox.ControlPermissions.ApplyPermissionType()
+                    .ProjectTypeNameTextBox.ControlPermissions.ApplyPermissionType()
+                    .TaxAuthorityIDComboBox.ControlPermissions.ApplyPermissionType()
                 End With
 
             Catch ex As ScreenDataException

@@ -247,7 +247,7 @@ Namespace ProjectType.Details
                 }
 
             ' Each detail field below pairs the admin security group with a ReadOnly design
-            ' permission. That pairing keeps the value fixed once the record is added.
+            ' permission. RefreshState lifts it on Add and keeps the value fixed once added.
             DefaultDueDayTextBox.ControlPermissions.SecurityGroup = "Project Data Admin"
             ' MT-318 ProjectType Details screen - Default Due Day cannot be changed once added
             DefaultDueDayTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
