@@ -226,6 +226,9 @@ CREATE FUNCTION usp_permissions_deletedbuser(
     p_dbuserid int DEFAULT NULL)
 RETURNS void
 LANGUAGE sql AS $$
+    -- the record and all associated data: the user's team roles and leave allowances
+    DELETE FROM dbuserteamrole WHERE dbuserteamrole.dbuserid = p_dbuserid;
+    DELETE FROM teamleaveallowance WHERE teamleaveallowance.dbuserid = p_dbuserid;
     DELETE FROM dbuser WHERE dbuser.dbuserid = p_dbuserid;
 $$;
 

@@ -25,10 +25,10 @@ Public Class AddUserStateTests
             Invoke(button.ButtonControl, {EventArgs.Empty})
     End Sub
 
-    Private Shared Function UserCount(userName As String) As Long
+    Private Shared Function UserCount(userName As String, Optional sql As String = "SELECT count(*) FROM dbuser WHERE username = @p0") As Long
         Using conn As New Microsoft.Data.SqlClient.SqlConnection(SqlClientTests.ConnectionString)
             conn.Open()
-            Using cmd As New Microsoft.Data.SqlClient.SqlCommand("SELECT count(*) FROM dbuser WHERE username = @p0", conn)
+            Using cmd As New Microsoft.Data.SqlClient.SqlCommand(sql, conn)
                 cmd.Parameters.AddWithValue("@p0", userName)
                 Return CLng(cmd.ExecuteScalar())
             End Using
@@ -76,8 +76,13 @@ Public Class AddUserStateTests
                 Assert.Equal(PermissionType.Enabled, f.DeleteButton.ControlPermissions.CurrentPermissionType)
                 Assert.True(f.DeleteButton.Visible)
                 Assert.Equal(PermissionType.ReadOnly, f.UserNameTextBox.ControlPermissions.CurrentPermissionType)
+                Dim userID As String = CStr(f.DBUserID.Value)
+                Const allowances As String = "SELECT count(*) FROM teamleaveallowance WHERE dbuserid::text = @p0"
+                Assert.Equal(1, UserCount(userID, allowances))
                 Click(f.DeleteButton)
+                ' The record and all associated data: its leave allowance goes with it.
                 Assert.Equal(0, UserCount(userName))
+                Assert.Equal(0, UserCount(userID, allowances))
             Finally
                 App.MainForm = previous
             End Try
