@@ -55,7 +55,6 @@ Public Enum UserInteractionType
     Form = Refresh
     Load = Refresh
     Loading = Refresh
-    DataLoad = Refresh
     AfterDataLoad = Refresh
     ScreenLoad = Refresh
     Retrieval = Refresh
@@ -191,8 +190,9 @@ Public Enum UserInteractionType
     ModalControl = Modal
     ParentModalDependencies = Modal
 #End Region
-#Region "ComboBox: a combo box's choice changed (Dependents and Non-US Unemployment Benefit keep their combos open for it, unlike a typed change)"
+#Region "ComboBox: a combo box's choice changed (Dependents, Non-US Unemployment Benefit and Household, as DataLoad, keep their combos open for it, unlike a typed change)"
     ComboBox = 6
+    DataLoad = ComboBox
 #End Region
 End Enum
 End Namespace
