@@ -18,7 +18,6 @@ Public Enum UserInteractionType
     Others = None
     General = None
     [Default] = None
-    Mixed = None
     Any = None
     AnyInteraction = None
     AllControls = None
@@ -158,8 +157,9 @@ Public Enum UserInteractionType
     Block = ControlChanged
     ActionInProgress = ControlChanged
 #End Region
-#Region "Click: a button was clicked"
+#Region "Click: a button was clicked (Save, Cancel and the reload after them: TaxReturnFile's Mixed lifts or applies every lock)"
     Click = 3
+    Mixed = Click
     ButtonClick = Click
     Clicking = Click
     UserClick = Click

@@ -120,6 +120,8 @@ Public Class TaxReturnFileHouseholdStateTests
                                  f.FileSubTypeIDComboBox.SelectedValue = 7
                                  Click(f.MainSaveButton)
                                  after = f.DownloadAllButton.ControlPermissions.CurrentPermissionType
+                                 ' The reload after Save lifts the lock the drop put on the grid.
+                                 Assert.Equal(PermissionType.Enabled, f.TaxReturnFileGrid.ControlPermissions.CurrentPermissionType)
                              End Sub)
         Assert.Equal(PermissionType.Hidden, before)
         Assert.Equal(PermissionType.Enabled, after)
