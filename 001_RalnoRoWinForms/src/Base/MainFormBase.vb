@@ -103,13 +103,15 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
     ''' <summary>
     ''' Opens a screen as a tab in the screen dock. Unless multiple instances are allowed, a screen
     ''' of the same type that is already open with the same spawn parameters (the same record) is
-    ''' shown instead; one open for another record stays, and the new one opens beside it.
+    ''' shown instead, refreshed (as a new one would load); one open for another record stays, and
+    ''' the new one opens beside it.
     ''' </summary>
     Public Sub OpenScreen(configurationType As Type, spawnParameters As ISpawnParameters, Optional allowMultipleInstances As Boolean = True)
         If Not allowMultipleInstances Then
             Dim existing As ScreenWindow = ScreenDock.Screens.FirstOrDefault(Function(w) w.Configuration IsNot Nothing AndAlso w.Configuration.GetType Is configurationType AndAlso IsSameSpawn(w.SpawnParameters, spawnParameters))
             If existing IsNot Nothing Then
                 ScreenDock.SelectScreen(existing)
+                existing.Configuration.Refresh()
                 Exit Sub
             End If
         End If
