@@ -11,6 +11,8 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
 
     Private ReadOnly _openDialogs As New List(Of DialogForm)
     Private _isModal As Boolean
+    ''' <summary>The screen that was showing when IsModal became True: the one with the unsaved changes.</summary>
+    Private _modalScreen As ScreenWindow
 
     ''' <summary>A menu option was chosen; e.Name is the option's Name (the screen key).</summary>
     Public Event MenuOptionClicked(sender As Object, e As Menu.MenuOptionClickedEventArgs)
@@ -54,6 +56,7 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
             Return _isModal
         End Get
         Set(value As Boolean)
+            If value AndAlso Not _isModal Then _modalScreen = ScreenDock.CurrentScreen
             _isModal = value
             ScreenDock.IsLocked = value
         End Set
@@ -103,15 +106,15 @@ Public MustInherit Class MainFormBase : Inherits BaseForm
     ''' <summary>
     ''' Opens a screen as a tab in the screen dock. Unless multiple instances are allowed, a screen
     ''' of the same type that is already open with the same spawn parameters (the same record) is
-    ''' shown instead, refreshed (as a new one would load); one open for another record stays, and
-    ''' the new one opens beside it.
+    ''' shown instead, refreshed (as a new one would load) unless it holds unsaved changes, which a
+    ''' refresh would reload away; one open for another record stays, and the new one opens beside it.
     ''' </summary>
     Public Sub OpenScreen(configurationType As Type, spawnParameters As ISpawnParameters, Optional allowMultipleInstances As Boolean = True)
         If Not allowMultipleInstances Then
             Dim existing As ScreenWindow = ScreenDock.Screens.FirstOrDefault(Function(w) w.Configuration IsNot Nothing AndAlso w.Configuration.GetType Is configurationType AndAlso IsSameSpawn(w.SpawnParameters, spawnParameters))
             If existing IsNot Nothing Then
                 ScreenDock.SelectScreen(existing)
-                existing.Configuration.Refresh()
+                If Not (IsModal AndAlso existing Is _modalScreen) Then existing.Configuration.Refresh()
                 Exit Sub
             End If
         End If
