@@ -53,8 +53,12 @@ Public Class CacheItem
         result.RootName = RootName
         result.RootDisplayName = RootDisplayName
         result.IsMaxRows = IsMaxRows
-        ' The procedure has already filtered the rows; the caller gets its own copy.
-        result.MasterData = MasterData.Copy
+        ' The procedure returns every client's letters; the caller gets its own table of the
+        ' requested client's letters (every letter when no client is given).
+        Dim rows = From row In MasterData
+                   Where ClientID Is Nothing OrElse row.Field(Of Integer?)(Fields.CLIENTID) = ClientID
+                   Select row
+        result.MasterData = If(rows.Any, rows.CopyToDataTable, MasterData.Clone)
 
         Return result
 

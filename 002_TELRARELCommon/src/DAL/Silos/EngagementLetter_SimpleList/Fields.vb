@@ -5,5 +5,6 @@ Namespace DAL.Silos.EngagementLetter_SimpleList
 Public Module Fields
     Public ENGAGEMENTLETTERID As String = "ENGAGEMENTLETTERID"
     Public ENGAGEMENTLETTERNAME As String = "ENGAGEMENTLETTERNAME"
+    Public CLIENTID As String = "CLIENTID"
 End Module
 End Namespace
