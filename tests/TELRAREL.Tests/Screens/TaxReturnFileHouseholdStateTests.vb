@@ -24,7 +24,7 @@ Public Class TaxReturnFileHouseholdStateTests
         WFSV.CurrentUser = SignIn.LoadCurrentUser(1)
     End Sub
 
-    Private Shared Function NewTaxReturnID() As Integer
+    Friend Shared Function NewTaxReturnID() As Integer
         Dim client = RENNONOR.DataLayer.Client.Save(1, Nothing, Nothing, "FH" & New Random().Next(1, 99999), Nothing, "Hana", True, "Holder", Nothing, 1, Nothing, Nothing, Nothing, False, 1, Nothing, False, Nothing, Nothing, False)
         Assert.True(client.Success, client.ExtendedErrorMessage)
         Dim taxReturn = RENNONOR.DataLayer.TaxReturn_Start.Save(Nothing, CInt(client.ReturnValue), 2024, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1)
@@ -32,13 +32,13 @@ Public Class TaxReturnFileHouseholdStateTests
         Return CInt(taxReturn.ReturnValue)
     End Function
 
-    Private Shared Sub Click(button As RalnoRo.WinForms.Controls.Buttons.Button)
+    Friend Shared Sub Click(button As RalnoRo.WinForms.Controls.Buttons.Button)
         GetType(System.Windows.Forms.Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
             Invoke(button.ButtonControl, {EventArgs.Empty})
     End Sub
 
     ''' <summary>Opens the TDO's Files screen on a fresh main form and works it.</summary>
-    Private Shared Sub OnFiles(taxReturnID As Integer, work As Action(Of Files.Fields))
+    Friend Shared Sub OnFiles(taxReturnID As Integer, work As Action(Of Files.Fields))
         Dim previous = App.MainForm
         Using form As New TestMainForm
             App.MainForm = form

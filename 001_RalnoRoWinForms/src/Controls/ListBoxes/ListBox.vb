@@ -50,11 +50,15 @@ Namespace Controls.ListBoxes
 			End Set
 		End Property
 
+		' The AllowDrop the screen gave; read only takes drops away and full access gives this back.
+		Private _allowDrop As Boolean
+
 		Public Overrides Property AllowDrop As Boolean
 			Get
 				Return ListControl.AllowDrop
 			End Get
 			Set(value As Boolean)
+				_allowDrop = value
 				ListControl.AllowDrop = value
 			End Set
 		End Property
@@ -83,12 +87,13 @@ Namespace Controls.ListBoxes
 		Public Overrides Sub ApplyReadOnly()
 			MyBase.ApplyReadOnly()
 			ListControl.BackColor = ReadOnlyBackColor
-			AllowDrop = False
+			ListControl.AllowDrop = False
 		End Sub
 
 		Public Overrides Sub ApplyFullAccess()
 			MyBase.ApplyFullAccess()
 			ListControl.BackColor = FullAccessBackColor
+			ListControl.AllowDrop = _allowDrop
 		End Sub
 
 	End Class
