@@ -403,7 +403,7 @@ Namespace Controls.Grids
 				Case ColumnType.Button, ColumnType.DropDownButton
 					viewColumn = New DataGridViewButtonColumn With {.Text = If(column.ColumnType = ColumnType.DropDownButton AndAlso String.IsNullOrEmpty(column.Caption), "...", column.Caption), .UseColumnTextForButtonValue = True}
 				Case Else
-					Dim textColumn As New DataGridViewTextBoxColumn
+					Dim textColumn As New DataGridViewTextBoxColumn With {.CellTemplate = New TextCell}
 					If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then textColumn.MaxInputLength = column.MaxLength.Value
 					viewColumn = textColumn
 			End Select
@@ -789,6 +789,22 @@ Namespace Controls.Grids
 				If editor IsNot Nothing AndAlso DataGridView.CurrentCell Is Me AndAlso editor.SelectedIndex >= 0 Then Return If(editor.SelectedValue, DBNull.Value)
 				Dim item = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) String.Equals(r(column.DisplayMember).ToString, If(formattedValue, "").ToString))
 				Return If(item Is Nothing, DBNull.Value, item(column.ValueMember))
+			End Function
+		End Class
+
+		''' <summary>
+		''' A text cell. Mono's reads its editor's text as a plain number, so the text a percent column
+		''' shows ("40.0 %") failed and held the cell in edit: here such text is its fraction (0.4).
+		''' </summary>
+		Private Class TextCell
+			Inherits DataGridViewTextBoxCell
+			Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+				Dim text = TryCast(formattedValue, String)
+				Dim percentSymbol = Globalization.NumberFormatInfo.GetInstance(cellStyle.FormatProvider).PercentSymbol
+				Dim number As Double
+				If If(cellStyle.Format, "").StartsWith("p", StringComparison.OrdinalIgnoreCase) AndAlso text IsNot Nothing AndAlso text.Contains(percentSymbol) AndAlso
+					Double.TryParse(text.Replace(percentSymbol, ""), Globalization.NumberStyles.Number, cellStyle.FormatProvider, number) Then Return number / 100
+				Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
 			End Function
 		End Class
 

@@ -46,7 +46,10 @@ Namespace Controls.Grids
 			End Set
 		End Property
 
-		''' <summary>The value to validate: what is being typed when the column's cell is in edit, else Value.</summary>
+		''' <summary>
+		''' The value to validate: what is being typed when the column's cell is in edit, as the cell takes
+		''' it (a percent column's "40.0 %" is 0.4; text it cannot take stays text), else Value.
+		''' </summary>
 		Public ReadOnly Property ValidationValue(column As GridColumn) As Object
 			Get
 				Dim view = ViewRow.DataGridView
@@ -56,7 +59,11 @@ Namespace Controls.Grids
 					If edited Is Nothing OrElse (TypeOf edited Is String AndAlso String.IsNullOrWhiteSpace(CStr(edited))) Then Return Nothing
 					Dim combo = TryCast(view.EditingControl, DataGridViewComboBoxEditingControl)
 					If combo IsNot Nothing Then Return combo.SelectedValue
-					Return edited
+					Try
+						Return view.CurrentCell.ParseFormattedValue(edited, view.CurrentCell.InheritedStyle, Nothing, Nothing)
+					Catch ex As Exception
+						Return edited
+					End Try
 				End If
 				Return Value(column)
 			End Get
