@@ -2471,11 +2471,6 @@ LANGUAGE plpgsql AS $$
 DECLARE
     v_duedate date;
 BEGIN
-    -- the name is optional (the editor asks none); a name given is unique for the client
-    IF EXISTS (SELECT FROM project x WHERE lower(x.projectname) = lower(trim(p_projectname))
-               AND x.projectid IS DISTINCT FROM p_projectid AND x.clientid IS NOT DISTINCT FROM p_clientid) THEN
-        RAISE EXCEPTION '* A Project named ''%'' already exists', trim(p_projectname);
-    END IF;
     -- the due date the project type gives for the last tax year (its day and month, the years after)
     SELECT make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid,
                      least(pt.defaultdueday, extract(day FROM (make_date(COALESCE(p_taxyearto, p_taxyearfrom) + COALESCE(pt.defaultdueyearoffset, 1), pt.defaultduemonthid, 1) + interval '1 month - 1 day'))::int))
