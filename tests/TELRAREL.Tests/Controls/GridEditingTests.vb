@@ -103,6 +103,35 @@ Public Class GridEditingTests
         End Using
     End Sub
 
+    ' A fee as Standard Fees shows it.
+    Private Structure Number_Columns
+        Public Shared Property ItemID As GridColumn
+        Public Shared Property Fee As GridColumn
+    End Structure
+
+    <Fact>
+    Public Sub NumberCell_ShownWithThousands_IsLeftAsItStandsAndTakesTyping()
+        Number_Columns.ItemID = New GridColumn("ITEMID", ColumnType.Key)
+        Number_Columns.Fee = New GridColumn("FEE", ColumnType.Numeric, "Fee", 90, PinnedColumnPosition.None, PermissionType.Editable, format:="n2")
+        Dim data As New DataTable
+        data.Columns.Add("ITEMID", GetType(Integer))
+        data.Columns.Add("FEE", GetType(Decimal))
+        data.Rows.Add(1, 1250.5D)
+        Using grid As New Grid("Grid", GetType(Number_Columns), "ITEMID", PermissionType.Editable)
+            grid.RefreshGrid(data, Nothing)
+            grid.ControlPermissions.ApplyPermissionType()
+            Dim v = View(grid)
+            For Each typed In {Nothing, "2,000.25"}
+                v.CurrentCell = v.Rows(0).Cells("FEE")
+                v.BeginEdit(True)
+                If typed IsNot Nothing Then v.EditingControl.Text = typed
+                Assert.True(v.EndEdit())
+                Assert.False(v.IsCurrentCellInEditMode)
+            Next
+            Assert.Equal(2000.25D, data.Rows(0)("FEE"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub LinkAndDropDownColumns_AreButtons()
         Using grid = ListGrid()

@@ -793,8 +793,9 @@ Namespace Controls.Grids
 		End Class
 
 		''' <summary>
-		''' A text cell. Mono's reads its editor's text as a plain number, so the text a percent column
-		''' shows ("40.0 %") failed and held the cell in edit: here such text is its fraction (0.4).
+		''' A text cell. Mono's reads its editor's text as a plain number, so the text a number column
+		''' shows ("40.0 %", "1,250.50") failed and held the cell in edit: here a percent is its fraction
+		''' (0.4), and a number type's text is read in any number style, as .NET's grid reads it.
 		''' </summary>
 		Private Class TextCell
 			Inherits DataGridViewTextBoxCell
@@ -804,6 +805,15 @@ Namespace Controls.Grids
 				Dim number As Double
 				If If(cellStyle.Format, "").StartsWith("p", StringComparison.OrdinalIgnoreCase) AndAlso text IsNot Nothing AndAlso text.Contains(percentSymbol) AndAlso
 					Double.TryParse(text.Replace(percentSymbol, ""), Globalization.NumberStyles.Number, cellStyle.FormatProvider, number) Then Return number / 100
+				' Mono leaves a bound column's ValueType Object: the type is the data column's.
+				Dim type = If(ValueType Is GetType(Object), TryCast(DataGridView?.DataSource, DataView)?.Table.Columns(OwningColumn.DataPropertyName)?.DataType, ValueType)
+				Dim parse = type?.GetMethod("Parse", {GetType(String), GetType(Globalization.NumberStyles), GetType(IFormatProvider)})
+				If parse IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(text) Then
+					Try
+						Return parse.Invoke(Nothing, {text, Globalization.NumberStyles.Any, cellStyle.FormatProvider})
+					Catch ex As Reflection.TargetInvocationException
+					End Try
+				End If
 				Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
 			End Function
 		End Class
