@@ -5,10 +5,13 @@ Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Main
 Imports Xunit
 Imports UserDetails = TELRAREL.Main.Screens.DBUser.Details
+Imports LocationList = TELRAREL.Main.Screens.Location.List
 
 ''' <summary>
 ''' A user's Team Roles: a saved Target cell (shown "40.0 %") is entered and left with Tab as it
-''' stands; a figure typed as it shows ("50 %") is saved; a negative one is refused.
+''' stands; a figure typed as it shows ("50 %") is saved; a negative one is refused: the cell keeps it, flagged.
+''' Work Locations: a Default Vacation figure below its column's MinValue (0) is flagged on the cell and
+''' nothing of it is saved; 0 is saved as typed.
 ''' </summary>
 Public Class TeamRoleTargetTests
     Private Class TestMainForm : Inherits MainFormBase
@@ -42,23 +45,62 @@ Public Class TeamRoleTargetTests
                 Dim cfg = form.ScreenDock.CurrentScreen.Configuration
                 Dim f = DirectCast(cfg.Fields, UserDetails.Fields)
                 f.Tabs.SelectTab("DBUserTeamRole")
-                ' Enters the row's Target cell (its editor showing shown), types typed if given and leaves it with Tab.
-                Dim tabOut = Sub(shown As String, typed As String)
+                ' Enters the row's Target cell (its editor showing shown), types typed if given and leaves it with Tab; True when it was left.
+                Dim tabOut = Function(shown As String, typed As String)
                                  Dim v = f.DBUserTeamRoleGrid.Controls.OfType(Of DataGridView).Single
                                  v.CurrentCell = v.Rows.Cast(Of DataGridViewRow).Single(Function(r) Equals(DirectCast(r.DataBoundItem, DataRowView)?.Row("DBUSERTEAMROLEID"), id)).Cells("TARGETWORKLOADPERCENT")
                                  v.BeginEdit(True)
                                  Assert.Equal(shown, v.EditingControl.Text)
                                  If typed IsNot Nothing Then v.EditingControl.Text = typed
                                  GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Tab})
-                                 Assert.False(v.IsCurrentCellInEditMode)
-                             End Sub
-                tabOut("40.0 %", Nothing)
+                                 Return Not v.IsCurrentCellInEditMode AndAlso v.CurrentCell.ErrorText = ""
+                             End Function
+                Assert.True(tabOut("40.0 %", Nothing))
                 Assert.False(f.DBUserTeamRoleGrid.IsDirty)
-                tabOut("40.0 %", "50 %")
+                Assert.True(tabOut("40.0 %", "50 %"))
                 cfg.KeyDown(New KeyEventArgs(Keys.Alt Or Keys.S))
                 Assert.Equal(0.5D, CDec(Scalar(target, id)))
-                tabOut("50.0 %", "-10 %")
+                Assert.False(tabOut("50.0 %", "-10 %"))
                 Assert.NotEqual(PermissionType.Edit, f.DBUserTeamRoleSaveButton.ControlPermissions.CurrentPermissionType)
+            Finally
+                App.MainForm = previous
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Sub Click(button As RalnoRo.WinForms.Controls.Buttons.Button)
+        GetType(System.Windows.Forms.Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button.ButtonControl, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub DefaultVacation_BelowItsRange_IsFlaggedAndNotSaved()
+        Dim id = CInt(Scalar("INSERT INTO location (locationname, isactive, timezoneid, defaultworkpatternid, defaultleaveallowance, defaultsickleaveallowance) VALUES ('Range ' || @p0, TRUE, 1, 1, 20, 5) RETURNING locationid", Guid.NewGuid.ToString("N").Substring(0, 8)))
+        TELRAREL.Common.DAL.Silos.Location.CacheExpiry.ExpireSaveRelatedCache()
+        Const allowance As String = "SELECT defaultleaveallowance FROM location WHERE locationid = @p0"
+        Dim previous = App.MainForm
+        Using form As New TestMainForm
+            App.MainForm = form
+            form.Show()
+            Try
+                form.OpenScreen(GetType(LocationList.Configuration), New LocationList.SpawnParameters, False)
+                Dim f = DirectCast(form.ScreenDock.CurrentScreen.Configuration.Fields, LocationList.Fields)
+                Click(f.FilterPanelFilterButton)
+                Dim v = f.Grid.Controls.OfType(Of DataGridView).Single
+                ' Types into the row's Default Vacation cell and leaves it with Tab, then saves.
+                Dim typeAndSave = Sub(typed As String)
+                                      If Not v.IsCurrentCellInEditMode Then
+                                          v.CurrentCell = v.Rows.Cast(Of DataGridViewRow).Single(Function(r) Equals(DirectCast(r.DataBoundItem, DataRowView)?.Row("LOCATIONID"), id)).Cells("DEFAULTLEAVEALLOWANCE")
+                                          v.BeginEdit(True)
+                                      End If
+                                      v.EditingControl.Text = typed
+                                      GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Tab})
+                                      If typed = "-3" Then Assert.NotEqual("", v.CurrentCell.ErrorText)
+                                      Click(f.GridSaveButton)
+                                  End Sub
+                typeAndSave("-3")
+                Assert.Equal(20, CInt(Scalar(allowance, id)))
+                typeAndSave("0")
+                Assert.Equal(0, CInt(Scalar(allowance, id)))
             Finally
                 App.MainForm = previous
             End Try

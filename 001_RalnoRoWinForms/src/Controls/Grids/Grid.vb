@@ -795,11 +795,22 @@ Namespace Controls.Grids
 		''' <summary>
 		''' A text cell. Mono's reads its editor's text as a plain number, so the text a number column
 		''' shows ("40.0 %", "1,250.50") failed and held the cell in edit: here a percent is its fraction
-		''' (0.4), and a number type's text is read in any number style, as .NET's grid reads it.
+		''' (0.4), and a number type's text is read in any number style, as .NET's grid reads it. A value
+		''' outside its column's MinValue to MaxValue is refused as text a number cannot take is.
 		''' </summary>
-		Private Class TextCell
+		Friend Class TextCell
 			Inherits DataGridViewTextBoxCell
 			Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+				Dim value = ParseText(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+				Dim column = TryCast(OwningColumn?.Tag, GridColumn)
+				If column IsNot Nothing AndAlso value IsNot Nothing AndAlso Not IsDBNull(value) AndAlso TypeOf value IsNot String AndAlso
+					((column.MinValue IsNot Nothing AndAlso value < column.MinValue) OrElse (column.MaxValue IsNot Nothing AndAlso value > column.MaxValue)) Then
+					Throw New FormatException($"The value must be from {column.MinValue} to {column.MaxValue}.")
+				End If
+				Return value
+			End Function
+
+			Friend Function ParseText(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
 				Dim text = TryCast(formattedValue, String)
 				Dim percentSymbol = Globalization.NumberFormatInfo.GetInstance(cellStyle.FormatProvider).PercentSymbol
 				Dim number As Double

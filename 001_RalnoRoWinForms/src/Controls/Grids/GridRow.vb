@@ -60,6 +60,9 @@ Namespace Controls.Grids
 					Dim combo = TryCast(view.EditingControl, DataGridViewComboBoxEditingControl)
 					If combo IsNot Nothing Then Return combo.SelectedValue
 					Try
+						' A figure outside its column's range is the figure typed, for the rules to judge.
+						Dim textCell = TryCast(view.CurrentCell, Grid.TextCell)
+						If textCell IsNot Nothing Then Return textCell.ParseText(edited, view.CurrentCell.InheritedStyle, Nothing, Nothing)
 						Return view.CurrentCell.ParseFormattedValue(edited, view.CurrentCell.InheritedStyle, Nothing, Nothing)
 					Catch ex As Exception
 						Return edited
