@@ -6,12 +6,15 @@ Imports TELRAREL.Main
 Imports Xunit
 Imports UserDetails = TELRAREL.Main.Screens.DBUser.Details
 Imports LocationList = TELRAREL.Main.Screens.Location.List
+Imports PriceList = TELRAREL.Main.Screens.ProjectPrice.List
 
 ''' <summary>
 ''' A user's Team Roles: a saved Target cell (shown "40.0 %") is entered and left with Tab as it
 ''' stands; a figure typed as it shows ("50 %") is saved; a negative one is refused: the cell keeps it, flagged.
 ''' Work Locations: a Default Vacation figure below its column's MinValue (0) is flagged on the cell and
 ''' nothing of it is saved; 0 is saved as typed.
+''' Standard Fees: letters typed into a fee while another change waits are held in the cell at Save, nothing
+''' saved, until Esc gives back the fee and the waiting change saves.
 ''' </summary>
 Public Class TeamRoleTargetTests
     Private Class TestMainForm : Inherits MainFormBase
@@ -101,6 +104,50 @@ Public Class TeamRoleTargetTests
                 Assert.Equal(20, CInt(Scalar(allowance, id)))
                 typeAndSave("0")
                 Assert.Equal(0, CInt(Scalar(allowance, id)))
+            Finally
+                App.MainForm = previous
+            End Try
+        End Using
+    End Sub
+
+    ' A mouse click as the window gets it: the button takes the focus, then is clicked unless that was refused.
+    Private Shared Sub MouseClick(button As RalnoRo.WinForms.Controls.Buttons.Button)
+        Dim control = DirectCast(button.ButtonControl, Control)
+        Dim wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        wndProc.Invoke(control, {Message.Create(control.Handle, &H201, New IntPtr(1), New IntPtr(&H50005))})
+        wndProc.Invoke(control, {Message.Create(control.Handle, &H202, IntPtr.Zero, New IntPtr(&H50005))})
+    End Sub
+
+    <Fact>
+    Public Sub StandardFee_LettersWhileAChangeWaits_AreHeldUntilEsc()
+        Dim id = CInt(Scalar("INSERT INTO projectprice (calendaryear, currencyid, projectcomplexityid, projecttypeid, standardprice) VALUES (2027, 1, 1, 1, 0) RETURNING projectpriceid"))
+        Const price As String = "SELECT standardprice FROM projectprice WHERE projectpriceid = @p0"
+        Dim previous = App.MainForm
+        Using form As New TestMainForm
+            App.MainForm = form
+            form.Show()
+            Try
+                form.OpenScreen(GetType(PriceList.Configuration), New PriceList.SpawnParameters, False)
+                Dim f = DirectCast(form.ScreenDock.CurrentScreen.Configuration.Fields, PriceList.Fields)
+                f.CalendarYearFilterComboBox.SelectedValue = 2027
+                Click(f.FilterPanelFilterButton)
+                Dim v = f.Grid.Controls.OfType(Of DataGridView).Single
+                Dim type = Sub(typed As String)
+                               v.CurrentCell = v.Rows.Cast(Of DataGridViewRow).Single(Function(r) Equals(DirectCast(r.DataBoundItem, DataRowView)?.Row("PROJECTPRICEID"), id)).Cells("STANDARDPRICE")
+                               v.BeginEdit(True)
+                               v.EditingControl.Focus()
+                               v.EditingControl.Text = typed
+                           End Sub
+                type("5")
+                GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Tab})
+                type("abc")
+                MouseClick(f.GridSaveButton)
+                Assert.Equal("abc", v.EditingControl?.Text)
+                Assert.NotEqual("", v.CurrentCell.ErrorText)
+                Assert.Equal(0D, CDec(Scalar(price, id)))
+                GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Escape})
+                MouseClick(f.GridSaveButton)
+                Assert.Equal(5D, CDec(Scalar(price, id)))
             Finally
                 App.MainForm = previous
             End Try

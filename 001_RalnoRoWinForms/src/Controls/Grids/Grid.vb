@@ -823,6 +823,8 @@ Namespace Controls.Grids
 					Try
 						Return parse.Invoke(Nothing, {text, Globalization.NumberStyles.Any, cellStyle.FormatProvider})
 					Catch ex As Reflection.TargetInvocationException
+						' Text a number cannot take, which the base cell of an Object column would pass on as text.
+						Throw ex.InnerException
 					End Try
 				End If
 				Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
@@ -963,6 +965,12 @@ Namespace Controls.Grids
 			' shown on the cell instead of an error dialog.
 			If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then _view.Rows(e.RowIndex).Cells(e.ColumnIndex).ErrorText = e.Exception?.Message
 			e.ThrowException = False
+		End Sub
+
+		Private Sub View_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles _view.Validating
+			' Text the current cell cannot take keeps the focus in the grid, as in .NET, so no Save or
+			' Cancel runs past it until it is corrected or Esc gives back the cell's value.
+			If _view.IsCurrentCellInEditMode AndAlso Not _view.EndEdit() Then e.Cancel = True
 		End Sub
 
 		Private Sub View_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellEndEdit

@@ -48,7 +48,7 @@ Namespace Controls.Grids
 
 		''' <summary>
 		''' The value to validate: what is being typed when the column's cell is in edit, as the cell takes
-		''' it (a percent column's "40.0 %" is 0.4; text it cannot take stays text), else Value.
+		''' it (a percent column's "40.0 %" is 0.4; text it cannot take, which never reaches the row, is Nothing), else Value.
 		''' </summary>
 		Public ReadOnly Property ValidationValue(column As GridColumn) As Object
 			Get
@@ -65,7 +65,7 @@ Namespace Controls.Grids
 						If textCell IsNot Nothing Then Return textCell.ParseText(edited, view.CurrentCell.InheritedStyle, Nothing, Nothing)
 						Return view.CurrentCell.ParseFormattedValue(edited, view.CurrentCell.InheritedStyle, Nothing, Nothing)
 					Catch ex As Exception
-						Return edited
+						Return Nothing
 					End Try
 				End If
 				Return Value(column)
