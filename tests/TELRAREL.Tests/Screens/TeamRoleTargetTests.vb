@@ -14,7 +14,8 @@ Imports PriceList = TELRAREL.Main.Screens.ProjectPrice.List
 ''' Work Locations: a Default Vacation figure below its column's MinValue (0) is flagged on the cell and
 ''' nothing of it is saved; 0 is saved as typed.
 ''' Standard Fees: letters typed into a fee while another change waits are held in the cell at Save, nothing
-''' saved, until Esc gives back the fee and the waiting change saves.
+''' saved, until Esc gives back the fee and the waiting change saves. An emptied number cell is no value: the
+''' new-row line entered there is dropped again once left, and a saved row's emptied figure is judged by its rule.
 ''' </summary>
 Public Class TeamRoleTargetTests
     Private Class TestMainForm : Inherits MainFormBase
@@ -104,6 +105,52 @@ Public Class TeamRoleTargetTests
                 Assert.Equal(20, CInt(Scalar(allowance, id)))
                 typeAndSave("0")
                 Assert.Equal(0, CInt(Scalar(allowance, id)))
+            Finally
+                App.MainForm = previous
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmptyNumberCell_IsNoValue_OnTheNewLineAndOnASavedRow()
+        Dim id = CInt(Scalar("INSERT INTO location (locationname, isactive, timezoneid, defaultworkpatternid, defaultleaveallowance, defaultsickleaveallowance) VALUES ('Empty ' || @p0, TRUE, 1, 1, 20, 5) RETURNING locationid", Guid.NewGuid.ToString("N").Substring(0, 8)))
+        TELRAREL.Common.DAL.Silos.Location.CacheExpiry.ExpireSaveRelatedCache()
+        Const allowances As String = "SELECT defaultleaveallowance || '|' || defaultsickleaveallowance FROM location WHERE locationid = @p0"
+        Dim previous = App.MainForm
+        Using form As New TestMainForm
+            App.MainForm = form
+            form.Show()
+            Try
+                form.OpenScreen(GetType(LocationList.Configuration), New LocationList.SpawnParameters, False)
+                Dim f = DirectCast(form.ScreenDock.CurrentScreen.Configuration.Fields, LocationList.Fields)
+                Click(f.FilterPanelFilterButton)
+                Dim v = f.Grid.Controls.OfType(Of DataGridView).Single
+                Dim saved = Function(column As String) v.Rows.Cast(Of DataGridViewRow).Single(Function(r) Equals(DirectCast(r.DataBoundItem, DataRowView)?.Row("LOCATIONID"), id)).Cells(column)
+                Dim tabKey = Sub() GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Tab})
+                v.CurrentCell = saved("DEFAULTSICKLEAVEALLOWANCE")
+                v.BeginEdit(True)
+                v.EditingControl.Text = "17"
+                tabKey()
+                Dim rowCount = v.Rows.Count
+                ' Into the new-row line's empty Default Vacation cell, then back to the saved row: the line is dropped again.
+                v.CurrentCell = v.Rows(v.NewRowIndex).Cells("DEFAULTLEAVEALLOWANCE")
+                v.BeginEdit(True)
+                Application.DoEvents()
+                Assert.Equal(rowCount + 1, v.Rows.Count)
+                v.CurrentCell = saved("LOCATIONNAME")
+                Application.DoEvents()
+                Assert.Equal(rowCount, v.Rows.Count)
+                MouseClick(f.GridSaveButton)
+                Assert.Equal("20|17", Scalar(allowances, id))
+                ' A saved row's figure emptied leaves the cell, unflagged; the row's rule refuses it, so nothing is saved.
+                v.CurrentCell = saved("DEFAULTLEAVEALLOWANCE")
+                v.BeginEdit(True)
+                v.EditingControl.Text = ""
+                tabKey()
+                Assert.Equal("DEFAULTSICKLEAVEALLOWANCE", v.CurrentCell.OwningColumn.Name)
+                Assert.Equal("", saved("DEFAULTLEAVEALLOWANCE").ErrorText)
+                MouseClick(f.GridSaveButton)
+                Assert.Equal("20|17", Scalar(allowances, id))
             Finally
                 App.MainForm = previous
             End Try

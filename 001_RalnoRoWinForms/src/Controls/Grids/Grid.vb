@@ -819,6 +819,8 @@ Namespace Controls.Grids
 				' Mono leaves a bound column's ValueType Object: the type is the data column's.
 				Dim type = If(ValueType Is GetType(Object), TryCast(DataGridView?.DataSource, DataView)?.Table.Columns(OwningColumn.DataPropertyName)?.DataType, ValueType)
 				Dim parse = type?.GetMethod("Parse", {GetType(String), GetType(Globalization.NumberStyles), GetType(IFormatProvider)})
+				' Text equal to the style's NullValue ("") is no value, as in .NET; Mono's base cell cannot read it as a number.
+				If parse IsNot Nothing AndAlso Equals(text, cellStyle.NullValue) Then Return cellStyle.DataSourceNullValue
 				If parse IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(text) Then
 					Try
 						Return parse.Invoke(Nothing, {text, Globalization.NumberStyles.Any, cellStyle.FormatProvider})
