@@ -18,7 +18,7 @@ Public Class StyleHelper
             style = style Or FontStyle.Italic
         End If
         ' Always Tahoma; each call creates a new Font that the caller owns and disposes.
-        Return New Font(New FontFamily("Tahoma"), fontSize, style)
+        Return New Font("Tahoma", fontSize, style)
     End Function
     ' The same, under the argument names some callers use.
     Public Shared Function GetFont(fontSize As Double, bold As Boolean, italic As Boolean) As Font
