@@ -149,8 +149,9 @@ Public Class LayoutPanel : Inherits TableLayoutPanel
 
     Public Sub ResetScrollbars()
         ' Scrolls direct children back to the top-left, but only those with AutoScroll enabled.
-        For Each childPanel As Panel In Me.Controls
-            If childPanel.AutoScroll Then
+        For Each childControl As Control In Me.Controls
+            Dim childPanel = TryCast(childControl, ScrollableControl)
+            If childPanel IsNot Nothing AndAlso childPanel.AutoScroll Then
                 childPanel.AutoScrollPosition = New Drawing.Point(0, 0)
             End If
         Next
