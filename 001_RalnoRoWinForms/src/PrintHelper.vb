@@ -48,41 +48,44 @@ Public Class PrintHelper
                             Return
                         End If
 
-                        ' Generate a PDF copy of the report so that we can push it to the printer
-                        If reportHelper.SaveAsPDF(Nothing, tempFilePath, Nothing) Then
+                        Try
+                            ' Generate a PDF copy of the report so that we can push it to the printer
+                            If reportHelper.SaveAsPDF(Nothing, tempFilePath, Nothing) Then
 
-                            ' Since they are potentially different from what the printer defaults too
-                            '   we should ensure the paper size for the report meets that paper required
-                            Dim parameters As String = ""
-                            If reportHelper.PageType.PrintWidth IsNot Nothing Then
-                                ' Sizes are in points; FIXEDMEDIA with PDFFitPage scales each PDF
-                                ' page to this size. These parameters go unquoted onto the
-                                ' Ghostscript command line, and the printer name has its quotes
-                                ' stripped so it stays inside its own quoted argument.
-                                parameters += String.Format("-dDEVICEWIDTHPOINTS={0} -dDEVICEHEIGHTPOINTS={1} -dFIXEDMEDIA -dPDFFitPage", reportHelper.PageType.PrintWidth, reportHelper.PageType.PrintHeight)
+                                ' Since they are potentially different from what the printer defaults too
+                                '   we should ensure the paper size for the report meets that paper required
+                                Dim parameters As String = ""
+                                If reportHelper.PageType.PrintWidth IsNot Nothing Then
+                                    ' Sizes are in points; FIXEDMEDIA with PDFFitPage scales each PDF
+                                    ' page to this size. These parameters go unquoted onto the
+                                    ' Ghostscript command line, and the printer name has its quotes
+                                    ' stripped so it stays inside its own quoted argument.
+                                    parameters += String.Format("-dDEVICEWIDTHPOINTS={0} -dDEVICEHEIGHTPOINTS={1} -dFIXEDMEDIA -dPDFFitPage", reportHelper.PageType.PrintWidth, reportHelper.PageType.PrintHeight)
+                                End If
+
+                                ' Push the PDF to the printer through GhostScript
+                                '    GhostScript is required to be installed and the
+                                '    gswin64c.exe file in its folder is used below
+                                Using p As Process = Process.Start(New ProcessStartInfo() With {
+                                    .FileName = String.Format("{0}\gswin64c.exe", ghostScriptLib),
+                                    .Arguments = String.Format("-sDEVICE=mswinpr2 -dBATCH -dNOPAUSE {0} -sOutputFile=""%printer%{1}"" ""{2}""", parameters, Replace(printerSettings.PrinterName, """", ""), tempFilePath),
+                                    .UseShellExecute = False,
+                                    .RedirectStandardInput = True,
+                                    .RedirectStandardOutput = False,
+                                    .CreateNoWindow = True
+                                    })
+                                    ' Waiting keeps the temp file from being deleted while Ghostscript
+                                    ' is still reading it.
+                                    p.WaitForExit()
+                                End Using
                             End If
 
-                            ' Push the PDF to the printer through GhostScript
-                            '    GhostScript is required to be installed and the
-                            '    gswin64c.exe file in its folder is used below
-                            Using p As Process = Process.Start(New ProcessStartInfo() With {
-                                .FileName = String.Format("{0}\gswin64c.exe", ghostScriptLib),
-                                .Arguments = String.Format("-sDEVICE=mswinpr2 -dBATCH -dNOPAUSE {0} -sOutputFile=""%printer%{1}"" ""{2}""", parameters, Replace(printerSettings.PrinterName, """", ""), tempFilePath),
-                                .UseShellExecute = False,
-                                .RedirectStandardInput = True,
-                                .RedirectStandardOutput = False,
-                                .CreateNoWindow = True
-                                })
-                                ' Waiting keeps the temp file from being deleted while Ghostscript
-                                ' is still reading it.
-                                p.WaitForExit()
-                            End Using
-                        End If
-
-                        ' Delete temp file
-                        If File.Exists(tempFilePath) Then
-                            File.Delete(tempFilePath)
-                        End If
+                        Finally
+                            ' Delete temp file
+                            If File.Exists(tempFilePath) Then
+                                File.Delete(tempFilePath)
+                            End If
+                        End Try
                     End If
                 Catch ex As Exception
                     Dim msg As String = String.Format("{0} printing '{1}'. Please try again.", "An error occurred while", report.DocumentFileName)
