@@ -65,9 +65,9 @@ Public Module CustomSV
         ' name.
         If Not emailRemoteServerID.HasValue Then Return New Structures.JobHelperResult(String.Format("An error occurred while emailing '{0}': The Email Remote Server for this Client has not been defined", displayName), Nothing, False, Nothing, Nothing)
         Dim appName As String = Helpers.RENNONOR.WebAppDisplayName(dbUserID)
-        ' Only the username is URL-encoded. The validation code and workflow type name go into
+        ' The username and workflow type name are URL-encoded. The validation code goes into
         ' the link as stored.
-        Dim url As String = String.Format("{0}/base/VerifyEmail?u={1}&v={2}&WT={3}", Helpers.WebHelper.BaseAddress, System.Web.HttpUtility.UrlEncode(compositeUsername), validationCode, workflowTypeName)
+        Dim url As String = String.Format("{0}/base/VerifyEmail?u={1}&v={2}&WT={3}", Helpers.WebHelper.BaseAddress, System.Web.HttpUtility.UrlEncode(compositeUsername), validationCode, System.Web.HttpUtility.UrlEncode(workflowTypeName))
         Dim notation As String
         ' An admin signup takes precedence over a changed address. Both take precedence over
         ' the plain sign-up text.
@@ -88,7 +88,7 @@ Public Module CustomSV
         body.Append(String.Format("{0}", notation))
         body.Append(String.Format("<p><a href=""{0}"">{1}</a></p>", url, url))
         body.Append("<p>(If you cannot click this link, please copy and paste it into your browser's address bar.)</p>")
-        body.Append(String.Format("<p>If you have already verified your account, please log in at <a href=""{0}/?WT={1}"">{2}</a></p>", Helpers.WebHelper.BaseAddress, workflowTypeName, Helpers.WebHelper.BaseAddress))
+        body.Append(String.Format("<p>If you have already verified your account, please log in at <a href=""{0}/?WT={1}"">{2}</a></p>", Helpers.WebHelper.BaseAddress, System.Web.HttpUtility.UrlEncode(workflowTypeName), Helpers.WebHelper.BaseAddress))
         ' Admin signups omit the "please ignore" line because the user did not sign up
         ' themselves.
         body.Append(String.Format("{0}", If(isAdminSignup, "", String.Format("<p>If you haven't signed up to {0}, please ignore this message.</p>", appName))))

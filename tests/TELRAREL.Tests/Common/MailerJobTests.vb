@@ -50,4 +50,19 @@ Public Class MailerJobTests
         Assert.DoesNotContain(sent, Function(m) m.Contains("X-RcptTo: admin@127.0.0.1"))
     End Sub
 
+    <Fact>
+    Public Sub SecurityRefresh_VerifyLinkCarriesAWorkflowTypeNameWithASpaceEncoded()
+        ' A web user of a client on the Tax Briefing workflow, waiting for its verification mail.
+        Dim userName As String = $"briefing{Environment.TickCount Mod 1000000}"
+        Dim userID = CInt(CCHAxcessFixture.Sql("INSERT INTO dbuser (username, displayname, emailaddress, dbuserstatusid, validationcode, iswebuser) VALUES (@p0, 'Web Briefing', @p1, 1, 'V1', true) RETURNING dbuserid", userName, $"{userName}@127.0.0.1"))
+        CCHAxcessFixture.Sql("INSERT INTO client (dbuserid, officeid, workflowtypeid) VALUES (@p0, 1, 10)", userID)
+        Dim start = MailFiles()
+
+        AssertRan(JobManager.Execute(jobID:=SecurityRefreshJobID))
+
+        Dim sent = MailsSince(start).Single(Function(m) m.Contains($"X-RcptTo: {userName}@127.0.0.1") AndAlso m.Contains("VerifyEmail"))
+        Assert.Contains("&WT=Tax+Briefing""", sent)
+        Assert.Contains("/?WT=Tax+Briefing""", sent)
+    End Sub
+
 End Class
