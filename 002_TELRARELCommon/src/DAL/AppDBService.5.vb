@@ -235,9 +235,10 @@ Namespace DAL
 
                 ' The appended CRLF lets a final "GO" with no line break still act as a separator.
                 sql = sql & vbCrLf
-                ' Splits on every uppercase "GO" immediately followed by CRLF, case-sensitive.
-                ' Scripts with bare LF line endings stay one batch.
-                Dim Batches() As String = System.Text.RegularExpressions.Regex.Split(sql, "GO" & vbCrLf)
+                ' Splits on every uppercase "GO" at the start of a line (after any spaces or tabs)
+                ' and immediately followed by CRLF, case-sensitive. Scripts with bare LF line endings
+                ' stay one batch.
+                Dim Batches() As String = System.Text.RegularExpressions.Regex.Split(sql, "(?m)^[ \t]*GO" & vbCrLf)
 
                 For Each sqlbatch In Batches
 
