@@ -193,7 +193,7 @@ Partial Public Class CacheItem
     Public Property CacheExpiryMins As Integer?
         Set(value As Integer?)
             If value.HasValue Then
-                ExpiryDateTime = Date.Now.AddSeconds(value.Value)
+                ExpiryDateTime = Date.Now.AddMinutes(value.Value)
             End If
             _cacheExpiryMins = value
         End Set
