@@ -47,19 +47,19 @@ Public Module ParameterHelper
                     builder.Append("NULL")
                 Else
                     Dim paramValue As String
-                    ' Text and time values are quoted as they are. Dates use year-month-day
+                    ' Text and time values are quoted, apostrophes doubled. Dates use year-month-day
                     ' formats, bits print as 0 or 1, and other types use their default string
                     ' form.
                     If param.SqlDbType = SqlDbType.VarChar _
                         OrElse param.SqlDbType = SqlDbType.NVarChar _
                         OrElse param.SqlDbType = SqlDbType.Time Then
-                        paramValue = $"'{param.Value}'"
+                        paramValue = "'" & param.Value.ToString().Replace("'", "''") & "'"
                     ElseIf param.SqlDbType = SqlDbType.Date Then
                         paramValue = $"'" & CDate(param.Value).ToString("yyyy-MM-dd") & "'"
                     ElseIf param.SqlDbType = SqlDbType.DateTime Then
                         paramValue = $"'" & CDate(param.Value).ToString("yyyy-MM-dd HH:mm:ss") & "'"
                     ElseIf param.SqlDbType = SqlDbType.Bit Then
-                        paramValue = $"{CInt(param.Value)}"
+                        paramValue = $"{If(CBool(param.Value), 1, 0)}"
                     Else
                         paramValue = $"{param.Value}"
                     End If
