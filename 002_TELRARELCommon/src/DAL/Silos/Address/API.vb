@@ -69,8 +69,9 @@ Namespace DAL.Silos.Address
 
                 ' Expired items are dropped before the lookup so a stale entry is not reused, and
                 ' an item whose expiry equals the current time counts as expired.
-                For Each existingItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Dim ignoreOutput = CacheItemList.TryTake(existingItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Newest expiry first, so when several cached items match, the one cached most
                 ' recently wins.
