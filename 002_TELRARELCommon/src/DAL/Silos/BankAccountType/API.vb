@@ -63,8 +63,9 @@ Public Class API
 
             ' Expired entries are taken out before the search, so the loop below cannot pick one
             ' of them.
-            For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the freshest fitting entry wins. A truncated entry is reused
