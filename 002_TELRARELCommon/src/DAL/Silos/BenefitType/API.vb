@@ -61,8 +61,9 @@ Public Class API
             End If
 
             ' Expired entries are removed first so the search below only sees live ones.
-            For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
 
             ' Latest expiry first, so the freshest fitting entry is chosen. A truncated entry
