@@ -64,9 +64,10 @@ Public Class API
 		Try
 
 			'1. Before we do anything - CLEAR ALL DEAD ITEMS out of the cache
-			For Each deadItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+			For n = 1 To CacheItemList.Count
 				' Expired items are removed first so the search below can never return stale data.
-				CacheItemList.TryTake(deadItem)
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			'2. Loop through the cache and get the record by SP Parameters; use the latest one
