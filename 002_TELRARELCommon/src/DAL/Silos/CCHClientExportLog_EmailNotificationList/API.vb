@@ -46,8 +46,9 @@ Namespace DAL.Silos.CCHClientExportLog_EmailNotificationList
 
             Try
 
-                For Each expired As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expired)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Picks the item with the latest expiry, if any. When the list is empty, result
