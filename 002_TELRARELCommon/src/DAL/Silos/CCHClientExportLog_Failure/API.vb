@@ -59,6 +59,9 @@ Namespace DAL.Silos.CCHClientExportLog_Failure
                 Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startTimeTicks = DateTime.Now.Ticks
+                ' A new buffer on each run keeps messages from earlier calls out of this
+                ' result.
+                _infoMessage = New StringBuilder
 
                 Try
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -68,9 +71,6 @@ Namespace DAL.Silos.CCHClientExportLog_Failure
                         cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19970%)
                         cmd.CommandText = result.ProcName
                         cmd.Parameters.AddRange(parameters.ToArray)
-                        ' A new buffer on each run keeps messages from earlier calls out of this
-                        ' result.
-                        _infoMessage = New StringBuilder
                         ' Attached before ExecuteNonQuery so PRINT output and low-severity
                         ' messages from the procedure are captured.
                         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
