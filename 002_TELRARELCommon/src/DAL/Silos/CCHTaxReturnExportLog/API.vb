@@ -78,11 +78,10 @@ Public Class API
 			'* USE IN MEMORY CACHE IF    *
 			'* IT EXISTS                 *
 			'*****************************
-			'1/ Remove all expired cache items (fast, uses index expiryDateTime)
-			Dim expired As CacheItem
-			For Each expired In CacheItemList _
-			 .Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(expired)
+			'1/ Remove all expired cache items (takes each item once and puts back those not yet expired, keeping their order)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 			'2/ Lookup cache if it is available. The newest items are always at the end of the bag so OrderByDescending is used
 			'The earliest expiry time should be quicker to find for a match
