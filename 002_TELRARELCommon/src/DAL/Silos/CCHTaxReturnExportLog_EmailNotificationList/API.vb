@@ -43,8 +43,9 @@ Public Class API
 
 
             ' An entry counts as expired once its expiry time is at or before now.
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             ' Takes the entry with the latest expiry; if none remain, the new item built above is
             ' used instead.
