@@ -56,8 +56,9 @@ Namespace DAL.Silos.CCHTaxReturnField
                 ' 1. Remove expired cache items
 
                 'Remove expired cache items
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' 2. Locate the best matching CacheItem
