@@ -61,8 +61,9 @@ Namespace DAL.Silos.CCHTaxReturnImportLog
       Try
 
         ' purge cache
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As Silos.CCHTaxReturnImportLog.CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' find suitable item: 1) if the current exists and isn't max rows and matches current filter params then reapply filter and return.
