@@ -47,8 +47,9 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_IsSuppressed
 
       Try
         'Expire all items where the default TTL (expiry) has been reached
-        For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake((item))
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         'From the cache get any matching items.
