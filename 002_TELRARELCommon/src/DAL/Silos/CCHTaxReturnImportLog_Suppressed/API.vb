@@ -55,6 +55,7 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_Suppressed
                 Dim conn As New Connection
                 Dim command As New SqlCommand()
                 Dim ticksStart As Long = Date.Now.Ticks
+                _infoMessage = New StringBuilder
                 Try
 
                     ' A failed open is thrown here and caught below, so the caller gets a
@@ -65,7 +66,6 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_Suppressed
                     command.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20038)
                     command.CommandText = procResult.ProcName
                     command.Parameters.AddRange(sprocParams.ToArray)
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so messages raised while the procedure runs are
                     ' captured.
                     AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
