@@ -40,8 +40,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             ' Purge the cache of any items that have expired 
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             ' Attempt to locate a valid cache item 
             ' For max rows cache items, search for a cache item with more rows than will satisfy the current requirements for this cache item 
