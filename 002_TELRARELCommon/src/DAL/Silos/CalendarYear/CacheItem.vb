@@ -141,7 +141,7 @@ Namespace DAL.Silos.CalendarYear
                                                  If CopyCacheItem.IsNext2OrCurrentOrPast AndAlso Not (CopyCacheItem.IsNext2OrCurrentOrPast AndAlso (row.Field(Of Boolean)(Fields.ISNEXT2ORCURRENTORPAST) = True)) Then Return False
                                                  Return True
                                                End Function).Select(Function(row) _
-                                               row)
+                                               row).ToList()
         Catch ex As Exception
           ' The silo name is added to the error, and the original exception is kept as the inner
           ' one.
