@@ -81,8 +81,9 @@ Namespace DAL.Silos.CanadianTFSAType
         End If
 
         'Clear the cache of obsolete items (ie exp date is older than now)
-        For Each item In CacheItemList.Where(Function(cacheEntry) cacheEntry.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'Is there a valid (ie not past its expiry date) cache item for these parameters?
