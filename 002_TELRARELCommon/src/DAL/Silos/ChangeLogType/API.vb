@@ -43,8 +43,9 @@ Namespace DAL.Silos.ChangeLogType
             Try
 
                 'clean up any expired caches
-                For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'check if cache exists (and get most recent to allow for max rows comparison)
