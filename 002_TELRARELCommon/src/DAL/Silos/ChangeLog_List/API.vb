@@ -42,10 +42,9 @@ Namespace DAL.Silos.ChangeLog_List
             Dim Temppath As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                For Each exp As CacheItem In CacheItemList.Where(Function(ByVal cached As CacheItem)
-                                                                     Return cached.ExpiryDateTime <= Date.Now
-                                                                 End Function)
-                    CacheItemList.TryTake(exp)
+                For n As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Latest expiry first, so the most recently loaded entry wins when several could
                 ' answer.
