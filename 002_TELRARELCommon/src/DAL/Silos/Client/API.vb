@@ -45,9 +45,9 @@ Public Class API
                 userName = userItem.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each expired In CacheItemList.Where( _
-                Function(entry) entry.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expired)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             For Each cachedItem In CacheItemList.OrderByDescending( _
