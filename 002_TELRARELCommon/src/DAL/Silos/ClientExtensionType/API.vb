@@ -33,8 +33,9 @@ Partial Public Class API
 
 		Try
 			'The retrieval process excludes Expired cached items
-			For Each expiredItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(expiredItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			'Return unexpired cached master data if found
