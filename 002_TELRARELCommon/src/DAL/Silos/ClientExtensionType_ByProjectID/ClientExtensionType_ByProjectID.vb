@@ -38,8 +38,9 @@ Namespace DAL.Silos.ClientExtensionType_ByProjectID
 
 			Try
 				' Expire those cache items where appropriate
-				For Each item As CacheItem In (From item1 As CacheItem In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Firstly see if a cache item is already there and if it is return it as a priority - ensure we get the most recent cache item if there are more than 1
