@@ -48,8 +48,9 @@ Namespace DAL.Silos.ClientPrice
             Try
 
                 ' Check for Cache expiry (run delete cache expiry function to expire older cache data)
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Get cache for criteria
