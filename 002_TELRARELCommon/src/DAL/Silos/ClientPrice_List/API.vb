@@ -57,8 +57,9 @@ Public Class API
         Try
 #Region "Remove Expired CacheItems"
 
-            For Each cacheitemtoremove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(cacheitemtoremove)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
 #End Region
