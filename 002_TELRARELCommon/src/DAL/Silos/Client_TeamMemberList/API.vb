@@ -57,14 +57,15 @@ Namespace DAL.Silos.Client_TeamMemberList
       Try
 
         ' Expiry...
-        For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
+        For n = 1 To CacheItemList.Count
           ' Expired items are dropped before the lookup so a result past its expiry time is never
           ' returned.
-          CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Fetch from cache...
-        For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+        For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime > Date.Now).OrderByDescending(Function(i) i.ExpiryDateTime)
           If item.IsMaxRows Then
             If Helpers.GeneralHelpers.ExactMatch(item.TeamMemberUID, TeamMemberUID) AndAlso
              Helpers.GeneralHelpers.ExactMatch(item.NewAdminUID, NewAdminUID) AndAlso
