@@ -88,6 +88,9 @@ Public Class API
             ' Taken before opening the connection, so the timing passed to Finalise includes
             ' connect time.
             Dim start As Long = Date.Now.Ticks
+            ' A fresh buffer per call keeps messages from earlier executions out of this
+            ' result.
+            _infoMessage = New StringBuilder
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 cmd.Connection = conn.Conn
@@ -97,9 +100,6 @@ Public Class API
                 cmd.CommandText = pr.ProcName
                 cmd.Parameters.AddRange(sqlParams.ToArray)
 
-                ' A fresh buffer per call keeps messages from earlier executions out of this
-                ' result.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
