@@ -57,6 +57,9 @@ Namespace DAL.Silos.Config_HelpTextUpdate
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As New SqlCommand
+                ' A fresh builder per call, filled by Proc_InfoMessage with server messages
+                ' raised while the procedure runs.
+                _infoMessage = New StringBuilder
                 ' Taken before the connection opens, so the recorded duration includes connect
                 ' time.
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -73,9 +76,6 @@ Namespace DAL.Silos.Config_HelpTextUpdate
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(paramList.ToArray)
 
-                    ' A fresh builder per call, filled by Proc_InfoMessage with server messages
-                    ' raised while the procedure runs.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
