@@ -63,6 +63,7 @@ Public Class API
       RENNONOR.ShowDALHourGlass?.Invoke()
       Dim conn As New Framework.Connection ' each connection is sepreately handled, hence, new connection for each api call. If you are joining the connection, call it once only
       Dim sqlCommand As New SqlCommand
+      _infoMessage = New StringBuilder
       ' The stamp is taken before the connection opens, so the recorded timing includes connect
       ' time.
       Dim stamp As Long = Date.Now.Ticks
@@ -77,7 +78,6 @@ Public Class API
         sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17757)
         sqlCommand.CommandText = procResult.ProcName
         sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
-        _infoMessage = New StringBuilder
         ' The handler is attached before running the procedure so every message it raises is
         ' captured.
         AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
