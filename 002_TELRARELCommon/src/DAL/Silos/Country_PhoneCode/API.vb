@@ -57,8 +57,9 @@ Public Class API
       End If
 
       ' Expired items are removed before any reuse is considered.
-      For Each item In CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       ' Items with the latest expiry are checked first, so the freshest match wins.
