@@ -60,8 +60,9 @@ Public Class API
                 compositeUsername = userDetailsResult.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             ' Newest expiry first, so the most recently loaded matching item is the one reused.
             For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
