@@ -56,8 +56,9 @@ Namespace DAL.Silos.CurrencySeries
       Try
 
         'Remove any expired items
-        For Each ExpiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(ExpiredItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'Look for most recent matching cache item
