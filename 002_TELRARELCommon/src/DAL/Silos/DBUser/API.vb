@@ -46,8 +46,9 @@ Namespace DAL.Silos.DBUser
 
             Try
                 'remove expired
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Now())
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now() Then CacheItemList.Add(taken)
                 Next
 
                 ' If more than one entry matches, the one with the latest expiry is used. Both
