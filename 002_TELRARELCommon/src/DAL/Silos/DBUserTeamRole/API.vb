@@ -46,13 +46,14 @@ Namespace DAL.Silos.DBUserTeamRole
 
 			Try
 
-				For Each item In (From itm In CacheItemList Where itm.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Entries are searched newest expiry first, so the most recently fetched entry for
 				' a DBUserID wins.
-				For Each item In (From itm In CacheItemList Order By itm.ExpiryDateTime Descending)
+				For Each item In (From itm In CacheItemList Where itm.ExpiryDateTime > Date.Now Order By itm.ExpiryDateTime Descending)
 
 					If item.IsMaxRows Then
 						If TELRAREL.Common.Helpers.GeneralHelpers.ExactMatch(item.DBUserID, DBUserID) Then
