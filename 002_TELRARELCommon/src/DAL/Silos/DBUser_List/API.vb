@@ -54,9 +54,9 @@ Namespace DAL.Silos.DBUser_List
 
 
                 ' Remove from the Cache list any expired item
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
-
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Scan the cache to see if this item
