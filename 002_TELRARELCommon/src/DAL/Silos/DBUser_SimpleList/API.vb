@@ -42,10 +42,11 @@ Public Class API
         Try
 
             ' remove aged items from cache list
-            For Each curItem In Me.CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
+            For n = 1 To Me.CacheItemList.Count
                 ' Items whose expiry is now or earlier are dropped before matching, so they are
                 ' not reused below.
-                Me.CacheItemList.TryTake(curItem)
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
             Next
 
             ' refresh cache contents
