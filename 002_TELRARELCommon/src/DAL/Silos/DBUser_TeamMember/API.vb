@@ -57,6 +57,9 @@ Namespace DAL.Silos.DBUser_TeamMember
                 ' Ticks are taken before the connection opens, so the recorded time includes
                 ' connecting.
                 Dim startTicksCount As Long = DateTime.Now.Ticks
+                ' The buffer is recreated before each run so server messages from an earlier
+                ' call are not carried over.
+                _infoMessage = New Text.StringBuilder
 
                 Try
 
@@ -70,9 +73,6 @@ Namespace DAL.Silos.DBUser_TeamMember
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(arrParams.ToArray)
 
-                    ' The buffer is recreated before each run so server messages from an earlier
-                    ' call are not carried over.
-                    _infoMessage = New Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
