@@ -47,8 +47,9 @@ Public Class API
         Try
 
             'clear expired cache items
-            For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'check the cache
