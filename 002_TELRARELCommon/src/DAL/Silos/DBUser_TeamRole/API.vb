@@ -52,8 +52,9 @@ Namespace DAL.Silos.DBUser_TeamRole
 			Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now) ' clear the expired items
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count ' clear the expired items
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Newest expiry comes first, so the most recently cached match wins.
