@@ -55,6 +55,9 @@ Namespace DAL.Silos.DBUser_TwoFactorAccessCodeRequest
 				Dim conn As New Framework.Connection
 				Dim cmd As New SqlClient.SqlCommand
 				Dim refTicks As Long = Date.Now.Ticks
+				' A fresh builder per call keeps messages from earlier calls out of this
+				' result.
+				_infoMessage = New Text.StringBuilder
 
 				Try
 					If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -68,9 +71,6 @@ Namespace DAL.Silos.DBUser_TwoFactorAccessCodeRequest
 					cmd.CommandText = ProcResult.ProcName
 					cmd.Parameters.AddRange(cmdParams.ToArray())
 
-					' A fresh builder per call keeps messages from earlier calls out of this
-					' result.
-					_infoMessage = New Text.StringBuilder
 					' Attached before executing so server messages raised during the procedure
 					' reach Proc_InfoMessage.
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
