@@ -39,8 +39,9 @@ Public Class API
     Public Function [Get](Optional EngagementLetterID As Integer? = Nothing) As CacheItem
 
         '//expire old cache items
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Starts as an empty item for this ID. A cache match replaces it, and only an item with no
