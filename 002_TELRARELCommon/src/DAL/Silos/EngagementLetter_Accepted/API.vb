@@ -60,6 +60,7 @@ Public Class API
             Dim dba As New Framework.Connection
             Dim cmd As New SqlCommand
             Dim startTick = Date.Now.Ticks
+            _infoMessage = New Text.StringBuilder
 
             Try
 
@@ -76,7 +77,6 @@ Public Class API
                 cmd.Parameters.AddRange(params.ToArray())
 
                 '//execute the sql command
-                _infoMessage = New Text.StringBuilder
                 ' The handler is attached before execution so that messages raised during the call
                 ' are captured.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
