@@ -75,6 +75,7 @@ Public Class API
             Dim startTicks As Long = Date.Now.Ticks
 
             Try
+                _infoMessage = New StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
                 End If
@@ -86,7 +87,6 @@ Public Class API
                 cmd.Parameters.AddRange(Parameters.ToArray)
 
                 'Capture, parse the info messages and set the result
-                _infoMessage = New StringBuilder
                 ' The handler is attached after the new StringBuilder is created, so messages
                 ' raised during ExecuteNonQuery go into it. It is detached in Finally so it does
                 ' not stay on the connection.
