@@ -67,9 +67,10 @@ Namespace DAL.Silos.ExchangeRateDate
                 ' ----------------------------------------------------------------------
                 ' BEGIN: Clean expired cache
                 ' ----------------------------------------------------------------------
-                For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item As CacheItem) Date.Compare(item.ExpiryDateTime, Date.Now) <= 0)
-                    Me.CacheItemList.TryTake(expiredItem)
-                Next expiredItem
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
+                Next
                 ' ----------------------------------------------------------------------
                 ' END: Clean expired cache
                 ' ----------------------------------------------------------------------
