@@ -45,6 +45,9 @@ Namespace DAL.Silos.ExchangeRateImport_Delete
                 ' Start time in ticks (100 ns each), passed to Finalise on every path so that
                 ' failed runs are timed as well.
                 Dim startquerytimer As Long = DateTime.Now.Ticks
+                ' A new builder for each run, so messages from an earlier Execute on this
+                ' instance are not carried into this result.
+                _infoMessage = New Text.StringBuilder
                 Try
                     If Not DBConn.OpenConn(_appDbCredentials.Server,
                                            _appDbCredentials.Database,
@@ -59,9 +62,6 @@ Namespace DAL.Silos.ExchangeRateImport_Delete
                     ' The list is always empty, so the procedure is called with no arguments.
                     comm.Parameters.AddRange(SQLParameters.ToArray)
 
-                    ' A new builder for each run, so messages from an earlier Execute on this
-                    ' instance are not carried into this result.
-                    _infoMessage = New Text.StringBuilder
                     AddHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' No Stored Proc return data is expected
