@@ -38,8 +38,9 @@ Namespace DAL.Silos.ExchangeRateSource
             ' never shown.
             Try
                 ' Remove expired items from cache
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Check cache, if item is cached and has not expired return that
