@@ -68,6 +68,7 @@ Public Class API
             Dim command As New Microsoft.Data.SqlClient.SqlCommand
             ' Taken before the open, so the recorded duration includes connection time.
             Dim StartTicks As Long = Date.Now.Ticks
+            _infoMessage = New System.Text.StringBuilder()
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     ' OpenConn reports failure by return value; throwing routes it into the
@@ -83,7 +84,6 @@ Public Class API
                 command.Parameters.AddRange(Parameters.ToArray)
 
                 'Executes the query.
-                _infoMessage = New System.Text.StringBuilder()
                 ' The handler is attached before ExecuteNonQuery so PRINT and low-severity
                 ' messages from the procedure are captured. _infoMessage belongs to the instance,
                 ' so run one Execute at a time per API object.
