@@ -46,8 +46,9 @@ Namespace DAL.Silos.ExchangeRate_Import
 
 			Try
 				'Clear expired cache items
-				For Each c As CacheItem In CacheItemList.Where(Function(citem) citem.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(c)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Only the unexpired item with the latest expiry is reused. If none is left, item
