@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports System.Collections.Concurrent
+Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.Common
 Imports Microsoft.Data.SqlClient
@@ -77,8 +78,9 @@ Public Class API
 
             'Expire all cache items for this silo with and expiry date earlier than now.
             '-----------------------------------------------------------------
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Attempt to find a fresh and matching cache item.
