@@ -26,8 +26,9 @@ Namespace DAL.Silos.ExtensionType
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
       ' Expired items are removed before matching so they are never returned.
-      For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(expiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
       For Each existingItem As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
         If existingItem.IsMaxRows Then
