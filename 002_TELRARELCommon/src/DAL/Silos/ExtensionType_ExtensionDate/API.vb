@@ -54,9 +54,9 @@ Namespace DAL.Silos.ExtensionType_ExtensionDate
         ' =========================================================
         ' Clear old cache
         ' =========================================================
-        For Each itemToRemove In (From item In CacheItemList
-                                  Where item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(itemToRemove)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' =========================================================
 
