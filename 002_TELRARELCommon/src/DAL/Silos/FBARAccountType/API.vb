@@ -83,9 +83,9 @@ Namespace DAL.Silos.FBARAccountType
         ' =========================================================
         ' Clear old cache
         ' =========================================================
-        For Each itemToRemove In (From item In CacheItemList
-                                  Where item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(itemToRemove)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' =========================================================
 
