@@ -69,8 +69,9 @@ Public Class API
         compositeUserName = CacheWebUser.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
       End If
 
-      For Each itm In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(itm)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Latest expiry first, so the most recently loaded matching item wins.
