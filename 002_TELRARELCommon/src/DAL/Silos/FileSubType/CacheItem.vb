@@ -70,6 +70,7 @@ Public Class CacheItem
                         (resultItem.FileSubTypeID Is Nothing OrElse If(resultItem.FileSubTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.FILESUBTYPEID) = resultItem.FileSubTypeID)) AndAlso
                         (Not resultItem.IsTaxReturnFile OrElse (resultItem.IsTaxReturnFile AndAlso row.Field(Of Boolean)(Fields.ISTAXRETURNFILE)))
                         Select row
+        processedList = processedList.ToList()
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for FileSubType", ex)
       End Try
