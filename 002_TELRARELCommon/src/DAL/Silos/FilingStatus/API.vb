@@ -43,8 +43,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove Expired Cache
-            For Each CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(CacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As DAL.Silos.FilingStatus.CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Get Latest Cache Item
