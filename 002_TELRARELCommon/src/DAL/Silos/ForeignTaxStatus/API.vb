@@ -43,12 +43,13 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove Expired Cache
-            For Each CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(CacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As DAL.Silos.ForeignTaxStatus.CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Get Latest Cache Item
-            For Each CacheItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
+            For Each CacheItem In (From item In CacheItemList Where item.ExpiryDateTime > Date.Now Order By item.ExpiryDateTime Descending)
                 ' Newest expiry is tried first, so the most recent matching load wins. A truncated
                 ' list may lack the requested row, so it is reused only for the same id.
                 If CacheItem.IsMaxRows Then 'max row breach cache profile doesn't need the FK for rootid
