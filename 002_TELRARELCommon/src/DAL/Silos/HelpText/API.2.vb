@@ -57,8 +57,9 @@ Public Class API
         Try
             ' first expire the outdated, no point in keeping them
             ' If present, then clear it
-            For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' get all the cache sorted by descending expiry date, so the last expired cache is the first
