@@ -45,8 +45,9 @@ Namespace DAL.Silos.HelpText_All
       ' The outer Finally hides the hourglass on every path, including cache hits where it was
       ' never shown.
       Try
-        For Each ItemExpired In (From cacheEntry In CacheItemList Where cacheEntry.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(ItemExpired)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'NOTE:  If exact match not found for the criteria & we didn't take max # rows at any time and a subset of the data is in the cache (because we took the max # rows), then [if a match is found in the cache with max # rows] we will deliver Nothing
