@@ -67,10 +67,11 @@ Namespace DAL.Silos.ISAType
 				End If
 
 				''' ensure we are dealing with the latest cache list before doing any look ups
-				For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
+				For n = 1 To CacheItemList.Count
 					' Expired items are removed before matching, so a stale item is never
 					' returned.
-					Me.CacheItemList.TryTake(item)
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 				Next
 
 				''' loop through available cached items first looking for one that has the exact same ISATypeID as the one requested.
