@@ -56,8 +56,9 @@ Namespace DAL.Silos.ImprovementType
                 End If
 
                 'Clear any expired cache items
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'NOTE: if maxRows is TRUE (db record denotes too many rows to cache so, even though there are no params currently
