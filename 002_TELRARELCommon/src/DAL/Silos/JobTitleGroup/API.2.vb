@@ -39,9 +39,10 @@ Namespace DAL.Silos.JobTitleGroup
 			Try
 
 				''' ensure we are dealing with the latest cache list before doing any look ups
-				For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
+				For n = 1 To CacheItemList.Count
 					' Expired items go first so a stale list is never served.
-					Me.CacheItemList.TryTake(item)
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 				Next
 
 				''' loop through available cached items until we find a match.
