@@ -36,9 +36,10 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'TIDY OUT EXPIRED ITEMS 
-            For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
-            Next item
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+            Next
             'FIND FIRST VALID ENTRY ON ITEM
             For Each item In From cachedItem In CacheItemList Order By cachedItem.ExpiryDateTime Descending
                 ' ENTRIES ARE TRIED IN ORDER OF LATEST EXPIRY, SO THE MOST RECENT MATCHING LOAD
@@ -106,8 +107,8 @@ Public Class API
                     End If
                     ci.MasterData = dt
 
-                    CacheItemList.Add(ci)
                     ci.Finalise(USCN, queryst, Nothing, Nothing, Nothing, False)
+                    CacheItemList.Add(ci)
                 Catch ex As SqlClient.SqlException
                     ci.Finalise(USCN, queryst, Nothing, Nothing, ex, False)
                 Catch ex As Exception
