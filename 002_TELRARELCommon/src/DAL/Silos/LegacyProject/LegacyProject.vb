@@ -35,8 +35,9 @@ Public Class API
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the first match wins. A capped (IsMaxRows) entry is reused
