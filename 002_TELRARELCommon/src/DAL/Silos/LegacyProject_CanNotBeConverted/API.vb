@@ -54,6 +54,9 @@ Namespace DAL.Silos.LegacyProject_CanNotBeConverted
                 Dim Conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startDateTime = Date.Now.Ticks
+                ' The buffer is renewed before the handler is attached, so messages from
+                ' an earlier run are not carried over.
+                _infoMessage = New StringBuilder
                 Try
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd.Connection = Conn.Conn
@@ -61,9 +64,6 @@ Namespace DAL.Silos.LegacyProject_CanNotBeConverted
                         cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18346)
                         cmd.CommandText = Response.ProcName
                         cmd.Parameters.AddRange(Parameters.ToArray)
-                        ' The buffer is renewed before the handler is attached, so messages from
-                        ' an earlier run are not carried over.
-                        _infoMessage = New StringBuilder
                         ' Collects server info messages, such as PRINT output, raised while the
                         ' procedure runs.
                         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
