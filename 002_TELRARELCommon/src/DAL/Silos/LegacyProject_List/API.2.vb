@@ -65,10 +65,9 @@ Namespace DAL.Silos.LegacyProject_List
 
             Try
 
-                For Each item In (From cached In CacheItemList
-                                  Where cached.ExpiryDateTime <= DateTime.Now)
-                    Dim destination As CacheItem = item
-                    CacheItemList.TryTake(destination)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items with the latest expiry, which are the most recently loaded, are tried
