@@ -80,10 +80,10 @@ Namespace DAL.Silos.LivedWith
                 End If
 
 				'Remove expired records
-				Dim ExpiredItem As CacheItem
                 ' An entry counts as expired once its ExpiryDateTime is at or before now.
-                For Each ExpiredItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(ExpiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Entries are checked newest expiry first, so the freshest match wins.
