@@ -128,8 +128,9 @@ Public Class API
 			End If
 
 			' Expired items are removed before the search, so a stale table is never reused.
-			For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(expiredItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 			' Newest expiry is tried first. A truncated item may be missing rows, so it serves
 			' only a request for exactly the same ID. A full item cached with no ID holds every
