@@ -76,8 +76,9 @@ Public Class API
 				callingUser = usr.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 			End If
 
-			For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(expiredItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 			' The procedure takes no parameters, so any unexpired cached item is reused, taking
 			' the one with the latest expiry first.
