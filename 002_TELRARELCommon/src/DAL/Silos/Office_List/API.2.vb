@@ -52,10 +52,10 @@ Namespace DAL.Silos.Office_List
       Try
 
         ' Clear out stale cache data
-        Dim exceptionedCacheItems = From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
         ' Expired entries are removed first, so the search below only sees entries still in date.
-        For Each thisCacheItem In exceptionedCacheItems
-          CacheItemList.TryTake(thisCacheItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         'Get Latest non-expired Cache Item
