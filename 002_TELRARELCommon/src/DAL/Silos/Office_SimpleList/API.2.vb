@@ -50,11 +50,11 @@ Namespace DAL.Silos.Office_SimpleList
       Try
 
         ' Clear out stale cache data
-        Dim exceptionedCacheItems = From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-        For Each thisCacheItem In exceptionedCacheItems
+        For n = 1 To CacheItemList.Count
           ' Expired entries are removed first, so the search below only sees entries still in
           ' date.
-          CacheItemList.TryTake(thisCacheItem)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         'Get Latest non-expired Cache Item
