@@ -46,10 +46,11 @@ Namespace DAL.Silos.ParentUserGroup
             Try
 
                 'Load the data if its not in the cache or if its expired
-                For Each item As CacheItem In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
+                For n = 1 To CacheItemList.Count
                     ' Expired items are removed before the lookup so they are never returned; an
                     ' expiry equal to now counts as expired.
-                    CacheItemList.TryTake(item)
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' The procedure takes no parameters, so any surviving item can serve the call; the
