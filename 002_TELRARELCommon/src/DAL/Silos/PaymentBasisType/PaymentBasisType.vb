@@ -71,8 +71,9 @@ Namespace DAL.Silos.PaymentBasisType
                 End If
 
                 'Load the data if its not in the cache or if its expired
-                For Each item As CacheItem In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' A truncated item is reused only when both ids match, because its rows may lack
