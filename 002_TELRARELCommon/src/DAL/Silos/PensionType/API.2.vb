@@ -63,8 +63,9 @@ Public Class API
       '-----
       ' Remove any expired master data items
       '(do not redim the array - to preserve the synchronisation locking)
-      For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       '-----
