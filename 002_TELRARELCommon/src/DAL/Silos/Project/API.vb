@@ -54,9 +54,9 @@ Public Class API
 
 
             'Wipe out anything past its use-by date
-            Dim itemsToExpire = From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-            For Each item In itemsToExpire
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Get the most recent one that matched the params
