@@ -50,8 +50,9 @@ Namespace DAL.Silos.ProjectAction_List
             Try
 
                 ' Expired entries are dropped before the search so they are never served.
-                For Each item In From ci In Me.CacheItemList Where ci.ExpiryDateTime <= Date.Now
-                    Me.CacheItemList.TryTake(item)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 ' Entries are checked newest expiry first, so the freshest match wins. Both
