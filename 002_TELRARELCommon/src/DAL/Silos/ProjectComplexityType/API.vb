@@ -49,8 +49,9 @@ Namespace DAL.Silos.ProjectComplexityType
             Try
 
                 ' Expired entries are dropped first so they are never served.
-                For Each item In From ci In Me.CacheItemList Where ci.ExpiryDateTime <= Date.Now
-                    Me.CacheItemList.TryTake(item)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 ' With no parameters, every entry answers the same query, so the one with the
