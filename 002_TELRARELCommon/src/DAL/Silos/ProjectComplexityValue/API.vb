@@ -55,8 +55,9 @@ Namespace DAL.Silos.ProjectComplexityValue
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'Cache Expiry
-                For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Newest items are checked first. A MaxRows item lost rows when it was truncated,
                 ' so it is reused only for the type it was loaded for. An item loaded with no type
