@@ -58,8 +58,9 @@ Public Class API
 		Try
 
 			'remove expired cache
-			For Each f In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(f)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so the most recently loaded match wins.
