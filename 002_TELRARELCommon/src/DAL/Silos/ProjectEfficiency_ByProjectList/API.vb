@@ -40,8 +40,9 @@ Namespace DAL.Silos.ProjectEfficiency_ByProjectList
 
             Try
 
-                For Each item In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' The entry with the latest expiry, i.e. the most recent load, is tried first.
