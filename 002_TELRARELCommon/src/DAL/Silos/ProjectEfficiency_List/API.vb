@@ -96,8 +96,9 @@ Public Class API
 
         Try
 
-            For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the freshest qualifying entry wins.
