@@ -56,6 +56,9 @@ Params.Add(ParameterHelper.CreateParameter("ProjectID", SqlDbType.Int, Parameter
                 Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks()
+                ' New builder for each call. The handler appends to whichever builder this
+                ' instance currently holds.
+                _infoMessage = New StringBuilder()
                 Try
                     'Connect to database
                     If conn.OpenConn(
@@ -73,9 +76,6 @@ Params.Add(ParameterHelper.CreateParameter("ProjectID", SqlDbType.Int, Parameter
                     cmd.CommandTimeout = If(OverrideQueryTimeout.HasValue,OverrideQueryTimeout,RENNONOR.DataLayer.GetQueryTimeout(18644))
                     cmd.CommandText = CurrentProc.ProcName
                     cmd.Parameters.AddRange(Params.ToArray())
-                    ' New builder for each call. The handler appends to whichever builder this
-                    ' instance currently holds.
-                    _infoMessage = New StringBuilder()
                     ' Attached before execution so messages raised while the proc runs are
                     ' captured.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
