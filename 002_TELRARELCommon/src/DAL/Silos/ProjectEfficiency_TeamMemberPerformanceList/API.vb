@@ -85,10 +85,11 @@ Namespace DAL.Silos.ProjectEfficiency_TeamMemberPerformanceList
             ' reach the caller, and the Finally still hides the hour glass.
             Try
                 ' Delete any past cacheitem data from the cache list
-                For Each remove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                For n = 1 To CacheItemList.Count
                     ' Expired entries are dropped here so the match loop below can never reuse
                     ' them.
-                    CacheItemList.TryTake(remove)
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Get the best cache item based on current parameters
