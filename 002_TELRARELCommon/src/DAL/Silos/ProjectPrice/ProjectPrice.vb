@@ -47,8 +47,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             'Find most recent cache item to "filter".
             For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
