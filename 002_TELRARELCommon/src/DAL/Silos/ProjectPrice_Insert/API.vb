@@ -56,6 +56,9 @@ Public Class API
       Dim startTicks As Long = DateTime.Now().Ticks()
       Try
 
+        ' Reset before the handler is attached, so only messages from this call are collected.
+        _infoMessage = New StringBuilder()
+
         If Not dbc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(dbc.ConnectionError)
         End If
@@ -67,8 +70,6 @@ Public Class API
 
         cmd.Parameters.AddRange(ParamList.ToArray)
 
-        ' Reset before the handler is attached, so only messages from this call are collected.
-        _infoMessage = New StringBuilder()
         ' Attached before execution because InfoMessage fires while the proc runs.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
