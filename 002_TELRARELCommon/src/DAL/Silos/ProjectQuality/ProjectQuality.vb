@@ -40,8 +40,9 @@ Public Class API
     Try
 
       ' Expired items are removed first so the search below can never return a stale entry.
-      For Each item As CacheItem In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
       Next
 
       ' Newest expiry first, so when several items match, the most recently loaded one is reused.
