@@ -37,8 +37,9 @@ Namespace DAL.Silos.ProjectQuality_ByTeamMemberRoleList
             Try
                 '--RENNONOR
 
-                For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so the most recently loaded matching item wins.
