@@ -40,8 +40,9 @@ Public Class API
         Try
 
             'obsolete any items that have passed their expiry date
-            For Each item In (From ci In CacheItemList Where Date.Compare(ci.ExpiryDateTime, Date.Now) <= 0)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'get master data
