@@ -97,13 +97,16 @@ Namespace DAL.Silos.ProjectType
 							Continue For
 						End If
 					End If
-					If Not existingItem.IsActive OrElse existingItem.IsActive = IsActive _
+					If (Not existingItem.IsActive OrElse existingItem.IsActive = IsActive) _
 					   AndAlso (Not existingItem.ProjectTypeID.HasValue OrElse _
 					   ExactMatch(existingItem.ProjectTypeID, ProjectTypeID)) _
 					   AndAlso (Not existingItem.TaxAuthorityID.HasValue OrElse _
 					   ExactMatch(existingItem.TaxAuthorityID, TaxAuthorityID)) _
 					Then
-						Return existingItem
+						Return existingItem.ApplyLinq(IsActive _
+						, ProjectTypeID _
+						, TaxAuthorityID _
+						)
 					End If
 
 				Next
