@@ -43,8 +43,9 @@ Namespace DAL.Silos.ProjectTypeEfficiency
             TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each item In CacheItemList.Where(Function(ci As CacheItem) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so if several items match the same ID, the one that expires
