@@ -44,8 +44,9 @@ Namespace DAL.Silos.ProjectTypeExtensionType
 			Try
 				' Expired entries are removed before the lookup, so an expired result is never
 				' returned.
-				For Each item In CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Sorting newest expiry first makes the most recently cached result win when
