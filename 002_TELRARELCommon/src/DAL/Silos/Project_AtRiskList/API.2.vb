@@ -61,8 +61,9 @@ Public Class API
 
     Try
       'Remove all items that have expired
-      For Each _itm In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(_itm)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       'Locate the most recent item that can be applied
