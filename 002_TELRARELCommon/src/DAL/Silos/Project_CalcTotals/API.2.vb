@@ -50,6 +50,9 @@ Public Class API
       Dim cConn As New Connection()
       Dim cmd As New SqlCommand()
       Dim ticks As Long = Date.Now.Ticks
+      ' Reset on each call and filled by Proc_InfoMessage with the server's informational
+      ' messages.
+      _infoMessage = New Text.StringBuilder
       Try
         If Not cConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(cConn.ConnectionError)
@@ -61,9 +64,6 @@ Public Class API
         cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(18385))
         cmd.CommandText = st.ProcName
         cmd.Parameters.AddRange(pl.ToArray)
-        ' Reset on each call and filled by Proc_InfoMessage with the server's informational
-        ' messages.
-        _infoMessage = New Text.StringBuilder
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
         ' Reached only after ExecuteNonQuery succeeds, and only when IsWeb is false.
