@@ -51,12 +51,10 @@ Namespace DAL.Silos.Project_ChildList
       Try
 
         ' //** Expire old entries
-        For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-
-          ' //** This will always work because only one process can access the collection at a time, so 
-          ' //** we can safely disregard the outcome.
-          CacheItemList.TryTake(item)
-
+        For n = 1 To CacheItemList.Count
+          ' //** Each entry is taken once; only those not yet expired are put back.
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' //** Search cache for a match
