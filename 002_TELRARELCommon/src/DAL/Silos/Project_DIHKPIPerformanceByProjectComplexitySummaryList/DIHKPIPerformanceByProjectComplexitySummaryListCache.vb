@@ -43,8 +43,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Now
         Try
             ' An entry counts as expired once its ExpiryDateTime is at or before Now.
-            For Each item In (From row In CacheItemList Where row.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
             ' The entry that expires last is tried first, so among several matches the most
             ' recently loaded one wins.
