@@ -57,8 +57,9 @@ Namespace DAL.Silos.Project_DIHKPIPerformanceList
       ' a failed fetch.
       Try
         '-- <expired entry cleanup>
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         '-- </expired entry cleanup>
 
