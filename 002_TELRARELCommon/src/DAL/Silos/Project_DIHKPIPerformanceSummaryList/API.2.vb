@@ -42,8 +42,9 @@ Public Class API
             '
             ' Clear out expired data.
             '
-            For Each expiredItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             '
             ' Now look for a match.
