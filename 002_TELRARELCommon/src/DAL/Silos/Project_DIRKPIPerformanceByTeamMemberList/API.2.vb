@@ -38,8 +38,9 @@ Namespace DAL.Silos.Project_DIRKPIPerformanceByTeamMemberList
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         ' Expired entries are dropped before lookup, so an expired table is not matched.
-        For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' Latest expiry first, so the most recently loaded matching entry wins.
         For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
