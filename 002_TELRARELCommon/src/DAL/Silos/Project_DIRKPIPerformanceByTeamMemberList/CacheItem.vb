@@ -126,6 +126,7 @@ Public Class CacheItem
                    (cpy.ParentUserGroupID Is Nothing OrElse row.Field(Of Integer?)(Fields.PARENTUSERGROUPID) = cpy.ParentUserGroupID) AndAlso
                    (cpy.IsTeamMemberActive = False OrElse row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE) = cpy.IsTeamMemberActive)
                         Select row
+                rows = rows.ToList()
 
             Catch ex As Exception
                 Throw New Exception($"Linq filtering exception for Project_DIRKPIPerformanceByTeamMemberList", ex)
