@@ -49,8 +49,9 @@ Public Class API
         Try
 
             ' Check if any of the cache items have expired. If so, remove it from the cache.
-            For Each cacheItemTmp In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now())
-                CacheItemList.TryTake(cacheItemTmp)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
             Next
 
             ' Check if the data already exists in the cache and use it (most recent carried across).
