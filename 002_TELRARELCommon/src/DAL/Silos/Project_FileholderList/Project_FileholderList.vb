@@ -53,10 +53,11 @@ Namespace DAL.Silos.Project_FileholderList
 			Try
 
 				'Invalidate expired cache items.
-				For Each expiredItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= DateTime.Now)
+				For n = 1 To CacheItemList.Count
 					' Expired items are dropped before the lookup, so a stale table is never
 					' reused.
-					CacheItemList.TryTake(expiredItem)
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Newest expiry first, so the most recently loaded matching item wins.
