@@ -56,8 +56,9 @@ Public Class API
 
             '=== REMOVE EXPIRED CACHE ITEMS ====================================================================================================
 
-            For Each expired In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expired)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so when several entries match, the most recently loaded one is
