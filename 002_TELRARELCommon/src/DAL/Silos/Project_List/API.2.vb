@@ -77,8 +77,9 @@ Public Class API
         Try
 
             ' remove any expired cache items
-            For Each item In CacheItemList.Where(Function(expired) expired.ExpiryDateTime <= Date.Now)                
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' The item with the latest expiry is tested first, so when several items match, the
