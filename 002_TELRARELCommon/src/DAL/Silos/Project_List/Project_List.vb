@@ -140,13 +140,14 @@ Public Class CacheItem
                                      If(res.ProjectStatusID.HasValue, res.ProjectStatusID.HasValue AndAlso row.Field(Of Integer?)(Fields.PROJECTSTATUSID) = res.ProjectStatusID, True) AndAlso
                                      If(res.HasNoParentProject, res.HasNoParentProject AndAlso row.Field(Of Boolean)(Fields.HASNOPARENTPROJECT), True)
                             Select row
+                filtered = filtered.ToList()
             Catch ex As Exception
                 ' The cause stays in the inner exception.
                 Throw New Exception("Linq filtering exception for Project_List", ex)
             End Try
             ' An empty match falls back to Clone, since CopyToDataTable throws on an empty
-            ' sequence. The result then has the master columns and no rows. Count runs the query
-            ' once, and CopyToDataTable runs it again.
+            ' sequence. The result then has the master columns and no rows. The query has already
+            ' run inside the try, so Count and CopyToDataTable read the stored rows.
             If filtered IsNot Nothing AndAlso filtered.Count > 0 Then
                 res.MasterData = filtered.CopyToDataTable
             Else
