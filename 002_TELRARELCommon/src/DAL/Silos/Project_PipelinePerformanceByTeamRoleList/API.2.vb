@@ -41,8 +41,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleList
             Try
 
                 'clean out any expired cache the item may have
-                For Each expired As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expired)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'look for existing cache item and get the data out instead
