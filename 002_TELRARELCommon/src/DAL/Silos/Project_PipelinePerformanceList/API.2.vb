@@ -49,8 +49,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceList
             Try
 
                 '  remove expired caches
-                For Each expiredItem In (From item In Me.CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                    Me.CacheItemList.TryTake(expiredItem)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 'check for cache existence
