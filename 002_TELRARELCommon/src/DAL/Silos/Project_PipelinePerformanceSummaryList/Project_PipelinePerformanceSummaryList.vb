@@ -46,8 +46,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceSummaryList
             Try
 
                 'Delete Expired Items from Cache
-                For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Retrieve Most Recent Cache Item (if any)
