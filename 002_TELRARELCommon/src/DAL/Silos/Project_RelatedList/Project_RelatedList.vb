@@ -49,12 +49,13 @@ Namespace DAL.Silos.Project_RelatedList
             Try
 
                 'Delete Expired Items from Cache
-                For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Retrieve Most Recent Cache Item (if any)
-                For Each item As CacheItem In (From i In CacheItemList Order By i.ExpiryDateTime Descending)
+                For Each item As CacheItem In (From i In CacheItemList Where i.ExpiryDateTime > DateTime.Now Order By i.ExpiryDateTime Descending)
                     ' Truncated items are reused only when both IDs pass ExactMatch.
                     If item.IsMaxRows Then
                         If ExactMatch(item.ClientID, ClientID) AndAlso ExactMatch(item.FilterProjectID, FilterProjectID) Then
