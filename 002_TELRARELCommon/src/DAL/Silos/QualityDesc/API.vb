@@ -91,9 +91,9 @@ Public Class API
             '#########################################################################
             '####################### REMOVE EXPIRED CACHES ###########################
             '#########################################################################
-            For Each _item In (From cached In CacheItemList
-                               Where cached.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(_item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             '#########################################################################
             '#########################################################################
