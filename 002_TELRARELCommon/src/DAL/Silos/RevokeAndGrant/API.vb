@@ -64,6 +64,9 @@ Public Class API
             Dim sqlCmd As New SqlCommand
 
             Dim startTicks = DateTime.Now.Ticks
+            ' A fresh builder per run, created before the handler is attached, keeps out
+            ' messages from earlier runs.
+            _infoMessage = New StringBuilder
 
             Try
                 If Not appDbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -76,9 +79,6 @@ Public Class API
                     sqlCmd.CommandText = procResult.ProcName
                     sqlCmd.Parameters.AddRange(ListParameters.ToArray)
 
-                    ' A fresh builder per run, created before the handler is attached, keeps out
-                    ' messages from earlier runs.
-                    _infoMessage = New StringBuilder
                     ' SqlClient raises InfoMessage for PRINT output and low-severity messages
                     ' while the proc runs.
                     AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
