@@ -57,8 +57,9 @@ Namespace DAL.Silos.ServiceLine
             Try
 
                 'Destroy expired items
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As TELRAREL.Common.DAL.Silos.ServiceLine.CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'See if there is already a cached version
