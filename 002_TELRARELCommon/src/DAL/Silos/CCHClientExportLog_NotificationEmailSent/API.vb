@@ -67,6 +67,9 @@ Public Class API
             ' connecting.
             Dim startTicks As Long = Date.Now.Ticks
 
+            ' A new buffer for each call, created before the handler is attached because the
+            ' handler appends to it.
+            _infoMessage = New Text.StringBuilder()
             Try
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(cn.ConnectionError)
@@ -78,9 +81,6 @@ Public Class API
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(sqlParams.ToArray)
 
-                ' A new buffer for each call, created before the handler is attached because the
-                ' handler appends to it.
-                _infoMessage = New Text.StringBuilder()
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()

@@ -53,6 +53,7 @@ Public Class API
             Dim conn = New Connection()
             Dim cmd = New SqlCommand()
             Dim sw = Date.Now.Ticks
+            _infoMessage = New StringBuilder
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
@@ -64,7 +65,6 @@ Public Class API
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
 
-                _infoMessage = New StringBuilder
                 ' Attached before execution so informational messages raised by the procedure are
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

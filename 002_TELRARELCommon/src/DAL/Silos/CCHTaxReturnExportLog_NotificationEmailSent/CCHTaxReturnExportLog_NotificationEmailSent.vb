@@ -58,6 +58,9 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_NotificationEmailSent
             ' Finalise includes the connect time.
             Dim Start As Long = DateTime.Now.Ticks
 
+            ' Reset before the handler is attached so Information carries only this call's
+            ' server messages.
+            _infoMessage = New StringBuilder
             Try
                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                   ' A failed open goes to the general Exception handler with the connection's
@@ -71,9 +74,6 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_NotificationEmailSent
                cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(Params.ToArray)
 
-               ' Reset before the handler is attached so Information carries only this call's
-               ' server messages.
-               _infoMessage = New StringBuilder
                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                cmd.ExecuteNonQuery()
 

@@ -59,6 +59,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
             Dim cmd = New SqlCommand
             Dim Start As Long = DateTime.Now.Ticks
 
+            _infoMessage = New StringBuilder
             Try
                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                   Throw New Exception(conn.ConnectionError)
@@ -70,7 +71,6 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
                cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(Params.ToArray)
 
-               _infoMessage = New StringBuilder
                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                cmd.ExecuteNonQuery()
 

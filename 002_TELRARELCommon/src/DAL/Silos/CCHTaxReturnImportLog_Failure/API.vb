@@ -59,6 +59,9 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_Failure
         Dim comm As New SqlCommand
         Dim procExecStart As Long = DateTime.Now.Ticks
 
+        ' A fresh builder per run, so Information holds only this run's server messages, such as
+        ' PRINT output.
+        _infoMessage = New StringBuilder
         Try
           If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(connection.ConnectionError)
@@ -69,9 +72,6 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_Failure
           comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.ObjectID.ProcObject_CCHTaxReturnImportLog_Failure)
           comm.CommandText = ProcResult.ProcName
           comm.Parameters.AddRange(ProcParams.ToArray)
-          ' A fresh builder per run, so Information holds only this run's server messages, such as
-          ' PRINT output.
-          _infoMessage = New StringBuilder
 
           AddHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

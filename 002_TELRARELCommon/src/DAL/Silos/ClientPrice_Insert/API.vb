@@ -51,6 +51,9 @@ Public Class API
             Dim connection As New Connection
             Dim cmd As New SqlClient.SqlCommand
             Dim interval As Long = DateTime.Now.Ticks
+            ' A new builder on each call keeps messages from an earlier execution out of this
+            ' result.
+            _Infomessage = New Text.StringBuilder ''<-- This is a way to hook into the SPs info messages
             Try
                 ' Open Database connection
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -62,9 +65,6 @@ Public Class API
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18647)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
-                ' A new builder on each call keeps messages from an earlier execution out of this
-                ' result.
-                _Infomessage = New Text.StringBuilder ''<-- This is a way to hook into the SPs info messages
                 ' The handler is attached before ExecuteNonQuery so messages the procedure raises
                 ' while running, such as PRINT output, are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ''<-- This is a way to hook into the SPs info messages

@@ -185,6 +185,9 @@ Public Class API
             ' Created before the Try so the Finally block can reach its Connection.
             Dim DatabaseCommand As New SqlClient.SqlCommand
             Dim ProcTicks = DateTime.Now.Ticks
+            ' A fresh buffer before the handler is attached, so messages from an earlier run
+            ' are not carried over.
+            _infoMessage = New StringBuilder
             Try
                 ' open connection
                 If Not DatabaseConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(DatabaseConnection.ConnectionError)
@@ -196,9 +199,6 @@ Public Class API
                 DatabaseCommand.CommandText = result.ProcName
                 DatabaseCommand.Parameters.AddRange(pList.ToArray)
 
-                ' A fresh buffer before the handler is attached, so messages from an earlier run
-                ' are not carried over.
-                _infoMessage = New StringBuilder
                 ' The handler goes on the connection, because InfoMessage is raised there for
                 ' PRINT output and low-severity messages.
                 AddHandler DatabaseCommand.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)

@@ -67,6 +67,9 @@ Namespace DAL.Silos.Client_TeamMember
         Dim con As New Framework.Connection
         Dim cmd As New SqlClient.SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
+        ' A fresh buffer for each call collects server messages, which are returned in
+        ' result.Information.
+        _infoMessage = New Text.StringBuilder
         Try
           If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(con.ConnectionError)
@@ -76,9 +79,6 @@ Namespace DAL.Silos.Client_TeamMember
           cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=19959)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(params.ToArray)
-          ' A fresh buffer for each call collects server messages, which are returned in
-          ' result.Information.
-          _infoMessage = New Text.StringBuilder
           ' Attached before execution so messages raised during the call are captured; the handler
           ' is removed in Finally so it is not attached again on the next call.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

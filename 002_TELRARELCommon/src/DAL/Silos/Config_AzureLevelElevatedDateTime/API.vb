@@ -63,6 +63,7 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
                 ' connect time.
                 Dim startTicks As Long = DateTime.Now.Ticks
 
+                _infoMessage = New StringBuilder
                 ' A failed open throws inside this Try and lands in the general Catch, so
                 ' connection errors come back in the ProcResult rather than as exceptions.
                 Try
@@ -88,7 +89,6 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
                     sqlComm.Parameters.AddRange(resultData.ToArray())
 
                     ' Execute sql command
-                    _infoMessage = New StringBuilder
                     ' Server PRINT and low-severity messages arrive through InfoMessage and end up
                     ' in procResult.Information.
                     AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage

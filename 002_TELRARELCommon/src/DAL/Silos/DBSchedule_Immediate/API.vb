@@ -52,6 +52,8 @@ Public Class API
             Dim conn As New Connection
             Dim cmd As New SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
+            ' Server messages raised while the procedure runs are handed back in Information.
+            _infoMessage = New StringBuilder
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
@@ -63,8 +65,6 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
-                ' Server messages raised while the procedure runs are handed back in Information.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 

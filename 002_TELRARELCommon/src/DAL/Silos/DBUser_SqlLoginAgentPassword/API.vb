@@ -41,6 +41,7 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 				Dim CN As New Framework.Connection
 				Dim CM As New Microsoft.Data.SqlClient.SqlCommand
 				Dim StartTicks As Long = DateTime.Now.Ticks
+				_infoMessage = New StringBuilder
 				Try
 					If Not CN.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						Throw New Exception(CN.ConnectionError)
@@ -53,7 +54,6 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 					CM.CommandText = result.ProcName
 					CM.Parameters.AddRange(parameters.ToArray())
 					
-					_infoMessage = New StringBuilder
 					' The handler is attached before execution so messages raised while the
 					' procedure runs are captured.
 					AddHandler CM.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -52,6 +52,9 @@ Public Class API
             Dim Cmd As New SqlCommand
             Dim StartTicks As Long = Date.Now.Ticks
 
+            ' A new builder for each call, so server messages from an earlier call never reach
+            ' this result.
+            _infoMessage = New Text.StringBuilder
             Try
                 If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     Throw New Exception(conn.ConnectionError)
@@ -62,9 +65,6 @@ Public Class API
                 Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19987)
                 Cmd.CommandText = proc.ProcName
                 Cmd.Parameters.AddRange(Params.ToArray)
-                ' A new builder for each call, so server messages from an earlier call never reach
-                ' this result.
-                _infoMessage = New Text.StringBuilder
                 AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 Cmd.ExecuteNonQuery()
 

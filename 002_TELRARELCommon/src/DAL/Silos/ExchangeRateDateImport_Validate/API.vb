@@ -73,6 +73,10 @@ Namespace DAL.Silos.ExchangeRateDateImport_Validate
                 ' Taken before the connection opens, so the elapsed time includes opening it.
                 Dim startTick As Long = DateTime.Now.Ticks
 
+                ' A fresh builder per run keeps messages from an earlier run out of this
+                ' result. The handler must be attached before execution to capture messages
+                ' raised by the procedure.
+                _infoMessage = New System.Text.StringBuilder
                 Try
 
                     ' ----------------------------------------------------------------------
@@ -84,10 +88,6 @@ Namespace DAL.Silos.ExchangeRateDateImport_Validate
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
-                    ' A fresh builder per run keeps messages from an earlier run out of this
-                    ' result. The handler must be attached before execution to capture messages
-                    ' raised by the procedure.
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()

@@ -48,6 +48,7 @@ Public Class API
 
             Dim timeStarted As Long = DateTime.Now.Ticks
 
+            _infoMessage = New StringBuilder()
             Try
 
                 If Not conn.OpenConn( _
@@ -62,7 +63,6 @@ Public Class API
                 command.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21388)
                 command.CommandText = procResult.ProcName
                 command.Parameters.AddRange(SQLParameters.ToArray)
-                _infoMessage = New StringBuilder()
                 ' Collects server info messages from the procedure into the fresh builder for this
                 ' call.
                 AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -45,6 +45,9 @@ Namespace DAL.Silos.ExchangeRateImport_DeleteInvalid
                 Dim sqlCmd As New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
 
+                ' A new builder on each run keeps messages from an earlier call out of
+                ' this result.
+                _infoMessage = New StringBuilder
                 Try
                     If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbConnection.ConnectionError)
@@ -54,9 +57,6 @@ Namespace DAL.Silos.ExchangeRateImport_DeleteInvalid
                         sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21435)
                         sqlCmd.CommandText = result.ProcName
                         sqlCmd.Parameters.AddRange(sqlParams.ToArray())
-                        ' A new builder on each run keeps messages from an earlier call out of
-                        ' this result.
-                        _infoMessage = New StringBuilder
                         ' Server informational messages raised during the call are collected into
                         ' _infoMessage.
                         AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -43,6 +43,8 @@ Namespace DAL.Silos.ExchangeRateImport_Validate
                 Dim comm As New SqlClient.SqlCommand
                 ' Tick count at the start, handed to Finalise on success and failure alike.
                 Dim startquerytimer As Long = DateTime.Now.Ticks
+                ' Reset per run so this result only carries messages raised by this call.
+                _infoMessage = New Text.StringBuilder
                 Try
                     If Not DBConn.OpenConn(_appDbCredentials.Server,
                                            _appDbCredentials.Database,
@@ -56,8 +58,6 @@ Namespace DAL.Silos.ExchangeRateImport_Validate
 
                     comm.Parameters.AddRange(SQLParameters.ToArray)
 
-                    ' Reset per run so this result only carries messages raised by this call.
-                    _infoMessage = New Text.StringBuilder
                     ' The server reports print output through InfoMessage, not as returned rows;
                     ' the handler collects it into Information.
                     AddHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -46,6 +46,8 @@ Public Class API
             ' Taken before the connection opens, so the recorded duration includes connecting.
             Dim startTicks As Long = Date.Now.Ticks
 
+            ' Create a new StringBuilder to capture the info from the Proc_InfoMessage event
+            _infoMessage = New StringBuilder
             Try
                 ' Open the connection
                 If Not clsADO.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -60,9 +62,6 @@ Public Class API
 
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
-
-                ' Create a new StringBuilder to capture the info from the Proc_InfoMessage event
-                _infoMessage = New StringBuilder
 
                 ' Listen for SQL PRINT / DEBUG statements. Trigger 'Proc_InfoMessage' with each PRINT / DEBUG statement
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -49,6 +49,10 @@ Namespace DAL.Silos.ProjectQuality_NotRequired
 				Dim Cmd As New SqlCommand
 				Dim LogEventID As Long = DateTime.Now.Ticks
 
+				' A new builder on each call keeps messages from an earlier call out of this
+				' result. The handler is attached before execution so that server messages
+				' raised by the procedure are collected.
+				_infoMessage = New StringBuilder
 				Try
 					If Not DB.OpenConn(_appDbCredentials.Server,
 									   _appDbCredentials.Database,
@@ -63,10 +67,6 @@ Namespace DAL.Silos.ProjectQuality_NotRequired
 						.Parameters.AddRange(parameters.ToArray)
 					End With
 
-					' A new builder on each call keeps messages from an earlier call out of this
-					' result. The handler is attached before execution so that server messages
-					' raised by the procedure are collected.
-					_infoMessage = New StringBuilder
 					AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					Cmd.ExecuteNonQuery()
 

@@ -63,6 +63,9 @@ Namespace DAL.Silos.ProjectQuality_Refresh
 				Dim procCmd As New SqlCommand
 				Dim procStartTicks As Long = DateTime.Now.Ticks
 
+				' A fresh builder for each call, with the handler attached before the
+				' procedure runs, so only this run's server messages are captured.
+				_infoMessage = New StringBuilder
 				' The Finally below clears related caches on failure as well as success, so no
 				' list keeps data the procedure may have changed before failing.
 				Try
@@ -79,9 +82,6 @@ Namespace DAL.Silos.ProjectQuality_Refresh
 					procCmd.CommandText = procResult.ProcName
 					procCmd.Parameters.AddRange(sqlParams.ToArray)
 
-					' A fresh builder for each call, with the handler attached before the
-					' procedure runs, so only this run's server messages are captured.
-					_infoMessage = New StringBuilder
 					AddHandler procCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					'execute the proc

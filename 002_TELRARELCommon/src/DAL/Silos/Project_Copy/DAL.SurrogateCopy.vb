@@ -59,6 +59,8 @@ Namespace DAL.Silos.Project_Copy
 
         Dim tickStart As Long = DateTime.Now.Ticks
 
+        ' Reset before the handler is attached, so that only this call's messages are collected.
+        _infoMessage = New System.Text.StringBuilder
         Try
 
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then 
@@ -73,8 +75,6 @@ Namespace DAL.Silos.Project_Copy
           cmd.CommandText = procResult.ProcName
 
           cmd.Parameters.AddRange(parameters.ToArray)
-          ' Reset before the handler is attached, so that only this call's messages are collected.
-          _infoMessage = New System.Text.StringBuilder
           ' InfoMessage carries PRINT output and low-severity messages, which ExecuteNonQuery does
           ' not return.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -62,6 +62,7 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
                 Dim conn As New TELRAREL.Common.DAL.Framework.Connection
                 Dim cmd As New Microsoft.Data.SqlClient.SqlCommand
                 Dim procStart As Long = DateTime.Now.Ticks
+                _infoMessage = New Text.StringBuilder
                 Try
 
                     ' Open database connection and configure SqlCommand
@@ -80,7 +81,6 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
                     cmd.Parameters.AddRange(procParams.ToArray)
 
                     ' Set up event handler for processing InfoMessage events
-                    _infoMessage = New Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()

@@ -91,6 +91,7 @@ Public Class API
 			Dim conn = New DAL.Framework.Connection
 			Dim cmd = New SqlCommand
 			Dim startTicks = DateTime.Now.Ticks
+			_infoMessage = New StringBuilder()
 			Try
 				' Open database connection
 				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -106,7 +107,6 @@ Public Class API
 				cmd.Parameters.AddRange(params.ToArray)
 
 				' Execute SQL command
-				_infoMessage = New StringBuilder()
 				' Messages from the procedure are collected here and returned in
 				' result.Information. The handler is removed in the Finally block on every path.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -129,6 +129,7 @@ Public Class API
       'Start tick used to measure time spent on proc execution
       Dim startTick As Long = DateTime.Now.Ticks
 
+      _infoMessage = New StringBuilder
       ' A SqlException and any other exception go into different Finalise arguments. The Finally
       ' still removes the handler, expires process caches and closes the connection on failure.
       Try
@@ -145,7 +146,6 @@ Public Class API
         command.Parameters.AddRange(params.ToArray)
 
         'Connection events
-        _infoMessage = New StringBuilder
         ' Collects server info messages into _infoMessage. That buffer is an instance field
         ' replaced on each call, so overlapping Execute calls on one API share it.
         AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage

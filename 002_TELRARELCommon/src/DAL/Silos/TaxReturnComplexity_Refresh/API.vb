@@ -96,6 +96,9 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 				Dim cmd As New Microsoft.Data.SqlClient.SqlCommand()
 				' Taken before the connection opens, so the recorded timing includes connect time.
 				Dim start_ts As Long = Date.Now.Ticks
+				' A fresh buffer for each run keeps earlier runs' server messages out of
+				' Information.
+				_infoMessage = New StringBuilder()
 				Try
 					If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
 					With cmd
@@ -105,9 +108,6 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 						.CommandText = procStatus.ProcName
 						.Parameters.AddRange(parameters.ToArray())
 
-						' A fresh buffer for each run keeps earlier runs' server messages out of
-						' Information.
-						_infoMessage = New StringBuilder()
 						AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 						.ExecuteNonQuery()
 					End With

@@ -159,6 +159,9 @@ Public Class API
             ' Taken before the connection opens, so the recorded time includes connecting.
             Dim ticks As Int64 = DateTime.Now.Ticks
 
+            ' Reset for each call. Because it is an instance field, it holds the messages of
+            ' the latest Execute on this instance.
+            _infoMessage = New StringBuilder
             ' ==========================================================================================================================================================
             ' Start the try catch and make the call
             ' ==========================================================================================================================================================
@@ -176,9 +179,6 @@ Public Class API
                 sqlcmd.CommandText = procResult.ProcName
                 sqlcmd.Parameters.AddRange(sqlParameters.ToArray)
 
-                ' Reset for each call. Because it is an instance field, it holds the messages of
-                ' the latest Execute on this instance.
-                _infoMessage = New StringBuilder
                 ' Attached before execution so PRINT and low-severity server messages raised by
                 ' the proc are captured.
                 AddHandler sqlcmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -76,6 +76,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
                 Dim timeTaken As Long = DateTime.Now.Ticks
 
 
+                _infoMessage = New StringBuilder
                 Try
                     ' A failed open is thrown here so the general Catch below records it on the
                     ' result instead of letting it escape.
@@ -89,7 +90,6 @@ Namespace DAL.Silos.TaxReturn_Cancel
                     cmd.Parameters.AddRange(inputParameters.ToArray)
 
                     'Send informational messages from SQL (PRINT ...) to the proc result for use in unit tests
-                    _infoMessage = New StringBuilder
                     ' The handler is attached before ExecuteNonQuery so messages printed during
                     ' the run are collected into the fresh buffer.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -65,6 +65,7 @@ Namespace DAL.Silos.TaxReturn_Commit
                 ' Taken before the connection opens, so the reported time includes connecting.
                 Dim startTicks As Long = DateTime.Now.Ticks
 
+                _infoMessage = New Text.StringBuilder
                 Try
                     'Open a (shared) connection
                     If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -84,7 +85,6 @@ Namespace DAL.Silos.TaxReturn_Commit
                         .Parameters.AddRange(paramList.ToArray)
 
                         'Capture output
-                        _infoMessage = New Text.StringBuilder
                         ' Attached before execution so messages raised by the procedure are
                         ' collected into _infoMessage. It is detached in Finally.
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -58,6 +58,9 @@ Namespace DAL.Silos.TaxReturn_Complete
                 ' Start time in ticks, passed to Finalise for every outcome.
                 Dim start As Long = DateTime.Now.Ticks
 
+                ' Recreated per call so messages from an earlier execution are not carried
+                ' into this result.
+                _infoMessage = New StringBuilder
                 Try
 
                     ' A failed open is thrown here and caught below, so the caller gets a failed
@@ -72,10 +75,6 @@ Namespace DAL.Silos.TaxReturn_Complete
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16734)
                     cmd.CommandText = rslt.ProcName
                     cmd.Parameters.AddRange(sqlParams.ToArray)
-
-                    ' Recreated per call so messages from an earlier execution are not carried
-                    ' into this result.
-                    _infoMessage = New StringBuilder
 
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()

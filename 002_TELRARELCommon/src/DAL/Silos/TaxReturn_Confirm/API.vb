@@ -97,6 +97,7 @@ Public Class API
 
       Dim processLog As Long = DateTime.Now.Ticks
 
+      _infoMessage = New StringBuilder
       Try
 
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -108,8 +109,6 @@ Public Class API
         Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16735)
         Cmd.CommandText = procResult.ProcName
         Cmd.Parameters.AddRange(ProcParams.ToArray())
-
-        _infoMessage = New StringBuilder
 
         AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         Cmd.ExecuteNonQuery()

@@ -127,6 +127,8 @@ Namespace DAL.Silos.TaxReturn_Copy
         Dim sqlCmd As New SqlCommand
         Dim startTime As Long = Date.Now.Ticks
 
+        ' A new builder on each run, so messages from an earlier call do not carry over.
+        _infoMessage = New Text.StringBuilder
         Try
 
           If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -139,8 +141,6 @@ Namespace DAL.Silos.TaxReturn_Copy
           sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DBWebCacheProcsEL.TaxReturn_Copy)
           sqlCmd.CommandText = result.ProcName
           sqlCmd.Parameters.AddRange(sqlParams.ToArray)
-          ' A new builder on each run, so messages from an earlier call do not carry over.
-          _infoMessage = New Text.StringBuilder
           ' Attached before the command runs, so messages the server sends during the copy are
           ' captured.
           AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -196,6 +196,9 @@ Namespace DAL.Silos.TaxReturn_ReadyToSendToCCH
 				Dim conn As New Framework.Connection
 				Dim cmd As New SqlCommand
 				Dim beginStamp As Long = DateTime.Now.Ticks
+				' A new builder is created before the run and passed to Information in
+				' Finally, so messages gathered before a failure still reach the caller.
+				_infoMessage = New Text.StringBuilder
 				'Set the parameters
 				Try
 					'Open a connection to the database server
@@ -209,9 +212,6 @@ Namespace DAL.Silos.TaxReturn_ReadyToSendToCCH
 					cmd.CommandText = results.ProcName
 
 					cmd.Parameters.AddRange(parameters.ToArray())
-					' A new builder is created before the run and passed to Information in
-					' Finally, so messages gathered before a failure still reach the caller.
-					_infoMessage = New Text.StringBuilder
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()

@@ -49,6 +49,8 @@ Public Class API
             Dim oCMD As New SqlCommand
             ' Start time that Finalise uses to record how long the call took.
             Dim StartTicks = DateTime.Now.Ticks
+            'Info messages captured from the procedure:
+            _infoMessage = New Text.StringBuilder
             Try
                 If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(oConn.ConnectionError)
@@ -60,8 +62,6 @@ Public Class API
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheDuration.TaxReturn_ResetCCHExport)
                     .CommandText = oProcResult.ProcName
                     .Parameters.AddRange(SQLParameters.ToArray)
-                    'Info messages captured from the procedure:
-                    _infoMessage = New Text.StringBuilder
                     ' Attached before executing so that messages the procedure raises while
                     ' running are collected.
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage

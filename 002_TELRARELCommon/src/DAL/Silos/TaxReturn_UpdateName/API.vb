@@ -107,6 +107,7 @@ Public Class API
             Dim Cmd As New SqlCommand
             Dim ProcStartTicks As Long = Date.Now.Ticks
 
+            _infoMessage = New StringBuilder
             Try
                 If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(Connection.ConnectionError)
@@ -119,7 +120,6 @@ Public Class API
                 Cmd.CommandText = ProcResult.ProcName
                 Cmd.Parameters.AddRange(parList.ToArray)
 
-                _infoMessage = New StringBuilder
                 AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 Cmd.ExecuteNonQuery()

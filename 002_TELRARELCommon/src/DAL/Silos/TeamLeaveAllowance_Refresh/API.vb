@@ -44,6 +44,10 @@ Namespace DAL.Silos.TeamLeaveAllowance_Refresh
                 Dim Conn As New Connection
                 Dim Proc As New SqlCommand
                 Dim ProcessKey As Long = Date.Now.Ticks
+                ' A new builder is made for every call so earlier messages never leak into
+                ' this result. The handler is attached before ExecuteNonQuery so messages
+                ' raised while the procedure runs are captured.
+                _infoMessage = New Text.StringBuilder
                 Try
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(Conn.ConnectionError)
                     Proc.Connection = Conn.Conn
@@ -53,10 +57,6 @@ Namespace DAL.Silos.TeamLeaveAllowance_Refresh
                     Proc.CommandText = returnVal.ProcName
                     Proc.Parameters.AddRange(SQLParameters.ToArray)
 
-                    ' A new builder is made for every call so earlier messages never leak into
-                    ' this result. The handler is attached before ExecuteNonQuery so messages
-                    ' raised while the procedure runs are captured.
-                    _infoMessage = New Text.StringBuilder
                     AddHandler Proc.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     Proc.ExecuteNonQuery()

@@ -48,6 +48,9 @@ Namespace DAL.Silos.TeamLeave_Approve
         Dim cmd As New SqlCommand
         Dim StartTicks As Long = DateTime.Now.Ticks
 
+        ' An instance field, so Execute calls running at once on one API share and overwrite the
+        ' same builder.
+        _infoMessage = New System.Text.StringBuilder
         Try
 
           If Not (cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
@@ -60,9 +63,6 @@ Namespace DAL.Silos.TeamLeave_Approve
           cmd.CommandText = returnProcResult.ProcName
           cmd.Parameters.AddRange(SQLParameters.ToArray)
 
-          ' An instance field, so Execute calls running at once on one API share and overwrite the
-          ' same builder.
-          _infoMessage = New System.Text.StringBuilder
           ' Attached before ExecuteNonQuery so informational messages raised during the procedure
           ' are captured.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -52,6 +52,10 @@ Namespace DAL.Silos.TimesheetKPI_Refresh
         Dim sq As New SqlClient.SqlCommand
 
         Dim tStart As Long = DateTime.Now.Ticks
+        ' A new builder for each call keeps messages from earlier runs out of this result. The
+        ' handler is attached before ExecuteNonQuery so messages raised during the call are
+        ' captured.
+        _infoMessage = New Text.StringBuilder
         Try
 
           If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(message:=conn.ConnectionError)
@@ -63,10 +67,6 @@ Namespace DAL.Silos.TimesheetKPI_Refresh
           sq.CommandText = ProcResult.ProcName
           sq.Parameters.AddRange(parms.ToArray)
 
-          ' A new builder for each call keeps messages from earlier runs out of this result. The
-          ' handler is attached before ExecuteNonQuery so messages raised during the call are
-          ' captured.
-          _infoMessage = New Text.StringBuilder
           AddHandler sq.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           sq.ExecuteNonQuery()

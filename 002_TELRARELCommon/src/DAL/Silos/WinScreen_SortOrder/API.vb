@@ -59,6 +59,9 @@ Public Class API
             Dim cmd As New SqlCommand
 
             Dim startTicks As Int64 = Date.Now.Ticks
+            ' A new builder on each run keeps server messages from earlier calls out of this
+            ' result.
+            _infoMessage = New StringBuilder
             Try
                 If db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                              _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -72,10 +75,6 @@ Public Class API
                 cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)
-
-                ' A new builder on each run keeps server messages from earlier calls out of this
-                ' result.
-                _infoMessage = New StringBuilder
 
                 ' Attached before execution so server messages raised during the procedure are
                 ' collected.
