@@ -59,6 +59,7 @@ Public Class CacheItem
                           (Not useCase.IsActive OrElse useCase.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))
                           Select row
                           )
+                results = results.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Affiliation", ex)
             End Try

@@ -112,6 +112,7 @@ ParameterHelper.CreateParameter("IsSuppressed", SqlDbType.Bit, ParameterDirectio
               (If(filteredCacheItem.CCHImportStatusID IsNot Nothing, If(filteredCacheItem.CCHImportStatusID Is Nothing, False, (row.Field(Of Integer?)(Fields.CCHIMPORTSTATUSID) = filteredCacheItem.CCHImportStatusID)), True)) AndAlso
               (If(filteredCacheItem.IsSuppressed, If(Not filteredCacheItem.IsSuppressed, False, (row.Field(Of Boolean)(Fields.ISSUPPRESSED) = True)), True)))
               Select row)
+            filteredMD = filteredMD.ToList()
 
           Catch ex As Exception
             ' Wrapping names this silo in the error and keeps the original as the inner exception.

@@ -103,7 +103,7 @@ Public Class CacheItem : Inherits Framework.CacheItem
                 ' A Nothing argument means no restriction on that column. HasPrice False also
                 ' means no restriction, and True keeps only rows whose HASPRICE is True. Example:
                 ' CalendarYear 2024 with every other argument Nothing keeps all 2024 rows for any
-                ' client or office. The query is deferred, so it runs when rows is counted below.
+                ' client or office. ToList runs the query inside this Try.
                 rows =
                             From row As DataRow In MasterData
                             Where (Not oCI.CalendarYear.HasValue OrElse (oCI.CalendarYear.HasValue AndAlso row.Field(Of Nullable(Of Integer))(Fields.CALENDARYEAR) = oCI.CalendarYear)) AndAlso
@@ -114,6 +114,7 @@ Public Class CacheItem : Inherits Framework.CacheItem
                                   (Not oCI.TaxContactUID.HasValue OrElse (oCI.TaxContactUID.HasValue AndAlso row.Field(Of Nullable(Of Integer))(Fields.TAXCONTACTUID) = oCI.TaxContactUID)) AndAlso
                                   (Not oCI.EngagementLetterID.HasValue OrElse (oCI.EngagementLetterID.HasValue AndAlso row.Field(Of Nullable(Of Integer))(Fields.ENGAGEMENTLETTERID) = oCI.EngagementLetterID))
                             Select row
+                rows = rows.ToList()
             Catch e As Exception
                 Throw New Exception("Linq filtering exception for ClientPrice_List", e)
             End Try

@@ -117,6 +117,7 @@ Public Class CacheItem
 							AndAlso (results.TaxContactUID Is Nothing OrElse row.Field(Of Nullable(Of Int32))(Fields.TAXCONTACTUID) = results.TaxContactUID) _
 							AndAlso (Not results.IsActive OrElse results.IsActive = row.Field(Of Boolean)(Fields.ISACTIVE))
 							Select row)
+				results2 = results2.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for Client_List", ex)
 			End Try

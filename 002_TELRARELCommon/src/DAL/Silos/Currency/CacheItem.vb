@@ -74,6 +74,7 @@ Public Class CacheItem
                 ' Field(Of Boolean) requires the ISCLIENTPRICE and ISNOTUSD columns to be non-null
                 ' in every row that reaches those tests.
                 result = (From row In Me.MasterData Where (If(ret.CurrencyID Is Nothing, True, If(ret.CurrencyID Is Nothing, False, row.Field(Of Integer?)(Fields.CURRENCYID) = ret.CurrencyID))) AndAlso (If(ret.IsClientPrice = True, ret.IsClientPrice = True AndAlso row.Field(Of Boolean)(Fields.ISCLIENTPRICE) = True, True)) AndAlso (If(ret.IsNotUSD = True, ret.IsNotUSD = True AndAlso row.Field(Of Boolean)(Fields.ISNOTUSD) = True, True)) Select row)
+                result = result.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Currency", ex)
             End Try

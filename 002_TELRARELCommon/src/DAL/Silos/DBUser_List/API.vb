@@ -299,6 +299,7 @@ Namespace DAL.Silos.DBUser_List
                                 AndAlso (Not New_CI.IsNotSystem OrElse New_CI.IsNotSystem AndAlso row.Field(Of Boolean)(Fields.ISNOTSYSTEM) = New_CI.IsNotSystem) _
                                 AndAlso (Not New_CI.IsCompositeActive OrElse New_CI.IsCompositeActive AndAlso row.Field(Of Boolean)(Fields.ISCOMPOSITEACTIVE) = New_CI.IsCompositeActive)) _
                         .Select(Function(row) row)
+                    items = items.ToList()
 
 
                 Catch E As Exception

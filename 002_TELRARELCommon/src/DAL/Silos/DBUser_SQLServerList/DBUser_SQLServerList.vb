@@ -209,11 +209,12 @@ Public Class CacheItem
                 TempList = From rw As DataRow In MasterData.AsEnumerable
                            Where (Not NewCacheItem.IsNotSystem) OrElse (NewCacheItem.IsNotSystem AndAlso rw.Field(Of Boolean)(Fields.ISNOTSYSTEM)) _
                 Select rw
+                TempList = TempList.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for DBUser_SQLServerList", ex)
             End Try
 
-            ' The deferred query runs again for the copy. CopyToDataTable throws on an empty
+            ' The rows were read inside the Try. CopyToDataTable throws on an empty
             ' sequence, so no match falls back to Clone: same columns, zero rows.
             If TempList IsNot Nothing AndAlso TempList.Count > 0 Then
                 NewCacheItem.MasterData = TempList.CopyToDataTable

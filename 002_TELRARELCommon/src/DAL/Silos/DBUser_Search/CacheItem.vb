@@ -80,6 +80,7 @@ Public Class CacheItem
                                 AndAlso If(item.IsActive, If(item.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE), True, False), True)
 
                     End Function).Select(Function(row) row)
+                linqFilteredData = linqFilteredData.ToList()
 
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for DBUser_Search", ex)

@@ -62,6 +62,7 @@ Namespace DAL.Silos.DBUser_SimpleList
 							And If(n.IsActive = Nothing OrElse n.IsActive = Nothing, True, row.Field(Of Boolean)(Fields.ISACTIVE) = n.IsActive) _
 						)
 						Select row
+					f = f.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for DBUser_SimpleList", ex)
 				End Try

@@ -61,6 +61,7 @@ Namespace DAL.Silos.ExchangeRateSource
 					rows = From row In MasterData
 						   Where (Not IsFileImport) OrElse (IsFileImport AndAlso row.Field(Of Boolean)(Fields.ISFILEIMPORT))
 						   Select row
+					rows = rows.ToList()
 
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for ExchangeRateSource", ex)

@@ -66,7 +66,7 @@ Public Class CacheItem
         }
         If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
             Dim results As IEnumerable(Of DataRow) = Nothing
-            ' The query is deferred, so rows are read only when they are counted and copied below.
+            ' ToList reads the rows inside the Try, so a row error is wrapped there.
             Try
                 ' A row passes when no type ID is asked for or its EXPENSETYPEID matches, and when
                 ' the flag is off or the row's ISALLTAXSELFEMPLOYMENT is true. Example: type 7
@@ -75,6 +75,7 @@ Public Class CacheItem
                           Where (linqResult.ExpenseTypeID Is Nothing OrElse (linqResult.ExpenseTypeID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.EXPENSETYPEID) = linqResult.ExpenseTypeID)) AndAlso
                                 (Not linqResult.IsAllTaxSelfEmployment OrElse (linqResult.IsAllTaxSelfEmployment AndAlso row.Field(Of Boolean)(Fields.ISALLTAXSELFEMPLOYMENT)))
                           Select row
+                results = results.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for ExpenseType", ex)
             End Try

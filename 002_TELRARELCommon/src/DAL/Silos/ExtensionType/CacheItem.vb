@@ -58,6 +58,7 @@ Namespace DAL.Silos.ExtensionType
         ' error surfaces as the wrapped exception below.
         datRows = Me.MasterData.AsEnumerable.Where(Function(row) (cachedItem.TaxAuthorityID Is Nothing OrElse row.Field(Of Integer?)(Fields.TAXAUTHORITYID) = cachedItem.TaxAuthorityID) AndAlso
                                                                  (cachedItem.IsActive = False OrElse cachedItem.IsActive = row.Field(Of Boolean)(Fields.ISACTIVE))).Select(Function(row) row)
+        datRows = datRows.ToList()
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for ExtensionType", ex)
       End Try

@@ -66,13 +66,14 @@ Namespace DAL.Silos.HelpText_All
         Dim FilteredData As IEnumerable(Of DataRow)
         Try
           ' Nothing or False criteria keep all rows. True keeps rows whose HASHELPTEXT is True,
-          ' and Field(Of Boolean) throws if that column is DBNull. The query is deferred and runs
-          ' at Count below.
+          ' and Field(Of Boolean) throws if that column is DBNull. ToList runs the query inside
+          ' this Try.
           FilteredData = From row In MasterData _
                           Where (If(NewItem.HelpTextID IsNot Nothing, If(NewItem.HelpTextID Is Nothing, False, row.Field(Of Integer?)(Fields.HELPTEXTID) = NewItem.HelpTextID), True)) _
                           AndAlso (If(NewItem.ScreenID IsNot Nothing, If(NewItem.ScreenID Is Nothing, False, row.Field(Of Integer?)(Fields.SCREENID) = NewItem.ScreenID), True)) _
                           AndAlso (If(NewItem.HasHelpText, If(NewItem.HasHelpText, row.Field(Of Boolean)(Fields.HASHELPTEXT), False), True)) _
                           Select row
+          FilteredData = FilteredData.ToList()
         Catch exCast As Exception
           Throw New Exception("Linq filtering exception for HelpText_All", exCast)
         End Try

@@ -92,6 +92,7 @@ Namespace DAL.Silos.JobTitle
                     rows = (From row In MasterData
                          Where (Not cacheItem.IsActive OrElse (cacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
                          Select row)
+                    rows = rows.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for JobTitle", ex)

@@ -181,11 +181,12 @@ Public Class CacheItem : Inherits DAL.Framework.CacheItem
         If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
             Dim LinqResults As IEnumerable(Of DataRow)
             Try
-                ' THE QUERY ONLY RUNS AT COUNT BELOW. AN ERROR READING A ROW, SUCH AS A NULL
-                ' ISROLE WHEN ISROLE IS TRUE, IS RAISED THERE AND NOT WRAPPED HERE.
+                ' TOLIST RUNS THE QUERY HERE. AN ERROR READING A ROW, SUCH AS A NULL
+                ' ISROLE WHEN ISROLE IS TRUE, IS WRAPPED BY THE CATCH BELOW.
                 LinqResults = From row In MasterData
                               Where (Not ci.IsRole OrElse (ci.IsRole AndAlso row.Field(Of Boolean)(Fields.ISROLE)))
                               Select row
+                LinqResults = LinqResults.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for KPIStatus", ex)
             End Try

@@ -62,6 +62,7 @@ Partial Public Class CacheItem
                              AndAlso(Not IsConvertible OrElse (IsConvertible AndAlso row.Field(Of Boolean)(Fields.ISCONVERTIBLE))) _
                                                 )
                                               Select row
+                    _masterRows = _masterRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for LegacyProject_List", ex)
                 End Try

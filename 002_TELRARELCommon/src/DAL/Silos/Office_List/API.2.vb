@@ -242,6 +242,7 @@ Namespace DAL.Silos.Office_List
           sourceTable = From row In Me.MasterData
                         Where (thisCacheItem.IsCCHTaxReturnImport = False OrElse (thisCacheItem.IsCCHTaxReturnImport AndAlso row.Field(Of Boolean)(Fields.ISCCHTAXRETURNIMPORT)))
                         Select row
+          sourceTable = sourceTable.ToList()
 
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Office_List", ex) ' Create a more user-friendly exception

@@ -174,6 +174,7 @@ Public Class CacheItem
                                 (Not response.IsTeamMemberActive OrElse response.IsTeamMemberActive AndAlso CType(row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE), Boolean) = True)
                             )
                            Select row
+                filteredData = filteredData.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for ProjectEfficiency_ByClientList", ex)
             End Try

@@ -261,8 +261,8 @@ Namespace DAL.Silos.ProjectEfficiency_ByProjectList
                   Dim qResults As IEnumerable(Of DataRow)
 
                   Try
-                        ' This query runs lazily. Row reads, and any cast errors they raise,
-                        ' happen at Count and CopyToDataTable below, not inside this Try.
+                        ' ToList runs this query here. Row reads, and any cast errors they raise,
+                        ' happen inside this Try.
                         qResults = From row In Me.MasterData _
                         Where _
                             (ClientID Is Nothing OrElse row.Field(Of Integer?)(Fields.CLIENTID) = ClientID) AndAlso _
@@ -275,6 +275,7 @@ Namespace DAL.Silos.ProjectEfficiency_ByProjectList
                             (Not IsComplete OrElse row.Field(Of Boolean)(Fields.ISCOMPLETE)) AndAlso _
                             (Not IsTeamMemberActive OrElse row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE)) _
                         Select row
+                        qResults = qResults.ToList()
 
                   Catch ex As Exception
                         Throw New Exception("Linq filtering exception for ProjectEfficiency_ByProjectList", ex)

@@ -119,6 +119,7 @@ Public Class CacheItem
                 AndAlso If(result.TeamMemberUID Is Nothing, True, If(result.TeamMemberUID Is Nothing, False, row.Field(Of Integer?)(Fields.TEAMMEMBERUID) = result.TeamMemberUID)) _
                 AndAlso If(result.IsTeamMemberActive, If(result.IsTeamMemberActive = True, row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE), False), True)
                       Select row
+                qry = qry.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for ProjectEfficiency_ByTeamMemberList", ex)
             End Try

@@ -113,9 +113,8 @@ LinqCachedItem.IsMaxRows = Me.IsMaxRows
                     ' False flag cannot select rows where that column is false. For example,
                     ' IsComplete = False and IsNotComplete = False returns both complete and
                     ' incomplete rows. When an ID filter is set, rows with a NULL in that column
-                    ' compare as Nothing and are excluded. The query is deferred: rows are read
-                    ' when counted and copied below, so errors from row.Field are raised there
-                    ' rather than inside this Try.
+                    ' compare as Nothing and are excluded. ToList reads the rows inside this Try,
+                    ' so errors from row.Field are wrapped by the catch below.
                     LinqRows = From row In Me.MasterData
                Where (
                     (LinqCachedItem.IsNotComplete = False OrElse (LinqCachedItem.IsNotComplete AndAlso CType(row.Field(Of Boolean)(Fields.ISNOTCOMPLETE), Boolean))) _
@@ -130,12 +129,13 @@ LinqCachedItem.IsMaxRows = Me.IsMaxRows
                 ANDALSO (LinqCachedItem.IsTeamMemberActive = False OrElse (LinqCachedItem.IsTeamMemberActive AndAlso CType(row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE), Boolean))) _
                )
               Select row
+                    LinqRows = LinqRows.ToList()
                 Catch linqEx As Exception
                     Throw New Exception("Linq filtering exception for ProjectEfficiency_List", linqEx)
                 End Try
 
-                ' CopyToDataTable throws on an empty sequence, hence the Count check. Count
-                ' enumerates the query, and CopyToDataTable enumerates it again.
+                ' CopyToDataTable throws on an empty sequence, hence the Count check. Both read
+                ' the rows already listed.
                 If Not LinqRows Is Nothing AndAlso LinqRows.Count > 0 Then
                     LinqCachedItem.MasterData = LinqRows.CopyToDataTable
                 Else

@@ -93,6 +93,7 @@ Namespace DAL.Silos.ProjectPrice
                               (Not ret.ProjectTypeID.HasValue OrElse (ret.ProjectTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.PROJECTTYPEID) = ret.ProjectTypeID)) AndAlso _
                               (Not ret.HasPrice OrElse (ret.HasPrice AndAlso row.Field(Of Boolean)(Fields.HASPRICE)))
                         Select row)
+          selectRows = selectRows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for ProjectPrice", ex)
         End Try

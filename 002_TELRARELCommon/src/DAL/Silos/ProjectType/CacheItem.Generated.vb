@@ -63,13 +63,14 @@ Namespace DAL.Silos.ProjectType
 				Dim filteredRows As IEnumerable(Of DataRow)
 				Try
 					' A False IsActive means any active flag, not inactive only, and a Nothing ID
-					' means any value. The query is deferred: it runs at Count and CopyToDataTable
-					' below, so row.Field errors surface outside this Try.
+					' means any value. ToList runs the query inside this Try,
+					' so row.Field errors are wrapped by the catch below.
 					filteredRows = From row In MasterData.AsEnumerable()
 								   Where (Not newCacheItem.IsActive OrElse (newCacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
 										 (Not newCacheItem.ProjectTypeID.HasValue OrElse (newCacheItem.ProjectTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.PROJECTTYPEID) = newCacheItem.ProjectTypeID)) AndAlso
 										 (Not newCacheItem.TaxAuthorityID.HasValue OrElse (newCacheItem.TaxAuthorityID.HasValue AndAlso row.Field(Of Integer?)(Fields.TAXAUTHORITYID) = newCacheItem.TaxAuthorityID))
 								   Select row
+					filteredRows = filteredRows.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for ProjectType", ex)
 				End Try

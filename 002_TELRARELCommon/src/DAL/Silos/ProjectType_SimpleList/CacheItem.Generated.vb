@@ -64,21 +64,22 @@ Namespace DAL.Silos.ProjectType_SimpleList
 				Dim filteredRows As IEnumerable(Of DataRow)
 				Try
 					' A False IsActive or HasNoParentProject means no restriction, not a match on
-					' False, and a Nothing ID means any value. The query is deferred and runs at
-					' Count and CopyToDataTable below, outside this Try.
+					' False, and a Nothing ID means any value. ToList runs the query inside
+					' this Try.
 					filteredRows = From row In MasterData.AsEnumerable()
 								   Where (Not newCacheItem.IsActive OrElse (newCacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
 										 (Not newCacheItem.ProjectTypeID.HasValue OrElse (newCacheItem.ProjectTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.PROJECTTYPEID) = newCacheItem.ProjectTypeID)) AndAlso
 										 (Not newCacheItem.TaxAuthorityID.HasValue OrElse (newCacheItem.TaxAuthorityID.HasValue AndAlso row.Field(Of Integer?)(Fields.TAXAUTHORITYID) = newCacheItem.TaxAuthorityID)) AndAlso
 										 (Not newCacheItem.HasNoParentProject OrElse (newCacheItem.HasNoParentProject AndAlso row.Field(Of Boolean)(Fields.HASNOPARENTPROJECT)))
 								   Select row
+					filteredRows = filteredRows.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for ProjectType_SimpleList", ex)
 				End Try
 
 				' CopyToDataTable throws on an empty sequence, so when nothing matches the item
-				' gets an empty Clone that keeps the columns. The query runs once for Count and
-				' again for the copy.
+				' gets an empty Clone that keeps the columns. Count and the copy read the listed
+				' rows.
 				If filteredRows IsNot Nothing AndAlso filteredRows.Count > 0 Then
 					newCacheItem.MasterData = filteredRows.CopyToDataTable
 				Else

@@ -112,6 +112,7 @@ Public Class CacheItem
                     AndAlso ((InHouseKPIReportStatusID Is Nothing) OrElse ((Not InHouseKPIReportStatusID Is Nothing) AndAlso (row.Field(Of Integer?)(Fields.INHOUSEKPIREPORTSTATUSID) = InHouseKPIReportStatusID.Value))) _
                     AndAlso ((OfficeID_ServiceLineID Is Nothing) OrElse ((Not OfficeID_ServiceLineID Is Nothing) AndAlso (row.Field(Of Integer?)(Fields.OFFICEID_SERVICELINEID) = OfficeID_ServiceLineID.Value))) _
                     Select row
+                results = results.ToList()
             Catch ex As Exception
                 ' Names the silo so the failing filter can be traced from the outer exception.
                 Throw New Exception("Linq filtering exception for Project_DIHKPIPerformanceList", ex)

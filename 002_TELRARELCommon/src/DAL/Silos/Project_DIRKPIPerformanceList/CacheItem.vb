@@ -119,6 +119,7 @@ ByVal RoleKPIReportStatusID As Integer?) As CacheItem
                                                                   (Not _cacheItem.HasNoParentProject OrElse (_cacheItem.HasNoParentProject AndAlso row.Field(Of Boolean)(Fields.HASNOPARENTPROJECT))) AndAlso
                                                                   (_cacheItem.TeamRoleID Is Nothing OrElse row.Field(Of Integer?)(Fields.TEAMROLEID) = _cacheItem.TeamRoleID) AndAlso
                                                                   (_cacheItem.RoleKPIReportStatusID Is Nothing OrElse row.Field(Of Integer?)(Fields.ROLEKPIREPORTSTATUSID) = _cacheItem.RoleKPIReportStatusID)).Select(Function(row) row)
+                results = results.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Project_DIRKPIPerformanceList", ex)
             End Try

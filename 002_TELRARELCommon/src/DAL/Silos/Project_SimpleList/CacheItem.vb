@@ -117,6 +117,7 @@ Public Class CacheItem
                 rows = From row In Me.MasterData
                        Where ((toReturn.ProjectID Is Nothing OrElse toReturn.ProjectID = row.Field(Of Integer?)(Fields.PROJECTID)) AndAlso (toReturn.ClientID Is Nothing OrElse toReturn.ClientID = row.Field(Of Integer?)(Fields.CLIENTID)) AndAlso (Not toReturn.HasNoParentProject OrElse (toReturn.HasNoParentProject AndAlso row.Field(Of Boolean)(Fields.HASNOPARENTPROJECT))) AndAlso (Not toReturn.IsActive OrElse (toReturn.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))))
                        Select row
+                rows = rows.ToList()
 
             Catch ex As Exception
 

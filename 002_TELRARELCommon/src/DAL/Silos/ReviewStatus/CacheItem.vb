@@ -86,6 +86,7 @@ Public Class CacheItem
                 ' With IsPass False every row is kept; otherwise only rows whose ISPASS column is
                 ' True.
                 MasterDataSubSet = (From row In MasterData Where (Not result.IsPass) OrElse (result.IsPass AndAlso row.Field(Of Boolean)(Fields.ISPASS)) Select row)
+                MasterDataSubSet = MasterDataSubSet.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for ReviewStatus", ex)
             End Try

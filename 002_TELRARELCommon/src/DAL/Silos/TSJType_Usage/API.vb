@@ -277,12 +277,12 @@ Namespace DAL.Silos.TSJType_Usage
                     ' Keeps a row when no WebUID was given, its CLIENTID is null, or its CLIENTID
                     ' is in the user's list; and, when IsNotTaxPayer is requested, only rows
                     ' flagged ISNOTTAXPAYER. Example: list {3, 7} keeps clients 3, 7 and null,
-                    ' drops 5. The query runs when rows.Count and CopyToDataTable enumerate it
-                    ' below.
+                    ' drops 5. ToList runs the query inside this Try.
                     rows = From row In Me.MasterData.AsEnumerable()
                            Where (Not WebUID.HasValue OrElse Not row.Field(Of Integer?)(Fields.CLIENTID).HasValue OrElse clientIDList.Contains(row.Field(Of Int32?)(Fields.CLIENTID))) _
                            AndAlso (If(newItem.IsNotTaxPayer, newItem.IsNotTaxPayer AndAlso row.Field(Of Boolean)(Fields.ISNOTTAXPAYER), True))
                            Select row
+                    rows = rows.ToList()
 
                 Catch ex As System.Exception
                     Throw New System.Exception("Linq filtering exception for TSJType_Usage", ex)

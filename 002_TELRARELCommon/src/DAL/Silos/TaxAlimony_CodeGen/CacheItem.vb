@@ -91,6 +91,7 @@ Public Class CacheItem : Inherits Framework.CacheItem
                                (Not ec.IsActive OrElse (ec.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
                                (Not ec.IsNotActive OrElse (ec.IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE)))
                                Select row
+                selectedrows = selectedrows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxAlimony_CodeGen", ex)
             End Try

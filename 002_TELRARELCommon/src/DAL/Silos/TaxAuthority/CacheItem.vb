@@ -93,6 +93,7 @@ Namespace DAL.Silos.TaxAuthority
                               Where ((Not newResult.IsActive OrElse (newResult.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))) AndAlso
                                     (newResult.TaxAuthorityID Is Nothing OrElse (Not newResult.TaxAuthorityID Is Nothing AndAlso row.Field(Of Integer?)(Fields.TAXAUTHORITYID) = newResult.TaxAuthorityID))
                               Select row
+                    linqQry = linqQry.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxAuthority", ex)

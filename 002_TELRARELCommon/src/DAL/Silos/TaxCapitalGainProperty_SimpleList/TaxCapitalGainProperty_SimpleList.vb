@@ -296,8 +296,8 @@ Namespace DAL.Silos.TaxCapitalGainProperty_SimpleList
             If WebUID.HasValue OrElse (LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0) Then
                 Dim rows As IEnumerable(Of DataRow)
                 Try
-                    ' The query is deferred and runs when rows.Count and CopyToDataTable enumerate
-                    ' it. Rows with a null CLIENTID pass the security test for every user. Each
+                    ' ToList runs the query inside this Try.
+                    ' Rows with a null CLIENTID pass the security test for every user. Each
                     ' flag filters only when it is requested as True.
                     rows = From row As DataRow In MasterData
                            Where (Not WebUID.HasValue OrElse row.Field(Of Integer?)(Fields.CLIENTID) Is Nothing OrElse ClientIDs.Contains(row.Field(Of Integer?)(Fields.CLIENTID))) AndAlso
@@ -306,6 +306,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty_SimpleList
                            If(item.HasPropertyImprovement, row.Field(Of Boolean)(Fields.HASPROPERTYIMPROVEMENT) = item.HasPropertyImprovement, True) AndAlso
                            If(item.HasRented, row.Field(Of Boolean)(Fields.HASRENTED) = item.HasRented, True)
                            Select row
+                    rows = rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxCapitalGainProperty_SimpleList", ex)
                 End Try

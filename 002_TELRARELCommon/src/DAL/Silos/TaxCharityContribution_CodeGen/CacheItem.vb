@@ -68,6 +68,7 @@ Namespace DAL.Silos.TaxCharityContribution_CodeGen
                            Where (Not newItem.IsFairMarketValue5000OrLess OrElse (newItem.IsFairMarketValue5000OrLess AndAlso row.Field(Of Boolean)(Fields.ISFAIRMARKETVALUE5000ORLESS))) AndAlso
                                  (Not newItem.IsFairMarketValueGreatThan5000 OrElse (newItem.IsFairMarketValueGreatThan5000 AndAlso row.Field(Of Boolean)(Fields.ISFAIRMARKETVALUEGREATTHAN5000)))
                            Select row
+                    rows = rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxCharityContribution_CodeGen", ex)
                 End Try

@@ -105,10 +105,11 @@ Namespace DAL.Silos.TaxDependentProvider_CodeGen
           ' IsActive True keeps only rows whose ISACTIVE is True, and IsNotActive does the same
           ' with ISNOTACTIVE. Both False keeps every row. A TSJTypeID of Nothing keeps all rows;
           ' otherwise a row must be equal, and a null TSJTYPEID never matches. Field(Of Boolean)
-          ' throws on DBNull once a flag is set. The query is deferred and runs at Count below.
+          ' throws on DBNull once a flag is set. ToList runs the query inside this Try.
           dra = From row In MasterData
                 Where Not (filteredList.IsActive AndAlso (Not filteredList.IsActive OrElse Not row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso Not (filteredList.IsNotActive AndAlso (Not filteredList.IsNotActive OrElse Not row.Field(Of Boolean)(Fields.ISNOTACTIVE))) AndAlso (filteredList.TSJTypeID Is Nothing OrElse (filteredList.TSJTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.TSJTYPEID) = filteredList.TSJTypeID))
                 Select row
+          dra = dra.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxDependentProvider_CodeGen", ex)
         End Try

@@ -68,6 +68,7 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
           rows = From row In MasterData
                   Where (Not newCacheItem.IsActive OrElse (newCacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
                   Select row
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxDependentProvider_TSJTypeCodeGen", ex)
         End Try

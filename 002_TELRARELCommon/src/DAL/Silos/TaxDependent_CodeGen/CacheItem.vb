@@ -83,14 +83,14 @@ Public Class CacheItem
         If Not LinqParameters Is Nothing AndAlso LinqParameters.Count > 0 Then
             Dim filteredRows As IEnumerable(Of DataRow)
             Try
-                ' The query is deferred. Rows are read when it is counted and copied below, not
-                ' inside this Try.
+                ' ToList reads the rows inside this Try.
                 filteredRows = From row In MasterData
                                Where
                                ((Not IsActive) OrElse (IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) _
                                AndAlso
                                ((Not IsNotActive) OrElse (IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE)))
                                Select row
+                filteredRows = filteredRows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxDependent_CodeGen", ex)
             End Try

@@ -73,6 +73,7 @@ Namespace DAL.Silos.TaxDividend_CodeGen
 						)
 						Select row
 					)
+					L = L.ToList()
 
 				Catch ex As Exception
 					Throw New Exception($"Linq filtering exception for TaxDividend_CodeGen", ex)

@@ -250,6 +250,7 @@ Namespace DAL.Silos.TaxEmployer_CodeGen
                   (Not oCacheItemLinq.IsActive OrElse (oCacheItemLinq.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
                   (Not oCacheItemLinq.IsNotActive OrElse (oCacheItemLinq.IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE)))
                   Select row)
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxEmployer_CodeGen", ex)
         End Try

@@ -349,6 +349,7 @@ Namespace DAL.Silos.TaxGift_CodeGen
                                                                          AndAlso (If(newCacheItem.IsFromPerson, row.Field(Of Boolean)(Fields.ISFROMPERSON) = True, True)) _
                                                                          AndAlso If(newCacheItem.TSJTypeID.HasValue, If(newCacheItem.TSJTypeID.HasValue, row.Field(Of Integer?)(Fields.TSJTYPEID) = newCacheItem.TSJTypeID, CType(False, Boolean?)), True)
                                                                           Select row
+                    filteredDT = filteredDT.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxGift_CodeGen", ex)
                 End Try

@@ -111,6 +111,7 @@ Namespace DAL.Silos.TaxHomeHistory_CodeGen
                         (Not IsSpouse OrElse (IsSpouse AndAlso row.Field(Of Boolean)(Fields.ISSPOUSE))) AndAlso
                         (Not IsTaxPayer OrElse (IsTaxPayer AndAlso row.Field(Of Boolean)(Fields.ISTAXPAYER)))
                         Select row
+            dr = dr.ToList()
 
           Catch ex As Exception
             Throw New Exception("Linq filtering exception for TaxHomeHistory_CodeGen", ex)

@@ -74,6 +74,7 @@ Namespace DAL.Silos.TaxHousehold_CodeGen
                         (Not this.IsAllSpouse OrElse (this.IsAllSpouse AndAlso row.Field(Of Boolean)(Fields.ISALLSPOUSE) = True)) AndAlso
                         (Not this.IsAllTaxPayer OrElse (this.IsAllTaxPayer AndAlso row.Field(Of Boolean)(Fields.ISALLTAXPAYER) = True))
                      Select row
+          linqData = linqData.ToList()
         Catch ex As System.Exception
           Throw New System.Exception("Linq filtering exception for TaxHousehold_CodeGen", ex)
         End Try

@@ -121,8 +121,8 @@ Public Class CacheItem
          Try
             ' A flag that is False applies no filter on its column. When both flags are True, a
             ' row must have ISACTIVE and ISNOTACTIVE both set. Example: IsActive True and
-            ' IsNotActive False keep only rows where ISACTIVE is 1. Evaluation is deferred until
-            ' Count below.
+            ' IsNotActive False keep only rows where ISACTIVE is 1. ToList evaluates it inside
+            ' this Try.
             queryResult = From row In Me.MasterData
                           Where _
                             ((Not lCacheItem.IsActive) OrElse _
@@ -130,6 +130,7 @@ Public Class CacheItem
                             ((Not lCacheItem.IsNotActive) OrElse _
                              (lCacheItem.IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE)))
                           Select row
+            queryResult = queryResult.ToList()
          Catch ex As Exception
             Throw New Exception("Linq filtering exception for TaxIRAContribution_CodeGen", ex)
          End Try

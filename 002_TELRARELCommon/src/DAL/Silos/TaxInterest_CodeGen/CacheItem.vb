@@ -67,6 +67,7 @@ Inherits TELRAREL.Common.DAL.Framework.CacheItem
                 filteredRows = (From row As DataRow In MasterData
                                 Where If(IsActive, row.Field(Of Boolean)(Fields.ISACTIVE) = True, True)
                                 Select row)
+                filteredRows = filteredRows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxInterest_CodeGen", ex)
             End Try

@@ -87,6 +87,7 @@ Public Class CacheItem
                                         )
                                     Select row
                 )
+                    linqFiltered = linqFiltered.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxPFIC_SimpleList", ex)
                 End Try

@@ -199,6 +199,7 @@ Namespace DAL.Silos.TaxPayment_USEstimateCodeGen
 					q = From row As DataRow In MasterData
 					Where (Not IsIRS OrElse (IsIRS AndAlso row.Field(Of Boolean)(Fields.ISIRS))) AndAlso _
 					      (Not IsUSState OrElse (IsUSState AndAlso row.Field(Of Boolean)(Fields.ISUSSTATE)))
+					q = q.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for TaxPayment_USEstimateCodeGen", ex)
 				End Try

@@ -234,11 +234,12 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
             (newCachedItem.IsUSState = False OrElse (newCachedItem.IsUSState = True AndAlso row.Field(Of Boolean)(Fields.ISUSSTATE))) AndAlso
             True
           ).Select(Function(row) row)
+          linqRows = linqRows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxPayment_USExtensionCodeGen", ex)
         End Try
 
-        ' Where is deferred, so the predicates run here on Count and again in CopyToDataTable.
+        ' The predicates ran inside the Try; Count and CopyToDataTable read the listed rows.
         If linqRows IsNot Nothing AndAlso linqRows.Count > 0 Then
           'did it apply to more than just the columns ie to the rows...
           newCachedItem.MasterData = linqRows.CopyToDataTable

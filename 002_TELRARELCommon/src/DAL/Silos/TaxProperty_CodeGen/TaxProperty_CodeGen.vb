@@ -344,13 +344,14 @@ Namespace DAL.Silos.TaxProperty_CodeGen
                 Try
 
                     ' row.Field(Of Boolean) throws on DBNull, so a column must be non-null
-                    ' whenever its flag is set. The query is deferred, so rows are only evaluated
-                    ' at data.Count below.
+                    ' whenever its flag is set. ToList evaluates the rows inside this
+                    ' Try.
                     data = From row In MasterData
                            Where (Not IsNonUS OrElse (IsNonUS AndAlso row.Field(Of Boolean)(Fields.ISNONUS))) AndAlso
                                  (Not IsActive OrElse (IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
                                  (Not IsNotActive OrElse (IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE)))
                            Select row
+                    data = data.ToList()
 
                 Catch ex As Exception
 

@@ -107,13 +107,14 @@ Namespace DAL.Silos.TaxProperty_SimpleList
                             If(Not oItem.HasPropertyExpense, True, If(oItem.HasPropertyExpense = True, row.Field(Of Boolean)(Fields.HASPROPERTYEXPENSE) = True, False)) AndAlso
                             If(Not oItem.HasPropertyImprovement, True, If(oItem.HasPropertyImprovement = True, row.Field(Of Boolean)(Fields.HASPROPERTYIMPROVEMENT) = True, False))
                       Select row
+          oDataRows = oDataRows.ToList()
 
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxProperty_SimpleList", ex)
         End Try
 
-        ' The query is deferred and runs here, so errors raised while reading rows surface at
-        ' Count or CopyToDataTable, not inside the Try above. CopyToDataTable throws on an empty
+        ' The query ran inside the Try above, so errors raised while reading rows were wrapped
+        ' there. CopyToDataTable throws on an empty
         ' sequence, so no matches yields Clone: the same columns and no rows.
         If oDataRows IsNot Nothing AndAlso oDataRows.Count > 0 Then
           oItem.MasterData = oDataRows.CopyToDataTable

@@ -275,10 +275,11 @@ Namespace DAL.Silos.TaxRelationship
                       Where (If(oItem.TaxRelationshipID Is Nothing, True, If(oItem.TaxRelationshipID IsNot Nothing, row.Field(Of Integer?)(Fields.TAXRELATIONSHIPID) = oItem.TaxRelationshipID, False))) AndAlso
                             (If(Not oItem.IsNotSpouse, True, If(oItem.IsNotSpouse = True, row.Field(Of Boolean)(Fields.ISNOTSPOUSE) = True, False)))
                       Select row
+          odataRows = odataRows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for TaxRelationship", ex)
         End Try
-        ' The query runs here. CopyToDataTable throws when there are no rows, so Clone supplies an
+        ' The query ran in the Try. CopyToDataTable throws when there are no rows, so Clone supplies an
         ' empty table with the same schema.
         If odataRows IsNot Nothing AndAlso odataRows.Count > 0 Then
           oItem.MasterData = odataRows.CopyToDataTable

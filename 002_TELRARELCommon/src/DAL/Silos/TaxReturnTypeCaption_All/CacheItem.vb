@@ -121,6 +121,7 @@ Namespace DAL.Silos.TaxReturnTypeCaption_All
 									  ((res.IsNotMasterCaption AndAlso row.Field(Of Boolean)(Fields.ISNOTMASTERCAPTION)) OrElse (Not res.IsNotMasterCaption))
 									  )
 						  Select row
+					qry = qry.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for TaxReturnTypeCaption_All", ex)
 				End Try

@@ -116,6 +116,7 @@ Public Class CacheItem
                             (res.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)) _
                         )) _
                         .Select(Function(row) row)
+                    filteredRows = filteredRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TaxReturnTypeTaxPeriod", ex)
                 End Try

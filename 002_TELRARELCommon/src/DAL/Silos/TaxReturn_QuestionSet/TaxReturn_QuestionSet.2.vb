@@ -115,6 +115,7 @@ Public Class CacheItem
 							AndAlso (Not newObj.IsValid OrElse (newObj.IsValid AndAlso row.Field(Of Boolean)(Fields.ISVALID))) _
 							AndAlso (newObj.ReportSectionID Is Nothing OrElse (Not newObj.ReportSectionID Is Nothing AndAlso row.Field(Of Integer?)(Fields.REPORTSECTIONID) = newObj.ReportSectionID)))
 						Select row
+				r = r.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for TaxReturn_QuestionSet", ex)
 			End Try

@@ -88,6 +88,7 @@ Namespace DAL.Silos.TaxReturn_WebList
      ' because Field(Of Boolean) cannot read a null.
      filteredRows = MasterData.AsEnumerable().Where(Function(row) (Not WebUID.HasValue OrElse (Not row.Field(Of Integer?)(Fields.CLIENTID).HasValue OrElse clientIDSecurity.Contains(row.Field(Of Integer?)(Fields.CLIENTID)))) AndAlso
                                                                   (Not returnCacheItem.TaxReturnStatusID_IsOpen OrElse (returnCacheItem.TaxReturnStatusID_IsOpen AndAlso row.Field(Of Boolean)(Fields.TAXRETURNSTATUSID_ISOPEN)))).Select(Function(row) row)
+     filteredRows = filteredRows.ToList()
     Catch ex As Exception
      Throw New Exception("Linq filtering exception for TaxReturn_WebList", ex)
     End Try

@@ -97,6 +97,7 @@ Public Class CacheItem
                                 ((cacheItemResults.TaxSelfEmploymentID Is Nothing) OrElse
                                 ((cacheItemResults.TaxSelfEmploymentID IsNot Nothing) AndAlso (row.Field(Of Integer?)(Fields.TAXSELFEMPLOYMENTID) = cacheItemResults.TaxSelfEmploymentID)))
                          Select row
+                selectedRows = selectedRows.ToList()
 
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxSelfEmploymentVehicle_CodeGen", ex)

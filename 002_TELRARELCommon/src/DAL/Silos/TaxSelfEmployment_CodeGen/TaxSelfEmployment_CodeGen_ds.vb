@@ -231,13 +231,14 @@ Public Class CacheItem
 				' Flags combine with AND, and a column is read only when its flag is True.
 				' Example: IsActive True with the others False keeps only rows where ISACTIVE is
 				' True. Field(Of Boolean) cannot hold DBNull, so a null in a tested column throws
-				' when the rows are enumerated.
+				' when ToList below reads the rows.
 				result = From row In MasterData
 						 Where (Not NewCacheItem.IsNotSelfEmploymentUS OrElse (NewCacheItem.IsNotSelfEmploymentUS AndAlso row.Field(Of Boolean)(Fields.ISNOTSELFEMPLOYMENTUS))) _
 						 AndAlso (Not NewCacheItem.IsActive OrElse (NewCacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) _
 						 AndAlso (Not NewCacheItem.IsNotActive OrElse (NewCacheItem.IsNotActive AndAlso row.Field(Of Boolean)(Fields.ISNOTACTIVE))) _
 						 AndAlso (Not NewCacheItem.HasProformaData OrElse (NewCacheItem.HasProformaData AndAlso row.Field(Of Boolean)(Fields.HASPROFORMADATA)))
 						 Select row
+				result = result.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for TaxSelfEmployment_CodeGen", ex)
 			End Try

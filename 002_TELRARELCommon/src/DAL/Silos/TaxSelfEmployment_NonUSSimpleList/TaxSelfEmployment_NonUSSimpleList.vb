@@ -117,6 +117,7 @@ Namespace DAL.Silos.TaxSelfEmployment_NonUSSimpleList
 
 					results = (From row In filtered
 							Select row)
+					results = results.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for TaxSelfEmployment_NonUSSimpleList", ex)
 				End Try

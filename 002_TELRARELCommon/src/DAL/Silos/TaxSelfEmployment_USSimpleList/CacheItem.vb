@@ -110,6 +110,7 @@ Public Class CacheItem
 						)
 					Select row
 				)
+				masterList = masterList.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for TaxSelfEmployment_USSimpleList", ex)
 			End Try

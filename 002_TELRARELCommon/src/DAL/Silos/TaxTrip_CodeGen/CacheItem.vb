@@ -95,6 +95,7 @@ Public Class CacheItem
                 ' column is True. For example, IsSpouse=True with IsTaxPayer=False keeps every
                 ' spouse row whatever its ISTAXPAYER value.
                 data = From row As DataRow In MasterData Where (Not IsSpouse OrElse If(IsSpouse, row.Field(Of Boolean)(Fields.ISSPOUSE) = True, False)) AndAlso (Not IsTaxPayer OrElse If(IsTaxPayer, row.Field(Of Boolean)(Fields.ISTAXPAYER) = True, False))
+                data = data.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxTrip_CodeGen", ex)
             End Try

@@ -110,6 +110,7 @@ Helpers.ParameterHelper.CreateParameter("TaxYear", SqlDbType.Int, ParameterDirec
 ))
 )
                 Select row
+                T0 = T0.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxYear_AddTaxReturnList", ex)
             End Try

@@ -209,8 +209,8 @@ Namespace DAL.Silos.TeamLeave_List
 
             If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
 
-                ' The query is deferred. The Where clause only runs when Count or CopyToDataTable
-                ' enumerates it below, and each of those enumerates it again.
+                ' ToList runs the Where clause inside the Try, once; Count and CopyToDataTable
+                ' read the listed rows.
                 Dim filteredDataTable As IEnumerable(Of DataRow)
                 Try
                     ' Apply the column filters.
@@ -225,10 +225,10 @@ Namespace DAL.Silos.TeamLeave_List
                     AndAlso If(cacheItemL.JobTitleID Is Nothing, True, row.Field(Of Integer?)(Fields.JOBTITLEID) = cacheItemL.JobTitleID) _
                     AndAlso If(cacheItemL.LeaveApproverUID Is Nothing, True, row.Field(Of Integer?)(Fields.LEAVEAPPROVERUID) = cacheItemL.LeaveApproverUID)
                     Select row
+                    filteredDataTable = filteredDataTable.ToList()
 
                 Catch ex As Exception
-                    ' Wraps errors raised while building the query. Errors raised when the rows
-                    ' are enumerated come from Count or CopyToDataTable below instead.
+                    ' Wraps errors raised while building the query or reading its rows.
                     Throw New Exception("Linq filtering exception for TeamLeave_List", ex)
                 End Try
 

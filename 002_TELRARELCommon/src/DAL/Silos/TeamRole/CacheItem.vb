@@ -74,6 +74,7 @@ Namespace DAL.Silos.TeamRole
                                                        (Not outCacheItem.HasRoleKPI OrElse row.Field(Of Boolean)(Fields.HASROLEKPI) = outCacheItem.HasRoleKPI) AndAlso
                                                        (Not outCacheItem.HasQualityRating OrElse row.Field(Of Boolean)(Fields.HASQUALITYRATING) = outCacheItem.HasQualityRating)).
                         Select(Function(row) row)
+                    filteredRows = filteredRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TeamRole", ex)
                 End Try

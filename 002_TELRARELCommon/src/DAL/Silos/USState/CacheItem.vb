@@ -65,6 +65,7 @@ Public Class CacheItem
                 rows = From row In MasterData
                       Where (If(result.USStateID Is Nothing, True, row.Field(Of Integer?)(Fields.USSTATEID) = result.USStateID)) AndAlso (If(result.HasStateFiling, row.Field(Of Boolean)(Fields.HASSTATEFILING) = True, True))
                       Select row
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for USState", ex)
             End Try

@@ -99,6 +99,7 @@ Namespace DAL.Silos.WorkflowAction_SimpleList
                                AndAlso If(result.WorkflowStatusID IsNot Nothing, If(result.WorkflowStatusID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = CType(result.WorkflowStatusID, Integer?)), True) _
                                AndAlso If(result.WorkflowTypeID IsNot Nothing, If(result.WorkflowTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWTYPEID) = CType(result.WorkflowTypeID, Integer?)), True)
                              Select row
+                    mydata = mydata.ToList()
 
                 Catch ex As Exception
                     Throw New Exception($"Linq filtering exception for {NameOf(WorkflowAction_SimpleList)}", ex)

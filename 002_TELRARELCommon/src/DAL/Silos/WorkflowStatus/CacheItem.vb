@@ -102,13 +102,13 @@ Namespace DAL.Silos.WorkflowStatus
             If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
                 Dim t As IEnumerable(Of DataRow)
                 Try
-                    ' The query is lazy, so rows are read only at t.Count and CopyToDataTable
-                    ' below, outside this Try. A null ISACTIVE throws when IsActive is True.
+                    ' ToList reads the rows inside this Try. A null ISACTIVE throws when IsActive is True.
                     t = From row In MasterData
                         Where
                         (If((s.WorkflowStatusID Is Nothing), True, (If(s.WorkflowStatusID Is Nothing, False, (row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = s.WorkflowStatusID))))) AndAlso
                         (If(s.IsActive = True, If(Not s.IsActive = True, False, (row.Field(Of Boolean)(Fields.ISACTIVE))), True))
                         Select row
+                    t = t.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for WorkflowStatus", ex)

@@ -243,8 +243,8 @@ Namespace DAL.Silos.YNAnswer
                 Dim Result As IEnumerable(Of DataRow)
                 Try
                     ' A False flag leaves its column unfiltered, and True requires the column to
-                    ' be True. A YNAnswerID of Nothing matches every ID. The query runs lazily,
-                    ' when Count and CopyToDataTable enumerate it below.
+                    ' be True. A YNAnswerID of Nothing matches every ID. ToList runs the query
+                    ' inside this Try.
                     Result =
                         From row As DataRow In MasterData.AsEnumerable
                         Where
@@ -272,6 +272,7 @@ Namespace DAL.Silos.YNAnswer
                                 )
                             )
                         Select row
+                    Result = Result.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for YNAnswer", ex)
                 End Try
