@@ -13,7 +13,7 @@ Namespace Helpers
                 Dim style As FontStyle = FontStyle.Regular
                 If isBold Then style = style Or FontStyle.Bold
                 If isItalic Then style = style Or FontStyle.Italic
-                Return New Font(New FontFamily("Tahoma"), fontSize, style)
+                Return New Font("Tahoma", fontSize, style)
             End Function
         End Class
     End Module

@@ -90,7 +90,7 @@ Namespace Jobs
 			If Not emailRemoteServerID.HasValue Then Return New JobHelperResult($"An error occurred while emailing '{clientName}': The Email Remote Server for this Client Remote Server has not been defined")
 
 			' Mail
-			Dim baseURL As String = $"{Helpers.WebHelper.BaseAddress}?WT={workflowTypeName}"
+			Dim baseURL As String = $"{Helpers.WebHelper.BaseAddress}?WT={System.Web.HttpUtility.UrlEncode(workflowTypeName)}"
 
 			Dim html = New Text.StringBuilder
 			html.Append($"<p>Dear {firstName},</p>")

@@ -122,7 +122,7 @@ Namespace Jobs
 								   replyToEmailAddress As String,
 								   engagementLetterTermsEmailText As String) As Structures.JobHelperResult
 			' Mail
-			Dim baseURL As String = $"{Helpers.WebHelper.BaseAddress}?WT={workflowTypeName}"
+			Dim baseURL As String = $"{Helpers.WebHelper.BaseAddress}?WT={System.Web.HttpUtility.UrlEncode(workflowTypeName)}"
 
 			Dim html = New Text.StringBuilder
 			html.Append($"<p>Dear {firstName},</p>")

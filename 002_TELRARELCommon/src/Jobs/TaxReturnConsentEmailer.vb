@@ -116,7 +116,7 @@ Public Class TaxReturnConsentEmailer
 
         ' The questionnaire link carries the workflow type name as WT, for example
         ' BaseAddress?WT=<workflow name>.
-        Dim wizardURL As String = $"{WebHelper.BaseAddress}?WT={workflowTypeName}"
+        Dim wizardURL As String = $"{WebHelper.BaseAddress}?WT={System.Web.HttpUtility.UrlEncode(workflowTypeName)}"
 
         Dim body As New StringBuilder
         body.Append($"<p>Dear {firstName},</p>")
