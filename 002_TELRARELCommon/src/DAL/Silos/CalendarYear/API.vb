@@ -129,8 +129,9 @@ Namespace DAL.Silos.CalendarYear
         End If
 
         ' Purge the cache of all expired records for this table
-        For Each item In Me.CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= Date.Now)
-          Me.CacheItemList.TryTake(item)
+        For n = 1 To Me.CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
         Next
 
         ' Check the cache for a match

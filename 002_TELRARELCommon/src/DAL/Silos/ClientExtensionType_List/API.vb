@@ -56,8 +56,9 @@ Namespace DAL.Silos.ClientExtensionType_List
             ' The Finally hides the hour glass on every exit, including cache hits where it was
             ' not shown.
             Try
-                For Each found In CacheItemList
-                    If found.ExpiryDateTime <= Date.Now Then CacheItemList.TryTake(found)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so the most recently filled matching entry is chosen.

@@ -55,8 +55,9 @@ Public Class API
             '-- First tidyup expired cache items...
             '-- Remove all the expired items...
             '---------------------------------------------------------------------------------
-            For Each lItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(lItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As Client_CCHExport.CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             '---------------------------------------------------------------------------------

@@ -63,8 +63,9 @@ Public Class API
 
 		Try
 
-			For Each _item In (From cacheEntry In CacheItemList Where cacheEntry.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(_item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so the most recently fetched matching entry is the one reused.

@@ -61,8 +61,9 @@ Public Class API
         Try
             ' Clear out expired cache items
             ' without this - possible memory leak 
-            For Each item In CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Try to find a cached item

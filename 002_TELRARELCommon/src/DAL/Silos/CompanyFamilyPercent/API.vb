@@ -59,9 +59,9 @@ Public Class API
                 compositeUsername = cached.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each expired In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                Dim tempItem = expired
-                CacheItemList.TryTake(tempItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items with the latest expiry are tried first, so the newest fitting copy wins.

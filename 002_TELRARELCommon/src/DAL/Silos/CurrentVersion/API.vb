@@ -40,8 +40,9 @@ Public Class API
         Dim compositeUsername As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
-            For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             ' Get has no arguments, so any cached item answers the request and no match check is
             ' needed.

@@ -62,8 +62,9 @@ Namespace DAL.Silos.DBFragmentField
             Try
 
                 'Remove expired cache entries
-                For Each expiredItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    Me.CacheItemList.TryTake(expiredItem)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 'Attempt to obtain from the cache

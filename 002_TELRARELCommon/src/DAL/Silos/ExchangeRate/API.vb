@@ -48,9 +48,9 @@ Namespace DAL.Silos.ExchangeRate
 
 			Try
 				'remove expired items from cache
-				For Each i In (From a In CacheItemList
-							   Where a.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(i)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Newest expiry first, so the most recently loaded compatible entry wins.

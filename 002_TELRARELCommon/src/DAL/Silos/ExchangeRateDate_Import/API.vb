@@ -31,8 +31,9 @@ Public Class API
         Try
 
             ' Drops items whose expiry has passed, so only live data can be returned below.
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Picks the live item with the latest expiry, if any. Otherwise the new item from

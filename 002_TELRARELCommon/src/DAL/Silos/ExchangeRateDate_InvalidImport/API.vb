@@ -41,8 +41,9 @@ Namespace DAL.Silos.ExchangeRateDate_InvalidImport
 
             Try
                 ' Expire stale cache
-                For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Takes the entry with the latest expiry. When the list is empty, the new entry

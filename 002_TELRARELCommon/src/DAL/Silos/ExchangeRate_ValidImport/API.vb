@@ -45,8 +45,9 @@ Namespace DAL.Silos.ExchangeRate_ValidImport
 
 			Try
 				'Clear expired cache items
-				For Each c As CacheItem In CacheItemList.Where(Function(citem) citem.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(c)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				For Each c As CacheItem In CacheItemList.OrderByDescending(Function(misc) misc.ExpiryDateTime)

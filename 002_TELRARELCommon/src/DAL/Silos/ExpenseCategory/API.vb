@@ -54,8 +54,9 @@ Public Class API
 
             'Expire all cache items for this silo with and expiry date earlier than now.
             '-----------------------------------------------------------------
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Attempt to find a fresh and matching cache item.

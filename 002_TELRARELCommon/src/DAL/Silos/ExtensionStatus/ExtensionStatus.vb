@@ -39,8 +39,9 @@ Optional ByVal ExtensionStatusID As Integer? = Nothing) As CacheItem
 
       Try
         'Expire all data in memory
-        For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
 

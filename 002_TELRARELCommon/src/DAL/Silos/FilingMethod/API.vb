@@ -47,8 +47,9 @@ Public Class API
 
     Try
 
-      For Each itm In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(itm)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' There is nothing to match, so the item with the latest expiry is taken as is.

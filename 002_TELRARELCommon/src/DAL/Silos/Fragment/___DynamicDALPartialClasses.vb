@@ -43,8 +43,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'housekeep any expired items
-            For Each item As CacheItem In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Newest expiry first, so the most recently loaded matching item wins when several
             ' qualify.
@@ -184,8 +185,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'housekeep any expired items
-            For Each item As CacheItem In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Same selection rules as the Fragment API: truncated items are reused only for the
             ' same ID, and full items when they were fetched without an ID or with the same ID.

@@ -59,9 +59,10 @@ Public Class API
             End If
 
             'TIDY OUT EXPIRED ITEMS 
-            For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
-            Next item
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+            Next
             'FIND FIRST VALID ENTRY ON ITEM
             For Each item In From cachedItem In CacheItemList Order By cachedItem.ExpiryDateTime Descending
                 ' ENTRIES ARE TRIED IN ORDER OF LATEST EXPIRY. A TRUNCATED ENTRY NEEDS AN EXACT ID

@@ -34,8 +34,9 @@ Public Class API
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' With no parameters any surviving entry matches, so the newest one is returned.

@@ -72,8 +72,9 @@ Public Class API
             End If
          End If
 
-         For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(expiredItem)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
          Next
 
          ' Newest expiry first, so the freshest match wins. A truncated item holds only part of

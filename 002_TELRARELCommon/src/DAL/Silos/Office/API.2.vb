@@ -37,8 +37,9 @@ Public Class API
 
       Try
 
-         For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(expiredItem)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
          Next
 
          ' Newest expiry first. Both branches match the same way. No branch accepts an item cached

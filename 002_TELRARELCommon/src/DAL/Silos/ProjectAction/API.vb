@@ -34,8 +34,9 @@ Namespace DAL.Silos.ProjectAction
             Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'expire old cache items
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'check if there's an applicable, non-expired cache item

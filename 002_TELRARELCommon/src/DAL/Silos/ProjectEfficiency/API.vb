@@ -26,9 +26,10 @@ Public Class API
         Try
 
 
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+            For n = 1 To CacheItemList.Count
                 ' CacheExpiry - remove expired item from list
-                CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' now get non-expired item (if it exists)

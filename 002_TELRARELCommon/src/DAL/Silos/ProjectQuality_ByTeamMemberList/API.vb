@@ -52,8 +52,9 @@ Public Class API
         Try
 
             ' delete stale caches
-            For Each staleItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(staleItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' check the cache

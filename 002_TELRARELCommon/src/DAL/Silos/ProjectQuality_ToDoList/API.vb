@@ -57,8 +57,9 @@ Public Class API
         Try
 
             'remove expired items from cache
-            For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'return valid cache item from cache

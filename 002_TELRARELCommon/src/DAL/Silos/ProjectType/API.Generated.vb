@@ -74,8 +74,9 @@ Namespace DAL.Silos.ProjectType
 			Try
 
 				'Expire any 'old' CacheItems
-				For Each oldItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(oldItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				For Each existingItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)

@@ -54,8 +54,9 @@ Namespace DAL.Silos.ProjectType
 
       Try
 
-        For Each item In CacheItemList.Where(Function(ci) (ci.ExpiryDateTime) <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Newest expiry first, so the most recently fetched matching entry wins.

@@ -82,8 +82,9 @@ Public Class API
         Dim errMessage As String = Nothing
         RENNONOR.LastActivityDateTime = Now
         Try
-            For Each item In (From row In CacheItemList Where row.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
             ' Latest expiry first, so the freshest matching entry is returned.
             For Each item In (From row In CacheItemList Order By row.ExpiryDateTime Descending)

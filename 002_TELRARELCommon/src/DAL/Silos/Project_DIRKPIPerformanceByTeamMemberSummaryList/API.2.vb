@@ -60,9 +60,9 @@ Public Class API
             End If
 
             ' Expired items are removed before the lookup.
-            For Each item In (From ci In CacheItemList
-                                Where ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items with the latest expiry are tried first, so the most recently loaded match

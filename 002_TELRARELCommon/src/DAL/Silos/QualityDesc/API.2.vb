@@ -55,9 +55,10 @@ Namespace DAL.Silos.QualityDesc
             Helpers.RENNONOR.LastActivityDateTime = System.DateTime.Now
             Try
                 'remove any expired
-                For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= System.DateTime.Now)
+                For n = 1 To CacheItemList.Count
                     ' An entry whose expiry equals the current time counts as expired.
-                    CacheItemList.TryTake(item)
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 'select most recent non expired
                 For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)

@@ -33,8 +33,9 @@ Namespace DAL.Silos.QuestionScreen
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
-        For Each item In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-          Me.CacheItemList.TryTake(item)
+        For n = 1 To Me.CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
         Next
 
         ' Later expiry means a more recent fetch, so when several items match, the newest one is

@@ -52,8 +52,9 @@ Public Class API
         Try
 
             ' EXPIRE OLD ITEMS FROM OUR DAL CACHE
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' SEE IF A PREVIOUSLY CALLED MASTER DATA SET EXISTS - ZERO RETURN PARAMETERS 

@@ -55,8 +55,9 @@ Namespace DAL.Silos.ServerEdition
 
             Try
                 'Remove all expired items from cache
-                For Each item In (From cached In CacheItemList Where cached.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Get the most recent cache item

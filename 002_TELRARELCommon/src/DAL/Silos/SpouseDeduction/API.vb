@@ -56,10 +56,10 @@ Namespace DAL.Silos.SpouseDeduction
                     userName = userResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                Dim cachePurge As CacheItem
                 ' Expired items are dropped before the lookup so they are not served.
-                For Each cachePurge In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(cachePurge)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 Dim cItem As CacheItem

@@ -66,8 +66,9 @@ Public Class API
                 silentUser = userCachei.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In Me.CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(item)
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
             Next
 
             ' Latest expiry first, so the most recently cached match is the one taken.

@@ -53,8 +53,9 @@ Namespace DAL.Silos.TaxAdvanceChildTaxCredit_List
             Try
 
                 ' Expired items are dropped before the search so they can never be returned.
-                For Each item In CacheItemList.Where(Function(itm) itm.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items are checked latest expiry first, so the newest matching entry wins. A

@@ -62,8 +62,9 @@ Namespace DAL.Silos.TaxAdvanceChildTaxCredit_SimpleList
 				End If
 
 				' Remove expired items
-				For Each ExpiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(ExpiredItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Check if data set is stored in cache

@@ -95,8 +95,9 @@ Namespace DAL.Silos.TaxAlimony
 				End If
 
 				'Remegr expired items (its an optimisation, We still need to test for expiry)
-				For Each item In (From itm In CacheItemList Where itm.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Find available item in cache

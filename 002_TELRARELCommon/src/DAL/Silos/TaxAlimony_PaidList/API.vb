@@ -52,8 +52,9 @@ Public Class API
         ' that expire later first.
         Try
             ' *** Remove all expired items from cache while we are here ***
-            For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' *** check if this dataset is in the cache ***

@@ -46,8 +46,9 @@ Namespace DAL.Silos.TaxAlimony_PaidSimpleList
 				End If
 
 				' Housekeep any expired items
-				For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Find the most recent (if multiple records exist - there should only be one as we enforce a single record/expiry per caller parameters) unexpired item in the list for this set of parameters

@@ -38,8 +38,9 @@ Public Class API
 
             ' Expired entries are dropped before the lookup so a stale table is not served. An
             ' expiry equal to Now already counts as expired.
-            For Each expiredItem As CacheItem In From cached In CacheItemList Where cached.ExpiryDateTime <= Now
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
 
             ' Find in cache...

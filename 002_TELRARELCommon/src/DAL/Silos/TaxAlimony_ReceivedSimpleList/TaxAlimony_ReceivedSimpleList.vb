@@ -56,8 +56,9 @@ Public Class API
                 sessionID = cacheResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each expiredItem As CacheItem In From cached In CacheItemList Where cached.ExpiryDateTime <= Now
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
 
             ' Find in cache...

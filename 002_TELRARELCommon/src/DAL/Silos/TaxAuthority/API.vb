@@ -41,8 +41,9 @@ Namespace DAL.Silos.TaxAuthority
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'delete cache items that are past their expiry date
-        For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'Get the most recent cache item to test (there can be multiples)

@@ -74,8 +74,9 @@ Namespace DAL.Silos.TaxCapitalGain
 						CompositeUserName = dbuser.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 					End If
 
-					For Each _item In (From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now)
-						CacheItemList.TryTake(_item)
+					For n = 1 To Me.CacheItemList.Count
+						Dim taken As CacheItem = Nothing
+						If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 					Next
 
 					' Entries are visited newest expiry first, so when several match, the most

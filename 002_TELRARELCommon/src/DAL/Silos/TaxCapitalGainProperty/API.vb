@@ -86,8 +86,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     usernameToFinalise = DBUser_DALSecurityResult.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each item As CacheItem In Me.CacheItemList.Where(Function(cacheEntry) cacheEntry.ExpiryDateTime <= DateTime.Now)
-                    Me.CacheItemList.TryTake(item)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 ' Entries are scanned newest-expiry first. When several cached entries match the

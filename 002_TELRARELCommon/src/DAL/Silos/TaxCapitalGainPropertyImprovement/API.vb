@@ -81,8 +81,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
         End If
 
         ' remove any expired items
-        For Each expiredItem In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(expiredItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' get the most recently cached record first in case of multiples but select last to whittle down if theres less records. Some optimisation shit

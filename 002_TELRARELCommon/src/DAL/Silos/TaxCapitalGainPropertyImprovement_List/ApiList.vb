@@ -55,8 +55,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement_List
                 '
                 ' get item from cache
                 ' 
-                For Each item As CacheItem In (From x In CacheItemList Where x.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Items are checked newest expiry first, so the most recent match wins. Both
                 ' branches reuse an item only when its property ID matches the request exactly,

@@ -51,8 +51,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement_SimpleList
           End If
         End If
 
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' Latest expiry first, so the most recently stored matching entry wins.
         For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)

@@ -80,10 +80,9 @@ Public Class API
 
             End If
 
-            For Each item In (From ci In Me.CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-
-                CacheItemList.TryTake(item)
-
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Entries are scanned in descending expiry order, so the one cached last wins. Both

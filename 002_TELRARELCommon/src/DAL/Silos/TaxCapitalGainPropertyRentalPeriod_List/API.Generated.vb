@@ -51,9 +51,9 @@ Public Class API
       Try
 
          'Remove expired caches from collection.
-         For Each itemToRemove In (From cacheEntry In CacheItemList
-            Where cacheEntry.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(itemToRemove)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
          Next
 
          'Get cache in date descending order, (the first one that matches the root key params passed in is always taken).

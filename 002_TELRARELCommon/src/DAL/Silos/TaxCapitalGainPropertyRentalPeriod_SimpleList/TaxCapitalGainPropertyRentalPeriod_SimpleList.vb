@@ -60,8 +60,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyRentalPeriod_SimpleList
         End If
 
         ' remove expired items from cache
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' see if we have cache item

@@ -56,8 +56,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty_CodeGen
       ' Delete expired cache items
       RENNONOR.LastActivityDateTime = Date.Now
       Try
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Return any existing data using new LINQ parameter method"

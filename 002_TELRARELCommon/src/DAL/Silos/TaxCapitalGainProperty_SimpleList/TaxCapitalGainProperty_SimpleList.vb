@@ -70,8 +70,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty_SimpleList
                 End If
 
                 'Expire any aged items
-                For Each aged As CacheItem In (From item_ As CacheItem In CacheItemList Where item_.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(aged)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Get Match

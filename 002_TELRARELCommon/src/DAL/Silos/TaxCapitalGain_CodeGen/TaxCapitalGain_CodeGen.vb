@@ -36,8 +36,9 @@ Namespace DAL.Silos.TaxCapitalGain_CodeGen
 
          Try
             ' Remove all expired caches
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-               CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+               Dim taken As CacheItem = Nothing
+               If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Look for valid cache

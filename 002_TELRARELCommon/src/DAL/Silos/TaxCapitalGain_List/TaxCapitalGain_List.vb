@@ -43,8 +43,9 @@ Public Class API
 
         Try
             'Expire cache as required
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items with the latest expiry are tried first, so when several match, that one is

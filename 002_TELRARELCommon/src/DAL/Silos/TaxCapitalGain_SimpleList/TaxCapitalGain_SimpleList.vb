@@ -62,8 +62,9 @@ Public Class API
             End If
 
             'Expire cache as required
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' The cache is keyed on TaxReturnID only. The unfiltered rows are cached and shared by

@@ -62,8 +62,9 @@ Public Class API
       End If
 
       'check for stale data and delete it
-      For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'get index from cache

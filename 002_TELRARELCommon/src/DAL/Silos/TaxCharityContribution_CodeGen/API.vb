@@ -44,8 +44,9 @@ Namespace DAL.Silos.TaxCharityContribution_CodeGen
             Try
                 ' Items whose expiry is at or before now are dropped before the lookup, so a stale
                 ' item is never reused.
-                For Each expired As CacheItem In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                    CacheItemList.TryTake(expired)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the freshest matching item wins.

@@ -53,8 +53,9 @@ Namespace DAL.Silos.TaxCharityContribution_List
 
             Try
 				'Garbage Collection
-				For Each item In (From cacheEntry In CacheItemList Where cacheEntry.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Get Cache Response Object

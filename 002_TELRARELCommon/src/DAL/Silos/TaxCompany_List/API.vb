@@ -38,9 +38,9 @@ Namespace DAL.Silos.TaxCompany_List
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'remove any expired versions of this cache
-                For Each x As CacheItem In (From item As CacheItem In CacheItemList
-                                            Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(x)
+                For n As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 'find most recent cached version of this cache...
                 For Each x As CacheItem In (From item As CacheItem In CacheItemList

@@ -38,9 +38,9 @@ Public Class API
 
         Try
 
-            For Each item In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now())
-                Dim temp = item
-                Me.CacheItemList.TryTake(temp)
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then Me.CacheItemList.Add(taken)
             Next
 
             'DS need to order the CacheItems with most recent first, else the generic code will fetch the oldest from cache. Useful for Realtime data.

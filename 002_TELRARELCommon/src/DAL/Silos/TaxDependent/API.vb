@@ -69,11 +69,11 @@ Namespace DAL.Silos.TaxDependent
                     compositeUsername = securityCacheItem.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                ' Enumerating a default BlockingCollection walks a snapshot of its
-                ' ConcurrentQueue, so taking items inside this loop does not invalidate the
-                ' enumeration.
-                For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                ' Each item is taken once from the head; those not yet expired are put back at
+                ' the tail, so their order is kept.
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' The newest expiry is searched first, so when several entries share a

@@ -74,8 +74,9 @@ Public Class API
                 compositeUsername = userCacheResult.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' The newest expiry is checked first, so the most recently loaded matching entry wins.

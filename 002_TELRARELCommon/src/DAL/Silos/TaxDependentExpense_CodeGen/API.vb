@@ -77,8 +77,9 @@ Namespace DAL.Silos.TaxDependentExpense_CodeGen
 			Try
 
 				' Expire any old cache records based on datetime expiry match:
-				For Each cache As CacheItem In (CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now))
-					CacheItemList.TryTake(cache)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Check if a cached item exists for the search criteria.

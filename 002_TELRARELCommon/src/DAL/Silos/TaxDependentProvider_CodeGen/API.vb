@@ -88,8 +88,9 @@ Namespace DAL.Silos.TaxDependentProvider_CodeGen
       Try
 
         '## Cache cleanup - must be run prior to cache access
-        For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         '## Acuire cacheItem from cache

@@ -77,8 +77,9 @@ Public Class API
       End If
 
       ' clear down expired cache
-      For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now).ToList
-        CacheItemList.TryTake(expiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' try cache

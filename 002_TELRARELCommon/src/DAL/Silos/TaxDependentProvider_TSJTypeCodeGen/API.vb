@@ -49,8 +49,9 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
       Try
 
         ' First we remove the items from the cache blockingCollection that have expired
-        For Each item In From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Once we have all items that have not yet expired, we will want to find the item wanted too see if we already have the data

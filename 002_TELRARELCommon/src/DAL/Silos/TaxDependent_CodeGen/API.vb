@@ -62,9 +62,10 @@ Public Class API
     Try
 
       'clear out out of date caches
-      For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+      For n = 1 To CacheItemList.Count
         ' Expired entries are removed before the lookup so they can never be matched.
-        CacheItemList.TryTake(item)
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       'check if cache is avaiable and if not get from db.

@@ -67,8 +67,9 @@ Public Class API
                 End If
 
                 ' clean out expired items
-                For Each item In From cItem In CacheItemList Where cItem.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As TaxDependent_SimpleList.CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' retrieve from cache

@@ -64,8 +64,9 @@ Namespace DAL.Silos.TaxDividend
 				End If
 
 				'Remove all expired items from the cache queue. Whats left is a list of valid cache items
-				For Each item In (From i As CacheItem In CacheItemList Where i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Find the matching cache item in the queue, in the correct sort order (descending)

@@ -54,8 +54,9 @@ Namespace DAL.Silos.TaxDividend_CodeGen
 			Try
 
 				' delete any expired cache
-				For Each item As CacheItem In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-					Me.CacheItemList.TryTake(item)
+				For n = 1 To Me.CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 				Next
 
 				' seek through the cache items in date order

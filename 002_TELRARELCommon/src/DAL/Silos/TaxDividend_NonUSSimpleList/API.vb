@@ -70,10 +70,11 @@ Public Class API
             End If
 
             'Refreshes the cache item data...
-            For Each itemToRemove In CacheItemList.Where(Function(item As TaxDividend_NonUSSimpleList.CacheItem) item.ExpiryDateTime <= DateTime.Now)
+            For n = 1 To CacheItemList.Count
                 ' Expired items are removed before the lookup, so the search below only sees items
                 ' still live at this point.
-                CacheItemList.TryTake(itemToRemove)
+                Dim taken As TaxDividend_NonUSSimpleList.CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Gets a reference to the cache item...

@@ -39,8 +39,9 @@ Namespace DAL.Silos.TaxDividend_USList
             '
             Try
                 ' Purge pass over entries whose expiry time has passed. It runs before the lookup.
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Entries are ordered by latest expiry first, so when several share a TaxReturnID
                 ' the most recent fetch is reused. A capped (IsMaxRows) entry is reused the same

@@ -58,8 +58,9 @@ Namespace DAL.Silos.TaxDividend_USSimpleList
                     End If
                 End If
                 '
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Latest expiry first, so the most recent fetch for a TaxReturnID is reused.
                 For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)

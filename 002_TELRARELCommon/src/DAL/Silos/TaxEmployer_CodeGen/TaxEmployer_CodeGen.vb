@@ -47,9 +47,9 @@ Namespace DAL.Silos.TaxEmployer_CodeGen
       Dim sError As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
-        For Each ochk As CacheItem In (From item As CacheItem In CacheItemList _
-                  Where item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(ochk)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Entries that expire latest are checked first. An entry with the same TaxReturnID is

@@ -74,8 +74,9 @@ Public Class API
 		Try
 
 			'Expire all Cache Items that are due to expire
-			For Each item As CacheItem In (From ci In CacheItemList Where CDate(ci.ExpiryDateTime) <= Date.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 

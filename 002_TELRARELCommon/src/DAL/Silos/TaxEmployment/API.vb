@@ -79,8 +79,9 @@ Namespace DAL.Silos.TaxEmployment
         End If
 
         'Delete expired cache items for this query
-        For Each item As CacheItem In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Entries are walked with the latest expiry first, so when several match the same ID, the

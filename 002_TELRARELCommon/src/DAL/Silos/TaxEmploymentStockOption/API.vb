@@ -79,8 +79,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption
 
                 ' Expired items are removed before the lookup so they are never returned. An item
                 ' expiring exactly now counts as expired.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items are scanned newest expiry first, so the most recently cached match wins,

@@ -42,8 +42,9 @@ Public Class API
         Try
 
             ' Expired items are swept before the lookup so a stale item is never reused.
-            For Each item In CacheItemList.Where(Function(c) c.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the most recently loaded matching item wins.

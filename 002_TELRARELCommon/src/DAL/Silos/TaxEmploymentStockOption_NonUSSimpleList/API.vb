@@ -56,8 +56,9 @@ Public Class API
                 currentUserName = u.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In CacheItemList.Where(Function(c) c.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' The match uses TaxReturnID alone, so one cached item serves every web user for that

@@ -54,8 +54,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption_USList
             Try
 
                 '// Flush the cache of unused and past its Cache Expiry entries This is a Shared Object amongst API Calls. Ensures Thread Safe
-                For Each item As CacheItem In (From cached In CacheItemList Where cached.ExpiryDateTime <= Date.Now())
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
                 Next
 
                 '// Check the items and set to loop through the actual Master Data if a match is required

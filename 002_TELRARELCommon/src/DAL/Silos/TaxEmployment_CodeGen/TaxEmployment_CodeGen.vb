@@ -44,8 +44,9 @@ Public Class API
 		' expire cache
 		RENNONOR.LastActivityDateTime = Date.Now()
 		Try
-			For Each item As CacheItem In CacheItemList.Where(Function(ByVal ci As CacheItem) ci.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Latest expiry first, so the newest matching entry wins. A truncated entry is reused

@@ -64,8 +64,9 @@ Namespace DAL.Silos.TaxEmployment_SimpleList
                 End If
 
                 'purge expired items
-                For Each expiredItem In CacheItemList.Where(Function(expired) expired.ExpiryDateTime <= DateTime.Now)
-                    _CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If _CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then _CacheItemList.Add(taken)
                 Next
 
                 'and reverse order to give most recently cahched item

@@ -70,9 +70,9 @@ Namespace DAL.Silos.TaxExpense
         End If
 
         ' Evict any expired cache items
-        For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-          Dim ignored As CacheItem = item
-          CacheItemList.TryTake(ignored)     ' We dont have a delegate to throw out...just ignore
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Search the cache to see if we already have this

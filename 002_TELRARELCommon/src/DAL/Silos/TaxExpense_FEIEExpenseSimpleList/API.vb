@@ -66,8 +66,9 @@ Public Class API
             End If
 
             ' Kill off the expired stuff
-            For Each item As Silos.TaxExpense_FEIEExpenseSimpleList.CacheItem In Me.CacheItemList.Where(Function(i) i.ExpiryDateTime <= Now)
-                Me.CacheItemList.TryTake(item)
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As Silos.TaxExpense_FEIEExpenseSimpleList.CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then Me.CacheItemList.Add(taken)
             Next
 
             ' Now look for something to return from the cache

@@ -40,8 +40,9 @@ Public Class API
 
         Try
             ' Expired items are removed before the lookup so an expired result is not reused.
-            For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the most recently loaded match wins. Either way an item is

@@ -59,8 +59,9 @@ Public Class API
             End If
 
             ' Expired items are removed before the lookup so an expired result is not reused.
-            For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first. The key is TaxReturnID alone, so users share one cached item

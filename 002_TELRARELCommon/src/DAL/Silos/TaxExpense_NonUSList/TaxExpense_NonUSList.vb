@@ -55,8 +55,9 @@ Namespace DAL.Silos.TaxExpense_NonUSList
 			Try
 
 				' Flush expired items (...this should be a separate function, but doesn't always get called!)
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Find most recent suitable item from cache

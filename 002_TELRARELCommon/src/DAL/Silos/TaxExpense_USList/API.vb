@@ -53,11 +53,11 @@ Public Class API
             '--------------------------------------------------------------------------
             'Remove Expired Cache
             '--------------------------------------------------------------------------
-            For Each item In (From expiredItem As CacheItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-
+            For n = 1 To CacheItemList.Count
                 ' Expired entries are removed before the lookup, so a stale item is never
                 ' returned. An entry expiring exactly now counts as expired.
-                CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             '--------------------------------------------------------------------------

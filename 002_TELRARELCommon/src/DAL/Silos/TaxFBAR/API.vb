@@ -84,8 +84,9 @@ Public Class API
             End If
             'SecurityEvaluation Ends
 
-            For Each itm In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(itm)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Entries are tried latest expiry first, so when more than one cached entry matches

@@ -57,9 +57,10 @@ Public Class API
     Try
 
       'Remove Expired CacheItems
-      For Each cache As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+      For n = 1 To CacheItemList.Count
         ' Expired items are removed first, so the lookup below never returns one.
-        CacheItemList.TryTake(cache)
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'Get newest CacheItem first, since older duplicates may exist (e.g. different Max Row value)

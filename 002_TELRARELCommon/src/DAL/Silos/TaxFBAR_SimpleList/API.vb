@@ -60,8 +60,9 @@ Public Class API
                 compositeUser = dtUser.Data.Rows(0).Field(Of String)(COMPOSITEUSERNAME)
             End If
 
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Latest-expiring entries are tried first, so the newest matching load wins; a

@@ -63,8 +63,9 @@ Public Class API
                 composituteUserName = dtUser.Data.Rows(0).Field(Of String)(COMPOSITEUSERNAME)
             End If
 
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)

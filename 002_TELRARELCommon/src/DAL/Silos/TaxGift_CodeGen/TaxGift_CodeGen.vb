@@ -78,10 +78,9 @@ Namespace DAL.Silos.TaxGift_CodeGen
             Try
 
                 ' remove expired cache records (prevents unbounded cache growth)
-                For Each item In From expiredItem In CacheItemList
-                                Where expiredItem.ExpiryDateTime <= Now
-                    Dim obj As CacheItem = item
-                    CacheItemList.TryTake(obj)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
                 Next
 
                 ' get the most recent non expired CacheItem

@@ -152,8 +152,9 @@ Namespace DAL.Silos.TaxGift_FromCorpSimpleList
         End If
 
         '/Clear cache of all expired caches
-        For Each oCache In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(oCache)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         '/Get sorted cache for this DAL

@@ -37,8 +37,9 @@ Public Class API
 
     Try
       'Remove all expired cache entries
-      For Each expired As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(expired)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       'Check if we have already cached this and return it if we have...but return the most recently created first

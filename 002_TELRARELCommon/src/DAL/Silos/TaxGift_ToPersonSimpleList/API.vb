@@ -60,8 +60,9 @@ Namespace DAL.Silos.TaxGift_ToPersonSimpleList
 				End If
 
 				' First we eliminate expired items.
-				For Each cachedItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(cachedItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Then loop all remaining (unexpired) items (newest first) to try to find a match.

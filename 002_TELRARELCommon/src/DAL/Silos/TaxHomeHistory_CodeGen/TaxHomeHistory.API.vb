@@ -40,8 +40,9 @@ Namespace DAL.Silos.TaxHomeHistory_CodeGen
             Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'Remove expired cache items
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'First check if required data has already been cached. If so, use it.

@@ -45,8 +45,9 @@ Namespace DAL.Silos.TaxHomeHistory_List
       Try
 
         ' Expired entries go first, so a stale item is never returned.
-        For Each existingItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Now)
-          CacheItemList.TryTake(existingItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
         Next
         ' Newest expiry first. The first TaxReturnID match wins, whether or not it was truncated.
         For Each existingItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)

@@ -61,8 +61,9 @@ Namespace DAL.Silos.TaxHomeHistory_SimpleList
           ownerName = userItem.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
         End If
         ' Expired entries are removed before the search, so a stale item is never returned.
-        For Each existingItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Now)
-          CacheItemList.TryTake(existingItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
         Next
         ' Newest expiry first, so the latest entry for a TaxReturnID wins. Truncated and full
         ' entries are matched the same way.

@@ -90,8 +90,9 @@ Public Class API
             End If
 
             'Get rid of old items
-            For Each delItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-               CacheItemList.TryTake(delItem)
+            For n = 1 To CacheItemList.Count
+               Dim taken As CacheItem = Nothing
+               If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so when several items match, the most recently cached one wins.

@@ -43,10 +43,11 @@ Namespace DAL.Silos.TaxHousehold_CodeGen
 
       Try
         'remove expired items from the cache
-        For Each expiredItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= Now
+        For n = 1 To CacheItemList.Count
           ' Expired entries are removed before matching, so an entry past its expiry is never
           ' returned.
-          CacheItemList.TryTake(expiredItem)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
         Next
 
         'look for a matching item in the cache

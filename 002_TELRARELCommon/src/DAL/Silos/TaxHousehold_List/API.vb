@@ -43,8 +43,9 @@ Namespace DAL.Silos.TaxHousehold_List
 			Try
 
 				' Remove expired entries
-				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Perform fast mem-based search

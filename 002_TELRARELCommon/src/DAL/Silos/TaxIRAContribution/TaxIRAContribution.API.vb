@@ -55,9 +55,9 @@ Namespace DAL.Silos.TaxIRAContribution
 					' Rows(0) assumes a successful user lookup returns at least one row.
 					compositeUserName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 				End If
-				For Each data As CacheItem In (From cached As CacheItem In CacheItemList Where
-									  cached.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(data)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 				' Ordering by expiry descending means the most recently loaded matching entry wins
 				' when several match.

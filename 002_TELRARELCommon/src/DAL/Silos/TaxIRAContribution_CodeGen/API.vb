@@ -78,8 +78,9 @@ Public Class API
          '********************************************************************************
          '*  First check cache expiry - remove from the collection if past expiry date   *
          '********************************************************************************
-         For Each lExpiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(lExpiredItem)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
          Next
          '-------------------------------------------------------------------------------------'
 

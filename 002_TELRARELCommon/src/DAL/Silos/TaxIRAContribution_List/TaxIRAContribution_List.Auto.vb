@@ -82,8 +82,9 @@ Namespace DAL.Silos.TaxIRAContribution_List
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently fetched entry for a TaxReturnID wins.

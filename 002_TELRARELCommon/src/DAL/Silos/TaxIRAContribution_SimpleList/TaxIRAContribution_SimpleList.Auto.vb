@@ -168,8 +168,9 @@ Namespace DAL.Silos.TaxIRAContribution_SimpleList
 
                 End If
 
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Cache entries are matched on TaxReturnID only, not WebUID. Users share one

@@ -60,8 +60,9 @@ Namespace DAL.Silos.TaxInterest
                 End If
 
                 ' always delete expired cache entries
-                For Each cacheEntry In CacheItemList.Where(Function(entry) entry.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(cacheEntry)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
 

@@ -40,10 +40,10 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Purge this item's cache of expired cache entries - cache items that have exceeded their expiry time
-            For Each ObjOld In Me.CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                Dim ObjOutOld As CacheItem = ObjOld
+            For n = 1 To Me.CacheItemList.Count
                 'Remove cache items that have expired
-                CacheItemList.TryTake(ObjOutOld)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Entries are tried by latest expiry first. The first entry whose TaxReturnID matches

@@ -59,8 +59,9 @@ Namespace DAL.Silos.TaxInterest_NonUSSimpleList
         'Tidy up the CacheItemList - remove any items that have expired.
         'Defaults to run for *all* calls to the GET.  Comment out if you only
         'want the cache cleaned out during calls for specific data sets.
-        For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Now())
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now() Then CacheItemList.Add(taken)
         Next
         
         'Now recycled latest cache item from list, if not found then create a new Cache

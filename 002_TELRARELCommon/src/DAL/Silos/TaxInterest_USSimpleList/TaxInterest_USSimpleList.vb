@@ -59,8 +59,9 @@ Namespace DAL.Silos.TaxInterest_USSimpleList
                 End If
 
                 'Remove any expired items from the cache
-                For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Newest first if re-created with different parameters

@@ -98,11 +98,11 @@ Namespace DAL.Silos.TaxPFIC
                 End If
 
                 'Ensure we aren't putting too many cache items in memory
-                For Each item As CacheItem In (From ci In CacheItemList _
-                                                 Where ci.ExpiryDateTime <= Date.Now)
-                    ' Expired entries are counted by the query, and one TryTake is made for each
-                    ' of them. This purge runs before the lookup below.
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    ' Each entry is taken once and put back only while unexpired. This purge runs
+                    ' before the lookup below.
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Always prefer one that is not expired

@@ -57,8 +57,9 @@ Namespace DAL.Silos.TaxPFICSale
                     End If
                 End If
 
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Newest expiry first, so the most recently cached match wins. The lookup compares
                 ' only TaxPFICSaleID, so an entry cached for one WebUID is reused for any other.

@@ -44,10 +44,9 @@ Namespace DAL.Silos.TaxPFIC_List
             Try
 
                 'remove dead items in the cache
-                For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= Date.Now)
-
-                    CacheItemList.TryTake(item)
-
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest-expiring items are checked first, so the newest fetch wins when several

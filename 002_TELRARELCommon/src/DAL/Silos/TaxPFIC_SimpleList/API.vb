@@ -78,10 +78,9 @@ Namespace DAL.Silos.TaxPFIC_SimpleList
                 End If
 
                 'remove dead items in the cache
-                For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= Date.Now)
-
-                    CacheItemList.TryTake(item)
-
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest-expiring items are checked first, so the newest fetch wins.

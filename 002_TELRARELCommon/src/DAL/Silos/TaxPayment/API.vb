@@ -66,8 +66,9 @@ Public Class API
             'END SECURITY
 
             'clear cache items that have expired
-            For Each expiredItem As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now) 'loop through all cahced items
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count 'loop through all cahced items
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items are checked newest expiry first, so when several items share a key the most

@@ -49,8 +49,9 @@ Public Class API
                     Username = UserInfoItem.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
             End If
-            For Each item As CacheItem In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(item)
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
             Next
             ' Newest first, so the latest match wins. A truncated item serves only its own id,
             ' since rows for other ids may be cut; a complete item loaded without an id serves any

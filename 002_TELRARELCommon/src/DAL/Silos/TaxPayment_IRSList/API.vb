@@ -65,8 +65,9 @@ Public Class API
 
         Try
 
-            For Each item In _CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                _CacheItemList.TryTake(Item)
+            For n = 1 To _CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If _CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then _CacheItemList.Add(taken)
             Next
 
             '  See if an entry already exists in the cache.

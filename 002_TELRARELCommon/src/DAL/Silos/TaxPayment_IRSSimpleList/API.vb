@@ -60,8 +60,9 @@ Public Class API
             End If
 
             ' Expired items are removed before the lookup, so a match found below is never stale.
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the most recently loaded item for this TaxReturnID wins.

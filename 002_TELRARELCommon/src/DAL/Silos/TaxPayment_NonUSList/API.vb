@@ -46,8 +46,9 @@ Public Class API
     Try
 
       ' Expired items are dropped before the lookup, so an expired result is never reused.
-      For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(expiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       ' The matching item that expires latest is reused; the match is by TaxReturnID through

@@ -66,8 +66,9 @@ Public Class API
       End If
 
       ' Expired items are dropped before the lookup, so an expired result is never reused.
-      For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(expiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       ' The cache key is TaxReturnID only, so cached rows are unfiltered and shared by all users;

@@ -41,9 +41,9 @@ Namespace DAL.Silos.TaxPayment_USEstimateCodeGen
 
 			Try
 				' purge any items from the cache that have passed their expiry date
-				For Each item In (From cacheEntry In CacheItemList
-					Where cacheEntry.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 				' Latest expiry first, so the most recently cached entry for this TaxReturnID
 				' wins.

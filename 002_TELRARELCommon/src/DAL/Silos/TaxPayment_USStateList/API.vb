@@ -46,9 +46,10 @@ Namespace DAL.Silos.TaxPayment_USStateList
       Try
 
         ' #### 1. Check for Expired Cache Items - all caches expire 
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+        For n = 1 To CacheItemList.Count
           ' Expired entries are dropped before the lookup, so they are never returned.
-          CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
 

@@ -45,8 +45,9 @@ Namespace DAL.Silos.TaxPayment_USStateRefundCodeGen
       Try ' ensure final execution of HideDALHourGlass
 
         ' Clean the expired items from the list
-        For Each item In From x In CacheItemList Where x.ExpiryDateTime <= Date.Now
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' get it from cache if available

@@ -93,8 +93,9 @@ Namespace DAL.Silos.TaxPayment_USStateSimpleList
 				End If
 
 				'Remove all expired items
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Find the one with the same SQL parameters that hasn't expired yet and has the most/some rows (or null)

@@ -72,8 +72,9 @@ Public Class API
 
 			' Expired entries are dropped before the lookup so that a stale entry is not matched
 			' below.
-			For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(expiredItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Latest expiry first, so the newest matching entry wins.

@@ -49,9 +49,9 @@ Public Class API
                 CompositeUsername = _cacheItemWebUID.Data.Rows(0).Field(Of String)(Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In (From _item As CacheItem In CacheItemList
-                              Where _item.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
             For Each item In (From _item As CacheItem In CacheItemList
                               Order By _item.ExpiryDateTime Descending)

@@ -79,8 +79,9 @@ Namespace DAL.Silos.TaxProperty
 
         ' Expired entries are dropped on every call before the lookup, so entries already expired
         ' at this point are never served.
-        For Each item In CacheItemList.Where(Function(loopitem) loopitem.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Sorted by latest expiry first, so when several entries match, the one that expires last

@@ -90,8 +90,9 @@ Public Class API
 
                 ' Remove all out of date items
 
-                For Each item As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Get the latest cache item

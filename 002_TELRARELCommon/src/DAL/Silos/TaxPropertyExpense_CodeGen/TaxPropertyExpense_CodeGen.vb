@@ -54,8 +54,9 @@ Namespace DAL.Silos.TaxPropertyExpense_CodeGen
 
                 Dim ScratchCacheItem As CacheItem
 
-                For Each ScratchCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(ScratchCacheItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items are checked newest expiry first, so when several items share a TaxReturnID

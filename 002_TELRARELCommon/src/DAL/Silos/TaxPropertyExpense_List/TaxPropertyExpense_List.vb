@@ -141,8 +141,9 @@ Namespace DAL.Silos.TaxPropertyExpense_List
             Try ' The database call is wrapped in a Try/Catch/Finally to handle/log any network issues and ensure the dataset object is always disposed.
 
                 ' Purge all cache items that have expired
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
 

@@ -99,10 +99,11 @@ Namespace DAL.Silos.TaxPropertyImprovement
 
 #End Region
 
-                ' Runs on every Get, before the lookup, issuing one TryTake for each entry whose
-                ' ExpiryDateTime has passed.
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                ' Runs on every Get, before the lookup, taking each entry once and putting back
+                ' those whose ExpiryDateTime has not passed.
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so when several entries match, the most recently loaded one

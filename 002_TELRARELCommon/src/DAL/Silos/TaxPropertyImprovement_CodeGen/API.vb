@@ -50,8 +50,9 @@ Namespace DAL.Silos.TaxPropertyImprovement_CodeGen
             Try
 
                 'remove expired cache entries from the list
-                For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'find any in-date matching cache entry in the list

@@ -60,8 +60,9 @@ Public Class API
 
         Try
 
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             '--- look for a FULL dataset cache hit from most recent to oldest

@@ -66,10 +66,9 @@ Namespace DAL.Silos.TaxProperty_CodeGen
 
                 ' clear redundant cache
 
-                For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-
-                    CacheItemList.TryTake(item)
-
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' get latest matching set of params

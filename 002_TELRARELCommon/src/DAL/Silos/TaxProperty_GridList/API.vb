@@ -57,10 +57,11 @@ Public Class API
             '##################################################################################################
             'remove any cache items that must be refreshed (i.e. timeout has expired)
             '##################################################################################################
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                ' The filter uses <=, so an item whose ExpiryDateTime equals the current time
-                ' counts as expired.
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                ' Only items expiring after now are put back, so an item whose ExpiryDateTime
+                ' equals the current time counts as expired.
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             '##################################################################################################
             'does a cache item for the requested data exist?

@@ -96,8 +96,9 @@ Public Class API
             '##################################################################################################
             'remove any cache items that must be refreshed (i.e. timeout has expired)
             '##################################################################################################
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             '##################################################################################################
             'does a cache item for the requested data exist?

@@ -70,8 +70,9 @@ Namespace DAL.Silos.TaxRelationship
         End If
 
         ' Delete all cache items where the cache has expired
-        For Each item In From i In CacheItemList Where i.ExpiryDateTime <= DateTime.Now
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Try to find a cache item in ItemList  in descending order of ExpiryDateTime

@@ -39,8 +39,9 @@ Public Class API
         Try
 
             REM Remove CacheItems from the list that have expired
-            For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Now())
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now() Then CacheItemList.Add(taken)
             Next
 
             REM If no cache, search for matching CacheItem in the cache

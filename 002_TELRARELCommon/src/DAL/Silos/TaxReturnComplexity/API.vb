@@ -45,8 +45,9 @@ Public Class API
       Try
 
          ' Clear any expired entries
-         For Each item As CacheItem In CacheItemList.Where(Function(expiredItem) CBool(expiredItem.ExpiryDateTime <= Date.Now))
-            CacheItemList.TryTake(item)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
          Next
 
          ' See if there's a non expired entry

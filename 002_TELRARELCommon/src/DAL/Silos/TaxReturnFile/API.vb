@@ -66,9 +66,9 @@ Public Class API
             End If
 
             'Cleanup
-            For Each itemToRemove In (From item In CacheItemList
-                                      Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(itemToRemove)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Try and find it in the cache

@@ -45,9 +45,9 @@ Namespace DAL.Silos.TaxReturnStatus
             RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    Dim oItem = item
-                    CacheItemList.TryTake(oItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' If the list is empty, oCacheItem stays the new item with no MasterData, and that

@@ -34,8 +34,9 @@ Namespace DAL.Silos.TaxReturnType
       Try
         ' Expired items are dropped before one is picked, so data past its expiry is never
         ' returned.
-        For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' If several items remain, the one with the latest expiry is used.
         For Each item In CacheItemList.OrderByDescending(Function(cacheItem) cacheItem.ExpiryDateTime)

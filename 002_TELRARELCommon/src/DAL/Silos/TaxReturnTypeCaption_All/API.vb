@@ -56,9 +56,10 @@ Public Class API
 
         Try
 
-            ' The test uses <=, so an item expiring exactly now counts as expired.
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            ' Only items expiring after now are put back, so one expiring exactly now counts as expired.
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' sort the cache descending. We'll return the first matching cacheItem because SPROC returns rows in most optimal order.

@@ -46,8 +46,9 @@ Public Class API
         Try
 
             'Expire any cache entries that exceeded their lifetime
-            For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Get (if available) the latest, non-expired cache entry for the filters provided

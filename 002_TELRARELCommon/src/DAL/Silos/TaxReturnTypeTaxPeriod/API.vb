@@ -72,9 +72,10 @@ Public Class API
                     securityGroup = getUserRes.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each aCacheItem As CacheItem In From item As CacheItem In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now()
-                    Me.CacheItemList.TryTake(aCacheItem)
-                Next  ' For Each
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then Me.CacheItemList.Add(taken)
+                Next
 
                 For Each cachedItem As CacheItem In From item As CacheItem In Me.CacheItemList Order By item.ExpiryDateTime Descending ' Descending order is needed when fetching from Cache. We need the most recent item, not the first in the list!
 

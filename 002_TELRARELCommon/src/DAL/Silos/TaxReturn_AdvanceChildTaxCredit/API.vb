@@ -75,8 +75,9 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                 End If
 
                 ' null out any items that are past the expiry date
-                For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Try and find the first matching instance that is not past its expiry date

@@ -65,8 +65,9 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                 End If
 
                 ' Expire all timed out Cache Items - including not just this one 
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Get latest unexpired cache item for this screen, parent ID and parent ID value

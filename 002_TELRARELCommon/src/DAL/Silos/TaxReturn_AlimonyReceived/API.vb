@@ -90,8 +90,9 @@ Public Class API
             End If
 
             'remove any expired cache items
-            For Each expiredItem As Silos.TaxReturn_AlimonyReceived.CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As Silos.TaxReturn_AlimonyReceived.CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'get the last expiring cache matching the query criteria (cache items are sorted by expiry datetime)

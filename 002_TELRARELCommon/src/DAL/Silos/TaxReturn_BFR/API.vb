@@ -56,8 +56,9 @@ Namespace DAL.Silos.TaxReturn_BFR
           _compositeUsername = dbWebUserResponse.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
         End If
 
-        For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Newest expiry first, so the most recently cached entry for this TaxReturnID wins.

@@ -64,9 +64,9 @@ Public Class API
                 ' This assumes a successful user lookup returns at least one row.
                 CompositeUsername = UserResult.Data.Rows(0).Field(Of String)(silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
-            For Each I In (From item In CacheItemList
-                    Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(I)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' The newest item by expiry is tried first, and the first item whose TaxReturnID

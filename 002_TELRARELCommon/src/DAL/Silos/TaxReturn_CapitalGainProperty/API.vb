@@ -70,8 +70,9 @@ Public Class API
             End If
 
             'remove expired cache items
-            For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'loop through all cache items of this type providing the method's argument has been satisfied

@@ -76,10 +76,9 @@ Public Class API
 
 
             'Remove all expired items
-            For Each item As CacheItem In From i In CacheItemList
-                                          Where i.ExpiryDateTime <= Date.Now
-                                          Select i
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Get the latest request in date order and check if it matches the params

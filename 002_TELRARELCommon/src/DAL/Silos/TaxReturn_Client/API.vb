@@ -66,8 +66,9 @@ Public Class API
          End If
 
          ' If there are any cached items older than the expiry time, get rid of them
-         For Each item In CacheItemList.Where(Function(ci As CacheItem) ci.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(item)
+         For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
          Next
 
          ' find most recent cached item that fits the critera - works with/without linq

@@ -89,9 +89,9 @@ Namespace DAL.Silos.TaxReturn_CopyFromList
         End If
 
         'remove expired data
-        For Each item As CacheItem In (From cachedItem In CacheItemList
-                                       Where cachedItem.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'take the first available match (if multiple matches, take the most recent)

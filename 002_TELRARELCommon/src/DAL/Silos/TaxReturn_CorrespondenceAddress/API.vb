@@ -72,9 +72,9 @@ Public Class API
       End If
 
       'Remove all out of date items from the cache - a task can then be scheduled to periodically call this
-      For Each itm As CacheItem In From item In CacheItemList
-                                   Where item.ExpiryDateTime <= Date.Now
-        CacheItemList.TryTake(itm)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Newest expiry first, so when several entries match, the most recently cached one is used.

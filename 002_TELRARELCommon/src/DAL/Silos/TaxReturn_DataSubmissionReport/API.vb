@@ -44,8 +44,9 @@ Namespace DAL.Silos.TaxReturn_DataSubmissionReport
 			TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each item In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-					Me.CacheItemList.TryTake(item)
+				For n = 1 To Me.CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
 				Next
 				' Entries are tried newest expiry first. Whether capped or not, an entry is reused
 				' only when ExactMatch holds for its TaxReturnID.

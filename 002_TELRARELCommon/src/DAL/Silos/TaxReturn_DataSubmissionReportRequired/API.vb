@@ -41,8 +41,9 @@ Namespace DAL.Silos.TaxReturn_DataSubmissionReportRequired
 			TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each item In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-					Me.CacheItemList.TryTake(item)
+				For n = 1 To Me.CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
 				Next
 				' With no parameters, any live entry will do, and the one with the latest expiry
 				' is taken.

@@ -78,9 +78,9 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
 
                 ' Expired items are handled before the lookup below. An item whose ExpiryDateTime
                 ' equals the current time counts as expired.
-                For Each item In From ci As CacheItem In CacheItemList
-                                 Where ci.ExpiryDateTime <= DateTime.Now
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items are visited newest expiry first, so when several items share a TaxReturnID

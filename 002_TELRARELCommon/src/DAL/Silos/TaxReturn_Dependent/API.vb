@@ -93,12 +93,11 @@ Public Class API
 
       End If
 
-      For Each item In CacheItemList.Where(Function(ci)
-                                             ' An entry counts as expired once its ExpiryDateTime
-                                             ' is at or before now.
-                                             Return ci.ExpiryDateTime <= Date.Now
-                                           End Function)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        ' An entry counts as expired once its ExpiryDateTime
+        ' is at or before now.
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'find out if there is actually any need to re-execute the query

@@ -58,8 +58,9 @@ Public Class API
             End If
 
             ' Expired items are removed before the lookup, so an expired item is never returned.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the first item whose TaxReturnID passes ExactMatch wins,

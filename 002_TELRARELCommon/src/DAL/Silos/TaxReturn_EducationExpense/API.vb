@@ -85,8 +85,9 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
         End If
 
         ' throw away expired cache items
-        For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' take the last cache item that fits the parameter - sorting descending to get most recent item

@@ -59,9 +59,9 @@ Partial Public Class API
 		' because due to concurrency in a webserver, it may have expired
 		' since the check above, resulting in a call to the database
 
-		For Each item In Me.CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-
-			Me.CacheItemList.TryTake(item)
+		For n = 1 To Me.CacheItemList.Count
+			Dim taken As CacheItem = Nothing
+			If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
 		Next
 
 		' Then try and find a cache match to get our

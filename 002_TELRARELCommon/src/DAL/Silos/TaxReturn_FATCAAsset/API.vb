@@ -78,8 +78,9 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
 
         'The user has access so now see if the data exists in the cache already
         'First expire any old items in the cache
-        For Each item As CacheItem In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         ' Latest expiry comes first, so the newest load for a TaxReturnID is reused.
         For Each item As CacheItem In CacheItemList.OrderByDescending(Function(i As CacheItem) i.ExpiryDateTime)

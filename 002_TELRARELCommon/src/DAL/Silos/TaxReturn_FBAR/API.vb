@@ -65,8 +65,9 @@ Namespace DAL.Silos.TaxReturn_FBAR
                     compositeUserName = DBUserResult.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each expiredItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so when several entries match the same TaxReturnID the

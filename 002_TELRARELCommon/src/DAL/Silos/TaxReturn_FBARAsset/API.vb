@@ -56,8 +56,9 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                     userName = result.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Return any non-expired cached datatables

@@ -83,10 +83,11 @@ Public Class API
             End If
 
             '' Expiry
-            For Each item In (From fil In CacheItemList Where fil.ExpiryDateTime <= Date.Now)
+            For n = 1 To CacheItemList.Count
                 ' Expired entries are removed before the lookup, so an item at or past its
                 ' ExpiryDateTime is never served from cache.
-                CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             '' Look for cached item

@@ -49,8 +49,9 @@ Namespace DAL.Silos.TaxReturn_FrontloadChecklistReport
 
             Try
 
-                For Each RemoveItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(RemoveItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently loaded entry for a TaxReturnID wins;

@@ -72,8 +72,9 @@ Namespace DAL.Silos.TaxReturn_HSAContribution
 
         ' Remove expired items from the cache
         ' =================================================================================================================
-        For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(expiredItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         ' =================================================================================================================
 

@@ -59,8 +59,9 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 				End If
 
 				' Expired items are removed first, so the lookup below only sees unexpired ones.
-				For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' CacheItemList is an unsorted list - need to get the most recently created cache, so order by descending date

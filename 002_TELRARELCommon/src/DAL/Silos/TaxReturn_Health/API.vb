@@ -84,8 +84,9 @@ Public Class API
       End If
 
       'Expire all old cache
-      For Each UnexpiredCache In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(UnexpiredCache)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'Apply any parameters and refresh if necessary

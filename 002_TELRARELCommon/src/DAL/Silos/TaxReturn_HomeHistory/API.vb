@@ -85,10 +85,11 @@ Namespace DAL.Silos.TaxReturn_HomeHistory
                 End If
 
                 'remove outdated items
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                For n = 1 To CacheItemList.Count
                     ' Expired entries go first, so an item at or past its ExpiryDateTime is never
                     ' served below.
-                    CacheItemList.TryTake(expiredItem)
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'check if requested item in cache (retrieve most current version)

@@ -59,10 +59,10 @@ Namespace DAL.Silos.TaxReturn_Household
             End If
 
             'First clean up all stale cache
-            For Each item In (From staleItem In CacheItemList
-                              Where staleItem.ExpiryDateTime <= DateTime.Now)
+            For n = 1 To CacheItemList.Count
                ' Expired items are removed before the lookup, so an expired item is never reused.
-               CacheItemList.TryTake(item)
+               Dim taken As CacheItem = Nothing
+               If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Now see if we have a current cache hit

@@ -75,9 +75,9 @@ Public Class API
 #End Region
 
         ' Expired items are dropped before the search, so a stale result is never matched.
-        For Each expiredItem In (From item As CacheItem In CacheItemList
-          Where item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(expiredItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
 #Region "Attempt to find a match on the cache"

@@ -103,8 +103,9 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
 
 
                 ' 1.
-                For Each expiredItem As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Find a replacement

@@ -72,8 +72,9 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
 
 
         'Try to find a valid prior version in the cache... start by expiring everything
-        For Each item As CacheItem In (From cacheItems In CacheItemList Where cacheItems.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Newest entry first; the first with a matching TaxReturnID is reused, whether or not it

@@ -72,8 +72,9 @@ Namespace DAL.Silos.TaxReturn_ISA
                     End If
                 End If
 
-                For Each itemToRemove As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(itemToRemove)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Items with the latest expiry are checked first. The first one whose TaxReturnID

@@ -58,8 +58,9 @@ Namespace DAL.Silos.TaxReturn_IsConfirmNotification
             RENNONOR.LastActivityDateTime = DateTime.Now()
 
             Try
-                For Each ExpiredItem As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(ExpiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
 

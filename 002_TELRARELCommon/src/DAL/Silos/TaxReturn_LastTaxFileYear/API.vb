@@ -70,8 +70,9 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
                 End If
 
                 'REMOVE ALL ITEMS THAT HAVE PAST EXPIRY DATETIME
-                For Each oldItem In CacheItemList.Where(Function(cached As CacheItem) cached.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(oldItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently cached item with a matching

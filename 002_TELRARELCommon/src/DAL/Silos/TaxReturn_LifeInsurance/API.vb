@@ -63,8 +63,9 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     ' otherwise.
                     _compositeUsername = _userResult.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
-                For Each item In (From cached In CacheItemList Where cached.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' The entry expiring last is tried first, so it wins when several match
                 ' TaxReturnID. A truncated entry (IsMaxRows) is reused on the same terms as a

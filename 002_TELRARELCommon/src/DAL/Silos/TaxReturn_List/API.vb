@@ -92,8 +92,9 @@ Public Class API
 		Try
 
 			' Remove any expired items from the cache
-			For Each item As TaxReturn_List.CacheItem In (From wItem In CacheItemList Where wItem.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As TaxReturn_List.CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
             ' Any compatible cached data ?

@@ -74,8 +74,9 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                 End If
 
                 'clear the expired cache entries of this cache type
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Entries are ordered by latest expiry first, so when several match, the one with

@@ -62,9 +62,9 @@ Public Class API
                 userNameOfLoggedOnUser = userResult.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each itemToExpire In (From item In CacheItemList
-                                      Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(itemToExpire)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items are scanned newest expiry first, so the most recently cached match wins. Both

@@ -95,8 +95,9 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                 End If
 
                 ' Purge any cache items that are past their ExpiryDateTime
-                For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Get the most recently fetched cache item with matching parameters.

@@ -61,8 +61,9 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
 
         ' Expired items are removed before the lookup so a stale item is never returned. An item
         ' whose ExpiryDateTime equals the current time counts as expired.
-        For Each item In (From item1 In _CacheItemList Where item1.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To _CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Items are scanned newest expiry first, so when several cached items match the same

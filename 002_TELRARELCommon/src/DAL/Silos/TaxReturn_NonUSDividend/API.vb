@@ -70,8 +70,9 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
                 End If
 
                 ' Expired entries are removed first so the search below cannot return a stale one.
-                For Each temp In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(temp)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so when several entries match the TaxReturnID the most

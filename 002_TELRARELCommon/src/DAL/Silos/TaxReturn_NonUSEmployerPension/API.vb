@@ -76,8 +76,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
 #End Region
 
 #Region " Cache Expiry "
-                For Each toExpire In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(toExpire)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 #End Region
 

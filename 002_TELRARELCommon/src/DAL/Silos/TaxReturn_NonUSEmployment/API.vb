@@ -76,8 +76,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployment
         'end RoleSecurity
 
         'just in case - weed out expired items
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now())
-          CacheItemList.TryTake(expiredItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
         Next
 
         'do we have the data cached: re-look open for possible return items

@@ -76,11 +76,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmploymentIncome
               
                   'Remove any stale cache
                   
-                      For Each cached As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                            
-                          Dim retVal As CacheItem = cached
-                          CacheItemList.TryTake(retVal)
-                            
+                      For n = 1 To CacheItemList.Count
+                          Dim taken As CacheItem = Nothing
+                          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                       Next
                           
                   'Get from Cache

@@ -72,8 +72,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmploymentStockOption
                End If
 
                'CacheItemList houskeeping
-               For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                  CacheItemList.TryTake(expiredItem)
+               For n = 1 To CacheItemList.Count
+                  Dim taken As CacheItem = Nothing
+                  If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                Next
 
                'Look for a suitable cache hit

@@ -48,8 +48,9 @@ Public Class API
           End If
         End If
       End If
-      For Each mExpiredItem As CacheItem In CacheItemList.Where(Function(item) (item.ExpiryDateTime <= DateTime.Now))
-        CacheItemList.TryTake(mExpiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
       ' Newest expiry first, so the most recently loaded item for the same TaxReturnID is reused.
       For Each mCachedItem As CacheItem In CacheItemList.OrderByDescending(Function(item) (item.ExpiryDateTime))

@@ -55,8 +55,9 @@ Public Class API
                 CompositeUsername = lookupDBUser.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each expiredItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Newest expiry comes first, so the latest load for the TaxReturnID wins. Both
             ' branches match the same way, so a truncated item is reused just like a full one.

@@ -64,8 +64,9 @@ Public Class API
 
 			End If
 
-			For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(expiredItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so the most recently loaded item for this TaxReturnID wins.

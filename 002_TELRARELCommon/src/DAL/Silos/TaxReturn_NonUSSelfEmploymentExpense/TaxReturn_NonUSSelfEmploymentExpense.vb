@@ -64,12 +64,10 @@ Namespace DAL.Silos.TaxReturn_NonUSSelfEmploymentExpense
         End Select
 
         '-- remove expired cache entries
-        For Each item As CacheItem In (
-            From item1 As CacheItem In CacheItemList
-              Where item1.ExpiryDateTime <= DateTime.Now
-        )
+        For n = 1 To CacheItemList.Count
           ' Expired entries are removed before the lookup, so an expired entry is never returned.
-          CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         '-- ready to process cache

@@ -147,8 +147,9 @@ Public Class API
             End If
 
             ' Expired items are dropped first, so they can never be matched below.
-            For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Assign cache item to closest cache expiry date.

@@ -64,9 +64,9 @@ Namespace DAL.Silos.TaxReturn_NonUSTaxPaid
 
 				' Expired items are removed before the lookup so that a stale entry is never
 				' matched.
-				For Each cachedItem In Me.CacheItemList.Where(Function(c) c.ExpiryDateTime <= DateTime.Now)
-					Dim outitem = cachedItem
-					Me.CacheItemList.TryTake(outitem)
+				For n = 1 To Me.CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
 				Next
 
 				' Entries are scanned newest expiry first, and one is reused only when its

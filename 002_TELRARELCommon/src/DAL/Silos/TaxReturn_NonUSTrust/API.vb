@@ -82,8 +82,9 @@ Namespace DAL.Silos.TaxReturn_NonUSTrust
         '
         ' remove expired caches
         '
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         '

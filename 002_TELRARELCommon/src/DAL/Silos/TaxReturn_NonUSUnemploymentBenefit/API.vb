@@ -117,8 +117,9 @@ Namespace DAL.Silos.TaxReturn_NonUSUnemploymentBenefit
 
                 ' Expired items are removed before the lookup, so an item whose ExpiryDateTime is
                 ' at or before now is never reused.
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
 #End Region

@@ -68,8 +68,9 @@ Public Class API
             End If
 
             'purge all expired items (all rows) from cache & reset CacheItem if an unexpired cache item found corresponding to param list
-            For Each cachedItem In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(cachedItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'sort list with furthest in future at the beginning

@@ -47,8 +47,9 @@ Public Class API
             End If
 
 			'delete all items with cache expired...
-			For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			'find first matching item...

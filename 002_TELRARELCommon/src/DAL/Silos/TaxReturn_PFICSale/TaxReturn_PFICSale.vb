@@ -75,10 +75,9 @@ Namespace DAL.Silos.TaxReturn_PFICSale
                 End If
 
                 ' clean cache - remove expired items
-                For Each expiredItem In From item In CacheItemList
-                                        Where item.ExpiryDateTime <= Date.Now
-                    Dim tmpItem = expiredItem
-                    CacheItemList.TryTake(tmpItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As TELRAREL.Common.DAL.Silos.TaxReturn_PFICSale.CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' check if item is in cache already and if so use it

@@ -35,8 +35,9 @@ Public Class API
 
         Try
             ' See if there is a cache item that matches what we need
-            For Each CacheItem In (From item In CacheItemList Where CDate(item.ExpiryDateTime) <= Date.Now)
-                CacheItemList.TryTake(CacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Items are ordered by expiry, latest first, so among several matches the one that
             ' expires last is used.

@@ -52,8 +52,9 @@ Namespace DAL.Silos.TaxReturn_PropertyExpense
           End If
         End If
         'Cleanup cache of expired data
-        For Each item In From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         'Find first matching cacheItem where all populated params match
         For Each item In CacheItemList.OrderByDescending(Function(item1) item1.ExpiryDateTime)

@@ -61,8 +61,9 @@ Public Class API
             End If
 
             'Purge expired items.
-            For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Find a suitable match. Where we have a match return that, otherwise create a cache item.

@@ -78,8 +78,9 @@ Public Class API
 
 				' Entries at or past ExpiryDateTime are removed before the lookup, so an expired
 				' entry is never returned.
-				For Each item In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'================

@@ -58,9 +58,10 @@ Public Class API
             End If
 
             ' Purge anything that has expired from cache	
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+            For n = 1 To CacheItemList.Count
                 ' Expired items are purged before the search so stale rows are never reused.
-                CacheItemList.TryTake(expiredItem)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' start with the most recent first	

@@ -64,8 +64,9 @@ Public Class API
 
 				' Expired entries are removed first, so the lookup below only sees entries still
 				' within ExpiryDateTime.
-				For Each item In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'================

@@ -59,8 +59,9 @@ Namespace DAL.Silos.TaxReturn_ReadyToSendToCCH
 			Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 			Try
 
-				For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				'See if data has been cached for the requested fields and retrieve this

@@ -48,8 +48,9 @@ Namespace DAL.Silos.TaxReturn_ResidentialAddress
                     usrEmailAddress = usrCI.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each item In CacheItemList.Where(Function(x As CacheItem) x.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently cached item for this TaxReturnID wins;

@@ -82,9 +82,10 @@ Namespace DAL.Silos.TaxReturn_SIPP
         End If
 
         'remove expired cache items first
-        For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+        For n = 1 To CacheItemList.Count
           ' Expired items are purged before the lookup below, so a stale item is never reused.
-          CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         'Existing cache item ?

@@ -34,9 +34,9 @@ Namespace DAL.Silos.TaxReturn_Search
 
 			Try
 				'Remove all expired cache items
-				Dim ExpiredCacheItem As CacheItem
-				For Each ExpiredCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(ExpiredCacheItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				For Each CacheItemFromList As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)

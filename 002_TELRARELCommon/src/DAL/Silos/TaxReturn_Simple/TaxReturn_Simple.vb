@@ -63,12 +63,9 @@ Namespace DAL.Silos.TaxReturn_Simple
 					CurrentUser = cr.Data.Rows(0).Field(Of String)(DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 				End If
 
-				For Each item In CacheItemList.
-														Where(Function(i) i.ExpiryDateTime <= Date.Now)
-
-					Dim x = CType(item, CacheItem)
-					CacheItemList.TryTake(x)
-
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Newest expiry first, so the most recently cached match wins when several exist.

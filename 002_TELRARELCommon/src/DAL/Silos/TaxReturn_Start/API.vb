@@ -48,8 +48,9 @@ Public Class API
         End If
       End If
       ' An entry whose expiry equals the current time already counts as expired.
-      For Each TDOitem As CacheItem In CacheItemList.Where(Function(itm) itm.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(TDOitem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
       ' Newest expiry comes first, so when several entries match, the most recently cached one is
       ' reused.

@@ -58,8 +58,9 @@ Namespace DAL.Silos.TaxReturn_StateFilingIdentity
             End If
 
             'cleanup old cache
-            For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-              CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+              Dim taken As CacheItem = Nothing
+              If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'is the item already in cache?

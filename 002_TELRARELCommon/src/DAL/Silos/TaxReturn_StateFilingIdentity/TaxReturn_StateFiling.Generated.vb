@@ -190,8 +190,9 @@ Namespace DAL.Silos.TaxReturn_StateFiling
             'Find matching cache
             'First remove any expired cache
 
-            For Each item As CacheItem In (From _item In CacheItemList Where _item.ExpiryDateTime <= DateTime.Now)
-               CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+               Dim taken As CacheItem = Nothing
+               If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Find matching cache

@@ -68,10 +68,10 @@ Public Class API
             End If
 
             'Clear any expired cache items
-            For Each item In (From expiredItem In CacheItemList
-                              Where expiredItem.ExpiryDateTime <= Date.Now)
+            For n = 1 To CacheItemList.Count
                 'Remove item
-                CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Loop through each cache item with LINQ and get the first one that matches or return nothing

@@ -80,8 +80,9 @@ Public Class API
 			End If
 
 			'Remove expired cache items
-			For Each DeleteCache As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(DeleteCache)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 

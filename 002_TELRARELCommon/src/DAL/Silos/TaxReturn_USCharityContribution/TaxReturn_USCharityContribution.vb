@@ -79,9 +79,9 @@ Namespace DAL.Silos.TaxReturn_USCharityContribution
 
 
                 'Remove overdue cached objects
-                For Each item In CacheItemList _
-                    .Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Does this Request Match the Cached Item requirements? Ordered by Expiry DateTime

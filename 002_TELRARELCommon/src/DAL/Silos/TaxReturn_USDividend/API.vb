@@ -57,8 +57,9 @@ Namespace DAL.Silos.TaxReturn_USDividend
 
 				' Expired entries are removed before the lookup, so an item past its
 				' ExpiryDateTime is never returned.
-				For Each itemRemove In (From blItem In CacheItemList Where blItem.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(itemRemove)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Latest expiry first, so when several cached items match TaxReturnID the one that

@@ -83,8 +83,9 @@ Namespace DAL.Silos.TaxReturn_USEmploymentStockOption
 
 
 				'Remove expired cache items
-				For Each item In From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Date.Now
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Get cache item based on matching sql parameters else clone master data

@@ -49,8 +49,9 @@ Public Class API
                 websecUsername = temp.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In From itm In CacheItemList Where itm.ExpiryDateTime <= Date.Now
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' A match is chosen on TaxReturnID alone, whether or not that result was truncated;

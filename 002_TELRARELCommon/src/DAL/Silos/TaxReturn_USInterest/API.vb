@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxReturn_USInterest
                 End If
 
                 'Housekeeping remove expired cache
-                For Each item In (From ci In CacheItemList
-                                  Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Noting that cacheitemlist can change while the loop is still running

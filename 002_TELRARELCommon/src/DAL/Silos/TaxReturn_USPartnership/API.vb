@@ -65,8 +65,9 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                 End If
 
                 ' Remove expired items from the cache
-                For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Attempt to get matching item, ordered by expirty datetime descending,

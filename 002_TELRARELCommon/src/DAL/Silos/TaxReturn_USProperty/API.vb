@@ -67,8 +67,9 @@ Namespace DAL.Silos.TaxReturn_USProperty
 
 				End If
 
-				For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Newest expiry first, so the latest cached copy for a TaxReturnID wins.

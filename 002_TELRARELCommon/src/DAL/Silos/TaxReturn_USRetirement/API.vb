@@ -58,9 +58,9 @@ Namespace DAL.Silos.TaxReturn_USRetirement
 				End If
 
 				'Delete expired items from the cache
-				For Each item As CacheItem In (From i In CacheItemList
-					Where i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'Return any newer items

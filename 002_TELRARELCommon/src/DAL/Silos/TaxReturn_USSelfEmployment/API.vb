@@ -54,8 +54,9 @@ Public Class API
 
             ' Expired entries are purged before the lookup so a stale item can never be returned
             ' as a cache hit.
-            For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
             ' Newest expiry is checked first, so the most recently cached entry wins when several
             ' match the same TaxReturnID.

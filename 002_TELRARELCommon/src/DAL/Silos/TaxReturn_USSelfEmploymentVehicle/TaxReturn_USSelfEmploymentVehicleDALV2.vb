@@ -101,8 +101,9 @@ Public Class API
             End If
 
             ' Clean out all the expired cache items
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Check if the same cache exists
             For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)

@@ -69,11 +69,9 @@ Namespace DAL.Silos.TaxReturn_USStudentLoan
                 End If
 
                 'Purge  
-                Dim ql_cache_items2Purge = (From item In CacheItemList
-                                             Where item.ExpiryDateTime <= DateTime.Now()).ToList()
-
-                For Each exp_cache_item In ql_cache_items2Purge
-                    CacheItemList.TryTake(exp_cache_item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now() Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so when several entries share a TaxReturnID the one set

@@ -58,8 +58,9 @@ Public Class API
         currentUserComposite = row.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
       End If
 
-      For Each item In CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       ' Items with the latest expiry are checked first. An entry is reused only when its

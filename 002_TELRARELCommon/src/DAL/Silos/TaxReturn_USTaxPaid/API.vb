@@ -68,8 +68,9 @@ Public Class API
         End If
 
         'Purge  
-        For Each exp_cache_item In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now())
-            CacheItemList.TryTake(exp_cache_item)
+        For n = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now() Then CacheItemList.Add(taken)
         Next
 
         ' Newest expiry first, so the most recently set matching entry wins. Truncated entries

@@ -82,8 +82,9 @@ Namespace DAL.Silos.TaxReturn_USTravel
                 End If
 
                 '3. Purge expired cache items
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 '4. Find cache item

@@ -58,9 +58,9 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     ' The username comes from the first row and is passed to Finalise for logging.
                     username = r.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    Dim removeItem = item
-                    CacheItemList.TryTake(removeItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Newest expiry comes first, so the latest matching load wins. An item is reused
                 ' only when its TaxReturnID exactly matches, whether or not it was truncated.

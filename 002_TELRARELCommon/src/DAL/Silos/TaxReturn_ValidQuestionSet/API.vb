@@ -70,8 +70,9 @@ Public Class API
 
             ' Expiry is compared with local time (Date.Now), so ExpiryDateTime must be local as
             ' well.
-            For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Latest-expiring entries are checked first, so the freshest match wins. Both branches

@@ -68,8 +68,9 @@ Public Class API
       End If
 
       'get rid of any expired cache
-      For Each item As CacheItem In CacheItemList.Where(Function(c As CacheItem) c.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       'retrieve the cache

@@ -74,8 +74,9 @@ Namespace DAL.Silos.TaxReturn_WebList
     End If
 
     'remove any expired records (I think it is only one at most, but just in case it is more hence the ForEach loop)
-    For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-     CacheItemList.TryTake(item)
+    For n = 1 To CacheItemList.Count
+     Dim taken As CacheItem = Nothing
+     If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
     Next
 
     'take the latest matching (can be more than one if cacheexpirymins has been reduced from original setting in the webDBUser settings list)

@@ -51,8 +51,9 @@ Public Class API
     Try
 
       ' Purge old items from cache list
-      For Each itemToPurge In (From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(itemToPurge)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Attempt to retrieve lookup from cache

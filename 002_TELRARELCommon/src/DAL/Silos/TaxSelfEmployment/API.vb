@@ -73,8 +73,9 @@ Public Class API
                 sUser = rcSecurity.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
 
-            For Each item In From rcItem In CacheItemList Where rcItem.ExpiryDateTime <= Date.Now
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry is searched first, so the most recently cached match wins. A capped

@@ -68,9 +68,10 @@ Public Class API
       '-end-rowsecurity-section-
 
       '-begin-cache-expiry-section-
-      For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
+      For n = 1 To CacheItemList.Count
         ' Expired items are removed before the search, so an expired item is never returned.
-        CacheItemList.TryTake(item)
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Newest expiry is checked first, so the freshest matching item wins. Either branch reuses

@@ -50,11 +50,9 @@ Public Class API
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
       ' Ensure any out of date cache items are removed
-      For Each item In
-        From i In Me.CacheItemList
-          Where i.ExpiryDateTime <= DateTime.Now
-
-        Me.CacheItemList.TryTake(item)
+      For n = 1 To Me.CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
       Next
       ' Get the existing valid cache item if any
       For Each item In

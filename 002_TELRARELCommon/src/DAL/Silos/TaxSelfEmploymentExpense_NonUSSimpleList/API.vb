@@ -91,8 +91,9 @@ Namespace DAL.Silos.TaxSelfEmploymentExpense_NonUSSimpleList
                     End If
 
                     'remove expired items...
-                    For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                        CacheItemList.TryTake(item)
+                    For n = 1 To CacheItemList.Count
+                        Dim taken As CacheItem = Nothing
+                        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                     Next
 
                     'look for a non-expired match...

@@ -49,8 +49,9 @@ Namespace DAL.Silos.TaxSelfEmploymentExpense_OtherCodeGen
 
 			Try
 
-				For Each item In (From cachedItem In CacheItemList Where cachedItem.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Items with the latest expiry come first, so the longest-lived matching item

@@ -53,8 +53,9 @@ Public Class API
                 currentUsername = dbUser.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             End If
             ' Expired items are dropped before the search so they can never be reused.
-            For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Latest expiry first, so the most recently loaded match wins.
             For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)

@@ -62,8 +62,9 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 				End If
 
 				' remove old items
-				For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				' find an item in cache that matches our criteria

@@ -58,8 +58,9 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle_CodeGen
             Try
 
                 ' clear out all expired items
-                For Each item As CacheItem In (From item1 As CacheItem In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the first item whose TaxReturnID matches exactly is

@@ -21,9 +21,10 @@ Partial Public Class API
 
         Try
 
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
-            Next item
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+            Next
 
             ' find the latest not expired
             For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)

@@ -56,8 +56,9 @@ Public Class API
             End If
 
             ' Expiry is at or before now, so an item expiring this exact moment counts as expired.
-            For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items with the latest expiry are tried first. The cache key is TaxReturnID only.

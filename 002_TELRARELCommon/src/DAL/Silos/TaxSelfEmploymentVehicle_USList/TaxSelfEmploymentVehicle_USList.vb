@@ -39,9 +39,9 @@ Public Class API
         TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            Dim expiredItem As CacheItem
-            For Each expiredItem In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             Dim cachedItem As CacheItem

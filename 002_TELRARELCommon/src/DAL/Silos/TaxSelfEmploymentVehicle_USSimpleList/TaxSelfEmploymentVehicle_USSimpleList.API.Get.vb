@@ -46,9 +46,9 @@ Partial Public Class API
             End If
 
             ' Purge any dirty, stale cache item(s) in the queue
-            For Each staleItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                Dim removedItem As CacheItem = staleItem
-                CacheItemList.TryTake(removedItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Return fresh cache item (if already in the Cache object)

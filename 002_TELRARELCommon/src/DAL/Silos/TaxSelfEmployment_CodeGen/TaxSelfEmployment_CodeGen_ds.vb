@@ -56,8 +56,9 @@ Public Class API
 
 		Try
 			'expire stale cache items
-			For Each ci In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(ci)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			'NOTE: we get the newest first to favour newly loaded data (just in case)

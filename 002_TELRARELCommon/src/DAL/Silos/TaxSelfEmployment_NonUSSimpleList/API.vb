@@ -71,8 +71,9 @@ Namespace DAL.Silos.TaxSelfEmployment_NonUSSimpleList
                 'the API, we want only to proceed with cache load if the Item
                 'is not there yet, OR it has "recently" expired.
 
-                For Each expiredItem In From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Try and use existing unexpired item in cache

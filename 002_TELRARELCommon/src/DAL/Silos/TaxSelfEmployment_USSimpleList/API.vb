@@ -72,8 +72,9 @@ Namespace DAL.Silos.TaxSelfEmployment_USSimpleList
             End If
 
             ' get rid of all expired items
-            For Each item In From i In CacheItemList Where i.ExpiryDateTime <= Date.Now
-               CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+               Dim taken As CacheItem = Nothing
+               If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             '' populate from cache list if present

@@ -74,9 +74,9 @@ Public Class API
             End If
 
             ' Remove expired items from the cache 
-            For Each RemoveItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                Dim j As CacheItem = RemoveItem
-                CacheItemList.TryTake(j)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Try and get a cache item that matches the same constraints for the 

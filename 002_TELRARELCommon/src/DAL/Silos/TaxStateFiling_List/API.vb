@@ -42,8 +42,9 @@ Namespace DAL.Silos.TaxStateFiling_List
       Dim errMessage As String = Nothing
       TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
-        For Each removeItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(removeItem)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         ' we don't need to lock the collection with a sychronize lock as the blocking collection class handles concurrency
         For Each item In CacheItemList.OrderByDescending(Function(itm) itm.ExpiryDateTime)

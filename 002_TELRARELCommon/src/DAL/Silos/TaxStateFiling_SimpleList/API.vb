@@ -66,8 +66,9 @@ Public Class API
             End If
 
             'Remove expired cache items
-            For Each expiredItem In CacheItemList.Where(Function(cached As CacheItem) cached.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Check for cache

@@ -42,8 +42,9 @@ Namespace DAL.Silos.TaxThreshold
 
             Try
                 ' Clear anything that has expired in the cache
-                For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Me.CacheItemList.TryTake(expiredItem)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 ' Do we have it in the cache already ?

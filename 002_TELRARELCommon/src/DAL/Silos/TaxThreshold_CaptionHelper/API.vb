@@ -41,9 +41,10 @@ Public Class API
 		Try
 			' Expired entries are dropped first, so the search below never picks an entry past its
 			' expiry.
-			For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
-		    Next
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+			Next
 
 			' The latest expiry comes first, so the most recently loaded matching entry wins.
 			For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)

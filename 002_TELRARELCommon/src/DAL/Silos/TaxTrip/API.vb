@@ -67,8 +67,9 @@ Namespace DAL.Silos.TaxTrip
 
                 ' Expired entries are removed before the search below, so an entry with
                 ' ExpiryDateTime at or before now is never returned.
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently loaded entry with a matching TaxTripID

@@ -62,11 +62,11 @@ Namespace DAL.Silos.TaxTrip_CodeGen
 
                 ' Clear expired caches
 
-                For Each cache As CacheItem In CacheItemList.
-                                Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                For n = 1 To CacheItemList.Count
                     ' Expired entries are dropped before the lookup, so an expired result is never
                     ' returned.
-                    CacheItemList.TryTake(cache)
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' If there is a cache pull the latest one

@@ -57,8 +57,9 @@ Public Class API
             End If
 
             ' Expired items are removed before the search, so an expired item is never returned.
-            For Each item In (From cached In CacheItemList Where cached.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items are checked from the latest expiry first, so the most recently cached match

@@ -65,9 +65,9 @@ Public Class API
             End If
 
             ' empty expired cache items
-            For Each item In (From i In CacheItemList
-                                 Where i.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' check if we just want to return the data from cache or whether we are going to re-get it from db

@@ -36,8 +36,9 @@ Public Class API
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			' Expired items are removed before the search so they are never returned.
-			For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so the most recent load wins when several items share a key.

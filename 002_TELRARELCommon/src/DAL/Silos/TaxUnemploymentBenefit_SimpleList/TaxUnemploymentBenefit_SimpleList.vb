@@ -61,8 +61,9 @@ Public Class API
                 End If
             End If
 
-            For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the most recently cached match wins. A hit replaces the new

@@ -60,8 +60,9 @@ Public Class API
                 End If
             End If
 
-            For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             For Each existingItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)

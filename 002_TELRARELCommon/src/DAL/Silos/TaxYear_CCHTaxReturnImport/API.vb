@@ -46,8 +46,9 @@ Public Class API
         Try
 
             ' Expired items are removed first so they can never be picked below.
-            For Each expiredItem In (From cached In Me.CacheItemList Where cached.ExpiryDateTime <= DateTime.Now)
-                Me.CacheItemList.TryTake(expiredItem)
+            For n = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
             Next
 
             ' The loop reuses the local item, so it takes the first entry and stops. With an empty

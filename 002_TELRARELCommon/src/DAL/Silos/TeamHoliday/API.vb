@@ -43,8 +43,9 @@ Namespace DAL.Silos.TeamHoliday
             Try
 
                 'Purge cache
-                For Each _item As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(_item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 'Interrogate cache
                 For Each _item As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)

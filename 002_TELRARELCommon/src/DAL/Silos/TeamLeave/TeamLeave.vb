@@ -44,8 +44,9 @@ Namespace DAL.Silos.TeamLeave
       Try
 
         'Expire cache
-        For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= DateTime.Now)
-          Call CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Latest-expiring items are checked first, so when several items match, the most recently

@@ -43,8 +43,9 @@ Public Class API
 
         Try
             'First things first, flush away any expired Cache items
-            For Each item In CacheItemList.Where(Function(x As CacheItem) x.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' First check for an unexpired Master Data table

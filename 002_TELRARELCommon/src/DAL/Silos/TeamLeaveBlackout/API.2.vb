@@ -41,15 +41,12 @@ Namespace DAL.Silos.TeamLeaveBlackout
             'https://www.c-sharpcorner.com/UploadFile/1e5156/using-blockingcollection-in-C-Sharp/
 
             'Remove all items which have an expired Updated date time
-            CacheItemList.Where(
-           Function(cacheEntry)
-               ' Expiry is compared with local time, so an entry that expires exactly now already
-               ' counts as expired and is never returned.
-               Return cacheEntry.ExpiryDateTime <= Date.Now
-           End Function
-     ).ToList.ForEach(Sub(cacheEntry)
-                          CacheItemList.TryTake(cacheEntry)
-                      End Sub)
+            For n = 1 To CacheItemList.Count
+                ' Expiry is compared with local time, so an entry that expires exactly now already
+                ' counts as expired and is never returned.
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+            Next
 
 
             'Search registered cached list and obtain the last one

@@ -40,8 +40,9 @@ Public Class API
 
 		Try
 			'Expire the old cache item
-			For Each item In CacheItemList.Where(Function(ci As CacheItem) ci.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			'Select a current cache item (if it exists)

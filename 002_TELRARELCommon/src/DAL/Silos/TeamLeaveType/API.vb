@@ -46,13 +46,10 @@ Namespace DAL.Silos.TeamLeaveType
                 'https://www.c-sharpcorner.com/UploadFile/1e5156/using-blockingcollection-in-C-Sharp/
 
                 'Remove all items which have an expired Updated date time
-                For Each item In CacheItemList.Where(
-                    Function(cacheEntry)
-                        ' An entry whose expiry equals the current time counts as expired.
-                        Return cacheEntry.ExpiryDateTime <= Date.Now
-                    End Function
-                )
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    ' An entry whose expiry equals the current time counts as expired.
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Search registered cached list and obtain the last one

@@ -50,8 +50,9 @@ Public Class API
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
-      For Each cacheItem In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(cacheItem)
+      For n = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Items are checked newest expiry first, so the most recently cached match wins.

@@ -47,9 +47,9 @@ Namespace DAL.Silos.TemplateFile
             Try
 
                 'Remove expired items from the general collection
-                Dim expiredItems = From item In Me.CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-                For Each expiredItem In expiredItems
-                    Me.CacheItemList.TryTake(expiredItem)
+                For n = 1 To Me.CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 Dim cacheResultInUse As CacheItem = Nothing

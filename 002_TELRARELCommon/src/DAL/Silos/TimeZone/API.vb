@@ -35,8 +35,9 @@ Public Class API
 
 		Try
 
-			For Each oCacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(oCacheItem)
+			For n = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Uses the unexpired item with the latest expiry. If none exists, oReturn keeps its

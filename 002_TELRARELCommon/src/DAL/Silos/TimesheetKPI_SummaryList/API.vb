@@ -57,11 +57,12 @@ Public Class API
 
             ' Clean up cache : remove expired items
 
-            For Each expiredItem In (From item In Me.CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
+            For n = 1 To Me.CacheItemList.Count
                 ' Expired items are removed before matching, so stale data is never served. Expiry
                 ' is only checked when Get is called.
-                Me.CacheItemList.TryTake(expiredItem)
-            Next expiredItem
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
+            Next
 
             ' Check if cacheitem exists
 

@@ -33,8 +33,9 @@ Namespace DAL.Silos.Timesheet_List
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         ' Expired entries are removed before matching, so a stale entry can never be reused.
-        For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         ' Entries with the latest expiry are checked first, so the newest matching entry wins.
         For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)

@@ -35,8 +35,9 @@ Namespace DAL.Silos.TopData_TaxReturn
             TELRAREL.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                For Each dbr As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(dbr)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Reuses the item with the latest expiry. When the list is empty, ret stays the

@@ -40,8 +40,9 @@ Public Class API
 
             ' Purge cached items if expired
             '------------------------------
-            For Each item As CacheItem In (From item1 As CacheItem In CacheItemList Where item1.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Get latest cached item so we can inspect its expiry settings if it exists

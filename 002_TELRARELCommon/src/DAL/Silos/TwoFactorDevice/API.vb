@@ -73,8 +73,9 @@ Namespace DAL.Silos.TwoFactorDevice
                 End If
 
                 'remove expired items
-                For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'find item if it exists in the list

@@ -63,9 +63,9 @@ Public Class API
             
             ' Expired items are removed before the lookup, so an item whose expiry is at or before
             ' now is never served.
-            For Each item In (From ci In CacheItemList
-                                Where ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Items with the latest expiry are tried first, so the most recently loaded match

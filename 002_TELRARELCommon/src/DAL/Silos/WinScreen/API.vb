@@ -59,8 +59,9 @@ Namespace DAL.Silos.WinScreen
                         compositeUsername = SecurityResult.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                     End If
                 End If
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Entries are tried newest expiry first. A truncated entry does not hold every
                 ' row, so it is reused only for the exact same QuestionID. A complete entry cached

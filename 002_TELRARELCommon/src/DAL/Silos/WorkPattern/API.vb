@@ -42,8 +42,9 @@ Namespace DAL.Silos.WorkPattern
             Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each expired As CacheItem In (From entry In CacheItemList Where entry.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expired)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' This reuses the variable item, so it becomes the entry with the latest expiry.
                 ' On an empty cache it stays the new item with no MasterData.

@@ -63,8 +63,9 @@ Public Class API
         Try
 
             ' Maintenance
-            For Each item In (From cacheitem In CacheItemList Where cacheitem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Entries with the latest expiry are checked first, so the most recently loaded
             ' matching entry is reused.

@@ -63,8 +63,9 @@ Namespace DAL.Silos.WorkflowAction_SimpleList
             Try
 
                 'Trim cache to just items that have not expired
-                For Each cacheItem In From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(cacheItem)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Try and find a match

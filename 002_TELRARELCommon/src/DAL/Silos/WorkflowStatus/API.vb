@@ -44,8 +44,9 @@ Namespace DAL.Silos.WorkflowStatus
 			RENNONOR.LastActivityDateTime = DateTime.Now
 			Try
 				'Delete cache items that have expired (ie are one second or beyond "out by date")
-				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(expiredItem)
+				For n = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				'check cache (try get from cache but only when the cache requirement/need is an exact match)

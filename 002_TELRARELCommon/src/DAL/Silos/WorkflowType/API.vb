@@ -40,8 +40,9 @@ Namespace DAL.Silos.WorkflowType
 
 			Try
 
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item) 'remove any expired cache item
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken) 'remove any expired cache item
                 Next
 
                 ' Newest entries are checked first, so the latest matching load wins.

@@ -65,8 +65,9 @@ Namespace DAL.Silos.YNAnswer
                     LockedWebUser = data.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
-                For Each expired As CacheItem In (From entry In CacheItemList Where entry.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expired)
+                For n = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Entries are checked newest first, and the first compatible one wins.
