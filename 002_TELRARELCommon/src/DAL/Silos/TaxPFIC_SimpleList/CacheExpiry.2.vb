@@ -1,6 +1,6 @@
 Namespace DAL.Silos.TaxPFIC_SimpleList
 
-Public Class CacheExpiry
+Partial Public Class CacheExpiry
 
 
 
