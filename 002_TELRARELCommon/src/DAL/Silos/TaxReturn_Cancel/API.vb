@@ -59,7 +59,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
                 Dim changeLogHelper As New ChangeLogHelper(False, False, True)
 
                 ' Read before the procedure runs, so the change log gets the name as it stood
-                ' before the cancel or undo; the first row is assumed present.
+                ' before the cancel or undo; Nothing when it found no row.
                 Dim selectResult As CacheItem = RENNONOR.DataLayer.TaxReturn.Get(TaxReturnID)
 
                 'Get affected wc items for change log
@@ -123,7 +123,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
                                                                                                 4,
                                                                                                 changeLogHelper.ChangeText,
                                                                                                 TaxReturnID,
-                                                                                                selectResult.Data.Rows(0).Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
+                                                                                                selectResult.Data.SafeRows(0)?.Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
                                                                                                 WC_ID,
                                                                                                 Assignment,
                                                                                                 9180,
