@@ -111,7 +111,7 @@ Namespace DAL.Silos.TaxReturn_Complete
                                                       4,
                                                       chgLogger.ChangeText,
                                                       TaxReturnID,
-                                                      tofield.Data.Rows(0).Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME),
+                                                      tofield.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME),
                                                       sendToClientID, subPageCode, 9134, Nothing, Nothing, Nothing)
                     End If
 
