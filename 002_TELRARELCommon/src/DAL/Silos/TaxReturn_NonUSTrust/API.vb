@@ -115,9 +115,9 @@ Namespace DAL.Silos.TaxReturn_NonUSTrust
           ' The ID is the clock in 100-nanosecond ticks, so loads in the same tick get the same
           ' ID.
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ADG.TaxReturn_NonUSTaxPaid)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ADG.TaxReturn_NonUSTaxPaid)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ADG.TaxReturn_NonUSTaxPaid)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ADG.TaxReturn_NonUSTrust)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ADG.TaxReturn_NonUSTrust)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ADG.TaxReturn_NonUSTrust)
 
           Dim conn As New Framework.Connection,
               cmd As SqlCommand,
