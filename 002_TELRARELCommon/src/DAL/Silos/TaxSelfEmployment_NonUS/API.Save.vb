@@ -129,7 +129,7 @@ Partial Public Class API
           ' new values and no changes would be found.
           changeLogResult = RENNONOR.DataLayer.TaxSelfEmployment.Get(TaxSelfEmploymentID, WebUID)
           If Not changeLogResult.Success Then
-            procResult.Finalise(Nothing, Nothing, changeLogResult.ExtendedErrorMessage, Nothing, Nothing, False)
+            procResult.Finalise(CreatedBy, Nothing, changeLogResult.ExtendedErrorMessage, Nothing, Nothing, False)
             Return procResult
           End If
           ' If the row is not found, the old values stay Nothing and the comparison behaves like
