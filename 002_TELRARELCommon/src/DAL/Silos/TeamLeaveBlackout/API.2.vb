@@ -50,10 +50,17 @@ Namespace DAL.Silos.TeamLeaveBlackout
 
 
             'Search registered cached list and obtain the last one
-            Dim Item = New CacheItem
-            ' Only the entry with the latest expiry is used. On an empty list, Item stays a new
-            ' CacheItem with no MasterData, and that triggers a fresh load.
+            Dim Item = L_Item
+            ' Only the matching entry with the latest expiry is used. When none matches, Item stays
+            ' L_Item with the caller's filters and no MasterData, and that triggers a fresh load.
             For Each oItem In CacheItemList.
+                Where(
+                    Function(cacheEntry)
+                        Return Object.Equals(cacheEntry.TeamLeaveBlackoutID, L_Item.TeamLeaveBlackoutID) AndAlso
+                            Object.Equals(cacheEntry.FilterFromDate, L_Item.FilterFromDate) AndAlso
+                            Object.Equals(cacheEntry.FilterToDate, L_Item.FilterToDate)
+                    End Function
+                ).
                 OrderByDescending(
                     Function(cacheEntry)
                         Return cacheEntry.ExpiryDateTime
