@@ -354,6 +354,7 @@ Public Class CCHAxcessHelper
         ' The total comes from the first page only, and the loop ends once that many returns have
         ' been collected. For example, a TotalCount of 250 with pages of 100 gives PageIndex 1, 2
         ' and 3, returning 100, 100 and 50. A TotalCount of 0 ends the loop after one request.
+        ' An empty page ends it too, as when returns leave CCH between pages.
         Do Until (totalRecordCount.HasValue AndAlso
                          taxReturnInfoList.Count >= totalRecordCount.Value)
 
@@ -377,9 +378,12 @@ Public Class CCHAxcessHelper
                 totalRecordCount = getAllDeserializeResult.Result.TotalCount
             End If
 
-            If getAllDeserializeResult.Result.Returns IsNot Nothing Then
-                taxReturnInfoList.AddRange(getAllDeserializeResult.Result.Returns)
+            If getAllDeserializeResult.Result.Returns Is Nothing OrElse
+                Not getAllDeserializeResult.Result.Returns.Any Then
+                Exit Do
             End If
+
+            taxReturnInfoList.AddRange(getAllDeserializeResult.Result.Returns)
 
         Loop
 
@@ -1204,8 +1208,10 @@ Public Class CCHAxcessHelper
                 logLine.Contains("Changes to the return") OrElse
                 logLine.Contains("Any changes to the tax") OrElse
                 (logLine.Contains("Exception thrown while importing") AndAlso
+                logLines.ToList.IndexOf(logLine) + 1 < logLines.Length AndAlso
                 logLines(logLines.ToList.IndexOf(logLine) + 1).Contains("InvalidDataAtReturnDetailsLevel")) OrElse
                 (logLine.Contains("InvalidDataAtReturnDetailsLevel") AndAlso
+                logLines.ToList.IndexOf(logLine) > 0 AndAlso
                 logLines(logLines.ToList.IndexOf(logLine) - 1).Contains("Exception thrown while importing")) Then
                 Continue For
             End If
@@ -1425,7 +1431,7 @@ Public Class CCHAxcessHelper
 
         Dim checkClientExistsDeserializeResult = DeserializeHttpResponseBody(Of ClientSearchResponse)(checkClientExistsResult.ResponseBody, "check Client")
         If checkClientExistsDeserializeResult.IsError Then
-            Return checkClientExistsDeserializeResult
+            Return New APIError(Of Boolean)(checkClientExistsDeserializeResult.ErrorMessage)
         End If
 
         Dim clientSearchResponse = checkClientExistsDeserializeResult.Result
@@ -1535,11 +1541,11 @@ Public Class CCHAxcessHelper
             DataLayer.Client_CCHExport.Get(clientID)
 
         If Not clientExportDataCache.Success Then
-            Return New APIError(Of ClientIndividual)(clientExportDataCache.ExtendedErrorMessage)
+            Return New APIError(Of Client)(clientExportDataCache.ExtendedErrorMessage)
         End If
 
         If Not clientExportDataCache.IsSingleRow Then
-            Return New APIError(Of ClientIndividual)(clientExportDataCache.SingleRowDataErrorMessage)
+            Return New APIError(Of Client)(clientExportDataCache.SingleRowDataErrorMessage)
         End If
 
         Dim row = clientExportDataCache.Data.Rows(0)
@@ -1554,7 +1560,7 @@ Public Class CCHAxcessHelper
                   End Function).SingleOrDefault
 
         If clientOffice Is Nothing Then
-            Return New APIError($"* '{officeName}' is not an available office in CCH")
+            Return New APIError(Of Client)($"* '{officeName}' is not an available office in CCH")
         End If
 
         ' A client with no CCH record is created from the row. IsNew makes SendClient POST it
@@ -2376,6 +2382,13 @@ Public Class CCHAxcessHelper
                     httpResult.StatusCode = Net.HttpStatusCode.InternalServerError OrElse
                     httpResult.StatusCode = Net.HttpStatusCode.Unauthorized OrElse
                     httpResult.StatusCode = 429 Then
+
+                    ' A 401 to Login's own Authenticate request refuses the credentials: a re-login
+                    ' would post them again through Login, which recurses. It goes back to Login,
+                    ' which records the failure.
+                    If httpResult.StatusCode = Net.HttpStatusCode.Unauthorized AndAlso TypeOf obj Is CCHCredential Then
+                        Return httpResult
+                    End If
 
                     Dim httpRetryWaitTimeResult = HTTPRetryWaitTime(httpResult, "attempting to re-login to post to CCH")
 
