@@ -80,8 +80,8 @@ Namespace Helpers.CCHAxcess.Models
             Me.CountryName = countryName
         End Sub
         ''' <summary>
-        ''' Nothing compares unequal. Every property except StateCode is compared, so two addresses
-        ''' that differ only in StateCode are equal. Dates must match to the tick, because
+        ''' Nothing compares unequal. Every property is compared, so two addresses that differ
+        ''' in any property, StateCode included, are unequal. Dates must match to the tick, because
         ''' Date.Compare has to return 0.
         ''' </summary>
         Public Overloads Function Equals(other As ClientAddress) As Boolean Implements IEquatable(Of ClientAddress).Equals
@@ -107,6 +107,7 @@ Namespace Helpers.CCHAxcess.Models
                                              IsMailingAddress = other.IsMailingAddress AndAlso
                                              IsPrimary = other.IsPrimary AndAlso
                                              GeneralHelpers.ExactMatch(EmployeePlanSubEntityTypeCd, other.EmployeePlanSubEntityTypeCd) AndAlso
+                                             GeneralHelpers.ExactMatch(StateCode, other.StateCode) AndAlso
                                              GeneralHelpers.ExactMatch(AptOrSuiteNo, other.AptOrSuiteNo) AndAlso
                                              GeneralHelpers.ExactMatch(CountryName, other.CountryName)
             )
