@@ -98,8 +98,8 @@ Namespace Helpers.CCHAxcess.Models
         ''' <summary>
         ''' Returns False for Nothing, and AndAlso stops there before any member of other is read.
         ''' The dates are compared with DateTime.Compare, which looks only at ticks, so two values
-        ''' with equal ticks but a different Kind count as equal. CountryCode is not part of this
-        ''' comparison, so two phones that differ only there are equal.
+        ''' with equal ticks but a different Kind count as equal. CountryCode is part of this
+        ''' comparison, so two phones that differ only there are not equal.
         ''' </summary>
         Public Overloads Function Equals(other As ClientPhone) as Boolean Implements System.IEquatable(Of ClientPhone).Equals
             Return Not other Is Nothing AndAlso
@@ -116,6 +116,7 @@ Namespace Helpers.CCHAxcess.Models
                    GeneralHelpers.ExactMatch(Number, other.Number) AndAlso
                    GeneralHelpers.ExactMatch(Extension, other.Extension) AndAlso
                    GeneralHelpers.ExactMatch(PhoneType, other.PhoneType) AndAlso
+                   GeneralHelpers.ExactMatch(CountryCode, other.CountryCode) AndAlso
                    IsSIPNumber = other.IsSIPNumber AndAlso
                    IsPrimary = other.IsPrimary AndAlso
                    GeneralHelpers.ExactMatch(EmployeePlanSubEntityTypeCd, other.EmployeePlanSubEntityTypeCd)
