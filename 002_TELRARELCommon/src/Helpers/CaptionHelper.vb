@@ -34,17 +34,9 @@ Namespace Helpers
                     For Each keyword As String In _keywords
                         If item.Caption.Contains(KEYWORDOPEN + keyword + KEYWORDCLOSE) Then item.HasKeyword = True
                     Next
-                    ' support for double slash in captions for new lines
-                    If item.Caption.Contains("//") Then
-                        Dim doubleSlashIndex As Integer = item.Caption.IndexOf("//")
-                        If doubleSlashIndex > -1 Then
-                            ' The index-0 test comes first so that Substring is never called with
-                            ' -1.
-                            If (doubleSlashIndex = 0) OrElse Not item.Caption.Substring(doubleSlashIndex - 1, 1) = ":" Then
-                                item.Caption = item.Caption.Replace("//", vbNewLine)
-                            End If
-                        End If
-                    End If
+                    ' support for double slash in captions for new lines. A "//" after a colon
+                    ' belongs to a web address ("https://") and stays.
+                    item.Caption = System.Text.RegularExpressions.Regex.Replace(item.Caption, "(?<!:)//", vbNewLine)
                 End If
                 ' CellID wins over ScreenControlID, so a row with both goes only to the view-cell
                 ' list. A row with neither is dropped.
@@ -242,7 +234,7 @@ Namespace Helpers
                             Dim clientRow As DataRow = GeneralHelpers.SafeRows(RENNONOR.DataLayer.Client.Get(clientID, webUID).Data, 0)
                             value = clientRow?.Field(Of String)(DAL.Silos.Client.Fields.COMPANYNAME)
                         ElseIf taxYear.HasValue Then
-                            value = CStr(GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxThreshold_CaptionHelper.Get(taxYear).Data, 0)?.Item(keyword))
+                            value = Convert.ToString(GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxThreshold_CaptionHelper.Get(taxYear).Data, 0)?.Item(keyword))
                         End If
                         caption = caption.Replace(KEYWORDOPEN + keyword + KEYWORDCLOSE, value)
                     End If
