@@ -23,7 +23,7 @@ Namespace Helpers.FileImportHelper
                     Dim header = row(cell)
                     'This could add duplicate column names, but for now lets keep it
                     _importFileModel.AddColumn(
-                        conformSQLFieldName(If(header, $"Column{cell}")), If(_importFileModel.HeaderRowNo Is Nothing, Nothing, header), GetType(String), Nothing, False)
+                        conformSQLFieldName(If(_importFileModel.HeaderRowNo Is Nothing OrElse String.IsNullOrWhiteSpace(header), $"Column{cell}", header)), If(_importFileModel.HeaderRowNo Is Nothing, Nothing, header), GetType(String), Nothing, False)
                 Next
                 ' These three columns are always appended last. Import assumes exactly three of
                 ' them after the file columns.
@@ -92,10 +92,11 @@ Namespace Helpers.FileImportHelper
                 ' Example: StartRowNo 2 starts at line index 1 and records RowNo 2.
                 Dim recordNo As Integer = _importFileModel.StartRowNo - 1
                 Dim rowNo = recordNo + 1
-                Dim rowIsEmpty As Boolean = False
 
                 For row = recordNo To fileRows.Count - 1
                     Dim values() As String = fileRows(row).Split(CChar(","))
+                    ' A line with no value in any cell (blank, or only commas) is skipped.
+                    Dim rowIsEmpty As Boolean = values.All(Function(v) String.IsNullOrWhiteSpace(v))
                     cellInErrorText = ""
                     Dim rowInError As Boolean = False
                     Dim importRow As DataRow = _importData.NewRow
@@ -109,11 +110,10 @@ Namespace Helpers.FileImportHelper
                            ic.FieldName <> "ErrorMessage" AndAlso
                            ic.FieldName <> "IsValid" Then
 
-                            ' A whitespace-only cell counts as empty. A line with fewer cells than
-                            ' expected throws here and ends the whole import.
-                            If Not String.IsNullOrWhiteSpace(values(colNo)) Then
+                            ' A whitespace-only cell counts as empty. A non-empty line with fewer cells
+                            ' than expected throws here and ends the whole import.
+                            If Not rowIsEmpty AndAlso Not String.IsNullOrWhiteSpace(values(colNo)) Then
                                 importValue = values(colNo)
-                                rowIsEmpty = False
                             End If
 
                             ' An empty optional cell leaves the column DBNull.
