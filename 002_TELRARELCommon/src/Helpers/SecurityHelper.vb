@@ -11,9 +11,10 @@ Public Class SecurityHelper
 
     ''' <summary>
     ''' Runs the security steps in a fixed order and returns the first result that is a critical
-    ''' error, skipping every later step. Deployment runs rebuild SQL Server users and password
-    ''' state. Scheduled runs send pending reset, verification and two factor emails instead. The
-    ''' result of the final policy step is returned as it is.
+    ''' error, skipping every later step except putting back dropped role memberships. Deployment
+    ''' runs rebuild SQL Server users and password state. Scheduled runs send pending reset,
+    ''' verification and two factor emails instead. The result of the final policy step is returned
+    ''' as it is.
     ''' </summary>
     Public Shared Function ProcessAllSecurity(
         ByRef appDbService As AppDBService,
@@ -38,8 +39,9 @@ Public Class SecurityHelper
         End If
 
         ' Memberships are removed ahead of ProcessAllRoles because SQL Server refuses DROP ROLE
-        ' while a role still has members. They are only put back by SQLRoleMemberAddAll after
-        ' missing users have been created, so newly created users receive them too.
+        ' while a role still has members. They are put back by SQLRoleMemberAddAll after
+        ' missing users have been created, so newly created users receive them too, or before
+        ' returning when a later step fails.
         AddInfo.Invoke("Dropping all Role Memberships ...", True)
         result = SQLRoleMemberDropAll(appDbService)
         If result.IsCriticalError Then
@@ -49,6 +51,7 @@ Public Class SecurityHelper
         AddInfo.Invoke("Processing all Roles ...", True)
         result = ProcessAllRoles(appDbService)
         If result.IsCriticalError Then
+            SQLRoleMemberAddAll(appDbService)
             Return result
         End If
 
@@ -61,6 +64,7 @@ Public Class SecurityHelper
             If sqlServerUserList Is Nothing Then
                 Dim sqlServerUserListCacheItem = RENNONOR.DataLayer.DBUser_SQLServerList.Get(False)
                 If Not sqlServerUserListCacheItem.Success Then
+                    SQLRoleMemberAddAll(appDbService)
                     Return New Structures.JobHelperResult(sqlServerUserListCacheItem.ExtendedErrorMessage)
                 End If
                 ' Lowercased so it matches the lowercased login names compared in
@@ -71,6 +75,7 @@ Public Class SecurityHelper
             AddInfo.Invoke("Clearing inactive Logins ...", True)
             result = ClearInactiveLogins(appDbService, sqlServerUserList, AddInfo, AddWarning)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
         End If
@@ -81,6 +86,7 @@ Public Class SecurityHelper
         AddInfo.Invoke("Checking for missing Logins ...", True)
         result = CheckForMissingLogins(appDbService, AddInfo, AddWarning, AddError)
         If result.IsCriticalError Then
+            SQLRoleMemberAddAll(appDbService)
             Return result
         End If
 
@@ -88,30 +94,35 @@ Public Class SecurityHelper
             AddInfo.Invoke("Processing all Windows Users ...", True)
             result = ProcessAllSQLServerUsers(appDbService)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
 
             AddInfo.Invoke("Processing all User Passwords ...", True)
             result = ProcessDBUserPassword(appDbService)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
         Else
             AddInfo.Invoke("Processing Password Resets ...", True)
             result = ProcessPasswordResets(appDbService, AddInfo, AddError)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
 
             AddInfo.Invoke("Processing Email Address Verification Requests ...", True)
             result = ProcessEmailVerificationRequests(appDbService, AddInfo, AddError)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
 
             AddInfo.Invoke("Processing Two Factor Authentication Setup Emails ...", True)
             result = ProcessTwoFactorSetupEmails(appDbService, AddInfo, AddError)
             If result.IsCriticalError Then
+                SQLRoleMemberAddAll(appDbService)
                 Return result
             End If
         End If
@@ -121,6 +132,7 @@ Public Class SecurityHelper
         AddInfo.Invoke("Checking for missing Users ...", True)
         result = CreateMissingUsers(appDbService, AddWarning)
         If result.IsCriticalError Then
+            SQLRoleMemberAddAll(appDbService)
             Return result
         End If
 
@@ -368,7 +380,7 @@ Public Class SecurityHelper
     ''' <summary>
     ''' Turns CHECK_POLICY off on every policy-checked SQL login whose name starts with the
     ''' lowercased namespace followed by an underscore. This matches how ProcessUser creates logins
-    ''' outside Azure. The step stops at the first failure.
+    ''' outside Azure. On Azure the step does nothing. The step stops at the first failure.
     ''' </summary>
     Private Shared Function CheckLoginPasswordPolicy(ByRef appDbService As AppDBService, AddInfo As Action(Of String, Boolean)) As Structures.JobHelperResult
 
@@ -379,6 +391,11 @@ Public Class SecurityHelper
             appDbService.DBConnection.AppDbCredentials.UserName,
             appDbService.DBConnection.AppDbCredentials.Password
             )
+
+        If masterDBService.IsAzure Then
+            masterDBService.CloseConn()
+            Return New Structures.JobHelperResult
+        End If
 
         Dim logins As DAL.Framework.CacheItem = masterDBService.ExecuteSqlSelect(
             "SELECT Name As LoginName FROM sys.sql_logins WHERE is_policy_checked = 1" &
@@ -499,6 +516,7 @@ Public Class SecurityHelper
                     End If
 
                 End If
+                dbService.CloseConn()
 
             End If
 
@@ -821,7 +839,7 @@ Public Class SecurityHelper
             )
         Dim loginsCacheItem As DAL.Framework.CacheItem = masterDBService.ExecuteSqlSelect(
                 "SELECT Name As LoginName FROM sys.sql_logins WHERE type_desc = 'SQL_LOGIN'" &
-                $" AND name COLLATE DATABASE_DEFAULT LIKE ('{EscapeSqlLiteral(appNamespaceLower)}_%')")
+                $" AND name COLLATE DATABASE_DEFAULT LIKE ('{EscapeSqlLiteral(appNamespaceLower)}\_%') ESCAPE '\'")
         If Not loginsCacheItem.Success Then
             masterDBService.CloseConn()
             Return New Structures.JobHelperResult(loginsCacheItem.ExtendedErrorMessage)
@@ -1234,8 +1252,8 @@ Public Class SecurityHelper
         ' through to the Else branch.
         If twoFactorTypeID = 2 Then
             Dim twoFactorSecretKey As String = GetTwoFactorSecretKey(dbUserID)
-            If twoFactorSecretKey Is Nothing Then
-                Return Nothing
+            If String.IsNullOrEmpty(twoFactorSecretKey) Then
+                Return New Structures.JobHelperResult("The Authenticator Access Code could not be validated: Two Factor Secret Key is not configured")
             End If
             ' Spaces are removed, so a code typed as "123 456" still validates.
             If Not (New TwoFactorAuthenticator).ValidateTwoFactorPIN(twoFactorSecretKey, twoFactorAccessCode.Replace(" ", ""), False) Then
