@@ -385,17 +385,20 @@ Namespace Jobs
             End If
 
             ' The key/value form needs "@name = " exactly, case-sensitive, with single spaces
-            ' around "=". Otherwise the whole text must be JSON or JObject.Parse throws. In JSON
-            ' the key is matched as given, ignoring case.
+            ' around "=". Otherwise text starting with "{" must be JSON or JObject.Parse throws,
+            ' and other text gives the default. In JSON the key is matched with or without the
+            ' leading "@", ignoring case.
             Dim search As String = $"@{fieldName} = "
             Dim value As Object
             If ParameterText.ToString.Contains(search) Then
                 Dim index As Integer = ParameterText.IndexOf(search) + search.Length
                 value = TrimBeforeFirst(ParameterText.Substring(index, ParameterText.Length - index), "@").Trim()
-            Else
+            ElseIf ParameterText.TrimStart().StartsWith("{") Then
                 Dim json As JObject = JObject.Parse(ParameterText)
 
-                value = json.GetValue(fieldName, StringComparison.OrdinalIgnoreCase)?.Value(Of String)
+                value = If(json.GetValue("@" & fieldName, StringComparison.OrdinalIgnoreCase), json.GetValue(fieldName, StringComparison.OrdinalIgnoreCase))?.Value(Of String)
+            Else
+                value = Nothing
             End If
 
             ' A missing or empty value, or the literal "NULL", gives the default of T, for example
@@ -406,10 +409,9 @@ Namespace Jobs
                 If GetType(T) = GetType(String) Then
                     Return value
                 ElseIf GetType(T) = GetType(DateTime?) Then
-                    ' Only this exact layout parses. hh is the 12-hour field (01-12) with no
-                    ' AM/PM, and other text throws FormatException here instead of returning
-                    ' Nothing.
-                    Return CType(CObj(DateTime.ParseExact(value.ToString, "MM/dd/yyyy hh:mm:ss", Globalization.DateTimeFormatInfo.InvariantInfo)), T)
+                    ' Only this exact layout parses. HH is the 24-hour field (00-23), and other
+                    ' text throws FormatException here instead of returning Nothing.
+                    Return CType(CObj(DateTime.ParseExact(value.ToString, "MM/dd/yyyy HH:mm:ss", Globalization.DateTimeFormatInfo.InvariantInfo)), T)
                 Else
                     Dim returnValue As T
                     ' Other types go through their TypeConverter, and a value that does not
