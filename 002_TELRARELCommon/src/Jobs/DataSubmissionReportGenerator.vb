@@ -79,6 +79,7 @@ Namespace Jobs
 																			   extension:=extension,
 																			   clientID:=clientID,
 																			   folderID:=Nothing)
+				If IO.File.Exists(fileNamePath) Then IO.File.Delete(fileNamePath)
 				If hr.IsCriticalError Then
 					AddError($"An error occurred while uploading the file:{vbCrLf}{vbCrLf}* {hr.CriticalErrorMessage}")
 					Continue For
