@@ -55,7 +55,7 @@ Namespace Jobs
         jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
         ' Names whichever key was used in the lookup and the upper-cased application database
         ' name, so the message points at the schedules to deploy.
-        jobExecution.JobExecutionResult.JobErrorMessage = $"The DBScheduleJob record for {If(jobDefID.HasValue, $"JobDefID = {jobDefID}", $"JobID = {jobID}")} could not be found, please deploy {DataLayer.DBConnection.AppDbCredentials.Database.ToUpper()} Schedules"
+        jobExecution.JobExecutionResult.JobErrorMessage = $"The DBScheduleJob record for {If(jobID.HasValue, $"JobID = {jobID}", $"JobDefID = {jobDefID}")} could not be found, please deploy {DataLayer.DBConnection.AppDbCredentials.Database.ToUpper()} Schedules"
       Else
         With scheduleJobCacheItem.Data.Rows(0)
           ' These overrides change only the loaded row. They must stay above the JobExecution
