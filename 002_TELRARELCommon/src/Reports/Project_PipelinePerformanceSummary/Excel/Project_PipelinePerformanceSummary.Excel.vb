@@ -61,7 +61,7 @@ Namespace Reports.Project_PipelinePerformanceSummary.Excel
 
             ' Both percentage columns stay out of the Total row, since summed row percentages are
             ' not an overall share. p1 expects a fraction: 0.4 shows as 40.0%.
-            grid.AddColumn(Project_PipelinePerformanceSummaryList.Fields.PROJECTPERCENT, ColumnType.Integer, ColumnSummaryType.None,
+            grid.AddColumn(Project_PipelinePerformanceSummaryList.Fields.PROJECTPERCENT, ColumnType.Decimal, ColumnSummaryType.None,
                            alignmentH:=AlignmentH.Centre,
                            headerText:="%",
                            dataFormatString:="{0:p1}",
@@ -74,7 +74,7 @@ Namespace Reports.Project_PipelinePerformanceSummary.Excel
                            dataFormatString:="{0:n0}",
                            width:=ReportDefaultWidths.InBatch)
 
-            grid.AddColumn(Project_PipelinePerformanceSummaryList.Fields.PROJECTTAXYEARPERCENT, ColumnType.Integer, ColumnSummaryType.None,
+            grid.AddColumn(Project_PipelinePerformanceSummaryList.Fields.PROJECTTAXYEARPERCENT, ColumnType.Decimal, ColumnSummaryType.None,
                            alignmentH:=AlignmentH.Centre,
                            headerText:="%",
                            dataFormatString:="{0:p1}",
