@@ -66,7 +66,7 @@ Public Class Report
       .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.QUESTIONTEXT, columnWidth:=200, headingName:="Question Set")
       .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.SCREENFULLCAPTION, columnWidth:=200, headingName:="Web Screen")
       .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.COLUMNNAME, columnWidth:=200, headingName:="Field Name")
-      .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.SHORTCAPTION, columnWidth:=150, headingName:="Caption")
+      .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.SHORTCAPTION, columnWidth:=150, headingName:="Short Caption")
       .AddColumn(DAL.Silos.TaxReturnTypeCaption_All.Fields.CAPTION, columnWidth:=250, headingName:="Caption")
       ' The line break splits the heading so it fits the 60-wide column. The next two columns do
       ' the same.
