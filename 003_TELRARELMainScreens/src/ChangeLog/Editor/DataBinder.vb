@@ -64,7 +64,12 @@ Public Class DataBinder
         End If
 
 
-        LoadScreenData()
+        Try
+            LoadScreenData()
+        Catch
+            WFSV.IsSuppressEvents = False
+            Throw
+        End Try
         ' Events are switched back on before the early exit so they are not left suppressed.
         If _cfg.IsAbortAndClose Then
             WFSV.IsSuppressEvents = False
