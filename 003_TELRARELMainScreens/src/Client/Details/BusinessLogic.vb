@@ -878,9 +878,9 @@ Namespace Client.Details
 							Exit Sub
 						End If
 					Catch ex As Exception
-						' A throwing pre-save hook is only logged. No save happens and no message
-						' is shown.
+						' A throwing pre-save hook is logged and reported, and no save happens.
 						MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\Client\Client.Details\BusinessLogic.vb", NameOf(MainSaveButton_Click))
+						MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 						Exit Sub
 					End Try
 
