@@ -152,6 +152,7 @@ Public Class DataBinder
 			' Events stay suppressed while the values and lists are reset. They are turned back on
 			' before the filter button permission is worked out.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			'Initialise
 			If Not _cfg.IsInitialised Then
@@ -198,7 +199,9 @@ Public Class DataBinder
 				.IsActiveFilterCheckBox.IsChecked = True
 			End If
 
-			WFSV.IsSuppressEvents = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 
 
 			'Handle runtime permissions
