@@ -118,6 +118,7 @@ Public Class DataBinder
             ' Setting SelectedValue and calling Initialize below would otherwise fire the combo
             ' change handlers while the lists are half built.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Filters are cleared only on first load; a later refresh keeps the user's selections.
             If Not _cfg.IsInitialised Then
@@ -170,7 +171,9 @@ Public Class DataBinder
 
             ClientIDFilterSelector_SetDisplayValue()
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            Finally
+                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button stays disabled until at least one filter is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
