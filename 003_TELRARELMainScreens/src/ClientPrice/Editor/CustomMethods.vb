@@ -305,6 +305,8 @@ Namespace ClientPrice.Editor
                         RENNONOR.DataLayer.Project_List.Get(
                             Nothing, .ClientID, .CalendarYear - 1, Nothing, Nothing, .ProjectTypeIDComboBox.SelectedValue)
 
+                    If Not result.Success Then Return New Structures.CustomMethodError(result)
+
                     If Not result.IsEmpty Then
                         .FormQtyTextBox.Value = GeneralHelpers.Max(Of Integer)(result.Data, DAL.Silos.Project_List.Fields.FORMQTY)
                     End If
