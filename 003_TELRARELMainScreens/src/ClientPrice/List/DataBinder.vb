@@ -142,6 +142,7 @@ Namespace ClientPrice.List
 
             ' Stops filter change events from firing while the combo boxes are rebuilt and preset.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
             ' Defaults are only applied on first load. Later calls keep the user's current
             ' selections.
             If _cfg.IsInitialised = False Then
@@ -224,7 +225,9 @@ Namespace ClientPrice.List
             ' the matching client name.
             ClientIDFilterSelector_SetDisplayValue()
 
+            Finally
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filters_IsValid also sets or clears the validation label, so this call updates that
             ' message as well.
