@@ -13,10 +13,10 @@ Public Class Configuration
     Private _businessLogic As BusinessLogic
     Private _controller As Controller
     ''' <summary>
-    ''' Defaults to True, so the content panel shows on the first Refresh with valid filters unless
-    ''' something clears this first.
+    ''' Defaults to False, so the content panel stays hidden on the first Refresh with valid filters
+    ''' until the Filter button is clicked or spawn filter values set this.
     ''' </summary>
-    Private _IsFilterButtonClicked As Boolean = True
+    Private _IsFilterButtonClicked As Boolean = False
     Private _SpawnParameters As SpawnParameters
 
 #End Region
@@ -75,7 +75,7 @@ Public Class Configuration
         Get
             ' Compares by control name, so any active control named "CancelButton" on the content
             ' panel counts.
-            Return (Screen.ActiveControl.Name = "CancelButton")
+            Return (Screen.ActiveControl IsNot Nothing AndAlso Screen.ActiveControl.Name = "CancelButton")
         End Get
     End Property
 
