@@ -623,9 +623,9 @@ Namespace DBFragmentField.Details
             With _cfg.Fields
                 ' A disabled grid or one with no data never blocks saving.
                 If .DBFragmentFieldGrid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse .DBFragmentFieldGrid.Data Is Nothing Then Return True
-                ' A missing validity flag counts as invalid: CBool of an empty Boolean? gives
+                ' A missing validity flag counts as invalid: an empty Boolean? is read as
                 ' False. A row that has never been checked therefore blocks saving.
-                Dim hasInvalidRecords = .DBFragmentFieldGrid.Data.AsEnumerable().Any(Function(row) Not CBool(row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_ISVALID.ColumnName)))
+                Dim hasInvalidRecords = .DBFragmentFieldGrid.Data.AsEnumerable().Any(Function(row) Not row.Field(Of Boolean?)(Fields.DBFragmentFieldGrid_Columns.COLUMN_ISVALID.ColumnName).GetValueOrDefault())
                 Dim currentRow = .DBFragmentFieldGrid.CurrentRow(True)
                 ' When every stored flag passes but the grid has pending edits, the current row is
                 ' checked again directly. Its stored flag may not yet reflect the edit in
@@ -647,7 +647,7 @@ Namespace DBFragmentField.Details
         Public Function CCHTaxReturnWorksheetSectionGrid_IsValid() As Boolean
             With _cfg.Fields
                 If .CCHTaxReturnWorksheetSectionGrid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse .CCHTaxReturnWorksheetSectionGrid.Data Is Nothing Then Return True
-                Dim hasInvalidRecords = .CCHTaxReturnWorksheetSectionGrid.Data.AsEnumerable().Any(Function(row) Not CBool(row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISVALID.ColumnName)))
+                Dim hasInvalidRecords = .CCHTaxReturnWorksheetSectionGrid.Data.AsEnumerable().Any(Function(row) Not row.Field(Of Boolean?)(Fields.CCHTaxReturnWorksheetSectionGrid_Columns.COLUMN_ISVALID.ColumnName).GetValueOrDefault())
                 Dim currentRow = .CCHTaxReturnWorksheetSectionGrid.CurrentRow(True)
                 If Not hasInvalidRecords AndAlso .CCHTaxReturnWorksheetSectionGrid.IsDirty AndAlso currentRow IsNot Nothing Then
                     Return CCHTaxReturnWorksheetSectionGrid_RowIsValid(currentRow)
@@ -670,7 +670,7 @@ Namespace DBFragmentField.Details
         Public Function CCHTaxReturnFieldGrid_IsValid() As Boolean
             With _cfg.Fields
                 If .CCHTaxReturnFieldGrid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse .CCHTaxReturnFieldGrid.Data Is Nothing Then Return True
-                Dim hasInvalidRecords = .CCHTaxReturnFieldGrid.Data.AsEnumerable().Any(Function(row) Not CBool(row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISVALID.ColumnName)))
+                Dim hasInvalidRecords = .CCHTaxReturnFieldGrid.Data.AsEnumerable().Any(Function(row) Not row.Field(Of Boolean?)(Fields.CCHTaxReturnFieldGrid_Columns.COLUMN_ISVALID.ColumnName).GetValueOrDefault())
                 Dim currentRow = .CCHTaxReturnFieldGrid.CurrentRow(True)
                 If Not hasInvalidRecords AndAlso .CCHTaxReturnFieldGrid.IsDirty AndAlso currentRow IsNot Nothing Then
                     Return CCHTaxReturnFieldGrid_RowIsValid(currentRow)
