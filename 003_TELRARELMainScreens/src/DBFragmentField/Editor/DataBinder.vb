@@ -39,6 +39,7 @@ Namespace DBFragmentField.Editor
                 ' not taken as user edits. Any early exit must switch suppression off again, as
                 ' the abort exit below does inline.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
                 ' Only on first load are the fields cleared and the ID taken from the spawn
                 ' parameters. Later refreshes keep the current ID, including one assigned by a
                 ' save.
@@ -81,7 +82,9 @@ Namespace DBFragmentField.Editor
                 If .FragmentFieldID IsNot Nothing Then
                     .WorkSheetNameTextBox.Value = CacheItem.GetSingleValue(Of String)(Silos.DBFragmentField.Fields.WORKSHEETNAME, True)
                 End If
+                Finally
                 Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Cleared after filling so the loaded values count as unchanged.
                 IsDirty = False
