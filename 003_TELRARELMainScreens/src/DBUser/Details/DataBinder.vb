@@ -56,6 +56,7 @@ Public Class DataBinder
             ' Every assignment below runs with IsSuppressEvents set. It must be cleared on each
             ' exit path, as at the abort exit and at the end.
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not (_cfg.IsInitialised) Then
                 .DBUserID = Nothing
@@ -276,6 +277,10 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
             ' Loading values is not an edit, so the dirty flag is reset last.
             IsDirty = False
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
         End With
     End Sub
 
