@@ -175,6 +175,7 @@ Namespace DBUser_TeamMember.Details
             Dim f = _cfg.Fields
 
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Selections are cleared only on first load. On later calls the user's current filters
             ' are kept.
@@ -217,7 +218,9 @@ Namespace DBUser_TeamMember.Details
                                                    Common.DAL.Silos.DBUser_SimpleList.Fields.DBUSERID,
                                                    Common.DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            Finally
+                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button is enabled only when a team member is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
