@@ -271,7 +271,7 @@ Public Class API
             Dim param_TaxReturnID As Integer? = Nothing
             Dim param_USEmploymentStockOptionYNAnswerID As Integer? = Nothing
             Dim param_USEmploymentYNAnswerID As Integer? = Nothing
-            Dim param_ClientID As Integer? = Nothing
+            Dim param_ClientID As Integer? = ClientID
             Dim param_USEmploymentStockOptionFileYNAnswerID As Integer? = Nothing
 
             ' Old values are read before the save so Compare can see what changed. This Get may
