@@ -165,6 +165,8 @@ Namespace Global.TELRAREL.Main
         ''' </summary>
         Public Shared Sub ScreenCriticalError(configuration As Configuration)
             If configuration Is Nothing OrElse Not configuration.IsAbortAndClose Then Exit Sub
+            ' A screen that failed while filling its controls would leave change events off for all.
+            WFSV.IsSuppressEvents = False
             Dim abort As Object = If(CObj(configuration.AbortException), configuration.AbortMessage)
             Dim reported As Object = Nothing
             If _reportedAborts.TryGetValue(configuration, reported) AndAlso Equals(reported, abort) Then Exit Sub
