@@ -389,6 +389,7 @@ Namespace Config.Editor
                         ' An exception in a custom pre-save method is logged and also stops the
                         ' save.
                         MainForm.LogCustomMethodException(ex)
+                        MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                         Exit Sub
                     End Try
 

@@ -597,6 +597,7 @@ Namespace TaxReturnFile.Details
 
 			Catch ex As Exception
 				MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturnFile\TaxReturnFile.Details\BusinessLogic.vb", "MainSaveButton_Click")
+				MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 				Exit Sub
 			End Try
 

@@ -347,9 +347,10 @@ Public Class BusinessLogic
 						Return
 					End If
 				Catch ex As Exception
-					' An exception from the pre-save is logged and the save is abandoned without a
-					' message.
+					' An exception from the pre-save is logged and reported, and the save is
+					' abandoned.
 					MainForm.LogCustomMethodException(ex)
+					MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 					Return
 				End Try
 				Dim ok As Boolean = _cfg.DataBinder.Main_Save

@@ -370,6 +370,7 @@ Namespace TaxReturn_AlimonyReceived.Editor
                     End If
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_AlimonyReceived\TaxReturn_AlimonyReceived.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+                    MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                     Exit Sub
                 End Try
 

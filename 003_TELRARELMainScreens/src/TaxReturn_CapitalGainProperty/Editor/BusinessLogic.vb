@@ -477,7 +477,7 @@ Namespace TaxReturn_CapitalGainProperty.Editor
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                             Exit Sub
                         End If
-                    Catch ex As Exception : MainForm.LogCustomMethodException(ex) : Exit Sub : End Try
+                    Catch ex As Exception : MainForm.LogCustomMethodException(ex) : MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False) : Exit Sub : End Try
 
                     ' Call the main screen save process
                     Dim isSaved As Boolean = _cfg.DataBinder.Main_Save

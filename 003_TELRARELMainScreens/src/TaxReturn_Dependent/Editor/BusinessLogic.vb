@@ -443,6 +443,7 @@ Namespace TaxReturn_Dependent.Editor
                         End If
                     Catch ex As Exception
                         MainForm.LogCustomMethodException(ex)
+                        MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                         Exit Sub
                     End Try
                     'Save the record

@@ -397,6 +397,7 @@ Public Class BusinessLogic
                     End If
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_DependentExpense\TaxReturn_DependentExpense.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+                    MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                     Exit Sub
                 End Try
 

@@ -514,8 +514,9 @@ Namespace TaxReturn_Expenses.Editor
                         End If
                     Catch ex As Exception
                         ' An exception from the custom pre-save is logged and the save is
-                        ' abandoned without a message.
+                        ' abandoned with a message.
                         MainForm.LogCustomMethodException(ex)
+                        MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                         Exit Sub
                     End Try
                     Dim isSaved As Boolean = _cfg.DataBinder.Main_Save

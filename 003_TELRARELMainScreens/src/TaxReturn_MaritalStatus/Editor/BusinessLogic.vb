@@ -942,6 +942,7 @@ Namespace TaxReturn_MaritalStatus.Editor
           ' A custom pre-save exception is logged and the save abandoned. The screen stays open
           ' rather than aborting, unlike the field handlers.
           MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_MaritalStatus\TaxReturn_MaritalStatus.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+          MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
           Exit Sub
         End Try
         Dim isSaved As Boolean = _cfg.DataBinder.Main_Save()

@@ -353,6 +353,7 @@ Namespace TaxReturn_NonUSInterest.Editor
             End If
           Catch ex As Exception
             MainForm.LogCustomMethodException(ex)
+            MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
             ' An exception from a custom method is logged and the save is abandoned.
             Exit Sub
           End Try

@@ -455,7 +455,7 @@ Namespace TaxReturn_NonUSSelfEmployment.Editor
 
 		    Try
 		      ' A failing or throwing custom pre-save step cancels the save. An exception is
-		      ' logged, not shown.
+		      ' logged and shown.
 		      _cfg.CustomMethodResult = _cfg.CustomMethods.Main_PreSave(sender, e)
 
 		      If Not _cfg.CustomMethodResult.Success Then
@@ -464,6 +464,7 @@ Namespace TaxReturn_NonUSSelfEmployment.Editor
 		      End If
 		    Catch ex As Exception
 		      MainForm.LogCustomMethodException(ex)
+		      MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 		      Exit Sub
 		    End Try
 

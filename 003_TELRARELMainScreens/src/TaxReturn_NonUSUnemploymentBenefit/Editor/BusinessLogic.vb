@@ -459,6 +459,7 @@ Namespace TaxReturn_NonUSUnemploymentBenefit.Editor
                             End If
                         Catch ex As System.Exception
                             MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_NonUSUnemploymentBenefit\TaxReturn_NonUSUnemploymentBenefit.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+                            MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                             Exit Sub
                         End Try
 

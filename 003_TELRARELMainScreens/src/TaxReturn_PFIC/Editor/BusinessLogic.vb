@@ -468,6 +468,7 @@ Namespace TaxReturn_PFIC.Editor
 						End If
 					Catch ex As Exception
 						MainForm.LogCustomMethodException(ex)
+						MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 						'*LogException called so no need to log a second time
 						Exit Sub
 					End Try

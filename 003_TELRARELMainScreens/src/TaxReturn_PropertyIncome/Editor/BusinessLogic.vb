@@ -449,8 +449,8 @@ Public Class BusinessLogic
          If .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Available Then
             If _cfg.DataBinder.Main_PreSave() Then
                Try
-                  ' A failed or throwing custom pre-save stops the save. A message is shown only
-                  ' when the result carries one.
+                  ' A failed or throwing custom pre-save stops the save. A failed result shows a
+                  ' message only when it carries one; an exception is shown.
                   _cfg.CustomMethodResult = _cfg.CustomMethods.Main_PreSave(sender, e)
 
                   If _cfg.CustomMethodResult.Success = False Then
@@ -462,6 +462,7 @@ Public Class BusinessLogic
 
                Catch ex As Exception
                   MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_PropertyIncome\TaxReturn_PropertyIncome.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+                  MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                   Exit Sub
 
                End Try

@@ -350,6 +350,7 @@ Namespace TaxReturn_StateFiling.Editor
         Catch ex As Exception
           ' A failing custom pre-save is logged and nothing is saved.
           MainForm.LogCustomMethodException(ex)
+          MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
           Exit Sub
         End Try
 

@@ -334,6 +334,7 @@ Namespace TaxReturn_USInterest.Editor
 					End If
 				Catch ex As Exception
 					MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_USInterest\TaxReturn_USInterest.Editor\BusinessLogic.vb", "MainSaveButton_Click")
+					MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
 					Exit Sub ' Abort the OnSaveButton_Click
 				End Try
 

@@ -405,6 +405,7 @@ Namespace TaxReturn_USSelfEmployment.Editor
                             MainForm.LogCustomMethodException(ex, _
                                    "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TaxReturn_USSelfEmployment\TaxReturn_USSelfEmployment.Editor\BusinessLogic.vb", _
                                    "MainSaveButton_Click")
+                            MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                             Exit Sub
                         End Try
 

@@ -220,6 +220,7 @@ Namespace TeamLeaveBlackout.Editor
                             End If
                         Catch ex As Exception
                             Main.MainForm.LogCustomMethodException(ex)
+                            MessageBoxHelper.ShowOK(String.Format("{0} performing the pre save action:{1}{2}{3}", "An error occurred while", vbCrLf, vbCrLf, ex.Message), False)
                             Return
                         End Try
                         isSaved = _cfg.DataBinder.Main_Save
