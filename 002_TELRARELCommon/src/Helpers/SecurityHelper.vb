@@ -399,7 +399,7 @@ Public Class SecurityHelper
 
         Dim logins As DAL.Framework.CacheItem = masterDBService.ExecuteSqlSelect(
             "SELECT Name As LoginName FROM sys.sql_logins WHERE is_policy_checked = 1" &
-            $" AND name COLLATE DATABASE_DEFAULT LIKE ('{EscapeSqlLiteral(appDbService.APPNAMESPACE.ToLower())}_%')")
+            $" AND name COLLATE DATABASE_DEFAULT LIKE ('{EscapeSqlLiteral(appDbService.APPNAMESPACE.ToLower())}\_%') ESCAPE '\'")
         If Not logins.Success Then
             masterDBService.CloseConn()
             Return New Structures.JobHelperResult(logins.ExtendedErrorMessage)
