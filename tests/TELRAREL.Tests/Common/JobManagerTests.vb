@@ -37,4 +37,19 @@ Public Class JobManagerTests
         Assert.Contains("could not be found", result.JobErrorMessage)
     End Sub
 
+    <Fact>
+    Public Sub SecurityRefresh_AFailingStep_LeavesTheRoleMembershipsInPlace()
+        ' "public" is missing from pg_roles and cannot be created, so Processing all Roles fails
+        ' after every role membership has been dropped.
+        Dim roleID = CInt(CCHAxcessFixture.Sql("INSERT INTO dbuserrole (userrolename) VALUES ('public') RETURNING userroleid"))
+        Try
+            Dim result = JobManager.Execute(jobID:=1144)
+            Assert.Equal(Enums.EventStatus.AbortedWithCriticalError, result.Result)
+            Assert.Contains("reserved", result.ResultText)
+        Finally
+            CCHAxcessFixture.Sql("DELETE FROM dbuserrole WHERE userroleid = @p0", roleID)
+        End Try
+        Assert.True(CBool(CCHAxcessFixture.Sql("SELECT pg_has_role('TELRAREL_admin', 'Admin', 'MEMBER')")))
+    End Sub
+
 End Class

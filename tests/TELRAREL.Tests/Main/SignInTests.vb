@@ -75,4 +75,11 @@ Public Class SignInTests
         Assert.Equal(PermissionType.ReadOnly, context.GetPermissionType("Clients Basic Info", False))
         Assert.Equal(PermissionType.AccessDenied, context.GetPermissionType("Admin", False))
     End Sub
+
+    <Fact>
+    Public Sub ValidateTwoFactorAccessCode_WithoutASecretKey_GivesAnError()
+        ' The seeded administrator has no authenticator app secret key.
+        Dim result = SecurityHelper.ValidateTwoFactorAccessCode(2, 1, "123456")
+        Assert.Contains("Two Factor Secret Key is not configured", result?.CriticalErrorMessage)
+    End Sub
 End Class
