@@ -38,6 +38,19 @@ Public Class JobManagerTests
     End Sub
 
     <Fact>
+    Public Sub ProjectCalcTotals_KeyValueParameters_GiveTheAbsentOnesTheirDefaults()
+        ' As the backup jobs' parameters are stored; only @ProjectID is given.
+        CCHAxcessFixture.Sql("UPDATE dbschedulejob SET parametertext = '@ProjectID = 0' WHERE jobid = 1644")
+        Try
+            Dim result = JobManager.Execute(jobID:=1644)
+            Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
+            Assert.Contains("@ProjectID = 0", result.Information)
+        Finally
+            CCHAxcessFixture.Sql("UPDATE dbschedulejob SET parametertext = NULL WHERE jobid = 1644")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SecurityRefresh_AFailingStep_LeavesTheRoleMembershipsInPlace()
         ' "public" is missing from pg_roles and cannot be created, so Processing all Roles fails
         ' after every role membership has been dropped.
