@@ -2,6 +2,7 @@ Imports System.IO
 Imports Npgsql
 Imports TELRAREL.Common.DAL
 Imports TELRAREL.Common.DAL.Constants
+Imports TELRAREL.Common.DAL.Helpers
 Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Common.Jobs
 Imports Xunit
@@ -97,6 +98,24 @@ Public Class CCHJobTests
         Assert.Equal("Main Office", held("Individual").Value(Of String)("OfficeName"))
         Assert.Equal(CInt(TELRAREL.Common.DAL.Constants.Enums.CCHClientExportStatus.Sent), CInt(CCHAxcessFixture.Sql("SELECT clientexportstatusid FROM cchclientexportlog WHERE clientid = @p0 ORDER BY clientexportlogid DESC LIMIT 1", clientID)))
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT isreadytosendtocch FROM client WHERE clientid = @p0", clientID)))
+    End Sub
+
+    <Fact>
+    Public Sub ClientExport_WithAPasswordCCHRefuses_EndsAndRecordsTheLoginFailure()
+        CCHAxcessFixture.Sql("UPDATE remoteserver SET loginpassword = 'wrong' WHERE remoteserverid = 4")
+        RENNONOR.DataLayer.RemoteServer.CacheItemList.Clear()
+        Try
+            Dim run = Task.Run(Function() JobManager.Execute(jobID:=ClientExportJobID))
+
+            Assert.True(run.Wait(30000), "The job is still logging in")
+            Assert.NotEqual(Enums.EventStatus.Completed, run.Result.Result)
+            Assert.IsType(Of Date)(CCHAxcessFixture.Sql("SELECT cchloginfailuredatetime FROM config"))
+        Finally
+            CCHAxcessFixture.Sql("UPDATE remoteserver SET loginpassword = 'telrarel' WHERE remoteserverid = 4")
+            CCHAxcessFixture.Sql("UPDATE config SET cchloginfailuredatetime = NULL")
+            RENNONOR.DataLayer.RemoteServer.CacheItemList.Clear()
+            RENNONOR.DataLayer.Config.CacheItemList.Clear()
+        End Try
     End Sub
 
     ''' <summary>
