@@ -143,6 +143,28 @@ Public Class PracticeProcedureTests
     End Sub
 
     <Fact>
+    Public Sub DailyExchangeRateImport_SkipsABlankLine()
+        Dim csvFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(csvFile, "Currency Series Name,Exchange Rate Date,Exchange Rate to USD" & vbCrLf &
+                                "GBPUSD,2026-03-02,1.2675" & vbCrLf & vbCrLf & "GBPUSD,2026-03-03,1.2712" & vbCrLf)
+        Try
+            Dim model As New ImportFileModel(csvFile)
+            model.AddColumn("RowNo", Nothing, GetType(Integer), Nothing)
+            model.AddColumn("CurrencySeriesName", "Currency Series Name", GetType(String), 25)
+            model.AddColumn("ExchangeRateDate", "Exchange Rate Date", GetType(Date), 50)
+            model.AddColumn("ExchangeRateToUSD", "Exchange Rate to USD", GetType(Decimal), 25)
+            model.AddColumn("IsValid", Nothing, GetType(Boolean), Nothing)
+            model.AddColumn("ErrorMessage", Nothing, GetType(String), Nothing)
+            Dim helper As New CSVImportHelper(model)
+            Dim result = helper.Import()
+            Assert.True(result.IsSuccess, result.ErrorMessage)
+            Assert.Equal(2, helper.ImportData.Rows.Count)
+        Finally
+            File.Delete(csvFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UserDetails_ReadWorkingHoursAndLeaveApproverAsTheScreenReadsThem()
         ' As DBUser/Details loads a user: the seeded user works 8 hours and admin approves the leave.
         Dim user = DataLayer().DBUser_Internal.Get(2)
