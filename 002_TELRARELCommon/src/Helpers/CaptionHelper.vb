@@ -212,7 +212,7 @@ Namespace Helpers
                             Else
                                 value = "<br class=""triple-line""/>"
                             End If
-                        ElseIf (keyword = CLIENTID) Then
+                        ElseIf (keyword = CaptionHelper.CLIENTID) Then
                             ' A missing client ID gives an empty string.
                             value = String.Format("{0}", clientID)
                         ElseIf (keyword = YOU) Then
@@ -226,7 +226,7 @@ Namespace Helpers
                         ElseIf (keyword = COMPANYWEBADDRESS) Then
                             Dim isEXPATUS As Boolean? = If(workflowTypeID = 1, True, Nothing)
                             value = If(isEXPATUS, "https://www.bluecrest-filing.example/", "https://www.harborline-returns.example/")
-                        ElseIf (keyword = CURRENCYCODE) Then
+                        ElseIf (keyword = CaptionHelper.CURRENCYCODE) Then
                             value = String.Format("{0}", currencyCode)
                         ElseIf (keyword = COMPANYNAME) Then
                             ' This hits the data layer on every call. A missing client row leaves

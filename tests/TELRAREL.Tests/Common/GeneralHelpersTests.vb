@@ -4,6 +4,12 @@ Imports Xunit
 Public Class GeneralHelpersTests
 
     <Fact>
+    Public Sub ParseKeywords_ForAClient_ReplacesThePlaceholders()
+        ' With a client ID, {YOU} once threw: the keyword was compared with the clientID argument.
+        Assert.Equal("Did you or your spouse file for client 7?", CaptionHelper.ParseKeywords(Nothing, "Did {YOU} file for client {CLIENTID}?", 7, Nothing, True, Nothing))
+    End Sub
+
+    <Fact>
     Public Sub ExactMatch_NothingMatchesOnlyNothing()
         Assert.True(GeneralHelpers.ExactMatch(CType(Nothing, Integer?), CType(Nothing, Integer?)))
         Assert.False(GeneralHelpers.ExactMatch(CType(Nothing, Integer?), 0))
