@@ -221,6 +221,7 @@ Namespace ExchangeRateDate.List
             With _cfg.Fields
 
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load all filters start empty, before their combo lists are loaded.
                 If Not _cfg.IsInitialised Then
@@ -250,7 +251,9 @@ Namespace ExchangeRateDate.List
 
                 ' Events are re-enabled before the validity check. The filter button is hidden
                 ' while either date is outside its picker's range.
-                WFSV.IsSuppressEvents = False 
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 If _cfg.DataBinder.Filters_IsValid() Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Standard
                 Else
