@@ -217,7 +217,7 @@ Namespace ExtensionType.List
                     Case "GRID_VIEWPROJECTTYPEBUTTON"
                         ' Only rows that have an ExtensionTypeID can open the project type list,
                         ' because that ID becomes the list's filter.
-                        If row.Value(Fields.Grid_Columns.ExtensionTypeID) IsNot Nothing Then
+                        If row.Value(Fields.Grid_Columns.ExtensionTypeID) IsNot Nothing AndAlso row.Value(Fields.Grid_Columns.ExtensionTypeID) IsNot DBNull.Value Then
                             App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.ProjectType.List.Configuration), New TELRAREL.Main.Screens.ProjectType.List.SpawnParameters With {
                                 .FilterExtensionTypeID = CType(row.Value(Fields.Grid_Columns.ExtensionTypeID), Integer?)
                             })
