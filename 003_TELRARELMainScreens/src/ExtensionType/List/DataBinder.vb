@@ -159,6 +159,7 @@ Public Class DataBinder
 			' Events stay suppressed while the filters are reset and refilled, so these changes
 			' don't fire the filter handlers.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			If Not _cfg.IsInitialised Then
 				.TaxAuthorityIDFilterComboBox.SelectedValue = Nothing
@@ -198,7 +199,9 @@ Public Class DataBinder
 
 			End If
 
-			WFSV.IsSuppressEvents = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 
 
 			If _cfg.DataBinder.Filters_IsValid() Then
