@@ -61,7 +61,12 @@ Namespace Fragment.Editor
 					.FragmentID = _cfg.SpawnParameters.FragmentID
 				End If
 
-				LoadScreenData()
+				Try
+					LoadScreenData()
+				Catch
+					Settings.WFSV.IsSuppressEvents = False
+					Throw
+				End Try
 
 				' Events must be switched back on before leaving early.
 				If _cfg.IsAbortAndClose Then
