@@ -159,6 +159,7 @@ Public Class DataBinder
 
         '*** suppress events while the filter controls are set up
         WFSV.IsSuppressEvents = True
+        Try
 
         '*** on screen init, clear the filter controls
         If _cfg.IsInitialised = False Then
@@ -187,8 +188,10 @@ Public Class DataBinder
             fields.HasHelpTextFilterCheckBox.IsChecked = False
         End If
 
+        Finally
         '*** reset suppress events
         WFSV.IsSuppressEvents = False
+        End Try
 
         '*** enable the filter button only if the filters are valid
         If _cfg.DataBinder.Filters_IsValid Then
