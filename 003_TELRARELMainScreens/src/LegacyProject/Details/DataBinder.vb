@@ -128,7 +128,12 @@ Namespace LegacyProject.Details
 
                 End If
 
-                LoadScreenData()
+                Try
+                    LoadScreenData()
+                Catch
+                    WFSV.IsSuppressEvents = False
+                    Throw
+                End Try
 
                 If _cfg.IsAbortAndClose Then
 
