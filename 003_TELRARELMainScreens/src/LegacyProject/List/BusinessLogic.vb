@@ -141,7 +141,7 @@ Namespace LegacyProject.List
 			With _cfg.Fields
 				Select Case buttonName
 					Case "GRID_EDITPROJECTBUTTON"
-						If row.Value(TELRAREL.Main.Screens.LegacyProject.List.Fields.Grid_Columns.LegacyProjectID) IsNot Nothing Then
+						If row.Value(TELRAREL.Main.Screens.LegacyProject.List.Fields.Grid_Columns.ProjectID) IsNot Nothing Then
 							App.MainForm.OpenScreen(GetType(TelrarelProjectDetails.Configuration), New TelrarelProjectDetails.SpawnParameters() With {.ProjectID = row.Value(TELRAREL.Main.Screens.LegacyProject.List.Fields.Grid_Columns.ProjectID)}, False)
 						End If
 					
