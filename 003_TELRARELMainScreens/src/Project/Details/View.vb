@@ -285,12 +285,12 @@ Namespace Project.Details
         End Function
 
         ''' <summary>
-        ''' Two sections: a fixed 39 px strip holding the add button, above a percent-height section
+        ''' Two sections: a fixed 49 px strip holding the add button, above a percent-height section
         ''' holding the grid.
         ''' </summary>
         Private Function GetClientExtensionTypePanel() As Panel
             Dim sections As New List(Of ViewSection)
-            sections.Add(New ViewSection() With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 39})
+            sections.Add(New ViewSection() With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 49})
             sections.Add(New ViewSection() With {.HeightSizeType = Windows.Forms.SizeType.Percent, .Height = 100})
             ' A 200 px column minus 20 px padding leaves 180 px, which fits the 160 px add button.
             sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 200, .Padding = New Windows.Forms.Padding(10, 10, 10, 10)})
