@@ -521,7 +521,7 @@ Namespace Project.Editor
                 Dim BufferIsValid As Boolean = True                                   ' Grid record-buffer validation, use in conjunction with individual control permission resets
                 ' Save is enabled only when every required field passes Main_IsValid; otherwise
                 ' the button falls back to its dependency or security state.
-                If Not Main_IsValid() Then BufferIsValid = False
+                If Not Main_IsValid() Then IsValid = False
                 Static lastIsValid As Boolean
                 If IsValid <> lastIsValid Then
                     lastIsValid = IsValid
