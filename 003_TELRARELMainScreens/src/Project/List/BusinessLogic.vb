@@ -223,7 +223,7 @@ Namespace Project.List
                 ' nothing.
                 Select Case buttonName
                     Case "GRID_EDITLEGACYPROJECTBUTTON"
-                        If row.Value(.Grid_Columns.ProjectID) IsNot Nothing Then
+                        If row.Value(.Grid_Columns.LegacyProjectID) IsNot Nothing Then
                             App.MainForm.OpenScreen(GetType(TELRAREL.Main.Screens.LegacyProject.Details.Configuration),
                                                         New TELRAREL.Main.Screens.LegacyProject.Details.SpawnParameters With {.LegacyProjectID = row.Value(Fields.Grid_Columns.LegacyProjectID)})
                         End If
