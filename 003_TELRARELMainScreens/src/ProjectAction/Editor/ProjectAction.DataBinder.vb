@@ -47,8 +47,9 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             ' Events stay suppressed while controls are filled so that setting values here does
-            ' not fire change handlers. Both exit paths below must turn suppression back off.
+            ' not fire change handlers. Every exit path below must turn suppression back off.
             WFSV.IsSuppressEvents = True
+            Try
 
 #Region "DEFAULTS"
             ' Defaults are cleared only on the first pass, so a later refresh keeps what the user
@@ -205,6 +206,10 @@ Public Class DataBinder
             ' Filling the controls is not a user edit, so the screen starts clean after each
             ' refresh.
             IsDirty = False
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
         End With
     End Sub
 
