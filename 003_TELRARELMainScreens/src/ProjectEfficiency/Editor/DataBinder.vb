@@ -68,7 +68,12 @@ Public Class DataBinder
 				.ProjectEfficiencyID = _cfg.SpawnParameters.ProjectEfficiencyID
 			End If
 
-			LoadScreenData()
+			Try
+				LoadScreenData()
+			Catch
+				Settings.IsSuppressEvents = False
+				Throw
+			End Try
 
 			If _cfg.IsAbortAndClose Then
 				Settings.IsSuppressEvents = False
