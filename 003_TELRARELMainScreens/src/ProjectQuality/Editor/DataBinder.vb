@@ -42,6 +42,7 @@ Namespace ProjectQuality.Editor
       With _cfg.Fields
         'suppress events during update
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Only the first load resets the fields. Later refreshes keep the current ID, which after
         ' a successful save is the value returned by Save.
@@ -105,8 +106,10 @@ Namespace ProjectQuality.Editor
         .WorkQualityRatingIDComboBox.Initialize(SCREENDATA.WorkQualityRatingIDComboBox_CACHEITEM.Data, QualityRating.Fields.QUALITYRATINGID, QualityRating.Fields.RATING)
         If .ProjectQualityID IsNot Nothing Then .WorkQualityRatingIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.ProjectQuality.Fields.WORKQUALITYRATINGID)
 
-        'screen refresh complete
-        WFSV.IsSuppressEvents = False
+        Finally
+          'screen refresh complete
+          WFSV.IsSuppressEvents = False
+        End Try
         ' Cleared after loading so the values bound above do not count as user edits.
         IsDirty = False
       End With
