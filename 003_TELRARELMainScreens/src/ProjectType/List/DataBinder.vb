@@ -160,6 +160,7 @@ Public Class DataBinder
         FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM = RENNONOR.DataLayer.TaxAuthority.Get(False, Nothing)
 
         If Not FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Success Then
+            Settings.WFSV.IsSuppressEvents = False
             Throw New ScreenDataException(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM, False, False)
         Else
             f.TaxAuthorityIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxAuthorityID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYID, TELRAREL.Common.DAL.Silos.TaxAuthority.Fields.TAXAUTHORITYNAME)
@@ -170,6 +171,7 @@ Public Class DataBinder
         FILTER_PANEL_DATA.FilterExtensionTypeID_CACHEITEM = RENNONOR.DataLayer.ExtensionType.Get(Nothing, False, Nothing)
 
         If Not FILTER_PANEL_DATA.FilterExtensionTypeID_CACHEITEM.Success Then
+            Settings.WFSV.IsSuppressEvents = False
             Throw New ScreenDataException(FILTER_PANEL_DATA.FilterExtensionTypeID_CACHEITEM, False, False)
         Else
             f.FilterExtensionTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterExtensionTypeID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.ExtensionType.Fields.EXTENSIONTYPEID, TELRAREL.Common.DAL.Silos.ExtensionType.Fields.EXTENSIONTYPENAME)
