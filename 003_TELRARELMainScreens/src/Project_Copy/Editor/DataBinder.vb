@@ -30,6 +30,7 @@ Public Class DataBinder
         ' Controls are filled in code here, so events are suppressed to keep the handlers from
         ' reacting. Both the abort exit and the normal end set this back to False.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' A first-time refresh starts with no project, no client and no tax years selected.
         If Not _cfg.IsInitialised Then
@@ -75,6 +76,9 @@ Public Class DataBinder
         WFSV.IsSuppressEvents = False
         ' Filling controls is not a user edit, so the screen starts clean.
         Me.IsDirty = False
+        Finally
+            WFSV.IsSuppressEvents = False
+        End Try
 
     End Sub
 
