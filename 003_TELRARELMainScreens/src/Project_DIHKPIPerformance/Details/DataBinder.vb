@@ -317,13 +317,14 @@ Namespace Project_DIHKPIPerformance.Details
         '--------------------------------------------------------------------------------
         Public Sub RefreshMainFilters()
 
-            ' This method has no Try block, so a ScreenDataException thrown below reaches the
+            ' This method has no Catch block, so a ScreenDataException thrown below reaches the
             ' caller.
             Dim f As Fields = _cfg.Fields
 
             ' Change events are held back while the filter lists are reloaded and reset. This
             ' stops each assignment from triggering its own handlers.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' The first load clears every filter. Later calls keep the user's choices and only
             ' reload the lists.
@@ -392,7 +393,9 @@ Namespace Project_DIHKPIPerformance.Details
 
             If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then f.OfficeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.OfficeID
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            Finally
+                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' This runs after events are turned back on. The filter button shows only when
             ' Filters_IsValid passes.
