@@ -228,7 +228,7 @@ Public Class BusinessLogic
 
                 Case Fields.Grid_Columns.EditLegacyProjectButton.Name
 
-                    If IsNothing(row.Value(Fields.Grid_Columns.ProjectID)) Then
+                    If IsNothing(row.Value(Fields.Grid_Columns.LegacyProjectID)) Then
                         Exit Sub
                     End If
 
