@@ -137,7 +137,7 @@ Public Class DataBinder
                 If f.Project_PipelinePerformanceSummaryGrid.ErrorData.Rows.Count > errorText.Count Then
                     ' Set through the Fields type rather than through f, so this column setting is
                     ' shared and not per instance.
-                    Fields.Project_PipelinePerformanceSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                    Fields.Project_PipelinePerformanceSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                 Else
                     Fields.Project_PipelinePerformanceSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 End If
@@ -240,7 +240,7 @@ Public Class DataBinder
 
                 '*** Set row error button permission
                 If f.Project_PipelinePerformanceGrid.ErrorData.Rows.Count > errorText.Count Then
-                    Fields.Project_PipelinePerformanceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                    Fields.Project_PipelinePerformanceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                 Else
                     Fields.Project_PipelinePerformanceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 End If
@@ -334,7 +334,7 @@ Public Class DataBinder
 
                 '*** Set row error button permission
                 If f.Project_PipelinePerformanceByTeamRoleSummaryGrid.ErrorData.Rows.Count > errorText.Count Then
-                    Fields.Project_PipelinePerformanceByTeamRoleSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                    Fields.Project_PipelinePerformanceByTeamRoleSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                 Else
                     Fields.Project_PipelinePerformanceByTeamRoleSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 End If
@@ -430,7 +430,7 @@ Public Class DataBinder
 
                 '*** Set row error button permission
                 If f.Project_PipelinePerformanceByTeamRoleGrid.ErrorData.Rows.Count > errorText.Count Then
-                    Fields.Project_PipelinePerformanceByTeamRoleGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                    Fields.Project_PipelinePerformanceByTeamRoleGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                 Else
                     Fields.Project_PipelinePerformanceByTeamRoleGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 End If
