@@ -45,6 +45,7 @@ Namespace QualityDesc.Editor
                 ' Suppressed so the change handlers ignore values set while loading; the early
                 ' exit below resets it too.
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only on first load are the controls emptied and the ID taken from the spawn
                 ' parameters. Later refreshes keep the current ID, for example one assigned by a
@@ -124,6 +125,9 @@ Namespace QualityDesc.Editor
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
                 ' A fresh load counts as unchanged.
                 IsDirty = False
+                Finally
+                    RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
