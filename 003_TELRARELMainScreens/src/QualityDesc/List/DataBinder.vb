@@ -154,6 +154,7 @@ Namespace QualityDesc.List
             With _cfg.Fields
                 'SET SETTING SO EVENTS CAN BE SUPPRESSED DWHILE LOADING FILTERS
                 WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 'ONLY CLEAR IF WE'VE NEVER LOADED INTO THIS INSTANCE OF THE FORM
                 If Not _cfg.IsInitialised Then
@@ -176,7 +177,9 @@ Namespace QualityDesc.List
                 If Not FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM)
                 .JobTitleGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobTitleGroupID_CACHEITEM.Data, Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPID, Common.DAL.Silos.JobTitleGroup.Fields.JOBTITLEGROUPNAME)
 
-                WinForms.Settings.WFSV.IsSuppressEvents = False
+                Finally
+                    WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 'WE ONLY HAVE VALIDATION RULES ON THE FILTER PANEL AT THE MOMENT (THE MODAL BUTTON IS ON TOP OF THE FILTER PANEL)
                 If _cfg.DataBinder.Filters_IsValid Then
