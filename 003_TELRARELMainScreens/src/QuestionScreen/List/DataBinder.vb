@@ -97,7 +97,7 @@ Namespace QuestionScreen.List
           ' with 1 not found leaves 2 shown.
           If flds.Grid.ErrorData.Rows.Count > notFoundPrimaryValues.Count Then
             ' allow row errors which can be displayed to the user can be cleared
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
           Else
             ' dont let the user clear row errors that could not be displayed to the user
             Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
@@ -165,6 +165,7 @@ Namespace QuestionScreen.List
       ' Stops the filter combos raising change events while their data and selections are reset
       ' below.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Before the screen is initialised both filters start empty.
       If Not _cfg.IsInitialised Then
@@ -193,7 +194,9 @@ Namespace QuestionScreen.List
       End If
 
 
-      WFSV.IsSuppressEvents = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
       If _cfg.DataBinder.Filters_IsValid() Then
         flds.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
