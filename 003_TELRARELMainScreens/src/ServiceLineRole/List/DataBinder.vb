@@ -115,6 +115,7 @@ Public Class DataBinder
 
         ' Events stay suppressed while the filter combos are cleared and refilled.
         RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
         ' Filters are cleared only before the screen is initialised, so later reloads keep the
         ' user's selection.
         If Not _cfg.IsInitialised() Then
@@ -134,7 +135,9 @@ Public Class DataBinder
         End If
         _f.TeamRoleIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TeamRoleID_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.TeamRole.Fields.TEAMROLEID, TELRAREL.Common.DAL.Silos.TeamRole.Fields.TEAMROLENAME)
 
-        RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+        Finally
+            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
         ' Filters_IsValid returns True, so the filter button ends up enabled here.
         If _cfg.DataBinder.Filters_IsValid Then
             _f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
