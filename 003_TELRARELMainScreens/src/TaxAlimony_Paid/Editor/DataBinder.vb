@@ -41,6 +41,7 @@ Public Class DataBinder
         ' Suppress control events while values are loaded so change handlers don't fire or mark
         ' the screen dirty; every exit path below must turn this back off.
         WFSV.IsSuppressEvents = True
+        Try
         ' Only the first load clears the fields and takes the record ID from the spawn parameters;
         ' later refreshes keep the current ID, which a successful save may have just set.
         If Not _cfg.IsInitialised Then
@@ -107,7 +108,9 @@ Public Class DataBinder
 
         If f.TaxAlimonyID IsNot Nothing Then f.VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxAlimony.Fields.VERSIONNO, True)
         If f.TaxAlimonyID Is Nothing AndAlso f.TaxReturnID IsNot Nothing Then f.VersionNo = RENNONOR.DataLayer.TaxReturn_Simple.Get(f.TaxReturnID, Nothing).GetSingleValue(Of Integer?)(TaxReturn_Simple.Fields.VERSIONNO, True)
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' Freshly loaded values count as unchanged.
         IsDirty = False
