@@ -47,6 +47,7 @@ Public Class DataBinder
             ' Values assigned to controls while events are suppressed are not treated as user
             ' edits. IsDirty is cleared at the end for the same reason.
             WFSV.IsSuppressEvents = True
+            Try
 
             'set new/dummy
             If Not _cfg.IsInitialised Then
@@ -75,8 +76,8 @@ Public Class DataBinder
             'load existing data
             LoadScreenData()
 
-            ' An early exit must re-enable events itself, because the reset further down is
-            ' skipped.
+            ' An early exit re-enables events here, and the Finally block below also resets
+            ' them.
             If _cfg.IsAbortAndClose Then
                 WFSV.IsSuppressEvents = False
                 Exit Sub
@@ -131,7 +132,9 @@ Public Class DataBinder
             If .TaxCapitalGainID IsNot Nothing Then .VersionNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TaxCapitalGainSilo.Fields.VERSIONNO)
             If .TaxCapitalGainID Is Nothing AndAlso .TaxReturnID IsNot Nothing Then .VersionNo = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID).GetSingleValue(Of Integer?)(TaxReturn_Simple.Fields.VERSIONNO)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             Me.IsDirty = False
 
