@@ -208,7 +208,7 @@ Implements IFields
             .MinValue = 0D,
             .MaxValue = 100000000000D,
             .MaxLength = 28,
-            .FormatString = "g3",
+            .FormatString = "g",
             .Height = 23
         }
 
