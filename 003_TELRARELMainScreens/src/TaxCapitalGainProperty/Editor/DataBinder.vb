@@ -83,6 +83,7 @@ Namespace TaxCapitalGainProperty.Editor
             With _cfg.Fields
                 'were we already displayed?
                 WFSV.IsSuppressEvents = True
+                Try
                 ' Defaults are applied only on the first display. A later refresh keeps the
                 ' current ID, which may be one set by Main_Save after an insert.
                 If Not _cfg.IsInitialised Then
@@ -318,6 +319,10 @@ Namespace TaxCapitalGainProperty.Editor
                 ' Cleared after binding so that values loaded from the database do not count as
                 ' user edits.
                 IsDirty = False
+                Catch
+                    WFSV.IsSuppressEvents = False
+                    Throw
+                End Try
             End With
         End Sub
 
