@@ -64,6 +64,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             Settings.WFSV.IsSuppressEvents = True
+            Try
 
             'SETUP SCREEN VARIABLES AND CACHED DATA
             If Not (_cfg.IsInitialised) Then
@@ -144,6 +145,10 @@ Public Class DataBinder
             ' The values match what was just loaded, so the screen starts clean.
             Settings.WFSV.IsSuppressEvents = False
             IsDirty = False
+            Catch
+                Settings.WFSV.IsSuppressEvents = False
+                Throw
+            End Try
         End With
     End Sub
 
