@@ -50,6 +50,7 @@ Namespace TaxDependent.Editor
 				' loaded values. Every exit path must turn them back on, as the early exit below
 				' does.
 				WFSV.IsSuppressEvents = True	'turn off events
+				Try
 
 				' First run only: clear every field, then take the dependent ID from the spawn
 				' parameters. Nothing there means a new dependent.
@@ -205,6 +206,9 @@ Namespace TaxDependent.Editor
 				WFSV.IsSuppressEvents = False	'turn events back on
 				' Loading values is not an edit, so the screen starts clean after every refresh.
 				Me.IsDirty = False
+				Finally
+					WFSV.IsSuppressEvents = False	'turn events back on
+				End Try
 			End With
 		End Sub
 
