@@ -41,6 +41,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             ' BEGIN YOUR INITIAL DEFAULTS HERE! (for all data controls)
             If Not _cfg.IsInitialised Then
@@ -119,7 +120,9 @@ Public Class DataBinder
 
             ' Filling the controls in code is not a user edit, so the dirty flag is cleared after
             ' events are restored.
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
             IsDirty = False
         End With
     End Sub
