@@ -38,6 +38,7 @@ Public Class DataBinder
             ' Control events are off while values are filled in, so filling them in is not handled
             ' as user edits.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are cleared only on the first load. On a later refresh they keep their
             ' values, including an ID set by Main_Save.
@@ -129,7 +130,9 @@ Public Class DataBinder
             ' it was cleared, so the box stays empty.
             If .TaxEmployerID Is Nothing Then If .EmployerAddressID IsNot Nothing Then .EmployerFullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.EmployerAddressID, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Address.Fields.FULLADDRESS, True)
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filling the controls is not a user change, so the screen starts clean.
             IsDirty = False
