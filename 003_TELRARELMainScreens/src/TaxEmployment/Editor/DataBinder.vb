@@ -45,6 +45,7 @@ Namespace TaxEmployment.Editor
             ' not fire change handlers. The early return for IsAbortAndClose turns them back on
             ' before leaving.
             WFSV.IsSuppressEvents = True
+            Try
 
             '================================================
             ' TO get around a nasty bug with the auto-number 
@@ -304,7 +305,9 @@ Namespace TaxEmployment.Editor
 
             ' IsDirty is cleared last, after events are back on, so values set by the load itself
             ' never count as user edits.
-            WFSV.IsSuppressEvents = False
+            Finally
+               WFSV.IsSuppressEvents = False
+            End Try
             IsDirty = False
          End With
       End Sub
