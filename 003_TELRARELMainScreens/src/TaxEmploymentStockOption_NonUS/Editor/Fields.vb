@@ -196,7 +196,7 @@ Public Class Fields
         }
         GrantPriceTextBox_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
 
-        ' As a .NET format string, "g3" keeps three significant digits, so 1234 shows as 1.23E+03,
+        ' As a .NET format string, "g" with no precision shows a decimal in full, so 1234 shows as 1234,
         ' unlike the "n2" price fields that show 1,234.00.
         NoOfSharesTextBox = New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {
             .IsRequired = True,
@@ -204,7 +204,7 @@ Public Class Fields
             .MinValue = 0,
             .MaxValue = 100000000000D,
             .MaxLength = 28,
-            .FormatString = "g3",
+            .FormatString = "g",
             .Height = 23
         }
         NoOfSharesTextBox.ControlPermissions.SecurityGroup = "TDO Submissions"
