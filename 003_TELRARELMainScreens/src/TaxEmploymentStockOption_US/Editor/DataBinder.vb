@@ -44,6 +44,8 @@ Public Class DataBinder
             ' do not react to loading. Every exit path must set this back to False.
             WFSV.IsSuppressEvents = True
 
+            Try
+
             'Are we performing an initial load of this screen? If so, set any default values
             If _cfg.IsInitialised = False Then
 
@@ -175,7 +177,9 @@ Public Class DataBinder
                 .TaxReturnStatusID_IsFinal = RENNONOR.DataLayer.TaxReturn_Simple.Get(.TaxReturnID, Nothing).GetSingleValue(Of Boolean)(Silos.TaxReturn_Simple.Fields.TAXRETURNSTATUSID_ISFINAL)
             End If
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filling the controls is not a user edit, so the screen starts clean.
             IsDirty = False
