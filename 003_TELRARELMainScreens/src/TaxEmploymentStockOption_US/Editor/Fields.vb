@@ -90,9 +90,9 @@ Namespace TaxEmploymentStockOption_US.Editor
             Me.GrantPriceTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Grant Price: *"}
             Me.GrantPriceTextBox_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
 
-            ' Shares have the same 0 to 100,000,000,000 limits as the prices but use "g3" instead
+            ' Shares have the same 0 to 100,000,000,000 limits as the prices but use "g" instead
             ' of "n2".
-            Dim maskedNumericTextBox12 As New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NoOfSharesTextBox", .IsRequired = True, .MinValue = CType(0, Decimal), .MaxValue = CType(100000000000, Decimal), .MaxLength = 28, .FormatString = "g3", .Height = 23}
+            Dim maskedNumericTextBox12 As New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NoOfSharesTextBox", .IsRequired = True, .MinValue = CType(0, Decimal), .MaxValue = CType(100000000000, Decimal), .MaxLength = 28, .FormatString = "g", .Height = 23}
             Me.NoOfSharesTextBox = maskedNumericTextBox12
             Me.NoOfSharesTextBox.ControlPermissions.SecurityGroup = "TDO Submissions"
             Me.NoOfSharesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.NoAccess
