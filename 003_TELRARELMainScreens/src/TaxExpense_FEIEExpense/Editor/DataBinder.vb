@@ -35,6 +35,7 @@ Public Class DataBinder
          ' Suppresses change handlers while values are set in code. Suppression is lifted again on
          ' both the early exit and the normal end.
          RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+         Try
 
          ' On later refreshes this block is skipped, so TaxExpenseID keeps its current value,
          ' including the one assigned by Main_Save.
@@ -118,7 +119,9 @@ Public Class DataBinder
          Else
             .OtherExpenseTextTextBox_Label.Caption = "Other Expense Description: "
          End If
+         Finally
          RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+         End Try
 
          Me.IsDirty = False
 
