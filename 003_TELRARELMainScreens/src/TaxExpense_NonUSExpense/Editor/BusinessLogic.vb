@@ -113,7 +113,7 @@ Partial Public Class BusinessLogic
 
 				If .ExpenseCategoryID.HasValue Then
 
-					.ExpenseTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled - 1
+					.ExpenseTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 					SCREENDATA.ExpenseTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ExpenseType.Get(Nothing, .ExpenseCategoryID, False, Nothing)
 
