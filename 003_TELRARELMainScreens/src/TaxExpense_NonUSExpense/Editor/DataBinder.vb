@@ -46,6 +46,7 @@ Public Class DataBinder
 			' Events stay suppressed while controls are filled, so setting values does not fire
 			' the change handlers. Every return path must set this back to False.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' First load only: clear all fields, then take the expense ID from the spawn
 			' parameters. Later refreshes keep the ID, which Main_Save replaces after a save.
@@ -124,6 +125,9 @@ Public Class DataBinder
 			WFSV.IsSuppressEvents = False
 			' Filling controls does not count as a user edit.
 			IsDirty = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 		End With
 	End Sub
 	Public Sub SetControlInitialValues()
