@@ -60,6 +60,7 @@ Namespace TaxGift_FromCorp.Editor
                 ' suppressed. Each path out of the method must set the flag back to False, as the
                 ' abort branch below and the final step both do.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 'Init required fields in case loading fails half-way through. 
                 If Not _cfg.IsInitialised Then
@@ -224,6 +225,9 @@ Namespace TaxGift_FromCorp.Editor
                 ' Cleared after the reload so a Refresh (F5) also discards the dirty state of any
                 ' pending edits.
                 Me.IsDirty = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
