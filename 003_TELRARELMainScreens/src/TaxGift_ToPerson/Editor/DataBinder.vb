@@ -49,6 +49,7 @@ Public Class DataBinder
       ' Events stay suppressed while values are loaded so that setting controls is not taken as a
       ' user edit; every exit below must turn suppression off again.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' -----------------------------------------------------------------------------------------------------------------
       ' Reset or Set screen values to the initial values, i.e. from before any data is loaded.
@@ -181,6 +182,9 @@ Public Class DataBinder
       ' Loading or reverting the values is not a user change.
       Me.IsDirty = False
 
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
     End With
   End Sub
 
