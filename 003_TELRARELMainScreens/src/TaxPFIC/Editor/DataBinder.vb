@@ -51,6 +51,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
             ' Initialisation
             If Not _cfg.IsInitialised Then
                 .AddressID = Nothing
@@ -326,6 +327,9 @@ Public Class DataBinder
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
             ' Filling controls is not a user edit, so a freshly loaded screen starts clean.
             IsDirty = False
+            Finally
+                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
         End With
     End Sub
     ''' <summary>
