@@ -43,6 +43,7 @@ Namespace TaxPFICSale.Editor
                 ' Events stay suppressed while fields are filled, so loading values never looks
                 ' like a user edit. Every exit from this method must turn suppression back off.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and the sale ID is taken from the spawn parameters only on
                 ' the first load. Later refreshes keep the current ID, such as the one set by a
@@ -68,8 +69,7 @@ Namespace TaxPFICSale.Editor
 
                 LoadScreenData()
 
-                ' Suppression is switched off here because this early exit skips the reset at the
-                ' end of the method.
+                ' Suppression is also switched off here, before this early exit.
                 If _cfg.IsAbortAndClose Then
                     WFSV.IsSuppressEvents = False
                     Exit Sub
@@ -118,7 +118,9 @@ Namespace TaxPFICSale.Editor
                 If .TaxPFICSaleID Is Nothing AndAlso .TaxPFICID IsNot Nothing Then .TaxPFICFullNameTextBox.Value = RENNONOR.DataLayer.TaxPFIC_SimpleList.Get(.TaxPFICID, Nothing, False).GetSingleValue(Of String)(DAL.Silos.TaxPFIC_SimpleList.Fields.TaxPFICFullName, True)
 
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Loading values does not count as a change.
                 IsDirty = False
 
