@@ -98,7 +98,7 @@ Namespace TaxPFICSale.Editor
                     .MinValue = 0D,
                     .MaxValue = 100000000000D,
                     .MaxLength = 28,
-                    .FormatString = "g3",
+                    .FormatString = "g",
                     .Height = 23
                 }
             With SaleNoOfUnitsTextBox.ControlPermissions
