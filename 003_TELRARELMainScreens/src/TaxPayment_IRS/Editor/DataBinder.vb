@@ -46,6 +46,7 @@ Namespace TaxPayment_IRS.Editor
                 ' handlers do not fire. Every exit path must turn this back off, as the early
                 ' return below does.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
                 ' Only the first load clears the fields and takes the ID from the spawn
                 ' parameters. Later refreshes keep the current TaxPaymentID, so after an insert
                 ' they reload the saved row.
@@ -132,6 +133,9 @@ Namespace TaxPayment_IRS.Editor
                 Settings.WFSV.IsSuppressEvents = False
                 ' Values filled in during the refresh do not count as user edits.
                 Me.IsDirty = False
+                Finally
+                    Settings.WFSV.IsSuppressEvents = False
+                End Try
             End With
 
         End Sub
