@@ -45,6 +45,7 @@ Public Class DataBinder
       ' Change events stay off while controls are filled, so loading values does not count as user
       ' edits. Every exit from this method must turn them back on.
       WFSV.IsSuppressEvents = True
+      Try
 
       'Set Defaults
       If Not _cfg.IsInitialised Then
@@ -132,6 +133,9 @@ Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Cleared last, so that loading the record leaves the screen clean.
       Me.IsDirty = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
     End With
   End Sub
   ''' <summary>
