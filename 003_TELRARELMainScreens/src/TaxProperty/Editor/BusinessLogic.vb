@@ -342,8 +342,9 @@ Public Class BusinessLogic
 				' Called directly so the '*' captions match the new flag before validation runs.
 				HasBeenRented_TextChanged(sender, e)
 				If .EverRentedYNAnswerIDComboBox.SelectedValue.HasValue Then
-					' This flag is set from the same IsYes value as HasBeenRented.
-					.HasBeenRentedAndNoProformaData = RENNONOR.DataLayer.YNAnswer.Get(False, .EverRentedYNAnswerIDComboBox.SelectedValue, False, Nothing).GetSingleValue(Of Boolean)(Silos.YNAnswer.Fields.IsYes, True)
+					' This flag is set from the same IsYes value as HasBeenRented, and is false
+					' when proforma data exists.
+					.HasBeenRentedAndNoProformaData = RENNONOR.DataLayer.YNAnswer.Get(False, .EverRentedYNAnswerIDComboBox.SelectedValue, False, Nothing).GetSingleValue(Of Boolean)(Silos.YNAnswer.Fields.IsYes, True) AndAlso Not GeneralHelpers.ExactMatch(.HasProformaData, True)
 				Else
 					.HasBeenRentedAndNoProformaData = False
 				End If
