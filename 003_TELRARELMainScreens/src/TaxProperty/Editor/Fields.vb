@@ -311,7 +311,7 @@ Namespace TaxProperty.Editor
 			OwnershipPercentTextBox = New MaskedNumericTextBox(Of Decimal)() With {
 					.Name = "OwnershipPercentTextBox",
 					.MinValue = 0,
-					.MaxValue = 100000000000D,
+					.MaxValue = 1D,
 					.MaxLength = 28,
 					.FormatString = "p2",
 					.Height = 23
