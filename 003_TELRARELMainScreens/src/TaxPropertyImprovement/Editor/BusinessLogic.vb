@@ -254,10 +254,9 @@ Public Class BusinessLogic
         If _currentState.HasProformaData Then .ImprovementDateDatePicker.ControlPermissions.StatePermissionType = Security.PermissionType.Editable
         If _currentState.HasProformaData Then .ImprovementTypeIDComboBox.ControlPermissions.StatePermissionType = Security.PermissionType.Editable
         If _currentState.HasProformaData Then .OtherImprovementTextTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.Editable
-        ' The free text gets the same state permission that proforma data gives the other fields
-        ' whenever no type is chosen or the chosen type's ISOTHER flag is not True, so this line
-        ' can apply even without proforma data.
-        If _currentState.ImprovementTypeID_IsNotOther Then .OtherImprovementTextTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.Editable
+        ' The free text is disabled whenever no type is chosen or the chosen type's ISOTHER flag is
+        ' not True, so this line can apply even without proforma data.
+        If _currentState.ImprovementTypeID_IsNotOther Then .OtherImprovementTextTextBox.ControlPermissions.StatePermissionType = Security.PermissionType.Disabled
 
         If _currentState.HasProformaData Then
           .MainSaveButton.ControlPermissions.StatePermissionType = Security.PermissionType.Editable
