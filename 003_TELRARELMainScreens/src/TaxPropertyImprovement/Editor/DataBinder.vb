@@ -69,6 +69,7 @@ Namespace TaxPropertyImprovement.Editor
         ' Events stay suppressed while values are loaded so handlers do not treat them as edits.
         ' Every exit path must set this back to False.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Defaults and the spawn ID are applied only on the first refresh. Later refreshes keep
         ' the ID that Main_Save set after a save.
@@ -132,7 +133,9 @@ Namespace TaxPropertyImprovement.Editor
         ' A new record has no stored address, so it is read from the parent property.
         If Not .TaxPropertyImprovementID.HasValue AndAlso .TaxPropertyID.HasValue Then .PropertyShortAddressTextBox.Value = RENNONOR.DataLayer.TaxProperty_SimpleList.Get(.TaxPropertyID, Nothing, False, False, Nothing).GetSingleValue(Of String)(TaxProperty_SimpleList.Fields.PROPERTYSHORTADDRESS)
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
         ' Loading is not a user change, so the dirty flag is cleared last.
         IsDirty = False
 
