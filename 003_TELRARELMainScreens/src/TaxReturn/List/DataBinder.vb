@@ -89,6 +89,7 @@ Namespace TaxReturn.List
 			' Events stay off while the combos are reset and reloaded, so selection changes here
 			' do not fire the screen's handlers.
 			WFSV.IsSuppressEvents = True
+			Try
 			' Defaults are set only on first load, so later refreshes keep the user's chosen
 			' filters.
 			If Not _cfg.IsInitialised Then
@@ -131,7 +132,9 @@ Namespace TaxReturn.List
 			' This must run after ClientID is set above, because the displayed name is looked up
 			' from it.
 			ClientIDFilterSelector_SetDisplayValue()
-			WFSV.IsSuppressEvents = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 			If _cfg.DataBinder.Filters_IsValid Then
 				flds.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Modify
 			Else
