@@ -50,7 +50,7 @@ Namespace TaxReturn.Selector
 
 #Region "Grid"
         Private Function VerticalGroupPanel() As LayoutPanel
-            VerticalGroupPanel = RENNONOR.View.CreateHorizontalLayoutPanel("Vertical Group Panel")
+            VerticalGroupPanel = RENNONOR.View.CreateVerticalLayoutPanel("Vertical Group Panel")
             VerticalGroupPanel.HasBorder = False
             With _cfg.Fields
                 VerticalGroupPanel.AddComponent( _
