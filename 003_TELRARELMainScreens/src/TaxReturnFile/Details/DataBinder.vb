@@ -81,6 +81,7 @@ Public Class DataBinder
             ' Events stay suppressed while controls are set from code. Every exit path must turn
             ' this back off.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only set this if the screen is NOT already initialised
             ' (e.g. when re-fetching data after saving a record)
@@ -141,6 +142,9 @@ Public Class DataBinder
             ' ** Reset IsDirty to false
             WFSV.IsSuppressEvents = False
             IsDirty = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
     End Sub
 
