@@ -48,6 +48,7 @@ Namespace TaxReturnTypeCaption.Editor
 
             ' Every exit below must set this back to False, including the early abort return.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are cleared and the ID is taken from the spawn parameters only before
             ' initialisation. A later refresh keeps the current ID, including one set by a save.
@@ -174,6 +175,10 @@ Namespace TaxReturnTypeCaption.Editor
             ElseIf (Not _cfg.IsInitialised) Then
                 screenFields.TaxReturnTypeFullNameTextBox.Value = _cfg.SpawnParameters.TaxReturnTypeFullName
             End If
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             WFSV.IsSuppressEvents = False
 
