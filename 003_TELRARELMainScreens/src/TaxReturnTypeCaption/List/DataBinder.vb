@@ -132,8 +132,9 @@ Namespace TaxReturnTypeCaption.List
             Dim screenFields = _cfg.Fields
 
             ' Stops change handlers from firing while selections are reset and combo boxes are
-            ' rebound. Events are turned back on once all lookups are bound.
+            ' rebound. Events are turned back on once all lookups are bound or one fails.
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 'Initialise filter selections
                 screenFields.TaxReturnTypeIDFilterComboBox.SelectedValue = Nothing
@@ -190,7 +191,9 @@ Namespace TaxReturnTypeCaption.List
                                                 TELRAREL.Common.DAL.Silos.QuestionInfoStatus.Fields.QUESTIONINFOSTATUSID,
                                                 TELRAREL.Common.DAL.Silos.QuestionInfoStatus.Fields.QUESTIONINFOSTATUSNAME)
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button is enabled only when at least one filter is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
