@@ -48,6 +48,7 @@ Public Class DataBinder
         With _cfg.Fields
             'Supress Control Event Handling During Update Operations
             WFSV.IsSuppressEvents = True
+            Try
             ' Only the first refresh resets the fields and takes TaxReturnID from the spawn
             ' parameters. Later refreshes keep the current ID, including one set by Main_Save.
             If Not _cfg.IsInitialised Then
@@ -81,8 +82,10 @@ Public Class DataBinder
             .AlimonyReceivedYNAnswerIDComboBox.Initialize(SCREENDATA.AlimonyReceivedYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .AlimonyReceivedYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_AlimonyReceived.Fields.ALIMONYRECEIVEDYNANSWERID, True)
 
+            Finally
             'Restart Control Event Handling After Update Operations
             WFSV.IsSuppressEvents = False
+            End Try
             ' The loads above set values in code, so the screen is marked clean.
             IsDirty = False
         End With
@@ -151,7 +154,7 @@ Public Class DataBinder
                         ' This is true only when at least one errored row was placed back on the
                         ' grid.
                         If .Grid.ErrorData.Rows.Count > PreviousErrorList.Count Then
-                            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.NotDisplayed
+                            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Editor
                         Else
                             Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.MaskContents
                         End If
