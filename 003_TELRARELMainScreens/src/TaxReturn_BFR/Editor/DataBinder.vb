@@ -48,6 +48,7 @@ Namespace TaxReturn_BFR.Editor
         ' Stops the SelectedValue assignments below from raising the combo change handlers as if
         ' the user had changed them. Every normal exit sets this back to False.
         WFSV.IsSuppressEvents = True
+        Try
 
         'Set Initial Values when initialising the Screen
         If Not _cfg.IsInitialised Then
@@ -101,6 +102,9 @@ Namespace TaxReturn_BFR.Editor
         If Not SCREENDATA.SpouseBFRYNAnswerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.SpouseBFRYNAnswerIDComboBox_CACHEITEM, False, False)
         .SpouseBFRYNAnswerIDComboBox.Initialize(SCREENDATA.SpouseBFRYNAnswerIDComboBox_CACHEITEM.Data, Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
         If .TaxReturnID.HasValue Then .SpouseBFRYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_BFR.Fields.SPOUSEBFRYNANSWERID, True)
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
       End With
 
