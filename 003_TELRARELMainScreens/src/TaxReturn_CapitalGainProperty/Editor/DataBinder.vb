@@ -103,6 +103,7 @@ Public Class DataBinder
             ' THESE ARE RE-ENABLED BEFORE END OF THIS SUB
             ' ---------------------------------------------------------------------------------------------------------------
             WFSV.IsSuppressEvents = True
+            Try
 
             ' SETUP PARENT IDENTITY CONTROLS - SO WE KNOW WHAT UNIQUE RECORD TO WORK WITH
             If Not _cfg.IsInitialised Then ' CONTROLS ARE BEING INITIALIZED IN THEIR DEFAULT DESIGN-TIME STATE, SO SET DESIGN-TIME DEFAULTS
@@ -120,8 +121,7 @@ Public Class DataBinder
 
             ' LOAD THE SCREEN DATA
             LoadScreenData()
-            ' Returning early skips the re-enable at the end of this sub, so events must be turned
-            ' back on here or they stay suppressed.
+            ' Events are also turned back on here before returning early.
             If _cfg.IsAbortAndClose Then ' something went very wrong
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
                 Exit Sub
@@ -172,11 +172,13 @@ Public Class DataBinder
             If .TaxReturnID IsNot Nothing Then
                 .CapitalGainPropertyYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(API.Fields.CAPITALGAINPROPERTYYNANSWERID)
             End If
+            Finally
 
             ' ---------------------------------------------------------------------------------------------------------------
             ' RE-ENABLE ANY LATE EVENTS DISABLED 
             ' ---------------------------------------------------------------------------------------------------------------
             WFSV.IsSuppressEvents = False
+            End Try
             ' Filling the controls above must not count as user edits, so dirtiness is reset only
             ' after all values are set.
             IsDirty = False ' This defaults the screen back to not dirty (no changes)
