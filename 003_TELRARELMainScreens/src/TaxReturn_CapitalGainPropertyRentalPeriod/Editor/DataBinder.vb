@@ -72,7 +72,12 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
                 End If
 
-                LoadScreenData()
+                Try
+                    LoadScreenData()
+                Catch
+                    WFSV.IsSuppressEvents = False
+                    Throw
+                End Try
 
                 ' Event suppression must be lifted before leaving early, or the screen would stop
                 ' reacting to its controls.
