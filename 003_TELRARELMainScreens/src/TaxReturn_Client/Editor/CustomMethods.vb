@@ -45,10 +45,8 @@ Namespace TaxReturn_Client.Editor
                 Dim dr = RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowYesNo("The name does not match your profile name. Would you like update your profile name?",
                     False)
 
-                ' Only Yes sets the flag. No leaves IsUpdateName as it was.
-                If dr = DialogResult.Yes Then
-                    f.IsUpdateName = True
-                End If
+                ' The answer sets the flag: Yes to True, No to False.
+                f.IsUpdateName = (dr = DialogResult.Yes)
 
                 Return New CustomMethodSuccess
             End If
