@@ -64,6 +64,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are pushed into the controls, so change handlers
             ' don't react to loading. Every exit path must switch suppression back off.
             WFSV.IsSuppressEvents = True
+            Try
 
             'This is set at the time the form is initialised
             If Not _cfg.IsInitialised Then
@@ -207,6 +208,9 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
             ' Set after events are back on, so the values loaded above do not count as user edits.
             IsDirty = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With 'Fields
     End Sub 'RefreshControls
 
