@@ -221,7 +221,7 @@ Namespace TaxReturn_Dependent.Editor
 							' The error button is concealed only when every error row was skipped.
 							' For example, with 3 error rows and 1 skipped, it is not concealed.
 							If .Grid.ErrorData.Rows.Count > skippedRows.Count Then
-								Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Deny
+								Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Allow
 							Else
 								Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Conceal
 							End If
