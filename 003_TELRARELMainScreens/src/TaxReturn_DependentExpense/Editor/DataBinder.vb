@@ -89,6 +89,7 @@ Public Class DataBinder
         .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
       End If
 
+      Try
       LoadScreenData()
       ' Events are turned back on before the early return so an abort does not leave them
       ' suppressed.
@@ -110,6 +111,9 @@ Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Programmatic loading must not count as a user change.
       IsDirty = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
     End With
 
