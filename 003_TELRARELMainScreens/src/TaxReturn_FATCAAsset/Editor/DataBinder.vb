@@ -64,6 +64,7 @@ Namespace TaxReturn_FATCAAsset.Editor
             With _cfg.Fields
 
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' These run only on the first pass. Later refreshes keep the current TaxReturnID,
                 ' which Main_Save may have replaced.
@@ -81,8 +82,7 @@ Namespace TaxReturn_FATCAAsset.Editor
                 ' Load the main Screen Record
                 LoadScreenData()
 
-                ' Events must be re-enabled before this early return, or they would stay
-                ' suppressed.
+                ' Events are re-enabled before this early return.
                 If _cfg.IsAbortAndClose Then
 
                     WFSV.IsSuppressEvents = False
@@ -152,7 +152,9 @@ Namespace TaxReturn_FATCAAsset.Editor
 
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Values loaded while events were suppressed do not count as edits.
                 IsDirty = False
