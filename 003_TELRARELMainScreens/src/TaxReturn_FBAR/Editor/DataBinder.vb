@@ -51,7 +51,12 @@ Namespace TaxReturn_FBAR.Editor
           .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
         End If
 
-        LoadScreenData()
+        Try
+          LoadScreenData()
+        Catch
+          WFSV.IsSuppressEvents = False
+          Throw
+        End Try
 
         ' Events must be turned back on before leaving early, or the screen stays suppressed.
         If _cfg.IsAbortAndClose Then
