@@ -49,6 +49,7 @@ Partial Public Class DataBinder
             ' not trigger change handlers; every exit from this method must set the flag back to
             ' False.
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
 
@@ -90,7 +91,9 @@ Partial Public Class DataBinder
                                                       YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .FEIEExpenseYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_FEIEExpense.Fields.FEIEEXPENSEYNANSWERID, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             Me.IsDirty = False
 
