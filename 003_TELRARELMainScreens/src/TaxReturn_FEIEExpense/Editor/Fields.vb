@@ -103,12 +103,12 @@ Public Class Fields
         ' Every data column is ReadOnly, so the values cannot be edited in the grid cells.
         TaxExpense_FEIEGrid_Columns.CompositeExpenseText = New GridColumn(TaxExpense_FEIEList.Fields.CompositeExpenseText, ColumnType.Text, "Expense Type", , , PermissionType.ReadOnly, , , , , 73, , , "TDO Submissions") '2019-08-28
         TaxExpense_FEIEGrid_Columns.CurrencyCode = New GridColumn(TaxExpense_FEIEList.Fields.CurrencyCode, ColumnType.Text, "", , , PermissionType.ReadOnly, , , , , 3, , , "TDO Submissions") '2016-01-08
-        TaxExpense_FEIEGrid_Columns.ExpenseAmt = New GridColumn(TaxExpense_FEIEList.Fields.ExpenseAmt, ColumnType.Integer, "Expense Amt", 90, , PermissionType.ReadOnly, , , , , , , , "TDO Submissions", , , , , ContentAlignment.MiddleRight, , , , "#####,###,###,###,##0.00", "n2") '2019-08-28
+        TaxExpense_FEIEGrid_Columns.ExpenseAmt = New GridColumn(TaxExpense_FEIEList.Fields.ExpenseAmt, ColumnType.Decimal, "Expense Amt", 90, , PermissionType.ReadOnly, , , , , , , , "TDO Submissions", , , , , ContentAlignment.MiddleRight, , , , "#####,###,###,###,##0.00", "n2") '2019-08-28
         TaxExpense_FEIEGrid_Columns.PostSeparator117404 = New GridColumn("PostSeparator117404", ColumnType.Separator, , 5, , PermissionType.ReadOnly)
         TaxExpense_FEIEGrid_Columns.ExchangeRateText = New GridColumn(TaxExpense_FEIEList.Fields.ExchangeRateText, ColumnType.Text, "Exchange" & vbCrLf & "Rate", , , PermissionType.ReadOnly, , , , , 79, , , "TDO Submissions") '2019-08-28
         ' The Sum summary totals this column over all rows in the shown format; rows of 1,000.00
         ' and 250.50 total 1,250.50.
-        TaxExpense_FEIEGrid_Columns.USDExpenseAmt = New GridColumn(TaxExpense_FEIEList.Fields.USDExpenseAmt, ColumnType.Integer, "USD" & vbCrLf & "Expense Amt", 90, , PermissionType.ReadOnly, , , , , , , , "TDO Submissions", ColumnSummaryType.Sum, "#####,###,###,###,##0.00", , , ContentAlignment.MiddleRight, , , , "#####,###,###,###,##0.00", "n2") '2019-08-28
+        TaxExpense_FEIEGrid_Columns.USDExpenseAmt = New GridColumn(TaxExpense_FEIEList.Fields.USDExpenseAmt, ColumnType.Decimal, "USD" & vbCrLf & "Expense Amt", 90, , PermissionType.ReadOnly, , , , , , , , "TDO Submissions", ColumnSummaryType.Sum, "#####,###,###,###,##0.00", , , ContentAlignment.MiddleRight, , , , "#####,###,###,###,##0.00", "n2") '2019-08-28
         ' The only column with Full permission, pinned right at width 29, so a row is changed
         ' through this button.
         TaxExpense_FEIEGrid_Columns.EditTaxExpense_FEIEExpenseButton = New GridColumn("TAXEXPENSE_FEIEGRID_EDITTAXEXPENSE_FEIEEXPENSEBUTTON", ColumnType.Button, ">>", 29, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Full, True, , , , , , , "TDO Submissions") '2019-08-28
