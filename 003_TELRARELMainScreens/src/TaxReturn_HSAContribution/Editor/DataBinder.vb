@@ -82,6 +82,7 @@ Namespace TaxReturn_HSAContribution.Editor
             ' Events stay suppressed while fields are filled, so handlers never see a half-loaded
             ' screen. The early return below restores them.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Values are reset, and TaxReturnID is taken from the spawn parameters, only on first
             ' load. Later refreshes keep the TaxReturnID, which Main_Save may have set.
@@ -129,7 +130,9 @@ Namespace TaxReturn_HSAContribution.Editor
             screenFields.HSACoverageTypeIDComboBox.Initialize(SCREENDATA.HSACoverageTypeIDComboBox_CACHEITEM.Data, HSACoverageType.Fields.HSACOVERAGETYPEID, HSACoverageType.Fields.HSACOVERAGETYPENAME)
             If screenFields.TaxReturnID IsNot Nothing Then screenFields.HSACoverageTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(TELRAREL.Common.DAL.Silos.TaxReturn_HSAContribution.Fields.HSACOVERAGETYPEID, True)
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             Me.IsDirty = False
 
