@@ -72,6 +72,7 @@ Public Class DataBinder
     With _cfg.Fields
       'Suppress events
       WFSV.IsSuppressEvents = True
+      Try
       ' Form Load
       If Not _cfg.IsInitialised Then
         ' Reinitialise fields
@@ -113,6 +114,11 @@ Public Class DataBinder
 
       ' Attach and load data to "HSADistributionYNAnswerIDComboBox"
       If .TaxReturnID IsNot Nothing Then .HSADistributionYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONYNANSWERID, True)
+
+      Catch
+        WFSV.IsSuppressEvents = False
+        Throw
+      End Try
 
       'Resume events
       WFSV.IsSuppressEvents = False
