@@ -126,10 +126,10 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                             End If
 
                             ' The choice counts merged and inserted rows together. For example,
-                            ' with 3 error rows and 1 skipped, the result is Hidden. Disabled is
+                            ' with 3 error rows and 1 skipped, the result is Edit. Disabled is
                             ' used only when every error row was skipped.
                             If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid.ErrorData.Rows.Count > skippedRows.Count Then
-                                Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                                Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                             Else
                                 Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                             End If
@@ -234,7 +234,7 @@ Namespace Project_DIRKPIPerformanceByTeamMember.Details
                             End If
 
                             If _cfg.Fields.Project_DIRKPIPerformanceByTeamMemberGrid.ErrorData.Rows.Count > skippedRows.Count Then
-                                Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                                Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
                             Else
                                 Fields.Project_DIRKPIPerformanceByTeamMemberGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                             End If
