@@ -247,7 +247,7 @@ Namespace TaxReturn_USEmploymentIncome.Editor
                             End If
 
                             If .Grid.ErrorData.Rows.Count > errorRowNotFoundMessageList.Count Then
-                                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Invisible
+                                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                             Else
                                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                             End If
