@@ -177,7 +177,7 @@ Public Class DataBinder
             ' True when at least one error row was placed in the grid. Example: 3 error rows with
             ' 3 lost gives Disabled.
             If .Grid.ErrorData.Rows.Count > LostErrorRows.Count Then
-              Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Invisible
+              Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Else
               Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
             End If
