@@ -152,11 +152,11 @@ Public Class DataBinder
                         Next
                         If l_SyncExceptions.Count > 0 Then MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbNewLine & vbNewLine}Rows affected:{vbNewLine & vbNewLine}{String.Join(vbNewLine, l_SyncExceptions.ToArray)}", False)
 
-                        ' Hidden when at least one error row was shown, and Disabled when none
+                        ' Enabled when at least one error row was shown, and Disabled when none
                         ' were. For 3 error rows with 1 unmatched, 2 are shown, so the button is
-                        ' Hidden.
+                        ' Enabled.
                         If .Grid.ErrorData.Rows.Count > l_SyncExceptions.Count Then
-                            COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                            COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                         Else
                             COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                         End If
