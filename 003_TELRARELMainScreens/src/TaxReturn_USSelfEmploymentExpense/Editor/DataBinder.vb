@@ -221,9 +221,9 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
                 MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & vbNewLine & vbNewLine & "Rows affected:" & vbNewLine & vbNewLine & String.Join(vbNewLine, invalidRowsList.ToArray))
               End If
               ' If at least one error row was placed in the grid, the error button column is set
-              ' to DENY; if every error row was dropped, it is hidden.
+              ' to WRITE; if every error row was dropped, it is hidden.
               If .Grid.ErrorData.Rows.Count > invalidRowsList.Count Then
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DENY
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.WRITE
               Else
                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.HIDDEN
               End If
