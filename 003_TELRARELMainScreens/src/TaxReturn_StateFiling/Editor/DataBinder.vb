@@ -180,7 +180,7 @@ Namespace TaxReturn_StateFiling.Editor
                             ' The column setting differs when at least one error row was matched
                             ' or inserted into the grid.
                             If .Grid.ErrorData.Rows.Count > mismatchedErrorRows.Count Then
-                                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.InvisibleAndDisabled
+                                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                             Else
                                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Invisible
                             End If
