@@ -180,10 +180,9 @@ Public Class Fields
         Me.AcquiredDateDatePicker_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
 
 
-        ' "g3" is the .NET general format limited to three significant digits. 12.5 shows as 12.5,
-        ' but 1234.5 shows as 1.23e+03, so larger unit counts display rounded in exponent form.
-        ' The start-of-year unit box uses the same format.
-        Dim AdditionalNoOfUnitsTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "AdditionalNoOfUnitsTextBox", .MinValue = 0, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "g3", .Height = 23}
+        ' "g" is the .NET general format with no precision, so a unit count shows in full (1234.5
+        ' as 1234.5). The start-of-year unit box uses the same format.
+        Dim AdditionalNoOfUnitsTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "AdditionalNoOfUnitsTextBox", .MinValue = 0, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "g", .Height = 23}
         Me.AdditionalNoOfUnitsTextBox = AdditionalNoOfUnitsTextBox
         Me.AdditionalNoOfUnitsTextBox.ControlPermissions.SecurityGroup = "TDO Submissions"
         Me.AdditionalNoOfUnitsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Show
@@ -379,7 +378,7 @@ Public Class Fields
         Me.StartDateDatePicker_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
 
 
-        Dim StartOfYearNoOfUnitsTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "StartOfYearNoOfUnitsTextBox", .MinValue = 0, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "g3", .Height = 23}
+        Dim StartOfYearNoOfUnitsTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "StartOfYearNoOfUnitsTextBox", .MinValue = 0, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "g", .Height = 23}
         Me.StartOfYearNoOfUnitsTextBox = StartOfYearNoOfUnitsTextBox
         Me.StartOfYearNoOfUnitsTextBox.ControlPermissions.SecurityGroup = "TDO Submissions"
         Me.StartOfYearNoOfUnitsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Show
