@@ -1,11 +1,13 @@
 Imports RalnoRo.WinForms.Base
 Imports RalnoRo.WinForms.Layout.Screens
+Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings
 Imports TELRAREL.Common.DAL
 Imports TELRAREL.Common.Helpers
 Imports TELRAREL.Main
 Imports Xunit
 Imports PFICSaleEditor = TELRAREL.Main.Screens.TaxPFICSale.Editor
+Imports PropertyEditor = TELRAREL.Main.Screens.TaxProperty.Editor
 
 ''' <summary>
 ''' A TDO submission's entity editors as the program opens them from their sections.
@@ -73,5 +75,36 @@ Public Class TaxEntityEditorTests
                      units = box.Value
                  End Sub)
         Assert.Equal(12.25D, CDec(units))
+    End Sub
+
+    <Fact>
+    Public Sub Property_WithLastYearsProperty_OffersSaveOnceRentedIsAnswered()
+        Dim clientID = NewClientID()
+        Dim lastYear = NewTaxReturnID(clientID, 2023)
+        Dim thisYear = NewTaxReturnID(clientID, 2024)
+        ' A first-version questionnaire, whose Ever Rented the user answers.
+        Using conn As New Microsoft.Data.SqlClient.SqlConnection(SqlClientTests.ConnectionString)
+            conn.Open()
+            Using cmd As New Microsoft.Data.SqlClient.SqlCommand("UPDATE taxreturn SET taxreturntypeid = 1 WHERE taxreturnid = @p0", conn)
+                cmd.Parameters.AddWithValue("@p0", thisYear)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim address = RENNONOR.DataLayer.Address.Save(Nothing, "Town", Nothing, Nothing, "AB1 2CD", 1, 1, Nothing, "1 Street")
+        Assert.True(address.Success, address.ExtendedErrorMessage)
+        ' Last year's property is this year's proforma data.
+        Assert.True(RENNONOR.DataLayer.TaxProperty.Save(Nothing, lastYear, 1, CInt(address.ReturnValue), 200, 0, #5/15/2023#, 2, #1/1/2020#, 250000D, 300000D, Nothing, Nothing, Nothing, 2, Nothing, Nothing, Nothing, 1, 1, 2, 1, 1).Success)
+        Dim prop = RENNONOR.DataLayer.TaxProperty.Save(Nothing, thisYear, 1, CInt(address.ReturnValue), Nothing, 10, Nothing, 2, #1/1/2020#, 250000D, 300000D, Nothing, Nothing, Nothing, 2, Nothing, Nothing, Nothing, 2, 1, 2, 1, 1)
+        Assert.True(prop.Success, prop.ExtendedErrorMessage)
+        Dim save As PermissionType
+        InDialog(GetType(PropertyEditor.Configuration), New PropertyEditor.SpawnParameters With {.TaxPropertyID = CInt(prop.ReturnValue)},
+                 Sub(dialog)
+                     Dim f = DirectCast(dialog.Configuration.Fields, PropertyEditor.Fields)
+                     f.EverRentedYNAnswerIDComboBox.SelectedValue = 1
+                     f.ConvertToRentDateDatePicker.Value = #6/1/2024#
+                     f.RentDaysTextBox.Value = 100
+                     save = f.MainSaveButton.ControlPermissions.CurrentPermissionType
+                 End Sub)
+        Assert.Equal(PermissionType.Enabled, save)
     End Sub
 End Class
