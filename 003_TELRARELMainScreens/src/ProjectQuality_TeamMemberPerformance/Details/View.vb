@@ -111,7 +111,7 @@ Public Class View
 	Private Function GetProjectQuality_ByTeamMemberRolePanel() As Panel
 		Dim sections As New List(Of ViewSection)
 
-		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 39})
+		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 49})
 		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100}) ' Grid
 
 		sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
@@ -140,7 +140,7 @@ Public Class View
 	Private Function GetProjectQuality_ReportPanel() As Panel
 		Dim sections As New List(Of ViewSection)
 
-		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 39})
+		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 49})
 		sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100}) ' Grid
 
 		sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
