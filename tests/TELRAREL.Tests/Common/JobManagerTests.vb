@@ -53,7 +53,8 @@ Public Class JobManagerTests
     <Fact>
     Public Sub SecurityRefresh_AFailingStep_LeavesTheRoleMembershipsInPlace()
         ' "public" is missing from pg_roles and cannot be created, so Processing all Roles fails
-        ' after every role membership has been dropped.
+        ' after every role membership has been dropped. A first, clean run makes the logins and memberships.
+        JobManager.Execute(jobID:=1144)
         Dim roleID = CInt(CCHAxcessFixture.Sql("INSERT INTO dbuserrole (userrolename) VALUES ('public') RETURNING userroleid"))
         Try
             Dim result = JobManager.Execute(jobID:=1144)
