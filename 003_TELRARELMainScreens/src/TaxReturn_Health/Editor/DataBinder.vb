@@ -54,6 +54,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are set from code, so every exit path, including
             ' the abort below, must turn them back on.
             WFSV.IsSuppressEvents = True
+            Try
 
 
 
@@ -89,6 +90,10 @@ Public Class DataBinder
             .HealthYNAnswerIDComboBox.Initialize(SCREENDATA.HealthYNAnswerIDComboBox_CACHEITEM.Data, Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
 
             If .TaxReturnID IsNot Nothing Then .HealthYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_Health.Fields.HEALTHYNANSWERID, True)
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
 
             WFSV.IsSuppressEvents = False
