@@ -68,6 +68,7 @@ Public Class DataBinder
 
             ' Suppress combobox change events
             WFSV.IsSuppressEvents = True
+            Try
 
             ' refresh control sets (if required)
             If Not _cfg.IsInitialised Then
@@ -118,6 +119,9 @@ Public Class DataBinder
             If .TaxReturnID.HasValue Then
                 .HouseholdYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxReturn_Household.Fields.HouseholdYNAnswerID, True)
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
 
         ' clear the combobox change event suppression
