@@ -52,6 +52,7 @@ Namespace TaxReturn_IPPIN.Editor
                 ' Must be turned back on at every exit from this method, including the early
                 ' return below.
                 WFSV.IsSuppressEvents = True 'Prevent Control changed events firing
+                Try
 
                 'Form level initialisation
                 If Not _cfg.IsInitialised Then
@@ -111,7 +112,9 @@ Namespace TaxReturn_IPPIN.Editor
                 .SpouseIPPINYNAnswerIDComboBox.Initialize(SCREENDATA.SpouseIPPINYNAnswerIDComboBox_CACHEITEM.Data, YNAnswer.Fields.YNANSWERID, YNAnswer.Fields.YNANSWERNAME)
                 If .TaxReturnID.HasValue Then .SpouseIPPINYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_IPPIN.Fields.SPOUSEIPPINYNANSWERID)
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Values just loaded count as unchanged.
                 IsDirty = False
