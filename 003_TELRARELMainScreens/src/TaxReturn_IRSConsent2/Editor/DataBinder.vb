@@ -51,9 +51,10 @@ Public Class DataBinder
 	Public Sub RefreshControls()
 		With _cfg.Fields
 
-			' Value assignments below happen with events suppressed. Every normal exit turns this
-			' off again, but an exception thrown below leaves it on.
+			' Value assignments below happen with events suppressed. Every exit, including one
+			' through an exception thrown below, turns this off again.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' Fields are reset only on the first load. TaxReturnID is taken from the spawn
 			' parameters after the reset, so later refreshes keep the ID set by a save.
@@ -97,6 +98,9 @@ Public Class DataBinder
 
 			' Cleared last so that loading values does not count as an edit.
 			IsDirty = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 		End With
 	End Sub
 
