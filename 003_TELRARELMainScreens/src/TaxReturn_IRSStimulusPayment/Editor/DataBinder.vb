@@ -56,6 +56,7 @@ Namespace TaxReturn_IRSStimulusPayment.Editor
         ' every exit path must turn suppression back off, as the early return and the final reset
         ' do.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Soft-inits run only on the first load. On a refresh the current TaxReturnID is kept, so
         ' a row saved during this session is the one that reloads.
@@ -150,7 +151,9 @@ Namespace TaxReturn_IRSStimulusPayment.Editor
         End If
 
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
         ' Loading is not a user edit, so the screen starts clean.
         Me.IsDirty = False
       End With
