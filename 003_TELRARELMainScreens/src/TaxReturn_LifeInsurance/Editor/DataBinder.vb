@@ -36,6 +36,7 @@ Public Class DataBinder
             ' Events are off while values are loaded so change handlers do not treat the load as
             ' user edits.
             WFSV.IsSuppressEvents = True
+            Try
 
             '******************************************************************************************************************
             ' Set any default values for when we initially show the screen.
@@ -84,6 +85,10 @@ Public Class DataBinder
             If SCREENDATA.LifeInsuranceYNAnswerIDComboBox_CACHEITEM.Success = False Then Throw New Structures.ScreenDataException(SCREENDATA.LifeInsuranceYNAnswerIDComboBox_CACHEITEM)
             .LifeInsuranceYNAnswerIDComboBox.Initialize(SCREENDATA.LifeInsuranceYNAnswerIDComboBox_CACHEITEM.Data, DAL.Silos.YNAnswer.Fields.YNANSWERID, DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .LifeInsuranceYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.TaxReturn_LifeInsurance.Fields.LIFEINSURANCEYNANSWERID)
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             WFSV.IsSuppressEvents = False
 
