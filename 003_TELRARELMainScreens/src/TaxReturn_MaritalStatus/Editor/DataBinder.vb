@@ -62,6 +62,7 @@ Namespace TaxReturn_MaritalStatus.Editor
                 ' Control events stay off while values are pushed in, so change handlers do not
                 ' react to loading. Both normal exits switch them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only on the first refresh are all fields and controls cleared. Later refreshes
                 ' keep the current TaxReturnID, such as the one a save returned, and reload that
@@ -288,6 +289,10 @@ Namespace TaxReturn_MaritalStatus.Editor
                 WFSV.IsSuppressEvents = False
                 ' Binding the loaded values does not count as an edit.
                 IsDirty = False
+                Catch
+                    WFSV.IsSuppressEvents = False
+                    Throw
+                End Try
             End With
         End Sub
 #End Region
