@@ -50,6 +50,7 @@ Public Class DataBinder
          ' Suppress control events while fields are loaded so setting the combo value does not run
          ' change handlers; every exit path below must turn this back off.
          RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+         Try
 
          ' Only the first refresh resets the fields and takes the return ID from the spawn
          ' parameters; later refreshes keep the current ID, including one assigned by a save.
@@ -92,7 +93,9 @@ Public Class DataBinder
             .NonUSDividendYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.TaxReturn_NonUSDividend.Fields.NONUSDIVIDENDYNANSWERID, True)
          End If
 
-         RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+         Finally
+            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+         End Try
 
          ' Freshly loaded values match the stored data, so the editor starts clean.
          IsDirty = False
