@@ -104,6 +104,7 @@ Namespace TaxReturn_NonUSEmployerPension.Editor
 
 				' The early return below also turns event suppression off again.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only the first load resets every field and takes the TaxReturnID from the spawn
 				' parameters. Later refreshes keep the current ID, including one set by a save.
@@ -173,6 +174,9 @@ Namespace TaxReturn_NonUSEmployerPension.Editor
 				WFSV.IsSuppressEvents = False
 				' The loaded values count as unchanged.
 				Me.IsDirty = False
+				Finally
+					WFSV.IsSuppressEvents = False
+				End Try
 
 			End With
 
