@@ -70,9 +70,10 @@ Namespace TaxReturn_NonUSPrivatePension.Editor
       With _cfg.Fields
 
         ' Events stay suppressed while controls are filled, so the TextChanged and
-        ' SelectedValueChanged handlers do not react to values set here. The abort branch and the
-        ' end of this method each set it back to False.
+        ' SelectedValueChanged handlers do not react to values set here. It is set back to False
+        ' however this method ends.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' IMPORTANT: Set control values once only at the beginning
         '            The SpawnParameters values carryover after search save.
@@ -115,6 +116,9 @@ Namespace TaxReturn_NonUSPrivatePension.Editor
         WFSV.IsSuppressEvents = False
         ' Cleared last, so values set while loading do not count as user edits.
         IsDirty = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
       End With
     End Sub
 
