@@ -80,7 +80,12 @@ Public Class DataBinder
                 ' opens.
                 .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
             End If
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                Throw
+            End Try
             ' Events are re-enabled before the early exit, otherwise they would stay suppressed
             ' after an aborted load.
             If _cfg.IsAbortAndClose = True Then
