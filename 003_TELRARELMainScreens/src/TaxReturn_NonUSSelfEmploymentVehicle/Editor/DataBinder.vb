@@ -64,7 +64,12 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
                     .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
                 End If
 
-                LoadScreenData()
+                Try
+                    LoadScreenData()
+                Catch
+                    WFSV.IsSuppressEvents = False
+                    Throw
+                End Try
                 ' Suppression is lifted before leaving early, or later events on the screen would
                 ' stay muted.
                 If _cfg.IsAbortAndClose Then
