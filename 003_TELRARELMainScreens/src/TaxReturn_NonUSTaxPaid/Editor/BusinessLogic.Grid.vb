@@ -75,10 +75,14 @@ Partial Public Class BusinessLogic
 						.OpenDialog(GetType(TaxPayment_NonUS.Editor.Configuration), New TaxPayment_NonUS.Editor.SpawnParameters With
 																		{.TaxPaymentID = row.Value(Fields.Grid_Columns.TaxPaymentID)})
 
-					' Unlike the add button, this reloads even when the screen has unsaved
-					' changes.
+					' With unsaved answers only the grid is reloaded, so they are kept; otherwise
+					' the whole screen is, as after the add button.
 					If screenResult.Result <> DialogResult.Cancel OrElse screenResult.HasRowVersionValidation Then
-						_cfg.Refresh()
+						If _cfg.DataBinder.IsDirty Then
+							_cfg.DataBinder.Refresh_Grid()
+						Else
+							_cfg.Refresh()
+						End If
 					End If
 				End If
 
