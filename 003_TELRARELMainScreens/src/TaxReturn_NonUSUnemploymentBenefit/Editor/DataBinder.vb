@@ -51,6 +51,7 @@ Namespace TaxReturn_NonUSUnemploymentBenefit.Editor
                 ' treat loaded values as user edits. Every exit path must turn suppression back
                 ' off.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
                 If Not _cfg.IsInitialised Then
                     'Set default values for any new user inputted search fields here
                     .ClientID = Nothing
@@ -94,6 +95,9 @@ Namespace TaxReturn_NonUSUnemploymentBenefit.Editor
                 Settings.WFSV.IsSuppressEvents = False
                 ' Loading values is not an edit, so the screen starts out clean.
                 IsDirty = False
+                Finally
+                    Settings.WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
