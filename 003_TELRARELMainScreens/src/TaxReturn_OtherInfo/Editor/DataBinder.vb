@@ -81,6 +81,7 @@ Namespace TaxReturn_OtherInfo.Editor
                     .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
                 End If
 
+                Try
                 LoadScreenData()
                 ' The event flag is restored before the early exit. Without that, later change
                 ' events would stay suppressed.
@@ -117,6 +118,9 @@ Namespace TaxReturn_OtherInfo.Editor
                 WFSV.IsSuppressEvents = False
                 ' Values set above were loaded rather than edited, so IsDirty is cleared last.
                 IsDirty = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
             End With
 
         End Sub
