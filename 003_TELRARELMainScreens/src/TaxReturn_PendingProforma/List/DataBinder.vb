@@ -99,8 +99,9 @@ Public Class DataBinder
     Public Sub RefreshMainFilters()
         With _cfg.Fields
             ' Events are suppressed while the combos are reset and filled. They are switched back
-            ' on once all four lists are loaded.
+            ' on when loading ends, whether or not all four lists loaded.
             WFSV.IsSuppressEvents = True
+            Try
             ' Filters are cleared only before the screen is initialised. Later calls keep the
             ' user's selections.
             If Not _cfg.IsInitialised Then
@@ -133,7 +134,9 @@ Public Class DataBinder
             .TaxContactUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.TaxContactUID_CACHEITEM.Data, DAL.Silos.DBUser_TeamRole.Fields.DBUSERID, DAL.Silos.DBUser_TeamRole.Fields.DISPLAYNAME)
 
             'finished
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
             ' Filters_IsValid always returns True, so the filter button always gets Full
             ' permission.
             If _cfg.DataBinder.Filters_IsValid Then
