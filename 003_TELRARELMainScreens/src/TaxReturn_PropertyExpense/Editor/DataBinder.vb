@@ -63,7 +63,12 @@ Public Class DataBinder
                 .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
             End If
 
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             If _cfg.IsAbortAndClose Then
                 ' Events must be re-enabled on this early exit too, or the screen would stay
