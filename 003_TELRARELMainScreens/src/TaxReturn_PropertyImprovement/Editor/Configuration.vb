@@ -164,9 +164,11 @@ Public Class Configuration
             If Not IsInitialised OrElse _dataBinder.IsDirty OrElse Not SCREENDATA.IsValid() Then
                 Dim c As New RefreshProgressHelper
                 c.ShowHelper("Loading Screen Control Data, Please Wait...", "Refresh Screen Control Data")
-                _dataBinder.RefreshControls()
-
-                c.CloseHelper()
+                Try
+                    _dataBinder.RefreshControls()
+                Finally
+                    c.CloseHelper()
+                End Try
             End If
             ' Set unconditionally, so the grid refresh below always runs on this path.
             IsContentShowing = True
@@ -178,9 +180,11 @@ Public Class Configuration
             If Not MainTab_IsInitialised OrElse Not TAB_MAIN_FILTER_DATA.IsValid(Me.Fields) Then
                 Dim c As New RefreshProgressHelper
                 c.ShowHelper("Loading Main Tab Data, Please Wait...", "Refresh Screen Control Data")
-                _dataBinder.RefreshTabFilters_MainTab()
-
-                c.CloseHelper()
+                Try
+                    _dataBinder.RefreshTabFilters_MainTab()
+                Finally
+                    c.CloseHelper()
+                End Try
             End If
             IsScreenTabFilterRefreshInProgress = False
 
