@@ -90,7 +90,12 @@ Public Class DataBinder
             End If
 
             ' Load screen Data
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
 
             ' Events must be re-enabled before leaving early, or they stay suppressed for the
