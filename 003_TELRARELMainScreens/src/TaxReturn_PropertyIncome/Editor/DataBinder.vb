@@ -47,6 +47,7 @@ Namespace TaxReturn_PropertyIncome.Editor
                 ' Events are suppressed while values are set here, so change handlers do not treat
                 ' the load as user edits. Every exit path must switch suppression back off.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are reset only on first load. Later refreshes keep the TaxReturnID, which
                 ' may have been set by a save, and reload from it.
@@ -81,7 +82,9 @@ Namespace TaxReturn_PropertyIncome.Editor
                 If .TaxReturnID IsNot Nothing Then .PropertyIncomeYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.TaxReturn_PropertyIncome.Fields.PROPERTYINCOMEYNANSWERID, True)
 
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Values set during the load are not user changes.
                 IsDirty = False
