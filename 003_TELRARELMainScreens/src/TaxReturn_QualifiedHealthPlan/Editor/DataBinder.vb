@@ -43,6 +43,7 @@ Namespace TaxReturn_QualifiedHealthPlan.Editor
         ' Raised while controls are filled and preselected; both the early exit and the normal end
         ' lower it again.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Only the first load resets the screen vars and combos and takes TaxReturnID from the
         ' spawn parameters; later refreshes keep the current ID, including one set by Main_Save.
@@ -89,6 +90,10 @@ Namespace TaxReturn_QualifiedHealthPlan.Editor
         WFSV.IsSuppressEvents = False
         ' Values set during loading do not count as user edits.
         IsDirty = False
+        Catch
+          WFSV.IsSuppressEvents = False
+          Throw
+        End Try
       End With
     End Sub
 
