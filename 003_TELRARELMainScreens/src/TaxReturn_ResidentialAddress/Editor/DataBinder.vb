@@ -45,6 +45,7 @@ Namespace TaxReturn_ResidentialAddress.Editor
         ' loaded values. Every exit from this method must set this back to False, as the abort
         ' branch and the end of the method do.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Only the first load clears the fields and takes TaxReturnID from the spawn parameters. A
         ' later refresh keeps the current TaxReturnID, which after a successful save is the ID
@@ -135,6 +136,9 @@ Namespace TaxReturn_ResidentialAddress.Editor
         WFSV.IsSuppressEvents = False
         ' The controls now match the loaded data, so nothing counts as changed yet.
         Me.IsDirty = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
       End With
     End Sub
