@@ -41,6 +41,7 @@ Public Class DataBinder
       ' Suppression must be lifted on every exit, which is why the abort path below resets it
       ' before returning.
       WFSV.IsSuppressEvents = true
+      Try
       ' Defaults and the spawn ID apply only before initialisation. Later refreshes keep the
       ' current TaxReturnID, including one assigned by Main_Save.
       If not _cfg.IsInitialised Then
@@ -74,6 +75,10 @@ Public Class DataBinder
       .SIPPYNAnswerIDComboBox.Initialize(SCREENDATA.SIPPYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
       
       If .TaxReturnID IsNot Nothing Then .SIPPYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_SIPP.Fields.SIPPYNANSWERID, True)
+      Catch
+        WFSV.IsSuppressEvents = false
+        Throw
+      End Try
 
 
       WFSV.IsSuppressEvents = false
