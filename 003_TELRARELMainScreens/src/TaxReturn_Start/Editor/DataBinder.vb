@@ -51,6 +51,7 @@ Public Class DataBinder
       ' handlers. Every way out of the method must set this back to False, as the abort branch
       ' does.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Only the first load clears the fields. A later refresh keeps what is on screen and reloads
       ' only the lists and the saved row.
@@ -248,6 +249,9 @@ Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Filling the controls is not a user edit, so the screen starts clean.
       Me.IsDirty = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
     End With
   End Sub
 
