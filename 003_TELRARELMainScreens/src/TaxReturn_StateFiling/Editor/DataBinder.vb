@@ -60,6 +60,7 @@ Namespace TaxReturn_StateFiling.Editor
                 ' Events stay suppressed while values are set programmatically, and must be
                 ' switched back on before every exit, including the abort below.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load resets the fields and takes the return ID from the spawn
                 ' parameters; later refreshes keep the current ID, such as one set by a save.
@@ -114,6 +115,9 @@ Namespace TaxReturn_StateFiling.Editor
                 WFSV.IsSuppressEvents = False
                 ' Values set during loading are not user edits, so the screen starts clean.
                 _IsDirty = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
             End With
 
