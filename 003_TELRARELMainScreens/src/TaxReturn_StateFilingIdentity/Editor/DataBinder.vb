@@ -42,6 +42,7 @@ Namespace TaxReturn_StateFilingIdentity.Editor
         ' Every exit from this method has to set this back to False, as the abort branch below
         ' does.
         RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' The fields are reset and the TaxReturnID is taken from the spawn parameters only on the
         ' first refresh. Later refreshes keep the current ID, including one set by Main_Save.
@@ -129,7 +130,9 @@ Namespace TaxReturn_StateFilingIdentity.Editor
         .SpouseIdentityTypeIDComboBox.Initialize(SCREENDATA.SpouseIdentityTypeIDComboBox_CACHEITEM.Data, Common.DAL.Silos.IdentityType.Fields.IDENTITYTYPEID, Common.DAL.Silos.IdentityType.Fields.IDENTITYTYPENAME)
         If .TaxReturnID IsNot Nothing Then .SpouseIdentityTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_StateFilingIdentity.Fields.SPOUSEIDENTITYTYPEID, True)
 
-        RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+        Finally
+          RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
         ' Cleared after all values are loaded, so populating the controls does not count as an
         ' edit.
         IsDirty = False
