@@ -54,6 +54,7 @@ Public Class DataBinder
 
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are reset and TaxReturnID is taken from the spawn parameters only on the
             ' first refresh. Later refreshes keep the current TaxReturnID, including one assigned
@@ -103,6 +104,9 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
             ' Cleared last so the values loaded above don't count as unsaved changes.
             IsDirty = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
 
     End Sub
