@@ -61,7 +61,12 @@ Public Class DataBinder
         .TaxReturnID = _cfg.SpawnParameters.TaxReturnID
 
       End If
-      LoadScreenData()
+      Try
+        LoadScreenData()
+      Catch
+        WFSV.IsSuppressEvents = False
+        Throw
+      End Try
       If _cfg.IsAbortAndClose Then
         WFSV.IsSuppressEvents = False
         Exit Sub
