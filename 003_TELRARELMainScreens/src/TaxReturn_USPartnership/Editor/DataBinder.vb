@@ -69,6 +69,7 @@ Namespace TaxReturn_USPartnership.Editor
         ' Events are suppressed while values are assigned in code. Every exit from this method
         ' must switch suppression back off.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' perform initialisation, when refresh called for first tim
         If Not _cfg.IsInitialised Then
@@ -113,6 +114,9 @@ Namespace TaxReturn_USPartnership.Editor
         WFSV.IsSuppressEvents = False
         ' A completed refresh always leaves the screen marked as unchanged.
         IsDirty = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
       End With
 
