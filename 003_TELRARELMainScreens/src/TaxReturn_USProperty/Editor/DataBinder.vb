@@ -62,6 +62,7 @@ Namespace TaxReturn_USProperty.Editor
         ' Events stay suppressed while controls are filled, so handlers do not react to loaded
         ' values. Each return path below turns suppression back off.
         WFSV.IsSuppressEvents = True
+        Try
         ' On first load every field is cleared and TaxReturnID comes from the spawn parameters. On
         ' a later refresh the current TaxReturnID is kept, including one assigned by a save.
         If Not _cfg.IsInitialised Then
@@ -125,6 +126,10 @@ Namespace TaxReturn_USProperty.Editor
         .USPropertyYNAnswerIDComboBox.Initialize(SCREENDATA.USPropertyYNAnswerIDComboBox_CACHEITEM.Data, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, TELRAREL.Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
 
         If .TaxReturnID IsNot Nothing Then .USPropertyYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USProperty.Fields.USPROPERTYYNANSWERID, True)
+
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
       End With
 
