@@ -60,6 +60,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are set from code below. Every exit from this
             ' method has to turn suppression back off, as the early return does.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Only the first refresh clears the fields and takes TaxReturnID from the spawn
             ' parameters. Later refreshes keep the current TaxReturnID, such as one set by
@@ -119,7 +120,9 @@ Public Class DataBinder
                 .USRetirementYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(TELRAREL.Common.DAL.Silos.TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID, True)
             End If
 
+            Finally
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' Cleared last, so values loaded here do not count as user edits.
             Me.IsDirty = False
