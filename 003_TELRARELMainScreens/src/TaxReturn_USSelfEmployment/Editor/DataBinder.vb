@@ -53,6 +53,7 @@ Namespace TaxReturn_USSelfEmployment.Editor
                 ' Events are suppressed while values are set in code, and must be switched back on
                 ' before every return.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Prepare the individual data
                 If Not _cfg.IsInitialised Then
@@ -88,6 +89,9 @@ Namespace TaxReturn_USSelfEmployment.Editor
 
                 ' Values loaded in code are not user edits, so the screen starts clean.
                 WFSV.IsSuppressEvents = False : IsDirty = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
