@@ -103,7 +103,12 @@ Namespace TaxReturn_USSelfEmploymentExpense.Editor
         '
         ' LOAD THE SCREEN
         ' 
-        LoadScreenData()
+        Try
+          LoadScreenData()
+        Catch
+          WFSV.IsSuppressEvents = False
+          Throw
+        End Try
         '
         ' LOAD SCREEN DATA
         ' 
