@@ -76,7 +76,12 @@ Namespace TaxReturn_USSelfEmploymentVehicle.Editor
 				fields.TaxReturnStatusID_IsFinal = False
 				fields.TaxReturnID = _cfg.SpawnParameters.TaxReturnID
 			End If
-			LoadScreenData()
+			Try
+				LoadScreenData()
+			Catch
+				WFSV.IsSuppressEvents = False
+				Throw
+			End Try
 			If _cfg.IsAbortAndClose Then
 				WFSV.IsSuppressEvents = False
 				Exit Sub
