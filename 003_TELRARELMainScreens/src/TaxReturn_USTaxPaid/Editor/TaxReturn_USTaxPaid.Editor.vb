@@ -59,7 +59,7 @@ Public Class Fields : Implements IFields
         Me.USStateTaxYNAnswerIDComboBox_Label.ControlPermissions.SecurityGroup = "TDO Submissions"
         ' Unlike the three answer boxes, which are Editable, the amount box has a ReadOnly design
         ' permission. Its value type is Decimal.
-        Me.USTaxPriorYearOverpaymentAmtTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = "USTaxPriorYearOverpaymentAmtTextBox", .FormatString = "g3", .Height = 23}
+        Me.USTaxPriorYearOverpaymentAmtTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = "USTaxPriorYearOverpaymentAmtTextBox", .FormatString = "n2", .Height = 23}
         Me.USTaxPriorYearOverpaymentAmtTextBox.ControlPermissions.SecurityGroup = "TDO Submissions"
         Me.USTaxPriorYearOverpaymentAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         Me.USTaxPriorYearOverpaymentAmtTextBox_Label = New Label() With {.Caption = "Prior Year Overpayment:"}
