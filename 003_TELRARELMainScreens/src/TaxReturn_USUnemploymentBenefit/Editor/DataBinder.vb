@@ -39,6 +39,7 @@ Namespace TaxReturn_USUnemploymentBenefit.Editor
                 ' Suppresses events so that setting values does not fire SelectedValueChanged.
                 ' Each exit from this method must turn them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Runs on first load only: resets the flags and takes TaxReturnID from the spawn
                 ' parameters. Later refreshes keep the current TaxReturnID, which a save may have
@@ -74,6 +75,9 @@ Namespace TaxReturn_USUnemploymentBenefit.Editor
 
                 WFSV.IsSuppressEvents = False
                 IsDirty = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
