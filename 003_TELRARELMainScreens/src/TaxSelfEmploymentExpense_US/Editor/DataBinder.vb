@@ -76,6 +76,7 @@ Public Class DataBinder
 
 			'Suppress Events
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' Runs only before the first initialisation. It resets every field and then takes the
 			' ID from the spawn parameters, so the checks below see Nothing for a new record.
@@ -176,6 +177,10 @@ Public Class DataBinder
 			' cleared.
 			WFSV.IsSuppressEvents = False
 			Me.IsDirty = False
+
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 
 		End With
 
