@@ -321,6 +321,7 @@ Public Class DataBinder
       ' Events stay suppressed while controls are filled, so the TextChanged and ValueChanged
       ' handlers don't react to loaded values. Each exit path must switch them back on.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Fields are cleared only on the first load. The vehicle ID is set last from the spawn
       ' parameters, and a null ID means a new record is being added.
@@ -407,6 +408,9 @@ Public Class DataBinder
 
       WFSV.IsSuppressEvents = False
       Me.IsDirty = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
     End With
 
   End Sub
