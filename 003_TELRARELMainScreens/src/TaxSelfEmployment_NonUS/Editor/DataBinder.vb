@@ -51,6 +51,7 @@ Namespace TaxSelfEmployment_NonUS.Editor
 				' Control change handlers are muted while values are set in code. Every way out of
 				' this method must turn them back on, as the early return below does.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only the first refresh clears every field and takes the record ID from the spawn
 				' parameters. Later refreshes keep the current ID, so a refresh after Main_Save
@@ -429,7 +430,9 @@ Namespace TaxSelfEmployment_NonUS.Editor
 					.FullAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID, Nothing).GetSingleValue(Of String)(TELRAREL.Common.DAL.Silos.Address.Fields.FULLADDRESS, True)
 				End If
 
-				WFSV.IsSuppressEvents = False
+				Finally
+					WFSV.IsSuppressEvents = False
+				End Try
 
 			End With
 
