@@ -89,7 +89,12 @@ Public Class DataBinder
             End If
 
             ' The following code needs to be run whenever a save is performed
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             If _cfg.IsAbortAndClose Then
                 WFSV.IsSuppressEvents = False
