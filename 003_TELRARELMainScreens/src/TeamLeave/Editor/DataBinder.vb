@@ -47,6 +47,7 @@ Public Class DataBinder
       ' Change handlers stay muted while values are filled in, so loading is not taken as user
       ' edits. Every exit path must turn this back off.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Fields are cleared only on first load. On later refreshes the current TeamLeaveID is kept,
       ' so a refresh after saving reloads the saved row.
@@ -129,6 +130,10 @@ Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Binding is not a user change, so the screen starts clean.
       Me.IsDirty = False
+      Catch
+        WFSV.IsSuppressEvents = False
+        Throw
+      End Try
     End With
   End Sub
 
