@@ -272,7 +272,7 @@ Namespace TeamLeave.Editor
             LeaveYearComboBox_Label.ControlPermissions.SecurityGroup = "Team Leave"
             ' The bounds given are 0 to 100000000000, so zero hours falls inside the range and
             ' negative values fall outside it.
-            NoOfHoursTextBox = New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of System.Decimal)() With {.Name = "NoOfHoursTextBox", .MinValue = 0D, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "g1", .Height = 23}
+            NoOfHoursTextBox = New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of System.Decimal)() With {.Name = "NoOfHoursTextBox", .MinValue = 0D, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "G", .Height = 23}
             NoOfHoursTextBox.ControlPermissions.SecurityGroup = "Team Leave"
             NoOfHoursTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             NoOfHoursTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "No of Hours Per Day:"}
