@@ -102,7 +102,12 @@ Public Class DataBinder
             End If
 
             'Get the current values of SCREENDATA into the screen controls
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             ' Suppression is switched back off before leaving early, otherwise every later control
             ' event would be ignored.
