@@ -158,7 +158,7 @@ Namespace Timesheet.Editor
                 .MinValue = 0D,
                 .MaxValue = 100000000000D,
                 .MaxLength = 28,
-                .FormatString = "g2",
+                .FormatString = "F2",
                 .Height = 23
             }
 
