@@ -104,6 +104,7 @@ Public Class DataBinder
 		' Stops change handlers from firing while many filter values are set below. It is switched
 		' back on before the filter button state is worked out.
 		WFSV.IsSuppressEvents = True
+		Try
 
 		' On first load every filter is cleared, so only the defaults or spawn values set below
 		' apply.
@@ -209,7 +210,9 @@ Public Class DataBinder
 		' Must run after ClientID has its final value for this pass.
 		ClientIDFilterSelector_SetDisplayValue()
 
-		WFSV.IsSuppressEvents = False
+		Finally
+			WFSV.IsSuppressEvents = False
+		End Try
 
 		' The filter button is hidden whenever the current filters cannot be used for a query.
 		f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = If(_cfg.DataBinder.Filters_IsValid(), RalnoRo.WinForms.Security.PermissionType.Modify, RalnoRo.WinForms.Security.PermissionType.Invisible)
