@@ -190,7 +190,7 @@ Namespace TaxReturn_AdvanceChildTaxCredit.Editor
                             ' TaxReturnID.
                             Dim screenResult2 = App.MainForm.OpenDialog(GetType(Screens.TaxAdvanceChildTaxCredit.Editor.Configuration), New Screens.TaxAdvanceChildTaxCredit.Editor.SpawnParameters With {.TaxAdvanceChildTaxCreditID = row.Value(Fields.Grid_Columns.TaxAdvanceChildTaxCreditID)})
                             If screenResult2.Result <> DialogResult.Cancel OrElse screenResult2.HasRowVersionValidation Then
-                                _cfg.Refresh()
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
                             End If
                         End If
 

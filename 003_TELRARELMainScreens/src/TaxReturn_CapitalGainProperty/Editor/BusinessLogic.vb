@@ -229,7 +229,9 @@ Namespace TaxReturn_CapitalGainProperty.Editor
 
                             Dim result As ScreenResult = App.MainForm.OpenDialog(GetType(TaxCapitalGainProperty.Editor.Configuration), spawnParams)
 
-                            If result.Result = DialogResult.OK OrElse result.HasRowVersionValidation Then _cfg.Refresh()
+                            If result.Result = DialogResult.OK OrElse result.HasRowVersionValidation Then
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
+                            End If
 
                         End If
 

@@ -162,7 +162,7 @@ Namespace TaxReturn_Dependent.Editor
                             ' Same rule as adding: refresh after a non-cancel result or a
                             ' row-version validation.
                             If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                                _cfg.Refresh()
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
                             End If
                         End If
                 End Select

@@ -154,7 +154,7 @@ Public Class BusinessLogic
                         Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentExpense.Editor.SpawnParameters With {.TaxDependentExpenseID = row.Value(_cfg.Fields.TaxDependentExpenseGrid_Columns.TaxDependentExpenseID)}
                         Dim scPopupResult = MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxDependentExpense.Editor.Configuration), ssParameters)
                         If scPopupResult.Result <> DialogResult.Cancel OrElse scPopupResult.HasRowVersionValidation Then
-                            _cfg.Refresh()
+                            If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxDependentExpenseGrid() Else _cfg.Refresh()
                         End If
                     End If
             End Select
@@ -185,7 +185,7 @@ Public Class BusinessLogic
                         Dim ssParameters = New TELRAREL.Main.Screens.TaxDependentProvider.Editor.SpawnParameters With {.TaxDependentProviderID = row.Value(_cfg.Fields.TaxDependentProviderGrid_Columns.TaxDependentProviderID)}
                         Dim scPopupResult = MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxDependentProvider.Editor.Configuration), ssParameters)
                         If scPopupResult.Result <> DialogResult.Cancel OrElse scPopupResult.HasRowVersionValidation Then
-                            _cfg.Refresh()
+                            If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxDependentProviderGrid() Else _cfg.Refresh()
                         End If
                     End If
             End Select

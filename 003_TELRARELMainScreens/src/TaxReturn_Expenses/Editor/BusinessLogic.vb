@@ -232,8 +232,10 @@ Namespace TaxReturn_Expenses.Editor
                                                                    .TaxExpenseID = DirectCast(row.Value(Fields.TaxExpense_NonUSGrid_Columns.TaxExpenseID), Integer?)
                                                                    }
                                                                   )
-                            ' Unlike the add handlers, this refresh is not gated on IsDirty.
-                            If screenResult.Result <> System.Windows.Forms.DialogResult.Cancel OrElse screenResult.HasRowVersionValidation Then _cfg.Refresh()
+                            ' With unsaved answers only the grid is reloaded, so they are kept.
+                            If screenResult.Result <> System.Windows.Forms.DialogResult.Cancel OrElse screenResult.HasRowVersionValidation Then
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxExpense_NonUSGrid() Else _cfg.Refresh()
+                            End If
                         End If
                 End Select
             End With  ' End - Editing zone 7a
@@ -250,7 +252,9 @@ Namespace TaxReturn_Expenses.Editor
                                                                    .TaxExpenseID = DirectCast(row.Value(Fields.TaxExpense_USGrid_Columns.TaxExpenseID), Integer?)
                                                                    }
                                                                   )
-                            If screenResult.Result <> System.Windows.Forms.DialogResult.Cancel OrElse screenResult.HasRowVersionValidation Then _cfg.Refresh()
+                            If screenResult.Result <> System.Windows.Forms.DialogResult.Cancel OrElse screenResult.HasRowVersionValidation Then
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxExpense_USGrid() Else _cfg.Refresh()
+                            End If
                         End If
                 End Select
             End With  ' End - Editing zone 7b

@@ -366,10 +366,10 @@ Namespace TaxReturn_Gift.Editor
                                                                   }
                                                                      )
 
-              ' This path does not check DataBinder.IsDirty, unlike the add buttons. It reloads
+              ' With unsaved answers only the grid is reloaded, so they are kept. It reloads
               ' whenever the editor was not cancelled, or when a RowVersion validation occurred.
               If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                _cfg.Refresh()
+                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxGift_FromCorpGrid() Else _cfg.Refresh()
               End If
 
             End If
@@ -395,7 +395,7 @@ Namespace TaxReturn_Gift.Editor
                                                                      )
 
               If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                _cfg.Refresh()
+                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxGift_FromPersonGrid() Else _cfg.Refresh()
               End If
 
             End If
@@ -421,7 +421,7 @@ Namespace TaxReturn_Gift.Editor
                                                                      )
 
               If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                _cfg.Refresh()
+                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxGift_ToPersonGrid() Else _cfg.Refresh()
               End If
 
             End If

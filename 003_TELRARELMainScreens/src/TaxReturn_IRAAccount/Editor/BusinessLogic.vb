@@ -154,7 +154,7 @@ Namespace TaxReturn_IRAAccount.Editor
                             ' Reload when the dialog was not cancelled, or when a row-version
                             ' check was flagged even on cancel.
                             If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                                _cfg.Refresh()
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
                             End If
                         End If
                 End Select

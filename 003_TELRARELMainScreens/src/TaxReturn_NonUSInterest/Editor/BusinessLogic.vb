@@ -140,9 +140,9 @@ Namespace TaxReturn_NonUSInterest.Editor
             ' Rows without a TaxInterestID are ignored, so no dialog opens for them.
             If row.Value(Fields.Grid_Columns.TaxInterestID) IsNot Nothing Then
               Dim dialogScreenResult As ScreenResult = App.MainForm.OpenDialog(GetType(TaxInterest_NonUS.Editor.Configuration), New TaxInterest_NonUS.Editor.SpawnParameters With {.TaxInterestID = DirectCast(row.Value(Fields.Grid_Columns.TaxInterestID), Integer?)})
-              ' Unlike the add path, this reload is not gated on IsDirty.
+              ' With unsaved answers only the grid is reloaded, so they are kept.
               If dialogScreenResult.Result <> Windows.Forms.DialogResult.Cancel OrElse dialogScreenResult.HasRowVersionValidation Then
-                _cfg.Refresh()
+                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
               End If
             End If
 

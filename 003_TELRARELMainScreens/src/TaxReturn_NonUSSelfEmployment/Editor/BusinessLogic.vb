@@ -222,7 +222,7 @@ Namespace TaxReturn_NonUSSelfEmployment.Editor
 
 		          If sr.Result <> DialogResult.Cancel OrElse sr.HasRowVersionValidation Then
 
-		            _cfg.Refresh()
+		            If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
 
 		          End If
 

@@ -158,7 +158,7 @@ Namespace TaxReturn_PFIC.Editor
 							}
 							Dim result = App.MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxPFIC.Editor.Configuration), autoParams)
 							If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-								_cfg.Refresh()
+								If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
 							End If
 						End If
 				End Select

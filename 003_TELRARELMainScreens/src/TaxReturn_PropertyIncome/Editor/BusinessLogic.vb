@@ -209,10 +209,10 @@ Public Class BusinessLogic
                ' Rows without a TaxPropertyID open nothing.
                If row.Value(Fields.Grid_Columns.TaxPropertyID) IsNot Nothing Then
                   Dim screenResult As ScreenResult = App.MainForm.OpenDialog(GetType(TaxProperty.Editor.Configuration), New TaxProperty.Editor.SpawnParameters With {.TaxPropertyID = row.Value(Fields.Grid_Columns.TaxPropertyID)})
-                  ' Unlike the add path, this refresh does not check IsDirty.
+                  ' With unsaved answers only the grid is reloaded, so they are kept.
                   If screenResult.Result <> DialogResult.Cancel _
                   OrElse screenResult.HasRowVersionValidation Then
-                     _cfg.Refresh()
+                     If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
                   End If
                End If
          End Select

@@ -83,8 +83,10 @@ Partial Public Class BusinessLogic
           Dim dr As RalnoRo.WinForms.Layout.Screens.ScreenResult = Base.App.MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxEmploymentStockOption_US.Editor.Configuration), New TELRAREL.Main.Screens.TaxEmploymentStockOption_US.Editor.SpawnParameters With {
             .TaxEmploymentStockOptionID = row.Value(Fields.Grid_Columns.TaxEmploymentStockOptionID)
           })
-          ' Unlike the add button, this reloads without checking the dirty flag.
-          If dr.Result <> DialogResult.Cancel OrElse dr.HasRowVersionValidation Then _cfg.Refresh()
+          ' With unsaved answers only the grid is reloaded, so they are kept.
+          If dr.Result <> DialogResult.Cancel OrElse dr.HasRowVersionValidation Then
+            If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
+          End If
       End Select
     End With
   End Sub

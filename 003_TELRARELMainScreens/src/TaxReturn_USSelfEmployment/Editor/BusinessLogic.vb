@@ -171,7 +171,7 @@ Namespace TaxReturn_USSelfEmployment.Editor
                             Dim result = App.MainForm.OpenDialog(GetType(Screens.TaxSelfEmployment_US.Editor.Configuration), _
                                                                  New Screens.TaxSelfEmployment_US.Editor.SpawnParameters With {.TaxSelfEmploymentID = CType(row.Value(Fields.Grid_Columns.TaxSelfEmploymentID), Integer?)})
                             If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
-                                _cfg.Refresh()
+                                If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_Grid() Else _cfg.Refresh()
                             End If
 
                         End If

@@ -225,7 +225,7 @@ Public Class BusinessLogic
                     'Only refresh on a successful save/close or delete
                     If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
                         'HasRowVersionValidation catches deleted child rows - cancels should not occur but are handled for safety
-                        _cfg.Refresh()
+                        If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxPayment_IRSGrid() Else _cfg.Refresh()
                     End If
                 End If
         End Select
@@ -250,7 +250,7 @@ Public Class BusinessLogic
                     'Only refresh on a successful save/close or delete
                     If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then
                         'HasRowVersionValidation catches deleted child rows - cancels should not occur but are handled for safety
-                        _cfg.Refresh()
+                        If _cfg.DataBinder.IsDirty Then _cfg.DataBinder.Refresh_TaxPayment_USStateGrid() Else _cfg.Refresh()
                     End If
                 End If
         End Select
