@@ -53,7 +53,7 @@ Public Class TaxReturnFileHouseholdStateTests
     End Sub
 
     ''' <summary>Works the dialog that open opens, once it shows.</summary>
-    Private Shared Sub InDialog(open As Action, work As Action(Of DialogForm))
+    Friend Shared Sub InDialog(open As Action, work As Action(Of DialogForm))
         Dim shown = Application.OpenForms.OfType(Of DialogForm).ToList()
         Using opener As New Timer With {.Interval = 200}
             AddHandler opener.Tick, Sub()
