@@ -1,6 +1,7 @@
 Imports Microsoft.Data.SqlClient
 Imports RalnoRo.WinForms.Base
 Imports RalnoRo.WinForms.Controls.DateTimePickers
+Imports RalnoRo.WinForms.Controls.TextBoxes
 Imports RalnoRo.WinForms.Layout.Screens
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings
@@ -15,11 +16,14 @@ Imports HolidayEditor = TELRAREL.Main.Screens.TeamHoliday.Editor
 Imports OfficeDetails = TELRAREL.Main.Screens.Office.Details
 Imports ProjectTypeDetails = TELRAREL.Main.Screens.ProjectType.Details
 Imports QAEditor = TELRAREL.Main.Screens.QualityDesc.Editor
+Imports TeamLeaveEditor = TELRAREL.Main.Screens.TeamLeave.Editor
+Imports TimesheetEditor = TELRAREL.Main.Screens.Timesheet.Editor
 
 ''' <summary>
 ''' Editors whose fields the first commit wires for editing, as the program opens them: Office
 ''' Details (and job 1530, which mails what it saves), QA Expectations, Public Holidays, Project Type
-''' Details closed unsaved, a date picker at its limit and the Daily Exchange Rates import.
+''' Details closed unsaved, a date picker at its limit, the Daily Exchange Rates import and the hours
+''' boxes of a timesheet and a team leave.
 ''' </summary>
 Public Class EditorStateTests
     Private Class TestMainForm : Inherits MainFormBase
@@ -67,6 +71,14 @@ Public Class EditorStateTests
             App.MainForm.OpenDialog(configurationType, spawnParameters)
         End Using
     End Sub
+
+    ''' <summary>Types into a number box and leaves it, which shows the value in its format; Save reads the value back from it.</summary>
+    Private Shared Function TypedValue(box As MaskedNumericTextBox(Of Decimal), text As String) As Object
+        TextBoxTests.Editor(box).Text = text
+        GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(box.Controls.OfType(Of Telerik.WinControls.UI.RadTextBox).First(), {EventArgs.Empty})
+        Return box.Value
+    End Function
 
     Private Shared Sub Execute(sql As String, ParamArray values() As Object)
         Using conn As New SqlConnection(SqlClientTests.ConnectionString)
@@ -226,5 +238,17 @@ Public Class EditorStateTests
         Assert.Equal(1, shown)
         Dim rates = RENNONOR.DataLayer.ExchangeRateDate.Get(3, #2026-06-01#, #2026-06-30#, source.ReturnValue)
         Assert.Equal(1, rates.Data.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TimesheetAndTeamLeave_KeepTheHoursAsTyped()
+        Dim hours As New List(Of Object)
+        OnMainForm(Sub(form)
+                       InDialog(GetType(TimesheetEditor.Configuration), New TimesheetEditor.SpawnParameters,
+                                Sub(dialog) hours.Add(TypedValue(DirectCast(dialog.Configuration.Fields, TimesheetEditor.Fields).TimesheetHoursTextBox, "37.5")))
+                       InDialog(GetType(TeamLeaveEditor.Configuration), New TeamLeaveEditor.SpawnParameters,
+                                Sub(dialog) hours.Add(TypedValue(DirectCast(dialog.Configuration.Fields, TeamLeaveEditor.Fields).NoOfHoursTextBox, "7.5")))
+                   End Sub)
+        Assert.Equal({37.5D, 7.5D}, hours.Select(Function(h) CDec(h)).ToArray())
     End Sub
 End Class
