@@ -143,42 +143,42 @@ Namespace Reports.DataSubmission.Template
                 ' The heading is added before the distribution row is fetched. If that fetch
                 ' throws, the heading is already in the report.
                 _report.AddTextSection("Health Savings Account Distributions", Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left, RalnoRo.Reporting.Constants.AbstractBorderType.Border, True, False, 10, Color.Black, Color.LightGray, False, False, False, 0, Nothing, RalnoRo.Reporting.Constants.SpacerType.Normal)
-                Dim trhdc As CacheItem = RENNONOR.DataLayer.TaxReturn_HSADistribution.Get(_taxReturnID, Nothing)
-                If Not trhdc.Success Then Throw New CacheItemException(trhdc, False, False)
+                Dim hsaDistributionItem As CacheItem = RENNONOR.DataLayer.TaxReturn_HSADistribution.Get(_taxReturnID, Nothing)
+                If Not hsaDistributionItem.Success Then Throw New CacheItemException(hsaDistributionItem, False, False)
                 ' Exactly one distribution row per tax return is required. None or several throw.
-                If Not trhdc.IsSingleRow Then Throw New CacheItemException(trhdc, True, False)
+                If Not hsaDistributionItem.IsSingleRow Then Throw New CacheItemException(hsaDistributionItem, True, False)
 
-                Dim iFK_HSADistributionYnAnswerID As Int32? = trhdc.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONYNANSWERID)
+                Dim iFK_HSADistributionYnAnswerID As Int32? = hsaDistributionItem.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONYNANSWERID)
                 If iFK_HSADistributionYnAnswerID.HasValue Then
                     Dim ntsC1 As New Sections.NonBreakingTextSection(_report.PageType, RalnoRo.Reporting.Constants.AlignmentH.Left, RalnoRo.Reporting.Constants.AbstractBorderType.Border, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
                     atLeastOneAnswer = True
                     ntsC1.AddParagraph(CaptionHelper.GetScreenControlCaption(46297, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
                     ' The stored ID is turned into its display name. A missing or duplicate answer
                     ' row throws.
-                    Dim cYN1 As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, trhdc.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONYNANSWERID), False, Nothing)
+                    Dim cYN1 As CacheItem = RENNONOR.DataLayer.YNAnswer.Get(False, hsaDistributionItem.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONYNANSWERID), False, Nothing)
                     If Not cYN1.Success Then Throw New CacheItemException(cYN1, False, False)
                     If Not cYN1.IsSingleRow Then Throw New CacheItemException(cYN1, True, False)
                     ntsC1.AddParagraph(cYN1.Data.Rows(0).Field(Of String)(YNAnswer.Fields.YNANSWERNAME), True, Nothing, Nothing, False, False)
                     _report.AddSection(ntsC1, RalnoRo.Reporting.Constants.SpacerType.Normal)
                 End If
 
-                Dim dDec1 As Decimal? = trhdc.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONEXPENSEAMT)
+                Dim dDec1 As Decimal? = hsaDistributionItem.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONEXPENSEAMT)
                 If dDec1.HasValue Then
                     Dim ntsC2 As New Sections.NonBreakingTextSection(_report.PageType, RalnoRo.Reporting.Constants.AlignmentH.Left, RalnoRo.Reporting.Constants.AbstractBorderType.Border, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
                     atLeastOneAnswer = True
                     ntsC2.AddParagraph(CaptionHelper.GetScreenControlCaption(46296, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-                    ntsC2.AddParagraph(CStr(trhdc.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONEXPENSEAMT).Value), True, Nothing, "{0:###,0.00}", True, False)
+                    ntsC2.AddParagraph(CStr(hsaDistributionItem.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONEXPENSEAMT).Value), True, Nothing, "{0:###,0.00}", True, False)
                     _report.AddSection(ntsC2, RalnoRo.Reporting.Constants.SpacerType.Normal)
                 End If
 
                 ' dDec1 is reused for the prior-year amount, so the order of these two blocks does
                 ' not matter.
-                dDec1 = trhdc.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONPRIORYEAREXPENSEAMT)
+                dDec1 = hsaDistributionItem.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONPRIORYEAREXPENSEAMT)
                 If dDec1.HasValue Then
                     Dim ntsC3 As New Sections.NonBreakingTextSection(_report.PageType, RalnoRo.Reporting.Constants.AlignmentH.Left, RalnoRo.Reporting.Constants.AbstractBorderType.Border, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
                     atLeastOneAnswer = True
                     ntsC3.AddParagraph(CaptionHelper.GetScreenControlCaption(49844, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-                    ntsC3.AddParagraph(CStr(trhdc.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONPRIORYEAREXPENSEAMT).Value), True, Nothing, "{0:###,0.00}", True, False)
+                    ntsC3.AddParagraph(CStr(hsaDistributionItem.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxReturn_HSADistribution.Fields.HSADISTRIBUTIONPRIORYEAREXPENSEAMT).Value), True, Nothing, "{0:###,0.00}", True, False)
                     _report.AddSection(ntsC3, RalnoRo.Reporting.Constants.SpacerType.Normal)
                 End If
 

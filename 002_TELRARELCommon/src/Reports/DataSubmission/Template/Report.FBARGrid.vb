@@ -91,13 +91,13 @@ Partial Public Class Report
             End If
 
             If fbarData.Data.Rows(0).Field(Of Integer?)(TaxFBAR.Fields.TSJTYPEID) IsNot Nothing Then
-              Dim jursdctntext As New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.TB, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
-              jursdctntext.AddParagraph(CaptionHelper.GetScreenControlCaption(49971, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
+              Dim tsjTypetext As New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.TB, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
+              tsjTypetext.AddParagraph(CaptionHelper.GetScreenControlCaption(49971, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
               Dim tsjTypeData As CacheItem = RENNONOR.DataLayer.TSJType.Get(fbarData.Data.Rows(0).Field(Of Integer?)(TaxFBAR.Fields.TSJTYPEID), False, Nothing)
               If Not tsjTypeData.Success Then Throw New CacheItemException(tsjTypeData, False, False)
               If Not tsjTypeData.IsSingleRow Then Throw New CacheItemException(tsjTypeData, True, False)
-              jursdctntext.AddParagraph(tsjTypeData.Data.Rows(0).Field(Of String)(TSJType.Fields.TSJTYPENAME), True, Nothing, Nothing, False, False)
-              _report.AddSection(jursdctntext, SpacerType.Large)
+              tsjTypetext.AddParagraph(tsjTypeData.Data.Rows(0).Field(Of String)(TSJType.Fields.TSJTYPENAME), True, Nothing, Nothing, False, False)
+              _report.AddSection(tsjTypetext, SpacerType.Large)
             End If
 
             If fbarData.Data.Rows(0).Field(Of String)(TaxFBAR.Fields.ACCOUNTREF) IsNot Nothing Then

@@ -37,47 +37,47 @@ Namespace Reports.DataSubmission.Template
 			If Not tq.IsEmpty Then
 
 				' Additional Properties
-				Dim tcgprp_sl As CacheItem = RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_SimpleList.Get(Nothing, _taxReturnID, Nothing)
-				If Not tcgprp_sl.Success Then Throw New CacheItemException(tcgprp_sl, False, False)
+				Dim rentalPeriodList As CacheItem = RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod_SimpleList.Get(Nothing, _taxReturnID, Nothing)
+				If Not rentalPeriodList.Success Then Throw New CacheItemException(rentalPeriodList, False, False)
 
 				' Descriptive Text Section
 				_report.AddTextSection("Real Property Rental Periods", Nothing, AlignmentH.Left, AbstractBorderType.None, True, False, 10.0, Color.Black, Color.LightGray, False, False, False, 0, Nothing, SpacerType.Standard)
 
-				For Each defrow As DataRow In tcgprp_sl.Data.Rows
+				For Each defrow As DataRow In rentalPeriodList.Data.Rows
 					' Rows with a null ID are skipped entirely and add no spacer or line.
 					If defrow.Field(Of Integer?)(TaxCapitalGainPropertyRentalPeriod_SimpleList.Fields.TAXCAPITALGAINPROPERTYRENTALPERIODID).HasValue Then
 
 						' Property
-						Dim tcgprp As CacheItem = RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod.Get(defrow.Field(Of Integer?)(TaxCapitalGainPropertyRentalPeriod_SimpleList.Fields.TAXCAPITALGAINPROPERTYRENTALPERIODID), Nothing)
-						If Not tcgprp.Success Then Throw New CacheItemException(tcgprp, False, False)
+						Dim rentalPeriodItem As CacheItem = RENNONOR.DataLayer.TaxCapitalGainPropertyRentalPeriod.Get(defrow.Field(Of Integer?)(TaxCapitalGainPropertyRentalPeriod_SimpleList.Fields.TAXCAPITALGAINPROPERTYRENTALPERIODID), Nothing)
+						If Not rentalPeriodItem.Success Then Throw New CacheItemException(rentalPeriodItem, False, False)
 						' Exactly one row is required; zero or several rows throw, which aborts
 						' the whole report.
-						If Not tcgprp.IsSingleRow Then Throw New CacheItemException(tcgprp, True, False)
+						If Not rentalPeriodItem.IsSingleRow Then Throw New CacheItemException(rentalPeriodItem, True, False)
 
 						' Property
-						If tcgprp.Data.Rows(0).Field(Of String)(TaxCapitalGainPropertyRentalPeriod.Fields.PROPERTYSHORTADDRESS) IsNot Nothing Then
+						If rentalPeriodItem.Data.Rows(0).Field(Of String)(TaxCapitalGainPropertyRentalPeriod.Fields.PROPERTYSHORTADDRESS) IsNot Nothing Then
 							Dim nbqPropertyShortAddress As NonBreakingTextSection = New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.None, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
 							nbqPropertyShortAddress.AddParagraph(CaptionHelper.GetScreenControlCaption(50127, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-							nbqPropertyShortAddress.AddParagraph(tcgprp.Data.Rows(0).Field(Of String)(TaxCapitalGainPropertyRentalPeriod.Fields.PROPERTYSHORTADDRESS), True, Nothing, Nothing, False, False)
+							nbqPropertyShortAddress.AddParagraph(rentalPeriodItem.Data.Rows(0).Field(Of String)(TaxCapitalGainPropertyRentalPeriod.Fields.PROPERTYSHORTADDRESS), True, Nothing, Nothing, False, False)
 							_report.AddSection(nbqPropertyShortAddress, SpacerType.Standard)
 						End If
 
 						' Start 
-						If tcgprp.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.STARTDATE) IsNot Nothing Then
+						If rentalPeriodItem.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.STARTDATE) IsNot Nothing Then
 							Dim nbqStartDate As NonBreakingTextSection = New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.None, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
 							nbqStartDate.AddParagraph(CaptionHelper.GetScreenControlCaption(49921, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
 							' Value is read only inside the null check above, so it cannot throw
 							' here.
-							nbqStartDate.AddParagraph(CStr(tcgprp.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.STARTDATE).Value), True, Nothing, "{0:dd MMM yyyy}", False, True)
+							nbqStartDate.AddParagraph(CStr(rentalPeriodItem.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.STARTDATE).Value), True, Nothing, "{0:dd MMM yyyy}", False, True)
 							_report.AddSection(nbqStartDate, SpacerType.Standard)
 						End If
 
 						' Finished 
 						' This is not required if NULL.
-						If tcgprp.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.ENDDATE) IsNot Nothing Then
+						If rentalPeriodItem.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.ENDDATE) IsNot Nothing Then
 							Dim nbqFinishedDate As NonBreakingTextSection = New NonBreakingTextSection(_report.PageType, AlignmentH.Left, AbstractBorderType.None, False, False, Nothing, Nothing, Nothing, False, False, 0, Nothing)
 							nbqFinishedDate.AddParagraph(CaptionHelper.GetScreenControlCaption(49920, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False, Nothing, Nothing, False, False)
-							nbqFinishedDate.AddParagraph(CStr(tcgprp.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.ENDDATE).Value), True, Nothing, "{0:dd MMM yyyy}", False, True)
+							nbqFinishedDate.AddParagraph(CStr(rentalPeriodItem.Data.Rows(0).Field(Of DateTime?)(TaxCapitalGainPropertyRentalPeriod.Fields.ENDDATE).Value), True, Nothing, "{0:dd MMM yyyy}", False, True)
 							_report.AddSection(nbqFinishedDate, SpacerType.Standard)
 						End If
 
