@@ -22,7 +22,7 @@ Namespace DAL
         ''' initialised until something sets this.
         ''' </summary>
         Private _isInitialised As Boolean
-#If False Then ' repeat: the implicit backing fields of the DBConnection, APPNAMESPACE, IsAzure, IsLive... and InfoMessage members declared in AppDBService.3.vb and .5.vb
+#If False Then ' repeat: the implicit backing fields of the DBConnection, APPNAMESPACE, IsAzure, IsLive... and InfoMessage members declared in AppDBService.Construction.vb and AppDBService.EnvironmentFlags.vb
         ''' <summary>
         ''' Starts as Nothing, so any member call on the connection before it is assigned throws a
         ''' NullReferenceException.

@@ -4,7 +4,7 @@ Imports TELRAREL.Common.DTO.Models
 
 Namespace DAL
     Partial Public Class AppDBService
-#If False Then ' repeat: DBConnection and APPNAMESPACE are declared in AppDBService.3.vb
+#If False Then ' repeat: DBConnection and APPNAMESPACE are declared in AppDBService.Construction.vb
         Public Property DBConnection As Connection
         Public Property APPNAMESPACE As String
 #End If

@@ -3,7 +3,7 @@ Namespace DAL
 
     Partial Public Class AppDBService
 
-#If False Then ' repeat: DBConnection is declared in AppDBService.3.vb, the flags in AppDBService.2.vb
+#If False Then ' repeat: DBConnection is declared in AppDBService.Construction.vb, the flags in AppDBService.EnvironmentFlags.vb
         Public Property DBConnection As Framework.Connection
         Public Property IsAzure As Boolean
 
@@ -146,7 +146,7 @@ Namespace DAL
         End Function
 
         ' general errors
-        ' Public Property InfoMessage As Text.StringBuilder ' repeat: InfoMessage is declared in AppDBService.3.vb
+        ' Public Property InfoMessage As Text.StringBuilder ' repeat: InfoMessage is declared in AppDBService.Construction.vb
 
         Private Sub _
             Proc_InfoMessage(sender As Object, e As Microsoft.Data.SqlClient.SqlInfoMessageEventArgs)
