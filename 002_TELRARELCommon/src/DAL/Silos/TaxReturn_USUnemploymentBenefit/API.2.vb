@@ -1,2 +1,0 @@
-Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
-End Namespace
