@@ -18,23 +18,23 @@ Namespace DAL
                 Return False
             End If
 
-            Dim wrkdataitem As CacheItem
-            Dim wrkstr As String
+            Dim dataItem As CacheItem
+            Dim serverEdition As String
 
-            wrkdataitem = ExecuteSqlSelect("SELECT CONVERT(VARCHAR(MAX), SERVERPROPERTY('edition')) AS ServerEdition")
-            If Not wrkdataitem.Success Then
-                DBConnection.ConnectionError = wrkdataitem.UserErrorMessage(Nothing)
+            dataItem = ExecuteSqlSelect("SELECT CONVERT(VARCHAR(MAX), SERVERPROPERTY('edition')) AS ServerEdition")
+            If Not dataItem.Success Then
+                DBConnection.ConnectionError = dataItem.UserErrorMessage(Nothing)
                 Return False
             End If
-            If wrkdataitem.IsEmpty Then
-                DBConnection.ConnectionError = wrkdataitem.EmptyDataErrorMessage
+            If dataItem.IsEmpty Then
+                DBConnection.ConnectionError = dataItem.EmptyDataErrorMessage
                 Return False
             End If
 
             ' Rows(0) is reachable because the empty case has already returned.
-            wrkstr = wrkdataitem.Data.Rows(0).Field(Of String)("ServerEdition").Trim
+            serverEdition = dataItem.Data.Rows(0).Field(Of String)("ServerEdition").Trim
             ' Exact match after trimming, so any other edition text counts as not Azure.
-            IsAzure = (wrkstr = "SQL Azure")
+            IsAzure = (serverEdition = "SQL Azure")
 
             ' On master only Azure detection runs, and the procedure and config data are not
             ' loaded.
@@ -44,16 +44,16 @@ Namespace DAL
 
             ' Procedure data loads once per instance, and later opens reuse it.
             If _dbProcDataData Is Nothing Then
-                wrkdataitem = DBProcData.Get(Nothing)
-                If Not wrkdataitem.Success Then
-                    DBConnection.ConnectionError = wrkdataitem.UserErrorMessage(Nothing)
+                dataItem = DBProcData.Get(Nothing)
+                If Not dataItem.Success Then
+                    DBConnection.ConnectionError = dataItem.UserErrorMessage(Nothing)
                     Return False
                 End If
-                If wrkdataitem.IsEmpty Then
-                    DBConnection.ConnectionError = wrkdataitem.EmptyDataErrorMessage
+                If dataItem.IsEmpty Then
+                    DBConnection.ConnectionError = dataItem.EmptyDataErrorMessage
                     Return False
                 Else
-                    _dbProcDataData = wrkdataitem.Data
+                    _dbProcDataData = dataItem.Data
                 End If
             End If
 
@@ -64,18 +64,18 @@ Namespace DAL
             End If
 
             '-- global config
-            wrkdataitem = Config.Get(Nothing)
-            If Not wrkdataitem.Success Then
-                DBConnection.ConnectionError = wrkdataitem.UserErrorMessage(Nothing)
+            dataItem = Config.Get(Nothing)
+            If Not dataItem.Success Then
+                DBConnection.ConnectionError = dataItem.UserErrorMessage(Nothing)
                 Return False
             End If
             ' Fails unless the config query returns exactly one row.
-            If Not wrkdataitem.IsSingleRow Then
-                DBConnection.ConnectionError = wrkdataitem.SingleRowDataErrorMessage
+            If Not dataItem.IsSingleRow Then
+                DBConnection.ConnectionError = dataItem.SingleRowDataErrorMessage
                 Return False
             End If
-            IsLiveDatabase = wrkdataitem.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.IsLiveDatabase)
-            IsLiveServer = wrkdataitem.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.IsLiveServer)
+            IsLiveDatabase = dataItem.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.IsLiveDatabase)
+            IsLiveServer = dataItem.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.IsLiveServer)
 
             _isInitialised = True
 
@@ -170,7 +170,7 @@ Namespace DAL
             '-- set command parameters
             sqlCmd.CommandText = sql
 
-            Dim wrkprocrslt As New Framework.ProcResult With {.CommandText = sql, .IsHideParameterText = isHideParameterText}
+            Dim result As New Framework.ProcResult With {.CommandText = sql, .IsHideParameterText = isHideParameterText}
 
             ' The builder is shared by all calls, so it is cleared to keep only this call's
             ' messages. InfoMessage must be set before any command runs.
@@ -189,13 +189,13 @@ Namespace DAL
                 sqlCmd.ExecuteNonQuery()
                 ' Finalise takes a general exception in the fourth argument and a SqlException in
                 ' the fifth.
-                wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
+                result.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
             Catch ex As Microsoft.Data.SqlClient.SqlException
-                wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
+                result.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
             Catch generalex As Exception
-                wrkprocrslt.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
+                result.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
             Finally
-                wrkprocrslt.Information = InfoMessage
+                result.Information = InfoMessage
                 ' Closes the shared connection after every command, so the next command needs it
                 ' reopened.
                 If Not sqlCmd.Connection Is Nothing Then
@@ -207,7 +207,7 @@ Namespace DAL
             End Try
 
             '-- return to caller
-            Return wrkprocrslt
+            Return result
 
         End Function
 
@@ -218,7 +218,7 @@ Namespace DAL
             ' Needs DBConnection.Conn to be open already. All batches commit or roll back
             ' together.
             Dim sqlTran As Microsoft.Data.SqlClient.SqlTransaction = DBConnection.Conn.BeginTransaction
-            Dim wrkprocrslt As New Framework.ProcResult With {.CommandText = sql}
+            Dim result As New Framework.ProcResult With {.CommandText = sql}
 
             InfoMessage.Clear()
 
@@ -255,7 +255,7 @@ Namespace DAL
                 Next
 
                 sqlTran.Commit()
-                wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
+                result.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
 
             Catch ex As Microsoft.Data.SqlClient.SqlException
 
@@ -265,9 +265,9 @@ Namespace DAL
                     If Not sqlTran.Connection Is Nothing Then
                         sqlTran.Rollback()
                     End If
-                    wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
+                    result.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
                 Catch rollbackex As Microsoft.Data.SqlClient.SqlException
-                    wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, rollbackex, False)
+                    result.Finalise(Nothing, starttime, Nothing, Nothing, rollbackex, False)
                 End Try
 
             Catch generalex As Exception
@@ -276,13 +276,13 @@ Namespace DAL
                     If Not sqlTran.Connection Is Nothing Then
                         sqlTran.Rollback()
                     End If
-                    wrkprocrslt.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
+                    result.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
                 Catch rollbackex As Microsoft.Data.SqlClient.SqlException
-                    wrkprocrslt.Finalise(Nothing, starttime, Nothing, Nothing, rollbackex, False)
+                    result.Finalise(Nothing, starttime, Nothing, Nothing, rollbackex, False)
                 End Try
 
             Finally
-                wrkprocrslt.Information = InfoMessage
+                result.Information = InfoMessage
                 ' Closes the shared connection after every script, so the next command needs it
                 ' reopened.
                 If Not sqlCmd.Connection Is Nothing Then
@@ -292,7 +292,7 @@ Namespace DAL
             End Try
 
             '-- return to caller
-            Return wrkprocrslt
+            Return result
 
         End Function
 
@@ -303,7 +303,7 @@ Namespace DAL
             Dim sqlDA As New Microsoft.Data.SqlClient.SqlDataAdapter
             Dim dtData As New DataTable
             Dim sqlCmd As Microsoft.Data.SqlClient.SqlCommand = DBConnection.Conn.CreateCommand
-            Dim wrkdataitem As New CacheItem With {.SelectCommand = sql}
+            Dim dataItem As New CacheItem With {.SelectCommand = sql}
 
             '-- specify control timeout parameters
             If timeout.HasValue Then
@@ -320,19 +320,19 @@ Namespace DAL
                 sqlDA.Fill(dtData)
                 dtData.EndLoadData()
 
-                wrkdataitem.MasterData = dtData
+                dataItem.MasterData = dtData
                 ' Tick counts give each loaded result a time-based identifier.
-                wrkdataitem.CacheItemID = DateTime.Now.Ticks
+                dataItem.CacheItemID = DateTime.Now.Ticks
 
-                wrkdataitem.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
+                dataItem.Finalise(Nothing, starttime, Nothing, Nothing, Nothing, False)
 
             Catch ex As Microsoft.Data.SqlClient.SqlException
 
-                wrkdataitem.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
+                dataItem.Finalise(Nothing, starttime, Nothing, Nothing, ex, False)
 
             Catch generalex As Exception
 
-                wrkdataitem.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
+                dataItem.Finalise(Nothing, starttime, Nothing, generalex, Nothing, False)
 
             Finally
                 sqlDA.Dispose()
@@ -340,7 +340,7 @@ Namespace DAL
             End Try
 
             '-- return to caller
-            Return wrkdataitem
+            Return dataItem
 
         End Function
 

@@ -237,7 +237,7 @@ Public Class DataBinder
 
 				' Deleted rows processing 
 
-				For Each deletedRow In .Grid.Data.AsEnumerable.Where(Function(desletedRow) desletedRow.Field(Of Boolean?)(COLUMN_ISDELETED.ColumnName).GetValueOrDefault()).Select(Function(extensiontype) extensiontype)
+				For Each deletedRow In .Grid.Data.AsEnumerable.Where(Function(gridRow) gridRow.Field(Of Boolean?)(COLUMN_ISDELETED.ColumnName).GetValueOrDefault()).Select(Function(extensiontype) extensiontype)
 
 					Dim ProcResult As ProcResult = RENNONOR.DataLayer.ExtensionType.Delete(deletedRow.Field(Of Int32?)(TELRAREL.Common.DAL.Silos.ExtensionType.Fields.EXTENSIONTYPEID))
 

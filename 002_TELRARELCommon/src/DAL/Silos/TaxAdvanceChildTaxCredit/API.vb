@@ -72,13 +72,13 @@ Public Class API
             Next
 
             ' Latest expiry first, so the most recently cached match is the one taken.
-            Dim cachiez As List(Of CacheItem) = Me.CacheItemList _
+            Dim cacheItems As List(Of CacheItem) = Me.CacheItemList _
                 .OrderByDescending(Function(item) item.ExpiryDateTime) _
                 .ToList
 
             ' Matching is on the ID alone, not on WebUID. One cached result can serve every user,
             ' and ApplyLinq(WebUID) below gives each caller its own view.
-            For Each item In cachiez
+            For Each item In cacheItems
                 If item.IsMaxRows Then
                     If GeneralHelpers.ExactMatch(item.TaxAdvanceChildTaxCreditID, TaxAdvanceChildTaxCreditID) Then
                         cachei = item

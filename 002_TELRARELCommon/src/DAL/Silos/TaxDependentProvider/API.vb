@@ -98,7 +98,7 @@ Public Class API
                 ci.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20000)
 
                 Dim dbConn As New TELRAREL.Common.DAL.Framework.Connection
-                Dim sqlConnecton As Microsoft.Data.SqlClient.SqlConnection
+                Dim sqlConnection As Microsoft.Data.SqlClient.SqlConnection
                 Dim sqlComm As Microsoft.Data.SqlClient.SqlCommand
                 Dim sqlDA As New SqlDataAdapter
                 Dim dtFromSQL As New DataTable
@@ -114,11 +114,11 @@ Public Class API
                         Throw New Exception(dbConn.ConnectionError)
                     End If
 
-                    sqlConnecton = dbConn.Conn
+                    sqlConnection = dbConn.Conn
                     sqlComm = New SqlCommand
 
                     With sqlComm
-                        .Connection = sqlConnecton
+                        .Connection = sqlConnection
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = ci.QueryTimeout
                         .CommandText = ci.ProcName
@@ -334,7 +334,7 @@ Public Class API
             End If
 
             Dim dbConn As New TELRAREL.Common.DAL.Framework.Connection
-            Dim sqlConnecton As Microsoft.Data.SqlClient.SqlConnection
+            Dim sqlConnection As Microsoft.Data.SqlClient.SqlConnection
             Dim sqlComm As Microsoft.Data.SqlClient.SqlCommand
             Dim dblBegin As Long = DateTime.Now.Ticks
 
@@ -344,11 +344,11 @@ Public Class API
                     Throw New Exception(dbConn.ConnectionError)
                 End If
 
-                sqlConnecton = dbConn.Conn
+                sqlConnection = dbConn.Conn
                 sqlComm = New SqlCommand
 
                 With sqlComm
-                    .Connection = sqlConnecton
+                    .Connection = sqlConnection
                     .CommandType = CommandType.StoredProcedure
                     ' Save uses its own timeout key, 19999, which is also the key passed to
                     ' DBWebCacheExpiry.Save below.
@@ -537,7 +537,7 @@ Public Class API
             End If
 
             Dim dbConn As New TELRAREL.Common.DAL.Framework.Connection
-            Dim sqlConnecton As Microsoft.Data.SqlClient.SqlConnection
+            Dim sqlConnection As Microsoft.Data.SqlClient.SqlConnection
             Dim sqlComm As Microsoft.Data.SqlClient.SqlCommand
             Dim dblBegin As Long = DateTime.Now.Ticks
 
@@ -547,11 +547,11 @@ Public Class API
                     Throw New Exception(dbConn.ConnectionError)
                 End If
 
-                sqlConnecton = dbConn.Conn
+                sqlConnection = dbConn.Conn
                 sqlComm = New SqlCommand
 
                 With sqlComm
-                    .Connection = sqlConnecton
+                    .Connection = sqlConnection
                     .CommandType = CommandType.StoredProcedure
                     ' Delete uses the key 20001 both for the timeout and for DBWebCacheExpiry.Save
                     ' below.

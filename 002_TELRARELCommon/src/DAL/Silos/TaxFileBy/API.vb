@@ -39,7 +39,7 @@ Public Class API
         ci.RootName = "TaxFileBy"
         ci.RootDisplayName = "TaxFileBy"
 
-        Dim composituteUserName As String = Nothing
+        Dim userName As String = Nothing
 
         LastActivityDateTime = Date.Now
 
@@ -56,11 +56,11 @@ Public Class API
             If WebUID IsNot Nothing Then
                 Dim dtUser As TELRAREL.Common.DAL.Framework.CacheItem = DataLayer.DBUser_DALSecurity.Get(WebUID)
                 If dtUser.Success = False Then
-                    ci.Finalise(composituteUserName, Nothing, dtUser.ExtendedErrorMessage, Nothing, Nothing, False)
+                    ci.Finalise(userName, Nothing, dtUser.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return ci
                 End If
                 ' Assumes a successful user lookup returns at least one row.
-                composituteUserName = dtUser.Data.Rows(0).Field(Of String)(COMPOSITEUSERNAME)
+                userName = dtUser.Data.Rows(0).Field(Of String)(COMPOSITEUSERNAME)
             End If
 
             For n = 1 To CacheItemList.Count
@@ -135,12 +135,12 @@ Public Class API
                     ci.MasterData = dt
                     ' Only a successful fill is cached; failures are finalised but not added.
                     CacheItemList.Add(ci)
-                    ci.Finalise(composituteUserName, queryExecStart, Nothing, Nothing, Nothing, False)
+                    ci.Finalise(userName, queryExecStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    ci.Finalise(composituteUserName, queryExecStart, Nothing, Nothing, ex, False)
+                    ci.Finalise(userName, queryExecStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ci.Finalise(composituteUserName, queryExecStart, Nothing, ex, Nothing, False)
+                    ci.Finalise(userName, queryExecStart, Nothing, ex, Nothing, False)
                 Finally
                     If Not context Is Nothing Then
                         context.CloseConn()

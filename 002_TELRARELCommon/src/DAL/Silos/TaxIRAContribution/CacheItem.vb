@@ -72,14 +72,14 @@ Public Class CacheItem
         ApplyLinq.RootDisplayName = Me.RootDisplayName
         ApplyLinq.IsMaxRows = Me.IsMaxRows
 
-        Dim lclntuids As List(Of Integer?) = New List(Of Integer?)
+        Dim clientIDs As List(Of Integer?) = New List(Of Integer?)
 
         'Client UID 
         If WebUID.HasValue Then
             'We are not caching clientuids for the access roles required to magage this user. Doing so 
             'could lead to a situation where a role change within the app may lead to the wrong clientuids 
             'being stored in cache.
-            lclntuids = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, TELRAREL.Common.DAL.Silos.RowSecurity.Fields.CLIENTID)
+            clientIDs = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, TELRAREL.Common.DAL.Silos.RowSecurity.Fields.CLIENTID)
         End If
 
         ' The inner WebUID test in the query is always true inside this block, so the filter
@@ -94,7 +94,7 @@ Public Class CacheItem
                               Where _
                                If(WebUID.HasValue, _
                                   If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue, _
-                                     lclntuids.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True), True)
+                                     clientIDs.Contains(row.Field(Of Integer?)(Fields.CLIENTID)), True), True)
                               Select row
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for TaxIRAContribution", ex)

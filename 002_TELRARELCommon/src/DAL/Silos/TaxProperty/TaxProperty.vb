@@ -73,12 +73,12 @@ Namespace DAL.Silos.TaxProperty
 
             ' This stays empty without a WebUID. Then only rows with no CLIENTID would pass a
             ' filter.
-            Dim clietnids As New List(Of Integer?)
+            Dim clientIDs As New List(Of Integer?)
 
             If WebUID.HasValue Then
                 ' Distinct CLIENTID values from the user's row-security set. A row passes only if
                 ' its CLIENTID is in this list.
-                clietnids = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
+                clientIDs = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
             End If
 
             If WebUID.HasValue Then
@@ -90,7 +90,7 @@ Namespace DAL.Silos.TaxProperty
                     ' A row with a null CLIENTID is kept for every user. Rows with a client are
                     ' kept only when that client is visible to the user.
                     data = From row In MasterData
-                           Where Not WebUID.HasValue OrElse Not row.Field(Of Integer?)(Fields.CLIENTID).HasValue OrElse clietnids.Contains(row.Field(Of Integer?)(Fields.CLIENTID))
+                           Where Not WebUID.HasValue OrElse Not row.Field(Of Integer?)(Fields.CLIENTID).HasValue OrElse clientIDs.Contains(row.Field(Of Integer?)(Fields.CLIENTID))
                            Select row
 
                 Catch ex As Exception

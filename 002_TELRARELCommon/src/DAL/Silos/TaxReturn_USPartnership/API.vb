@@ -184,7 +184,7 @@ Namespace DAL.Silos.TaxReturn_USPartnership
             Dim p As New List(Of SqlParameter)
             Dim lDBUser As String = Nothing
             Dim lIsNew As Boolean = TaxReturnID.HasValue
-            Dim hcl As Boolean = RENNONOR.HasChangeLog
+            Dim hasChangeLog As Boolean = RENNONOR.HasChangeLog
 
             ' Update the RENNONOR last activity date time... 
             ' The purpose of this value is for web clients, as web clients remain connected to the database, 
@@ -224,7 +224,7 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                         lDBUser = u.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                         ' The user's own change-log setting replaces the global RENNONOR.HasChangeLog
                         ' value.
-                        hcl = u.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
+                        hasChangeLog = u.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
                         ' Two separate gates. First the user's role must grant full access, then
                         ' row security must cover ClientID. An empty result from either stops the
                         ' save with a message.
@@ -254,39 +254,39 @@ Namespace DAL.Silos.TaxReturn_USPartnership
 
                 Dim cl As New Helpers.ChangeLogHelper(lIsNew, False, False)
 
-                Dim crtr As CacheItem = Nothing
-                Dim crec As Integer? = Nothing
-                Dim cram As String = Nothing
-                Dim crty As Integer? = Nothing
-                Dim crtslc As Integer? = Nothing
-                Dim crtcn As Integer? = Nothing
+                Dim existingData As CacheItem = Nothing
+                Dim existingClientID As Integer? = Nothing
+                Dim existingClientName As String = Nothing
+                Dim existingTaxReturnID As Integer? = Nothing
+                Dim existingUSPartnershipYNAnswerID As Integer? = Nothing
+                Dim existingUSPartnershipScheduleK1AvailabilityTypeID As Integer? = Nothing
 
                 ' Current values are read before the save so Compare can record old against new.
                 ' When no row comes back, the old values stay Nothing.
-                If hcl Then
+                If hasChangeLog Then
                     If lIsNew Then
-                        crtr = RENNONOR.DataLayer.TaxReturn_USPartnership.Get(TaxReturnID, WebUID)
-                        If Not crtr.Success Then
-                            r.Finalise(Nothing, Nothing, crtr.ExtendedErrorMessage, Nothing, Nothing, False)
+                        existingData = RENNONOR.DataLayer.TaxReturn_USPartnership.Get(TaxReturnID, WebUID)
+                        If Not existingData.Success Then
+                            r.Finalise(Nothing, Nothing, existingData.ExtendedErrorMessage, Nothing, Nothing, False)
                             Return r
                         Else
-                            If GeneralHelpers.IsNotEmpty(crtr.Data) Then
-                                crty = crtr.Data.Rows(0).Field(Of Integer?)(Fields.TAXRETURNID)
-                                crtslc = crtr.Data.Rows(0).Field(Of Integer?)(Fields.USPARTNERSHIPYNANSWERID)
-                                crtcn = crtr.Data.Rows(0).Field(Of Integer?)(Fields.USPARTNERSHIPSCHEDULEK1AVAILABILITYTYPEID)
+                            If GeneralHelpers.IsNotEmpty(existingData.Data) Then
+                                existingTaxReturnID = existingData.Data.Rows(0).Field(Of Integer?)(Fields.TAXRETURNID)
+                                existingUSPartnershipYNAnswerID = existingData.Data.Rows(0).Field(Of Integer?)(Fields.USPARTNERSHIPYNANSWERID)
+                                existingUSPartnershipScheduleK1AvailabilityTypeID = existingData.Data.Rows(0).Field(Of Integer?)(Fields.USPARTNERSHIPSCHEDULEK1AVAILABILITYTYPEID)
                             End If
                         End If
                     End If
 
-                    cl.Compare("TaxReturnID", TaxReturnID, crty)
+                    cl.Compare("TaxReturnID", TaxReturnID, existingTaxReturnID)
                     ' Display names are looked up for both the new and the old ID so the change
                     ' text shows names. A missing lookup row gives Nothing.
-                    cl.Compare("US Company, Partnership or Trust?", USPartnershipYNAnswerID, crtslc,
+                    cl.Compare("US Company, Partnership or Trust?", USPartnershipYNAnswerID, existingUSPartnershipYNAnswerID,
                                If(USPartnershipYNAnswerID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, USPartnershipYNAnswerID, False, WebUID).Data, 0)?.Field(Of String)(Silos.YNAnswer.Fields.YNANSWERNAME), Nothing),
-                               If(crtslc.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, crtslc, False, WebUID).Data, 0)?.Field(Of String)(Silos.YNAnswer.Fields.YNANSWERNAME), Nothing))
-                    cl.Compare("Schedule K1 Available?", USPartnershipScheduleK1AvailabilityTypeID, crtcn,
+                               If(existingUSPartnershipYNAnswerID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, existingUSPartnershipYNAnswerID, False, WebUID).Data, 0)?.Field(Of String)(Silos.YNAnswer.Fields.YNANSWERNAME), Nothing))
+                    cl.Compare("Schedule K1 Available?", USPartnershipScheduleK1AvailabilityTypeID, existingUSPartnershipScheduleK1AvailabilityTypeID,
                                If(USPartnershipScheduleK1AvailabilityTypeID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.ScheduleK1AvailabilityType.Get(USPartnershipScheduleK1AvailabilityTypeID, WebUID).Data, 0)?.Field(Of String)(Silos.ScheduleK1AvailabilityType.Fields.AVAILABILITYTYPENAME), Nothing),
-                               If(crtcn.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.ScheduleK1AvailabilityType.Get(crtcn, WebUID).Data, 0)?.Field(Of String)(Silos.ScheduleK1AvailabilityType.Fields.AVAILABILITYTYPENAME), Nothing))
+                               If(existingUSPartnershipScheduleK1AvailabilityTypeID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.ScheduleK1AvailabilityType.Get(existingUSPartnershipScheduleK1AvailabilityTypeID, WebUID).Data, 0)?.Field(Of String)(Silos.ScheduleK1AvailabilityType.Fields.AVAILABILITYTYPENAME), Nothing))
 
                 End If
 
@@ -335,15 +335,15 @@ Namespace DAL.Silos.TaxReturn_USPartnership
 
                     ' The log entry is written only after a successful save that has changes. It
                     ' reads the record back by the returned ID to get its full name.
-                    If hcl AndAlso r.Success Then
+                    If hasChangeLog AndAlso r.Success Then
                         If cl.HasChanges Then
-                            Dim crat = RENNONOR.DataLayer.TaxReturn_USPartnership.Get(r.ReturnValue, WebUID)
+                            Dim newData = RENNONOR.DataLayer.TaxReturn_USPartnership.Get(r.ReturnValue, WebUID)
                             RENNONOR.DataLayer.ChangeLog.Save(,
                                                             If(lIsNew, 2, 1),
                                                             cl.ChangeText,
                                                             r.ReturnValue,
-                                                            GeneralHelpers.SafeRows(crat.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                             crec, cram, 9230, WebUID)
+                                                            GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
+                                             existingClientID, existingClientName, 9230, WebUID)
                         End If
                     End If
 

@@ -19,9 +19,9 @@ Public Class CacheItem: Inherits Framework.CacheItem
 
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
-			Dim lnqprms As New List(Of SqlParameter)
-			lnqprms.AddRange(SQLParameters)
-			Return lnqprms
+			Dim paramList As New List(Of SqlParameter)
+			paramList.AddRange(SQLParameters)
+			Return paramList
 		End Get
 	End Property
 
@@ -49,18 +49,18 @@ Public Class CacheItem: Inherits Framework.CacheItem
 		
 		If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 			'THESE ROWS WILL CONTAIN THE NEWLY FILTERED DATA SO WE COPY THEM INTO THE SET WE'RE CREATING
-			Dim rslts As IEnumerable(Of DataRow)
+			Dim results As IEnumerable(Of DataRow)
 			Try	
-		    	rslts = From row In Me.MasterData.AsEnumerable()
+		    	results = From row In Me.MasterData.AsEnumerable()
 		       	Where 
 					(citm.TaxThresholdID Is Nothing OrElse row.Field(Of Integer?)(Fields.TAXTHRESHOLDID) = citm.TaxThresholdID)
 				Select row
 		    Catch ex As Exception
 				Throw New Exception("Linq filtering exception for TaxThreshold", ex)
 			End Try
-		    If rslts IsNot Nothing AndAlso rslts.Count > 0 Then
+		    If results IsNot Nothing AndAlso results.Count > 0 Then
 				'COPY THE FILTERED ROWS INTO A NEW DATATABLE FOR THE NEW CACHEITEM
-				citm.MasterData = rslts.CopyToDataTable()
+				citm.MasterData = results.CopyToDataTable()
 		    Else
 				' CopyToDataTable throws on an empty sequence, so when nothing matches the result
 				' is an empty table with the same columns.

@@ -19,9 +19,9 @@ Public Class CacheItem: Inherits Framework.CacheItem
 
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
-			Dim lnqprms As New List(Of SqlParameter)
-			lnqprms.AddRange(SQLParameters)
-			Return lnqprms
+			Dim paramList As New List(Of SqlParameter)
+			paramList.AddRange(SQLParameters)
+			Return paramList
 		End Get
 	End Property
 
