@@ -596,25 +596,25 @@ Public Class CCHAxcessHelper
     Private Function ParseXMLFile(fileName As String) As IAPIResult(Of TaxReturnImportData)
 
         Dim taxReturnElement = XDocument.Load(fileName).Descendants("TaxReturn").First
-        Dim returnHederElement = taxReturnElement.Descendants("ReturnHeader").First
+        Dim returnHeaderElement = taxReturnElement.Descendants("ReturnHeader").First
 
-        Dim returnHeder As New ReturnHeader(
-            returnHederElement.Attributes("ClientID").First.Value,
-            CInt(returnHederElement.Attributes("TaxYear").First.Value),
-            returnHederElement.Attributes("ReturnType").First.Value,
-            returnHederElement.Attributes("ReturnGroupName").First.Value,
-            returnHederElement.Attributes("Country").First.Value,
-            returnHederElement.Attributes("OfficeName").First.Value,
-            returnHederElement.Attributes("BusinessUnitName").First.Value,
-            returnHederElement.Attributes("ConfigurationSet").First.Value,
-            CInt(returnHederElement.Attributes("ReturnVersion").First.Value),
-            returnHederElement.Attributes("EINorSSN").First.Value,
-            CLng(returnHederElement.Attributes("ControlNumber").First.Value)
+        Dim taxReturnHeader As New ReturnHeader(
+            returnHeaderElement.Attributes("ClientID").First.Value,
+            CInt(returnHeaderElement.Attributes("TaxYear").First.Value),
+            returnHeaderElement.Attributes("ReturnType").First.Value,
+            returnHeaderElement.Attributes("ReturnGroupName").First.Value,
+            returnHeaderElement.Attributes("Country").First.Value,
+            returnHeaderElement.Attributes("OfficeName").First.Value,
+            returnHeaderElement.Attributes("BusinessUnitName").First.Value,
+            returnHeaderElement.Attributes("ConfigurationSet").First.Value,
+            CInt(returnHeaderElement.Attributes("ReturnVersion").First.Value),
+            returnHeaderElement.Attributes("EINorSSN").First.Value,
+            CLng(returnHeaderElement.Attributes("ControlNumber").First.Value)
         )
 
         Dim viewElements = taxReturnElement.Descendants("View")
 
-        Dim taxReturnImportData = New TaxReturnImportData(returnHeder)
+        Dim taxReturnImportData = New TaxReturnImportData(taxReturnHeader)
 
         For Each viewElement In viewElements
             ' FirstAttribute is used, so the view type must be the first attribute of the View
@@ -1323,7 +1323,7 @@ Public Class CCHAxcessHelper
 
             clientIndividual = getClientResult.Result
 
-            Dim getClientAddressesResult = GetClientAddesses(clientRef)
+            Dim getClientAddressesResult = GetClientAddresses(clientRef)
             If getClientAddressesResult.IsError Then
                 Return getClientAddressesResult
             End If
@@ -1468,7 +1468,7 @@ Public Class CCHAxcessHelper
 
     End Function
 
-    Private Function GetClientAddesses(clientRef As String) As IAPIResult(Of ClientAddress())
+    Private Function GetClientAddresses(clientRef As String) As IAPIResult(Of ClientAddress())
 
         Dim getClientAddressesResult = HttpGet(API_CLIENT,
                                                clientID:=clientRef,

@@ -181,9 +181,9 @@ Public Class BusinessLogic
     Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
         With _cfg.Fields
             Dim IsDirty As Boolean = _cfg.DataBinder.IsDirty
-            Dim ValuesVailid As Boolean = True
+            Dim ValuesValid As Boolean = True
 
-            If Not Main_IsValid() Then ValuesVailid = False
+            If Not Main_IsValid() Then ValuesValid = False
 
             'DO NOT CHANGE UNLESS NECESSARY - Breaks ESC and initialisation
 
@@ -197,7 +197,7 @@ Public Class BusinessLogic
             ' clean or incomplete record leaves it at None.
             Select Case IsDirty
                 Case True
-                    If ValuesVailid Then
+                    If ValuesValid Then
                         .MainSaveButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Active
                     Else
                         .MainSaveButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.None

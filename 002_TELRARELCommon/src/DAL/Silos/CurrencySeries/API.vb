@@ -108,7 +108,7 @@ Namespace DAL.Silos.CurrencySeries
           Dim oSqlCommand As SqlCommand
           Dim oSqlDataAdapter As New SqlDataAdapter
           Dim oDataTable As New DataTable
-          Dim ExeciptionTicks As Long = Date.Now.Ticks
+          Dim executionStartTicks As Long = Date.Now.Ticks
           oCacheItem.Parameters = oCacheItem.SQLParameters
 
           Try
@@ -146,16 +146,16 @@ Namespace DAL.Silos.CurrencySeries
               ' from ApplyLinq.
               CacheItemList.Add(oCacheItem)
 
-              oCacheItem.Finalise(cacheError, ExeciptionTicks, Nothing, Nothing, Nothing, False)
+              oCacheItem.Finalise(cacheError, executionStartTicks, Nothing, Nothing, Nothing, False)
             Else
               ' A failed open goes through the generic handler below, so the connection error
               ' lands on the item.
               Throw New Exception(oConnection.ConnectionError)
             End If
           Catch eSQL As SqlException
-            oCacheItem.Finalise(cacheError, ExeciptionTicks, Nothing, Nothing, eSQL, False)
+            oCacheItem.Finalise(cacheError, executionStartTicks, Nothing, Nothing, eSQL, False)
           Catch ex As Exception
-            oCacheItem.Finalise(cacheError, ExeciptionTicks, Nothing, ex, Nothing, False)
+            oCacheItem.Finalise(cacheError, executionStartTicks, Nothing, ex, Nothing, False)
           Finally
             If oConnection IsNot Nothing Then oConnection.CloseConn()
             oConnection.Dispose()
@@ -211,7 +211,7 @@ Namespace DAL.Silos.CurrencySeries
 
         Dim oConnection As New DAL.Framework.Connection
         Dim oSqlCommand As SqlCommand
-        Dim ExeciptionTicks As Long = Date.Now.Ticks
+        Dim executionStartTicks As Long = Date.Now.Ticks
         Try
 
           If oConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -233,14 +233,14 @@ Namespace DAL.Silos.CurrencySeries
               oProcResult.ReturnValue = oSqlCommand.Parameters("@CurrencySeriesID").Value
             End If
 
-            oProcResult.Finalise(saveError, ExeciptionTicks, Nothing, Nothing, Nothing, False)
+            oProcResult.Finalise(saveError, executionStartTicks, Nothing, Nothing, Nothing, False)
           Else
             Throw New Exception(oConnection.ConnectionError)
           End If
         Catch eSQL As SqlException
-          oProcResult.Finalise(saveError, ExeciptionTicks, Nothing, Nothing, eSQL, False)
+          oProcResult.Finalise(saveError, executionStartTicks, Nothing, Nothing, eSQL, False)
         Catch ex As Exception
-          oProcResult.Finalise(saveError, ExeciptionTicks, Nothing, ex, Nothing, False)
+          oProcResult.Finalise(saveError, executionStartTicks, Nothing, ex, Nothing, False)
         Finally
           'Expire expired cache
           CacheExpiry.ExpireSaveRelatedCache()
@@ -282,7 +282,7 @@ Namespace DAL.Silos.CurrencySeries
         Helpers.RENNONOR.ShowDALHourGlass?.Invoke
 
         Dim oConnection As New DAL.Framework.Connection
-        Dim ExeciptionTicks As Long = Date.Now.Ticks
+        Dim executionStartTicks As Long = Date.Now.Ticks
         Try
 
           If oConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -296,14 +296,14 @@ Namespace DAL.Silos.CurrencySeries
 
             oSqlCommand.ExecuteNonQuery()
 
-            oProcResult.Finalise(deleteError, ExeciptionTicks, Nothing, Nothing, Nothing, False)
+            oProcResult.Finalise(deleteError, executionStartTicks, Nothing, Nothing, Nothing, False)
           Else
             Throw New Exception(oConnection.ConnectionError)
           End If
         Catch eSQL As SqlException
-          oProcResult.Finalise(deleteError, ExeciptionTicks, Nothing, Nothing, eSQL, False)
+          oProcResult.Finalise(deleteError, executionStartTicks, Nothing, Nothing, eSQL, False)
         Catch ex As Exception
-          oProcResult.Finalise(deleteError, ExeciptionTicks, Nothing, ex, Nothing, False)
+          oProcResult.Finalise(deleteError, executionStartTicks, Nothing, ex, Nothing, False)
         Finally
           'Expire expired cache
           CacheExpiry.ExpireDeleteRelatedCache()

@@ -41,13 +41,13 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement_SimpleList
         End If
 
         If WebUID.HasValue Then
-          Dim cacheItemw As TELRAREL.Common.DAL.Framework.CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
-          If Not cacheItemw.Success Then
-            oCacheItem.Finalise(oldUserName, Nothing, cacheItemw.ExtendedErrorMessage, Nothing, Nothing, False)
+          Dim userCacheItem As TELRAREL.Common.DAL.Framework.CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          If Not userCacheItem.Success Then
+            oCacheItem.Finalise(oldUserName, Nothing, userCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
             Return oCacheItem
           Else
             ' Takes the first row, so a successful lookup must return at least one row.
-            oldUserName = cacheItemw.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+            oldUserName = userCacheItem.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
           End If
         End If
 

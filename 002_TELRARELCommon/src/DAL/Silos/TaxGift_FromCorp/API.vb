@@ -121,7 +121,7 @@ Public Class API
             ' hides it on every exit, including the early returns above.
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim changeLogHelper As New ChangeLogHelper(IsUpdate, False, False)
-            Dim cacheItemm As CacheItem = Nothing
+            Dim oldData As CacheItem = Nothing
             Dim _TaxReturnID As Integer?
             Dim _TaxReturnName As String = Nothing
             Dim old_TaxGiftID As Integer? = Nothing
@@ -140,23 +140,23 @@ Public Class API
             ' against Nothing.
             If HasChangeLog Then
                 If IsUpdate Then
-                    cacheItemm = RENNONOR.DataLayer.TaxGift.Get(TaxGiftID, WebUID)
-                    If Not cacheItemm.Success Then
+                    oldData = RENNONOR.DataLayer.TaxGift.Get(TaxGiftID, WebUID)
+                    If Not oldData.Success Then
                         ' A failed read of the old row aborts the save before anything is written.
-                        result.Finalise(Nothing, Nothing, cacheItemm.ExtendedErrorMessage, Nothing, Nothing, False)
+                        result.Finalise(Nothing, Nothing, oldData.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return result
                     End If
-                    If GeneralHelpers.IsNotEmpty(cacheItemm.Data) Then
-                        old_TaxGiftID = cacheItemm.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TAXGIFTID)
-                        _TaxReturnID0 = cacheItemm.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TAXRETURNID)
-                        _TSJTypeID = cacheItemm.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TSJTYPEID)
-                        _CurrencyID = cacheItemm.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.CURRENCYID)
-                        _GiftAmt = cacheItemm.Data.Rows(0).Field(Of Decimal?)(TaxGift.Fields.GIFTAMT)
-                        _GiftDate = cacheItemm.Data.Rows(0).Field(Of Date?)(TaxGift.Fields.GIFTDATE)
-                        _GiftDesc = cacheItemm.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTDESC)
-                        _GiftToFromText = cacheItemm.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTTOFROMTEXT)
-                        _GiftReasonText = cacheItemm.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTREASONTEXT)
-                        _GiftCorpTypeID = cacheItemm.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.GIFTCORPTYPEID)
+                    If GeneralHelpers.IsNotEmpty(oldData.Data) Then
+                        old_TaxGiftID = oldData.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TAXGIFTID)
+                        _TaxReturnID0 = oldData.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TAXRETURNID)
+                        _TSJTypeID = oldData.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.TSJTYPEID)
+                        _CurrencyID = oldData.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.CURRENCYID)
+                        _GiftAmt = oldData.Data.Rows(0).Field(Of Decimal?)(TaxGift.Fields.GIFTAMT)
+                        _GiftDate = oldData.Data.Rows(0).Field(Of Date?)(TaxGift.Fields.GIFTDATE)
+                        _GiftDesc = oldData.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTDESC)
+                        _GiftToFromText = oldData.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTTOFROMTEXT)
+                        _GiftReasonText = oldData.Data.Rows(0).Field(Of String)(TaxGift.Fields.GIFTREASONTEXT)
+                        _GiftCorpTypeID = oldData.Data.Rows(0).Field(Of Integer?)(TaxGift.Fields.GIFTCORPTYPEID)
                     End If
                 End If
 
@@ -214,12 +214,12 @@ Public Class API
                 If HasChangeLog AndAlso result.Success AndAlso changeLogHelper.HasChanges Then
                     ' The row is re-read by ReturnValue so that an insert logs against its new id
                     ' and full name.
-                    cacheItemm = RENNONOR.DataLayer.TaxGift.Get(result.ReturnValue, WebUID)
-                    _TaxReturnID = GeneralHelpers.SafeRows(cacheItemm.Data, 0)?.Field(Of Integer?)(TaxGift.Fields.TAXRETURNID)
+                    oldData = RENNONOR.DataLayer.TaxGift.Get(result.ReturnValue, WebUID)
+                    _TaxReturnID = GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of Integer?)(TaxGift.Fields.TAXRETURNID)
                     ' The return name is looked up only when the saved row yields a TaxReturnID.
                     ' Otherwise it is logged as Nothing.
                     If _TaxReturnID.HasValue Then _TaxReturnName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(_TaxReturnID, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(cacheItemm.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, 10920, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, 10920, WebUID, Nothing, Nothing)
                 End If
                 connX?.CloseConn()
                 connX.Dispose()

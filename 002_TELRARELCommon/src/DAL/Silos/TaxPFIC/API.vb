@@ -87,14 +87,14 @@ Namespace DAL.Silos.TaxPFIC
                 End If
 
                 If WebUID IsNot Nothing Then
-                    Dim wscci As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
-                    If Not wscci.Success Then
-                        cci.Finalise(compositeUsername, Nothing, wscci.ExtendedErrorMessage, Nothing, Nothing, False)
+                    Dim userCacheItem As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+                    If Not userCacheItem.Success Then
+                        cci.Finalise(compositeUsername, Nothing, userCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)
                         Return cci
                     End If
                     ' Row 0 is read without a row count check, so the user lookup must return a
                     ' row whenever Success is True.
-                    compositeUsername = wscci.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+                    compositeUsername = userCacheItem.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
                 'Ensure we aren't putting too many cache items in memory

@@ -37,11 +37,11 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
 
       ' MasterData starts as Nothing. It stays Nothing unless a cached entry replaces this item,
       ' which triggers a reload.
-      Dim cachendItem As New CacheItem(TaxReturnID)
+      Dim result As New CacheItem(TaxReturnID)
 
-      cachendItem.ProcName = "usp_GetTaxPayment_USExtensionCodeGen"
-      cachendItem.RootName = "TaxPayment_USExtensionCodeGen"
-      cachendItem.RootDisplayName = "TaxPayment_USExtensionCodeGen"
+      result.ProcName = "usp_GetTaxPayment_USExtensionCodeGen"
+      result.RootName = "TaxPayment_USExtensionCodeGen"
+      result.RootDisplayName = "TaxPayment_USExtensionCodeGen"
 
       Dim errMessage As String = Nothing
 
@@ -68,13 +68,13 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
             ' only match the Proc @Parameters Exactly in IsMaxRows subsets
             If Not GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID) Then Continue For
 
-            cachendItem = item
+            result = item
             Exit For
           End If
 
           ' only match the Proc @Parameters Exactly in non-MaxRows Subsets
           If GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID) Then
-            cachendItem = item
+            result = item
             Exit For
           End If
         Next
@@ -82,14 +82,14 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
         ' cache item was not found
 
         ' #### 3. Rebuild the Cache
-        If cachendItem.MasterData Is Nothing Then  ' RELOAD CACHE
+        If result.MasterData Is Nothing Then  ' RELOAD CACHE
 
           ' CacheExists looks entries up by this id.
-          cachendItem.CacheItemID = DateTime.Now.Ticks
+          result.CacheItemID = DateTime.Now.Ticks
           ' All three settings come from the same key, so change them together.
-          cachendItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19995)
-          cachendItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19995)
-          cachendItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19995)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19995)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19995)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19995)
 
           Dim cn As New Connection
           Dim cm As SqlClient.SqlCommand
@@ -97,7 +97,7 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
           Dim dt As New DataTable
           Dim sw As Long = DateTime.Now.Ticks
 
-          cachendItem.Parameters = cachendItem.SQLParameters 'inline assignment to force reevaluation
+          result.Parameters = result.SQLParameters 'inline assignment to force reevaluation
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
@@ -107,12 +107,12 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
             cm = New SqlClient.SqlCommand With {
               .Connection = cn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = cachendItem.QueryTimeout,
-              .CommandText = cachendItem.ProcName
+              .CommandTimeout = result.QueryTimeout,
+              .CommandText = result.ProcName
             }
             ' Each call to SQLParameters builds new SqlParameter objects. A parameter can belong
             ' to only one command's collection.
-            cm.Parameters.AddRange(cachendItem.SQLParameters.ToArray)
+            cm.Parameters.AddRange(result.SQLParameters.ToArray)
             da.SelectCommand = cm
             ' Suspends notifications and constraint checks while Fill loads the rows.
             dt.BeginLoadData()
@@ -120,19 +120,19 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
             dt.EndLoadData()
             ' Example: with MaxRows 500 and 620 rows returned, the first 500 rows are kept and
             ' IsMaxRows is set.
-            If dt.Rows.Count > cachendItem.MaxRows Then
-              cachendItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cachendItem.MaxRows).CopyToDataTable
+            If dt.Rows.Count > result.MaxRows Then
+              result.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
             End If
-            cachendItem.MasterData = dt
+            result.MasterData = dt
             ' Only successful loads are cached, so after a failure the next call queries the
             ' database again.
-            CacheItemList.Add(cachendItem)
-            cachendItem.Finalise(errMessage, sw, Nothing, Nothing, Nothing, False)
+            CacheItemList.Add(result)
+            result.Finalise(errMessage, sw, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            cachendItem.Finalise(errMessage, sw, Nothing, Nothing, ex, False)
+            result.Finalise(errMessage, sw, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cachendItem.Finalise(errMessage, sw, Nothing, ex, Nothing, False)
+            result.Finalise(errMessage, sw, Nothing, ex, Nothing, False)
           Finally
             ' Runs on success and failure alike. Only the connection and adapter are disposed
             ' here.
@@ -142,14 +142,14 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
           End Try
 
           ' A failed item has no MasterData, so filtering is skipped.
-          If cachendItem.Success = False Then Return cachendItem
+          If result.Success = False Then Return result
 
         End If
 
         ' Fires on every call served from a truncated entry, cache hits included.
-        If cachendItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(cachendItem)
+        If result.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(result)
         ' Returns a new item, so the caller's flags never change the cached MasterData.
-        Return cachendItem.ApplyLinq(IsIRS:=IsIRS, IsUSState:=IsUSState)
+        Return result.ApplyLinq(IsIRS:=IsIRS, IsUSState:=IsUSState)
 
       Finally
         ' Hides the hourglass on every path, including cache hits, even though it is only shown on

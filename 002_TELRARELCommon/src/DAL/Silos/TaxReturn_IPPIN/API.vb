@@ -61,14 +61,14 @@ Public Class API
         End If
 
         If WebUID.HasValue Then
-          Dim WebUseer As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
-          If Not WebUseer.Success Then
-            resp.Finalise(Nothing, Nothing, WebUseer.ExtendedErrorMessage, Nothing, Nothing, False)
+          Dim webUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          If Not webUser.Success Then
+            resp.Finalise(Nothing, Nothing, webUser.ExtendedErrorMessage, Nothing, Nothing, False)
             Return resp
           Else
             ' Reads row 0 right after Success, so a successful user lookup is expected to hold at
             ' least one row.
-            userName = WebUseer.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+            userName = webUser.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
           End If
         End If
 
@@ -225,18 +225,18 @@ Public Class API
         End If
 
         If WebUID.HasValue Then
-          Dim WebUseer As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
-          If Not WebUseer.Success Then
-            result.Finalise(changeUserName, Nothing, WebUseer.ExtendedErrorMessage, Nothing, Nothing, False)
+          Dim webUser As Framework.CacheItem = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
+          If Not webUser.Success Then
+            result.Finalise(changeUserName, Nothing, webUser.ExtendedErrorMessage, Nothing, Nothing, False)
             Return result
           Else
-            changeUserName = WebUseer.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
+            changeUserName = webUser.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
             ' The user's own setting replaces the global change-log flag.
-            hasChangeLog = WebUseer.Data.Rows(0).Field(Of Boolean)(DBUser_DALSecurity.Fields.HASCHANGELOG)
+            hasChangeLog = webUser.Data.Rows(0).Field(Of Boolean)(DBUser_DALSecurity.Fields.HASCHANGELOG)
 
             ' The role check comes first, then row security on ClientID. Each refusal returns a
             ' failed result before anything is written.
-            Dim result_EditScreen As Framework.CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, WebUseer.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
+            Dim result_EditScreen As Framework.CacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, webUser.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
 
             If Not result_EditScreen.Success Then
               result.Finalise(changeUserName, Nothing, result_EditScreen.ExtendedErrorMessage, Nothing, Nothing, False)

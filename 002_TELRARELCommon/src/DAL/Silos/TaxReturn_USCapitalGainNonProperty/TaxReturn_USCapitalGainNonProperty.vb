@@ -64,9 +64,9 @@ Namespace DAL.Silos.TaxReturn_USCapitalGainNonProperty
             item.IsMaxRows = Me.IsMaxRows
 
             'People Filtering
-            Dim accessableClientList As New List(Of Integer?)
+            Dim accessibleClientList As New List(Of Integer?)
             ' Without a WebUID the list stays empty and no row security lookup is made.
-            If WebUID.HasValue Then accessableClientList = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
+            If WebUID.HasValue Then accessibleClientList = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
 
             'Filtering
             If WebUID.HasValue Then
@@ -78,7 +78,7 @@ Namespace DAL.Silos.TaxReturn_USCapitalGainNonProperty
                     newmasterQuery = From row In Me.MasterData
                                      Where If(WebUID.HasValue,
                                               If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue,
-                                                 accessableClientList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)),
+                                                 accessibleClientList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)),
                                                  True),
                                               True)
                                      Select row

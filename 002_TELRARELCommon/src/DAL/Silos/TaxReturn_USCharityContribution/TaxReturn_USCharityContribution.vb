@@ -272,8 +272,8 @@ Namespace DAL.Silos.TaxReturn_USCharityContribution
             item.IsMaxRows = Me.IsMaxRows
 
             'People Filtering
-            Dim accessableClientList As New List(Of Integer?)
-            If WebUID.HasValue Then accessableClientList = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
+            Dim accessibleClientList As New List(Of Integer?)
+            If WebUID.HasValue Then accessibleClientList = GeneralHelpers.DistinctValues(Of Integer?)(RENNONOR.DataLayer.RowSecurity.Get(Nothing, WebUID, False, True).Data, RowSecurity.Fields.CLIENTID)
 
             'Filtering
             If WebUID.HasValue Then
@@ -285,7 +285,7 @@ Namespace DAL.Silos.TaxReturn_USCharityContribution
                     newmasterQuery = From row In Me.MasterData
                                      Where If(WebUID.HasValue,
                                               If(row.Field(Of Integer?)(Fields.CLIENTID).HasValue,
-                                                 accessableClientList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)),
+                                                 accessibleClientList.Contains(row.Field(Of Integer?)(Fields.CLIENTID)),
                                                  True),
                                               True)
                                      Select row

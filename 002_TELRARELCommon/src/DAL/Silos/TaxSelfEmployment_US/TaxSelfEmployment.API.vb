@@ -93,7 +93,7 @@ Public Class API
             '-------------------------------------------------------------------------------------------------------------------------
             If WebUID.HasValue Then
                 Dim res As CacheItem
-                Dim uhtfa As CacheItem
+                Dim fullAccessResult As CacheItem
                 Dim row As CacheItem
                 '-------------------------------------------------------------------------------------------------------------------------
                 res = RENNONOR.DataLayer.DBUser_DALSecurity.Get(WebUID)
@@ -106,13 +106,13 @@ Public Class API
                 userName = res.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 hasChangeLog = res.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
                 '-----------------------------------------------------------------------------------------------------------------------
-                uhtfa = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, res.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
-                If Not uhtfa.Success Then
-                    procResult.Finalise(userName, Nothing, uhtfa.ExtendedErrorMessage, Nothing, Nothing, False)
+                fullAccessResult = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, res.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
+                If Not fullAccessResult.Success Then
+                    procResult.Finalise(userName, Nothing, fullAccessResult.ExtendedErrorMessage, Nothing, Nothing, False)
                     Return procResult
                 End If
                 '-----------------------------------------------------------------------------------------------------------------------
-                If GeneralHelpers.IsEmpty(uhtfa.Data) Then
+                If GeneralHelpers.IsEmpty(fullAccessResult.Data) Then
                     procResult.Finalise(userName, Nothing, "The current user does not have role security permission to edit this data", Nothing, Nothing, False)
                     Return procResult
                 End If
