@@ -63,9 +63,9 @@ End Class
 Public Class CCHJobTests
     Implements IClassFixture(Of CCHAxcessFixture)
 
-    Private Const ClientExportJobID As Integer = 1395
-    Private Const TaxReturnImportJobID As Integer = 1389
-    Private Const TaxReturnExportJobID As Integer = 1391
+    Private Const ClientExportJobID As Integer = Enums.DBScheduleJob.CustomCCHClientExportzalvonixTELRAREL
+    Private Const TaxReturnImportJobID As Integer = Enums.DBScheduleJob.CustomCCHTaxReturnImportzalvonixTELRAREL
+    Private Const TaxReturnExportJobID As Integer = Enums.DBScheduleJob.CustomCCHTaxReturnExportzalvonixTELRAREL
     Private ReadOnly _cch As CCHAxcessFixture
 
     Public Sub New(fixture As CCHAxcessFixture)

@@ -40,7 +40,7 @@ Public Class CCHTrainingOfficeTests
         Dim clientRef As String = $"TR{_tag}"
         Dim clientID As Integer = SaveClient(Nothing, clientRef, "before@127.0.0.1", 2)
         Assert.True(RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(clientID, 1).Success)
-        JobManager.Execute(jobID:=1395)
+        JobManager.Execute(jobID:=Constants.Enums.DBScheduleJob.CustomCCHClientExportzalvonixTELRAREL)
         SaveClient(clientID, clientRef, "after@127.0.0.1", 2)
 
         ' Its return, rolled over in CCH's Training office, is imported; the TDO screen's Export To CCH
@@ -51,14 +51,14 @@ Public Class CCHTrainingOfficeTests
             New XAttribute("ReturnType", "I"), New XAttribute("ReturnGroupName", "Training"), New XAttribute("Country", "US"), New XAttribute("OfficeName", "Training"),
             New XAttribute("BusinessUnitName", "Tax"), New XAttribute("ConfigurationSet", "Default"), New XAttribute("ReturnVersion", 1),
             New XAttribute("EINorSSN", "123-45-6789"), New XAttribute("ControlNumber", 0)))).Save(returnFile)
-        JobManager.Execute(jobID:=1389)
+        JobManager.Execute(jobID:=Constants.Enums.DBScheduleJob.CustomCCHTaxReturnImportzalvonixTELRAREL)
         Dim taxReturnID As Integer = CInt(CCHAxcessFixture.Sql("SELECT taxreturnid FROM taxreturn WHERE clientid = @p0", clientID))
         Assert.True(RENNONOR.DataLayer.TaxReturn.Get(taxReturnID).GetSingleValue(Of Boolean)(Silos.TaxReturn.Fields.ISTRAININGOFFICE))
         For Each time In {1, 2}
             Assert.True(RENNONOR.DataLayer.TaxReturn_ReadyToSendToCCH.Execute(taxReturnID, Nothing, 1).Success)
             Assert.True(RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(clientID, 1).Success)
-            JobManager.Execute(jobID:=1391)
-            JobManager.Execute(jobID:=1395)
+            JobManager.Execute(jobID:=Constants.Enums.DBScheduleJob.CustomCCHTaxReturnExportzalvonixTELRAREL)
+            JobManager.Execute(jobID:=Constants.Enums.DBScheduleJob.CustomCCHClientExportzalvonixTELRAREL)
             Assert.Equal("1 12", CStr(CCHAxcessFixture.Sql("SELECT (SELECT clientexportstatusid FROM cchclientexportlog WHERE clientid = @p0 ORDER BY clientexportlogid DESC LIMIT 1) || ' ' || " &
                                                            "(SELECT cchexportstatusid FROM cchtaxreturnexportlog WHERE taxreturnid = @p1 ORDER BY taxreturnexportlogid DESC LIMIT 1)", clientID, taxReturnID)))
         Next

@@ -31,7 +31,7 @@ Public Class JobHostTests
     <Fact>
     Public Sub WebsiteActionNotification_MailsTheAlertAddress()
         Dim start = MailFiles()
-        Dim result = JobManager.Execute(jobID:=1370)
+        Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.WebsiteActionNotificationzalvonixTELRAREL)
         Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
         Assert.Contains(MailsSince(start), Function(m) m.Contains($"X-RcptTo: {RENNONOR.AlertEmailAddress}") AndAlso m.Contains("Subject: Total Tax Website Online"))
     End Sub
@@ -45,7 +45,7 @@ Public Class JobHostTests
         Dim storage As New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output)
         Assert.Equal("an orphan", New IO.StreamReader(storage.DownloadMemoryStream(upload.FileRefID.ToString).memoryStream).ReadToEnd)
 
-        Dim result = JobManager.Execute(jobID:=1274)
+        Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.DeleteOrphanFileRefszalvonixTELRAREL)
 
         Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
         Assert.DoesNotContain(upload.FileRefID.ToString, storage.GetBlobList(upload.FileRefID.ToString).Item2)

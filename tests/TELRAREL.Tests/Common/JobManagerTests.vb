@@ -42,7 +42,7 @@ Public Class JobManagerTests
         ' As the backup jobs' parameters are stored; only @ProjectID is given.
         CCHAxcessFixture.Sql("UPDATE dbschedulejob SET parametertext = '@ProjectID = 0' WHERE jobid = 1644")
         Try
-            Dim result = JobManager.Execute(jobID:=1644)
+            Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.ExecProcProjectCalcTotalszalvonixTELRAREL)
             Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
             Assert.Contains("@ProjectID = 0", result.Information)
         Finally
@@ -54,10 +54,10 @@ Public Class JobManagerTests
     Public Sub SecurityRefresh_AFailingStep_LeavesTheRoleMembershipsInPlace()
         ' "public" is missing from pg_roles and cannot be created, so Processing all Roles fails
         ' after every role membership has been dropped. A first, clean run makes the logins and memberships.
-        JobManager.Execute(jobID:=1144)
+        JobManager.Execute(jobID:=Enums.DBScheduleJob.SecurityRefreshzalvonixTELRAREL)
         Dim roleID = CInt(CCHAxcessFixture.Sql("INSERT INTO dbuserrole (userrolename) VALUES ('public') RETURNING userroleid"))
         Try
-            Dim result = JobManager.Execute(jobID:=1144)
+            Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.SecurityRefreshzalvonixTELRAREL)
             Assert.Equal(Enums.EventStatus.AbortedWithCriticalError, result.Result)
             Assert.Contains("reserved", result.ResultText)
         Finally

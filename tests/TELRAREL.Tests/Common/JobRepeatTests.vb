@@ -102,7 +102,7 @@ Public Class JobRepeatTests
 
         ' Sent again, the test database may not update a client outside CCH's Training office: it fails.
         Assert.True(RENNONOR.DataLayer.Client_ReadyToSendToCCH.Execute(clientID, 1).Success)
-        Assert.Equal(Enums.EventStatus.CompletedWithErrors, JobManager.Execute(jobID:=1395).Result)
+        Assert.Equal(Enums.EventStatus.CompletedWithErrors, JobManager.Execute(jobID:=Enums.DBScheduleJob.CustomCCHClientExportzalvonixTELRAREL).Result)
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT isreadytosendtocch FROM client WHERE clientid = @p0", clientID)))
         Assert.Contains("Training office", CStr(CCHAxcessFixture.Sql("SELECT cchresponsetext FROM usp_getclient(p_clientid => @p0)", clientID)))
 
@@ -162,7 +162,7 @@ Public Class JobRepeatTests
         CCHAxcessFixture.Sql("UPDATE dbuser SET isactive = false WHERE dbuserid = @p0", staffID)
         AssertRan(1144)
         Assert.False(CBool(CCHAxcessFixture.Sql("SELECT rolcanlogin FROM pg_roles WHERE rolname = @p0", login)))
-        Dim result = JobManager.Execute(jobID:=1144)
+        Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.SecurityRefreshzalvonixTELRAREL)
         Assert.DoesNotContain($"'{login}'", result.Information & result.ResultText)
         CCHAxcessFixture.Sql($"DROP ROLE ""{login}""")
     End Sub

@@ -11,7 +11,7 @@ Imports Xunit
 Public Class MailerJobTests
 
     Private Const MailFolder As String = "/tmp/telrarel-mail/new"
-    Private Const SecurityRefreshJobID As Integer = 1144
+    Private Const SecurityRefreshJobID As Integer = Enums.DBScheduleJob.SecurityRefreshzalvonixTELRAREL
     Private Const PlainUserID As Integer = 2
 
     Public Sub New()

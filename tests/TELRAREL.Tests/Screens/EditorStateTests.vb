@@ -115,7 +115,7 @@ Public Class EditorStateTests
         Execute("INSERT INTO client (firstname, lastname, emailaddress, officeid, isactive) VALUES ('Ann', 'Client', @p0, 1, true);" &
                 "INSERT INTO engagementletter (clientid, officeid, calendaryear) SELECT clientid, 1, 2026 FROM client WHERE emailaddress = @p0", email)
         Dim before As New HashSet(Of String)(IO.Directory.GetFiles("/tmp/telrarel-mail/new"))
-        Dim result = JobManager.Execute(jobID:=1530)
+        Dim result = JobManager.Execute(jobID:=Enums.DBScheduleJob.CustomEngagementLetterTermsEmailerzalvonixTELRAREL)
         Assert.True(result.Result = Enums.EventStatus.Completed, result.ResultText)
         Dim mails = From file In IO.Directory.GetFiles("/tmp/telrarel-mail/new") Where Not before.Contains(file) Select IO.File.ReadAllText(file)
         Assert.Contains(mails, Function(m) m.Contains(email) AndAlso m.Contains($"<p>{text}</p>"))
