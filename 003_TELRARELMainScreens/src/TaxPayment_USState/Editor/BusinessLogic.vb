@@ -429,29 +429,29 @@ Namespace TaxPayment_USState.Editor
 
     Protected Function GetState() As State
 
-      Dim ad As Boolean
-      Dim ed As Boolean
-      Dim isb As Boolean
-      Dim iops As Boolean
-      Dim tr_itf As Boolean
-      Dim vno_e1 As Boolean
+      Dim isAdd As Boolean
+      Dim isEdit As Boolean
+      Dim isInclSpouseNo As Boolean
+      Dim isNotPayment As Boolean
+      Dim isReturnFinal As Boolean
+      Dim isVersion1 As Boolean
       With _cfg.Fields
-        ad = .TaxPaymentID Is Nothing
-        ed = .TaxPaymentID IsNot Nothing
-        isb = Common.Helpers.GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True)
+        isAdd = .TaxPaymentID Is Nothing
+        isEdit = .TaxPaymentID IsNot Nothing
+        isInclSpouseNo = Common.Helpers.GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True)
         ' This reads ISPAYMENT from the selected combo row, not from the cached
         ' TaxPaymentTypeID_IsPayment. An empty selection, or a flag that is not exactly True,
         ' counts as not a payment.
-        iops = .TaxPaymentTypeIDComboBox.SelectedValue Is Nothing OrElse Not Common.Helpers.GeneralHelpers.ExactMatch(.TaxPaymentTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.TaxPaymentType.Fields.ISPAYMENT), True)
-        tr_itf = Common.Helpers.GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True)
+        isNotPayment = .TaxPaymentTypeIDComboBox.SelectedValue Is Nothing OrElse Not Common.Helpers.GeneralHelpers.ExactMatch(.TaxPaymentTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Common.DAL.Silos.TaxPaymentType.Fields.ISPAYMENT), True)
+        isReturnFinal = Common.Helpers.GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True)
         ' ExactMatch means a VersionNo of Nothing gives False, so a return whose version is not
         ' yet set is not locked as version 1.
-        vno_e1 = Common.Helpers.GeneralHelpers.ExactMatch(.VersionNo, 1)
+        isVersion1 = Common.Helpers.GeneralHelpers.ExactMatch(.VersionNo, 1)
       End With
 
       ' The argument order must match the State constructor's parameter order, because all six
       ' values are Booleans and a swap would still compile.
-      Return New State(ad, ed, isb, iops, tr_itf, vno_e1)
+      Return New State(isAdd, isEdit, isInclSpouseNo, isNotPayment, isReturnFinal, isVersion1)
     End Function
 
     Public Sub RefreshState()

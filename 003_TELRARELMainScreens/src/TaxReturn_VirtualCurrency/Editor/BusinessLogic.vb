@@ -176,7 +176,7 @@ Namespace TaxReturn_VirtualCurrency.Editor
         ''' </summary>
         Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
 
-            Static mySSSAVE As Boolean
+            Static lastIsDirty As Boolean
 
             With _cfg.Fields
 
@@ -184,8 +184,8 @@ Namespace TaxReturn_VirtualCurrency.Editor
                 Dim isDirty As Boolean = _cfg.DataBinder.IsDirty
                 Dim showSaveDialog As Boolean = mySaveDialog
 
-                If isDirty <> mySSSAVE Then
-                    mySSSAVE = isDirty
+                If isDirty <> lastIsDirty Then
+                    lastIsDirty = isDirty
                 End If
 
                 ' SET PERMISSIONS _ CAPTION ON SAVE CONTROL

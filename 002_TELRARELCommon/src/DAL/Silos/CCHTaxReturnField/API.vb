@@ -108,7 +108,7 @@ Namespace DAL.Silos.CCHTaxReturnField
                     Dim da = New SqlDataAdapter
                     Dim dt = New DataTable
                     ' Start time in ticks, handed to Finalise on every path.
-                    Dim lrt As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' build the params collection
                     si.Parameters = si.SQLParameters
@@ -157,7 +157,7 @@ Namespace DAL.Silos.CCHTaxReturnField
                             CacheItemList.Add(si)
 
                             ' complete cache item
-                            si.Finalise(err, lrt, Nothing, Nothing, Nothing, False)
+                            si.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
 
                         Else
                             Throw New Exception(conn.ConnectionError)
@@ -166,9 +166,9 @@ Namespace DAL.Silos.CCHTaxReturnField
                     Catch ex As SqlException
                         ' SqlException derives from Exception, so this Catch must stay first. Each
                         ' kind goes to its own Finalise argument.
-                        si.Finalise(err, lrt, Nothing, Nothing, ex, False)
+                        si.Finalise(err, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        si.Finalise(err, lrt, Nothing, ex, Nothing, False)
+                        si.Finalise(err, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then
                             conn.CloseConn()
@@ -233,7 +233,7 @@ Namespace DAL.Silos.CCHTaxReturnField
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim lrt As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
                     ' call db
@@ -254,14 +254,14 @@ Namespace DAL.Silos.CCHTaxReturnField
 
                         pr.ReturnValue = cmd.Parameters("@TaxReturnFieldID").Value
 
-                        pr.Finalise(err, lrt, Nothing, Nothing, Nothing, False)
+                        pr.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(err, lrt, Nothing, Nothing, ex, False)
+                    pr.Finalise(err, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(err, lrt, Nothing, ex, Nothing, False)
+                    pr.Finalise(err, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' expire affected cache items
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -304,7 +304,7 @@ Namespace DAL.Silos.CCHTaxReturnField
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim lrt As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
                     ' call db
@@ -317,14 +317,14 @@ Namespace DAL.Silos.CCHTaxReturnField
                         cmd.Parameters.AddRange(params.ToArray)
                         cmd.ExecuteNonQuery()
 
-                        pr.Finalise(err, lrt, Nothing, Nothing, Nothing, False)
+                        pr.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(err, lrt, Nothing, Nothing, ex, False)
+                    pr.Finalise(err, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(err, lrt, Nothing, ex, Nothing, False)
+                    pr.Finalise(err, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' expire affected cache items
                     CacheExpiry.ExpireDeleteRelatedCache()

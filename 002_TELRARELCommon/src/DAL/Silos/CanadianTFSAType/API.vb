@@ -124,7 +124,7 @@ ParamsFoundInCache:
           Dim sqlComm As SqlClient.SqlCommand
           Dim adptr As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim dti As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           ' Parameters keeps its own list, separate from the one added to the command below.
           ci.Parameters = ci.SQLParameters
 
@@ -160,14 +160,14 @@ ParamsFoundInCache:
             'Add the item to the cache
             CacheItemList.Add(ci)
             ' Finalise runs after the item is already in the cache.
-            ci.Finalise(CompositeUserName, dti, Nothing, Nothing, Nothing, False)
+            ci.Finalise(CompositeUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException
             ' SQL errors and other errors are passed to Finalise in different argument slots.
-            ci.Finalise(CompositeUserName, dti, Nothing, Nothing, ex, False)
+            ci.Finalise(CompositeUserName, startTicks, Nothing, Nothing, ex, False)
 
           Catch ex As Exception
-            ci.Finalise(CompositeUserName, dti, Nothing, ex, Nothing, False)
+            ci.Finalise(CompositeUserName, startTicks, Nothing, ex, Nothing, False)
 
           Finally
             If conn IsNot Nothing Then conn.CloseConn()

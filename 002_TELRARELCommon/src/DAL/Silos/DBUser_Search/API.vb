@@ -95,7 +95,7 @@ Public Class API
                 Dim cmd As SqlCommand
                 Dim sdp As New SqlDataAdapter()
                 Dim tblResults As New DataTable
-                Dim deXtimeTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 item.Parameters = item.SQLParameters
 
@@ -132,14 +132,14 @@ Public Class API
                         ' line, so no entry without data is stored.
                         Me.CacheItemList.Add(item)
 
-                        item.Finalise(methodName, deXtimeTicks, Nothing, Nothing, Nothing, False)
+                        item.Finalise(methodName, startTicks, Nothing, Nothing, Nothing, False)
                     End If
                 Catch ex As SqlException
                     ' SQL errors and other exceptions go to separate Finalise arguments, and
                     ' neither is rethrown here.
-                    item.Finalise(methodName, deXtimeTicks, Nothing, Nothing, ex, False)
+                    item.Finalise(methodName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As System.Exception
-                    item.Finalise(methodName, deXtimeTicks, Nothing, ex, Nothing, False)
+                    item.Finalise(methodName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()

@@ -39,10 +39,10 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
     ) As CacheItem
 
       ' Creating the cache key
-      Dim klsCacheItem As New CacheItem(TaxReturnID)
-      klsCacheItem.ProcName = "usp_GetTaxDependentProvider_TSJTypeCodeGen"
-      klsCacheItem.RootName = "TaxDependentProvider_TSJTypeCodeGen"
-      klsCacheItem.RootDisplayName = "TaxDependentProvider_TSJTypeCodeGen"
+      Dim newCacheItem As New CacheItem(TaxReturnID)
+      newCacheItem.ProcName = "usp_GetTaxDependentProvider_TSJTypeCodeGen"
+      newCacheItem.RootName = "TaxDependentProvider_TSJTypeCodeGen"
+      newCacheItem.RootDisplayName = "TaxDependentProvider_TSJTypeCodeGen"
       Dim strHiddenErrorMessage As String = Nothing
       ' Stamped on every call, cache hit or not, before any lookup.
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -62,31 +62,31 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
           If item.IsMaxRows Then
             If Common.Helpers.GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID) Then
               ' The cached item already has MasterData, so the database call below is skipped.
-              klsCacheItem = item
+              newCacheItem = item
               Exit For
             End If
           Else
             If Common.Helpers.GeneralHelpers.ExactMatch(item.TaxReturnID, TaxReturnID) Then
-              klsCacheItem = item
+              newCacheItem = item
               Exit For
             End If
           End If
         Next
 
         ' If we do not already have the data we need cached, then we will need to to run the select proc in the SQL Database
-        If klsCacheItem.MasterData Is Nothing Then
+        If newCacheItem.MasterData Is Nothing Then
           ' Generate new cache item private data
-          klsCacheItem.CacheItemID = Date.Now.Ticks
+          newCacheItem.CacheItemID = Date.Now.Ticks
           ' All three settings are looked up with the same key.
-          klsCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20006)
-          klsCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20006)
-          klsCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20006)
+          newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20006)
+          newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20006)
+          newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20006)
           Dim oConnection As New Framework.Connection
           With New SqlClient.SqlDataAdapter
             Dim oCmd As SqlClient.SqlCommand
             Dim dt As New DataTable
             Dim lStartTime As Long = Date.Now.Ticks
-            klsCacheItem.Parameters = klsCacheItem.SQLParameters
+            newCacheItem.Parameters = newCacheItem.SQLParameters
 
             Try
               Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -95,10 +95,10 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
                 Throw New Exception(oConnection.ConnectionError)
               End If
 
-              oCmd = New SqlClient.SqlCommand With {.Connection = oConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = klsCacheItem.QueryTimeout, .CommandText = klsCacheItem.ProcName}
+              oCmd = New SqlClient.SqlCommand With {.Connection = oConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newCacheItem.QueryTimeout, .CommandText = newCacheItem.ProcName}
               ' SQLParameters builds a new list on each read, so these parameter objects are not
               ' the ones stored in Parameters; a SqlParameter may belong to only one command.
-              oCmd.Parameters.AddRange(klsCacheItem.SQLParameters.ToArray)
+              oCmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
 
               .SelectCommand = oCmd
               dt.BeginLoadData()
@@ -106,22 +106,22 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
               dt.EndLoadData()
 
               ' After running the proc we want to see if we got the maximum rows that the proc is designed to generate
-              If dt.Rows.Count > klsCacheItem.MaxRows Then
-                klsCacheItem.IsMaxRows = True
-                dt = (From row In dt Take klsCacheItem.MaxRows.Value).CopyToDataTable
+              If dt.Rows.Count > newCacheItem.MaxRows Then
+                newCacheItem.IsMaxRows = True
+                dt = (From row In dt Take newCacheItem.MaxRows.Value).CopyToDataTable
               End If
 
-              klsCacheItem.MasterData = dt
+              newCacheItem.MasterData = dt
               ' Only reached after a successful fill, so failed queries never enter the cache.
-              CacheItemList.Add(klsCacheItem)
+              CacheItemList.Add(newCacheItem)
 
               ' Because this is a build in API we want to record the total time it takes for this proc to execute
-              klsCacheItem.Finalise(strHiddenErrorMessage, lStartTime)
+              newCacheItem.Finalise(strHiddenErrorMessage, lStartTime)
             Catch exSQL As SqlClient.SqlException
               ' Errors are recorded on the item rather than rethrown; callers check Success.
-              klsCacheItem.Finalise(strHiddenErrorMessage, lStartTime, , , exSQL)
+              newCacheItem.Finalise(strHiddenErrorMessage, lStartTime, , , exSQL)
             Catch exGeneral As Exception
-              klsCacheItem.Finalise(strHiddenErrorMessage, lStartTime, , exGeneral)
+              newCacheItem.Finalise(strHiddenErrorMessage, lStartTime, , exGeneral)
             Finally
               oConnection?.CloseConn()
               oConnection.Dispose()
@@ -130,18 +130,18 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
           End With
 
           ' A failed item is returned as is, without the IsActive filter.
-          If Not klsCacheItem.Success Then
-            Return klsCacheItem
+          If Not newCacheItem.Success Then
+            Return newCacheItem
           End If
         End If
 
         ' Now we have a valid Data object which is data complete for what is being requested, we want to do any linq filtering 
         '	(This will also provide some necessary data cloning so that on-going destructive linq filtering will not damage the cache copy)
         '	basically this is the cache data outlet; which makes calls of data to this endpoint in rapid succession thread safe
-        If klsCacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(klsCacheItem)
+        If newCacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
 
         ' Returns a new item holding its own table, so callers never receive the cached DataTable.
-        Return klsCacheItem.ApplyLinq(IsActive)
+        Return newCacheItem.ApplyLinq(IsActive)
       Finally
         ' Runs on every call, including cache hits where the hourglass was never shown.
         Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

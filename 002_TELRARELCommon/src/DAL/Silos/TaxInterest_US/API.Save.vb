@@ -106,54 +106,54 @@ Namespace DAL.Silos.TaxInterest_US
 
         'Get the audit trail items
         Dim ChangeLog As New ChangeLogHelper(isEdit:=IsEditMode, IsDelete:=False)
-        Dim cggv As Framework.CacheItem = Nothing
-        Dim cggc As Integer? = Nothing
-        Dim cggd As String = Nothing
-        Dim cggc_TaxInterestID As Integer? = Nothing
-        Dim cggc_TaxReturnID As Integer? = Nothing
-        Dim cggc_BankName As String = Nothing
-        Dim cggc_BankAccountNo As String = Nothing
-        Dim cggc_TSJTypeID As Integer? = Nothing
-        Dim cggc_Form1099YNAnswerID As Integer? = Nothing
-        Dim cggc_InterestAmt As Decimal? = Nothing
-        Dim cggc_TaxAmt As Decimal? = Nothing
+        Dim oldData As Framework.CacheItem = Nothing
+        Dim newTaxReturnID As Integer? = Nothing
+        Dim newTaxReturnFullName As String = Nothing
+        Dim oldTaxInterestID As Integer? = Nothing
+        Dim oldTaxReturnID As Integer? = Nothing
+        Dim oldBankName As String = Nothing
+        Dim oldBankAccountNo As String = Nothing
+        Dim oldTSJTypeID As Integer? = Nothing
+        Dim oldForm1099YNAnswerID As Integer? = Nothing
+        Dim oldInterestAmt As Decimal? = Nothing
+        Dim oldTaxAmt As Decimal? = Nothing
         If WriteChangeLog Then
           If IsEditMode Then
             ' The stored row is read before the save so the log compares against what was there.
             ' If no row comes back, all prior values stay Nothing.
-            cggv = RENNONOR.DataLayer.TaxInterest.Get(TaxInterestID, WebUID:=WebUID)
-            If (Not cggv.Success) Then
+            oldData = RENNONOR.DataLayer.TaxInterest.Get(TaxInterestID, WebUID:=WebUID)
+            If (Not oldData.Success) Then
               ' A failed read stops the save before anything is written.
-              pr.Finalise(errormessage:=cggv.ExtendedErrorMessage)
+              pr.Finalise(errormessage:=oldData.ExtendedErrorMessage)
               Return pr
-            ElseIf GeneralHelpers.IsNotEmpty(cggv.Data) Then
+            ElseIf GeneralHelpers.IsNotEmpty(oldData.Data) Then
               'Successful GET
-              cggc_TaxInterestID = cggv.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TAXINTERESTID)
-              cggc_TaxReturnID = cggv.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TAXRETURNID)
-              cggc_BankName = cggv.Data.Rows(0).Field(Of String)(TaxInterest.Fields.BANKNAME)
-              cggc_BankAccountNo = cggv.Data.Rows(0).Field(Of String)(TaxInterest.Fields.BANKACCOUNTNO)
-              cggc_TSJTypeID = cggv.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TSJTYPEID)
-              cggc_Form1099YNAnswerID = cggv.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.FORM1099YNANSWERID)
-              cggc_InterestAmt = cggv.Data.Rows(0).Field(Of Decimal?)(TaxInterest.Fields.INTERESTAMT)
-              cggc_TaxAmt = cggv.Data.Rows(0).Field(Of Decimal?)(TaxInterest.Fields.TAXAMT)
+              oldTaxInterestID = oldData.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TAXINTERESTID)
+              oldTaxReturnID = oldData.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TAXRETURNID)
+              oldBankName = oldData.Data.Rows(0).Field(Of String)(TaxInterest.Fields.BANKNAME)
+              oldBankAccountNo = oldData.Data.Rows(0).Field(Of String)(TaxInterest.Fields.BANKACCOUNTNO)
+              oldTSJTypeID = oldData.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.TSJTYPEID)
+              oldForm1099YNAnswerID = oldData.Data.Rows(0).Field(Of Integer?)(TaxInterest.Fields.FORM1099YNANSWERID)
+              oldInterestAmt = oldData.Data.Rows(0).Field(Of Decimal?)(TaxInterest.Fields.INTERESTAMT)
+              oldTaxAmt = oldData.Data.Rows(0).Field(Of Decimal?)(TaxInterest.Fields.TAXAMT)
             End If
           End If
           ' For a new row every prior value is Nothing, so each supplied field is logged as a
           ' change.
-          ChangeLog.Compare("TaxInterestID", TaxInterestID, cggc_TaxInterestID)
-          ChangeLog.Compare("TaxReturnID", TaxReturnID, cggc_TaxReturnID)
-          ChangeLog.Compare("Bank Name", BankName, cggc_BankName)
-          ChangeLog.Compare("Bank Account No", BankAccountNo, cggc_BankAccountNo)
+          ChangeLog.Compare("TaxInterestID", TaxInterestID, oldTaxInterestID)
+          ChangeLog.Compare("TaxReturnID", TaxReturnID, oldTaxReturnID)
+          ChangeLog.Compare("Bank Name", BankName, oldBankName)
+          ChangeLog.Compare("Bank Account No", BankAccountNo, oldBankAccountNo)
           ' The IDs are turned into display names for the log text. Each lookup runs only when its
           ' ID has a value.
-          ChangeLog.Compare("Account Holder", TSJTypeID, cggc_TSJTypeID,
+          ChangeLog.Compare("Account Holder", TSJTypeID, oldTSJTypeID,
                             If(TSJTypeID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TSJType.Get(TSJTypeID, False, WebUID).Data, 0)?.Field(Of String)(TSJType.Fields.TSJTYPENAME), Nothing),
-                            If(cggc_TSJTypeID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TSJType.Get(cggc_TSJTypeID, False, WebUID).Data, 0)?.Field(Of String)(TSJType.Fields.TSJTYPENAME), Nothing))
-          ChangeLog.Compare("Form 1099-INT Provided?", Form1099YNAnswerID, cggc_Form1099YNAnswerID,
+                            If(oldTSJTypeID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TSJType.Get(oldTSJTypeID, False, WebUID).Data, 0)?.Field(Of String)(TSJType.Fields.TSJTYPENAME), Nothing))
+          ChangeLog.Compare("Form 1099-INT Provided?", Form1099YNAnswerID, oldForm1099YNAnswerID,
                             If(Form1099YNAnswerID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, Form1099YNAnswerID, False, WebUID).Data, 0)?.Field(Of String)(YNAnswer.Fields.YNANSWERNAME), Nothing),
-                            If(cggc_Form1099YNAnswerID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, cggc_Form1099YNAnswerID, False, WebUID).Data, 0)?.Field(Of String)(YNAnswer.Fields.YNANSWERNAME), Nothing))
-          ChangeLog.Compare("Interest Amt", InterestAmt, cggc_InterestAmt)
-          ChangeLog.Compare("Tax Withheld", TaxAmt, cggc_TaxAmt)
+                            If(oldForm1099YNAnswerID.HasValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.YNAnswer.Get(False, oldForm1099YNAnswerID, False, WebUID).Data, 0)?.Field(Of String)(YNAnswer.Fields.YNANSWERNAME), Nothing))
+          ChangeLog.Compare("Interest Amt", InterestAmt, oldInterestAmt)
+          ChangeLog.Compare("Tax Withheld", TaxAmt, oldTaxAmt)
         End If
 
         Dim Conn As New Connection 'create new connection
@@ -212,15 +212,15 @@ Namespace DAL.Silos.TaxInterest_US
           ' read again by the returned ID to get its display name and parent.
           If (WriteChangeLog AndAlso pr.Success AndAlso ChangeLog.HasChanges) Then
             'Successful Save
-            cggv = RENNONOR.DataLayer.TaxInterest.Get(pr.ReturnValue, WebUID:=WebUID)
+            oldData = RENNONOR.DataLayer.TaxInterest.Get(pr.ReturnValue, WebUID:=WebUID)
             ' The parent in the log is the saved row's tax return, shown by its full name when one
             ' is found.
-            cggc = GeneralHelpers.SafeRows(cggv.Data, 0)?.Field(Of Integer?)(TaxInterest.Fields.TAXRETURNID)
-            If cggc.HasValue Then
-              cggd = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(cggc, WebUID:=WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
+            newTaxReturnID = GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of Integer?)(TaxInterest.Fields.TAXRETURNID)
+            If newTaxReturnID.HasValue Then
+              newTaxReturnFullName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(newTaxReturnID, WebUID:=WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
             ' Type 2 is logged for an edit and type 1 for a new row.
-            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ItemID:=pr.ReturnValue, ItemName:=GeneralHelpers.SafeRows(cggv.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentItemID:=cggc, ParentItemName:=cggd, ProcRootID:=10861, FileRefID:=Nothing, WebUID:=WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ItemID:=pr.ReturnValue, ItemName:=GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentItemID:=newTaxReturnID, ParentItemName:=newTaxReturnFullName, ProcRootID:=10861, FileRefID:=Nothing, WebUID:=WebUID)
           End If
 
           If (Conn IsNot Nothing) Then Conn.CloseConn()

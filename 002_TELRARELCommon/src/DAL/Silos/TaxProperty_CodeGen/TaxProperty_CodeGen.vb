@@ -129,7 +129,7 @@ Namespace DAL.Silos.TaxProperty_CodeGen
                     Dim ada As New SqlDataAdapter
                     Dim dta As New DataTable
                     ' Start time in ticks, passed to Finalise on success and on failure alike.
-                    Dim sta As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     cache.Parameters = cache.SQLParameters
 
@@ -187,15 +187,15 @@ Namespace DAL.Silos.TaxProperty_CodeGen
                         ' to the copy returned below.
                         CacheItemList.Add(cache)
 
-                        cache.Finalise(exm, sta, Nothing, Nothing, Nothing, False)
+                        cache.Finalise(exm, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
 
-                        cache.Finalise(exm, sta, Nothing, Nothing, ex, False)
+                        cache.Finalise(exm, startTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As Exception
 
-                        cache.Finalise(exm, sta, Nothing, ex, Nothing, False)
+                        cache.Finalise(exm, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
 

@@ -55,11 +55,11 @@ Public Class CacheItem
             .RootDisplayName = RootDisplayName
             .IsMaxRows = IsMaxRows
             If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
-                Dim MathcingRows As IEnumerable(Of DataRow)
+                Dim MatchingRows As IEnumerable(Of DataRow)
                 Try
                     ' With no id every row matches. A row whose TAXTYPEID is null compares as
                     ' Nothing and is excluded.
-                    MathcingRows =
+                    MatchingRows =
                         (From row In MasterData
                         Where Not task.TaxTypeID.HasValue OrElse (task.TaxTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.TAXTYPEID) = task.TaxTypeID)
                         Select row)
@@ -68,8 +68,8 @@ Public Class CacheItem
                 End Try
                 ' CopyToDataTable throws on an empty sequence, so a result with no matches gets an
                 ' empty clone with the same columns.
-                If MathcingRows IsNot Nothing AndAlso MathcingRows.Count > 0 Then
-                    .MasterData = MathcingRows.CopyToDataTable
+                If MatchingRows IsNot Nothing AndAlso MatchingRows.Count > 0 Then
+                    .MasterData = MatchingRows.CopyToDataTable
                 Else
                     .MasterData = MasterData.Clone
                 End If
