@@ -65,11 +65,11 @@ Namespace ClientPrice.Editor
             ' The three "FullPriceText" boxes (client, previous year, standard) are plain text and
             ' marked Locked. All three labels share the caption "Total Fee:", so only the control
             ' Name tells them apart.
-            Dim ctllClientFullPriceTextTextBox = New NonMaskedTextBox() With {
+            Dim ctlClientFullPriceTextTextBox = New NonMaskedTextBox() With {
             .Name = "ClientFullPriceTextTextBox",
             .Height = 23
         }
-            ClientFullPriceTextTextBox = ctllClientFullPriceTextTextBox
+            ClientFullPriceTextTextBox = ctlClientFullPriceTextTextBox
             ClientFullPriceTextTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             ClientFullPriceTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             ClientFullPriceTextTextBox_Label = New Label() With {
@@ -84,11 +84,11 @@ Namespace ClientPrice.Editor
 
             ' This box is both required and marked Locked. The numeric ClientID is kept apart in
             ' its own nullable property.
-            Dim ctllClientIDSelector = New NonMaskedTextBox With {
+            Dim ctlClientIDSelector = New NonMaskedTextBox With {
             .IsRequired = True,
             .Name = "ClientIDSelector"
         }
-            ClientIDSelector = ctllClientIDSelector
+            ClientIDSelector = ctlClientIDSelector
             ClientIDSelector.ControlPermissions.SecurityGroup = "Client Service Fees"
             ClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.Locked
             ClientIDSelector_Label = New Label() With {
@@ -98,7 +98,7 @@ Namespace ClientPrice.Editor
 
             ' The range is 0 to 100,000,000,000. With "n2" the largest value shows as
             ' "100,000,000,000.00", which is 18 characters, so MaxLength 28 leaves room beyond it.
-            Dim ctllClientPriceTextBox = New MaskedNumericTextBox(Of Decimal) With {
+            Dim ctlClientPriceTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "ClientPriceTextBox",
             .IsRequired = True,
             .MinValue = 0.0D,
@@ -107,7 +107,7 @@ Namespace ClientPrice.Editor
             .FormatString = "n2",
             .Height = 23
         }
-            ClientPriceTextBox = ctllClientPriceTextBox
+            ClientPriceTextBox = ctlClientPriceTextBox
             ClientPriceTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             ' Only the fields meant for input are marked Enabled: fee, form count, complexity,
             ' project type, both tax years and the engagement letter. Everything derived or
@@ -120,12 +120,12 @@ Namespace ClientPrice.Editor
 
             ' With "p1" a stored value of 0.125 shows as 12.5%, so the box holds a fraction, not a
             ' whole percent. No MinValue or MaxValue is set here, unlike the fee box.
-            Dim ctllClientPricePercentTextBox = New MaskedNumericTextBox(Of Decimal) With {
+            Dim ctlClientPricePercentTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "ClientPricePercentTextBox",
             .FormatString = "p1",
             .Height = 23
         }
-            ClientPricePercentTextBox = ctllClientPricePercentTextBox
+            ClientPricePercentTextBox = ctlClientPricePercentTextBox
             ClientPricePercentTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             ClientPricePercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             ClientPricePercentTextBox_Label = New Label() With {
@@ -136,7 +136,7 @@ Namespace ClientPrice.Editor
             ' The bounds are written as Decimal literals even though the box is Integer.
             ' 2,000,000,000 still fits under Integer.MaxValue (2,147,483,647). MaxLength 9 caps
             ' typed entry at nine characters, for example 999999999.
-            Dim ctllFormQtyTextBox = New MaskedNumericTextBox(Of Integer) With {
+            Dim ctlFormQtyTextBox = New MaskedNumericTextBox(Of Integer) With {
             .Name = "FormQtyTextBox",
             .IsRequired = True,
             .MinValue = 0.0D,
@@ -145,7 +145,7 @@ Namespace ClientPrice.Editor
             .FormatString = "n0",
             .Height = 23
         }
-            FormQtyTextBox = ctllFormQtyTextBox
+            FormQtyTextBox = ctlFormQtyTextBox
             FormQtyTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             FormQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             FormQtyTextBox_Label = New Label() With {
@@ -155,11 +155,11 @@ Namespace ClientPrice.Editor
 
             ' The previous-year values are shown as text, not numeric boxes, so no mask or range
             ' applies to them.
-            Dim ctllPrevYearClientFullPriceTextTextBox = New NonMaskedTextBox() With {
+            Dim ctlPrevYearClientFullPriceTextTextBox = New NonMaskedTextBox() With {
             .Name = "PrevYearClientFullPriceTextTextBox",
             .Height = 23
         }
-            PrevYearClientFullPriceTextTextBox = ctllPrevYearClientFullPriceTextTextBox
+            PrevYearClientFullPriceTextTextBox = ctlPrevYearClientFullPriceTextTextBox
             PrevYearClientFullPriceTextTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             PrevYearClientFullPriceTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             PrevYearClientFullPriceTextTextBox_Label = New Label() With {
@@ -167,11 +167,11 @@ Namespace ClientPrice.Editor
         }
             PrevYearClientFullPriceTextTextBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllPrevYearClientPriceTextTextBox = New NonMaskedTextBox() With {
+            Dim ctlPrevYearClientPriceTextTextBox = New NonMaskedTextBox() With {
             .Name = "PrevYearClientPriceTextTextBox",
             .Height = 23
         }
-            PrevYearClientPriceTextTextBox = ctllPrevYearClientPriceTextTextBox
+            PrevYearClientPriceTextTextBox = ctlPrevYearClientPriceTextTextBox
             PrevYearClientPriceTextTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             PrevYearClientPriceTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             PrevYearClientPriceTextTextBox_Label = New Label() With {
@@ -179,12 +179,12 @@ Namespace ClientPrice.Editor
         }
             PrevYearClientPriceTextTextBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllProjectComplexityIDComboBox = New ComboBox() With {
+            Dim ctlProjectComplexityIDComboBox = New ComboBox() With {
             .Name = "ProjectComplexityIDComboBox",
             .IsRequired = True,
             .Height = 23
         }
-            ProjectComplexityIDComboBox = ctllProjectComplexityIDComboBox
+            ProjectComplexityIDComboBox = ctlProjectComplexityIDComboBox
             ProjectComplexityIDComboBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             ProjectComplexityIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ProjectComplexityIDComboBox_Label = New Label() With {
@@ -192,12 +192,12 @@ Namespace ClientPrice.Editor
         }
             ProjectComplexityIDComboBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllProjectTypeIDComboBox = New ComboBox() With {
+            Dim ctlProjectTypeIDComboBox = New ComboBox() With {
             .Name = "ProjectTypeIDComboBox",
             .IsRequired = True,
             .Height = 23
         }
-            ProjectTypeIDComboBox = ctllProjectTypeIDComboBox
+            ProjectTypeIDComboBox = ctlProjectTypeIDComboBox
             ProjectTypeIDComboBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             ProjectTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ProjectTypeIDComboBox_Label = New Label() With {
@@ -205,11 +205,11 @@ Namespace ClientPrice.Editor
         }
             ProjectTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllStandardFullPriceTextTextBox = New NonMaskedTextBox() With {
+            Dim ctlStandardFullPriceTextTextBox = New NonMaskedTextBox() With {
             .Name = "StandardFullPriceTextTextBox",
             .Height = 23
         }
-            StandardFullPriceTextTextBox = ctllStandardFullPriceTextTextBox
+            StandardFullPriceTextTextBox = ctlStandardFullPriceTextTextBox
             StandardFullPriceTextTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             StandardFullPriceTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             StandardFullPriceTextTextBox_Label = New Label() With {
@@ -219,12 +219,12 @@ Namespace ClientPrice.Editor
 
             ' The standard fee uses the same "n2" format as the client fee but has no range or
             ' required flag, and it is marked Locked.
-            Dim ctllStandardPriceTextBox = New MaskedNumericTextBox(Of Decimal) With {
+            Dim ctlStandardPriceTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "StandardPriceTextBox",
             .FormatString = "n2",
             .Height = 23
         }
-            StandardPriceTextBox = ctllStandardPriceTextBox
+            StandardPriceTextBox = ctlStandardPriceTextBox
             StandardPriceTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             StandardPriceTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             StandardPriceTextBox_Label = New Label() With {
@@ -232,12 +232,12 @@ Namespace ClientPrice.Editor
         }
             StandardPriceTextBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllTaxYearFromComboBox = New ComboBox() With {
+            Dim ctlTaxYearFromComboBox = New ComboBox() With {
             .Name = "TaxYearFromComboBox",
             .IsRequired = True,
             .Height = 23
         }
-            TaxYearFromComboBox = ctllTaxYearFromComboBox
+            TaxYearFromComboBox = ctlTaxYearFromComboBox
             TaxYearFromComboBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             TaxYearFromComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             TaxYearFromComboBox_Label = New Label() With {
@@ -247,11 +247,11 @@ Namespace ClientPrice.Editor
 
             ' Tax Year To is the one editable field that is not required. Its caption has no "*",
             ' matching IsRequired. Keep the "*" captions in step with IsRequired on every field.
-            Dim ctllTaxYearToComboBox = New ComboBox() With {
+            Dim ctlTaxYearToComboBox = New ComboBox() With {
             .Name = "TaxYearToComboBox",
             .Height = 23
         }
-            TaxYearToComboBox = ctllTaxYearToComboBox
+            TaxYearToComboBox = ctlTaxYearToComboBox
             TaxYearToComboBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             TaxYearToComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             TaxYearToComboBox_Label = New Label() With {
@@ -259,12 +259,12 @@ Namespace ClientPrice.Editor
         }
             TaxYearToComboBox_Label.ControlPermissions.SecurityGroup = "Client Service Fees"
 
-            Dim ctllEngagementLetterIDComboBox = New ComboBox() With {
+            Dim ctlEngagementLetterIDComboBox = New ComboBox() With {
             .Name = "EngagementLetterIDComboBox",
             .IsRequired = True,
             .Height = 23
         }
-            EngagementLetterIDComboBox = ctllEngagementLetterIDComboBox
+            EngagementLetterIDComboBox = ctlEngagementLetterIDComboBox
             EngagementLetterIDComboBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             EngagementLetterIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             EngagementLetterIDComboBox_Label = New Label() With {
@@ -274,11 +274,11 @@ Namespace ClientPrice.Editor
 
             ' This shows the currency code as text; the numeric currency is held separately in
             ' CurrencyID.
-            Dim ctllCurrencyCodeTextBox = New NonMaskedTextBox() With {
+            Dim ctlCurrencyCodeTextBox = New NonMaskedTextBox() With {
             .Name = "CurrencyCodeTextBox",
             .Height = 23
         }
-            CurrencyCodeTextBox = ctllCurrencyCodeTextBox
+            CurrencyCodeTextBox = ctlCurrencyCodeTextBox
             CurrencyCodeTextBox.ControlPermissions.SecurityGroup = "Client Service Fees"
             CurrencyCodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
             CurrencyCodeTextBox_Label = New Label() With {
