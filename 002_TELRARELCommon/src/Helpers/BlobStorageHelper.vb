@@ -50,7 +50,7 @@ Namespace Helpers
                     names.Add(item.Name)
                 Next
             Catch ex As Exception
-                Return (New JobHelperResult(ex, $"{"An error occurred while"} listing the stored files"), names)
+                Return (New JobHelperResult(ex, $"An error occurred while listing the stored files"), names)
             End Try
             Return (New JobHelperResult(), names)
         End Function
@@ -63,7 +63,7 @@ Namespace Helpers
                 _container.GetBlobClient(fileStorageName).DownloadTo(stream)
                 stream.Position = 0
             Catch ex As Exception
-                Return (New JobHelperResult(ex, $"{"An error occurred while"} downloading '{fileStorageName}'"), stream)
+                Return (New JobHelperResult(ex, $"An error occurred while downloading '{fileStorageName}'"), stream)
             End Try
             Return (New JobHelperResult(), stream)
         End Function
@@ -79,7 +79,7 @@ Namespace Helpers
                 Dim target As String = IO.Path.Combine(folder, If(String.IsNullOrEmpty(fileExtension), fileName, IO.Path.ChangeExtension(fileName, fileExtension)))
                 IO.File.WriteAllBytes(target, download.memoryStream.ToArray)
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} saving '{fileName}'")
+                Return New JobHelperResult(ex, $"An error occurred while saving '{fileName}'")
             End Try
             Return New JobHelperResult()
         End Function
@@ -92,7 +92,7 @@ Namespace Helpers
                     _container.GetBlobClient(fileStorageName).Upload(stream, overwrite:=True)
                 End Using
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} storing '{fileStorageName}'")
+                Return New JobHelperResult(ex, $"An error occurred while storing '{fileStorageName}'")
             End Try
             Return New JobHelperResult()
         End Function
@@ -107,7 +107,7 @@ Namespace Helpers
                     _container.GetBlobClient(fileStorageName).Delete()
                 End If
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} deleting '{fileStorageName}'")
+                Return New JobHelperResult(ex, $"An error occurred while deleting '{fileStorageName}'")
             End Try
             Return New JobHelperResult()
         End Function
@@ -136,7 +136,7 @@ Namespace Helpers
                 container.CreateIfNotExists()
                 _container = container
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} connecting to the storage server")
+                Return New JobHelperResult(ex, $"An error occurred while connecting to the storage server")
             End Try
             Return New JobHelperResult()
         End Function

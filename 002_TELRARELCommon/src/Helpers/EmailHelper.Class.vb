@@ -89,7 +89,7 @@ Namespace Helpers
                 AddAttachment(attachment.FileName, attachment.ByteData)
                 Return New JobHelperResult()
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} attaching the report")
+                Return New JobHelperResult(ex, $"An error occurred while attaching the report")
             End Try
         End Function
 

@@ -39,7 +39,7 @@ Namespace Helpers
             Try
                 content = IO.File.ReadAllBytes(filePathName)
             Catch ex As Exception
-                Return New FileUploadHelperResult($"{"An error occurred while"} reading '{filePathName}': {ex.Message}")
+                Return New FileUploadHelperResult($"An error occurred while reading '{filePathName}': {ex.Message}")
             End Try
 
             Dim saveResult As ProcResult = SaveFileRef(documentName, extension, ApplicationTypeID, clientID, folderID, content.Length)

@@ -897,7 +897,7 @@ Public Class SecurityHelper
                 If Not response.IsSuccessStatusCode Then
                     Dim responseString As String = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
-                        Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your login: {response.ReasonPhrase}")
+                        Return New Structures.JobHelperResult($"An error occurred while verifying your login: {response.ReasonPhrase}")
                     End If
                     Dim result = JsonConvert.DeserializeObject(Of ErrorResult)(responseString)
                     Return New Structures.JobHelperResult(result.ErrorMessage)
@@ -906,7 +906,7 @@ Public Class SecurityHelper
 
             End Using
         Catch ex As Exception
-            Return New Structures.JobHelperResult($"{"An error occurred while"} resetting your password: {ex.Message}")
+            Return New Structures.JobHelperResult($"An error occurred while resetting your password: {ex.Message}")
 
         End Try
     End Function
@@ -942,7 +942,7 @@ Public Class SecurityHelper
                 If Not response.IsSuccessStatusCode Then
                     Dim responseString = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
-                        Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your login: {response.ReasonPhrase}")
+                        Return New Structures.JobHelperResult($"An error occurred while verifying your login: {response.ReasonPhrase}")
                     End If
                     Dim result = JsonConvert.DeserializeObject(Of ErrorResult)(responseString)
                     Return New Structures.JobHelperResult(result.ErrorMessage)
@@ -994,7 +994,7 @@ Public Class SecurityHelper
                     Dim responseString As String = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
                         Return New VerifyLoginResult With {
-                            .ErrorMessage = $"{"An error occurred while"} verifying your login: {response.ReasonPhrase}"
+                            .ErrorMessage = $"An error occurred while verifying your login: {response.ReasonPhrase}"
                         }
                     End If
 
@@ -1022,7 +1022,7 @@ Public Class SecurityHelper
             End Using
         Catch ex As Exception
             Return New VerifyLoginResult With {
-                .ErrorMessage = $"{"An error occurred while"} verifying your login:{vbCrLf}{vbCrLf}{ex.Message}"
+                .ErrorMessage = $"An error occurred while verifying your login:{vbCrLf}{vbCrLf}{ex.Message}"
             }
 
         End Try
@@ -1061,7 +1061,7 @@ Public Class SecurityHelper
                 If Not response.IsSuccessStatusCode Then
                     Dim responseString As String = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
-                        Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your session: {response.ReasonPhrase}")
+                        Return New Structures.JobHelperResult($"An error occurred while verifying your session: {response.ReasonPhrase}")
                     End If
 
                     Dim result = JsonConvert.DeserializeObject(Of ErrorResult)(responseString)
@@ -1079,7 +1079,7 @@ Public Class SecurityHelper
                 Threading.Thread.Sleep(3000)
                 Return VerifySession(securityWebServiceURL, dbUserID, majorVersion, minorVersion, buildVersion, logInDateTime, True)
             Else
-                Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your session: Could not connect to the Security Web Service")
+                Return New Structures.JobHelperResult($"An error occurred while verifying your session: Could not connect to the Security Web Service")
 
             End If
 
@@ -1110,7 +1110,7 @@ Public Class SecurityHelper
 
                     Dim responseString As String = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
-                        Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your login: {response.ReasonPhrase}")
+                        Return New Structures.JobHelperResult($"An error occurred while verifying your login: {response.ReasonPhrase}")
                     End If
 
                     Dim result = JsonConvert.DeserializeObject(Of ErrorResult)(responseString)
@@ -1123,7 +1123,7 @@ Public Class SecurityHelper
 
             End Using
         Catch ex As Exception
-            Return New Structures.JobHelperResult($"{"An error occurred while"} requesting an Authenticator App Setup Email: {ex.Message}")
+            Return New Structures.JobHelperResult($"An error occurred while requesting an Authenticator App Setup Email: {ex.Message}")
 
         End Try
     End Function
@@ -1152,7 +1152,7 @@ Public Class SecurityHelper
 
                     Dim responseString As String = response.Content.ReadAsStringAsync().Result
                     If String.IsNullOrEmpty(responseString) Then
-                        Return New Structures.JobHelperResult($"{"An error occurred while"} verifying your login: {response.ReasonPhrase}")
+                        Return New Structures.JobHelperResult($"An error occurred while verifying your login: {response.ReasonPhrase}")
                     End If
 
                     Dim result = JsonConvert.DeserializeObject(Of ErrorResult)(responseString)
@@ -1165,7 +1165,7 @@ Public Class SecurityHelper
 
             End Using
         Catch ex As Exception
-            Return New Structures.JobHelperResult($"{"An error occurred while"} requesting an Access Code: {ex.Message}")
+            Return New Structures.JobHelperResult($"An error occurred while requesting an Access Code: {ex.Message}")
 
         End Try
     End Function
@@ -1181,7 +1181,7 @@ Public Class SecurityHelper
 
         If twoFactorSecretKey Is Nothing Then
             Return New TwoFactorSetupInfo With {
-                .ErrorMessage = $"{"An error occurred while"} retrieving Two Factor Authentication Setup Code: Two Factor Secret Key is not configured"
+                .ErrorMessage = $"An error occurred while retrieving Two Factor Authentication Setup Code: Two Factor Secret Key is not configured"
             }
         End If
 
@@ -1221,7 +1221,7 @@ Public Class SecurityHelper
 
         If generatedCode Is Nothing Then
             Return New TwoFactorSetupInfo With {
-                .ErrorMessage = $"{"An error occurred while"} retrieving Two Factor Authentication Setup Code"
+                .ErrorMessage = $"An error occurred while retrieving Two Factor Authentication Setup Code"
             }
         End If
 
@@ -1382,7 +1382,7 @@ Public Class SecurityHelper
 
         'Cannot use a generic error message here as this method is called from Job_SecurityMaintenance
 
-        Dim errorPrefix = $"{"An error occurred while"} requesting a Two Factor Authenticator App setup email"
+        Dim errorPrefix = $"An error occurred while requesting a Two Factor Authenticator App setup email"
 
         Dim dbUser = RENNONOR.DataLayer.DBUser.Get(dbUserID)
         If Not dbUser.Success Then
@@ -1445,7 +1445,7 @@ Public Class SecurityHelper
 
         'Cannot use a generic error message here as this method is called from Job_SecurityMaintenance
 
-        Dim errorPrefix = $"{"An error occurred while"} requesting an access code"
+        Dim errorPrefix = $"An error occurred while requesting an access code"
         Dim errorMessage = "Your access code could not be sent"
 
         ' The stored procedure issues the access code first. The user row is read afterwards, so

@@ -34,12 +34,12 @@ Namespace Helpers
                     Dim response = client.GetAsync(url).Result
                     Dim content As String = response.Content.ReadAsStringAsync().Result
                     If Not response.IsSuccessStatusCode Then
-                        Return New JobHelperResult($"{"An error occurred while"} calling '{url}': {CInt(response.StatusCode)} {response.ReasonPhrase}{If(String.IsNullOrEmpty(content), "", $"{vbCrLf}{content}")}")
+                        Return New JobHelperResult($"An error occurred while calling '{url}': {CInt(response.StatusCode)} {response.ReasonPhrase}{If(String.IsNullOrEmpty(content), "", $"{vbCrLf}{content}")}")
                     End If
                     Return New JobHelperResult(criticalErrorMessage:=Nothing, information:=content)
                 End Using
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} calling '{url}'")
+                Return New JobHelperResult(ex, $"An error occurred while calling '{url}'")
             End Try
         End Function
 

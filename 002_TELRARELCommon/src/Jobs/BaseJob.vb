@@ -329,7 +329,7 @@ Namespace Jobs
                 End If
                 If isBold Then
                     ' Bold text is wrapped in <b> tags, so the info text can carry HTML markup.
-                    text = $"{"<b>"}{text}{"</b>"}"
+                    text = $"<b>{text}</b>"
                 End If
                 _infoText.AppendLine(text)
                 If lineBreak Then

@@ -59,7 +59,7 @@ Namespace Jobs
                     End If
                 Next
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} deleting old backups")
+                Return New JobHelperResult(ex, $"An error occurred while deleting old backups")
             End Try
             Return New JobHelperResult()
         End Function
@@ -127,7 +127,7 @@ Namespace Jobs
                 cmd.ExecuteNonQuery()
                 Return New JobHelperResult()
             Catch ex As Exception
-                Return New JobHelperResult(ex, $"{"An error occurred while"} executing '{sql}'")
+                Return New JobHelperResult(ex, $"An error occurred while executing '{sql}'")
             Finally
                 conn.Dispose()
             End Try

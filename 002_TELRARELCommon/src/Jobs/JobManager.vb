@@ -85,7 +85,7 @@ Namespace Jobs
           ' given that record's EventLogID.
           If Not jobExecution.SaveEventLog Then
             jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-            jobExecution.JobExecutionResult.JobErrorMessage = $"{"An error occurred while"} creating the Event Log record for JobID = {.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)}"
+            jobExecution.JobExecutionResult.JobErrorMessage = $"An error occurred while creating the Event Log record for JobID = {.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)}"
           Else
             Try
               ' Most subtypes map to one class. Subtypes 54 and 27 are split again by JOBID. Every
@@ -331,7 +331,7 @@ Namespace Jobs
               End If
             Catch ex As Exception
               jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-              jobExecution.JobExecutionResult.JobErrorMessage = $"{"An error occurred while"} executing the Job:{vbCrLf}{vbCrLf}{ex.Message}"
+              jobExecution.JobExecutionResult.JobErrorMessage = $"An error occurred while executing the Job:{vbCrLf}{vbCrLf}{ex.Message}"
               jobExecution.JobExecutionResult.JobException = ex
             Finally
               ' Runs whether TryExecute returned or threw, but only when the job constructor

@@ -112,7 +112,7 @@ Public Class TaxReturnConsentEmailer
 
         ' A client with no email remote server cannot be mailed. This returns a critical error, so
         ' the caller logs it and continues.
-        If Not emailRemoteServerID.HasValue Then Return New Structures.JobHelperResult($"{"An error occurred while"} emailing '{clientName}': The Email Remote Server for this Client Remote Server has not been defined", Nothing, False, Nothing, Nothing)
+        If Not emailRemoteServerID.HasValue Then Return New Structures.JobHelperResult($"An error occurred while emailing '{clientName}': The Email Remote Server for this Client Remote Server has not been defined", Nothing, False, Nothing, Nothing)
 
         ' The questionnaire link carries the workflow type name as WT, for example
         ' BaseAddress?WT=<workflow name>.

@@ -130,7 +130,7 @@ Public Class TaxReturnNotification
 
                     ' The failure is recorded as an error, which stops the global flag from being
                     ' cleared below. The return's flag is left as it is.
-                    AddError($"{taxReturnFullName}: {"An error occurred while"} sending Notification Email to {officeName}:{vbNewLine}{vbNewLine}{helperResult.CriticalErrorMessage}")
+                    AddError($"{taxReturnFullName}: An error occurred while sending Notification Email to {officeName}:{vbNewLine}{vbNewLine}{helperResult.CriticalErrorMessage}")
                     Continue For
 
                 Else

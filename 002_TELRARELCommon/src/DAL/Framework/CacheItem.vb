@@ -85,7 +85,7 @@ Partial Public Class CacheItem
 
     Public ReadOnly Property ExtendedErrorMessage As String
         Get
-            Return $"{"An error occurred while"} executing '{EventName}':{vbCrLf}{vbCrLf}{ErrorTypeName}: {ErrorText}"
+            Return $"An error occurred while executing '{EventName}':{vbCrLf}{vbCrLf}{ErrorTypeName}: {ErrorText}"
         End Get
     End Property
 
@@ -94,7 +94,7 @@ Partial Public Class CacheItem
     ''' the raw error text.
     ''' </summary>
     Public Function UserErrorMessage(Optional customErrorPrefix As String = Nothing) As String
-        Dim errorPrefix As String = If(customErrorPrefix, $"{"An error occurred while"} getting data")
+        Dim errorPrefix As String = If(customErrorPrefix, $"An error occurred while getting data")
         If ErrorType = Enums.ErrorType.SQLTimeout Then
             Return $"{errorPrefix}:{vbCrLf}{vbCrLf}* '{ProcName}' timed out"
         ElseIf ErrorText.StartsWith("Could not find stored procedure") Then
@@ -243,7 +243,7 @@ Partial Public Class CacheItem
         Catch ex As ScreenDataException
             Throw ex
         Catch ex As Exception
-            Throw New ScreenDataException($"{"An error occurred while"} getting the value of '{fieldName}':{vbCrLf}{vbCrLf}{ex.Message}", False, False, ex, Me.ParameterText)
+            Throw New ScreenDataException($"An error occurred while getting the value of '{fieldName}':{vbCrLf}{vbCrLf}{ex.Message}", False, False, ex, Me.ParameterText)
         End Try
     End Function
 

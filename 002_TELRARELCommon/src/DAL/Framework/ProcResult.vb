@@ -97,7 +97,7 @@ Public Class ProcResult
 
     Public ReadOnly Property ExtendedErrorMessage As String
         Get
-            Return $"{"An error occurred while"} executing '{EventName}':{vbCrLf}{vbCrLf}{ErrorTypeName}: {ErrorText}"
+            Return $"An error occurred while executing '{EventName}':{vbCrLf}{vbCrLf}{ErrorTypeName}: {ErrorText}"
         End Get
     End Property
 
@@ -112,7 +112,7 @@ Public Class ProcResult
             End If
             Return ErrorText
         End If
-        Dim errorPrefix As String = If(customErrorPrefix, $"{"An error occurred while"} saving data")
+        Dim errorPrefix As String = If(customErrorPrefix, $"An error occurred while saving data")
         If ErrorType = Enums.ErrorType.SQLTimeout Then
             Return $"{errorPrefix}:{vbCrLf}{vbCrLf}* '{ProcName}' timed out"
         ElseIf IsProcedureNotFound Then

@@ -101,7 +101,7 @@ Friend Class ChangeLogHelper
             If _isDelete Then
                 _changeList.Add($"{caption}: {prevQuote}{prevDisplayValue}{prevQuote}")
             ElseIf _isEdit Then
-                _changeList.Add($"{caption}: {prevQuote}{prevDisplayValue}{prevQuote}{" > "}{quote}{displayValue}{quote}")
+                _changeList.Add($"{caption}: {prevQuote}{prevDisplayValue}{prevQuote} > {quote}{displayValue}{quote}")
             ElseIf _isProcess Then
                 _changeList.Add($"{caption}: {quote}{displayValue}{quote}")
             Else

@@ -366,7 +366,7 @@ Public Class CCHAxcessHelper
                                        $"TaxYear eq '{taxYear}' and ReturnVersion eq '1' and OfficeName eq '{officeName}' and PageIndex eq '{pageIndex}' and PageSize eq '{pageSize}'")
 
             If Not getAllResult.Success Then
-                Return New APIError(Of List(Of String))($"{"An error occurred while"} getting the list of Tax Returns for '{officeName}': {getAllResult.ErrorMessage}")
+                Return New APIError(Of List(Of String))($"An error occurred while getting the list of Tax Returns for '{officeName}': {getAllResult.ErrorMessage}")
             End If
 
             Dim getAllDeserializeResult = DeserializeHttpResponseBody(Of ReturnsResponse)(getAllResult.ResponseBody, "list of Tax Returns")
@@ -421,7 +421,7 @@ Public Class CCHAxcessHelper
                                                    New ReturnLatestHistoryRequest(cchReturnIDList.GetRange(pageIndex, pageSize).ToArray, {ACTIVITY_RCP}))
 
             If Not rolledOverHistoryResult.Success Then
-                Return New APIError(Of List(Of String))($"{"An error occurred while"} getting the rolled over Tax Return histories: {rolledOverHistoryResult.ErrorMessage}")
+                Return New APIError(Of List(Of String))($"An error occurred while getting the rolled over Tax Return histories: {rolledOverHistoryResult.ErrorMessage}")
             End If
 
             Dim rolledOverHistoryDeserializeResult = DeserializeHttpResponseBody(Of ReturnLatestHistory())(rolledOverHistoryResult.ResponseBody, "rolled over Tax Return histories")
@@ -491,7 +491,7 @@ Public Class CCHAxcessHelper
                                                   New ExportRequest({cchReturnID}, ExportConfig))
 
         If Not requestTaxReturnFileResult.Success Then
-            Return New APIError(Of IXResponse)($"{"An error occurred while"} requesting the Tax Return file: {requestTaxReturnFileResult.ErrorMessage}")
+            Return New APIError(Of IXResponse)($"An error occurred while requesting the Tax Return file: {requestTaxReturnFileResult.ErrorMessage}")
         End If
 
         Dim requestTaxReturnFileDeserializeResult = DeserializeHttpResponseBody(Of IXResponse)(requestTaxReturnFileResult.ResponseBody, "Tax Return file request")
@@ -505,7 +505,7 @@ Public Class CCHAxcessHelper
         Dim fileResult = ixResponse.FileResults(0)
 
         If fileResult.IsError Then
-            Return New APIError(Of IXResponse)($"{"An error occurred while"} requesting the Tax Return file: {fileResult.Messages}")
+            Return New APIError(Of IXResponse)($"An error occurred while requesting the Tax Return file: {fileResult.Messages}")
         End If
 
         Return New APISuccess(Of IXResponse)(ixResponse)
@@ -518,7 +518,7 @@ Public Class CCHAxcessHelper
                                                $"BatchGuid eq '{executionID}'")
 
         If Not getZipFileLocationResult.Success Then
-            Return New APIError(Of BatchOutputFile)($"{"An error occurred while"} getting zip file location: {getZipFileLocationResult.ErrorMessage}")
+            Return New APIError(Of BatchOutputFile)($"An error occurred while getting zip file location: {getZipFileLocationResult.ErrorMessage}")
         End If
 
         Dim getZipFileLocationDeserializeResult = DeserializeHttpResponseBody(Of BatchOutputFile())(getZipFileLocationResult.ResponseBody, "Tax Return zip file location")
@@ -551,7 +551,7 @@ Public Class CCHAxcessHelper
                                                      zipFileLocation.FileName, _downloadDirectory)
 
         If Not downloadZipFileResult.Success Then
-            Return New APIError($"{"An error occurred while"} downloading the Tax Return zip file: {downloadZipFileResult.ErrorMessage}")
+            Return New APIError($"An error occurred while downloading the Tax Return zip file: {downloadZipFileResult.ErrorMessage}")
         End If
 
         Return New APISuccess
@@ -570,7 +570,7 @@ Public Class CCHAxcessHelper
             ' The zip was saved by DownloadZipFile under the same directory and file name.
             ZipFile.ExtractToDirectory(Path.Combine(_downloadDirectory, zipFileLocation.FileName), _extractDirectory)
         Catch ex As Exception
-            Return New APIError(Of String)($"{"An error occurred while"} extracting the Tax Return zip file: {ex.Message}")
+            Return New APIError(Of String)($"An error occurred while extracting the Tax Return zip file: {ex.Message}")
         End Try
 
         If Not Directory.Exists(_extractDirectory) Then
@@ -1039,7 +1039,7 @@ Public Class CCHAxcessHelper
         Dim getResult = HttpGet(API_RETURNS, filter)
 
         If Not getResult.Success Then
-            Return New APIError($"{"An error occurred while"} checking that CCH Return ID {cchReturnID} exists in CCH: {getResult.ErrorMessage}")
+            Return New APIError($"An error occurred while checking that CCH Return ID {cchReturnID} exists in CCH: {getResult.ErrorMessage}")
         End If
 
         Dim getDeserializeResult = DeserializeHttpResponseBody(Of ReturnsResponse)(getResult.ResponseBody, "CCH Return ID check")
@@ -1110,7 +1110,7 @@ Public Class CCHAxcessHelper
                 Return New APIError(Of String)($"{description} XML file generation failed: {generatorEngine.ErrorMsg}")
             End If
         Catch ex As Exception
-            Return New APICriticalError(Of String)($"{"An error occurred while"} generating the {description} XML file: {ex.Message}")
+            Return New APICriticalError(Of String)($"An error occurred while generating the {description} XML file: {ex.Message}")
         End Try
 
         Return New APISuccess(Of String)(xmlFileName)
@@ -1125,7 +1125,7 @@ Public Class CCHAxcessHelper
         Try
             taxReturnXMLFileAsBytes = System.IO.File.ReadAllBytes(fileName)
         Catch ex As Exception
-            Return New APIError(Of Byte())($"{"An error occurred while"} reading the {description} XML file as bytes: {ex.Message}")
+            Return New APIError(Of Byte())($"An error occurred while reading the {description} XML file as bytes: {ex.Message}")
         End Try
 
         Return New APISuccess(Of Byte())(taxReturnXMLFileAsBytes)
@@ -1140,7 +1140,7 @@ Public Class CCHAxcessHelper
                                                   New ImportRequest({Convert.ToBase64String(taxReturnXMLFileAsBytes)}, ImportConfig))
 
         If Not sendTaxReturnXMLFileResult.Success Then
-            Return New APIError(Of IXResponse)($"{"An error occurred while"} sending the {description} XML file: {sendTaxReturnXMLFileResult.ErrorMessage}")
+            Return New APIError(Of IXResponse)($"An error occurred while sending the {description} XML file: {sendTaxReturnXMLFileResult.ErrorMessage}")
         End If
 
         Dim sendTaxReturnXMLFileDeserializeResult = DeserializeHttpResponseBody(Of IXResponse)(sendTaxReturnXMLFileResult.ResponseBody, "send Tax Return XML file")
@@ -1154,7 +1154,7 @@ Public Class CCHAxcessHelper
         ' The service can accept the request but still reject the file. That rejection shows up
         ' here rather than in the HTTP status.
         If fileResult.IsError Then
-            Return New APIError(Of IXResponse)($"{"An error occurred while"} sending the {description} XML file: {fileResult.Messages}")
+            Return New APIError(Of IXResponse)($"An error occurred while sending the {description} XML file: {fileResult.Messages}")
         End If
 
         Return New APISuccess(Of IXResponse)(ixResponse)
@@ -1167,7 +1167,7 @@ Public Class CCHAxcessHelper
                                                  $"BatchItemGuid eq '{subItemExecutionID}'")
 
         If Not getFileProcessingLogResult.Success Then
-            Return New APIError(Of String)($"{"An error occurred while"} getting the {description} file processing log: {getFileProcessingLogResult.ErrorMessage}")
+            Return New APIError(Of String)($"An error occurred while getting the {description} file processing log: {getFileProcessingLogResult.ErrorMessage}")
         End If
 
         ' The log arrives as a JSON string. Deserializing it as String turns it back into the
@@ -1278,7 +1278,7 @@ Public Class CCHAxcessHelper
         Dim getAllOfficesResult = HttpGet(API_OFFICE_FOR_CLIENT)
 
         If Not getAllOfficesResult.Success Then
-            Return New APIError($"{"An error occurred while"} getting all offices: {getAllOfficesResult.ErrorMessage}")
+            Return New APIError($"An error occurred while getting all offices: {getAllOfficesResult.ErrorMessage}")
         End If
 
         Dim deserializeResult = DeserializeHttpResponseBody(Of ClientOffice())(getAllOfficesResult.ResponseBody, "get all offices")
@@ -1382,7 +1382,7 @@ Public Class CCHAxcessHelper
 
         Dim getTaxServiceTypeResult = HttpGet(API_FIRM_PRIMARY_SERVICE_TYPES)
         If Not getTaxServiceTypeResult.Success Then
-            Return New APIError($"{"An error occurred while"} getting Tax Service Type: {getTaxServiceTypeResult.ErrorMessage}")
+            Return New APIError($"An error occurred while getting Tax Service Type: {getTaxServiceTypeResult.ErrorMessage}")
         End If
 
         Dim getTaxServiceTypeDeserializeResult = DeserializeHttpResponseBody(Of FirmPrimaryServiceType())(getTaxServiceTypeResult.ResponseBody, "get Tax Service Type")
@@ -1426,7 +1426,7 @@ Public Class CCHAxcessHelper
         Dim checkClientExistsResult = HttpPost(API_CLIENT_SEARCH, clientSearchRequest)
 
         If Not checkClientExistsResult.Success Then
-            Return New APIError(Of Boolean)($"{"An error occurred while"} checking the Client exists in CCH: {checkClientExistsResult.ErrorMessage}")
+            Return New APIError(Of Boolean)($"An error occurred while checking the Client exists in CCH: {checkClientExistsResult.ErrorMessage}")
         End If
 
         Dim checkClientExistsDeserializeResult = DeserializeHttpResponseBody(Of ClientSearchResponse)(checkClientExistsResult.ResponseBody, "check Client")
@@ -1442,7 +1442,7 @@ Public Class CCHAxcessHelper
             ' Only the first match is checked. In test mode a client outside the Training office
             ' stops the export, so a test database never writes to such a client.
             If _isTest AndAlso clientSearchResponse.ClientList(0).OfficeName <> "Training" Then
-                Return New APIError(Of Boolean)($"{"An error occurred while"} checking the Client exists in CCH: This client is not in the Training office")
+                Return New APIError(Of Boolean)($"An error occurred while checking the Client exists in CCH: This client is not in the Training office")
             End If
             Return New APISuccess(Of Boolean)(True)
         End If
@@ -1455,7 +1455,7 @@ Public Class CCHAxcessHelper
                                       clientID:=clientRef)
 
         If Not getClientResult.Success Then
-            Return New APIError(Of ClientIndividual)($"{"An error occurred while"} getting the Client: {getClientResult.ErrorMessage}")
+            Return New APIError(Of ClientIndividual)($"An error occurred while getting the Client: {getClientResult.ErrorMessage}")
         End If
 
         Dim clientDeserializeResult = DeserializeHttpResponseBody(Of ClientIndividual)(getClientResult.ResponseBody, "get Client")
@@ -1475,7 +1475,7 @@ Public Class CCHAxcessHelper
                                                subResource:=API_CLIENT_ADDRESSLIST)
 
         If Not getClientAddressesResult.Success Then
-            Return New APIError(Of ClientAddress())($"{"An error occurred while"} getting the Client Addresses: {getClientAddressesResult.ErrorMessage}")
+            Return New APIError(Of ClientAddress())($"An error occurred while getting the Client Addresses: {getClientAddressesResult.ErrorMessage}")
         End If
 
         Dim clientAddressesDeserializeResult = DeserializeHttpResponseBody(Of ClientAddress())(getClientAddressesResult.ResponseBody, "get Client Addresses")
@@ -1494,7 +1494,7 @@ Public Class CCHAxcessHelper
                                             subResource:=API_CLIENT_EMAILLIST)
 
         If Not getClientEmailsResult.Success Then
-            Return New APIError(Of ClientEmail())($"{"An error occurred while"} getting the Client Emails: {getClientEmailsResult.ErrorMessage}")
+            Return New APIError(Of ClientEmail())($"An error occurred while getting the Client Emails: {getClientEmailsResult.ErrorMessage}")
         End If
 
         Dim clientEmailsDeserializeResult = DeserializeHttpResponseBody(Of ClientEmail())(getClientEmailsResult.ResponseBody, "get Client Emails")
@@ -1513,7 +1513,7 @@ Public Class CCHAxcessHelper
                                             subResource:=API_CLIENT_PHONELIST)
 
         If Not getClientPhonesResult.Success Then
-            Return New APIError(Of ClientPhone())($"{"An error occurred while"} getting the Client Phones: {getClientPhonesResult.ErrorMessage}")
+            Return New APIError(Of ClientPhone())($"An error occurred while getting the Client Phones: {getClientPhonesResult.ErrorMessage}")
         End If
 
         Dim clientPhonesDeserializeResult = DeserializeHttpResponseBody(Of ClientPhone())(getClientPhonesResult.ResponseBody, "get Client Phones")
@@ -1968,9 +1968,9 @@ Public Class CCHAxcessHelper
             ' that way, the plain HTTP error text is used.
             Dim sendClientDeserializeResult = DeserializeHttpResponseBody(Of ClientError)(sendClientResult.ResponseBody, $"{addOrUpdateShort} {description} error message")
             If sendClientDeserializeResult.IsError Then
-                Return New APIError($"{"An error occurred while"} {addOrUpdate} the {description}: {sendClientResult.ErrorMessage}")
+                Return New APIError($"An error occurred while {addOrUpdate} the {description}: {sendClientResult.ErrorMessage}")
             Else
-                Return New APIError($"{"An error occurred while"} {addOrUpdate} the {description}: {sendClientDeserializeResult.Result.StatusCode} {sendClientDeserializeResult.Result.StatusMessage} - {sendClientDeserializeResult.Result.ErrorMessage}")
+                Return New APIError($"An error occurred while {addOrUpdate} the {description}: {sendClientDeserializeResult.Result.StatusCode} {sendClientDeserializeResult.Result.StatusMessage} - {sendClientDeserializeResult.Result.ErrorMessage}")
             End If
         End If
 
@@ -1992,7 +1992,7 @@ Public Class CCHAxcessHelper
                 sb.AppendLine($" * {errorMessage.ErrorCode} - {errorMessage.ErrorDescription}")
             Next
 
-            Return New APIError($"{"An error occurred while"} {addOrUpdate} the {description}: {vbCrLf}{sb}")
+            Return New APIError($"An error occurred while {addOrUpdate} the {description}: {vbCrLf}{sb}")
         End If
 
         Return New APISuccess
@@ -2134,7 +2134,7 @@ Public Class CCHAxcessHelper
         Try
             result = Newtonsoft.Json.JsonConvert.DeserializeObject(Of T)(responseBody)
         Catch ex As Exception
-            Return New APIError(Of T)($"{"An error occurred while"} deserializing the {description} response: {ex.Message}")
+            Return New APIError(Of T)($"An error occurred while deserializing the {description} response: {ex.Message}")
         End Try
 
         Return New APISuccess(Of T)(result)
@@ -2168,7 +2168,7 @@ Public Class CCHAxcessHelper
                 File.Delete(fileName)
             End If
         Catch ex As Exception
-            Return New APIError($"{"An error occurred while"} deleting the {description} XML file '{fileName}': {ex.Message}")
+            Return New APIError($"An error occurred while deleting the {description} XML file '{fileName}': {ex.Message}")
         End Try
 
         Return New APISuccess
@@ -2194,7 +2194,7 @@ Public Class CCHAxcessHelper
                                     $"BatchGuid eq '{executionID}'")
 
             If Not getResult.Success Then
-                Return New APIError(Of BatchStatusResponse)($"{"An error occurred while"} getting the {description} status: {getResult.ErrorMessage}")
+                Return New APIError(Of BatchStatusResponse)($"An error occurred while getting the {description} status: {getResult.ErrorMessage}")
             End If
 
             Dim deserializeResult = DeserializeHttpResponseBody(Of BatchStatusResponse)(getResult.ResponseBody, description)
@@ -2605,9 +2605,9 @@ Public Class CCHAxcessHelper
                 System.Threading.Thread.Sleep(_httpUnauthorizedRetryWaitTime)
                 Dim loginResult = Login()
                 If loginResult.IsCriticalError Then
-                    Return New APICriticalError($"{"An error occurred while"} {description}: {loginResult.ErrorMessage}")
+                    Return New APICriticalError($"An error occurred while {description}: {loginResult.ErrorMessage}")
                 ElseIf loginResult.IsError Then
-                    Return New APIError($"{"An error occurred while"} {description}: {loginResult.ErrorMessage}")
+                    Return New APIError($"An error occurred while {description}: {loginResult.ErrorMessage}")
                 End If
             ' A body message such as "Rate limit is exceeded. Try again in 12 seconds." gives a
             ' 12000 ms wait. Any other message, an unparsable number or an unreadable body keeps
