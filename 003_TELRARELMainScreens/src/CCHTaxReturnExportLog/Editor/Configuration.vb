@@ -140,7 +140,7 @@ Namespace CCHTaxReturnExportLog.Editor
             ' Access denied exits before any parts are built, so Fields, DataBinder,
             ' BusinessLogic, Controller and View stay Nothing.
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("CCH Tax Return Export Log") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-                Me.AccessDenied($"User has Access Denied permission for {"CCH Tax Return Export Log"} Security Group")
+                Me.AccessDenied($"User has Access Denied permission for CCH Tax Return Export Log Security Group")
                 Exit Sub
             End If
 

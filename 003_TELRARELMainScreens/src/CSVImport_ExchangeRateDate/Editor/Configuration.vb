@@ -78,7 +78,7 @@ Namespace CSVImport_ExchangeRateDate.Editor
 			ScreenName = "CSVImport_ExchangeRateDate.Editor"
 			ScreenTitle = "Import Daily Exchange Rates File"
 			If Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("Admin") = Security.PermissionType.AccessDenied Then
-				AccessDenied($"User has Access Denied permission for {"Admin"} Security Group", "You do not have permission to access to this screen")
+				AccessDenied($"User has Access Denied permission for Admin Security Group", "You do not have permission to access to this screen")
 				Return
 			End If
 			Try

@@ -64,7 +64,7 @@ Namespace Client.List
             ' returns with IsInitialised still False and no Fields, so later calls that use Fields
             ' must not run for this screen.
             If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("Clients Basic Info") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-                AccessDenied($"User has Access Denied permission for {"Clients Basic Info"} Security Group", "You do not have permission to access to this screen")
+                AccessDenied($"User has Access Denied permission for Clients Basic Info Security Group", "You do not have permission to access to this screen")
                 Return
             End If
 

@@ -57,7 +57,7 @@ Public Class Configuration
         ' Access is checked before any screen class is built, so a denied user leaves the screen
         ' without Fields, binder or view.
         If Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("Client Service Fees") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"Client Service Fees"} Security Group")
+            AccessDenied($"User has Access Denied permission for Client Service Fees Security Group")
             Exit Sub
         End If
 

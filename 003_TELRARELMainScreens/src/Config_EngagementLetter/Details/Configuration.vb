@@ -41,7 +41,7 @@ Namespace Config_EngagementLetter.Details
       MyBase.ScreenTitle = "Engagement Letter & Info"
 
       If WFSV.CurrentUser.SecurityContext.GetPermissionType("Admin", False) = PermissionType.AccessDenied Then
-        AccessDenied($"User has Access Denied permission for {"Admin"} Security Group", "You do not have permission to access to this screen", "Initialise")
+        AccessDenied($"User has Access Denied permission for Admin Security Group", "You do not have permission to access to this screen", "Initialise")
         Exit Sub
       End If
 

@@ -75,7 +75,7 @@ Namespace DBUser.Details
             Me.ScreenTitle = "User Details"
 
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("User Admin") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-                AccessDenied($"User has Access Denied permission for {"User Admin"} Security Group",
+                AccessDenied($"User has Access Denied permission for User Admin Security Group",
                     $"You do not have permission to access to this screen",
                     NameOf(Initialise))
                 ' Leaves before any helper is created, so Fields, DataBinder, BusinessLogic and

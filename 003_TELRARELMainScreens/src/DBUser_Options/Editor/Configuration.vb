@@ -41,7 +41,7 @@ Namespace DBUser_Options.Editor
       MyBase.ScreenTitle = "User Options"
 
       If WFSV.CurrentUser.SecurityContext.GetPermissionType("Universal Full Access", False) = PermissionType.AccessDenied Then
-        AccessDenied($"User has Access Denied permission for {"Universal Full Access"} Security Group", "You do not have permission to access to this screen", "Initialise")
+        AccessDenied($"User has Access Denied permission for Universal Full Access Security Group", "You do not have permission to access to this screen", "Initialise")
         Exit Sub
       End If
 

@@ -140,7 +140,7 @@ Namespace EventLog.Editor
             ' Access denied exits before any parts are built, so Fields, DataBinder,
             ' BusinessLogic, Controller and View stay Nothing.
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("System") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-                Me.AccessDenied($"User has Access Denied permission for {"System"} Security Group")
+                Me.AccessDenied($"User has Access Denied permission for System Security Group")
                 Exit Sub
             End If
 

@@ -96,7 +96,7 @@ Public Class Configuration
         ScreenTitle = "Import Annual Exchange Rates File"
 
         If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("Admin") = PermissionType.NoAccess Then
-            AccessDenied($"User has Access Denied permission for {"Admin"} Security Group",
+            AccessDenied($"User has Access Denied permission for Admin Security Group",
                               "You do not have permission to access to this screen")
             Exit Sub
         End If

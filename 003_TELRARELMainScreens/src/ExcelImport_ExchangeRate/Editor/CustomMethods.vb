@@ -114,7 +114,7 @@ Public Class CustomMethods
                     errorMessage = result.ErrorMessage
             End Select
             UpdateProgress("Row processing failed")
-            Return New CustomMethodError($"{"An error occurred while"} processing row(s):{vbNewLine}{vbNewLine}{errorMessage}")
+            Return New CustomMethodError($"An error occurred while processing row(s):{vbNewLine}{vbNewLine}{errorMessage}")
         End If
 
         '========================================================================================================
@@ -133,7 +133,7 @@ Public Class CustomMethods
             If Not prr.Success Then
                 Return New CustomMethodError(prr)
             End If
-            Return New CustomMethodError($"{"An error occurred while"} validating the import:{vbNewLine}{vbNewLine}{prr1.ErrorMessage}")
+            Return New CustomMethodError($"An error occurred while validating the import:{vbNewLine}{vbNewLine}{prr1.ErrorMessage}")
         End If
 
         '==========================================================================================================

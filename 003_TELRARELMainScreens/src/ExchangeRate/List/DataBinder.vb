@@ -170,7 +170,7 @@ Namespace ExchangeRate.List
 								' error text must contain a "*" and must not be null.
 								missingRows.Add($"{Fields.Grid_Columns.ExchangeRateID.ColumnName}: {keyID}{vbNewLine}" &
 												$"{mText.Substring(mText.IndexOf("*"c))}{vbNewLine}" &
-												$"{""}")
+												$"")
 								Continue For
 							End If
 

@@ -86,7 +86,7 @@ Public Class CustomMethods
          ' Commit the annual exchange rate(s) to the database
          Dim exchangeRate_CommitResult = RENNONOR.DataLayer.ExchangeRate_Commit.Execute()
          If Not exchangeRate_CommitResult.Success Then
-            Return New CustomMethodError($"{"An error occurred while"} adding / updating Annual Exchange Rate(s):{vbNewLine}{vbNewLine}{exchangeRate_CommitResult.ErrorMessage}")
+            Return New CustomMethodError($"An error occurred while adding / updating Annual Exchange Rate(s):{vbNewLine}{vbNewLine}{exchangeRate_CommitResult.ErrorMessage}")
          End If
 
          ' Delete the annual exchange rate(s) imported from the temp table

@@ -100,7 +100,7 @@ Public Class Configuration
     If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("User Data Admin", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
       ' Refused users leave before any part is built, so Fields stays Nothing; the navigation
       ' overrides check for that.
-      AccessDenied($"User has Access Denied permission for {"User Data Admin"} Security Group", "You do not have permission to access to this screen")
+      AccessDenied($"User has Access Denied permission for User Data Admin Security Group", "You do not have permission to access to this screen")
       Exit Sub
     End If
 

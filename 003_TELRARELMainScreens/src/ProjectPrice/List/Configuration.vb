@@ -90,7 +90,7 @@ Public Class Configuration
         ' The permission check runs before any component is built. On denial Fields stays Nothing,
         ' which is why SelectNext and SelectPrevious test for Nothing.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("Standard Fees", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            MyBase.AccessDenied($"User has Access Denied permission for {"Standard Fees"} Security Group", "You do not have permission to access to this screen", System.Reflection.MethodInfo.GetCurrentMethod().Name)
+            MyBase.AccessDenied($"User has Access Denied permission for Standard Fees Security Group", "You do not have permission to access to this screen", System.Reflection.MethodInfo.GetCurrentMethod().Name)
             Exit Sub
         End If
 

@@ -64,7 +64,7 @@ Public Class Configuration
     ' The permission check comes first; when access is denied no fields, binder or logic objects
     ' are built.
     If WFSV.CurrentUser.SecurityContext.GetPermissionType("Project Copy", False) = RalnoRo.WinForms.Security.PermissionType.Access_Denied Then
-      Call AccessDenied($"User has Access Denied permission for {"Project Copy"} Security Group", $"You do not have permission to access to this screen", "Initialise")
+      Call AccessDenied($"User has Access Denied permission for Project Copy Security Group", $"You do not have permission to access to this screen", "Initialise")
     Else
       Try
         ' Each part is created only once, so calling Initialise again keeps existing instances

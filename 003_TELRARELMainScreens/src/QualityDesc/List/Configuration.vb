@@ -79,7 +79,7 @@ Public Class Configuration
         ' An AccessDenied permission on the security group stops initialisation before any
         ' component is created.
         If accessGroupPermission = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"QA Descriptions"} Security Group", $"You do not have permission to access to this screen")
+            AccessDenied($"User has Access Denied permission for QA Descriptions Security Group", $"You do not have permission to access to this screen")
             Exit Sub
         End If
 

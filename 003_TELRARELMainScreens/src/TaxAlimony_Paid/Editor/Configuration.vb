@@ -93,7 +93,7 @@ Public Class Configuration
         ' The permission check runs before any screen parts are built, so a denied user returns
         ' here with fields, binder, logic and handlers still unset.
         If Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen", "Initialise")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen", "Initialise")
             Return
         End If
 

@@ -122,7 +122,7 @@ Namespace TaxCapitalGainPropertyImprovement.Editor
             ' Permission is checked before any part is built. On access denied the method exits
             ' and those parts stay Nothing.
             If Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.AccessDenied Then
-                AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+                AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
                 Exit Sub
             End If
 

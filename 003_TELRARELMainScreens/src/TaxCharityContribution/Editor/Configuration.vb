@@ -73,7 +73,7 @@ Public Class Configuration
 		Me.ScreenTitle = "US Non-Cash Charitable Contribution"
 		
 		If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.AccessDenied Then
-			Me.AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+			Me.AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
 			Exit Sub
 		End If
 		

@@ -87,7 +87,7 @@ Public Class Configuration
       ' The check runs before any part is created, so on denial Fields, DataBinder, BusinessLogic,
       ' Controller and View stay Nothing.
       If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = Security.PermissionType.AccessDenied Then
-         AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+         AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
          Exit Sub
       End If
 

@@ -82,7 +82,7 @@ Namespace TaxExpense_USExpense.Editor
       ' A denied user gets none of the screen parts below, so nothing can be bound or shown for
       ' them.
       If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-        AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", $"You do not have permission to access to this screen")
+        AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", $"You do not have permission to access to this screen")
       Else
         Try
 

@@ -113,7 +113,7 @@ Public Class Configuration
         ' Fields, DataBinder and BusinessLogic still Nothing. It sits outside the Try, so the
         ' Finally below never reports this path as a critical error.
         If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", $"You do not have permission to access to this screen", "Initialise")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", $"You do not have permission to access to this screen", "Initialise")
             Return
         End If
 

@@ -91,7 +91,7 @@ Public Class Configuration
         ' The permission check runs before any screen objects are created, so a denied user
         ' returns with none of them built.
         If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
             Return
         End If
 

@@ -390,7 +390,7 @@ Public Class DataBinder
                         End If
 
                         ' Only the file name is shown, not its full path.
-                        .UpdateErrorList.Add($"{"An error occurred while"} saving '{Path.GetFileName(item.Item2)}':{vbCrLf}{procResult.ErrorMessage}")
+                        .UpdateErrorList.Add($"An error occurred while saving '{Path.GetFileName(item.Item2)}':{vbCrLf}{procResult.ErrorMessage}")
 
                         Continue For
                     End If

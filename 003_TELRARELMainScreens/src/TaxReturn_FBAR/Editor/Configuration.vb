@@ -55,7 +55,7 @@ Public Class Configuration
         ' The permission check runs before any parts are created. On AccessDenied the method exits
         ' and fields, binder, logic, controller and view are not built.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group",
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group",
                          "You do not have permission to access to this screen",
                          "Initialise")
             Exit Sub

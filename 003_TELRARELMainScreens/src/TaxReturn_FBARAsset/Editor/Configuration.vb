@@ -82,7 +82,7 @@ Namespace TaxReturn_FBARAsset.Editor
          ' The permission check runs before the Try block, so a denied user returns with no
          ' Fields, DataBinder, BusinessLogic, Controller or View created.
          If Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.DenyAccess Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
             Return
          End If
 

@@ -77,7 +77,7 @@ Public Class Configuration
         ' The permission check runs before any field, binder or view is built, so a denied user
         ' never gets screen parts constructed.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group",
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group",
                          "You do not have permission to access to this screen")
             Exit Sub
         End If

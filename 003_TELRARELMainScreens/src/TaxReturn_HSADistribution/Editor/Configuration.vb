@@ -124,7 +124,7 @@ Public Class Configuration
     ' The security check runs before any part is created. On denial it returns with those parts
     ' not yet built.
     If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = PermissionType.AccessDenied Then
-      AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have " &
+      AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have " &
                    "permission to access to this screen")
       Return
     End If

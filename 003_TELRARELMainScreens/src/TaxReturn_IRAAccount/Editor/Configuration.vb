@@ -83,7 +83,7 @@ Public Class Configuration
         ' Permission type 3 is treated as denied here. Exiting before the parts below are built
         ' leaves Fields, BusinessLogic and the rest as Nothing.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = 3 Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
             Exit Sub
         End If
 

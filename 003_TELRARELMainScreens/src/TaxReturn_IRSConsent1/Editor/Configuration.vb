@@ -93,7 +93,7 @@ Namespace TaxReturn_IRSConsent1.Editor
             ' The security check comes before any part is built. On denial Initialise returns
             ' without creating or replacing parts.
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = PermissionType.AccessDenied Then
-                AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+                AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
                 Return
             End If
             Try

@@ -75,7 +75,7 @@ Public Class Configuration
         ' The permission check runs before any part is built. On denial Fields, DataBinder,
         ' BusinessLogic, Controller and View all stay Nothing.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", $"You do not have permission to access to this screen", "Initialise")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", $"You do not have permission to access to this screen", "Initialise")
             Exit Sub
         End If
 

@@ -30,7 +30,7 @@ Namespace TaxReturn_NonUSEmploymentStockOption.Editor
             ' Check if user has permission to access screen
             ' ----------------------------------------------
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = PermissionType.NoAccess Then
-                AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen", "Initialise")
+                AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen", "Initialise")
                 Exit Sub
             End If
 

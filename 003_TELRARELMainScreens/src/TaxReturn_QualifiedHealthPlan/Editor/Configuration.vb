@@ -71,7 +71,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
 
         ' Check User's access to this Screen
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.Denied Then
-            Me.AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group",
+            Me.AccessDenied($"User has Access Denied permission for TDO Submissions Security Group",
                         "You do not have permission to access to this screen",
                         NameOf(Initialise))
             Exit Sub

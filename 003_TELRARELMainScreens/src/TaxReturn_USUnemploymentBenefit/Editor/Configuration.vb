@@ -60,7 +60,7 @@ Namespace TaxReturn_USUnemploymentBenefit.Editor
             ' The permission check runs before any part is built. If access is denied, Initialise
             ' exits with Fields, DataBinder, BusinessLogic and the others still Nothing.
             If RalnoRo.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-                AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen", "Initialise")
+                AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen", "Initialise")
                 Exit Sub
             End If
 

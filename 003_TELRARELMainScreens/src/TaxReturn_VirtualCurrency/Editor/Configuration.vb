@@ -129,7 +129,7 @@ Namespace TaxReturn_VirtualCurrency.Editor
 
             ' *** SECURITY - HOF CHECK
             If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions", False) = PermissionType.None Then
-                Me.AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen", "Initialise")
+                Me.AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen", "Initialise")
                 ' This exit happens before the Try, so the critical-error path in Finally does not
                 ' run on denial.
                 Exit Sub

@@ -97,7 +97,7 @@ Public Class Configuration
     ' The permission check runs before any screen objects are built. A denied user therefore never
     ' gets Fields, BusinessLogic or the event wiring.
     If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = PermissionType.AccessDenied Then
-      Me.AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+      Me.AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
     Else
       Try
 

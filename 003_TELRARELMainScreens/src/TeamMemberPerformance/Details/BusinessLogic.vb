@@ -55,7 +55,7 @@ Namespace TeamMemberPerformance.Details
           MessageBoxHelper.ShowOK(cacheEx.UserErrorMessage)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\TELRAREL\TELRAREL.Main\Screens\Gen\TeamMemberPerformance\TeamMemberPerformance.Details\BusinessLogic.vb", "ProjectQuality_Report_ExportProjectQuality_BreakdownButton_Click")
-          MessageBoxHelper.ShowOK($"{"An error occurred while"} exporting the report:{vbNewLine}{vbNewLine}{ex.Message}")
+          MessageBoxHelper.ShowOK($"An error occurred while exporting the report:{vbNewLine}{vbNewLine}{ex.Message}")
         End Try
       End With
     End Sub

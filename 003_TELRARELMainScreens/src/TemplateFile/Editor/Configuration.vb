@@ -77,7 +77,7 @@ Namespace TemplateFile.Editor
       ' The access check runs before any part is built, so a denied user exits with no handlers
       ' attached and no data loaded.
       If WFSV.CurrentUser.SecurityContext.GetPermissionType("Admin", False) = PermissionType.AccessDenied Then
-        AccessDenied($"User has Access Denied permission for {"Admin"} Security Group", "You do not have permission to access to this screen", "Initialise")
+        AccessDenied($"User has Access Denied permission for Admin Security Group", "You do not have permission to access to this screen", "Initialise")
         Exit Sub
       End If
 

@@ -87,7 +87,7 @@ Namespace Timesheet.List
 			' Check permissions
 			'---------------------------------------------------------------------------
 			If (WFSV.CurrentUser.SecurityContext.GetPermissionType("Timesheets") = RalnoRo.WinForms.Security.PermissionType.AccessDenied) Then
-				AccessDenied($"User has Access Denied permission for {"Timesheets"} Security Group", "You do not have permission to access to this screen")
+				AccessDenied($"User has Access Denied permission for Timesheets Security Group", "You do not have permission to access to this screen")
 				' On access denied the Try block is skipped. No fields, binder, logic, controller
 				' or view are created, and IsInitialised stays False.
 				Exit Sub
