@@ -140,7 +140,7 @@ Public Class LayoutPanel : Inherits TableLayoutPanel
         For Each childControl As Control In rootControl.Controls
             Dim result = FindPanelById(id, childControl)
             If result IsNot Nothing Then
-                Return CType(result, LayoutPanel)
+                Return result
             End If
         Next
 
