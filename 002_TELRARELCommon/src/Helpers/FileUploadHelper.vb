@@ -44,7 +44,7 @@ Namespace Helpers
 
             Dim saveResult As ProcResult = SaveFileRef(documentName, extension, ApplicationTypeID, clientID, folderID, content.Length)
             If Not saveResult.Success Then Return New FileUploadHelperResult(saveResult.ExtendedErrorMessage)
-            Dim fileRefID As Integer? = CType(saveResult.ReturnValue, Integer?)
+            Dim fileRefID As Integer? = saveResult.ReturnValue
 
             Dim uploadResult = New BlobStorageHelper(BlobStorageHelper.FileRefBlobType_enum.Output).UploadFile(fileRefID.ToString, content)
             If uploadResult.IsCriticalError Then

@@ -84,7 +84,7 @@ Public Class JobExecution
     Public Function SaveEventLog() As Boolean
         Dim result = SaveEventLogRecord(Enums.EventStatus.InProgress, Nothing)
         If result.Success Then
-            EventLogID = CType(result.ReturnValue, Integer?)
+            EventLogID = result.ReturnValue
             JobExecutionResult.EventLogID = EventLogID
         Else
             JobExecutionResult.JobErrorMessage = result.ExtendedErrorMessage

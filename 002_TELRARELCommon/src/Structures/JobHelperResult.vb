@@ -75,7 +75,7 @@ Public Class JobHelperResult
             End If
         End If
         Me.Information = If(information, procResult?.InformationString)
-        Me.ReturnValue = If(procResult?.Success, CType(procResult.ReturnValue, Integer?), Nothing)
+        Me.ReturnValue = If(procResult?.Success, procResult.ReturnValue, Nothing)
     End Sub
 
     Public Sub New(jobHelperResult As JobHelperResult, Optional customErrorPrefix As String = Nothing, Optional information As String = Nothing)

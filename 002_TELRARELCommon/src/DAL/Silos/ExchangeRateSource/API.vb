@@ -52,7 +52,7 @@ Namespace DAL.Silos.ExchangeRateSource
                             Exit For
                         End If
 
-                    ElseIf CBool(item.IsFileImport) = False OrElse item.IsFileImport = IsFileImport Then
+                    ElseIf item.IsFileImport = False OrElse item.IsFileImport = IsFileImport Then
                         ' Cached data is valid for criteria, grab it
                         ProcResult = item
                         Exit For

@@ -72,7 +72,7 @@ Public Class API
                 End If
                 ' Only the first security row is read. Its composite user name goes to every later
                 ' Finalise call.
-                compositeUserName = CType(security.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME), String)
+                compositeUserName = security.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 
             End If
 

@@ -171,7 +171,7 @@ Public Class CacheItem
                                 response.LocationID Is Nothing OrElse (response.LocationID IsNot Nothing AndAlso response.LocationID = row.Field(Of Integer?)(Fields.LOCATIONID))
                             ) AndAlso
                             (
-                                (Not response.IsTeamMemberActive OrElse response.IsTeamMemberActive AndAlso CType(row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE), Boolean) = True)
+                                (Not response.IsTeamMemberActive OrElse response.IsTeamMemberActive AndAlso row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE) = True)
                             )
                            Select row
                 filteredData = filteredData.ToList()

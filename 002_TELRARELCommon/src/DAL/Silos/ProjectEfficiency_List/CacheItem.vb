@@ -117,16 +117,16 @@ LinqCachedItem.IsMaxRows = Me.IsMaxRows
                     ' so errors from row.Field are wrapped by the catch below.
                     LinqRows = From row In Me.MasterData
                Where (
-                    (LinqCachedItem.IsNotComplete = False OrElse (LinqCachedItem.IsNotComplete AndAlso CType(row.Field(Of Boolean)(Fields.ISNOTCOMPLETE), Boolean))) _
-                ANDALSO (LinqCachedItem.ProjectID Is Nothing OrElse (LinqCachedItem.ProjectID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.PROJECTID), Nullable(Of Integer)) = LinqCachedItem.ProjectID)) _
-                ANDALSO (LinqCachedItem.TeamMemberUID Is Nothing OrElse (LinqCachedItem.TeamMemberUID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.TEAMMEMBERUID), Nullable(Of Integer)) = LinqCachedItem.TeamMemberUID)) _
-                ANDALSO (LinqCachedItem.TeamRoleID Is Nothing OrElse (LinqCachedItem.TeamRoleID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.TEAMROLEID), Nullable(Of Integer)) = LinqCachedItem.TeamRoleID)) _
-                ANDALSO (LinqCachedItem.ClientID Is Nothing OrElse (LinqCachedItem.ClientID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.CLIENTID), Nullable(Of Integer)) = LinqCachedItem.ClientID)) _
-                ANDALSO (LinqCachedItem.LocationID Is Nothing OrElse (LinqCachedItem.LocationID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.LOCATIONID), Nullable(Of Integer)) = LinqCachedItem.LocationID)) _
-                ANDALSO (LinqCachedItem.OfficeID Is Nothing OrElse (LinqCachedItem.OfficeID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.OFFICEID), Nullable(Of Integer)) = LinqCachedItem.OfficeID)) _
-                ANDALSO (LinqCachedItem.OfficeID_ServiceLineID Is Nothing OrElse (LinqCachedItem.OfficeID_ServiceLineID IsNot Nothing AndAlso CType(row.Field(Of Nullable(Of Integer))(Fields.OFFICEID_SERVICELINEID), Nullable(Of Integer)) = LinqCachedItem.OfficeID_ServiceLineID)) _
-                ANDALSO (LinqCachedItem.IsComplete = False OrElse (LinqCachedItem.IsComplete AndAlso CType(row.Field(Of Boolean)(Fields.ISCOMPLETE), Boolean))) _
-                ANDALSO (LinqCachedItem.IsTeamMemberActive = False OrElse (LinqCachedItem.IsTeamMemberActive AndAlso CType(row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE), Boolean))) _
+                    (LinqCachedItem.IsNotComplete = False OrElse (LinqCachedItem.IsNotComplete AndAlso row.Field(Of Boolean)(Fields.ISNOTCOMPLETE))) _
+                ANDALSO (LinqCachedItem.ProjectID Is Nothing OrElse (LinqCachedItem.ProjectID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.PROJECTID) = LinqCachedItem.ProjectID)) _
+                ANDALSO (LinqCachedItem.TeamMemberUID Is Nothing OrElse (LinqCachedItem.TeamMemberUID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.TEAMMEMBERUID) = LinqCachedItem.TeamMemberUID)) _
+                ANDALSO (LinqCachedItem.TeamRoleID Is Nothing OrElse (LinqCachedItem.TeamRoleID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.TEAMROLEID) = LinqCachedItem.TeamRoleID)) _
+                ANDALSO (LinqCachedItem.ClientID Is Nothing OrElse (LinqCachedItem.ClientID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.CLIENTID) = LinqCachedItem.ClientID)) _
+                ANDALSO (LinqCachedItem.LocationID Is Nothing OrElse (LinqCachedItem.LocationID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.LOCATIONID) = LinqCachedItem.LocationID)) _
+                ANDALSO (LinqCachedItem.OfficeID Is Nothing OrElse (LinqCachedItem.OfficeID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.OFFICEID) = LinqCachedItem.OfficeID)) _
+                ANDALSO (LinqCachedItem.OfficeID_ServiceLineID Is Nothing OrElse (LinqCachedItem.OfficeID_ServiceLineID IsNot Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.OFFICEID_SERVICELINEID) = LinqCachedItem.OfficeID_ServiceLineID)) _
+                ANDALSO (LinqCachedItem.IsComplete = False OrElse (LinqCachedItem.IsComplete AndAlso row.Field(Of Boolean)(Fields.ISCOMPLETE))) _
+                ANDALSO (LinqCachedItem.IsTeamMemberActive = False OrElse (LinqCachedItem.IsTeamMemberActive AndAlso row.Field(Of Boolean)(Fields.ISTEAMMEMBERACTIVE))) _
                )
               Select row
                     LinqRows = LinqRows.ToList()

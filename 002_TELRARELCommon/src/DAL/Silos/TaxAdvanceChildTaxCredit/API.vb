@@ -142,7 +142,7 @@ Public Class API
                         dt = dt.AsEnumerable.Take(cachei.MaxRows.Value).CopyToDataTable()
                     End If
 
-                    cachei.MasterData = DirectCast(dt, DataTable)
+                    cachei.MasterData = dt
                     ' Only a filled table reaches the cache. A failed query throws before this
                     ' line, so failures are never cached.
                     Me.CacheItemList.Add(cachei)

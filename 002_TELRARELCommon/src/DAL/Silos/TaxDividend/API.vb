@@ -146,7 +146,7 @@ Namespace DAL.Silos.TaxDividend
 						returnCacheItem.Finalise(DBWebUserName, CacheItemTicks, Nothing, ex, Nothing, False)
 					Finally
 						If connection IsNot Nothing Then connection.CloseConn()
-						DirectCast(connection, DAL.Framework.Connection).Dispose()
+						connection.Dispose()
 						adoDotNetAdapter.Dispose()
 					End Try
 
@@ -323,7 +323,7 @@ Namespace DAL.Silos.TaxDividend
 					' Related caches expire whether or not the delete succeeded.
 					CacheExpiry.ExpireDeleteRelatedCache()
 					If connection IsNot Nothing Then connection.CloseConn()
-					DirectCast(connection, DAL.Framework.Connection).Dispose()
+					connection.Dispose()
 				End Try
 
 				'Return the cache item

@@ -78,7 +78,7 @@ Namespace DAL.Silos.TaxEmployment_CodeGen
                     linqFilteredItem.MasterData = MasterData.Clone()
                 End If
             Else
-                Dim newTable = DirectCast(MasterData.Copy(), DataTable)
+                Dim newTable = MasterData.Copy()
                 linqFilteredItem.MasterData = newTable
             End If
 

@@ -53,14 +53,14 @@ Namespace DAL.Silos.TaxHomeHistory_List
         For Each existingItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
           If existingItem.IsMaxRows Then
             If ExactMatch(existingItem.TaxReturnID, TaxReturnID) Then
-              result = CType(existingItem, CacheItem)
+              result = existingItem
               Exit For
             Else
               Continue For
             End If
           End If
           If ExactMatch(existingItem.TaxReturnID, TaxReturnID) Then
-            result = CType(existingItem, CacheItem)
+            result = existingItem
             Exit For
           End If
         Next

@@ -192,7 +192,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					compositeUserName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 					hasChangeLog = dbUserResult.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
 					'role security editor
-					dbUserResult = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, CInt(dbUserResult.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID)))
+					dbUserResult = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, dbUserResult.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
 					If Not dbUserResult.Success Then
 						result.Finalise(compositeUserName, Nothing, dbUserResult.ExtendedErrorMessage)
 						Return result
@@ -356,7 +356,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					compositeUserName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
 					hasChangeLog = dbUserResult.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_DALSecurity.Fields.HASCHANGELOG)
 					'role security editor
-					dbUserResult = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, CInt(dbUserResult.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID)))
+					dbUserResult = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, dbUserResult.Data.Rows(0).Field(Of Integer)(Silos.DBUser_DALSecurity.Fields.USERROLEID))
 					If Not dbUserResult.Success Then
 						result.Finalise(compositeUserName, Nothing, dbUserResult.ExtendedErrorMessage)
 						Return result

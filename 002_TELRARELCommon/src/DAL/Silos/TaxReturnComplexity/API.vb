@@ -24,7 +24,7 @@ Public Class API
       Get
          ' True only when exactly one entry has this ID, so duplicate IDs read as absent; the key
          ' is CacheItemID, not TaxReturnID.
-         Return CacheItemList.Where(Function(item) CBool(item.CacheItemID = id)).Count = 1
+         Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
       End Get
    End Property
 
@@ -51,7 +51,7 @@ Public Class API
          Next
 
          ' See if there's a non expired entry
-         For Each lCacheItem In CacheItemList.OrderByDescending(Function(item) CDate(item.ExpiryDateTime))
+         For Each lCacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
             If lCacheItem.IsMaxRows Then
                If lCacheItem.TaxReturnID.ExactMatch(TaxReturnID) Then
                   cacheItem = lCacheItem

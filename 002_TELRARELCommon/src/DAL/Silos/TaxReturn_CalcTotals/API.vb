@@ -114,7 +114,7 @@ Public Class API
                 Else
                     ' The next line reuses cache, but its argument reads USERROLEID from this
                     ' result first.
-                    overrideWebUID = CType(cache.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME), String)
+                    overrideWebUID = cache.Data.Rows(0).Field(Of String)(DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                 End If
 
                 'then check full access

@@ -140,7 +140,7 @@ Partial Public Class API
 
 				' The proc returns the saved ID through the InputOutput TaxReturnID. DBNull is
 				' treated as a failed save.
-				If DirectCast(Command.Parameters("@TaxReturnID").Value, Object) Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
+				If Command.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
 
 				ReturnValue.ReturnValue = DirectCast(Command.Parameters("@TaxReturnID").Value, Integer?)
 

@@ -351,7 +351,7 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
 
           ' A null ID counts as failure. The Throw goes to the general Catch and is recorded in
           ' the result.
-          If DirectCast(sc.Parameters("@TaxReturnID").Value, Object) Is DBNull.Value Then
+          If sc.Parameters("@TaxReturnID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for TaxReturnID")
           Else
             result.ReturnValue = DirectCast(sc.Parameters("@TaxReturnID").Value, Integer?)
@@ -379,12 +379,12 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
              crudHelper.HasChanges Then
 
             ' Reads the record back by its returned ID to get TAXRETURNFULLNAME for the log entry.
-            Dim keyName As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FATCAAsset.Get(CType(result.ReturnValue, Integer?), WebUID)
+            Dim keyName As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_FATCAAsset.Get(result.ReturnValue, WebUID)
             ' Uses 2 for an update and 1 for a new record, matching doCRUDLogic.
             TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing,
                                                If(doCRUDLogic, 2, 1),
                                                crudHelper.ChangeText,
-                                               CType(result.ReturnValue, Integer?),
+                                               result.ReturnValue,
                                                TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(keyName.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                rtnID,
                                                parentName,

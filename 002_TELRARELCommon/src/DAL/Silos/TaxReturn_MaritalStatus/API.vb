@@ -547,9 +547,9 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                         ' This reload exists only to get TaxReturnFullName for the log entry. The
                         ' save connection stays open during this reload and during ChangeLog.Save,
                         ' because it is closed only further down.
-                        Dim getResultAfter As CacheItem = RENNONOR.DataLayer.TaxReturn_MaritalStatus.Get(CType(result.ReturnValue, Integer?), WebUID)
+                        Dim getResultAfter As CacheItem = RENNONOR.DataLayer.TaxReturn_MaritalStatus.Get(result.ReturnValue, WebUID)
                         ' Action code 2 is passed for an update and 1 for an insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, CType(result.ReturnValue, Integer?),
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue,
                                                       getResultAfter.Data.SafeRows(0)?.Field(Of String)(Fields.TaxReturnFullName),
                                                       subjectID, subjectText, 9210, WebUID, Nothing, Nothing)
                     End If

@@ -350,7 +350,7 @@ UserDependentYNAnswerID As Integer?,
                 ' The procedure must hand back TaxReturnID through the InputOutput parameter. A
                 ' null return is turned into an error, so ReturnValue is never left unset on
                 ' success.
-                If CType(sqlcmd.Parameters("@TaxReturnID").Value, Object) Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
+                If sqlcmd.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                 ' The output value arrives boxed, and DirectCast unboxes it into the nullable.
                 _returnObj.ReturnValue = DirectCast(sqlcmd.Parameters("@TaxReturnID").Value, Integer?)
 

@@ -232,7 +232,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
 
                     ' First the role check for this data, then the row check for ClientID. An
                     ' empty result from either check stops the save.
-                    DALSecurityCacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, CType(dbuserCacheItem.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID), Integer))
+                    DALSecurityCacheItem = RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.Get(561, dbuserCacheItem.Data.Rows(0).Field(Of Integer)(DBUser_DALSecurity.Fields.USERROLEID))
 
                     If Not DALSecurityCacheItem.Success Then
                         procResult.Finalise(CurrentUserCompositeUserName, Nothing, DALSecurityCacheItem.ExtendedErrorMessage, Nothing, Nothing, False)

@@ -68,7 +68,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmploymentStockOption
                      Return result
                   End If
                   ' A successful user lookup must return at least one row, or Rows(0) throws.
-                  CompositeUserName = CStr(userItem.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME))
+                  CompositeUserName = userItem.Data.Rows(0).Field(Of String)(TELRAREL.Common.DAL.Silos.DBUser_DALSecurity.Fields.COMPOSITEUSERNAME)
                End If
 
                'CacheItemList houskeeping

@@ -443,7 +443,7 @@ Namespace DAL.Silos.TaxReturn_NonUSTrust
                                                                           WebUID:=WebUID)
 
             RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
-                                          ChangeLogTypeID:=If(RecordExists, CInt(ChangeLogType.UpdateRecord), CInt(ChangeLogType.NewRecord)),
+                                          ChangeLogTypeID:=If(RecordExists, ChangeLogType.UpdateRecord, ChangeLogType.NewRecord),
                                           ChangeText:=lh.ChangeText,
                                           ItemID:=ProcResult.ReturnValue,
                                           ItemName:=GeneralHelpers.SafeRows(ci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),

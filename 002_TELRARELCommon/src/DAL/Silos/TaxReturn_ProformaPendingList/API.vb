@@ -41,7 +41,7 @@ Public Class API
             Next
             ' Items are ordered by expiry, latest first, so among several matches the one that
             ' expires last is used.
-            For Each CacheItem In (From item In CacheItemList Order By CDate(item.ExpiryDateTime) Descending)
+            For Each CacheItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
                 ' Default to MaxRows
                 If CacheItem.IsMaxRows Then
                     ' If we are only retrieving default rows, then we will use this item even if it has expired

@@ -72,7 +72,7 @@ Namespace DAL.Silos.TaxReturn_Simple
 				For Each item In CacheItemList.
 														OrderByDescending(Function(i) i.ExpiryDateTime)
 
-					Dim cacheItemCurrentlyCached = CType(item, CacheItem)
+					Dim cacheItemCurrentlyCached = item
 
 					If cacheItemCurrentlyCached.IsMaxRows Then
 						'we only know rows up to MaxRows

@@ -115,7 +115,7 @@ Public Class API
 					' A MaxRows of Nothing makes this comparison Nothing, which counts as False,
 					' so no cap applies. Example: MaxRows 500 with 620 rows keeps the first 500
 					' and sets IsMaxRows.
-					If myData.Rows.Count > CType(CacheItem.MaxRows, Integer?) Then
+					If myData.Rows.Count > CacheItem.MaxRows Then
 						CacheItem.IsMaxRows = True
 						myData = (From row In myData.AsEnumerable Take CacheItem.MaxRows.Value).CopyToDataTable
 					End If

@@ -95,9 +95,9 @@ Namespace DAL.Silos.WorkflowAction_SimpleList
                     ' dropped.
                     mydata = From row In MasterData
                              Where If(result.IsActive = True, result.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE), True) _
-                               AndAlso If(result.WorkflowActionID IsNot Nothing, If(result.WorkflowActionID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWACTIONID) = CType(result.WorkflowActionID, Integer?)), True) _
-                               AndAlso If(result.WorkflowStatusID IsNot Nothing, If(result.WorkflowStatusID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = CType(result.WorkflowStatusID, Integer?)), True) _
-                               AndAlso If(result.WorkflowTypeID IsNot Nothing, If(result.WorkflowTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWTYPEID) = CType(result.WorkflowTypeID, Integer?)), True)
+                               AndAlso If(result.WorkflowActionID IsNot Nothing, If(result.WorkflowActionID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWACTIONID) = result.WorkflowActionID), True) _
+                               AndAlso If(result.WorkflowStatusID IsNot Nothing, If(result.WorkflowStatusID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWSTATUSID) = result.WorkflowStatusID), True) _
+                               AndAlso If(result.WorkflowTypeID IsNot Nothing, If(result.WorkflowTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.WORKFLOWTYPEID) = result.WorkflowTypeID), True)
                              Select row
                     mydata = mydata.ToList()
 

@@ -43,7 +43,7 @@ Namespace Reports.DataSubmission.Template
 
 				' The answer and its caption print only when the stored id has a value. A null id
 				' adds nothing and leaves answers False.
-				If DirectCast(taxreturn_usdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_USDividend.Fields.USDIVIDENDYNANSWERID), Int32?).HasValue _
+				If taxreturn_usdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_USDividend.Fields.USDIVIDENDYNANSWERID).HasValue _
 				Then
 					' The caption and its looked-up text go into one section, so they are added to
 					' the report together.
@@ -62,7 +62,7 @@ Namespace Reports.DataSubmission.Template
 					_report.AddSection(tSection)
 				End If
 
-				If DirectCast(taxreturn_usdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_USDividend.Fields.USDIVIDENDFORM1099ANSWERTYPEID), Int32?).HasValue _
+				If taxreturn_usdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_USDividend.Fields.USDIVIDENDFORM1099ANSWERTYPEID).HasValue _
 				Then
 					Dim tSection As New NonBreakingTextSection(_report.PageType)
 					answers = True
@@ -193,7 +193,7 @@ Namespace Reports.DataSubmission.Template
 				' below is added.
 				If Not taxreturn_nonusdividend.IsSingleRow Then Throw New Structures.CacheItemException(taxreturn_nonusdividend, True, False)
 
-				If DirectCast(taxreturn_nonusdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_NonUSDividend.Fields.NONUSDIVIDENDYNANSWERID), Int32?).HasValue _
+				If taxreturn_nonusdividend.Data.Rows(0).Field(Of Int32?)(DAL.Silos.TaxReturn_NonUSDividend.Fields.NONUSDIVIDENDYNANSWERID).HasValue _
 				Then
 					Dim tSection As New NonBreakingTextSection(_report.PageType)
 					answers = True

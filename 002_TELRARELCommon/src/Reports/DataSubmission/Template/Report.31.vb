@@ -153,7 +153,7 @@ Partial Public Class Report
             If dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID).HasValue Then
                 Dim retirementStatusSection As New NonBreakingTextSection(_report.PageType)
                 sectionWrittenCounter = True
-                retirementStatusSection.AddParagraph(CaptionHelper.GetScreenControlCaption(CType(36784, Integer), _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID))
+                retirementStatusSection.AddParagraph(CaptionHelper.GetScreenControlCaption(36784, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID))
                 ' The answer is stored as an ID and shown by name. A missing or duplicated answer
                 ' row throws.
                 Dim YNAnswerRX = RENNONOR.DataLayer.YNAnswer.Get(False, dtRxUsRetirement.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_USRetirement.Fields.USRETIREMENTYNANSWERID))
@@ -165,7 +165,7 @@ Partial Public Class Report
 
             ' This caption is written in every case, so the placeholder below always appears after
             ' it and never in place of it.
-            _report.AddTextSection(CaptionHelper.GetViewCellCaption(CType(33842, Integer), _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID), , , , , , 10, bold:=True)
+            _report.AddTextSection(CaptionHelper.GetViewCellCaption(33842, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID), , , , , , 10, bold:=True)
 
             If Not sectionWrittenCounter Then
                 _report.AddTextSection("No answers provided")

@@ -57,7 +57,7 @@ Namespace Reports.DataSubmission.Template
             For Each r As DataRow In benefits.Data.Rows
                 ' Rows without a benefit ID are skipped entirely, including the spacer and divider
                 ' that follow each benefit.
-                If CType(r.Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit_SimpleList.Fields.TAXUNEMPLOYMENTBENEFITID), Integer?) Is Nothing Then Continue For
+                If r.Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit_SimpleList.Fields.TAXUNEMPLOYMENTBENEFITID) Is Nothing Then Continue For
                 Dim benefit As CacheItem = RENNONOR.DataLayer.TaxUnemploymentBenefit.Get(r.Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit_SimpleList.Fields.TAXUNEMPLOYMENTBENEFITID), Nothing)
                 If Not benefit.Success Then Throw New Structures.CacheItemException(benefit, False, False)
                 ' Each lookup by ID must return exactly one row. Zero or several rows throw, so
@@ -68,7 +68,7 @@ Namespace Reports.DataSubmission.Template
                 ' when the value is present. A benefit with no fields set still gets its spacer.
                 Dim grid As NonBreakingTextSection = Nothing
 
-                If CType(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.TSJTYPEID), Integer?) IsNot Nothing Then
+                If benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.TSJTYPEID) IsNot Nothing Then
                     grid = New NonBreakingTextSection(_report.PageType) : grid.AddParagraph(CaptionHelper.GetScreenControlCaption(46199, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
                     Dim item As CacheItem = RENNONOR.DataLayer.TSJType.Get(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.TSJTYPEID), False, Nothing)
                     If Not item.Success Then Throw New Structures.CacheItemException(item, False, False)
@@ -77,7 +77,7 @@ Namespace Reports.DataSubmission.Template
                     _report.AddSection(grid)
                 End If
 
-                If CType(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.COUNTRYID), Integer?) IsNot Nothing Then
+                If benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.COUNTRYID) IsNot Nothing Then
                     grid = New NonBreakingTextSection(_report.PageType) : grid.AddParagraph(CaptionHelper.GetScreenControlCaption(46195, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
                     Dim item As CacheItem = RENNONOR.DataLayer.Country.Get(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.COUNTRYID), False, False, False, Nothing)
                     If Not item.Success Then Throw New Structures.CacheItemException(item, False, False)
@@ -86,7 +86,7 @@ Namespace Reports.DataSubmission.Template
                     _report.AddSection(grid)
                 End If
 
-                If CType(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.BENEFITTYPEID), Integer?) IsNot Nothing Then
+                If benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.BENEFITTYPEID) IsNot Nothing Then
                     grid = New NonBreakingTextSection(_report.PageType) : grid.AddParagraph(CaptionHelper.GetScreenControlCaption(49723, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
                     Dim item As CacheItem = RENNONOR.DataLayer.BenefitType.Get(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.BENEFITTYPEID), Nothing)
                     If Not item.Success Then Throw New Structures.CacheItemException(item, False, False)
@@ -102,7 +102,7 @@ Namespace Reports.DataSubmission.Template
                     _report.AddSection(grid)
                 End If
 
-                If CType(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.CURRENCYID), Integer?) IsNot Nothing Then
+                If benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.CURRENCYID) IsNot Nothing Then
                     grid = New NonBreakingTextSection(_report.PageType) : grid.AddParagraph(CaptionHelper.GetScreenControlCaption(46196, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
                     Dim item As CacheItem = RENNONOR.DataLayer.Currency.Get(benefit.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxUnemploymentBenefit.Fields.CURRENCYID), False, False, Nothing)
                     If Not item.Success Then Throw New Structures.CacheItemException(item, False, False)
@@ -111,7 +111,7 @@ Namespace Reports.DataSubmission.Template
                     _report.AddSection(grid)
                 End If
 
-                If CType(benefit.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxUnemploymentBenefit.Fields.BENEFITAMT), Decimal?) IsNot Nothing Then
+                If benefit.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.TaxUnemploymentBenefit.Fields.BENEFITAMT) IsNot Nothing Then
                     grid = New NonBreakingTextSection(_report.PageType) : grid.AddParagraph(CaptionHelper.GetScreenControlCaption(46193, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
                     ' The value is converted with CStr, so it uses the current culture. As a
                     ' numeric pattern, ###,0.00 shows 1234.5 as 1,234.50 and 0 as 0.00.
@@ -144,7 +144,7 @@ Namespace Reports.DataSubmission.Template
             ' True means the answer row was written, so the fallback text is skipped; it starts
             ' False for each call, and the name reads the other way round.
             Dim tblSectionIsEmpty As Boolean
-            If (CType(result.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_AlimonyReceived.Fields.ALIMONYRECEIVEDYNANSWERID), Integer?)).HasValue Then
+            If (result.Data.Rows(0).Field(Of Integer?)(DAL.Silos.TaxReturn_AlimonyReceived.Fields.ALIMONYRECEIVEDYNANSWERID)).HasValue Then
                 Dim grid As New NonBreakingTextSection(_report.PageType)
                 tblSectionIsEmpty = True
                 grid.AddParagraph(CaptionHelper.GetScreenControlCaption(46602, _clientID, _taxReturnTypeID, _taxYear, _inclSpouse_IsYes, _workflowTypeID, True, Nothing, Nothing), False)
