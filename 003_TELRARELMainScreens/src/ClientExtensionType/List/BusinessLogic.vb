@@ -700,7 +700,7 @@ Public Class BusinessLogic
         Dim screenFields As Fields = _cfg.Fields
         If screenFields.Grid.ControlPermissions.CurrentPermissionType = PermissionType.Modal OrElse (screenFields.Grid.Data Is Nothing) Then Return True
         ' Reads the stored COLUMN_ISVALID flags instead of re-checking every row.
-        Dim bFound = CBool(screenFields.Grid.Data.AsEnumerable.Any(Function(row) Not (row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName))))
+        Dim bFound = screenFields.Grid.Data.AsEnumerable.Any(Function(row) Not (row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)))
         Dim currentRow As GridRow = screenFields.Grid.CurrentRow(True)
         ' In this class the stored flag is written only by Grid_GridChanged, so it can lag behind
         ' an edit in progress. When no stored flag is false and the grid is dirty, the current row

@@ -59,7 +59,7 @@ Namespace ClientPrice.List
                     For Each row As DataRow In Fields.Grid.ErrorData.Rows
                         ' A Nothing ClientPriceID marks a row that was added on the grid and never
                         ' saved, so it has no database row to match.
-                        Dim ClientPriceID? As Integer = DirectCast(row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.ClientPriceID.ColumnName), Integer?)
+                        Dim ClientPriceID? As Integer = row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.ClientPriceID.ColumnName)
 
                         If ClientPriceID IsNot Nothing Then
                             'update existing row with the error information

@@ -10,14 +10,14 @@ Public Class Controller
     With config
 
       ' Fields
-      AddHandler CType(.Fields.GridSaveButton, RalnoRo.WinForms.Controls.Buttons.Button).Click, AddressOf .BusinessLogic.GridSaveButton_Click
-      AddHandler CType(.Fields.GridCancelButton, RalnoRo.WinForms.Controls.Buttons.Button).Click, AddressOf .BusinessLogic.CancelButton_Click
+      AddHandler .Fields.GridSaveButton.Click, AddressOf .BusinessLogic.GridSaveButton_Click
+      AddHandler .Fields.GridCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
 
       ' Grid Controls
-      AddHandler CType(.Fields.Grid, RalnoRo.WinForms.Controls.Grids.Grid).GridChanged, AddressOf .BusinessLogic.Grid_GridChanged
+      AddHandler .Fields.Grid.GridChanged, AddressOf .BusinessLogic.Grid_GridChanged
 
       AddHandler .Fields.Grid.Leave, AddressOf .BusinessLogic.Grid_Leave
-      AddHandler CType(.Fields.Grid, RalnoRo.WinForms.Controls.Grids.Grid).RowClick, AddressOf .BusinessLogic.Grid_RowClick
+      AddHandler .Fields.Grid.RowClick, AddressOf .BusinessLogic.Grid_RowClick
 
     End With
 

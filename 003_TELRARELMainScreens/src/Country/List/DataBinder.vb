@@ -96,7 +96,7 @@ Public Class DataBinder
                 Dim msg As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                 ' Each entry is the key column name and key value, followed by the error text from
                 ' its first "*" onward.
-                invalidNoLongerExist.Add($"{CType(Fields.Grid_Columns.CountryID, RalnoRo.WinForms.Controls.Grids.GridColumn).ColumnName}: {primaryKeyValue}{Environment.NewLine}{msg.Substring(msg.IndexOf("*"c))}{Environment.NewLine}")
+                invalidNoLongerExist.Add($"{Fields.Grid_Columns.CountryID.ColumnName}: {primaryKeyValue}{Environment.NewLine}{msg.Substring(msg.IndexOf("*"c))}{Environment.NewLine}")
                 Continue For
               End If
 

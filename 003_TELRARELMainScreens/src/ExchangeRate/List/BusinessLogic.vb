@@ -374,7 +374,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
         'Set focus on the first control in the content panel.
-        _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), Control), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
 
     End Sub
 
@@ -706,7 +706,7 @@ Public Class BusinessLogic
 
             ' The scan reads the stored COLUMN_ISVALID flag. Only rows whose flag is exactly False
             ' count as errors, so a row with no flag yet is not counted.
-            Dim hasError = (From row As DataRow In .Grid.Data Where CType(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName), Boolean?) = False).Any()
+            Dim hasError = (From row As DataRow In .Grid.Data Where row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName) = False).Any()
 
             Dim currentRow As GridRow = _cfg.Fields.Grid.CurrentRow(True)
 

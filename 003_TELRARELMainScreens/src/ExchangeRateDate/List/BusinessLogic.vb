@@ -279,7 +279,7 @@ Namespace ExchangeRateDate.List
         End Sub
         Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.CollapseFilterPanel(Me._cfg.IsContentShowing)
-            Me._cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), Control))
+            Me._cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0))
         End Sub
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.ExpandFilterPanel(Me._cfg.IsContentShowing)

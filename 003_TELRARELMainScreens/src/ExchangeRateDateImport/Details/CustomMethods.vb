@@ -111,9 +111,9 @@ Public Class CustomMethods : Inherits RalnoRo.WinForms.Base.CustomMethods
                 Return New CustomMethodSingleRowDataError(cachedData)
             End If
 
-            .HasExchangeRateDateImport = CBool(cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASEXCHANGERATEDATEIMPORT))
-            .HasInvalidImport = CBool(cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASINVALIDIMPORT))
-            .HasValidImport = CBool(cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASVALIDIMPORT))
+            .HasExchangeRateDateImport = cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASEXCHANGERATEDATEIMPORT)
+            .HasInvalidImport = cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASINVALIDIMPORT)
+            .HasValidImport = cachedData.Data.Rows(0).Field(Of Boolean)(DAL.Silos.ExchangeRateDate_Import.Fields.HASVALIDIMPORT)
             ' The counts are nullable. A null count formats as empty, so ValidCount 12 gives
             ' "Valid Rows (12)" and Nothing gives "Valid Rows ()".
             .InvalidCount = cachedData.Data.Rows(0).Field(Of Integer?)(DAL.Silos.ExchangeRateDate_Import.Fields.INVALIDCOUNT)

@@ -63,7 +63,7 @@ Namespace Location.List
                         ' A row with no LocationID was never stored, so it can only be a failed
                         ' insert.
                         If locationID.HasValue Then
-                            Dim gridRow = From row In table.Rows Where CType(row, DataRow).Field(Of Nullable(Of Int32))(Fields.Grid_Columns.LocationID.ColumnName) = locationID Select row
+                            Dim gridRow = From row In table.Rows Where row.Field(Of Nullable(Of Int32))(Fields.Grid_Columns.LocationID.ColumnName) = locationID Select row
                             If Not gridRow.Any Then
                                 Dim errorMessage As String = errorDataRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' Only the error text from the first "*" onward is shown in the

@@ -82,7 +82,7 @@ Namespace ProjectAction.Editor
             Finally
                 ' The main form is told only when one of the catches above has set the abort flag.
                 If IsAbortAndClose Then
-                    DirectCast(My.Forms.MainForm, TELRAREL.Main.MainForm).ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
+                    My.Forms.MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
                 End If
             End Try
         End Sub
@@ -156,7 +156,7 @@ Namespace ProjectAction.Editor
                 SelectInitialControl()
 
                 If TELRAREL.Common.Helpers.RENNONOR.IsRefreshMenuCount Then
-                    DirectCast(My.Forms.MainForm, TELRAREL.Main.MainForm).RefreshMenuItems()
+                    My.Forms.MainForm.RefreshMenuItems()
                 End If
 
             Catch e As TELRAREL.Common.Structures.ScreenDataException
@@ -167,7 +167,7 @@ Namespace ProjectAction.Editor
                 ' Unlike Initialise, a failure here reaches the main form only when
                 ' IsNotValidation is also true.
                 If IsAbortAndClose AndAlso IsNotValidation Then
-                    DirectCast(My.Forms.MainForm, TELRAREL.Main.MainForm).ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
+                    My.Forms.MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
                 End If
             End Try
 

@@ -313,7 +313,7 @@ Namespace ProjectQuality_AssessorPerformance.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             'Focus will be retained if clicking on the collapse button;
             'In order to enable keyboard navigation, override the reset of focus here
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), Control), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -20,13 +20,13 @@ Namespace ProjectQuality_TeamMemberPerformance.Details
         ''' Raised only around tab filter reloads and spawn-driven tab selection in Refresh, and
         ''' lowered straight after.
         ''' </summary>
-        Public Property IsScreenTabFilterRefreshInProgress As Boolean = CBool(False)
-        Public Property ProjectQuality_ByTeamMemberRoleTab_IsInitialised As Boolean = CBool(False)
-        Public Property ProjectQuality_ReportTab_IsInitialised As Boolean = CBool(False)
+        Public Property IsScreenTabFilterRefreshInProgress As Boolean = False
+        Public Property ProjectQuality_ByTeamMemberRoleTab_IsInitialised As Boolean = False
+        Public Property ProjectQuality_ReportTab_IsInitialised As Boolean = False
         ''' <summary>
         ''' Starts True, so on the first load with valid filters Refresh shows the content at once.
         ''' </summary>
-        Public Property IsFilterButtonClicked As Boolean = CBool(True)
+        Public Property IsFilterButtonClicked As Boolean = True
         Public Property SpawnParameters As SpawnParameters
 
 #End Region

@@ -42,7 +42,7 @@ Public Class Configuration
 
   Friend Shadows ReadOnly Property Fields As Fields
     Get
-      Return DirectCast(DirectCast(_fields, Object), Fields)
+      Return DirectCast(_fields, Fields)
     End Get
   End Property
 

@@ -70,7 +70,7 @@ Namespace Project_DIRKPIPerformance.Details
               If rowpk1.HasValue Then
                 ' Only the first row with a matching key is replaced. Any other rows with the same
                 ' key keep their fresh values.
-                Dim rowindex = (From row In dt.Rows.Cast(Of DataRow)() Select row Where CType(row, DataRow).Field(Of Integer?)(Fields.Project_DIRKPIPerformanceSummaryGrid_Columns.RoleKPIReportStatusID.ColumnName) = rowpk1).Select(Function(row) row)
+                Dim rowindex = (From row In dt.Rows.Cast(Of DataRow)() Select row Where row.Field(Of Integer?)(Fields.Project_DIRKPIPerformanceSummaryGrid_Columns.RoleKPIReportStatusID.ColumnName) = rowpk1).Select(Function(row) row)
                 If rowindex.Any Then
                   ' ItemArray is copied by position, so ErrorData must have the same column layout
                   ' as dt, including the five status columns added above. The whole row is
@@ -168,7 +168,7 @@ Namespace Project_DIRKPIPerformance.Details
 
               'Locate corresponding row in the fresh data and update it
               If rowpk1.HasValue Then
-                Dim rowindex = (From row In dt.Rows.Cast(Of DataRow)() Select row Where CType(row, DataRow).Field(Of Integer?)(Fields.Project_DIRKPIPerformanceGrid_Columns.ProjectID.ColumnName) = rowpk1).Select(Function(row) row)
+                Dim rowindex = (From row In dt.Rows.Cast(Of DataRow)() Select row Where row.Field(Of Integer?)(Fields.Project_DIRKPIPerformanceGrid_Columns.ProjectID.ColumnName) = rowpk1).Select(Function(row) row)
                 If rowindex.Any Then
                   dt.Rows(dt.Rows.IndexOf(rowindex(0))).ItemArray = errorrow.ItemArray
                 Else

@@ -196,7 +196,7 @@ Public Class Configuration
             End Select
 
             ' Reset scrollbars set intial focus for current screen
-            CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing), RalnoRo.WinForms.Layout.Panels.LayoutPanel).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
             SelectInitialControl()
 
             ' Refresh Count
@@ -291,7 +291,7 @@ Public Class Configuration
     End Sub
 
     Friend Sub SelectFirstFilter()
-        Dim expandedFilterPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), RalnoRo.WinForms.Layout.Panels.LayoutPanel)
+        Dim expandedFilterPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing)
         ' Starts after the collapse button with wrap on, so the first tab stop in the expanded
         ' filter panel is selected.
         expandedFilterPanel.SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -309,7 +309,7 @@ Public Class Configuration
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
         With Fields
 
-            Dim ContentPanel = CType(RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), RalnoRo.WinForms.Layout.Panels.LayoutPanel)
+            Dim ContentPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
             If ContentPanel IsNot Nothing Then
                 ContentPanel.Visible = isVisible

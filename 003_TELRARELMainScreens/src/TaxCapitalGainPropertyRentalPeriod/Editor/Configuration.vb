@@ -126,7 +126,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
     Catch ex As Exception
       SetAbortAndClose(ex)
     Finally
-      If IsAbortAndClose Then MainForm.ScreenCriticalError(CType(Me, Configuration))
+      If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
     End Try
   End Sub
 
@@ -187,7 +187,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
     Catch ex As Exception
       SetAbortAndClose(ex)
     Finally
-      If IsAbortAndClose AndAlso IsNotValidation Then MainForm.ScreenCriticalError(CType(Me, Configuration))
+      If IsAbortAndClose AndAlso IsNotValidation Then MainForm.ScreenCriticalError(Me)
     End Try
   End Sub
 
@@ -234,7 +234,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
     If nextControl IsNot Nothing AndAlso Not nextControl.TabStop Then
       Return GetNextControl(nextControl, isForward, currentIndex, limit)
     Else
-      Return CType(nextControl, Control)
+      Return nextControl
     End If
   End Function
 

@@ -384,7 +384,7 @@ Public Class BusinessLogic
                 .TaxDependentProviderID.HasValue,
                 GeneralHelpers.ExactMatch(.HasProformaData, True),
                 GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True),
-                ((Not .ProviderTypeIDComboBox.SelectedValue.HasValue) OrElse GeneralHelpers.ExactMatch(DirectCast(.ProviderTypeIDComboBox.SelectedDataRow, DataRow).Field(Of Boolean)(TELRAREL.Common.DAL.Silos.ProviderType.Fields.ISNOTUS), True)),
+                ((Not .ProviderTypeIDComboBox.SelectedValue.HasValue) OrElse GeneralHelpers.ExactMatch(.ProviderTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(TELRAREL.Common.DAL.Silos.ProviderType.Fields.ISNOTUS), True)),
                 GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True)
             )
         End With

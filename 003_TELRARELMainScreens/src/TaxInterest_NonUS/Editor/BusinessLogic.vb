@@ -104,8 +104,8 @@ Namespace TaxInterest_NonUS.Editor
                     'TaxReturnID
                     If Not .TaxReturnID Is Nothing Then
                         .InclSpouse_IsNo = _
-                                CBool(Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get( _
-                                        .TaxReturnID).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.InclSpouse_IsNo, True))
+                                Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get( _
+                                        .TaxReturnID).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.InclSpouse_IsNo, True)
                     Else
                         .InclSpouse_IsNo = False
                     End If
@@ -114,8 +114,8 @@ Namespace TaxInterest_NonUS.Editor
                     'TaxReturnID
                     If Not .TaxReturnID Is Nothing Then
                         .TaxReturnStatusID_IsFinal = _
-                                CBool(Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get( _
-                                        .TaxReturnID).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.TaxReturnStatusID_IsFinal, True))
+                                Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get( _
+                                        .TaxReturnID).GetSingleValue(Of Boolean)(TaxReturn_Simple.Fields.TaxReturnStatusID_IsFinal, True)
                     Else
                         .TaxReturnStatusID_IsFinal = False
                     End If

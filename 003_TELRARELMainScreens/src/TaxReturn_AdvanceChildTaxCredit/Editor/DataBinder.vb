@@ -173,7 +173,7 @@ Public Class DataBinder
                             Dim tax_advance_child_tax_credit_id As Integer? = errRow.Field(Of Integer?)(Grid_Columns.TaxAdvanceChildTaxCreditID.ColumnName)
                             If tax_advance_child_tax_credit_id IsNot Nothing Then
                                 ' Find the row matching the error TaxAdvanceChildTaxCreditID
-                                Dim grdRows = From row In dt.Rows Select row Where DirectCast(row, DataRow).Field(Of Integer?)(Grid_Columns.TaxAdvanceChildTaxCreditID.ColumnName) = tax_advance_child_tax_credit_id
+                                Dim grdRows = From row In dt.Rows Select row Where row.Field(Of Integer?)(Grid_Columns.TaxAdvanceChildTaxCreditID.ColumnName) = tax_advance_child_tax_credit_id
                                 'Update any matching row with the error data
                                 If grdRows.Any Then
                                     ' Only the first matching row takes the error data.

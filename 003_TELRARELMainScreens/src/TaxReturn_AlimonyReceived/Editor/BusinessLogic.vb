@@ -154,7 +154,7 @@ Namespace TaxReturn_AlimonyReceived.Editor
 
                 Case "GRID_EDITTAXALIMONY_RECEIVEDBUTTON"
                     ' Rows without a TaxAlimonyID are ignored.
-                    If CObj(row.Value(Fields.Grid_Columns.TaxAlimonyID)) IsNot Nothing Then
+                    If row.Value(Fields.Grid_Columns.TaxAlimonyID) IsNot Nothing Then
                         Dim result = App.MainForm.OpenDialog(GetType(TELRAREL.Main.Screens.TaxAlimony_Received.Editor.Configuration), New TELRAREL.Main.Screens.TaxAlimony_Received.Editor.SpawnParameters With {
                             .TaxAlimonyID = row.Value(Fields.Grid_Columns.TaxAlimonyID)
                         })

@@ -122,7 +122,7 @@ Public Class DataBinder
                             PreviousError = R.Field(Of Integer?)(Fields.Grid_Columns.TaxAlimonyID.ColumnName)
                             If PreviousError IsNot Nothing Then
                                 Dim ErrorRows = From row In GridData.Rows
-                                                Let tablerow = CType(row, DataRow)
+                                                Let tablerow = row
                                                 Where tablerow.Field(Of Integer?)(Fields.Grid_Columns.TaxAlimonyID.ColumnName) = PreviousError
                                                 Select tablerow
                                 If Not ErrorRows.Any Then

@@ -37,7 +37,7 @@ Namespace TaxReturn_CapitalGainPropertyRentalPeriod.Editor
 
                     ' The single row must carry a return ID; a null one is treated as a data
                     ' error.
-                    If CType(ci.Data.Rows(0), DataRow).Field(Of Integer?)(Silos.TaxReturn_CapitalGainPropertyRentalPeriod.Fields.TAXRETURNID) Is Nothing _
+                    If ci.Data.Rows(0).Field(Of Integer?)(Silos.TaxReturn_CapitalGainPropertyRentalPeriod.Fields.TAXRETURNID) Is Nothing _
                         Then Throw New ScreenDataException("An error occurred while filtering results for 'Main_TaxCapitalGainPropertyIDFilterComboBox': 'TaxReturnID' is NULL", False, True, Nothing, ci.ParameterText)
 
                     SCREENDATA.CacheItem = ci

@@ -21,7 +21,7 @@ Namespace TaxReturn_Client.Editor
             Get
                 ' Late-bound through Object. This is true only while focus is on a control named
                 ' exactly "CancelButton".
-                Return CType(Screen.ActiveControl(), Object).Name = "CancelButton"
+                Return Screen.ActiveControl().Name = "CancelButton"
             End Get
         End Property
 

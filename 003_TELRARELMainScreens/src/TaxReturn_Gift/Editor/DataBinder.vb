@@ -188,7 +188,7 @@ Partial Public Class DataBinder
                             If primaryID.HasValue Then
                                 ' Error rows are matched to fetched rows by TaxGiftID. Only the
                                 ' first match is used if several share an ID.
-                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where CType(existingRow, DataRow).Field(Of Integer?)(Fields.TaxGift_FromCorpGrid_Columns.TaxGiftID.ColumnName) = primaryID Select CType(existingRow, DataRow)
+                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where existingRow.Field(Of Integer?)(Fields.TaxGift_FromCorpGrid_Columns.TaxGiftID.ColumnName) = primaryID Select existingRow
                                 Dim existingRows As IEnumerable(Of DataRow) = From existingRow As DataRow In lrows Select existingRow
                                 If Not existingRows.Any() Then
                                     'error on row that doesn't exist on grid - likely deleted or updated on another client. return error to user
@@ -287,7 +287,7 @@ Partial Public Class DataBinder
                         For Each row As DataRow In .TaxGift_FromPersonGrid.ErrorData.Rows
                             Dim primaryID As Integer? = row.Field(Of Integer?)(Fields.TaxGift_FromPersonGrid_Columns.TaxGiftID.ColumnName)
                             If primaryID.HasValue Then
-                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where CType(existingRow, DataRow).Field(Of Integer?)(Fields.TaxGift_FromPersonGrid_Columns.TaxGiftID.ColumnName) = primaryID Select CType(existingRow, DataRow)
+                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where existingRow.Field(Of Integer?)(Fields.TaxGift_FromPersonGrid_Columns.TaxGiftID.ColumnName) = primaryID Select existingRow
                                 Dim existingRows As IEnumerable(Of DataRow) = From existingRow As DataRow In lrows Select existingRow
                                 If Not existingRows.Any() Then
                                     'error on row that doesn't exist on grid - likely deleted or updated on another client. return error to user
@@ -368,7 +368,7 @@ Partial Public Class DataBinder
                         For Each row As DataRow In .TaxGift_ToPersonGrid.ErrorData.Rows
                             Dim primaryID As Integer? = row.Field(Of Integer?)(Fields.TaxGift_ToPersonGrid_Columns.TaxGiftID.ColumnName)
                             If primaryID.HasValue Then
-                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where CType(existingRow, DataRow).Field(Of Integer?)(Fields.TaxGift_ToPersonGrid_Columns.TaxGiftID.ColumnName) = primaryID Select CType(existingRow, DataRow)
+                                Dim lrows As IEnumerable(Of DataRow) = From existingRow As DataRow In dt.Rows.Cast(Of Object) Where existingRow.Field(Of Integer?)(Fields.TaxGift_ToPersonGrid_Columns.TaxGiftID.ColumnName) = primaryID Select existingRow
                                 Dim existingRows As IEnumerable(Of DataRow) = From existingRow As DataRow In lrows Select existingRow
                                 If Not existingRows.Any() Then
                                     'error on row that doesn't exist on grid - likely deleted or updated on another client. return error to user

@@ -128,7 +128,7 @@ Public Class DataBinder
 
     Public Sub Refresh_Grid()
 
-        Dim screenFields As Fields = CType(_cfg.Fields, Fields)
+        Dim screenFields As Fields = _cfg.Fields
 
         Try
 

@@ -33,7 +33,7 @@ Public Class BusinessLogic
 
     With _cfg
 
-      With CType(_cfg.Fields, Fields)
+      With _cfg.Fields
 
         ' The employer editor is opened for this screen's tax return.
         Dim spawnParams As New Screens.TaxEmployer.Editor.SpawnParameters With {.TaxReturnID = _cfg.Fields.TaxReturnID}
@@ -147,7 +147,7 @@ Public Class BusinessLogic
 
     With _cfg
 
-      With CType(.Fields, Fields)
+      With .Fields
         Select Case buttonName
 
           Case Is = "GRID_EDITTAXEMPLOYERBUTTON"
@@ -458,7 +458,7 @@ Public Class BusinessLogic
     With _cfg
 
 
-      With CType(_cfg.Fields, Fields)
+      With _cfg.Fields
         If .MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
 
           If _cfg.DataBinder.Main_PreSave() Then ' save all data
@@ -513,7 +513,7 @@ Public Class BusinessLogic
     With _cfg
 
 
-      With CType(_cfg.Fields, Fields)
+      With _cfg.Fields
         _cfg.DialogForm.DialogResult = DialogResult.Cancel
         _cfg.DialogForm.Close()
       End With

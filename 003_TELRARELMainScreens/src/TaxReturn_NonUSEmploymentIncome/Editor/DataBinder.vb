@@ -135,7 +135,7 @@ Public Class DataBinder
                                                          Select row).ToArray
                                 If l_REPLACEMENT_ROWS.Length = 0 Then
                                     'collect exception data and skip first line of error data at '*'
-                                    Dim l_ERRORTEXT = CStr(l_ERROR_ROW.Field(Of String)(COLUMN_ERRORTEXT.ColumnName))
+                                    Dim l_ERRORTEXT = l_ERROR_ROW.Field(Of String)(COLUMN_ERRORTEXT.ColumnName)
                                     l_SyncExceptions.Add($"{TaxEmploymentID.ColumnName}: {l_KEYVALUE}{vbNewLine}{l_ERRORTEXT.Substring(l_ERRORTEXT.IndexOf("*"c)) & vbNewLine}")
                                 Else
                                     'update existing row

@@ -30,7 +30,7 @@ Namespace TaxReturn_NonUSEmploymentStockOption.Editor
                 Dim sr As ScreenResult = App.MainForm.OpenDialog(GetType(TaxEmploymentStockOption_NonUS.Editor.Configuration), New TaxEmploymentStockOption_NonUS.Editor.SpawnParameters With {.TaxReturnID = _cfg.Fields.TaxReturnID})
                 ' A cancelled dialog still triggers a refresh when it reports row-version
                 ' validation, so the grid is reloaded in that case as well as after a save.
-                If CType(sr.Result, System.Windows.Forms.DialogResult) <> DialogResult.Cancel OrElse sr.HasRowVersionValidation Then
+                If sr.Result <> DialogResult.Cancel OrElse sr.HasRowVersionValidation Then
                     _cfg.Refresh()
                 End If
             End With
@@ -128,7 +128,7 @@ Namespace TaxReturn_NonUSEmploymentStockOption.Editor
                         ' Rows without an ID are ignored, so no dialog opens for them.
                         If row.Value(Fields.Grid_Columns.TaxEmploymentStockOptionID) IsNot Nothing Then
                             Dim sr As ScreenResult = App.MainForm.OpenDialog(GetType(TaxEmploymentStockOption_NonUS.Editor.Configuration), New TaxEmploymentStockOption_NonUS.Editor.SpawnParameters With {.TaxEmploymentStockOptionID = row.Value(Fields.Grid_Columns.TaxEmploymentStockOptionID)})
-                            If CType(sr.Result, System.Windows.Forms.DialogResult) <> DialogResult.Cancel OrElse sr.HasRowVersionValidation Then
+                            If sr.Result <> DialogResult.Cancel OrElse sr.HasRowVersionValidation Then
                                 _cfg.Refresh()
                             End If
                         End If

@@ -80,13 +80,13 @@ Namespace TaxReturn_NonUSSelfEmploymentVehicle.Editor
                 ' Each flag is read only when a return ID exists, because the cache item is
                 ' Nothing otherwise.
                 If (.TaxReturnID IsNot Nothing) Then
-                    .HasTaxSelfEmploymentVehicle_NonUS = CType(SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.HASTAXSELFEMPLOYMENTVEHICLE_NONUS, True), Boolean)
+                    .HasTaxSelfEmploymentVehicle_NonUS = SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.HASTAXSELFEMPLOYMENTVEHICLE_NONUS, True)
                 End If
                 If (.TaxReturnID IsNot Nothing) Then
-                    .IsNotValidNationality = CType(SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.ISNOTVALIDNATIONALITY, True), Boolean)
+                    .IsNotValidNationality = SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.ISNOTVALIDNATIONALITY, True)
                 End If
                 If (.TaxReturnID IsNot Nothing) Then
-                    .TaxReturnStatusID_IsFinal = CType(SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.TAXRETURNSTATUSID_ISFINAL, True), Boolean)
+                    .TaxReturnStatusID_IsFinal = SCREENDATA.CACHEITEM.GetSingleValue(Of Boolean)(Global.TELRAREL.Common.DAL.Silos.TaxReturn_NonUSSelfEmploymentVehicle.Fields.TAXRETURNSTATUSID_ISFINAL, True)
                 End If
                 WFSV.IsSuppressEvents = False
                 IsDirty = False

@@ -80,7 +80,7 @@ Public Class DataBinder
             If Not SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxReturnFileYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            .NonUSTaxReturnFileYNAnswerIDComboBox.Initialize(SCREENDATA.NonUSTaxReturnFileYNAnswerIDComboBox_CACHEITEM.Data, Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnFileYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXRETURNFILEYNANSWERID, True)
 
             'get data for NonUSTaxReturnYNAnswerIDComboBox
@@ -88,7 +88,7 @@ Public Class DataBinder
             If Not SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxReturnYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            .NonUSTaxReturnYNAnswerIDComboBox.Initialize(SCREENDATA.NonUSTaxReturnYNAnswerIDComboBox_CACHEITEM.Data, Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .NonUSTaxReturnYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXRETURNYNANSWERID, True)
 
             'get data for NonUSTaxYNAnswerIDComboBox
@@ -96,7 +96,7 @@ Public Class DataBinder
             If Not SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Success Then
                 Throw New ScreenDataException(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM, False, False)
             End If
-            .NonUSTaxYNAnswerIDComboBox.Initialize(DirectCast(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Data, DataTable), Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
+            .NonUSTaxYNAnswerIDComboBox.Initialize(SCREENDATA.NonUSTaxYNAnswerIDComboBox_CACHEITEM.Data, Common.DAL.Silos.YNAnswer.Fields.YNANSWERID, Common.DAL.Silos.YNAnswer.Fields.YNANSWERNAME)
             If .TaxReturnID IsNot Nothing Then .NonUSTaxYNAnswerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.TaxReturn_NonUSTaxPaid.Fields.NONUSTAXYNANSWERID, True)
 
 

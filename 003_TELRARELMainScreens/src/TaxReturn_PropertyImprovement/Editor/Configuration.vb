@@ -43,13 +43,13 @@ Public Class Configuration
     End Property
     Friend ReadOnly Property BusinessLogic As BusinessLogic
         Get
-            Return DirectCast(_businessLogic, BusinessLogic)
+            Return _businessLogic
         End Get
     End Property
 
     Friend ReadOnly Property DataBinder As DataBinder
         Get
-            Return DirectCast(_dataBinder, DataBinder)
+            Return _dataBinder
         End Get
     End Property
 

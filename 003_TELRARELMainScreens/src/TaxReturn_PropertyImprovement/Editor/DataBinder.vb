@@ -276,7 +276,7 @@ Public Class DataBinder
         ' Validate filters have been specified
         With _cfg.Fields
             ' Both Nothing and an empty Integer? count as no property chosen.
-            If Not CType(.Main_TaxPropertyIDFilterComboBox.SelectedValue, Integer?).HasValue Then
+            If Not .Main_TaxPropertyIDFilterComboBox.SelectedValue.HasValue Then
                 Return False
             End If
         End With

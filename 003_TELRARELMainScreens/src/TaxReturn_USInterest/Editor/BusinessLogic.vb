@@ -106,7 +106,7 @@ Namespace TaxReturn_USInterest.Editor
 		Public Sub RefreshState_Grid()
 			Try
 				Dim cfg As Fields = _cfg.Fields
-				Dim screenState As State = DirectCast(GetState(), State)
+				Dim screenState As State = GetState()
 
 				cfg.Grid.ControlPermissions.ResetState()
 
@@ -272,7 +272,7 @@ Namespace TaxReturn_USInterest.Editor
 				Dim cfg As Fields = _cfg.Fields
 
 				' Cached so CurrentState returns the state used for the last permission pass.
-				_currentState = DirectCast(GetState(), State)
+				_currentState = GetState()
 
 				' Reset first so a rule that matched on an earlier pass does not linger. Several
 				' rules set the same value, and any single match is enough.

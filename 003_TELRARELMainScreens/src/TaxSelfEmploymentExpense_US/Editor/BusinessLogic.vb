@@ -293,7 +293,7 @@ Namespace TaxSelfEmploymentExpense_US.Editor
             With _cfg.Fields
                 ' OrElse keeps SelectedDataRow from being read when no type is selected; that case
                 ' and any type whose ISOTHER is not exactly True both count as "not other".
-                GetState = New State(Not .TaxSelfEmploymentExpenseID.HasValue, .TaxSelfEmploymentExpenseID.HasValue, Not .ExpenseTypeIDComboBox.SelectedValue.HasValue OrElse Not GeneralHelpers.ExactMatch(CType(.ExpenseTypeIDComboBox.SelectedDataRow, System.Data.DataRow).Field(Of Boolean)(ExpenseType.Fields.ISOTHER), True), GeneralHelpers.ExactMatch(.HasProformaData, True), GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True))
+                GetState = New State(Not .TaxSelfEmploymentExpenseID.HasValue, .TaxSelfEmploymentExpenseID.HasValue, Not .ExpenseTypeIDComboBox.SelectedValue.HasValue OrElse Not GeneralHelpers.ExactMatch(.ExpenseTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(ExpenseType.Fields.ISOTHER), True), GeneralHelpers.ExactMatch(.HasProformaData, True), GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True))
             End With
         End Function
 

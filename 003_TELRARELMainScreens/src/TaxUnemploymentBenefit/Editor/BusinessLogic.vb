@@ -348,7 +348,7 @@ Namespace TaxUnemploymentBenefit.Editor
         ' other-name box locked.
         Return New State(
           Not .TaxUnemploymentBenefitID.HasValue,
-          Not .BenefitTypeIDComboBox.SelectedValue.HasValue OrElse Not GeneralHelpers.ExactMatch(DirectCast(.BenefitTypeIDComboBox.SelectedDataRow, System.Data.DataRow).Field(Of Boolean)(DAL.Silos.BenefitType.Fields.ISOTHER), True),
+          Not .BenefitTypeIDComboBox.SelectedValue.HasValue OrElse Not GeneralHelpers.ExactMatch(.BenefitTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(DAL.Silos.BenefitType.Fields.ISOTHER), True),
           .TaxUnemploymentBenefitID.HasValue,
           GeneralHelpers.ExactMatch(.InclSpouse_IsNo, True),
           GeneralHelpers.ExactMatch(.TaxReturnStatusID_IsFinal, True)

@@ -81,7 +81,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In ProjectEfficiency_ByTeamMemberGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.ProjectEfficiency_ByTeamMemberGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
+                            Dim target = From data In ProjectEfficiency_ByTeamMemberGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.ProjectEfficiency_ByTeamMemberGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -194,7 +194,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In TimesheetKPI_SummaryGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.TimesheetKPI_SummaryGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
+                            Dim target = From data In TimesheetKPI_SummaryGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.TimesheetKPI_SummaryGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -285,7 +285,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In ProjectEfficiencyGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.ProjectEfficiencyGrid_Columns.ProjectEfficiencyID.ColumnName) = rowID Select row2
+                            Dim target = From data In ProjectEfficiencyGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.ProjectEfficiencyGrid_Columns.ProjectEfficiencyID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -379,7 +379,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In Project_DIRKPIPerformanceByTeamMemberSummaryGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
+                            Dim target = From data In Project_DIRKPIPerformanceByTeamMemberSummaryGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.Project_DIRKPIPerformanceByTeamMemberSummaryGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -467,7 +467,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In ProjectQuality_ByTeamMemberGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.ProjectQuality_ByTeamMemberGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
+                            Dim target = From data In ProjectQuality_ByTeamMemberGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.ProjectQuality_ByTeamMemberGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -556,7 +556,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In ProjectQuality_ByTeamMemberRoleGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
+                            Dim target = From data In ProjectQuality_ByTeamMemberRoleGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.ProjectQuality_ByTeamMemberRoleGrid_Columns.TeamMemberUID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection
@@ -648,7 +648,7 @@ Namespace TeamMemberPerformance.Details
 
                         If rowID.HasValue Then
                             ' Update
-                            Dim target = From data In ProjectQuality_ReportGrid_DATA.CacheItem.Data.Rows Let row2 = CType(data, DataRow) Where row2.Field(Of Integer?)(Fields.ProjectQuality_ReportGrid_Columns.ProjectQualityID.ColumnName) = rowID Select row2
+                            Dim target = From data In ProjectQuality_ReportGrid_DATA.CacheItem.Data.Rows Let row2 = data Where row2.Field(Of Integer?)(Fields.ProjectQuality_ReportGrid_Columns.ProjectQualityID.ColumnName) = rowID Select row2
 
                             If Not target.Any Then
                                 ' Add to error collection

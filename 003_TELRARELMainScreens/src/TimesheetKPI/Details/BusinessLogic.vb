@@ -399,7 +399,7 @@ Namespace TimesheetKPI.Details
 
     Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), Control), True)
+      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
