@@ -36,7 +36,7 @@ Public Class DataLayerTests
     Public Sub Save_PassesSecurityAndHandsBackTheNewKey()
         Dim result = DataLayer().Address.Save(Nothing, "Springfield", Nothing, 5, "90001", 2, 2, Nothing, "1 Main Street")
         Assert.True(result.Success, result.ExtendedErrorMessage)
-        Dim id = DirectCast(result.ReturnValue, Integer?)
+        Dim id = result.ReturnValue
         Assert.Equal("Springfield", DataLayer().Address.Get(id, 2).GetSingleValue(Of String)(Silos.Address.Fields.TOWN))
     End Sub
 
