@@ -43,13 +43,13 @@ Public Class Configuration
     End Property
     Friend ReadOnly Property BusinessLogic As BusinessLogic
         Get
-            Return DirectCast(_businessLogic, BusinessLogic)
+            Return _businessLogic
         End Get
     End Property
 
     Friend ReadOnly Property DataBinder As DataBinder
         Get
-            Return DirectCast(_dataBinder, DataBinder)
+            Return _dataBinder
         End Get
     End Property
 
@@ -84,7 +84,7 @@ Public Class Configuration
 
         ' Denied users leave before any fields, binder or handlers are created.
         If WFSV.CurrentUser.SecurityContext.GetPermissionType("TDO Submissions") = RalnoRo.WinForms.Security.PermissionType.AccessDenied Then
-            AccessDenied($"User has Access Denied permission for {"TDO Submissions"} Security Group", "You do not have permission to access to this screen")
+            AccessDenied($"User has Access Denied permission for TDO Submissions Security Group", "You do not have permission to access to this screen")
             Return
         End If
 
