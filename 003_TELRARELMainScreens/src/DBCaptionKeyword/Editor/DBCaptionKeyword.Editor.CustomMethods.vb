@@ -21,13 +21,13 @@ Namespace DBCaptionKeyword.Editor
                 ' The braces are inserted as string expressions inside the interpolation, so this
                 ' value is {SINGLENEWLINE}. The same pattern gives the surrounding braces on every
                 ' keyword below.
-                .Keyword_SingleNewLineTextBox.Value = $"{{SINGLENEWLINE}}"
-                .Keyword_DoubleNewLineTextBox.Value = $"{{DOUBLENEWLINE}}"
-                .Keyword_TripleNewLineTextBox.Value = $"{{TRIPLENEWLINE}}"
-                .Keyword_CompanyNameTextBox.Value = $"{{COMPANYNAME}}"
-                .Keyword_CompanyWebAddressTextBox.Value = $"{{COMPANYWEBADDRESS}}"
-                .Keyword_YouTextBox.Value = $"{{YOU}}"
-                .Keyword_ContactLinkTextBox.Value = $"{{CONTACTLINK}}"
+                .Keyword_SingleNewLineTextBox.Value = "{SINGLENEWLINE}"
+                .Keyword_DoubleNewLineTextBox.Value = "{DOUBLENEWLINE}"
+                .Keyword_TripleNewLineTextBox.Value = "{TRIPLENEWLINE}"
+                .Keyword_CompanyNameTextBox.Value = "{COMPANYNAME}"
+                .Keyword_CompanyWebAddressTextBox.Value = "{COMPANYWEBADDRESS}"
+                .Keyword_YouTextBox.Value = "{YOU}"
+                .Keyword_ContactLinkTextBox.Value = "{CONTACTLINK}"
                 ' These keywords are the DAL field-name constants wrapped in braces. If a constant
                 ' is renamed, the keyword shown here changes with it.
                 .Keyword_TaxYearTextBox.Value = $"{{{Common.DAL.Silos.TaxReturn.Fields.TAXYEAR}}}"
