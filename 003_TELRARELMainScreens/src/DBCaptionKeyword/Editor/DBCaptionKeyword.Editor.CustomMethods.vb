@@ -18,9 +18,7 @@ Namespace DBCaptionKeyword.Editor
 
         Friend Function PostInitialise() As TELRAREL.Common.Structures.ICustomMethodResult
             With _cfg.Fields
-                ' The braces are inserted as string expressions inside the interpolation, so this
-                ' value is {SINGLENEWLINE}. The same pattern gives the surrounding braces on every
-                ' keyword below.
+                ' Each keyword is its name in braces, e.g. {SINGLENEWLINE}.
                 .Keyword_SingleNewLineTextBox.Value = "{SINGLENEWLINE}"
                 .Keyword_DoubleNewLineTextBox.Value = "{DOUBLENEWLINE}"
                 .Keyword_TripleNewLineTextBox.Value = "{TRIPLENEWLINE}"
