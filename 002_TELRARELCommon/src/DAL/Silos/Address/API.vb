@@ -94,9 +94,9 @@ Namespace DAL.Silos.Address
                 If addressItem.MasterData Is Nothing Then
                     ' The current tick count becomes the new item's cache ID.
                     addressItem.CacheItemID = Date.Now.Ticks
-                    addressItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16724)
-                    addressItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16724)
-                    addressItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16724)
+                    addressItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetAddress)
+                    addressItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetAddress)
+                    addressItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetAddress)
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
@@ -307,7 +307,7 @@ Namespace DAL.Silos.Address
                         cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16727),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveAddress),
                             .CommandText = result.ProcName
                         }
                         cmd.Parameters.AddRange(params.ToArray)

@@ -85,9 +85,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17790)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17790)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17790)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetAffiliation)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetAffiliation)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetAffiliation)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -181,7 +181,7 @@ Public Class API
                 End If
                 Dim cmd As New SqlCommand With {.Connection = cn.Conn,
                                                 .CommandType = CommandType.StoredProcedure,
-                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17807),
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveAffiliation),
                                                 .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -236,7 +236,7 @@ Public Class API
                 End If
                 Dim cmd As New SqlCommand With {.Connection = cn.Conn,
                                                 .CommandType = CommandType.StoredProcedure,
-                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17780),
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteAffiliation),
                                                 .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()

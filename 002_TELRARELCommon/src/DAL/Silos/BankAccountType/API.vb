@@ -91,9 +91,9 @@ Public Class API
             If ci.MasterData Is Nothing Then
                 ' The current tick count becomes the entry ID that CacheExists looks up.
                 ci.CacheItemID = Date.Now.Ticks
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16545)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16545)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(16545)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBankAccountType)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBankAccountType)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBankAccountType)
 
                 Dim conn As New Framework.Connection
                 Dim sqlComm As Microsoft.Data.SqlClient.SqlCommand

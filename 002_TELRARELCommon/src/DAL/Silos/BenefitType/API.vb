@@ -88,9 +88,9 @@ Public Class API
             If ci.MasterData Is Nothing Then
                 ' The tick count at load becomes the entry ID checked by CacheExists.
                 ci.CacheItemID = Date.Now.Ticks
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19855)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19855)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(19855)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBenefitType)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBenefitType)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBenefitType)
 
                 Dim conn As New Framework.Connection
                 Dim sqlComm As Microsoft.Data.SqlClient.SqlCommand

@@ -91,9 +91,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19856)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19856)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19856)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetBusinessActivity)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetBusinessActivity)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetBusinessActivity)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

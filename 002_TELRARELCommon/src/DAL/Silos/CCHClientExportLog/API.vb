@@ -103,9 +103,9 @@ Public Class API
 			If RetCacheItem.MasterData Is Nothing Then
 				'4.1. STORED PROCEDURE - create a new cache item with it's new unique ID
 				RetCacheItem.CacheItemID = Date.Now.Ticks
-				RetCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19936)
-				RetCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19936)
-				RetCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19936)
+				RetCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCCHClientExportLog)
+				RetCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCCHClientExportLog)
+				RetCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCCHClientExportLog)
 
 				Dim conn As New Connection
 				Dim cmd As SqlCommand
@@ -239,7 +239,7 @@ Public Class API
 				cmd = New SqlCommand With {
 					.Connection = conn.Conn,
 					.CommandType = System.Data.CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19912),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCCHClientExportLog),
 					.CommandText = retProcResult.ProcName
 				}
 				'3. Add the input parameters from the new procResult

@@ -61,9 +61,9 @@ Namespace DAL.Silos.CCHClientExportLog_EmailNotificationList
                 If result.MasterData Is Nothing Then
                     ' The load time in ticks is the id that CacheExists looks up.
                     result.CacheItemID = DateTime.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19918)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19918)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19918)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCCHClientExportLog_EmailNotificationList)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCCHClientExportLog_EmailNotificationList)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCCHClientExportLog_EmailNotificationList)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

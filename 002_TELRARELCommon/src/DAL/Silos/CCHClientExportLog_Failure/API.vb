@@ -68,7 +68,7 @@ Namespace DAL.Silos.CCHClientExportLog_Failure
 
                         cmd.Connection = conn.Conn
                         cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19970%)
+                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessCCHClientExportLog_Failure)
                         cmd.CommandText = result.ProcName
                         cmd.Parameters.AddRange(parameters.ToArray)
                         ' Attached before ExecuteNonQuery so PRINT output and low-severity

@@ -77,7 +77,7 @@ Public Class API
 
                 cmd.Connection = cn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19956)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHClientExportLog_NotificationEmailSent)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(sqlParams.ToArray)
 

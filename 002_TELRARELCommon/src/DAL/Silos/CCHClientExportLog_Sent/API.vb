@@ -77,7 +77,7 @@ Public Class API
 
                 cmd.Connection = cn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19971)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHClientExportLog_Sent)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(sqlParams.ToArray)
 

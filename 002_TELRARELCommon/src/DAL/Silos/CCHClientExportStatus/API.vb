@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19935)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19935)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19935)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetCCHClientExportStatus)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetCCHClientExportStatus)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetCCHClientExportStatus)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

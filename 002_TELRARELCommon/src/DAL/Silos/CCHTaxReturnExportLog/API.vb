@@ -121,9 +121,9 @@ Public Class API
 				ret.CacheItemID = Date.Now.Ticks
 				' Timeout, expiry and row limit are read per call, so changes to the stored
 				' settings apply to the next fetch.
-				ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19937)
-				ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19937)	  'Uses the default entry in the _usp_BCP_GetProcsCacheInfo stored proc
-				ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(19937)					  'Uses the default entry in the _usp_BCP_GetProcsCacheInfo stored proc
+				ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetCCHTaxReturnExportLog)
+				ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetCCHTaxReturnExportLog)	  'Uses the default entry in the _usp_BCP_GetProcsCacheInfo stored proc
+				ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetCCHTaxReturnExportLog)					  'Uses the default entry in the _usp_BCP_GetProcsCacheInfo stored proc
 
 				Dim conn = New Connection     'Use default constructor because ASPNet OAM lookup app settings conn str in the web.config
 				Dim cmd As SqlCommand
@@ -225,7 +225,7 @@ Public Class API
 
 				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-				cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19907), .CommandText = ret.ProcName}
+				cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveCCHTaxReturnExportLog), .CommandText = ret.ProcName}
 				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()

@@ -57,9 +57,9 @@ Public Class API
             If cacheItem.MasterData Is Nothing Then
                 ' IDs come from the clock, so two loads in the same tick share an ID.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19914)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19914)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19914)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCCHTaxReturnExportLog_EmailNotificationList)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCCHTaxReturnExportLog_EmailNotificationList)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCCHTaxReturnExportLog_EmailNotificationList)
                 Dim conn = New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -61,7 +61,7 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19972)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Failure)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
 

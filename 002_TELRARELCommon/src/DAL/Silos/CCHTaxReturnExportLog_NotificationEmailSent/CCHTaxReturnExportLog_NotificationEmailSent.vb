@@ -70,7 +70,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_NotificationEmailSent
 
                cmd.Connection = conn.Conn
                cmd.CommandType = CommandType.StoredProcedure
-               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19957)
+               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_NotificationEmailSent)
                cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(Params.ToArray)
 

@@ -67,7 +67,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
 
                cmd.Connection = conn.Conn
                cmd.CommandType = CommandType.StoredProcedure
-               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19973)
+               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Sent)
                cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(Params.ToArray)
 

@@ -97,11 +97,11 @@ Namespace DAL.Silos.CCHTaxReturnField
                     si.CacheItemID = DateTime.Now.Ticks
 
                     ' query db
-                    si.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19871)
+                    si.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCCHTaxReturnField)
                     ' Timeout, expiry and row cap share one lookup key. Save and Delete use their
                     ' own keys.
-                    si.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19871)
-                    si.MaxRows = RENNONOR.DataLayer.GetMaxRows(19871)
+                    si.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCCHTaxReturnField)
+                    si.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCCHTaxReturnField)
                     conn = New Framework.Connection
 
                     Dim cmd As SqlCommand
@@ -241,7 +241,7 @@ Namespace DAL.Silos.CCHTaxReturnField
 
                         cmd = New SqlCommand With {.Connection = conn.Conn}
                         cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19872)
+                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCCHTaxReturnField)
                         cmd.CommandText = pr.ProcName
                         cmd.Parameters.AddRange(params.ToArray)
                         cmd.ExecuteNonQuery()
@@ -312,7 +312,7 @@ Namespace DAL.Silos.CCHTaxReturnField
 
                         cmd = New SqlCommand With {.Connection = conn.Conn}
                         cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19869)
+                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCCHTaxReturnField)
                         cmd.CommandText = pr.ProcName
                         cmd.Parameters.AddRange(params.ToArray)
                         cmd.ExecuteNonQuery()

@@ -67,7 +67,7 @@ Namespace DAL.Silos.CCHTaxReturnImport
                     command = New SqlCommand With
                         {.Connection = conn.Conn,
                          .CommandType = CommandType.StoredProcedure,
-                         .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19861),
+                         .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveCCHTaxReturnImport),
                          .CommandText = procResult.ProcName}
                     command.Parameters.AddRange(sprocParams.ToArray)
                     command.ExecuteNonQuery()

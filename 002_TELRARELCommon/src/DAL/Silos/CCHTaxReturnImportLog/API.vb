@@ -123,9 +123,9 @@ Namespace DAL.Silos.CCHTaxReturnImportLog
 
           ' set cache item properties
           resultItem.CacheItemID = Date.Now.Ticks
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19874)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19874)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19874)
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetCCHTaxReturnImportLog)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetCCHTaxReturnImportLog)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetCCHTaxReturnImportLog)
 
           ' if we don't have a suitable cache item, go get it now
           Dim dbConn As New Connection
@@ -250,7 +250,7 @@ Namespace DAL.Silos.CCHTaxReturnImportLog
             Throw New Exception(dbConn.ConnectionError)
           End If
 
-          cmdSave = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19864), .CommandText = result.ProcName}
+          cmdSave = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveCCHTaxReturnImportLog), .CommandText = result.ProcName}
           cmdSave.Parameters.AddRange(params.ToArray)
           cmdSave.ExecuteNonQuery()
 

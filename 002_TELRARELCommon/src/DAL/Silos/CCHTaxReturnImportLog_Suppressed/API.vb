@@ -63,7 +63,7 @@ Namespace DAL.Silos.CCHTaxReturnImportLog_Suppressed
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     command.Connection = conn.Conn
                     command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20038)
+                    command.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHTaxReturnImportLog_Suppressed)
                     command.CommandText = procResult.ProcName
                     command.Parameters.AddRange(sprocParams.ToArray)
                     ' Attached before execution so messages raised while the procedure runs are

@@ -72,12 +72,12 @@ Public Class API
                 ' This ticks value is the ID that CacheExists looks up.
                 newCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Apply Query Timeout 
-                newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19868)
+                newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetCCHTaxReturnWorksheetSection)
                 ' Apply Cache Expiry Minutes 
-                Dim tmpCacheExpiryMins As Integer? = RENNONOR.DataLayer.GetCacheExpiryMins(19868)
+                Dim tmpCacheExpiryMins As Integer? = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetCCHTaxReturnWorksheetSection)
                 newCacheItem.CacheExpiryMins = tmpCacheExpiryMins
                 ' Cater for global max rows only if not set at the cache collection level 
-                newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19868)
+                newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetCCHTaxReturnWorksheetSection)
 
                 Dim conn As New Connection
                 Dim sqlCommand As SqlClient.SqlCommand
@@ -182,7 +182,7 @@ Public Class API
                 sqlCommand = New SqlClient.SqlCommand() With { _
                     .Connection = conn.Conn, _
                     .CommandType = CommandType.StoredProcedure, _
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19873), _
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveCCHTaxReturnWorksheetSection), _
                     .CommandText = newProcResult.ProcName _
                 }
                 sqlCommand.Parameters.AddRange(sqlParameters.ToArray)
@@ -237,7 +237,7 @@ Public Class API
                 sqlCommand = New SqlClient.SqlCommand() With { _
                     .Connection = conn.Conn, _
                     .CommandType = CommandType.StoredProcedure, _
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19870), _
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteCCHTaxReturnWorksheetSection), _
                     .CommandText = newProcResult.ProcName _
                 }
                 sqlCommand.Parameters.AddRange(sqlParameters.ToArray)

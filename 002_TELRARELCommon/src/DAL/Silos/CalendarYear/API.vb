@@ -205,9 +205,9 @@ Namespace DAL.Silos.CalendarYear
           ' then return False for it.
           ReturnItem.CacheItemID = DateTime.Now.Ticks
 
-          ReturnItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16712)
-          ReturnItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16712)
-          ReturnItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16712)
+          ReturnItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCalendarYear)
+          ReturnItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCalendarYear)
+          ReturnItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCalendarYear)
 
           Dim dbConnection As New Framework.Connection
           Dim dbCommand As SqlClient.SqlCommand

@@ -115,9 +115,9 @@ ParamsFoundInCache:
           'Set the cache id and lifetime
           ci.CacheItemID = Date.Now.Ticks
           ' The same key is used for the timeout, expiry and row-limit lookups.
-          ci.QueryTimeout = DataLayer.GetQueryTimeout(18838)
-          ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18838)
-          ci.MaxRows = DataLayer.GetMaxRows(18838)
+          ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCanadianTFSAType)
+          ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCanadianTFSAType)
+          ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCanadianTFSAType)
 
           'Run the stored proc and cache the resulting table if nothing has been retrieved from cache
           Dim conn As New Connection

@@ -72,9 +72,9 @@ Namespace DAL.Silos.ChangeLog
                 'populate the master data if cache item is empty
                 If itm.MasterData Is Nothing Then
                     itm.CacheItemID = Date.Now.Ticks
-                    itm.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16768)
-                    itm.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16768)
-                    itm.MaxRows = RENNONOR.DataLayer.GetMaxRows(16768)
+                    itm.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetChangeLog)
+                    itm.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetChangeLog)
+                    itm.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetChangeLog)
 
                     Dim conn As Connection = New Connection
                     Dim cmd As SqlCommand
@@ -213,7 +213,7 @@ Namespace DAL.Silos.ChangeLog
                                          _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'create command
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16773), .CommandText = pr.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveChangeLog), .CommandText = pr.ProcName}
                     cmd.Parameters.AddRange(Parameters.ToArray)
                     cmd.ExecuteNonQuery()
 

@@ -61,9 +61,9 @@ Namespace DAL.Silos.ChangeLogType
                     ' Reached only on a cache miss. The ID and the three settings are read once
                     ' per load and stay with the cached item.
                     newCacheItem.CacheItemID = Date.Now.Ticks
-                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16770)
-                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16770)
-                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16770)
+                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetChangeLogType)
+                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetChangeLogType)
+                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetChangeLogType)
 
                     Dim conn As Connection = New Connection
                     Dim cmd As SqlCommand

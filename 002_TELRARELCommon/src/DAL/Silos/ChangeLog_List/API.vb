@@ -71,9 +71,9 @@ Namespace DAL.Silos.ChangeLog_List
                 ' Cached entries always carry MasterData, so only a fresh item loads here.
                 If item.MasterData Is Nothing Then
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16769)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16769)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16769)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetChangeLog_List)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetChangeLog_List)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetChangeLog_List)
                     Dim cn As New Connection
                     Dim cmd As Microsoft.Data.SqlClient.SqlCommand
                     Dim dta As New Microsoft.Data.SqlClient.SqlDataAdapter

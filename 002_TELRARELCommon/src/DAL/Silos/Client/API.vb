@@ -70,9 +70,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' Did not find the base record in the cache so we need to query the database
                 item.CacheItemID = DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18068)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18068)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18068)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetClient)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetClient)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetClient)
                 Dim db As New Connection
                 Dim sqlCmd As SqlCommand
                 Dim sqlDa As New SqlDataAdapter
@@ -258,7 +258,7 @@ Public Class API
                 sqlCmd = New SqlCommand With {
                     .Connection = db.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18079),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveClient),
                     .CommandText = result.ProcName
                 }
 
@@ -327,7 +327,7 @@ Public Class API
                 sqlCmd = New SqlCommand With {
                     .Connection = db.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18081),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteClient),
                     .CommandText = result.ProcName
                 }
 

@@ -113,9 +113,9 @@ Namespace DAL.Silos.ClientExtensionType_List
                 If item.MasterData Is Nothing Then
                     ' The tick count of the fill start becomes the id that CacheExists looks up.
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18055)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18055)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18055)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientExtensionType_List)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientExtensionType_List)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientExtensionType_List)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim comm As SqlClient.SqlCommand

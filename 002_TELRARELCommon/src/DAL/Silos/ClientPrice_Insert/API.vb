@@ -62,7 +62,7 @@ Public Class API
                 ' Create Command
                 cmd.Connection = connection.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18647)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_Insert)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
                 ' The handler is attached before ExecuteNonQuery so messages the procedure raises

@@ -115,9 +115,9 @@ Public Class API
                 CacheItem.CacheItemID = DateTime.Now.Ticks
                 ' These settings are read on every database hit, so a changed value applies to the
                 ' next load.
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18653)
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18653)  
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18653)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPrice_List)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice_List)  
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice_List)
 
 #Region "Open Connection"
                 Dim connection As New Connection

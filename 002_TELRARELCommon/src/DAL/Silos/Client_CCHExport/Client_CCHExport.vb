@@ -91,9 +91,9 @@ Public Class API
             If lCacheItem.MasterData Is Nothing Then
 
                 lCacheItem.CacheItemID = DateTime.Now.Ticks
-                lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19969)
-                lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19969)
-                lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19969)
+                lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_CCHExport)
+                lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_CCHExport)
+                lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_CCHExport)
 
                 '-------------------------------------------------------------
                 '-- Go get the data...

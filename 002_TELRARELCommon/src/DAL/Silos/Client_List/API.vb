@@ -110,9 +110,9 @@ Public Class API
 
 				' Set basic properties
 				item.CacheItemID = Date.Now.Ticks
-				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18070)
-				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18070)
-				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18070)
+				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_List)
+				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_List)
+				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_List)
 
 				' Database fetch new data
 				' create the connection

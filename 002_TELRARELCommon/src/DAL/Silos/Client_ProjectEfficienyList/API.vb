@@ -101,9 +101,9 @@ Public Class API
                 With result
                     ' All three settings use the same key, so change it in all three places
                     ' together.
-                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21576)
-                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21576)
-                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(21576)
+                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_ProjectEfficienyList)
+                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_ProjectEfficienyList)
+                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_ProjectEfficienyList)
                 End With
 
                 ' run sp code

@@ -82,9 +82,9 @@ Public Class API
                 With result
                     ' All three settings use the same key, which differs from the one Execute
                     ' uses.
-                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19917)
-                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19917)
-                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(19917)
+                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_ReadyToSendToCCH)
+                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_ReadyToSendToCCH)
+                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_ReadyToSendToCCH)
                 End With
 
                 ' run sp code
@@ -196,7 +196,7 @@ Public Class API
                 DatabaseCommand.Connection = DatabaseConnection.Conn
                 DatabaseCommand.CommandType = CommandType.StoredProcedure
                 ' The same key is used for the web cache timestamp saved after the proc runs.
-                DatabaseCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18076)
+                DatabaseCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_ReadyToSendToCCH)
                 DatabaseCommand.CommandText = result.ProcName
                 DatabaseCommand.Parameters.AddRange(pList.ToArray)
 

@@ -85,9 +85,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18071)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18071)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18071)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetClient_Search)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetClient_Search)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetClient_Search)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19031)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19031)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19031)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetClient_TaxReturnReminderList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetClient_TaxReturnReminderList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetClient_TaxReturnReminderList)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -76,7 +76,7 @@ Namespace DAL.Silos.Client_TeamMember
           End If
           cmd.Connection = con.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=19959)
+          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=Constants.Enums.DBProcData.usp_ProcessClient_TeamMember)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(params.ToArray)
           ' Attached before execution so messages raised during the call are captured; the handler

@@ -89,9 +89,9 @@ Namespace DAL.Silos.Client_TeamMemberList
         If result.MasterData Is Nothing Then
           ' The current time in ticks becomes the id that CacheExists looks up.
           result.CacheItemID = Date.Now.Ticks
-          result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=19958)
-          result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(id:=19958)
-          result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(id:=19958)
+          result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=Constants.Enums.DBProcData.usp_GetClient_TeamMemberList)
+          result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(id:=Constants.Enums.DBProcData.usp_GetClient_TeamMemberList)
+          result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(id:=Constants.Enums.DBProcData.usp_GetClient_TeamMemberList)
           Dim con As New Framework.Connection
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable

@@ -96,7 +96,7 @@ Public Class API
                 cmd.Connection = conn.Conn
 
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18078)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessClient_UpdateName)
                 cmd.CommandText = pr.ProcName
                 cmd.Parameters.AddRange(sqlParams.ToArray)
 

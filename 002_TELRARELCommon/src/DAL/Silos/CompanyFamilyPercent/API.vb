@@ -89,9 +89,9 @@ Public Class API
 
                 ' Ticks act as the cache id; two loads in the same tick share one id.
                 resultItem.CacheItemID = Date.Now.Ticks
-                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18839)
-                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18839)
-                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18839)
+                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCompanyFamilyPercent)
+                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCompanyFamilyPercent)
+                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCompanyFamilyPercent)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

@@ -77,7 +77,7 @@ Partial Public Class API
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16507), .CommandText = result.ProcName}
+                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_SaveConfig), .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
 

@@ -80,7 +80,7 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
                     sqlComm.CommandType = CommandType.StoredProcedure
 
                     ' set timeout
-                    sqlComm.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21967)
+                    sqlComm.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
 
                     ' S.P name
                     sqlComm.CommandText = procResult.ProcName

@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19722)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19722)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19722)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_GetConfig_Deployment)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_System_GetConfig_Deployment)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_System_GetConfig_Deployment)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -75,7 +75,7 @@ Public Class API
         End If
         sqlCommand.Connection = conn.Conn
         sqlCommand.CommandType = CommandType.StoredProcedure
-        sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17757)
+        sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsTaxReturnConfirmNotification)
         sqlCommand.CommandText = procResult.ProcName
         sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
         ' The handler is attached before running the procedure so every message it raises is

@@ -60,7 +60,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16533)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_ProcessConfig_ReSetIsDeploymentInProgress)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20865)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20865)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(20865)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_GetConfig_WebStatus)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_System_GetConfig_WebStatus)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_System_GetConfig_WebStatus)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -59,7 +59,7 @@ Namespace DAL.Silos.Country
               Throw New Exception(sqlDbConn.ConnectionError)
             End If
 
-            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16683), .CommandText = oResult.ProcName}
+            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCountry), .CommandText = oResult.ProcName}
 
             'Add the SQL Parameters to the SQL Command
             sqlCmd.Parameters.AddRange(sqlParams.ToArray)

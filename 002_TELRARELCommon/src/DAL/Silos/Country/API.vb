@@ -112,9 +112,9 @@ Public Class API
 
         ' The tick count becomes the ID that CacheExists looks up.
         newLookup.CacheItemID = DateTime.Now.Ticks
-        newLookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16683)
-        newLookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16683)
-        newLookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(16683)
+        newLookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCountry)
+        newLookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCountry)
+        newLookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCountry)
 
         Dim dbConnection As New Connection
         Dim command As SqlCommand

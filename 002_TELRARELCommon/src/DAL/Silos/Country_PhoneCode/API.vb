@@ -87,9 +87,9 @@ Public Class API
 
         ' The tick count becomes the ID that CacheExists looks up.
         newLookup.CacheItemID = DateTime.Now.Ticks
-        newLookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18861)
-        newLookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18861)
-        newLookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(18861)
+        newLookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCountry_PhoneCode)
+        newLookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCountry_PhoneCode)
+        newLookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCountry_PhoneCode)
 
         Dim dbConnection As New Connection
         Dim command As SqlCommand

@@ -91,9 +91,9 @@ Public Class API
                 ' The load time in ticks doubles as the cache id. Two loads in the same tick would
                 ' share an id, and CacheExists then returns False for it.
                 ret.CacheItemID = DateTime.Now.Ticks
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16637)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16637)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(16637)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCurrency)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCurrency)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCurrency)
                 Dim connObject As New TELRAREL.Common.DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter

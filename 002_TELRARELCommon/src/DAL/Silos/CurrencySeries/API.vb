@@ -98,9 +98,9 @@ Namespace DAL.Silos.CurrencySeries
         If oCacheItem.MasterData Is Nothing Then 'No matching cache item exists
           ' Time-based ID, the value CacheExists looks up.
           oCacheItem.CacheItemID = Date.Now.Ticks
-          oCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21406)
-          oCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21406)
-          oCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21406)
+          oCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCurrencySeries)
+          oCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCurrencySeries)
+          oCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCurrencySeries)
 
           'EXECUTE
 
@@ -218,7 +218,7 @@ Namespace DAL.Silos.CurrencySeries
             oSqlCommand = New SqlCommand With {
                 .Connection = oConnection.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21408),
+                .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCurrencySeries),
                 .CommandText = oProcResult.ProcName
               }
             oSqlCommand.Parameters.AddRange(params.ToArray)
@@ -289,7 +289,7 @@ Namespace DAL.Silos.CurrencySeries
             Dim oSqlCommand As New SqlCommand With {
                 .Connection = oConnection.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21404),
+                .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCurrencySeries),
                 .CommandText = oProcResult.ProcName
               }
             oSqlCommand.Parameters.AddRange(params.ToArray)

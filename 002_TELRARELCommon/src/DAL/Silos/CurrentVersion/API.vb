@@ -55,9 +55,9 @@ Public Class API
                 ' The load time in ticks doubles as the cache id, and CacheExists relies on it
                 ' being unique.
                 ret.CacheItemID = DateTime.Now.Ticks
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16471)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16471)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(16471)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
                 Dim connObject As New TELRAREL.Common.DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter
@@ -145,7 +145,7 @@ Public Class API
                     command = New SqlClient.SqlCommand
                     command.Connection = connObject.Conn
                     command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16508)
+                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveCurrentVersion)
                     command.CommandText = ret.ProcName
                     command.Parameters.AddRange(paramList.ToArray())
                     command.ExecuteNonQuery()

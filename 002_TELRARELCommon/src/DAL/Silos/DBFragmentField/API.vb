@@ -107,9 +107,9 @@ Namespace DAL.Silos.DBFragmentField
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all looked up with the same key, so they
                     ' change together for this proc.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19822) 'usp_GetDBFragmentField
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19822) 'usp_GetDBFragmentField
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19822) 'usp_GetDBFragmentField
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBFragmentField) 'usp_GetDBFragmentField
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBFragmentField) 'usp_GetDBFragmentField
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBFragmentField) 'usp_GetDBFragmentField
 
                     Dim dalConnection As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
@@ -234,7 +234,7 @@ Namespace DAL.Silos.DBFragmentField
                         cmd = New SqlClient.SqlCommand() With {
                             .Connection = dalConnection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19823), 'usp_SaveDBFragmentField
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDBFragmentField), 'usp_SaveDBFragmentField
                             .CommandText = procResult.ProcName
                         }
 

@@ -60,7 +60,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20886)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_ProcessDBScheduleJob_ClearBlockedUntilDateTime)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

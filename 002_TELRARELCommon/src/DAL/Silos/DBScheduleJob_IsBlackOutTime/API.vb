@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21595)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21595)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21595)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_GetDBScheduleJob_IsBlackOutTime)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_System_GetDBScheduleJob_IsBlackOutTime)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_System_GetDBScheduleJob_IsBlackOutTime)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -61,7 +61,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16536)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_ProcessDBSchedule_Immediate)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

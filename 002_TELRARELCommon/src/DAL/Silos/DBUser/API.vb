@@ -75,9 +75,9 @@ Namespace DAL.Silos.DBUser
                 If resultItem.MasterData Is Nothing Then
                     ' The ID comes from the clock tick count, so IDs grow with creation time.
                     resultItem.CacheItemID = Now().Ticks
-                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16494)
-                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16494)
-                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16494)
+                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_GetDBUser)
+                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_Permissions_GetDBUser)
+                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_Permissions_GetDBUser)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand
@@ -227,7 +227,7 @@ Namespace DAL.Silos.DBUser
                     Dim cm As New SqlCommand With {
                         .Connection = cn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16503),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_SaveDBUser),
                         .CommandText = SaveProcresult_.ProcName
                     }
                     cm.Parameters.AddRange(SQLParameters.ToArray)
@@ -287,7 +287,7 @@ Namespace DAL.Silos.DBUser
                     Dim cm As New SqlCommand With {
                         .Connection = cn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16541),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_DeleteDBUser),
                         .CommandText = DeleteProcresult_.ProcName
                     }
                     cm.Parameters.AddRange(SQLParameters.ToArray)

@@ -62,9 +62,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16497)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16497)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16497)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_GetDBUserRole)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_Permissions_GetDBUserRole)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_Permissions_GetDBUserRole)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -159,7 +159,7 @@ Public Class API
                 End If
                 Dim cmd As New SqlCommand With {.Connection = cn.Conn,
                                                 .CommandType = CommandType.StoredProcedure,
-                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16504),
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_SaveDBUserRole),
                                                 .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -213,7 +213,7 @@ Public Class API
                 End If
                 Dim cmd As New SqlCommand With {.Connection = cn.Conn,
                                                 .CommandType = CommandType.StoredProcedure,
-                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16542),
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_DeleteDBUserRole),
                                                 .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()

@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16498)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16498)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16498)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -175,7 +175,7 @@ Public Class API
                 End If
                 Dim cmd As New SqlCommand With {.Connection = cn.Conn,
                                                 .CommandType = CommandType.StoredProcedure,
-                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16505),
+                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity),
                                                 .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()

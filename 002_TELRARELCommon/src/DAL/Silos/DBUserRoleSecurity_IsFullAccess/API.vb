@@ -71,9 +71,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18006)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18006)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18006)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

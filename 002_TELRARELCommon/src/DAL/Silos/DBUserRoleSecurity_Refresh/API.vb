@@ -60,7 +60,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18362)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_ProcessDBUserRoleSecurity_Refresh)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

@@ -76,9 +76,9 @@ Namespace DAL.Silos.DBUserTeamRole
 
 					' Creation ticks serve as the id that CacheExists looks up.
 					result.CacheItemID = Date.Now.Ticks
-					result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17792)
-					result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17792)
-					result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17792)
+					result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetDBUserTeamRole)
+					result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetDBUserTeamRole)
+					result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetDBUserTeamRole)
 
 					Dim db As New Connection
 					Dim cmd As SqlCommand = Nothing
@@ -187,7 +187,7 @@ Namespace DAL.Silos.DBUserTeamRole
 
 					If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
 
-					cmd = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17809), .CommandText = result.ProcName}
+					cmd = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveDBUserTeamRole), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
@@ -248,7 +248,7 @@ Namespace DAL.Silos.DBUserTeamRole
 
 					If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
 
-					Dim cmd As SqlCommand = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17782), .CommandText = result.ProcName}
+					Dim cmd As SqlCommand = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteDBUserTeamRole), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 

@@ -60,7 +60,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(21251))
+                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_ProcessDBUser_DeleteIsNotVerified))
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

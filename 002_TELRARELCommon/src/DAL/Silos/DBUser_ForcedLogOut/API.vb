@@ -86,9 +86,9 @@ Public Class API
         ' The tick count becomes the id checked by the CacheExists indexer.
         cacheItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap are looked up with the same key; keep the three in step.
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18348)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18348)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18348)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
 
         Dim dbConn As New Framework.Connection
         Dim sqlCmd As SqlCommand

@@ -90,9 +90,9 @@ Public Class API
 
         cacheItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap use the same key; keep the three in step.
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18084)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18084)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18084)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBUser_Internal)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_Internal)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_Internal)
 
         Dim dbConn As New Framework.Connection
         Dim sqlCmd As SqlCommand

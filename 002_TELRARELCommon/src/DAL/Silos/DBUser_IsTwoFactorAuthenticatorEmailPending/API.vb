@@ -78,9 +78,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21752)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21752)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21752)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_GetDBUser_IsTwoFactorAuthenticatorEmailPending)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_Permissions_GetDBUser_IsTwoFactorAuthenticatorEmailPending)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_Permissions_GetDBUser_IsTwoFactorAuthenticatorEmailPending)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -104,9 +104,9 @@ Namespace DAL.Silos.DBUser_List
                     cacheItemResult.CacheItemID = DateTime.Now.Ticks
                     ' The same key drives the timeout, the expiry and the row cap for this
                     ' procedure.
-                    cacheItemResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17101)
-                    cacheItemResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17101)
-                    cacheItemResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(17101)
+                    cacheItemResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
+                    cacheItemResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
+                    cacheItemResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
                     Dim dbConnection As New Connection
                     Dim dataAdapter As New SqlDataAdapter()
 

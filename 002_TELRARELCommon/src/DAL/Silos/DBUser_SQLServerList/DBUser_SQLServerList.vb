@@ -75,9 +75,9 @@ Public Class API
 
                 ' The tick count becomes the id that CacheExists looks up.
                 currentCacheItem.CacheItemID = Date.Now.Ticks
-                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21250)
-                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21250)
-                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(21250)
+                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_SQLServerList)
+                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_SQLServerList)
+                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_SQLServerList)
 
                 'create the database connection
                 Using dbConn As New Connection

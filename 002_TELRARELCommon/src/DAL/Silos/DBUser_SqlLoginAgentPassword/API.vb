@@ -50,7 +50,7 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 					CM.CommandType = CommandType.StoredProcedure
 					' The same value is passed to DBWebCacheExpiry.Save below. Keep the two in
 					' step.
-					CM.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18359)
+					CM.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
 					CM.CommandText = result.ProcName
 					CM.Parameters.AddRange(parameters.ToArray())
 					

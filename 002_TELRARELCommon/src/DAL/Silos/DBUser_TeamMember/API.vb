@@ -69,7 +69,7 @@ Namespace DAL.Silos.DBUser_TeamMember
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19979)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessDBUser_TeamMember)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(arrParams.ToArray)
 

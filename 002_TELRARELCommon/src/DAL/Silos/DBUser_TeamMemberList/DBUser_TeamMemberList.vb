@@ -76,9 +76,9 @@ Public Class API
 
                 ' The tick count becomes the id that CacheExists looks up.
                 currentCacheItem.CacheItemID = Date.Now.Ticks
-                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19978)
-                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19978)
-                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19978)
+                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBUser_TeamMemberList)
+                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_TeamMemberList)
+                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_TeamMemberList)
 
                 'create the database connection
                 Using dbConn As New Connection

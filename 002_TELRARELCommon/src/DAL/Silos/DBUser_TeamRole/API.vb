@@ -76,9 +76,9 @@ Namespace DAL.Silos.DBUser_TeamRole
 				If cacheItem.MasterData Is Nothing Then
 					' Ids come from clock ticks, so two misses in the same tick share an id.
 					cacheItem.CacheItemID = Date.Now.Ticks
-					cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17885)
-					cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17885)
-					cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17885)
+					cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBUser_TeamRole)
+					cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_TeamRole)
+					cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_TeamRole)
 
 					Dim conn As New Framework.Connection()
 					Dim sqlCmd As SqlClient.SqlCommand

@@ -67,7 +67,7 @@ Namespace DAL.Silos.DBUser_TwoFactorAccessCodeRequest
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					' The same setting key drives the timeout and the expiry mark saved below.
-					cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21755)
+					cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_TwoFactorAccessCodeRequest)
 					cmd.CommandText = ProcResult.ProcName
 					cmd.Parameters.AddRange(cmdParams.ToArray())
 

@@ -62,7 +62,7 @@ Public Class API
 
                 Cmd.Connection = conn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
-                Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19987)
+                Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessEngagementLetter_Declined)
                 Cmd.CommandText = proc.ProcName
                 Cmd.Parameters.AddRange(Params.ToArray)
                 AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

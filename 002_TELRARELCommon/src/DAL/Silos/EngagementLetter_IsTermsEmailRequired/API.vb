@@ -48,9 +48,9 @@ Public Class API
             If CacheItem.MasterData Is Nothing Then
                 'CacheItem does not exist so go get the data
                 CacheItem.CacheItemID = Date.Now.Ticks
-                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20128)
-                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20128)
-                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20128)
+                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEngagementLetter_IsTermsEmailRequired)
+                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEngagementLetter_IsTermsEmailRequired)
+                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEngagementLetter_IsTermsEmailRequired)
 
                 Dim conn As New Connection
                 Dim Cmd As SqlCommand

@@ -83,9 +83,9 @@ Public Class API
                 'CacheItem does not exist so go get the data
                 CacheItem.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are all read with the same key.
-                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19258)
-                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19258)
-                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19258)
+                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEngagementLetter_List)
+                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEngagementLetter_List)
+                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEngagementLetter_List)
 
                 Dim conn As New Connection
                 Dim Cmd As SqlCommand

@@ -82,7 +82,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18684)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessEngagementLetter_ReadyToSend)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(Parameters.ToArray)
 

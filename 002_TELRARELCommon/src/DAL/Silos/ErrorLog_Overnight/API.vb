@@ -60,7 +60,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(20070))
+                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_ProcessErrorLog_Overnight))
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

@@ -86,9 +86,9 @@ Namespace DAL.Silos.ExchangeRate
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row cap all come from the data layer settings under the
 					' same key.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16739)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16739)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16739)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRate)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRate)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRate)
 
 					Dim conn As New DAL.Framework.Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand
@@ -206,7 +206,7 @@ Namespace DAL.Silos.ExchangeRate
 					cmd = New Microsoft.Data.SqlClient.SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16760),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveExchangeRate),
 						.CommandText = item.ProcName
 					}
 					cmd.Parameters.AddRange(params.ToArray)
@@ -283,7 +283,7 @@ Namespace DAL.Silos.ExchangeRate
 					cmd = New Microsoft.Data.SqlClient.SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16757),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteExchangeRate),
 						.CommandText = item.ProcName
 					}
 					cmd.Parameters.AddRange(params.ToArray)

@@ -109,9 +109,9 @@ Namespace DAL.Silos.ExchangeRateDate
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Settings are stored on the item, so a cached item keeps the timeout, expiry
                     ' and row limit it was fetched with.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21378)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21378)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(21378)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRateDate)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRateDate)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRateDate)
                     ' ----------------------------------------------------------------------
                     ' END: This info is stored in the cache item so that the item can be refreshed if required by the user (click ABC button)
                     ' ----------------------------------------------------------------------
@@ -241,7 +241,7 @@ Namespace DAL.Silos.ExchangeRateDate
                     cmd = New SqlCommand
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21379)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveExchangeRateDate)
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -324,7 +324,7 @@ Namespace DAL.Silos.ExchangeRateDate
                     cmd = New SqlCommand
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21377)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteExchangeRateDate)
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 

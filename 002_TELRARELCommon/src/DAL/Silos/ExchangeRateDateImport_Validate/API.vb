@@ -84,7 +84,7 @@ Namespace DAL.Silos.ExchangeRateDateImport_Validate
 
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21385)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessExchangeRateDateImport_Validate)
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 

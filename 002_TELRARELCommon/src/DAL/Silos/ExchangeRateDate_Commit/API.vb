@@ -60,7 +60,7 @@ Public Class API
                 command.Connection = conn.Conn
                 command.CommandType = CommandType.StoredProcedure
                 ' Keyed by 21388, as is the expiry save after a successful run.
-                command.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21388)
+                command.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessExchangeRateDate_Commit)
                 command.CommandText = procResult.ProcName
                 command.Parameters.AddRange(SQLParameters.ToArray)
                 ' Collects server info messages from the procedure into the fresh builder for this

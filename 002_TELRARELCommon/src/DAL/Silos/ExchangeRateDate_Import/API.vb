@@ -48,9 +48,9 @@ Public Class API
 
                 ' The tick count becomes the id that CacheExists looks up.
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21387)
-                CacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21387)
-                CacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21387)
+                CacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRateDate_Import)
+                CacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRateDate_Import)
+                CacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRateDate_Import)
 
                 Dim conn As New DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand

@@ -61,9 +61,9 @@ Namespace DAL.Silos.ExchangeRateDate_InvalidImport
                     cacheEntry.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row cap are read from the data layer for this key on
                     ' every fresh query.
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21381)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21381)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(21381)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRateDate_InvalidImport)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRateDate_InvalidImport)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRateDate_InvalidImport)
 
                     Dim dbConnection As New Connection
                     Dim sqlCmd As SqlCommand

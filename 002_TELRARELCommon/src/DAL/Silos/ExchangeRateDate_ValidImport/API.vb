@@ -61,9 +61,9 @@ Namespace DAL.Silos.ExchangeRateDate_ValidImport
                     cacheEntry.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row cap are read from the data layer for this key on
                     ' every fresh query.
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21382)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21382)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(21382)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRateDate_ValidImport)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRateDate_ValidImport)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRateDate_ValidImport)
 
                     Dim dbConnection As New Connection
                     Dim sqlCmd As SqlCommand

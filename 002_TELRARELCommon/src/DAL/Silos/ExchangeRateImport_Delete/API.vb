@@ -56,7 +56,7 @@ Namespace DAL.Silos.ExchangeRateImport_Delete
 
                     comm.Connection = DBConn.Conn
                     comm.CommandType = CommandType.StoredProcedure
-                    comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21434)
+                    comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessExchangeRateImport_Delete)
                     comm.CommandText = ProcResult.ProcName
 
                     ' The list is always empty, so the procedure is called with no arguments.

@@ -54,7 +54,7 @@ Namespace DAL.Silos.ExchangeRateImport_DeleteInvalid
                     Else
                         sqlCmd.Connection = dbConnection.Conn
                         sqlCmd.CommandType = CommandType.StoredProcedure
-                        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21435)
+                        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessExchangeRateImport_DeleteInvalid)
                         sqlCmd.CommandText = result.ProcName
                         sqlCmd.Parameters.AddRange(sqlParams.ToArray())
                         ' Server informational messages raised during the call are collected into

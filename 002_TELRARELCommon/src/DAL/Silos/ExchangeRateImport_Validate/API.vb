@@ -53,7 +53,7 @@ Namespace DAL.Silos.ExchangeRateImport_Validate
 
                     comm.Connection = DBConn.Conn
                     comm.CommandType = CommandType.StoredProcedure
-                    comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21436)
+                    comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessExchangeRateImport_Validate)
                     comm.CommandText = ProcResult.ProcName
 
                     comm.Parameters.AddRange(SQLParameters.ToArray)

@@ -64,11 +64,11 @@ Namespace DAL.Silos.ExchangeRateSource
                 If ProcResult.MasterData Is Nothing Then
                     ' Assign Connection for this interaction
                     ProcResult.CacheItemID = DateTime.Now.Ticks
-                    ProcResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21407)
+                    ProcResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRateSource)
                     ' Timeout, expiry and row limit are read fresh for every database load, so a
                     ' changed setting applies to the next miss.
-                    ProcResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21407)
-                    ProcResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(21407)
+                    ProcResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRateSource)
+                    ProcResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRateSource)
 
                     ' Connect to the database and go get the Exchange Rate Source
                     Dim cn As New Framework.Connection
@@ -193,7 +193,7 @@ Namespace DAL.Silos.ExchangeRateSource
                     comm = New SqlClient.SqlCommand With {
                         .Connection = DBConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21409),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveExchangeRateSource),
                         .CommandText = ProcResult.ProcName
                     }
 
@@ -283,7 +283,7 @@ Namespace DAL.Silos.ExchangeRateSource
                     comm = New SqlClient.SqlCommand With {
                     .Connection = DBConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21405),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteExchangeRateSource),
                     .CommandText = ProcResult.ProcName
                   }
 

@@ -60,9 +60,9 @@ Namespace DAL.Silos.ExchangeRate_Import
 
 				If item.MasterData Is Nothing Then
 					item.CacheItemID = Date.Now.Ticks
-					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21437)
-					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21437)
-					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21437)
+					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRate_Import)
+					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRate_Import)
+					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRate_Import)
 
 					Dim Db As New Connection
 					Dim Command As SqlCommand

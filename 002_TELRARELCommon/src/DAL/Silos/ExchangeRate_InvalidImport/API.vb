@@ -57,9 +57,9 @@ Namespace DAL.Silos.ExchangeRate_InvalidImport
 
 				If item.MasterData Is Nothing Then
 					item.CacheItemID = Date.Now.Ticks
-					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21431)
-					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21431)
-					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21431)
+					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRate_InvalidImport)
+					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRate_InvalidImport)
+					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRate_InvalidImport)
 
 					Dim Db As New Connection
 					Dim Command As SqlCommand

@@ -58,9 +58,9 @@ Namespace DAL.Silos.ExchangeRate_ValidImport
 				If item.MasterData Is Nothing Then
 					' Ticks give each load its own id unless two loads start in the same tick.
 					item.CacheItemID = Date.Now.Ticks
-					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21432)
-					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21432)
-					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21432)
+					item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRate_ValidImport)
+					item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRate_ValidImport)
+					item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRate_ValidImport)
 
 					Dim Db As New Connection
 					Dim Command As SqlCommand

@@ -82,9 +82,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' The current time in ticks becomes the cache item ID that CacheExists looks for.
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16799)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16799)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16799)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExpenseCategory)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExpenseCategory)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExpenseCategory)
                 Dim dbConnection As New Connection
                 Dim sqlCmd As SqlCommand
                 Dim dataAdapter As New SqlDataAdapter

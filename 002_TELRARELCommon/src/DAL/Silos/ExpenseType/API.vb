@@ -112,9 +112,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' The current time in ticks becomes the cache item ID that CacheExists looks for.
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16642)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16642)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16642)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExpenseType)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExpenseType)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExpenseType)
                 Dim dbConnection As New Connection
                 Dim sqlCmd As SqlCommand
                 Dim dataAdapter As New SqlDataAdapter

@@ -67,9 +67,9 @@ Optional ByVal TaxPropertyID As Integer? = Nothing) As CacheItem
         If u.MasterData Is Nothing Then
           ' The load time in ticks becomes the entry's ID.
           u.CacheItemID = DateTime.Now.Ticks
-          u.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17180)
-          u.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17180)
-          u.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17180)
+          u.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExpenseType_ByTaxProperty)
+          u.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExpenseType_ByTaxProperty)
+          u.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExpenseType_ByTaxProperty)
 
           Dim conn As New DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand

@@ -115,9 +115,9 @@ Namespace DAL.Silos.ExtensionType_ExtensionDate
           cacheItemResult.CacheItemID = DateTime.Now.Ticks
           ' Reached only on a miss; a hit keeps the timeout, expiry and row limit it was stored
           ' with.
-          cacheItemResult.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18005)
-          cacheItemResult.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18005)
-          cacheItemResult.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18005)
+          cacheItemResult.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExtensionType_ExtensionDate)
+          cacheItemResult.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExtensionType_ExtensionDate)
+          cacheItemResult.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExtensionType_ExtensionDate)
 
 
           ' ===========================================================================================

@@ -146,9 +146,9 @@ Namespace DAL.Silos.FBARAccountType
           cacheItemResult.CacheItemID = DateTime.Now.Ticks
           ' Reached only on a miss; a hit keeps the timeout, expiry and row limit it was stored
           ' with.
-          cacheItemResult.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19041)
-          cacheItemResult.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19041)
-          cacheItemResult.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19041)
+          cacheItemResult.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetFBARAccountType)
+          cacheItemResult.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetFBARAccountType)
+          cacheItemResult.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetFBARAccountType)
 
 
           ' ===========================================================================================

@@ -101,9 +101,9 @@ Public Class API
 
         ' All three settings are read with the same key, 16751.
         resultItem.CacheItemID = Date.Now.Ticks
-        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16751)
-        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16751)
-        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16751)
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetFileSubType)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetFileSubType)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetFileSubType)
 
         Dim Connection As New Framework.Connection
         Dim SqlCommand As SqlClient.SqlCommand

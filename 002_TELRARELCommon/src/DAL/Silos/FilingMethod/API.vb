@@ -64,9 +64,9 @@ Public Class API
 
         resultItem.CacheItemID = Date.Now.Ticks
         ' All three settings are read with the same key, 17793.
-        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17793)
-        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17793)
-        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17793)
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetFilingMethod)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetFilingMethod)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetFilingMethod)
 
         Dim Connection As New Framework.Connection
         Dim SqlCommand As SqlClient.SqlCommand

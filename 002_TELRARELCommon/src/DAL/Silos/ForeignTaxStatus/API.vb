@@ -71,9 +71,9 @@ Public Class API
             If RC.MasterData Is Nothing Then
                 ' Clock ticks, so two loads in the same tick get the same id.
                 RC.CacheItemID = Date.Now.Ticks
-                RC.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16741)
-                RC.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16741)
-                RC.MaxRows = RENNONOR.DataLayer.GetMaxRows(16741)
+                RC.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetForeignTaxStatus)
+                RC.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetForeignTaxStatus)
+                RC.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetForeignTaxStatus)
 
                 Dim Cn As New Connection
                 Dim Cmd As SqlCommand

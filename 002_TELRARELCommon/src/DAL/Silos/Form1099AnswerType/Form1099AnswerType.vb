@@ -100,9 +100,9 @@ Namespace DAL.Silos.Form1099AnswerType
                     ' preprare the cacheItem
                     cacheEntry.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all looked up with the same key.
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18911)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18911)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(18911)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetForm1099AnswerType)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetForm1099AnswerType)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetForm1099AnswerType)
 
                     ' make the db call
                     Using oConn As New Framework.Connection,

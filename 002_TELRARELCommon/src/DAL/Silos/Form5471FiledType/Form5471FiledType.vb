@@ -100,9 +100,9 @@ Namespace DAL.Silos.Form5471FiledType
                     ' preprare the cacheItem
                     cacheEntry.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all looked up with the same key.
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18842)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18842)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(18842)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetForm5471FiledType)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetForm5471FiledType)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetForm5471FiledType)
 
                     ' make the db call
                     Using oConn As New Framework.Connection,

@@ -72,9 +72,9 @@ Public Class API
                 c.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are all read with the same key; keep the three
                 ' calls in step.
-                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19812)
-                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19812)
-                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(19812)
+                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetFragment)
+                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetFragment)
+                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetFragment)
                 cn = New Connection
                 da = New SqlDataAdapter
                 dt = New DataTable
@@ -208,9 +208,9 @@ Public Class API
             If c.MasterData Is Nothing Then
                 'not yet cached
                 c.CacheItemID = Date.Now.Ticks
-                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19060)
-                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19060)
-                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(19060)
+                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetFTCPaymentType)
+                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetFTCPaymentType)
+                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetFTCPaymentType)
                 cn = New Connection
                 da = New SqlDataAdapter
                 dt = New DataTable

@@ -91,9 +91,9 @@ Public Class API
                 ' if we didn't find a master file, query the DB and add to cache
                 cacheItem.CacheItemID = Date.Now.Ticks
                 ' The timeout, expiry and row cap all come from the same ID, 19322.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19322)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19322)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19322)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetHelpText)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetHelpText)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetHelpText)
 
                 Dim conn As New Framework.Connection()
                 Dim command As SqlCommand
@@ -218,7 +218,7 @@ Public Class API
                 command = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19320),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveHelpText),
                     .CommandText = res.ProcName
                 }
                 command.Parameters.AddRange(prms.ToArray)
@@ -285,7 +285,7 @@ Public Class API
                 command = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19321),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteHelpText),
                     .CommandText = res.ProcName
                 }
                 command.Parameters.AddRange(prms.ToArray)

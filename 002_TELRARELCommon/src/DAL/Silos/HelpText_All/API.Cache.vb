@@ -79,9 +79,9 @@ Namespace DAL.Silos.HelpText_All
 
           ' This becomes the ID that CacheExists looks up.
           Item.CacheItemID = Date.Now.Ticks
-          Item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19319) 'from silo ID
-          Item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19319)
-          Item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(19319)
+          Item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetHelpText_All) 'from silo ID
+          Item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetHelpText_All)
+          Item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetHelpText_All)
 
           Dim ConnSilo As New DAL.Framework.Connection
           Dim Comm As SqlClient.SqlCommand

@@ -98,9 +98,9 @@ Namespace DAL.Silos.ISAType
 				If currentCacheItem.MasterData Is Nothing Then
 					' The fetch time in ticks becomes the id that CacheExists looks for.
 					currentCacheItem.CacheItemID = Date.Now.Ticks
-					currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16546)
-					currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16546)
-					currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16546)
+					currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetISAType)
+					currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetISAType)
+					currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetISAType)
 
 					Dim currentCon As New TELRAREL.Common.DAL.Framework.Connection
 					Dim Cmd As SqlClient.SqlCommand

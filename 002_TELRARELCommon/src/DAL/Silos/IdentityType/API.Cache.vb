@@ -83,9 +83,9 @@ Namespace DAL.Silos.IdentityType
 
                     ' Ticks give each new item a distinct ID for CacheExists.
                     currentItem.CacheItemID = DateTime.Now.Ticks
-                    currentItem.QueryTimeout = DataLayer.GetQueryTimeout(19980)
-                    currentItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19980)
-                    currentItem.MaxRows = DataLayer.GetMaxRows(19980)
+                    currentItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetIdentityType)
+                    currentItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetIdentityType)
+                    currentItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetIdentityType)
 
                     Dim connection As New Connection
                     Dim command As SqlCommand

@@ -85,9 +85,9 @@ Namespace DAL.Silos.ImprovementType
                     ' The tick count gives each fetched item a distinct ID, so CacheExists finds
                     ' exactly one.
                     currentItem.CacheItemID = DateTime.Now.Ticks
-                    currentItem.QueryTimeout = DataLayer.GetQueryTimeout(19859)
-                    currentItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19859)
-                    currentItem.MaxRows = DataLayer.GetMaxRows(19859)
+                    currentItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetImprovementType)
+                    currentItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetImprovementType)
+                    currentItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetImprovementType)
 
                     Dim connection As New Connection
                     Dim command As SqlCommand

@@ -54,9 +54,9 @@ Namespace DAL.Silos.JobTitleGroup
 				''' if we didn't find one then get one from the server
 				If currentCacheItem.MasterData Is Nothing Then
 					currentCacheItem.CacheItemID = Date.Now.Ticks
-					currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18482)
-					currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18482)
-					currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18482)
+					currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobTitleGroup)
+					currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobTitleGroup)
+					currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobTitleGroup)
 
 					Dim currentCon As New TELRAREL.Common.DAL.Framework.Connection
 					Dim Cmd As SqlClient.SqlCommand
@@ -164,7 +164,7 @@ Namespace DAL.Silos.JobTitleGroup
 					Cmd = New SqlClient.SqlCommand
 					Cmd.Connection = currentCon.Conn
 					Cmd.CommandType = CommandType.StoredProcedure
-					Cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18483)
+					Cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobTitleGroup)
 					Cmd.CommandText = cmdResult.ProcName
 					Cmd.Parameters.AddRange(SQLParameters.ToArray)
 					Cmd.ExecuteNonQuery()
@@ -233,7 +233,7 @@ Namespace DAL.Silos.JobTitleGroup
 					Cmd = New SqlClient.SqlCommand
 					Cmd.Connection = currentCon.Conn
 					Cmd.CommandType = CommandType.StoredProcedure
-					Cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18481)
+					Cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobTitleGroup)
 					Cmd.CommandText = cmdResult.ProcName
 					Cmd.Parameters.AddRange(SQLParameters.ToArray)
 					Cmd.ExecuteNonQuery()

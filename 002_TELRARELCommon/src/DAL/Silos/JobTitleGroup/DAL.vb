@@ -185,9 +185,9 @@ Namespace DAL.Silos.JobTitle
                     c.CacheItemID = DateTime.Now.Ticks
 
                     ' The timeout, expiry and row limit all come from the same settings key.
-                    c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17829)
-                    c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17829)
-                    c.MaxRows = RENNONOR.DataLayer.GetMaxRows(17829)
+                    c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobTitle)
+                    c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobTitle)
+                    c.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobTitle)
 
                     Dim oConn As New TELRAREL.Common.DAL.Framework.Connection()
                     Dim oDataAdapter As New SqlDataAdapter()
@@ -302,7 +302,7 @@ Namespace DAL.Silos.JobTitle
                     oCommand = New SqlCommand With {
                         .Connection = oConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17831),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobTitle),
                         .CommandText = r.ProcName
                     }
 
@@ -372,7 +372,7 @@ Namespace DAL.Silos.JobTitle
                     oCommand = New SqlCommand With {
                         .Connection = oConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17828),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobTitle),
                         .CommandText = r.ProcName
                     }
 

@@ -87,9 +87,9 @@ Namespace DAL.Silos.KPIReportStatus
 
                     ' The id is the load time in ticks, which is the value CacheExists looks up.
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18486)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18486)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18486)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetKPIReportStatus)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetKPIReportStatus)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetKPIReportStatus)
 
                     Dim ec As New Connection
                     Dim sc As SqlCommand

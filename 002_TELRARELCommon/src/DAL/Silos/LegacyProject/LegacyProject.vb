@@ -64,9 +64,9 @@ Public Class API
                 Response.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap all come from the same key, so they stay together if
                 ' the key changes.
-                Response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18064)
-                Response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18064)
-                Response.MaxRows = RENNONOR.DataLayer.GetMaxRows(18064)
+                Response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetLegacyProject)
+                Response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetLegacyProject)
+                Response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetLegacyProject)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

@@ -50,9 +50,9 @@ Public Class API
 
                 Response.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap share one key.
-                Response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18167)
-                Response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18167)
-                Response.MaxRows = RENNONOR.DataLayer.GetMaxRows(18167)
+                Response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLegacyProjectStatus)
+                Response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLegacyProjectStatus)
+                Response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLegacyProjectStatus)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

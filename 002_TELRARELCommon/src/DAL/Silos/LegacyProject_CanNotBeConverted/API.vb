@@ -61,7 +61,7 @@ Namespace DAL.Silos.LegacyProject_CanNotBeConverted
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd.Connection = Conn.Conn
                         cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18346)
+                        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessLegacyProject_CanNotBeConverted)
                         cmd.CommandText = Response.ProcName
                         cmd.Parameters.AddRange(Parameters.ToArray)
                         ' Collects server info messages, such as PRINT output, raised while the

@@ -136,9 +136,9 @@ Namespace DAL.Silos.LegacyProject_List
 
                     ' Two loads in the same tick would get the same id.
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = DataLayer.GetQueryTimeout(18062)
-                    cacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18062)
-                    cacheItem.MaxRows = DataLayer.GetMaxRows(18062)
+                    cacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLegacyProject_List)
+                    cacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLegacyProject_List)
+                    cacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLegacyProject_List)
 
                     Dim dbc As New Framework.Connection()
                     Dim cmd As SqlCommand, sda As New SqlDataAdapter(), dst As New DataTable

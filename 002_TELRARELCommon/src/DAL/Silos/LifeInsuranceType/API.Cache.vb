@@ -115,9 +115,9 @@ Namespace DAL.Silos.LifeInsuranceType
                     ' apart.
                     Item.CacheItemID = Date.Now.Ticks
                     ' The same key feeds all three settings, so keep them in step.
-                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16547)
-                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16547)
-                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16547)
+                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLifeInsuranceType)
+                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLifeInsuranceType)
+                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLifeInsuranceType)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -115,9 +115,9 @@ Namespace DAL.Silos.LivedWith
                     ' apart.
                     Item.CacheItemID = Date.Now.Ticks
                     ' The same key feeds all three settings, so keep them in step.
-                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19860)
-                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19860)
-                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19860)
+                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLivedWith)
+                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLivedWith)
+                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLivedWith)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -69,9 +69,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17794)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17794)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17794)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetLocation)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetLocation)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetLocation)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -209,7 +209,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17810),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveLocation),
                     .CommandText = procResult.ProcName
                 }
                 cmd.Parameters.AddRange(parameterList.ToArray)
@@ -292,7 +292,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17783),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteLocation),
                     .CommandText = procResult.ProcName
                 }
                 cmd.Parameters.AddRange(parameterList.ToArray)

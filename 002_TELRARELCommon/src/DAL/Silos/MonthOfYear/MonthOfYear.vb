@@ -92,9 +92,9 @@ Public Class API
 				' Ticks serve as the item ID. CacheExists is true only when exactly one cached
 				' item has that ID.
 				sr.CacheItemID = DateTime.Now.Ticks
-				sr.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16713)
-				sr.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16713)
-				sr.MaxRows = RENNONOR.DataLayer.GetMaxRows(16713)
+				sr.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMonthOfYear)
+				sr.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMonthOfYear)
+				sr.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMonthOfYear)
 
 				Dim conn As New Framework.Connection() 'shouldn't use the context connection
 				Dim cmd As SqlClient.SqlCommand

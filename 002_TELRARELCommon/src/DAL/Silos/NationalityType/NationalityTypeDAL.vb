@@ -98,9 +98,9 @@ Public Class API
          ' row limit.
          If cacheItemVersion.MasterData Is Nothing Then
             cacheItemVersion.CacheItemID = Date.Now.Ticks
-            cacheItemVersion.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16549)
-            cacheItemVersion.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16549)
-            cacheItemVersion.MaxRows = RENNONOR.DataLayer.GetMaxRows(16549)
+            cacheItemVersion.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetNationalityType)
+            cacheItemVersion.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetNationalityType)
+            cacheItemVersion.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetNationalityType)
             Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim da As New SqlDataAdapter

@@ -62,9 +62,9 @@ Public Class API
          ' limit.
          If cacheItemVersion.MasterData Is Nothing Then
             cacheItemVersion.CacheItemID = Date.Now.Ticks
-            cacheItemVersion.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17795)
-            cacheItemVersion.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17795)
-            cacheItemVersion.MaxRows = RENNONOR.DataLayer.GetMaxRows(17795)
+            cacheItemVersion.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetOffice)
+            cacheItemVersion.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetOffice)
+            cacheItemVersion.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetOffice)
             Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim da As New SqlDataAdapter
@@ -183,7 +183,7 @@ Public Class API
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             ' The same key is used below to record web cache expiry, so the two stay paired.
-            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18717), .CommandText = procResult.ProcName}
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveOffice), .CommandText = procResult.ProcName}
 
             cmd.Parameters.AddRange(sqlParameters.ToArray)
 

@@ -94,9 +94,9 @@ Namespace DAL.Silos.Office_List
           thisItem.CacheItemID = DateTime.Now.Ticks ' Use the CacheItemID to track this specific item for Stale Cache Testing
           ' These calls sit outside the inner Try, so a failure propagates out of Get instead of
           ' being recorded by Finalise.
-          thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17884)
-          thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17884)
-          thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17884)
+          thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetOffice_List)
+          thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetOffice_List)
+          thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetOffice_List)
 
           Dim thisCxn As New Connection
           Dim thisSqlCommand As SqlCommand

@@ -89,9 +89,9 @@ Namespace DAL.Silos.Office_SimpleList
           thisItem.CacheItemID = DateTime.Now.Ticks ' Use the CacheItemID to track this specific item for Stale Cache Testing
           ' These calls sit outside the inner Try, so a failure propagates out of Get instead of
           ' being recorded by Finalise.
-          thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19240)
-          thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19240)
-          thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19240)
+          thisItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetOffice_SimpleList)
+          thisItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetOffice_SimpleList)
+          thisItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetOffice_SimpleList)
 
           Dim thisCxn As New Connection
           Dim thisSqlCommand As SqlCommand

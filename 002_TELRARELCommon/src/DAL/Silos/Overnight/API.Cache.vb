@@ -58,7 +58,7 @@ Public Class API
                 ' want to execute.
                 cmd.Connection = clsADO.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = If(OverrideQueryTimeout Is Nothing, TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20218), OverrideQueryTimeout.Value)
+                cmd.CommandTimeout = If(OverrideQueryTimeout Is Nothing, TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight), OverrideQueryTimeout.Value)
 
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)

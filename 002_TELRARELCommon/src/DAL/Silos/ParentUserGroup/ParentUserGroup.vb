@@ -67,9 +67,9 @@ Namespace DAL.Silos.ParentUserGroup
                     ParentUserGroup.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are read on each load, so changed settings
                     ' apply only to items loaded afterwards.
-                    ParentUserGroup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18565)
-                    ParentUserGroup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18565)
-                    ParentUserGroup.MaxRows = RENNONOR.DataLayer.GetMaxRows(18565)
+                    ParentUserGroup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetParentUserGroup)
+                    ParentUserGroup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetParentUserGroup)
+                    ParentUserGroup.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetParentUserGroup)
 
                     DBConn = New Connection
                     Data = New DataTable

@@ -100,9 +100,9 @@ Namespace DAL.Silos.PaymentBasisType
                     PaymentBasisType.CacheItemID = Date.Now.Ticks
                     ' Same settings lookup as the load path above; values read here stay fixed for
                     ' the life of this cached item.
-                    PaymentBasisType.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18837)
-                    PaymentBasisType.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18837)
-                    PaymentBasisType.MaxRows = RENNONOR.DataLayer.GetMaxRows(18837)
+                    PaymentBasisType.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPaymentBasisType)
+                    PaymentBasisType.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPaymentBasisType)
+                    PaymentBasisType.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPaymentBasisType)
 
                     DBConn = New Connection
                     Data = New DataTable

@@ -92,9 +92,9 @@ Public Class API
 
         ' CacheExists finds entries by this value.
         cacheItem.CacheItemID = DateTime.Now.Ticks
-        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18845)
-        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18845)
-        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18845)
+        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPensionContributionType)
+        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPensionContributionType)
+        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPensionContributionType)
 
         '-----
         ' Read and return the database

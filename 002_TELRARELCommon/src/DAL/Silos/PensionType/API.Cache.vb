@@ -92,9 +92,9 @@ Public Class API
 
         ' CacheExists finds entries by this value.
         cacheItem.CacheItemID = DateTime.Now.Ticks
-        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16550)
-        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16550)
-        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16550)
+        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPensionType)
+        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPensionType)
+        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPensionType)
 
         '-----
         ' Read and return the database

@@ -90,9 +90,9 @@ Public Class API
                 'generate a cacheItemId for the new item which wasn't in the cache.
                 ci.CacheItemID = Date.Now.Ticks
                 ' All three settings are read with the same key.
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17796)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17796)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(17796)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetProject)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetProject)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetProject)
 
                 'get a database connection
                 Dim conn As New Framework.Connection
@@ -257,7 +257,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = System.Data.CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17811),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveProject),
                     .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray())
@@ -335,7 +335,7 @@ Public Class API
                 Dim cmd As New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = System.Data.CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17784),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteProject),
                     .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray())

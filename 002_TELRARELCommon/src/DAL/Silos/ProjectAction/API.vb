@@ -63,9 +63,9 @@ Namespace DAL.Silos.ProjectAction
                     result.CacheItemID = Date.Now.Ticks
                     ' Timeout, cache expiry and row limit are all read for the same proc id, so
                     ' change all three together.
-                    result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17819) 'ProcID=17819
-                    result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17819) 'ProcID=17819
-                    result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17819) 'ProcID=17819
+                    result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectAction) 'ProcID=17819
+                    result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectAction) 'ProcID=17819
+                    result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectAction) 'ProcID=17819
 
                     Dim dbConnection As New Framework.Connection
                     Dim dbCommand As SqlClient.SqlCommand
@@ -160,7 +160,7 @@ Namespace DAL.Silos.ProjectAction
                     dbCommand = New SqlClient.SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17820), 'ProcID=17820
+                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectAction), 'ProcID=17820
                         .CommandText = result.ProcName
                     }
                     dbCommand.Parameters.AddRange(params.ToArray)
@@ -212,7 +212,7 @@ Namespace DAL.Silos.ProjectAction
                     dbCommand = New SqlClient.SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18398), 'ProcID=18398
+                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProjectAction), 'ProcID=18398
                         .CommandText = result.ProcName
                     }
                     dbCommand.Parameters.AddRange(params.ToArray)

@@ -80,9 +80,9 @@ Namespace DAL.Silos.ProjectAction_List
                     ' The ID is the current time in 100-nanosecond ticks. CacheExists looks
                     ' entries up by this ID.
                     l_CacheItem.CacheItemID = Date.Now.Ticks
-                    l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18457)
-                    l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18457)
-                    l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18457)
+                    l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectAction_List)
+                    l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectAction_List)
+                    l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectAction_List)
 
                     Dim l_Connection As New TELRAREL.Common.DAL.Framework.Connection
                     Dim l_SqlCommand As SqlCommand

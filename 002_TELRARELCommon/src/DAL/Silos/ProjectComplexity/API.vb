@@ -53,9 +53,9 @@ Public Class API
             If CacheItem.MasterData Is Nothing Then
 
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17797)
-                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17797)
-                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17797)
+                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectComplexity)
+                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectComplexity)
+                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectComplexity)
                 Dim DBConnection As New Framework.Connection
 
                 Dim SQLDataAdapter1 As New Microsoft.Data.SqlClient.SqlDataAdapter

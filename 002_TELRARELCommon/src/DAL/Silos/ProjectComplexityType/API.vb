@@ -66,9 +66,9 @@ Namespace DAL.Silos.ProjectComplexityType
 
                     l_CacheItem.CacheItemID = Date.Now.Ticks
                     ' All three settings are looked up with the same key.
-                    l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19127)
-                    l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19127)
-                    l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19127)
+                    l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectComplexityType)
+                    l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectComplexityType)
+                    l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectComplexityType)
 
                     Dim l_Connection As New TELRAREL.Common.DAL.Framework.Connection
                     Dim l_SqlCommand As SqlCommand

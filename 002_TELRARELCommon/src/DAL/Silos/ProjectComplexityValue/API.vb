@@ -79,9 +79,9 @@ Namespace DAL.Silos.ProjectComplexityValue
                 If rvCacheItem.MasterData Is Nothing Then
                     ' Ticks give each load a new ID, and CacheExists matches on it.
                     rvCacheItem.CacheItemID = DateTime.Now.Ticks
-                    rvCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19125)
-                    rvCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19125)
-                    rvCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19125)
+                    rvCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectComplexityValue)
+                    rvCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectComplexityValue)
+                    rvCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectComplexityValue)
                     Dim SqlConn As New Connection
                     Dim sqlcmd As SqlClient.SqlCommand
                     Dim sqlda As New SqlClient.SqlDataAdapter
@@ -191,7 +191,7 @@ Namespace DAL.Silos.ProjectComplexityValue
                     sqlCmd = New SqlClient.SqlCommand With {
                             .Connection = SqlConn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19126),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectComplexityValue),
                             .CommandText = rvSaveResult.ProcName
                         }
                     ' Add the Parameters
@@ -253,7 +253,7 @@ Namespace DAL.Silos.ProjectComplexityValue
                     Dim sqlCmd As New SqlClient.SqlCommand With {
                             .Connection = SqlConn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19124),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProjectComplexityValue),
                             .CommandText = rvDeleteResult.ProcName
                         }
                     ' Add the Parameters

@@ -53,9 +53,9 @@ Public Class API
             If CacheItem.MasterData Is Nothing Then
 
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19513)
-                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19513)
-                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19513)
+                CacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectEfficiency)
+                CacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectEfficiency)
+                CacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectEfficiency)
                 Dim DBConnection As New Framework.Connection
 
                 Dim SQLDataAdapter1 As New Microsoft.Data.SqlClient.SqlDataAdapter
@@ -149,7 +149,7 @@ Optional ByVal RowVersion As Byte() = Nothing) As Framework.ProcResult
                 SQLCommand = New Microsoft.Data.SqlClient.SqlCommand With {
                     .Connection = DBConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18571),
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectEfficiency),
                     .CommandText = pr.ProcName}
 
                 SQLCommand.Parameters.AddRange(args.ToArray)

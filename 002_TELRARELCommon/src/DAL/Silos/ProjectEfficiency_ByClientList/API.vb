@@ -120,9 +120,9 @@ Public Class API
 
 				' Clock ticks as the ID, so two loads within one tick share an ID.
 				RetVal.CacheItemID = DateTime.Now.Ticks
-				RetVal.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18584)
-				RetVal.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18584)
-				RetVal.MaxRows = RENNONOR.DataLayer.GetMaxRows(18584)
+				RetVal.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByClientList)
+				RetVal.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByClientList)
+				RetVal.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByClientList)
 
 				Dim DB As New Connection
 				Dim DA As New SqlDataAdapter

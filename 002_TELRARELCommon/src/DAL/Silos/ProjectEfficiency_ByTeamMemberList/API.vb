@@ -131,10 +131,10 @@ Public Class API
             If selectedItem.MasterData Is Nothing Then
 
                 selectedItem.CacheItemID = System.DateTime.Now.Ticks
-                selectedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18632)
+                selectedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByTeamMemberList)
 
-                selectedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18632)
-                selectedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18632)
+                selectedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByTeamMemberList)
+                selectedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectEfficiency_ByTeamMemberList)
 
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand

@@ -131,9 +131,9 @@ Public Class API
 
                 newCache.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit are read with the same key.
-                newCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18572)
-                newCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18572)
-                newCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(18572)
+                newCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectEfficiency_List)
+                newCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectEfficiency_List)
+                newCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectEfficiency_List)
 
                 Dim dalConn As New Connection
 

@@ -73,7 +73,7 @@ Params.Add(ParameterHelper.CreateParameter("ProjectID", SqlDbType.Int, Parameter
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     ' A supplied timeout takes precedence over the data layer's value.
-                    cmd.CommandTimeout = If(OverrideQueryTimeout.HasValue,OverrideQueryTimeout,RENNONOR.DataLayer.GetQueryTimeout(18644))
+                    cmd.CommandTimeout = If(OverrideQueryTimeout.HasValue,OverrideQueryTimeout,RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessProjectEfficiency_Refresh))
                     cmd.CommandText = CurrentProc.ProcName
                     cmd.Parameters.AddRange(Params.ToArray())
                     ' Attached before execution so messages raised while the proc runs are

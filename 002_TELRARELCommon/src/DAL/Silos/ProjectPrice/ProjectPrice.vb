@@ -79,11 +79,11 @@ Public Class API
                 cacheEntry.CacheItemID = DateTime.Now.Ticks
 
                 ' The same key is used for the timeout, the expiry and the row cap.
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18567)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectPrice)
 
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18567)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectPrice)
 
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(18567)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectPrice)
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
@@ -192,7 +192,7 @@ Public Class API
 
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18568), .CommandText = result.ProcName}
+                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectPrice), .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -254,7 +254,7 @@ Public Class API
 
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18566), .CommandText = result.ProcName}
+                cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProjectPrice), .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()

@@ -65,7 +65,7 @@ Public Class API
 
         cmd.Connection = dbc.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18654)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProjectPrice_Insert)
         cmd.CommandText = prc.ProcName
 
         cmd.Parameters.AddRange(ParamList.ToArray)

@@ -72,9 +72,9 @@ Public Class API
         cacheItem.CacheItemID = Now.Ticks
         ' Timeout, expiry and row cap are read on every miss, so setting changes apply to the next
         ' load without clearing the cache.
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19078)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19078)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19078)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality)
 
         Dim conn As New Connection
         Dim SQLcmd As SqlCommand
@@ -184,7 +184,7 @@ Public Class API
         End If
         SQLcmd = New SqlCommand With {.Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19079),
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectQuality),
               .CommandText = ProcResult.ProcName}
         SQLcmd.Parameters.AddRange(SqlParameter.ToArray)
         SQLcmd.ExecuteNonQuery()

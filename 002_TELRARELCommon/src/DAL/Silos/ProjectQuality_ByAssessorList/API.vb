@@ -76,9 +76,9 @@ Public Class API
 
                 ' The current time in ticks, so ids rise with creation time.
                 item.CacheItemID = System.DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19236)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19236)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19236)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_ByAssessorList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_ByAssessorList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_ByAssessorList)
 
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand

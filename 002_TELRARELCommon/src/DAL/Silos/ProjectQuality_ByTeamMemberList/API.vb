@@ -90,9 +90,9 @@ Public Class API
             If item.MasterData Is Nothing Then
 
                 item.CacheItemID = System.DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19136)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19136)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19136)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberList)
 
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand

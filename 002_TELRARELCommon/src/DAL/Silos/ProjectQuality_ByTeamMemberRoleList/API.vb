@@ -80,9 +80,9 @@ Namespace DAL.Silos.ProjectQuality_ByTeamMemberRoleList
                 ' No cached item matched, so the stored procedure is run.
                 If current_item.MasterData Is Nothing Then
                     current_item.CacheItemID = DateTime.Now.Ticks
-                    current_item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19134)
-                    current_item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19134)
-                    current_item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19134)
+                    current_item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberRoleList)
+                    current_item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberRoleList)
+                    current_item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_ByTeamMemberRoleList)
 
                     Dim Conn As New Framework.Connection, Cmd As SqlCommand, da As New SqlDataAdapter, dt As New DataTable
                     Dim CacheItemID As Long = DateTime.Now.Ticks

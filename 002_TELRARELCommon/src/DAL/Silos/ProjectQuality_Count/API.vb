@@ -48,9 +48,9 @@ Namespace DAL.Silos.ProjectQuality_Count
 					' The tick count becomes the entry's ID. CacheExists is true only when exactly
 					' one entry has that ID.
 					resultItem.CacheItemID = Date.Now.Ticks
-					resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19112)
-					resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19112)
-					resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19112)
+					resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_Count)
+					resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_Count)
+					resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_Count)
 
 					Dim DB As New Connection
 					Dim Cmd As SqlCommand

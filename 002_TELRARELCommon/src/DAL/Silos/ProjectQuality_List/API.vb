@@ -57,9 +57,9 @@ Namespace DAL.Silos.ProjectQuality_List
 				' MasterData is still Nothing only on a cache miss.
 				If resultItem.MasterData Is Nothing Then
 					resultItem.CacheItemID = Date.Now.Ticks
-					resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19097)
-					resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19097)
-					resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19097)
+					resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_List)
+					resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_List)
+					resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_List)
 
 					Dim DB As New Connection
 					Dim Cmd As SqlCommand

@@ -62,7 +62,7 @@ Namespace DAL.Silos.ProjectQuality_NotRequired
 					With Cmd
 						.Connection = DB.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20250)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProjectQuality_NotRequired)
 						.CommandText = proc.ProcName
 						.Parameters.AddRange(parameters.ToArray)
 					End With

@@ -78,7 +78,7 @@ Namespace DAL.Silos.ProjectQuality_Refresh
 
 					procCmd.Connection = dataLayerConn.Conn
 					procCmd.CommandType = CommandType.StoredProcedure
-					procCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19087)
+					procCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessProjectQuality_Refresh)
 					procCmd.CommandText = procResult.ProcName
 					procCmd.Parameters.AddRange(sqlParams.ToArray)
 

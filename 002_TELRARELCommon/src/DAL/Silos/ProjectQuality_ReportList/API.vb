@@ -69,9 +69,9 @@ Public Class API
                 ' The tick count also serves as the entry's ID.
                 result.CacheItemID = Date.Now.Ticks
                 ' All three settings are read with the same key, 19133.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19133)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19133)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19133)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_ReportList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_ReportList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_ReportList)
                 Dim cn As New Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

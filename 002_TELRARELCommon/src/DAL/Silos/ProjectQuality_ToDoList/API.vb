@@ -83,9 +83,9 @@ Public Class API
 
                 CI.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are all looked up with the same key on every load.
-                CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19113)
-                CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19113)
-                CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(19113)
+                CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectQuality_ToDoList)
+                CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectQuality_ToDoList)
+                CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectQuality_ToDoList)
 
                 Dim conn As New Connection
                 Dim sqa As New SqlDataAdapter

@@ -70,9 +70,9 @@ Public Class API
 
                 CI.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are looked up with one key on every load.
-                CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18057)
-                CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18057)
-                CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(18057)
+                CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectStatus)
+                CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectStatus)
+                CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectStatus)
 
                 Dim conn As New Connection
                 Dim sqa As New SqlDataAdapter

@@ -90,9 +90,9 @@ Namespace DAL.Silos.ProjectType
 
           ' Ticks gives the entry its ID, which CacheExists looks up.
           result.CacheItemID = Date.Now.Ticks
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17798)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17798)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17798)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectType)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectType)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectType)
 
           Using dbConnection As New Connection, sqlDA As New SqlDataAdapter
             Dim SQLCommand As SqlCommand
@@ -201,7 +201,7 @@ Namespace DAL.Silos.ProjectType
               Throw New Exception(dbConnection.ConnectionError)
             End If
 
-            SQLCommand = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17812), .CommandText = result.ProcName}
+            SQLCommand = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProjectType), .CommandText = result.ProcName}
             SQLCommand.Parameters.AddRange(parameters.ToArray)
             SQLCommand.ExecuteNonQuery()
 
@@ -258,7 +258,7 @@ Namespace DAL.Silos.ProjectType
               Throw New Exception(dbConnection.ConnectionError)
             End If
 
-            Dim SQLCommand As New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17785), .CommandText = result.ProcName}
+            Dim SQLCommand As New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProjectType), .CommandText = result.ProcName}
             SQLCommand.Parameters.AddRange(parameters.ToArray)
             SQLCommand.ExecuteNonQuery()
 

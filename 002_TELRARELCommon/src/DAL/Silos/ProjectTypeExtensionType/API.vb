@@ -71,9 +71,9 @@ Namespace DAL.Silos.ProjectTypeExtensionType
 					' The tick count becomes the cache ID. CacheExists treats an ID as present
 					' only when exactly one entry has it.
 					cacheItemResult.CacheItemID = DateTime.Now.Ticks
-					cacheItemResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17927)
-					cacheItemResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17927)
-					cacheItemResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(17927)
+					cacheItemResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetProjectTypeExtensionType)
+					cacheItemResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetProjectTypeExtensionType)
+					cacheItemResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetProjectTypeExtensionType)
 
 					Dim c As New DAL.Framework.Connection
 					Dim adapter As New SqlDataAdapter
@@ -181,7 +181,7 @@ Namespace DAL.Silos.ProjectTypeExtensionType
 					dbCommand = New SqlCommand With {
 					 .Connection = conn.Conn,
 					 .CommandType = CommandType.StoredProcedure,
-					 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17930),
+					 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveProjectTypeExtensionType),
 					 .CommandText = procResult.ProcName
 					}
 					dbCommand.Parameters.AddRange(params.ToArray)
@@ -239,7 +239,7 @@ Namespace DAL.Silos.ProjectTypeExtensionType
 					dbCommand = New SqlCommand With {
 					 .Connection = conn.Conn,
 					 .CommandType = CommandType.StoredProcedure,
-					 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17923),
+					 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteProjectTypeExtensionType),
 					 .CommandText = procResult.ProcName
 					}
 					dbCommand.Parameters.AddRange(params.ToArray)

@@ -113,9 +113,9 @@ Namespace DAL.Silos.ProjectType_SimpleList
 				If myCacheItem.MasterData Is Nothing Then
 
 					myCacheItem.CacheItemID = DateTime.Now.Ticks
-					myCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17832)
-					myCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17832)
-					myCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17832)
+					myCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProjectType_SimpleList)
+					myCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProjectType_SimpleList)
+					myCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProjectType_SimpleList)
 
 					Dim objConnection As New Connection(), objCommand As SqlClient.SqlCommand
 					Dim objDataAdapter As New SqlClient.SqlDataAdapter(), objDataTable As New DataTable

@@ -82,7 +82,7 @@ Public Class API
         cm = New Microsoft.Data.SqlClient.SqlCommand With {
           .Connection = conn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18060),
+          .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProject_AssignedToUID),
         .CommandText = pxm.ProcName
         }
         cm.Parameters.AddRange(params.ToArray())

@@ -91,9 +91,9 @@ Public Class API
         ' Ticks give the ID. Two fetches in the same tick share an ID, and CacheExists then
         ' reports False for it.
         _cacheItem.CacheItemID = DateTime.Now.Ticks
-        _cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18120)
-        _cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18120)
-        _cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18120)
+        _cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_AtRiskList)
+        _cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_AtRiskList)
+        _cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_AtRiskList)
 
         Dim conn As New Framework.Connection
         Dim cm As Microsoft.Data.SqlClient.SqlCommand

@@ -61,7 +61,7 @@ Public Class API
         cmd.CommandType = Data.CommandType.StoredProcedure
         ' A caller value wins whenever it has one, and 0 means no time limit for SqlCommand. The
         ' same number is passed to the cache save below.
-        cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(18385))
+        cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessProject_CalcTotals))
         cmd.CommandText = st.ProcName
         cmd.Parameters.AddRange(pl.ToArray)
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -88,9 +88,9 @@ Namespace DAL.Silos.Project_ChildList
 
           cacheItem.CacheItemID = DateTime.Now.Ticks
           ' All three limits are read with the same key, so they change together for this silo.
-          cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18387)
-          cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18387)
-          cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18387)
+          cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_ChildList)
+          cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_ChildList)
+          cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_ChildList)
 
           Dim conn As New TELRAREL.Common.DAL.Framework.Connection
 

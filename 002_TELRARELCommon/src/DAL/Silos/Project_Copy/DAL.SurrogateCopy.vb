@@ -71,7 +71,7 @@ Namespace DAL.Silos.Project_Copy
           ' for Nothing.
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18121)
+          cmd.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProject_Copy)
           cmd.CommandText = procResult.ProcName
 
           cmd.Parameters.AddRange(parameters.ToArray)

@@ -104,9 +104,9 @@ Public Class API
             Next
             If ret.MasterData Is Nothing Then
                 ret.CacheItemID = Date.Now.Ticks
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18422)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18422)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(18422)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_CurrentSimpleList)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_CurrentSimpleList)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_CurrentSimpleList)
                 Dim conn As New Connection
                 Dim sqlCmd As SqlCommand
                 Dim sqlAdp As New SqlDataAdapter

@@ -69,9 +69,9 @@ Public Class API
             Next
             If ret.MasterData Is Nothing Then
                 ret.CacheItemID = Date.Now.Ticks
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18471)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18471)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(18471)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceByProjectComplexitySummaryList)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceByProjectComplexitySummaryList)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceByProjectComplexitySummaryList)
                 Dim conn As New Connection
                 Dim sqlCmd As SqlCommand
                 Dim sqlAdp As New SqlDataAdapter

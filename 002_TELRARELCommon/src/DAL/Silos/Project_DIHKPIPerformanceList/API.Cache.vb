@@ -123,9 +123,9 @@ Namespace DAL.Silos.Project_DIHKPIPerformanceList
           newCacheItem.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row cap are read for each new fetch, so a new entry picks up the
           ' current settings.
-          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18459)
-          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18459)
-          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18459)
+          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceList)
+          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceList)
+          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceList)
 
           Dim con As Framework.Connection = New Framework.Connection()
           Dim cmd As SqlCommand

@@ -87,9 +87,9 @@ Public Class API
                 entry.CacheItemID = DateTime.Now.Ticks
                 ' All three settings are read under the same key, so this silo's timeout, expiry
                 ' and row cap are configured together.
-                entry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18460)
-                entry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18460)
-                entry.MaxRows = RENNONOR.DataLayer.GetMaxRows(18460)
+                entry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceSummaryList)
+                entry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceSummaryList)
+                entry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIHKPIPerformanceSummaryList)
                 '
                 ' Fetch the data.
                 Dim oConnection As New Connection

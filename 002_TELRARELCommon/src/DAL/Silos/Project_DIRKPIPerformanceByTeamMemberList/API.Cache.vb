@@ -95,9 +95,9 @@ Namespace DAL.Silos.Project_DIRKPIPerformanceByTeamMemberList
         If ci.MasterData Is Nothing Then
           ci.CacheItemID = DateTime.Now.Ticks
           ' The same key, 18464, selects the timeout, expiry and row limit.
-          ci.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18464)
-          ci.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18464)
-          ci.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18464)
+          ci.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberList)
+          ci.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberList)
+          ci.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberList)
           Dim c As Framework.Connection = New Framework.Connection
           Dim cmd As Microsoft.Data.SqlClient.SqlCommand
           Dim da As Microsoft.Data.SqlClient.SqlDataAdapter = New Microsoft.Data.SqlClient.SqlDataAdapter

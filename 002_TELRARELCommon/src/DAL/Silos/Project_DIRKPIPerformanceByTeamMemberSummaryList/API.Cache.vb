@@ -80,9 +80,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18472)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18472)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18472)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetProject_DIRKPIPerformanceByTeamMemberSummaryList)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

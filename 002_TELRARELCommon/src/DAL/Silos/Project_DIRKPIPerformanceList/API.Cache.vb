@@ -100,9 +100,9 @@ Public Class API
             If cacheItemIn.MasterData Is Nothing Then
 
                 cacheItemIn.CacheItemID = Date.Now().Ticks
-                cacheItemIn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18462)
-                cacheItemIn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18462)
-                cacheItemIn.MaxRows = RENNONOR.DataLayer.GetMaxRows(18462)
+                cacheItemIn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceList)
+                cacheItemIn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceList)
+                cacheItemIn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceList)
 
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlCommand

@@ -110,9 +110,9 @@ Namespace DAL.Silos.Project_DIRKPIPerformanceSummaryList
 				' successful fill.
 				If item.MasterData Is Nothing Then
 					item.CacheItemID = DateTime.Now.Ticks
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18463)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18463)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18463)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceSummaryList)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceSummaryList)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_DIRKPIPerformanceSummaryList)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand

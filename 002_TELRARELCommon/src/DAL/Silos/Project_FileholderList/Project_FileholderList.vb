@@ -113,9 +113,9 @@ Namespace DAL.Silos.Project_FileholderList
 				' successful fill.
 				If item.MasterData Is Nothing Then
 					item.CacheItemID = DateTime.Now.Ticks
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18386)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18386)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18386)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_FileholderList)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_FileholderList)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_FileholderList)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand

@@ -98,11 +98,11 @@ Public Class API
                 request.CacheItemID = Date.Now.Ticks
 
                 ' The same key is used for the timeout, expiry and row-limit lookups.
-                request.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18380)
+                request.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_HasWorkFlowTypeChangedCount)
 
-                request.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18380)
+                request.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_HasWorkFlowTypeChangedCount)
 
-                request.MaxRows = RENNONOR.DataLayer.GetMaxRows(18380)
+                request.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_HasWorkFlowTypeChangedCount)
 
                 Dim dbConnection As New Connection
                 Dim dbCMD As SqlCommand

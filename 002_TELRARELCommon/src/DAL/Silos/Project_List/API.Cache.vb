@@ -156,9 +156,9 @@ Public Class API
                 With cached
                     ' CacheExists looks up items by this tick value.
                     .CacheItemID = Date.Now.Ticks
-                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17818)
-                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17818)
-                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(17818)
+                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_List)
+                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_List)
+                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_List)
                 End With      
 
                 Dim conn As New Connection

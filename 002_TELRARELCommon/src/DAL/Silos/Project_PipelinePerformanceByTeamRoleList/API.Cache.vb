@@ -91,9 +91,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleList
                     'setup the rest of the item properties
                     item.CacheItemID = Date.Now.Ticks
                     ' All three settings are read with the same id; change them together.
-                    item.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18467)
-                    item.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18467)
-                    item.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18467)
+                    item.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleList)
+                    item.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleList)
+                    item.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleList)
 
                     Dim con As New DAL.Framework.Connection
                     Dim adp As New Microsoft.Data.SqlClient.SqlDataAdapter

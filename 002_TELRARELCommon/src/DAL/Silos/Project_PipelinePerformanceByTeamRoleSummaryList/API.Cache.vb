@@ -97,9 +97,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleSummaryList
                     fullCacheItemFromView.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read only when a new item is made. A cached
                     ' item keeps the values it was created with.
-                    fullCacheItemFromView.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18468)
-                    fullCacheItemFromView.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18468)
-                    fullCacheItemFromView.MaxRows = RENNONOR.DataLayer.GetMaxRows(18468)
+                    fullCacheItemFromView.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleSummaryList)
+                    fullCacheItemFromView.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleSummaryList)
+                    fullCacheItemFromView.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceByTeamRoleSummaryList)
 
                     ' get data
                     Dim conn As New Connection

@@ -90,9 +90,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceList
                     fullCacheItemFromView.CacheItemID = DateTime.Now.Ticks
                     ' Read only for a new item. A cached item keeps the settings it was created
                     ' with.
-                    fullCacheItemFromView.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18466)
-                    fullCacheItemFromView.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18466)
-                    fullCacheItemFromView.MaxRows = RENNONOR.DataLayer.GetMaxRows(18466)
+                    fullCacheItemFromView.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceList)
+                    fullCacheItemFromView.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceList)
+                    fullCacheItemFromView.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceList)
 
                     ' get data
                     Dim conn As New Connection

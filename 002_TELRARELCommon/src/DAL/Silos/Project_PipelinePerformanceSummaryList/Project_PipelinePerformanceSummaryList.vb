@@ -78,9 +78,9 @@ Namespace DAL.Silos.Project_PipelinePerformanceSummaryList
 
                     ' All three limits are read with the same key, so this query's timeout, expiry
                     ' and row cap are configured together.
-                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALWhereClauseValue:=18465)
-                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALWhereClauseValue:=18465)
-                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALWhereClauseValue:=18465)
+                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceSummaryList)
+                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceSummaryList)
+                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_PipelinePerformanceSummaryList)
 
                     Dim cnn As New Connection
                     Dim sqlCmd As SqlClient.SqlCommand

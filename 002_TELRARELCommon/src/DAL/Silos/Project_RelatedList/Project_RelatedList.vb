@@ -79,9 +79,9 @@ Namespace DAL.Silos.Project_RelatedList
                     newItem.CacheItemID = DateTime.Now.Ticks
 
                     ' One key drives the timeout, the expiry and the row cap for this query.
-                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALWhereClauseValue:=18039)
-                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALWhereClauseValue:=18039)
-                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALWhereClauseValue:=18039)
+                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_RelatedList)
+                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_RelatedList)
+                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALWhereClauseValue:=Constants.Enums.DBProcData.usp_GetProject_RelatedList)
 
                     Dim cnn As New Connection
                     Dim sqlCmd As SqlClient.SqlCommand

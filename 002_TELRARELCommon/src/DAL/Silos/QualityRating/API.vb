@@ -71,9 +71,9 @@ Namespace DAL.Silos.QualityRating
                     ' Load time in ticks becomes the ID that CacheExists looks up.
                     cacheItem.CacheItemID = System.DateTime.Now.Ticks
                     ' All three settings are read with the same key, which differs for each list.
-                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19084)
-                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19084)
-                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(19084)
+                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQualityRating)
+                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQualityRating)
+                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQualityRating)
                     Dim conn As New Framework.Connection
                     Dim SQLCMD As SqlCommand
                     Dim SQLDA As New SqlDataAdapter

@@ -71,9 +71,9 @@ Namespace DAL.Silos.QuestionInfoStatus
                     ' Load time in ticks becomes the ID that CacheExists looks up.
                     cacheItem.CacheItemID = System.DateTime.Now.Ticks
                     ' All three settings are read with the same key, which differs for each list.
-                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21410)
-                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21410)
-                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21410)
+                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuestionInfoStatus)
+                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuestionInfoStatus)
+                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuestionInfoStatus)
                     Dim conn As New Framework.Connection
                     Dim SQLCMD As SqlCommand
                     Dim SQLDA As New SqlDataAdapter

@@ -68,9 +68,9 @@ Namespace DAL.Silos.QuestionScreen
         If workItem.MasterData Is Nothing Then
           ' The tick count is the ID that CacheExists looks up.
           workItem.CacheItemID = DateTime.Now.Ticks
-          workItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18869)
-          workItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18869)
-          workItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18869)
+          workItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetQuestionScreen)
+          workItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetQuestionScreen)
+          workItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetQuestionScreen)
 
           Using conn As New Framework.Connection, adapter As New SqlDataAdapter
             ' Perform the actual data retrieval here...
@@ -182,7 +182,7 @@ Namespace DAL.Silos.QuestionScreen
             sqlcmd = New Microsoft.Data.SqlClient.SqlCommand With {
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18871),
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveQuestionScreen),
               .CommandText = returnObj.ProcName
             }
             sqlcmd.Parameters.AddRange(ParameterList.ToArray)
@@ -247,7 +247,7 @@ Namespace DAL.Silos.QuestionScreen
             Dim sqlcmd As New Microsoft.Data.SqlClient.SqlCommand With {
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18866),
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteQuestionScreen),
               .CommandText = returnObj.ProcName
             }
             sqlcmd.Parameters.AddRange(ParameterList.ToArray)

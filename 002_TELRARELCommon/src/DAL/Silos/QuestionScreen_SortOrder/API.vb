@@ -75,7 +75,7 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18880)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessQuestionScreen_SortOrder)
                     cmd.CommandText = procResult.ProcName
                     ' The list is empty, so the procedure is called without parameters.
                     cmd.Parameters.AddRange(procParams.ToArray)

@@ -79,9 +79,9 @@ Namespace DAL.Silos.QuestionSet
 
                     ' Cached data doesn't exist, execute the procedure
                     ci.CacheItemID = DateTime.Now.Ticks
-                    ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18865)
-                    ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18865)
-                    ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(18865)
+                    ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuestionSet)
+                    ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuestionSet)
+                    ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuestionSet)
 
                     ' Build SqlConnection, SqlCommand and SqlDataAdapter objects
                     Dim conn As New TELRAREL.Common.DAL.Framework.Connection
@@ -217,7 +217,7 @@ Namespace DAL.Silos.QuestionSet
 
                     cmd = New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                         .CommandType = CommandType.StoredProcedure,
-                                                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18872),
+                                                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveQuestionSet),
                                                                         .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(procParams.ToArray)
                     cmd.ExecuteNonQuery()
@@ -305,7 +305,7 @@ Namespace DAL.Silos.QuestionSet
 
                     cmd = New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                         .CommandType = CommandType.StoredProcedure,
-                                                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18867),
+                                                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteQuestionSet),
                                                                         .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(procParams.ToArray)
                     cmd.ExecuteNonQuery()

@@ -87,9 +87,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16808)
-                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16808)
-                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16808)
+                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetReviewStatus)
+                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetReviewStatus)
+                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetReviewStatus)
 
                 ' CREATE DB CONNECTION FOR THIS REQUEST
                 Dim appDbConnection As New TELRAREL.Common.DAL.Framework.Connection

@@ -70,9 +70,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19066)
-                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19066)
-                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19066)
+                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetReviewStatus_FFEligibility)
+                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetReviewStatus_FFEligibility)
+                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetReviewStatus_FFEligibility)
 
                 ' CREATE DB CONNECTION FOR THIS REQUEST
                 Dim appDbConnection As New TELRAREL.Common.DAL.Framework.Connection

@@ -75,7 +75,7 @@ Public Class API
 
                     sqlCmd.Connection = appDbConnection.Conn
                     sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16527)
+                    sqlCmd.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
                     sqlCmd.CommandText = procResult.ProcName
                     sqlCmd.Parameters.AddRange(ListParameters.ToArray)
 

@@ -84,9 +84,9 @@ Namespace DAL.Silos.SIPType
                 If obj.MasterData Is Nothing Then
                     obj.CacheItemID = DateTime.Now.Ticks
                     ' The same settings key feeds timeout, expiry and row limit.
-                    obj.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19039)
-                    obj.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19039)
-                    obj.MaxRows = RENNONOR.DataLayer.GetMaxRows(19039)
+                    obj.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSIPType)
+                    obj.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSIPType)
+                    obj.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSIPType)
 
                     Dim connection As New Framework.Connection
                     Dim command As SqlCommand

@@ -70,9 +70,9 @@ Namespace DAL.Silos.ServerEdition
 
                     waiting.CacheItemID = Date.Now.Ticks
                     ' The same key is used for the timeout, expiry and row cap lookups.
-                    waiting.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16488)
-                    waiting.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16488)
-                    waiting.MaxRows = RENNONOR.DataLayer.GetMaxRows(16488)
+                    waiting.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+                    waiting.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+                    waiting.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetServerEdition)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand

@@ -89,11 +89,11 @@ Namespace DAL.Silos.ServiceLine
                     result.CacheItemID = Date.Now.Ticks
 
                     'Determine db settings
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17800)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetServiceLine)
                     ' 17800 is the same key passed for the query timeout above; keep all three in
                     ' step.
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17800)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17800)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetServiceLine)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetServiceLine)
 
                     'Variables
                     Dim connector As New Connection
@@ -230,7 +230,7 @@ Namespace DAL.Silos.ServiceLine
                     sqlCo.Connection = connector.Conn
                     sqlCo.CommandType = CommandType.StoredProcedure
                     ' 17864 is also the key passed to DBWebCacheExpiry.Save below.
-                    sqlCo.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17864)
+                    sqlCo.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveServiceLine)
                     sqlCo.CommandText = result.ProcName
                     sqlCo.Parameters.AddRange(prmArray.ToArray)
 

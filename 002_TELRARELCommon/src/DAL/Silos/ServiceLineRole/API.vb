@@ -69,9 +69,9 @@ Namespace DAL.Silos.ServiceLineRole
                 If waiting.MasterData Is Nothing Then
 
                     waiting.CacheItemID = Date.Now.Ticks
-                    waiting.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17857)
-                    waiting.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17857)
-                    waiting.MaxRows = RENNONOR.DataLayer.GetMaxRows(17857)
+                    waiting.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetServiceLineRole)
+                    waiting.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetServiceLineRole)
+                    waiting.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetServiceLineRole)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
@@ -153,7 +153,7 @@ Namespace DAL.Silos.ServiceLineRole
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     ' The timeout key here differs from the one used for loading.
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17865), .CommandText = Save.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveServiceLineRole), .CommandText = Save.ProcName}
                     cmd.Parameters.AddRange(paramList.ToArray())
                     cmd.ExecuteNonQuery()
                     ' The lookup uses the '@'-prefixed name, so it must match the parameter's

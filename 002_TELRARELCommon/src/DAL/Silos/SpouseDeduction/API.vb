@@ -84,9 +84,9 @@ Namespace DAL.Silos.SpouseDeduction
                 If obj.MasterData Is Nothing Then
                     obj.CacheItemID = DateTime.Now.Ticks
                     ' The same settings key feeds timeout, expiry and row limit.
-                    obj.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16552)
-                    obj.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16552)
-                    obj.MaxRows = RENNONOR.DataLayer.GetMaxRows(16552)
+                    obj.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSpouseDeduction)
+                    obj.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSpouseDeduction)
+                    obj.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSpouseDeduction)
 
                     Dim connection As New Framework.Connection
                     Dim command As SqlCommand

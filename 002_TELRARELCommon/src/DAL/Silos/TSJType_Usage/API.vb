@@ -109,9 +109,9 @@ Namespace DAL.Silos.TSJType_Usage
                     currentItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit all come from data-layer settings under the
                     ' same key.
-                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19862)
-                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19862)
-                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19862)
+                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTSJType_Usage)
+                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTSJType_Usage)
+                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTSJType_Usage)
 
 
                     Dim conn As New Connection

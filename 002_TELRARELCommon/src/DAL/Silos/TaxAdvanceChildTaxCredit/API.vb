@@ -100,9 +100,9 @@ Public Class API
                 ' Ticks count 100-nanosecond intervals, so two loads in the same tick would share
                 ' an ID and CacheExists would then be False for both.
                 cachei.CacheItemID = Date.Now.Ticks
-                cachei.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18776)
-                cachei.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18776)
-                cachei.MaxRows = RENNONOR.DataLayer.GetMaxRows(18776)
+                cachei.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
+                cachei.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
+                cachei.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
 
 
                 Dim conn = New Connection
@@ -313,7 +313,7 @@ Quit:
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18815),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxAdvanceChildTaxCredit),
                         .CommandText = procResult.ProcName
                      }
                 cmd.Parameters.AddRange(parameterList.ToArray)
@@ -492,7 +492,7 @@ Quit:
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18767),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxAdvanceChildTaxCredit),
                         .CommandText = procResult.ProcName
                      }
                 cmd.Parameters.AddRange(parameterList.ToArray)

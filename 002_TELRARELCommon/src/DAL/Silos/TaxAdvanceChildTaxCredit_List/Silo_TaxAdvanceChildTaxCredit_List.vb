@@ -85,9 +85,9 @@ Namespace DAL.Silos.TaxAdvanceChildTaxCredit_List
                     ' The tick count becomes the ID that CacheExists looks up.
                     cacheitem.CacheItemID = DateTime.Now.Ticks
                     ' All three settings are read with the same argument; change them together.
-                    cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18980)
-                    cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18980)
-                    cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18980)
+                    cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_List)
+                    cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_List)
+                    cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_List)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

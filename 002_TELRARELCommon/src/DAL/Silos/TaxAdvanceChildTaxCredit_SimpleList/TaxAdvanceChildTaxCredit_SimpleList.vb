@@ -86,9 +86,9 @@ Namespace DAL.Silos.TaxAdvanceChildTaxCredit_SimpleList
 				If ReturnCacheItem.MasterData Is Nothing Then
 
 					ReturnCacheItem.CacheItemID = DateTime.Now.Ticks
-					ReturnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18777)
-					ReturnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18777)
-					ReturnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18777)
+					ReturnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_SimpleList)
+					ReturnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_SimpleList)
+					ReturnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit_SimpleList)
 
 					' Set up connection
 					Dim Conn As New Connection

@@ -125,11 +125,11 @@ Namespace DAL.Silos.TaxAlimony
 					result.CacheItemID = Date.Now.Ticks
 
 					'Get settings from DBWebCacheExpiry
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18778)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony)
 					' Timeout, expiry and row limit are all read under key 18778; changing one key
 					' alone splits these settings apart.
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18778)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18778)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony)
 
 					'Do call to db
 					Dim conn As New Connection
@@ -367,7 +367,7 @@ Namespace DAL.Silos.TaxAlimony
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
 						' Uses key 18942, the same key saved to DBWebCacheExpiry below.
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18942)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxAlimony)
 						.CommandText = result.ProcName
 					End With
 					cmd.Parameters.AddRange(cmdParameters.ToArray())

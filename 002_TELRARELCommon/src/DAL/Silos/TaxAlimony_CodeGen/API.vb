@@ -92,11 +92,11 @@ Public Class API
                 cr.CacheItemID = Date.Now.Ticks
 
                 ' *** Mandatory ***
-                cr.QueryTimeout = DataLayer.GetQueryTimeout(18979)
+                cr.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony_CodeGen)
                 ' *** Mandatory ***
-                cr.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18979)
+                cr.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony_CodeGen)
                 ' *** Mandatory. Can be set to nothing for no maximum ***
-                cr.MaxRows = DataLayer.GetMaxRows(18979)
+                cr.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony_CodeGen)
 
                 ' *** start of GetData() function ***
                 Dim SQLConnection As New Framework.Connection

@@ -187,7 +187,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                     Dim Command As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18944),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxAlimony_Paid),
                         .CommandText = procResult.ProcName
                     }
                     Command.Parameters.AddRange(paramList.ToArray)

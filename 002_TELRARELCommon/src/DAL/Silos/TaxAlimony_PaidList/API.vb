@@ -82,11 +82,11 @@ Public Class API
                 cr.CacheItemID = Date.Now.Ticks
 
                 ' *** Mandatory ***
-                cr.QueryTimeout = DataLayer.GetQueryTimeout(18947)
+                cr.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidList)
                 ' *** Mandatory ***
-                cr.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18947)
+                cr.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidList)
                 ' *** Mandatory. Can be set to nothing for no maximum ***
-                cr.MaxRows = DataLayer.GetMaxRows(18947)
+                cr.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidList)
 
                 ' *** start of GetData() function ***
                 Dim SQLConnection As New Framework.Connection

@@ -77,9 +77,9 @@ Namespace DAL.Silos.TaxAlimony_PaidSimpleList
 
 					' Use helper routine so that shared Cache Preferences which may be overriden by AppCache.vb can be used from the one central location.
 					i.CacheItemID = DateTime.Now.Ticks
-					i.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18948)
-					i.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18948)
-					i.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18948)
+					i.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidSimpleList)
+					i.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidSimpleList)
+					i.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony_PaidSimpleList)
 
 					Dim objConn As New Framework.Connection
 					Dim cmdSQL As SqlCommand

@@ -140,7 +140,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                     Dim cmd As New Microsoft.Data.SqlClient.SqlCommand() With {
                         .Connection = cn.Conn,
                         .CommandType = Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18943),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxAlimony_Received),
                         .CommandText = result.ProcName
                         }
                     cmd.Parameters.AddRange(parameters.ToArray)

@@ -64,9 +64,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' The current time in ticks becomes the key that CacheExists looks for.
                 item.CacheItemID = DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18946)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18946)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18946)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedList)
                 Dim dBConn As New Connection
                 Dim dBComm As SqlCommand
                 Dim dBAdapter As New SqlDataAdapter

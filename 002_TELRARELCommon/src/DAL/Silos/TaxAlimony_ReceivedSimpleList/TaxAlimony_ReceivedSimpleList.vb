@@ -82,9 +82,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' The current time in ticks becomes the key that CacheExists looks for.
                 item.CacheItemID = DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18949)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18949)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18949)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedSimpleList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedSimpleList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAlimony_ReceivedSimpleList)
                 Dim dBConn As New Connection
                 Dim dBComm As SqlCommand
                 Dim dBAdapter As New SqlDataAdapter

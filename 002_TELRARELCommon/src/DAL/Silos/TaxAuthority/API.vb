@@ -79,9 +79,9 @@ Namespace DAL.Silos.TaxAuthority
           ' The tick count becomes the key that CacheExists looks up.
           oCache.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit are all read with the same setting key.
-          oCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17801)
-          oCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17801)
-          oCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(17801)
+          oCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAuthority)
+          oCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAuthority)
+          oCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAuthority)
 
 
           Using sqlDbConn As New Connection
@@ -192,7 +192,7 @@ Namespace DAL.Silos.TaxAuthority
               Throw New Exception(sqlDbConn.ConnectionError)
             End If
 
-            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17814), .CommandText = oResult.ProcName}
+            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxAuthority), .CommandText = oResult.ProcName}
 
             'Add the SQL Parameters to the SQL Command
             sqlCmd.Parameters.AddRange(sqlParams.ToArray)
@@ -261,7 +261,7 @@ Namespace DAL.Silos.TaxAuthority
               Throw New Exception(sqlDbConn.ConnectionError)
             End If
 
-            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17787), .CommandText = oResult.ProcName}
+            sqlCmd = New SqlCommand With {.Connection = sqlDbConn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxAuthority), .CommandText = oResult.ProcName}
 
             'Add the SQL Parameters to the SQL Command
             sqlCmd.Parameters.AddRange(sqlParams.ToArray)

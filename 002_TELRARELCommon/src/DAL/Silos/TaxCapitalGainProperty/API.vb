@@ -116,9 +116,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty
 
                     result.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, cache lifetime and row limit all come from the same key, 16591.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16591)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16591)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16591)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
 
                     Dim conn As New Connection
                     Dim sqlCommand As SqlCommand
@@ -436,7 +436,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.CommandType = CommandType.StoredProcedure
                     ' The same key, 16604, sets this timeout and is passed to
                     ' DBWebCacheExpiry.Save below.
-                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16604)
+                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCapitalGainProperty)
                     sqlCommand.CommandText = result.ProcName
 
                     sqlCommand.Parameters.AddRange(listOfParams.ToArray)
@@ -697,7 +697,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.CommandType = CommandType.StoredProcedure
                     ' The same key, 16605, sets this timeout and is passed to
                     ' DBWebCacheExpiry.Save below.
-                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16605)
+                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCapitalGainProperty)
                     sqlCommand.CommandText = result.ProcName
 
                     sqlCommand.Parameters.AddRange(listOfParams.ToArray)

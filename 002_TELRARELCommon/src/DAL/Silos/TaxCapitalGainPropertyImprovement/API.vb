@@ -99,9 +99,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
 
           ' start the timer. item will be populated from the sp. assume it was successful
           item.CacheItemID = Date.Now.Ticks
-          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19885)
-          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19885)
-          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(19885)
+          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
+          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
+          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
 
           Dim connection As New Framework.Connection
           Dim sqlCmd As SqlCommand
@@ -395,7 +395,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
           sqlCmd = New SqlCommand With {
               .Connection = connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19886),
+              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxCapitalGainPropertyImprovement),
               .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(params.ToArray)
@@ -663,7 +663,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
           Dim sqlCmd As New SqlCommand With {
               .Connection = connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19884),
+              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyImprovement),
               .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(params.ToArray)

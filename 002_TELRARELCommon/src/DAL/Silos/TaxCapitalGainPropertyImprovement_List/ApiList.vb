@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement_List
                     dataItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read under the same key, so a setting for
                     ' this list applies to all three.
-                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19891)
-                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19891)
-                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19891)
+                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_List)
+                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_List)
+                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_List)
                     '
                     ' create data objects
                     ' 

@@ -81,9 +81,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement_SimpleList
 
           ' Ids come from clock ticks, so two fetches in the same tick share an id.
           oCacheItem.CacheItemID = Date.Now.Ticks
-          oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19946)
-          oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19946)
-          oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19946)
+          oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_SimpleList)
+          oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_SimpleList)
+          oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement_SimpleList)
 
 
           ' Provision - Start   ***************************************************************************************************

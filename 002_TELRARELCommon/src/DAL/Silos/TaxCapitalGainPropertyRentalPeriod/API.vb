@@ -114,9 +114,9 @@ Public Class API
                 ' The ticks of the current time become the cache key that CacheExists looks up.
                 returnCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The same key 19894 selects the timeout, expiry and row cap for this read.
-                returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19894)
-                returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19894)
-                returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19894)
+                returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
+                returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
+                returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
 
                 Dim conn As New Connection
                 Dim sda As New SqlDataAdapter
@@ -338,7 +338,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' Create the command
-                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19897), .CommandText = returnProcResult.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCapitalGainPropertyRentalPeriod), .CommandText = returnProcResult.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -541,7 +541,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' Create the command
-                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19893), .CommandText = returnProcResult.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyRentalPeriod), .CommandText = returnProcResult.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
 
                 cmd.ExecuteNonQuery()

@@ -76,9 +76,9 @@ Public Class API
 
             item.CacheItemID = DateTime.Now.Ticks
             ' The same value is passed to all three settings lookups, so keep them in step.
-            item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19895)
-            item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19895)
-            item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19895)
+            item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_List)
+            item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_List)
+            item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_List)
 
             Dim conn As New Connection
             Dim cmd As SqlCommand

@@ -102,9 +102,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyRentalPeriod_SimpleList
 
           ' The tick count gives this item an ID that the CacheExists indexer can look up.
           cacheEntry.CacheItemID = Date.Now.Ticks
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19960)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19960)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(19960)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_SimpleList)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_SimpleList)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod_SimpleList)
 
           ' set up variables for reading from db
           Dim dbconn As New Connection

@@ -90,9 +90,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty_List
           d.CacheItemID = DateTime.Now.Ticks
           ' All three settings share one key. The CacheItemID is the load time in ticks of 100 ns,
           ' so later loads get larger IDs.
-          d.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17013)
-          d.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17013)
-          d.MaxRows = RENNONOR.DataLayer.GetMaxRows(17013)
+          d.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_List)
+          d.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_List)
+          d.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_List)
 
 
           ' Instantiate connection

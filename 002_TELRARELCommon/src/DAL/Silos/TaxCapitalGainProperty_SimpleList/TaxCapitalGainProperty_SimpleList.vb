@@ -116,10 +116,10 @@ Namespace DAL.Silos.TaxCapitalGainProperty_SimpleList
                     item.CacheItemID = Date.Now.Ticks
 
                     'Set Query Parameters
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16996)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_SimpleList)
                     ' Timeout, expiry and row limit are all read under the same setting key.
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16996)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16996)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_SimpleList)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainProperty_SimpleList)
 
                     'Connection and Data Adapter
                     Dim cn As New Framework.Connection

@@ -60,9 +60,9 @@ Namespace DAL.Silos.TaxCapitalGain_CodeGen
                ' Two items made in the same tick would share an ID.
                Cache.CacheItemID = Date.Now.Ticks
                ' Timeout, expiry and row limit all come from the same key.
-               Cache.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16941)
-               Cache.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16941)
-               Cache.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16941)
+               Cache.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGain_CodeGen)
+               Cache.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGain_CodeGen)
+               Cache.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGain_CodeGen)
 
                Dim Connection As New Framework.Connection
                Dim SQLCmd As SqlClient.SqlCommand

@@ -91,9 +91,9 @@ Public Class API
         ReturnSet.CacheItemID = Date.Now.Ticks
         ' All three settings use the same key, 18781, so timeout, expiry and row limit come from
         ' one definition.
-        ReturnSet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18781)
-        ReturnSet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18781)
-        ReturnSet.MaxRows = RENNONOR.DataLayer.GetMaxRows(18781)
+        ReturnSet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCharityContribution)
+        ReturnSet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCharityContribution)
+        ReturnSet.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCharityContribution)
 
         Dim dbConn As New Framework.Connection,
           sCmd As SqlCommand, sDA As New SqlDataAdapter, dt As New DataTable, tick As Long = Date.Now.Ticks
@@ -313,7 +313,7 @@ Public Class API
                                _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
         sCmd = New SqlCommand With {.Connection = dbConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18816),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCharityContribution),
           .CommandText = ReturnSet.ProcName
         }
 
@@ -493,7 +493,7 @@ Public Class API
                                _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
         sCmd = New SqlCommand With {.Connection = dbConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18768),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCharityContribution),
           .CommandText = ReturnSet.ProcName
         }
 

@@ -67,9 +67,9 @@ Namespace DAL.Silos.TaxCharityContribution_CodeGen
                 If cache.MasterData Is Nothing Then
                     cache.CacheItemID = DateTime.Now.Ticks
                     ' All three settings are looked up with the same key.
-                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19998)
-                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19998)
-                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(19998)
+                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_CodeGen)
+                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_CodeGen)
+                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_CodeGen)
                     Dim conn As New Connection()
                     Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter()

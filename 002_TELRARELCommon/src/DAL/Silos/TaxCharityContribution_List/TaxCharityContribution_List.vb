@@ -73,9 +73,9 @@ Namespace DAL.Silos.TaxCharityContribution_List
 				If ci.MasterData Is Nothing Then
 
 					ci.CacheItemID = Date.Now.Ticks
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18782)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18782)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(18782)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_List)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_List)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_List)
 
 					Dim c As New Connection
 					Dim cmd As SqlCommand

@@ -76,9 +76,9 @@ Namespace DAL.Silos.TaxCharityContribution_SimpleList
 				If ci.MasterData Is Nothing Then
 
 					ci.CacheItemID = Date.Now.Ticks
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18783)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18783)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(18783)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_SimpleList)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_SimpleList)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCharityContribution_SimpleList)
 
 					Dim c As New Connection
 					Dim cmd As SqlCommand

@@ -100,9 +100,9 @@ Public Class API
                 ' The id comes from the clock ticks, and it has to stay unique for CacheExists to
                 ' find the item.
                 cacheItemFound.CacheItemID = Now.Ticks
-                cacheItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18784)
-                cacheItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18784)
-                cacheItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(18784)
+                cacheItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCompany)
+                cacheItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCompany)
+                cacheItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCompany)
 
                 Dim conn = New Connection
                 Dim da As New SqlDataAdapter
@@ -337,7 +337,7 @@ Public Class API
                 Dim sqlCommand As New SqlCommand
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18817)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxCompany)
                 sqlCommand.CommandText = result.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
 
@@ -533,7 +533,7 @@ Public Class API
                 Dim sqlCommand As New SqlCommand
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18769)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxCompany)
                 sqlCommand.CommandText = result.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
 

@@ -64,9 +64,9 @@ Namespace DAL.Silos.TaxCompany_List
                     ' The ticks of the load time serve as this item's ID.
                     lCacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with the same setting key.
-                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18785)
-                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18785)
-                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18785)
+                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCompany_List)
+                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCompany_List)
+                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCompany_List)
 
                     Dim lConnection As New DAL.Framework.Connection
                     Dim lSQLCommand As Microsoft.Data.SqlClient.SqlCommand

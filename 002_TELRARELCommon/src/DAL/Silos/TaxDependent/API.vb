@@ -100,9 +100,9 @@ Namespace DAL.Silos.TaxDependent
                     ' Ticks are 100-nanosecond units. CacheExists expects this ID to be held by
                     ' exactly one entry.
                     returnCacheItem.CacheItemID = Date.Now.Ticks
-                    returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16593)
-                    returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16593)
-                    returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16593)
+                    returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxDependent)
+                    returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxDependent)
+                    returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxDependent)
 
                     Dim dbConnection As New Connection
                     Dim command As SqlCommand
@@ -392,7 +392,7 @@ Namespace DAL.Silos.TaxDependent
                     Dim command As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16612),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDependent),
                         .CommandText = result.ProcName
                     }
                     command.Parameters.AddRange(sqlParameters.ToArray)
@@ -598,7 +598,7 @@ Namespace DAL.Silos.TaxDependent
                     Dim command As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16626),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxDependent),
                         .CommandText = result.ProcName
                     }
                     command.Parameters.AddRange(sqlParameters.ToArray)

@@ -97,10 +97,10 @@ Public Class API
             If cacheResult.MasterData Is Nothing Then
                 ' Ticks are 100 ns units, so IDs grow with load time.
                 cacheResult.CacheItemID = Date.Now.Ticks
-                cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16594)
+                cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
                 ' Timeout, expiry and row cap all come from the same key, 16594.
-                cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16594)
-                cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16594)
+                cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
+                cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
                 Dim connection As New DAL.Framework.Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -324,7 +324,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 cmd = New SqlCommand With {
                     .Connection = connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16613),
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxDependentExpense),
                     .CommandText = ProcResult.ProcName
                 }
 
@@ -501,7 +501,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 cmd = New SqlCommand With {
                     .Connection = connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16627),
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxDependentExpense),
                     .CommandText = ProcResult.ProcName
                 }
 

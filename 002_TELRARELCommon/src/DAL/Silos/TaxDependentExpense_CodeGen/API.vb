@@ -110,9 +110,9 @@ Namespace DAL.Silos.TaxDependentExpense_CodeGen
 					newCacheItem.CacheItemID = DateTime.Now.Ticks
 					' Timeout, expiry and max rows are all looked up with the same key, so all
 					' three must change together.
-					newCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(20004)
-					newCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20004)
-					newCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(20004)
+					newCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentExpense_CodeGen)
+					newCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentExpense_CodeGen)
+					newCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentExpense_CodeGen)
 
 					Dim conn As New DAL.Framework.Connection()
 					Dim cmd As SqlClient.SqlCommand

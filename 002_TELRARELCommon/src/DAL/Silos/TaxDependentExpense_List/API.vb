@@ -74,11 +74,11 @@ Public Class API
         'Sets the caching values
         ciSearch.CacheItemID = DateTime.Now.Ticks
         'Gets QueryTimeout from the config file
-        ciSearch.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(messageDALID:=17014)
+        ciSearch.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_List)
         'Gets CacheExpiryMins from the config file
-        ciSearch.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(messageDALID:=17014)
+        ciSearch.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_List)
         'Gets MaxRows from the config file
-        ciSearch.MaxRows = RENNONOR.DataLayer.GetMaxRows(messageDALID:=17014)
+        ciSearch.MaxRows = RENNONOR.DataLayer.GetMaxRows(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_List)
 
         'Set up the db connection
         Dim oConnection As New Connection

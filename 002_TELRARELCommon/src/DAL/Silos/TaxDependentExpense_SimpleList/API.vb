@@ -102,11 +102,11 @@ Public Class API
         'Sets the caching values
         ciSearch.CacheItemID = DateTime.Now.Ticks
         'Gets QueryTimeout from the config file
-        ciSearch.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(messageDALID:=16999)
+        ciSearch.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_SimpleList)
         'Gets CacheExpiryMins from the config file
-        ciSearch.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(messageDALID:=16999)
+        ciSearch.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_SimpleList)
         'Gets MaxRows from the config file
-        ciSearch.MaxRows = RENNONOR.DataLayer.GetMaxRows(messageDALID:=16999)
+        ciSearch.MaxRows = RENNONOR.DataLayer.GetMaxRows(messageDALID:=Constants.Enums.DBProcData.usp_GetTaxDependentExpense_SimpleList)
 
         'Set up the db connection
         Dim oConnection As New Connection

@@ -93,9 +93,9 @@ Public Class API
                 ci.CacheItemID = DateTime.Now.Ticks
                 ' All three lookups here use the key 20000; Save passes 19999 and Delete passes
                 ' 20001 to the same helpers.
-                ci.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20000)
-                ci.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20000)
-                ci.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20000)
+                ci.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxDependentProvider)
+                ci.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxDependentProvider)
+                ci.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxDependentProvider)
 
                 Dim dbConn As New TELRAREL.Common.DAL.Framework.Connection
                 Dim sqlConnection As Microsoft.Data.SqlClient.SqlConnection
@@ -352,7 +352,7 @@ Public Class API
                     .CommandType = CommandType.StoredProcedure
                     ' Save uses its own timeout key, 19999, which is also the key passed to
                     ' DBWebCacheExpiry.Save below.
-                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19999)
+                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDependentProvider)
                     .CommandText = pr.ProcName
                 End With
 
@@ -555,7 +555,7 @@ Public Class API
                     .CommandType = CommandType.StoredProcedure
                     ' Delete uses the key 20001 both for the timeout and for DBWebCacheExpiry.Save
                     ' below.
-                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20001)
+                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxDependentProvider)
                     .CommandText = pr.ProcName
                 End With
 

@@ -121,10 +121,10 @@ Namespace DAL.Silos.TaxDependentProvider_CodeGen
           cacheEntry.CacheItemID = DateTime.Now.Ticks
 
           ' assign cache item duration
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20005)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_CodeGen)
           ' Timeout, expiry and row cap all come from the same setting key.
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20005)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(20005)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_CodeGen)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_CodeGen)
 
           '### Dal eg from companies
           Dim dbconn As New TELRAREL.Common.DAL.Framework.Connection ' db collaborator

@@ -94,9 +94,9 @@ Public Class API
         result.CacheItemID = Date.Now.Ticks
         ' All three settings are read with the same key for this list. CacheItemID takes the
         ' current ticks and is the id that CacheExists looks for.
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20002)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20002)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(20002)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_List)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_List)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_List)
 
         ' access dataset
         Dim oConn As Framework.Connection = New Framework.Connection

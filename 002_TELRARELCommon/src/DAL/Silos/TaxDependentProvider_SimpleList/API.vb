@@ -113,9 +113,9 @@ Public Class API
         result.CacheItemID = Date.Now.Ticks
         ' All three settings use the same key for this list. CacheItemID takes the current ticks
         ' and is what CacheExists looks for.
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20003)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20003)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(20003)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_SimpleList)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_SimpleList)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_SimpleList)
 
         ' access dataset
         Dim oConn As Framework.Connection = New Framework.Connection

@@ -78,9 +78,9 @@ Namespace DAL.Silos.TaxDependentProvider_TSJTypeCodeGen
           ' Generate new cache item private data
           newCacheItem.CacheItemID = Date.Now.Ticks
           ' All three settings are looked up with the same key.
-          newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20006)
-          newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20006)
-          newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20006)
+          newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_TSJTypeCodeGen)
+          newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_TSJTypeCodeGen)
+          newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentProvider_TSJTypeCodeGen)
           Dim oConnection As New Framework.Connection
           With New SqlClient.SqlDataAdapter
             Dim oCmd As SqlClient.SqlCommand

@@ -80,9 +80,9 @@ Public Class API
             ' go get data when null
             If cacheHit.MasterData Is Nothing Then
                 cacheHit.CacheItemID = Date.Now.Ticks
-                cacheHit.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18931)
-                cacheHit.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18931)
-                cacheHit.MaxRows = RENNONOR.DataLayer.GetMaxRows(18931)
+                cacheHit.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependent_List)
+                cacheHit.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependent_List)
+                cacheHit.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependent_List)
 
                 Dim SQLConnection As Connection = New Connection()
 

@@ -92,9 +92,9 @@ Public Class API
                 ' go get data when null
                 If cacheHit.MasterData Is Nothing Then
                     cacheHit.CacheItemID = Date.Now.Ticks
-                    cacheHit.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16690)
-                    cacheHit.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16690)
-                    cacheHit.MaxRows = RENNONOR.DataLayer.GetMaxRows(16690)
+                    cacheHit.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependent_SimpleList)
+                    cacheHit.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependent_SimpleList)
+                    cacheHit.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependent_SimpleList)
 
                     Dim SQLConnection As Connection = New Connection()
 

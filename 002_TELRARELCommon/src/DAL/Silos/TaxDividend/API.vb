@@ -91,9 +91,9 @@ Namespace DAL.Silos.TaxDividend
 					' 100-nanosecond intervals, so the ID is the fetch time, and CacheExists
 					' relies on it being unique.
 					returnCacheItem.CacheItemID = (DateTime.Now.Ticks)
-					returnCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18922)
-					returnCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18922)
-					returnCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18922)
+					returnCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend)
+					returnCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend)
+					returnCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend)
 					Dim connection As New DAL.Framework.Connection
 					'Declarations
 					Dim cmd As SqlClient.SqlCommand
@@ -293,7 +293,7 @@ Namespace DAL.Silos.TaxDividend
 				Try
 					'Open database connection and send delete command
 					If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
-					Dim cmd = New SqlClient.SqlCommand() With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18926), .CommandText = returnCacheItem.ProcName}
+					Dim cmd = New SqlClient.SqlCommand() With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxDividend), .CommandText = returnCacheItem.ProcName}
 					cmd.Parameters.AddRange(cmdParameters.ToArray)
 					' The cache-bust and change-log steps follow here, so they happen only if the
 					' delete did not throw.

@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxDividend_CodeGen
 					' cache has no data - lets record the time
 					Result.CacheItemID = Date.Now.Ticks
 					' retrieve dynamic settings
-					Result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16925)
-					Result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16925)
-					Result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16925)
+					Result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend_CodeGen)
+					Result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend_CodeGen)
+					Result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend_CodeGen)
 
 					' setup locals
 					Dim dbConnection As New DAL.Framework.Connection

@@ -186,7 +186,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
           Dim cmd As New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18878), .CommandText = result.ProcName}
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDividend_NonUS), .CommandText = result.ProcName}
           cmd.Parameters.AddRange(SPParams.ToArray)
           cmd.ExecuteNonQuery()
 

@@ -95,9 +95,9 @@ Public Class API
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit are fixed on the item before the query runs, so
                 ' they describe this load.
-                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18876)
-                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18876)
-                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18876)
+                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSList)
+                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSList)
+                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSList)
                 Dim connection As New Framework.Connection
                 Dim command As SqlCommand
                 Dim adapter As New SqlDataAdapter

@@ -105,9 +105,9 @@ Public Class API
                 'Populates the cache item object...
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit are fixed on the item before the query runs.
-                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18874)
-                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18874)
-                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18874)
+                currentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSSimpleList)
+                currentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSSimpleList)
+                currentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend_NonUSSimpleList)
                 Dim connection As New Framework.Connection
                 Dim command As SqlCommand
                 Dim adapter As New SqlDataAdapter

@@ -201,7 +201,7 @@ Namespace DAL.Silos.TaxDividend_US
                     Dim dbCommand As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18879),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxDividend_US),
                         .CommandText = procResult.ProcName
                     }
 

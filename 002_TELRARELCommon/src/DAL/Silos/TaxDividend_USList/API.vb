@@ -66,9 +66,9 @@ Namespace DAL.Silos.TaxDividend_USList
                     resultCacheItem.CacheItemID = DateTime.Now.Ticks()
                     ' Timeout, cache expiry and row cap are read from the data layer settings
                     ' under this data set's key.
-                    resultCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18877)
-                    resultCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18877)
-                    resultCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18877)
+                    resultCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend_USList)
+                    resultCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend_USList)
+                    resultCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend_USList)
                     '
                     Dim clsConn As New DAL.Framework.Connection
                     Dim sqlCmd As SqlClient.SqlCommand

@@ -82,9 +82,9 @@ Namespace DAL.Silos.TaxDividend_USSimpleList
                     ' an ID.
                     resultCacheItem.CacheItemID = DateTime.Now.Ticks()
                     ' Timeout, cache expiry and row cap are read under this data set's own key.
-                    resultCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18875)
-                    resultCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18875)
-                    resultCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18875)
+                    resultCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend_USSimpleList)
+                    resultCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend_USSimpleList)
+                    resultCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend_USSimpleList)
                     '
                     Dim clsConn As New DAL.Framework.Connection
                     Dim sqlCmd As SqlClient.SqlCommand

@@ -109,9 +109,9 @@ Namespace DAL.Silos.TaxEmployer
                     ' CacheExists expects that value. Two entries created in the same tick share
                     ' an ID, and CacheExists then reports False for it.
                     CacheItem.CacheItemID = DateTime.Now.Ticks
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16988)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16988)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16988)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxEmployer)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxEmployer)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxEmployer)
 
                     Dim DBObj As New Connection
                     Dim AICommand As SqlCommand
@@ -364,7 +364,7 @@ Namespace DAL.Silos.TaxEmployer
                     dbCommand = New SqlCommand
                     dbCommand.Connection = DBObj.Conn
                     dbCommand.CommandType = CommandType.StoredProcedure
-                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16989)
+                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxEmployer)
                     dbCommand.CommandText = procResult.ProcName
                     dbCommand.Parameters.AddRange(ParameterList.ToArray)
                     dbCommand.ExecuteNonQuery()
@@ -569,7 +569,7 @@ Namespace DAL.Silos.TaxEmployer
                     dbCommand = New SqlCommand
                     dbCommand.Connection = DBObj.Conn
                     dbCommand.CommandType = CommandType.StoredProcedure
-                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16987)
+                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxEmployer)
                     dbCommand.CommandText = procResult.ProcName
                     dbCommand.Parameters.AddRange(ParameterList.ToArray)
                     dbCommand.ExecuteNonQuery()

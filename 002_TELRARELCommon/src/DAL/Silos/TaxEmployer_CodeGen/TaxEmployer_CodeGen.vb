@@ -75,9 +75,9 @@ Namespace DAL.Silos.TaxEmployer_CodeGen
         If oCacheToUse.MasterData Is Nothing Then
           oCacheToUse.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit are all looked up with the same key.
-          oCacheToUse.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17023)
-          oCacheToUse.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17023)
-          oCacheToUse.MaxRows = RENNONOR.DataLayer.GetMaxRows(17023)
+          oCacheToUse.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployer_CodeGen)
+          oCacheToUse.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployer_CodeGen)
+          oCacheToUse.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployer_CodeGen)
 
           Dim oData As New Framework.Connection
           Dim oDataView As SqlDataAdapter

@@ -101,9 +101,9 @@ Public Class API
 			' the cache after MasterData is set.
 			If methodInstance.MasterData Is Nothing Then
 				methodInstance.CacheItemID = Date.Now.Ticks
-				methodInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18891)
-				methodInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18891)
-				methodInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(18891)
+				methodInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployer_List)
+				methodInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployer_List)
+				methodInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployer_List)
 
 				'Setup Connections and Code to run the Query
 				Dim conn As New Connection

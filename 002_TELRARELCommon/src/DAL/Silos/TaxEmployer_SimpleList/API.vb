@@ -124,9 +124,9 @@ Public Class API
 			' MasterData is still Nothing only when no cached item matched.
 			If methodInstance.MasterData Is Nothing Then
 				methodInstance.CacheItemID = Date.Now.Ticks
-				methodInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17015)
-				methodInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17015)
-				methodInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(17015)
+				methodInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployer_SimpleList)
+				methodInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployer_SimpleList)
+				methodInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployer_SimpleList)
 
 				'Setup Connections and Code to run the Query
 				Dim conn As New Connection

@@ -106,9 +106,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption
                     resultCacheItem.CacheItemID = Now.Ticks
                     ' Timeout, expiry and row cap are looked up on each miss, all under the same
                     ' key.
-                    resultCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18920)
-                    resultCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18920)
-                    resultCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18920)
+                    resultCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
+                    resultCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
+                    resultCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
                     Dim dbConnection As New TELRAREL.Common.DAL.Framework.Connection
                     Dim command As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter
@@ -313,7 +313,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption
                     Dim command As New SqlCommand With {
                             .Connection = dbConnection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18921),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxEmploymentStockOption),
                             .CommandText = deleteResult.ProcName
                     }
                     command.Parameters.AddRange(parameterCollection.ToArray)

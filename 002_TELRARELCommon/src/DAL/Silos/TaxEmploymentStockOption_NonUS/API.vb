@@ -199,7 +199,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_NonUS
                     Dim SQL As New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18898),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_NonUS),
                         .CommandText = Result.ProcName
                     }
                     SQL.Parameters.AddRange(Params.ToArray)

@@ -220,7 +220,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 					Dim cmd = New SqlCommand With {
 								.Connection = connection.Conn,
 								.CommandType = CommandType.StoredProcedure,
-								.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18897),
+								.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_US),
 								.CommandText = mResult.ProcName
 							}
 

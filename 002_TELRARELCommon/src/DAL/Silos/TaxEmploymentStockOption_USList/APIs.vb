@@ -95,9 +95,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption_USList
 
                     ' Load-time ticks become the id checked by CacheExists.
                     ci.CacheItemID = Date.Now().Ticks
-                    ci.QueryTimeout = RENNONOR.DataLayer().GetQueryTimeout(18914)
-                    ci.CacheExpiryMins = RENNONOR.DataLayer().GetCacheExpiryMins(18914)   ' currently in Seconds
-                    ci.MaxRows = RENNONOR.DataLayer().GetMaxRows(18914)
+                    ci.QueryTimeout = RENNONOR.DataLayer().GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USList)
+                    ci.CacheExpiryMins = RENNONOR.DataLayer().GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USList)   ' currently in Seconds
+                    ci.MaxRows = RENNONOR.DataLayer().GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USList)
 
                     Dim apsx As New Connection
                     Dim adp As New SqlDataAdapter

@@ -116,9 +116,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption_USSimpleList
 
                     ' Load-time ticks become the id checked by CacheExists.
                     ci.CacheItemID = Date.Now().Ticks
-                    ci.QueryTimeout = RENNONOR.DataLayer().GetQueryTimeout(18915)
-                    ci.CacheExpiryMins = RENNONOR.DataLayer().GetCacheExpiryMins(18915)   ' currently in Seconds
-                    ci.MaxRows = RENNONOR.DataLayer().GetMaxRows(18915)
+                    ci.QueryTimeout = RENNONOR.DataLayer().GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USSimpleList)
+                    ci.CacheExpiryMins = RENNONOR.DataLayer().GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USSimpleList)   ' currently in Seconds
+                    ci.MaxRows = RENNONOR.DataLayer().GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmploymentStockOption_USSimpleList)
 
                     Dim apsx As New Connection
                     Dim adp As New SqlDataAdapter

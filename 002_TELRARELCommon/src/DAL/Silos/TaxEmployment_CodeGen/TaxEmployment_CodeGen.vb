@@ -72,9 +72,9 @@ Public Class API
 				' Populate Cache - Create New instance
 				oCacheDataItem.CacheItemID = Date.Now.Ticks
 				' Timeout, expiry and row limit are all read with the same key.
-				oCacheDataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17024)
-				oCacheDataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17024)
-				oCacheDataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17024)
+				oCacheDataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployment_CodeGen)
+				oCacheDataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployment_CodeGen)
+				oCacheDataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployment_CodeGen)
 				Dim oCnn As New DAL.Framework.Connection
 				Dim oCmd As Microsoft.Data.SqlClient.SqlCommand
 				Dim oDad As New Microsoft.Data.SqlClient.SqlDataAdapter

@@ -72,9 +72,9 @@ Namespace DAL.Silos.TaxEmployment_List
                 If item.MasterData Is Nothing Then
                     ' The tick count becomes the cache key that CacheExists looks up.
                     item.CacheItemID = DateTime.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16780)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16780)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16780)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployment_List)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployment_List)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployment_List)
 
                     Dim oConn As New Framework.Connection
                     Dim sdAdapter As New SqlClient.SqlDataAdapter

@@ -96,9 +96,9 @@ Namespace DAL.Silos.TaxEmployment_SimpleList
 
                 If item.MasterData Is Nothing Then
                     item.CacheItemID = DateTime.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16995)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16995)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16995)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxEmployment_SimpleList)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxEmployment_SimpleList)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxEmployment_SimpleList)
 
                     Dim oConn As New Framework.Connection
                     Dim sdAdapter As New SqlClient.SqlDataAdapter

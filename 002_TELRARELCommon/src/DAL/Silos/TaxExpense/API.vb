@@ -94,9 +94,9 @@ Namespace DAL.Silos.TaxExpense
           ' The current tick count is used as the cache key, so two items created within the same
           ' tick share an id.
           result.CacheItemID = Date.Now.Ticks
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16665)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16665)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16665)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense)
 
           Dim dbConnection As New Connection()
           Dim dbCommand As SqlClient.SqlCommand
@@ -303,7 +303,7 @@ Namespace DAL.Silos.TaxExpense
           dbCommand = New SqlClient.SqlCommand With {
             .Connection = dbConnection.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16668),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxExpense),
             .CommandText = result.ProcName
           }
           dbCommand.Parameters.AddRange(parameters.ToArray)
@@ -463,7 +463,7 @@ Namespace DAL.Silos.TaxExpense
           Dim dbCommand As New SqlClient.SqlCommand With {
             .Connection = dbConnection.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16660),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxExpense),
             .CommandText = result.ProcName
           }
           dbCommand.Parameters.AddRange(parameters.ToArray)

@@ -90,9 +90,9 @@ Public Class API
                 ' Looks like it's not cached 
 
                 _CacheItem.CacheItemID = Now.Ticks
-                _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19015)
-                _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19015)
-                _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19015)
+                _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEExpenseSimpleList)
+                _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEExpenseSimpleList)
+                _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEExpenseSimpleList)
 
                 Dim cn As New Framework.Connection ' Always a new connection for reading
                 Dim cmd As SqlCommand

@@ -66,9 +66,9 @@ Public Class API
                 MyCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The same setting number feeds the timeout, expiry and row cap, so these three
                 ' stay in step.
-                MyCacheItem.QueryTimeout = H.RENNONOR.DataLayer.GetQueryTimeout(16796)
-                MyCacheItem.CacheExpiryMins = H.RENNONOR.DataLayer.GetCacheExpiryMins(16796)
-                MyCacheItem.MaxRows = H.RENNONOR.DataLayer.GetMaxRows(16796)
+                MyCacheItem.QueryTimeout = H.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEList)
+                MyCacheItem.CacheExpiryMins = H.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEList)
+                MyCacheItem.MaxRows = H.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_FEIEList)
 
                 Dim DbConn = New F.Connection
                 Dim SqlCmd As SqlCommand

@@ -83,9 +83,9 @@ Public Class API
             If MyCacheItem.MasterData Is Nothing Then
                 MyCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' One setting number feeds the timeout, expiry and row cap.
-                MyCacheItem.QueryTimeout = H.RENNONOR.DataLayer.GetQueryTimeout(19014)
-                MyCacheItem.CacheExpiryMins = H.RENNONOR.DataLayer.GetCacheExpiryMins(19014)
-                MyCacheItem.MaxRows = H.RENNONOR.DataLayer.GetMaxRows(19014)
+                MyCacheItem.QueryTimeout = H.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSExpenseSimpleList)
+                MyCacheItem.CacheExpiryMins = H.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSExpenseSimpleList)
+                MyCacheItem.MaxRows = H.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSExpenseSimpleList)
 
                 Dim DbConn = New F.Connection
                 Dim SqlCmd As SqlCommand

@@ -89,9 +89,9 @@ Namespace DAL.Silos.TaxExpense_NonUSList
 				If ThisCacheItem.MasterData Is Nothing Then
 
 					ThisCacheItem.CacheItemID = Date.Now.Ticks
-					ThisCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16797)
-					ThisCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16797)
-					ThisCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16797)
+					ThisCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSList)
+					ThisCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSList)
+					ThisCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_NonUSList)
 
 					Dim con As New Framework.Connection
 

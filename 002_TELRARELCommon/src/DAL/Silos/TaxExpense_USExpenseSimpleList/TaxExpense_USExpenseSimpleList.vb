@@ -112,9 +112,9 @@ Namespace DAL.Silos.TaxExpense_USExpenseSimpleList
 				If ThisCacheItem.MasterData Is Nothing Then
 
 					ThisCacheItem.CacheItemID = Date.Now.Ticks
-					ThisCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19013)
-					ThisCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19013)
-					ThisCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19013)
+					ThisCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_USExpenseSimpleList)
+					ThisCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_USExpenseSimpleList)
+					ThisCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_USExpenseSimpleList)
 
 					Dim con As New Framework.Connection
 

@@ -95,9 +95,9 @@ Public Class API
 
                 ' Only reached on a miss, since a new item has no MasterData yet.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16798)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16798)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16798)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense_USList)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense_USList)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense_USList)
 
                 Dim connection As New Connection
                 Dim sqlCommand As SqlCommand

@@ -114,9 +114,9 @@ Public Class API
                 item.CacheItemID = DateTime.Now.Ticks
                 ' One key, 19035, selects the timeout, the cache expiry and the row cap for this
                 ' fetch. Save uses 19036 and Delete 19037.
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19035)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19035)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19035)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxFBAR)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxFBAR)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxFBAR)
 
                 'Now we execute the proc to get the result set
                 Dim conn As New Connection
@@ -479,7 +479,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19036),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxFBAR),
                     .CommandText = result.ProcName
                 }
                 ' Parameters are bound by name to a stored procedure, so their names must match
@@ -724,7 +724,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19037),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxFBAR),
                     .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(pList.ToArray)

@@ -100,7 +100,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				' The same id goes to DBWebCacheExpiry.Save below, so keep the two in step.
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19068)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxFBAR_CalcTotals)
 				cmd.CommandText = result.ProcName
 
 				' Load parameters

@@ -82,9 +82,9 @@ Public Class API
       If m.MasterData Is Nothing Then
 
         m.CacheItemID = Date.Now.Ticks
-        m.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19991)
-        m.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19991)
-        m.MaxRows = RENNONOR.DataLayer.GetMaxRows(19991)
+        m.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxFBAR_CodeGen)
+        m.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxFBAR_CodeGen)
+        m.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxFBAR_CodeGen)
 
         Dim cxn As Framework.Connection = New Framework.Connection
         Dim sqlTableAdapter As New SqlClient.SqlDataAdapter

@@ -82,9 +82,9 @@ Public Class API
       If m.MasterData Is Nothing Then
 
         m.CacheItemID = Date.Now.Ticks
-        m.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19038)
-        m.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19038)
-        m.MaxRows = RENNONOR.DataLayer.GetMaxRows(19038)
+        m.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxFBAR_List)
+        m.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxFBAR_List)
+        m.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxFBAR_List)
 
         Dim cxn As Framework.Connection = New Framework.Connection
         Dim sqlTableAdapter As New SqlClient.SqlDataAdapter

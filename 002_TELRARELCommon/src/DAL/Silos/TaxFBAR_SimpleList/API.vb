@@ -89,9 +89,9 @@ Public Class API
             If ci.MasterData Is Nothing Then
 
                 ci.CacheItemID = DateTime.Now.Ticks
-                ci.QueryTimeout = DataLayer.GetQueryTimeout(19042)
-                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19042)
-                ci.MaxRows = DataLayer.GetMaxRows(19042)
+                ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxFBAR_SimpleList)
+                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxFBAR_SimpleList)
+                ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxFBAR_SimpleList)
 
                 Dim context As New Connection
                 Dim cmd As SqlCommand

@@ -93,9 +93,9 @@ Public Class API
             If ci.MasterData Is Nothing Then
 
                 ci.CacheItemID = DateTime.Now.Ticks
-                ci.QueryTimeout = DataLayer.GetQueryTimeout(16554)
-                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(16554)
-                ci.MaxRows = DataLayer.GetMaxRows(16554)
+                ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxFileBy)
+                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxFileBy)
+                ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxFileBy)
 
                 Dim context As New Connection
                 Dim cmd As SqlCommand

@@ -93,9 +93,9 @@ Namespace DAL.Silos.TaxGift
                     ' The cache item id is the load time in ticks.
                     cacheResult.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all read with the same key.
-                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16666)
-                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16666)
-                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16666)
+                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift)
+                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift)
+                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift)
 
                     Dim sqlConn As New Connection
                     Dim sqlcmd As SqlCommand
@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxGift
                         .CommandType = CommandType.StoredProcedure
                         ' The same key is used for the timeout and for the web cache expiry save
                         ' below.
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20126)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift)
                         .CommandText = result.ProcName
                         .Parameters.AddRange(params.ToArray)
                     End With
@@ -518,7 +518,7 @@ Namespace DAL.Silos.TaxGift
                     With sqlcmd
                         .Connection = sqlConn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16661)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxGift)
                         .CommandText = result.ProcName
                         .Parameters.AddRange(params.ToArray)
                     End With

@@ -112,9 +112,9 @@ Namespace DAL.Silos.TaxGift_CodeGen
                     Dim startTimeTicks As Long = 0
                     ' Ticks of the load time serve as the entry's id.
                     newCacheItem.CacheItemID = Now.Ticks
-                    newCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(19989)
-                    newCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19989)
-                    newCacheItem.MaxRows = DataLayer.GetMaxRows(19989)
+                    newCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_CodeGen)
+                    newCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_CodeGen)
+                    newCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_CodeGen)
 
                     Dim conn As New Connection
                     Dim sqlComm As SqlClient.SqlCommand

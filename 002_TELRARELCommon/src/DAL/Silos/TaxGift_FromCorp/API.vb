@@ -185,7 +185,7 @@ Public Class API
                     Throw New Exception(connX.ConnectionError)
                 End If
                 ' The same key, 18971, is also passed to DBWebCacheExpiry.Save below.
-                Dim command = New SqlCommand With {.Connection = connX.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18971), .CommandText = result.ProcName}
+                Dim command = New SqlCommand With {.Connection = connX.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_FromCorp), .CommandText = result.ProcName}
 
                 command.Parameters.AddRange(parameterList.ToArray)
                 command.ExecuteNonQuery()

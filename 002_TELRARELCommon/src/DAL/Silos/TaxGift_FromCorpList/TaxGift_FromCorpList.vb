@@ -127,9 +127,9 @@ Namespace DAL.Silos.TaxGift_FromCorpList
 
           '/Set Item cache properties
           oCacheItem.CacheItemID = DateTime.Now.Ticks
-          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18965)
-          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18965)
-          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18965)
+          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpList)
+          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpList)
+          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpList)
 
 
           '/Set-up db objects

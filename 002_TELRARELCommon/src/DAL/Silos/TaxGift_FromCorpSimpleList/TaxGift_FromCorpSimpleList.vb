@@ -180,9 +180,9 @@ Namespace DAL.Silos.TaxGift_FromCorpSimpleList
 
           '/Set Item cache properties
           oCacheItem.CacheItemID = DateTime.Now.Ticks
-          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19018)
-          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19018)
-          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19018)
+          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpSimpleList)
+          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpSimpleList)
+          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_FromCorpSimpleList)
 
 
           '/Set-up db objects

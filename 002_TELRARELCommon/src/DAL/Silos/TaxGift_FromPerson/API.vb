@@ -212,7 +212,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 					'create command object
-					Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18972), .CommandText = procResult.ProcName}
+					Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_FromPerson), .CommandText = procResult.ProcName}
 
 					'add parameters to command
 					cmd.Parameters.AddRange(parameters.ToArray)

@@ -62,9 +62,9 @@ Public Class API
         ' The ID comes from the clock in 100-nanosecond ticks, and CacheExists looks items up by
         ' it.
         res.CacheItemID = Date.Now.Ticks
-        res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18966)
-        res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18966)
-        res.MaxRows = RENNONOR.DataLayer.GetMaxRows(18966)
+        res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonList)
+        res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonList)
+        res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonList)
 
         Dim conn As New Connection
         Dim command As SqlCommand

@@ -74,9 +74,9 @@ Public Class API
         res.CacheItemID = Date.Now.Ticks
         ' All three settings use the same key, so changing it here changes timeout, expiry and row
         ' limit together.
-        res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19016)
-        res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19016)
-        res.MaxRows = RENNONOR.DataLayer.GetMaxRows(19016)
+        res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonSimpleList)
+        res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonSimpleList)
+        res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_FromPersonSimpleList)
 
         Dim conn As New Connection
         Dim command As SqlCommand

@@ -248,7 +248,7 @@ Public Class API
                         {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18973),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_ToPerson),
                             .CommandText = procResult.ProcName
                         }
 

@@ -73,11 +73,11 @@ Namespace DAL.Silos.TaxGift_ToPersonList
 					' The creation time in ticks becomes the id that CacheExists looks up.
 					item.CacheItemID = Date.Now.Ticks
 
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18967)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonList)
 
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18967)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonList)
 
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18967)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonList)
 
 					Dim conn As New Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand

@@ -89,11 +89,11 @@ Namespace DAL.Silos.TaxGift_ToPersonSimpleList
 					' The creation time in ticks becomes the id that CacheExists looks up.
 					item.CacheItemID = Date.Now.Ticks
 
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19017)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonSimpleList)
 
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19017)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonSimpleList)
 
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19017)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift_ToPersonSimpleList)
 
 					Dim conn As New Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand

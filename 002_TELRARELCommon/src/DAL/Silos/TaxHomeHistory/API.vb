@@ -86,9 +86,9 @@ Public Class API
                 cachedMetaData.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row cap for reads all come from key 21416. Save uses 21417
                 ' and Delete uses 21415.
-                cachedMetaData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21416)
-                cachedMetaData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21416)
-                cachedMetaData.MaxRows = RENNONOR.DataLayer.GetMaxRows(21416)
+                cachedMetaData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
+                cachedMetaData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
+                cachedMetaData.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
 
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -287,7 +287,7 @@ Public Class API
 
                 Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                                  .CommandType = CommandType.StoredProcedure,
-                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21417),
+                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxHomeHistory),
                                                                                  .CommandText = saveResult.ProcName}
 
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
@@ -447,7 +447,7 @@ Public Class API
 
                 Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                                  .CommandType = CommandType.StoredProcedure,
-                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21415),
+                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxHomeHistory),
                                                                                  .CommandText = deleteResult.ProcName}
 
                 cmd.Parameters.AddRange(sqlParameters.ToArray)

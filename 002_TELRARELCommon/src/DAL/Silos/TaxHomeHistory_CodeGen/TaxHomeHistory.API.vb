@@ -66,9 +66,9 @@ Namespace DAL.Silos.TaxHomeHistory_CodeGen
                 'No cache data exists so get the data from the db
                 If d.MasterData Is Nothing Then
                     d.CacheItemID = Date.Now.Ticks
-                    d.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(21446)
-                    d.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21446)
-                    d.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(21446)
+                    d.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_CodeGen)
+                    d.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_CodeGen)
+                    d.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_CodeGen)
                     Dim Conn As New DAL.Framework.Connection
                     Dim Comm As SqlCommand
                     Dim da As New SqlDataAdapter

@@ -66,9 +66,9 @@ Namespace DAL.Silos.TaxHomeHistory_List
         Next
         If result.MasterData Is Nothing Then
           result.CacheItemID = Now.Ticks()
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21418)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21418)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21418)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_List)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_List)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_List)
           Dim connection As Connection = New Connection
           Dim command As SqlClient.SqlCommand
           Dim da As New SqlClient.SqlDataAdapter

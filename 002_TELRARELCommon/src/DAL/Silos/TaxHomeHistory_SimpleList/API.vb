@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxHomeHistory_SimpleList
         ' MasterData is still Nothing only when no cached entry matched.
         If result.MasterData Is Nothing Then
           result.CacheItemID = Now.Ticks()
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21419)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21419)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21419)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_SimpleList)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_SimpleList)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHomeHistory_SimpleList)
           Dim connection As Connection = New Connection
           Dim command As SqlClient.SqlCommand
           Dim da As New SqlClient.SqlDataAdapter

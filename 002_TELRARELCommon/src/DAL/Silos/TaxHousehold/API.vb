@@ -121,9 +121,9 @@ Public Class API
                result.CacheItemID = Date.Now.Ticks
                ' The same key, 16598, selects the timeout, expiry and row cap, so all three stay
                ' in step for this proc.
-               result.QueryTimeout = DataLayer.GetQueryTimeout(16598)
-               result.CacheExpiryMins = DataLayer.GetCacheExpiryMins(16598)
-               result.MaxRows = DataLayer.GetMaxRows(16598)
+               result.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHousehold)
+               result.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHousehold)
+               result.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHousehold)
                Dim cn As New Connection
                Dim da As New SqlDataAdapter
                Dim dt As New DataTable
@@ -336,7 +336,7 @@ Public Class API
 
                .Connection = cn.Conn
                .CommandType = CommandType.StoredProcedure
-               .CommandTimeout = DataLayer.GetQueryTimeout(16617)
+               .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxHousehold)
                .CommandText = result.ProcName
 
                .Parameters.AddRange(params.ToArray)
@@ -506,7 +506,7 @@ Public Class API
 
                .Connection = cn.Conn
                .CommandType = CommandType.StoredProcedure
-               .CommandTimeout = DataLayer.GetQueryTimeout(16631)
+               .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxHousehold)
                .CommandText = result.ProcName
 
                .Parameters.AddRange(params.ToArray)

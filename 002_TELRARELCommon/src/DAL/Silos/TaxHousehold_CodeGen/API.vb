@@ -69,9 +69,9 @@ Namespace DAL.Silos.TaxHousehold_CodeGen
           ' The ID comes from clock ticks, so two loads in the same tick get the same ID.
           result.CacheItemID = Now.Ticks
           ' The timeout, expiry and row limit are all read with the same key.
-          result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17032)
-          result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17032)
-          result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17032)
+          result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHousehold_CodeGen)
+          result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHousehold_CodeGen)
+          result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHousehold_CodeGen)
 
           Dim connection As New Connection
           Dim command As SqlCommand

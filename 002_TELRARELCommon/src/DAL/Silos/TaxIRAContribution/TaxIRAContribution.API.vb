@@ -76,9 +76,9 @@ Namespace DAL.Silos.TaxIRAContribution
 					' return False for it.
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, cache lifetime and row cap all come from the same settings key.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18790)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18790)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18790)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlClient.SqlCommand
 					Dim da As New SqlClient.SqlDataAdapter
@@ -266,7 +266,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					Dim cmd As New SqlClient.SqlCommand With {
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18819),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxIRAContribution),
 					.CommandText = result.ProcName
 				}
 					cmd.Parameters.AddRange(params.ToArray())
@@ -422,7 +422,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					Dim cmd As New SqlClient.SqlCommand With {
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18771),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxIRAContribution),
 					.CommandText = result.ProcName
 				}
 					cmd.Parameters.AddRange(params.ToArray())

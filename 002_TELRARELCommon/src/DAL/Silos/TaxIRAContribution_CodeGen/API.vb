@@ -116,9 +116,9 @@ Public Class API
             ' Set CacheItem properties
             lCacheItem.CacheItemID = DateTime.Now.Ticks
             ' Timeout, expiry and row limit are all looked up with the same key.
-            lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19984)
-            lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19984)
-            lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19984)
+            lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_CodeGen)
+            lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_CodeGen)
+            lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_CodeGen)
       '------------------------------------'
 
             Dim lconn As New Connection

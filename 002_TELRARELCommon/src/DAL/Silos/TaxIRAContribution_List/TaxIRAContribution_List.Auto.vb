@@ -118,9 +118,9 @@ Namespace DAL.Silos.TaxIRAContribution_List
 
                     ' The tick count becomes the ID that CacheExists looks up.
                     result.CacheItemID = DateTime.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18791)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18791)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18791)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_List)
 
                     Dim conn As New Connection
                     Dim sqlCmd As SqlCommand

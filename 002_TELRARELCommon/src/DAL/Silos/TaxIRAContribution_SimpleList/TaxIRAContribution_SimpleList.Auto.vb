@@ -200,9 +200,9 @@ Namespace DAL.Silos.TaxIRAContribution_SimpleList
                 If result.MasterData Is Nothing Then
 
                     result.CacheItemID = DateTime.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18792)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18792)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18792)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_SimpleList)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_SimpleList)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxIRAContribution_SimpleList)
 
                     Dim conn As New Connection
                     Dim sqlCmd As SqlCommand

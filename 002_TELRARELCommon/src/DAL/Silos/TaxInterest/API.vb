@@ -93,9 +93,9 @@ Namespace DAL.Silos.TaxInterest
                     item.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, expiry and row limit are all read under 18919. Change them
                     ' together.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18919)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18919)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18919)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxInterest)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxInterest)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxInterest)
 
                     Dim connection As New Connection
                     Dim command As SqlCommand
@@ -316,7 +316,7 @@ Namespace DAL.Silos.TaxInterest
                     command = New SqlCommand With {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20125),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxInterest),
                             .CommandText = item.ProcName
                         }
 
@@ -563,7 +563,7 @@ Namespace DAL.Silos.TaxInterest
                     command = New SqlCommand With {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18925),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxInterest),
                             .CommandText = item.ProcName
                         }
 

@@ -175,7 +175,7 @@ Public Class API
                 Dim _SqlCommand As New SqlCommand With {
                   .Connection = _Connection.Conn,
                   .CommandType = CommandType.StoredProcedure,
-                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18889),
+                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxInterest_NonUS),
                   .CommandText = _BlResult.ProcName
                 }
                 _SqlCommand.Parameters.AddRange(_SqlParameters.ToArray)

@@ -87,9 +87,9 @@ Namespace DAL.Silos.TaxInterest_NonUSList
           'Defaults
           result.CacheItemID = DateTime.Now.Ticks
           ' All three lookups use the same id, and their values are read fresh for each new fetch.
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18887)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18887)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18887)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSList)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSList)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSList)
           
            
           'Preare the data request

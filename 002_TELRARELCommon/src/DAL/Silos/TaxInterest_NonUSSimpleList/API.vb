@@ -99,9 +99,9 @@ Namespace DAL.Silos.TaxInterest_NonUSSimpleList
           'Defaults
           result.CacheItemID = DateTime.Now.Ticks
           ' All three lookups use the same id, and their values are read fresh for each new fetch.
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18927)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18927)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18927)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSSimpleList)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSSimpleList)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxInterest_NonUSSimpleList)
           
            
           'Preare the data request

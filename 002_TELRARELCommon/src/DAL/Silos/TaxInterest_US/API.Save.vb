@@ -171,7 +171,7 @@ Namespace DAL.Silos.TaxInterest_US
           With comm
             .Connection = Conn.Conn
             .CommandType = CommandType.StoredProcedure
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18890)
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxInterest_US)
             .CommandText = pr.ProcName
 
             ' Add the parameters

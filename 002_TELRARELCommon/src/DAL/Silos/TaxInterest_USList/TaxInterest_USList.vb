@@ -73,9 +73,9 @@ Namespace DAL.Silos.TaxInterest_USList
                 If cacheItem.MasterData Is Nothing Then
 
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18888)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18888)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18888)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxInterest_USList)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxInterest_USList)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxInterest_USList)
 
                     Dim conn As New Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand

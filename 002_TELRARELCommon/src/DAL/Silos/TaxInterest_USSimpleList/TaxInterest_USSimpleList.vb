@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxInterest_USSimpleList
 
                     ' CacheExists counts entries with this tick value and expects exactly one.
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18928)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18928)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18928)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxInterest_USSimpleList)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxInterest_USSimpleList)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxInterest_USSimpleList)
 
                     Dim conn As New Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand

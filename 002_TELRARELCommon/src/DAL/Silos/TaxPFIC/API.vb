@@ -130,9 +130,9 @@ Namespace DAL.Silos.TaxPFIC
                     ' then returns False for it.
                     cci.CacheItemID = Date.Now.Ticks
                     ' The timeout, cache lifetime and row cap all come from the same key, 19046.
-                    cci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19046)
-                    cci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19046)
-                    cci.MaxRows = RENNONOR.DataLayer.GetMaxRows(19046)
+                    cci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxPFIC)
+                    cci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxPFIC)
+                    cci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxPFIC)
 
                     Dim sqlCon As New Connection
                     Dim sqlCom As SqlCommand
@@ -703,7 +703,7 @@ Namespace DAL.Silos.TaxPFIC
                     sqlCom = New SqlCommand With {
                         .Connection = sqlCon.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19047),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxPFIC),
                         .CommandText = prResult.ProcName
                     }
                     sqlCom.Parameters.AddRange(lpSQLParameters.ToArray)
@@ -1204,7 +1204,7 @@ Namespace DAL.Silos.TaxPFIC
                     Dim sqlCom As New SqlCommand With {
                         .Connection = sqlCon.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19045),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxPFIC),
                         .CommandText = prResult.ProcName
                     }
 

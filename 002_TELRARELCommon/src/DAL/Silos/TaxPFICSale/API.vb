@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxPFICSale
                     ' The tick count becomes the cache ID. CacheExists requires exactly one item
                     ' with that ID.
                     result.CacheItemID = DateTime.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19051)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19051)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19051)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
                     Dim Connection As New Framework.Connection
                     Dim Command As SqlCommand
                     Dim DataAdapter As New SqlDataAdapter
@@ -273,7 +273,7 @@ Namespace DAL.Silos.TaxPFICSale
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19054), .CommandText = ProcResult.ProcName}
+                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPFICSale), .CommandText = ProcResult.ProcName}
                     Command.Parameters.AddRange(Parameters.ToArray)
                     Command.ExecuteNonQuery()
                     ' The procedure has already run by this point. The exception only marks the
@@ -416,7 +416,7 @@ Namespace DAL.Silos.TaxPFICSale
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19048), .CommandText = ProcResult.ProcName}
+                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPFICSale), .CommandText = ProcResult.ProcName}
                     Command.Parameters.AddRange(Parameters.ToArray)
                     Command.ExecuteNonQuery()
                     If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19048)

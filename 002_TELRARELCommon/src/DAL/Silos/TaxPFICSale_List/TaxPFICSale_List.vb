@@ -75,9 +75,9 @@ Namespace DAL.Silos.TaxPFICSale_List
 
                     rs.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit all read the same settings key.
-                    rs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19052)
-                    rs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19052)
-                    rs.MaxRows = RENNONOR.DataLayer.GetMaxRows(19052)
+                    rs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFICSale_List)
+                    rs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFICSale_List)
+                    rs.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFICSale_List)
 
                     'do task
                     Dim conn As New DAL.Framework.Connection

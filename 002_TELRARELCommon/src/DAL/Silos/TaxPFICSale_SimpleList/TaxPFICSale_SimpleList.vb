@@ -87,9 +87,9 @@ Namespace DAL.Silos.TaxPFICSale_SimpleList
                     ' one entry carries it.
                     result.CacheItemID = Date.Now.Ticks
 
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19053)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19053)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19053)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFICSale_SimpleList)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFICSale_SimpleList)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFICSale_SimpleList)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

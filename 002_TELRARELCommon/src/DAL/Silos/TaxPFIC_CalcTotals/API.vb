@@ -141,7 +141,7 @@ Public Class API
         command.Connection = conn.Conn
         command.CommandType = CommandType.StoredProcedure
         ' 19067 is used here and in DBWebCacheExpiry.Save, so keep both in step.
-        command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19067)
+        command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxPFIC_CalcTotals)
         command.CommandText = processResult.ProcName
         command.Parameters.AddRange(params.ToArray)
 

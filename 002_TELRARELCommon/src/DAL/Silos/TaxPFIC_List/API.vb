@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxPFIC_List
                     retval.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are read on each fetch, so configuration
                     ' changes apply to the next database call.
-                    retval.QueryTimeout = DataLayer.GetQueryTimeout(19049)
-                    retval.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19049)
-                    retval.MaxRows = DataLayer.GetMaxRows(19049)
+                    retval.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFIC_List)
+                    retval.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFIC_List)
+                    retval.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFIC_List)
 
                     Dim conn As New Connection
                     Dim command As SqlCommand

@@ -122,9 +122,9 @@ Namespace DAL.Silos.TaxPFIC_SimpleList
                     'retrieve from the database if the cache item wasn't found, or masterdata is nothing
                     retval.CacheItemID = Date.Now.Ticks
                     ' These configuration entries are separate from those of the plain list.
-                    retval.QueryTimeout = DataLayer.GetQueryTimeout(19050)
-                    retval.CacheExpiryMins = DataLayer.GetCacheExpiryMins(19050)
-                    retval.MaxRows = DataLayer.GetMaxRows(19050)
+                    retval.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFIC_SimpleList)
+                    retval.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFIC_SimpleList)
+                    retval.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFIC_SimpleList)
 
                     Dim conn As New Connection
                     Dim command As SqlCommand

@@ -97,9 +97,9 @@ Public Class API
                 ' This tick value is also the key that CacheExists looks up.
                 item.CacheItemID = DateTime.Now.Ticks 'set this Id so we know it originated from this cache (for linq operations)
 
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16667)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16667)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16667)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment)
 
                 ' start is taken before the connection opens and is passed to every Finalise
                 ' below.
@@ -296,7 +296,7 @@ Public Class API
 
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
-                cmd = New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19271), .CommandText = proc.ProcName}
+                cmd = New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment), .CommandText = proc.ProcName}
                 cmd.Parameters.AddRange(params.ToArray())
                 cmd.ExecuteNonQuery()
                 ' A DBNull in the InputOutput key means the procedure produced no id. Throwing
@@ -492,7 +492,7 @@ Public Class API
 
             Try
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
-                Dim cmd As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16662), .CommandText = proc.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPayment), .CommandText = proc.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray())
                 cmd.ExecuteNonQuery()

@@ -74,9 +74,9 @@ Public Class API
             If CurrentItem.MasterData Is Nothing Then
                 ' Tick count serves as the id; loads in the same tick would share it.
                 CurrentItem.CacheItemID = DateTime.Now.Ticks
-                CurrentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18836) 'Uses the SP ID
-                CurrentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18836) 'Uses the SP ID
-                CurrentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18836) 'Uses the SP ID
+                CurrentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPaymentType) 'Uses the SP ID
+                CurrentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPaymentType) 'Uses the SP ID
+                CurrentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPaymentType) 'Uses the SP ID
                 Dim dbConn As New Connection
                 Dim Cmd As SqlCommand
                 Dim dataAdapter As New SqlDataAdapter

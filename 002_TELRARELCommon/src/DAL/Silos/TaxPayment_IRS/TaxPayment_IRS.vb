@@ -155,7 +155,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                         Throw New Exception(connection.ConnectionError)
                     End If
 
-                    Dim command As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18968), .CommandText = result.ProcName}
+                    Dim command As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_IRS), .CommandText = result.ProcName}
                     command.Parameters.AddRange(parameters.ToArray)
 
                     command.ExecuteNonQuery()

@@ -105,11 +105,11 @@ Public Class API
 
                 ' Timeout, expiry and row cap are all read from the DataLayer settings under the
                 ' same key.
-                l_CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(18963)
+                l_CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_IRSList)
 
                 '  Stamp with values from RENNONOR layer
-                l_CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18963)
-                l_CacheItem.MaxRows = DataLayer.GetMaxRows(18963)
+                l_CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_IRSList)
+                l_CacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_IRSList)
 
                 Dim l_Connection As New Connection
                 Dim l_SqlClientCommand As SqlCommand

@@ -175,7 +175,7 @@ Public Class API
                 Dim sqlComm As New SqlClient.SqlCommand
                 sqlComm.Connection = conn.Conn
                 sqlComm.CommandType = CommandType.StoredProcedure
-                sqlComm.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18970)
+                sqlComm.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_NonUS)
                 sqlComm.CommandText = procRes.ProcName
 
                 sqlComm.Parameters.AddRange(params.ToArray())

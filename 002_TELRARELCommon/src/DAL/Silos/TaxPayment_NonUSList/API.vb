@@ -73,9 +73,9 @@ Public Class API
         ' The ID comes from clock ticks, so two loads in the same tick would share an ID.
         resultItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap are all read with the same settings key.
-        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18883)
-        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18883)
-        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18883)
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSList)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSList)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSList)
 
         Dim conn As Connection = New Connection
         Dim command As SqlCommand

@@ -91,9 +91,9 @@ Public Class API
 
         ' The ID comes from clock ticks, so two loads in the same tick would share an ID.
         resultItem.CacheItemID = Date.Now.Ticks
-        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19021)
-        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19021)
-        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19021)
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSSimpleList)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSSimpleList)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_NonUSSimpleList)
 
         Dim conn As Connection = New Connection
         Dim command As SqlCommand

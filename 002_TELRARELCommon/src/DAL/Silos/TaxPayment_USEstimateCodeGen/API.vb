@@ -69,13 +69,13 @@ Namespace DAL.Silos.TaxPayment_USEstimateCodeGen
 					result.CacheItemID = Date.Now.Ticks
 					' if specified (and valid) then apply the QueryTimeout 
 					' value, otherwise the default will be used
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19994)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USEstimateCodeGen)
 					' if specified (and valid) then apply the CacheExpiryMins 
 					' value, otherwise the default will be used
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19994)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USEstimateCodeGen)
 					' if specified (and valid) then apply the MaxRows 
 					' value, otherwise the default will be used
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19994)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USEstimateCodeGen)
 					Dim snc As New Connection
 					Dim scm As SqlCommand
 					Dim sda As New SqlDataAdapter

@@ -87,9 +87,9 @@ Namespace DAL.Silos.TaxPayment_USExtensionCodeGen
           ' CacheExists looks entries up by this id.
           result.CacheItemID = DateTime.Now.Ticks
           ' All three settings come from the same key, so change them together.
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19995)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19995)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19995)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USExtensionCodeGen)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USExtensionCodeGen)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USExtensionCodeGen)
 
           Dim cn As New Connection
           Dim cm As SqlClient.SqlCommand

@@ -230,7 +230,7 @@ Public Class API
           dbCmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18969),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_USState),
             .CommandText = result.ProcName
           }
 

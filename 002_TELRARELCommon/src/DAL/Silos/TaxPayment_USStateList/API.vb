@@ -80,9 +80,9 @@ Namespace DAL.Silos.TaxPayment_USStateList
 
           cachedItem.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and max rows share one key, so change them together.
-          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18964)
-          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18964)
-          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18964)
+          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateList)
+          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateList)
+          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateList)
 
           Dim cn As New Connection
           Dim cm As SqlClient.SqlCommand

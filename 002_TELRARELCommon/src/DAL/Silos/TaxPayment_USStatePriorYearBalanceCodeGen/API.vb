@@ -74,9 +74,9 @@ Namespace DAL.Silos.TaxPayment_USStatePriorYearBalanceCodeGen
           CompiledItem.CacheItemID = Date.Now.Ticks
           ' These settings are read only on a miss. A cached item keeps the timeout, expiry and
           ' row limit it was loaded with.
-          CompiledItem.QueryTimeout = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19996)
-          CompiledItem.CacheExpiryMins = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19996)
-          CompiledItem.MaxRows = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19996)
+          CompiledItem.QueryTimeout = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USStatePriorYearBalanceCodeGen)
+          CompiledItem.CacheExpiryMins = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USStatePriorYearBalanceCodeGen)
+          CompiledItem.MaxRows = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USStatePriorYearBalanceCodeGen)
 
           Dim conn As New DAL.Framework.Connection
           Dim cmd As Microsoft.Data.SqlClient.SqlCommand

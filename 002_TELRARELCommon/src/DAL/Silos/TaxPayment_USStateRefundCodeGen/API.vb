@@ -73,9 +73,9 @@ Namespace DAL.Silos.TaxPayment_USStateRefundCodeGen
           CompiledItem.CacheItemID = Date.Now.Ticks
           ' These settings are read only on a miss. A cached item keeps the timeout, expiry and
           ' row limit it was loaded with.
-          CompiledItem.QueryTimeout = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19997)
-          CompiledItem.CacheExpiryMins = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19997)
-          CompiledItem.MaxRows = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19997)
+          CompiledItem.QueryTimeout = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateRefundCodeGen)
+          CompiledItem.CacheExpiryMins = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateRefundCodeGen)
+          CompiledItem.MaxRows = Global.TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateRefundCodeGen)
 
           Dim conn As New DAL.Framework.Connection
           Dim cmd As Microsoft.Data.SqlClient.SqlCommand

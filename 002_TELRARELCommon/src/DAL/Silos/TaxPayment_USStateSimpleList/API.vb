@@ -124,9 +124,9 @@ Namespace DAL.Silos.TaxPayment_USStateSimpleList
 					'Assign initial values to the cache entry
 					result.CacheItemID = Now.Ticks
 					' The same key selects timeout, expiry and row limit.
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19020)
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19020)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19020)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateSimpleList)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateSimpleList)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment_USStateSimpleList)
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
 					Dim adapter As New SqlDataAdapter

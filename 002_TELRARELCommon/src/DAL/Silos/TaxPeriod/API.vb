@@ -102,9 +102,9 @@ Public Class API
 			If CacheItemReturn.MasterData Is Nothing Then
 
 				CacheItemReturn.CacheItemID = Date.Now.Ticks
-				CacheItemReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16688)
-				CacheItemReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16688)
-				CacheItemReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(16688)
+				CacheItemReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPeriod)
+				CacheItemReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPeriod)
+				CacheItemReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPeriod)
 
 				Dim dbConnection As New Connection
 				Dim dataAdapter As New SqlDataAdapter

@@ -76,9 +76,9 @@ Public Class API
             If _CacheItem.MasterData Is Nothing Then
 
                 _CacheItem.CacheItemID = Now.Ticks
-                _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18848)
-                _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18848)
-                _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18848)
+                _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPreferredSavingsAccountType)
+                _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPreferredSavingsAccountType)
+                _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPreferredSavingsAccountType)
 
                 Dim _connection As Framework.Connection = New Framework.Connection
                 Dim _command As SqlCommand

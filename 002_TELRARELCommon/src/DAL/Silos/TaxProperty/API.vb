@@ -112,9 +112,9 @@ Namespace DAL.Silos.TaxProperty
           ' carries a given ID.
           CacheItem.CacheItemID = Date.Now.Ticks
           ' All three settings are read with the same key, so change them together.
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16601)
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16601)
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16601)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxProperty)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxProperty)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxProperty)
 
           Dim cn As New Connection   'define here so we can finally this in all instances
           Dim cmd As SqlCommand
@@ -475,7 +475,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           {
             .Connection = cn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16638),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxProperty),
             .CommandText = ProcResult.ProcName
           }
 
@@ -764,7 +764,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           {
             .Connection = cn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16634),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxProperty),
             .CommandText = ProcResult.ProcName
           }
 

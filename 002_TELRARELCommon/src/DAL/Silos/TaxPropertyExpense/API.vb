@@ -133,9 +133,9 @@ Public Class API
                     search.CacheItemID = Date.Now.Ticks
                     ' The same key 16602 drives the timeout, cache expiry and row cap, so these
                     ' three settings stay consistent.
-                    search.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16602)
-                    search.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16602)
-                    search.MaxRows = RENNONOR.DataLayer.GetMaxRows(16602)
+                    search.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense)
+                    search.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense)
+                    search.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense)
 
                     Dim myConnection As New Connection
                     Dim cmd As SqlCommand
@@ -395,7 +395,7 @@ Public Class API
                     Dim cmd As New SqlCommand With {
                         .Connection = myConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16620),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPropertyExpense),
                         .CommandText = result.ProcName
                     }
 
@@ -632,7 +632,7 @@ Public Class API
                     Dim cmd As New SqlCommand With {
                         .Connection = myConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16635),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPropertyExpense),
                         .CommandText = result.ProcName
                     }
 

@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxPropertyExpense_CodeGen
                     CacheObject.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, the expiry and the row cap all come from settings read with the
                     ' same key.
-                    CacheObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16942)
-                    CacheObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16942)
-                    CacheObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(16942)
+                    CacheObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_CodeGen)
+                    CacheObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_CodeGen)
+                    CacheObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_CodeGen)
                     Dim Conn As New Connection
                     Dim Cmd As SqlClient.SqlCommand
                     Dim Adp As New SqlClient.SqlDataAdapter

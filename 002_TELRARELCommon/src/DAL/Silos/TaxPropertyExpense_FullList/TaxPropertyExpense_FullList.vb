@@ -265,11 +265,11 @@ Namespace DAL.Silos.TaxPropertyExpense_FullList
 
                     '******************************************************************************************************************************************
                     ' Set up any specific cache rules and constraints (overriden from each [Base].xml -> here!
-                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18864)
+                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_FullList)
                     ' The same number is passed to the timeout lookup above and to MaxRows below.
                     ' Keep all three in step.
-                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18864)
-                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(18864)
+                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_FullList)
+                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_FullList)
                     '******************************************************************************************************************************************
 
                     Dim xadoConnection As New Connection

@@ -185,11 +185,11 @@ Namespace DAL.Silos.TaxPropertyExpense_List
 
                     '******************************************************************************************************************************************
                     ' Set up any specific cache rules and constraints (overriden from each [Base].xml -> here!
-                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16776)
+                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_List)
                     ' The same number is passed to the timeout lookup above and to MaxRows below.
                     ' Keep all three in step.
-                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16776)
-                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(16776)
+                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_List)
+                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPropertyExpense_List)
                     '******************************************************************************************************************************************
 
                     Dim xadoConnection As New Connection

@@ -129,9 +129,9 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     ' CacheItemID is the key that CacheExists looks up.
                     cachedItem.CacheItemID = DateTime.Now.Ticks
                     ' The same key selects the timeout, expiry and row cap for this read.
-                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19880)
-                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19880)
-                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19880)
+                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxPropertyImprovement)
+                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxPropertyImprovement)
+                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxPropertyImprovement)
 
                     Dim openConnection = New Connection()
 
@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     Dim cmd = New SqlCommand() With {
                         .Connection = openConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19881),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxPropertyImprovement),
                         .CommandText = procOutcome.ProcName
                     }
 
@@ -546,7 +546,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     Dim cmd = New SqlCommand() With {
                                 .Connection = openConnection.Conn,
                                 .CommandType = CommandType.StoredProcedure,
-                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19875),
+                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxPropertyImprovement),
                                 .CommandText = procOutcome.ProcName
                     }
 

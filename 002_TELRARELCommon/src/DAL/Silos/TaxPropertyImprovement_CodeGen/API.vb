@@ -78,9 +78,9 @@ Namespace DAL.Silos.TaxPropertyImprovement_CodeGen
 
                     ' Ticks make the ID that CacheExists looks up.
                     ff.CacheItemID = Date.Now.Ticks
-                    ff.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19993)
-                    ff.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19993)
-                    ff.MaxRows = RENNONOR.DataLayer.GetMaxRows(19993)
+                    ff.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPropertyImprovement_CodeGen)
+                    ff.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPropertyImprovement_CodeGen)
+                    ff.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPropertyImprovement_CodeGen)
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter

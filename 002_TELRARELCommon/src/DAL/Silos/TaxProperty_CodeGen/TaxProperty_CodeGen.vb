@@ -118,11 +118,11 @@ Namespace DAL.Silos.TaxProperty_CodeGen
 
                     ' The same key, 17025, selects the timeout, the expiry and the row limit.
                     ' These three must stay in step.
-                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17025)
+                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxProperty_CodeGen)
 
-                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17025)
+                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxProperty_CodeGen)
 
-                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(17025)
+                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxProperty_CodeGen)
 
                     Dim con As New Framework.Connection
                     Dim cmd As SqlCommand = Nothing

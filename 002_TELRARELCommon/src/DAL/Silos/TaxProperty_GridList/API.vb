@@ -101,9 +101,9 @@ Public Class API
                     .CacheItemID = Date.Now.Ticks 'create a new cacheitemid to uniquely identify this data set
                     ' The timeout, expiry and row cap are all read from DataLayer using the same
                     ' key.
-                    .QueryTimeout = DataLayer.GetQueryTimeout(18982)
-                    .CacheExpiryMins = DataLayer.GetCacheExpiryMins(18982)
-                    .MaxRows = DataLayer.GetMaxRows(18982)
+                    .QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxProperty_GridList)
+                    .CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxProperty_GridList)
+                    .MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxProperty_GridList)
                 End With
 
                 Dim conn As New Connection

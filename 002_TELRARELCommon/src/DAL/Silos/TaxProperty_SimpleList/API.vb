@@ -150,9 +150,9 @@ Public Class API
                 With cacheItem
                     .CacheItemID = Date.Now.Ticks 'create a new cacheitemid to uniquely identify this data set
                     ' Same lookups as the grid list, but with this list's own key.
-                    .QueryTimeout = DataLayer.GetQueryTimeout(16691)
-                    .CacheExpiryMins = DataLayer.GetCacheExpiryMins(16691)
-                    .MaxRows = DataLayer.GetMaxRows(16691)
+                    .QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxProperty_SimpleList)
+                    .CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxProperty_SimpleList)
+                    .MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxProperty_SimpleList)
                 End With
 
                 Dim conn As New Connection

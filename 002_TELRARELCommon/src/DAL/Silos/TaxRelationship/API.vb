@@ -110,9 +110,9 @@ Namespace DAL.Silos.TaxRelationship
           ' No cache item found, add prepared cache  item and populate with data
 
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16689)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16689)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(16689)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxRelationship)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxRelationship)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxRelationship)
           Dim p_Client As New Connection
           Dim p_Command As SqlCommand
           Dim p_DA As New SqlDataAdapter

@@ -64,11 +64,11 @@ Public Class API
                 ' Tick count at creation, used as the ID that CacheExists looks up.
                 cacheItem.CacheItemID = Now().Ticks
                 REM load db connection setting from Framework.Common cache
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16556)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn)
                 ' Expiry and row cap come from the same data-layer setting ID as the query
                 ' timeout.
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16556)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16556)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn)
 
                 Dim dbQuery As New Framework.Connection
                 Dim sqlCommand As SqlClient.SqlCommand
@@ -180,7 +180,7 @@ Public Class API
                 Dim sqlCommand As New SqlClient.SqlCommand With {
                     .Connection = dbConnection.Conn,
                     .CommandType = System.Data.CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16607),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxReturn),
                     .CommandText = pr_Result.ProcName
                 }
                 sqlCommand.Parameters.AddRange(sqlParameters.ToArray)

@@ -70,9 +70,9 @@ Public Class API
 
             ' Tick count serves as the ID that CacheExists looks up.
             cacheItem.CacheItemID = Date.Now.Ticks
-            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19129)
-            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19129)
-            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19129)
+            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturnComplexity)
+            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturnComplexity)
+            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturnComplexity)
 
             Dim conn As New Connection
             Dim command As SqlCommand
@@ -164,7 +164,7 @@ Public Class API
 
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-            command = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(19130), .CommandText = procResult.ProcName}
+            command = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnComplexity), .CommandText = procResult.ProcName}
             command.Parameters.AddRange(param.ToArray)
             command.ExecuteNonQuery()
 

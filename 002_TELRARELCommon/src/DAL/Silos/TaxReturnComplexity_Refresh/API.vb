@@ -104,7 +104,7 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 					With cmd
 						.Connection = dbConn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19131)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturnComplexity_Refresh)
 						.CommandText = procStatus.ProcName
 						.Parameters.AddRange(parameters.ToArray())
 

@@ -110,9 +110,9 @@ Public Class API
 
                 ' The same key is used for the timeout, the expiry and the row limit, so they must
                 ' stay in step.
-                newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16747)
-                newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16747)
-                newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16747)
+                newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
+                newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
+                newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
 
                 Dim newConnection As New Framework.Connection, da As New SqlClient.SqlDataAdapter
                 Dim cmd As SqlClient.SqlCommand
@@ -317,7 +317,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand With {
                     .Connection = newConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16749),
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturnFile),
                     .CommandText = newItem.ProcName
                     }
                 cmd.Parameters.AddRange(pList.ToArray)
@@ -493,7 +493,7 @@ Public Class API
                 Dim cmd As New SqlClient.SqlCommand With {
                     .Connection = newConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16746),
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxReturnFile),
                     .CommandText = newItem.ProcName
                 }
                 cmd.Parameters.AddRange(pList.ToArray)

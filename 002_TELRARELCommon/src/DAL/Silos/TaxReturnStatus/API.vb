@@ -61,9 +61,9 @@ Namespace DAL.Silos.TaxReturnStatus
 #Region "Get MasterData"
                     ' Ticks give the id, at 100 ns each.
                     oCacheItem.CacheItemID = Date.Now.Ticks
-                    oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16733)
-                    oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16733)
-                    oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16733)
+                    oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnStatus)
+                    oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnStatus)
+                    oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnStatus)
 
                     Dim oConnection As New Framework.Connection
                     Dim sqlComm As SqlCommand

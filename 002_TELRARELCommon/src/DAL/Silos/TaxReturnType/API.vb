@@ -46,9 +46,9 @@ Namespace DAL.Silos.TaxReturnType
         If ci.MasterData Is Nothing Then
           ' The current tick count becomes the ID that CacheExists looks up.
           ci.CacheItemID = Date.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17150)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17150)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(17150)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturnType)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturnType)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturnType)
           Dim cn As New Connection
           Dim sc As SqlCommand
           Dim da As New SqlDataAdapter
@@ -119,7 +119,7 @@ Namespace DAL.Silos.TaxReturnType
         Dim timeStart = Date.Now.Ticks
         Try
           If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
-          sc = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17152), .CommandText = pr.ProcName}
+          sc = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnType), .CommandText = pr.ProcName}
           sc.Parameters.AddRange(parameters.ToArray)
           sc.ExecuteNonQuery()
           ' A DBNull ID is turned into an exception, so the result is finalised as a failure.
@@ -160,7 +160,7 @@ Namespace DAL.Silos.TaxReturnType
         Dim timeStart = Date.Now.Ticks
         Try
           If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
-          sc = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17148), .CommandText = pr.ProcName}
+          sc = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxReturnType), .CommandText = pr.ProcName}
           sc.Parameters.AddRange(parameters.ToArray)
           sc.ExecuteNonQuery()
           If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17148)

@@ -74,7 +74,7 @@ Public Class API
         Dim cmd As New SqlClient.SqlCommand
         cmd.Connection = Connection.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17153)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnTypeCaption)
         cmd.CommandText = objProcResult.ProcName
         cmd.Parameters.AddRange(Params.ToArray)
 
@@ -145,7 +145,7 @@ Public Class API
         Dim cmd As New SqlClient.SqlCommand
         cmd.Connection = Connection.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17154)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxReturnTypeCaption)
         cmd.CommandText = objProcResult.ProcName
         cmd.Parameters.AddRange(Params.ToArray)
 

@@ -124,13 +124,13 @@ Public Class API
                 cacheItem.CacheItemID = DateTime.Now.Ticks
 
                 'Allocate Timeout
-                cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17155)
+                cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_All)
 
                 'Allocate cache time
-                cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17155)
+                cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_All)
 
                 'Allocate maxRows
-                cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17155)
+                cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_All)
 
                 'Fetch from DB
                 Dim connection As New DAL.Framework.Connection

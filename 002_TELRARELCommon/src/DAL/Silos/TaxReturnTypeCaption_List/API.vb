@@ -62,9 +62,9 @@ Public Class API
                 ' The id is the current time in 100-nanosecond ticks.
                 resultItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit all read the same setting key.
-                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17156)
-                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17156)
-                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17156)
+                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_List)
+                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_List)
+                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnTypeCaption_List)
                 Dim dbFramework As New Framework.Connection
                 Dim dbCommand As SqlCommand
                 Dim dataAdapter As New SqlDataAdapter

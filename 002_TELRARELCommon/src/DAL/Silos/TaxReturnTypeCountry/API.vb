@@ -66,7 +66,7 @@ Public Class API
                 dbCommand = New SqlCommand With {
                     .Connection = dbFramework.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17166),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnTypeCountry),
                     .CommandText = result.ProcName
                 }
                 dbCommand.Parameters.AddRange(params.ToArray)

@@ -103,9 +103,9 @@ Public Class API
 
                 resultItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit share one setting key.
-                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17162)
-                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17162)
-                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17162)
+                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturnTypeIncomeType)
+                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturnTypeIncomeType)
+                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturnTypeIncomeType)
                 Dim dbFramework As New Connection
                 Dim dbCommand As SqlCommand
                 Dim dataAdapter As New SqlDataAdapter
@@ -223,7 +223,7 @@ Public Class API
                 dbCommand = New SqlCommand With {
                     .Connection = dbFramework.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17164),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnTypeIncomeType),
                     .CommandText = result.ProcName
                 }
                 dbCommand.Parameters.AddRange(params.ToArray)

@@ -109,10 +109,10 @@ Public Class API
                 If res.MasterData Is Nothing Then
                     res.CacheItemID = Date.Now().Ticks()
                     ' The timeout, expiry and row limit all come from the values keyed by 17163.
-                    res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17163)
-                    res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17163)
+                    res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnTypeTaxPeriod)
+                    res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnTypeTaxPeriod)
 
-                    res.MaxRows = RENNONOR.DataLayer.GetMaxRows(17163)
+                    res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnTypeTaxPeriod)
 
                     Dim cn As New Connection()
                     Dim adapter As New SqlDataAdapter()
@@ -242,7 +242,7 @@ Public Class API
                 With command
                     .Connection = cn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17165)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturnTypeTaxPeriod)
                     .CommandText = res.ProcName
                     .Parameters.AddRange(sqlParameters.ToArray())
 

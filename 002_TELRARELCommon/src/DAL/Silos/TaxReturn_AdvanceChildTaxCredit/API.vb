@@ -101,9 +101,9 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
 
                     ' Found no cache record so create one and load
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18793)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18793)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18793)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
 
                     Dim connection As New Framework.Connection()
                     Dim cmd As SqlCommand
@@ -304,7 +304,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                     command = New SqlCommand() With {
                         .Connection = connection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18820),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_AdvanceChildTaxCredit),
                         .CommandText = result.ProcName
                     }
 

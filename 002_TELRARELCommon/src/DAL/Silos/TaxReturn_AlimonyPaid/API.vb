@@ -94,11 +94,11 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                         .CacheItemID = Date.Now.Ticks
                         ' Timeout, expiry and max rows for the read all come from ID 18952. The
                         ' save's timeout and expiry record use 18951.
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18952)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18952)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
 
                         'Go invoke the db data proc ...
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(18952)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
                         ' These are created only inside the load branch, so a cache hit opens no
                         ' connection.
                         Dim dAl As New Connection 'This used for sql data access
@@ -279,7 +279,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
 
                     'Create the Sql command
                     Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand() With {.Connection = dAl.Conn, .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18951), .CommandText = procResult.ProcName}
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_AlimonyPaid), .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
 
                     'Execute the proc which is expected to return a write

@@ -121,9 +121,9 @@ Public Class API
                 [Get].CacheItemID = DateTime.Now.Ticks
                 ' All three settings use the same key, so timeout, expiry and row limit are
                 ' configured together.
-                [Get].QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18953)
-                [Get].CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18953)
-                [Get].MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18953)
+                [Get].QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
+                [Get].CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
+                [Get].MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
 
                 Dim DBConn As New DAL.Framework.Connection
                 Dim dbComm As SqlCommand
@@ -336,7 +336,7 @@ Public Class API
                 If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBConn.ConnectionError)
                 ' This key differs from the one Get uses and is the one passed to DBWebCacheExpiry
                 ' below.
-                Dim comm As New SqlCommand With {.Connection = DBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18950), .CommandText = Save.ProcName}
+                Dim comm As New SqlCommand With {.Connection = DBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_AlimonyReceived), .CommandText = Save.ProcName}
                 comm.Parameters.AddRange(paramList.ToArray())
                 comm.ExecuteNonQuery()
 

@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxReturn_BFR
           ' Tick count serves as the ID checked by CacheExists.
           result.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row cap are all read under the same key.
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16873)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16873)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16873)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_BFR)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_BFR)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_BFR)
 
           Dim _connection As New Framework.Connection
           Dim _command As SqlClient.SqlCommand = Nothing
@@ -305,7 +305,7 @@ Namespace DAL.Silos.TaxReturn_BFR
           Dim command As New SqlClient.SqlCommand() With {
                      .Connection = conn.Conn,
                      .CommandType = CommandType.StoredProcedure,
-                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16877),
+                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_BFR),
                      .CommandText = result.ProcName
                    }
 

@@ -87,9 +87,9 @@ Public Class API
             If CacheItem.MasterData Is Nothing Then
                 CacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The same setting key supplies the timeout, cache lifetime and row cap.
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16841)
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16841)
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16841)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
                 
                 Dim Connection As New Connection
                 Dim Command As SqlClient.SqlCommand = Nothing
@@ -292,7 +292,7 @@ Public Class API
                 Command = New SqlClient.SqlCommand With {
                     .Connection = Connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16840),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_BankAccount),
                     .CommandText = ProcResult.ProcName
                 }
                 Command.Parameters.AddRange(SQLParameters.ToArray)

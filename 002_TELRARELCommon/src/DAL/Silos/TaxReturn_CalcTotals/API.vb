@@ -175,7 +175,7 @@ Public Class API
 
                 sqlcmd.CommandType = CommandType.StoredProcedure
                 ' Uses the same key as the DBWebCacheExpiry.Save call below; keep the two in step.
-                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16736)
+                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturn_CalcTotals)
                 sqlcmd.CommandText = procResult.ProcName
                 sqlcmd.Parameters.AddRange(sqlParameters.ToArray)
 

@@ -84,7 +84,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
 
                     cmd.Connection = dbc.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16794)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Cancel)
 
                     cmd.CommandText = dbResult.ProcName
                     cmd.Parameters.AddRange(inputParameters.ToArray)

@@ -111,9 +111,9 @@ Public Class API
                 oResult.CacheItemID = Date.Now.Ticks
                 ' timeout, expiry and row limit all use the same key; keep them in step if it
                 ' changes
-                oResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16862)
-                oResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16862)
-                oResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16862)
+                oResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
+                oResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
+                oResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
 
                 Dim oConn As New Framework.Connection
                 Dim oComm As SqlClient.SqlCommand
@@ -332,7 +332,7 @@ Public Class API
                 End If
 
                 'define command object and execute it ...
-                oComm = New SqlClient.SqlCommand With {.Connection = oConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16866), .CommandText = oResult.ProcName}
+                oComm = New SqlClient.SqlCommand With {.Connection = oConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_CapitalGainProperty), .CommandText = oResult.ProcName}
 
                 'add remaining params to the command object
                 oComm.Parameters.AddRange(procParameters.ToArray)

@@ -109,9 +109,9 @@ Public Class API
                 ' starts in the same tick as another.
                 retVal.CacheItemID = Date.Now.Ticks
                 ' The same key is passed to all three settings lookups.
-                retVal.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19896)
-                retVal.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19896)
-                retVal.MaxRows = RENNONOR.DataLayer.GetMaxRows(19896)
+                retVal.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainPropertyRentalPeriod)
+                retVal.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainPropertyRentalPeriod)
+                retVal.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainPropertyRentalPeriod)
 
                 'Call the DB and fill the data table
                 Dim conn As New Framework.Connection()

@@ -97,9 +97,9 @@ Public Class API
             CacheItem.CacheItemID = DateTime.Now.Ticks
             ' The same settings key, 17008, supplies the timeout, the cache expiry and the row
             ' limit.
-            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17008)
-            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17008)
-            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17008)
+            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
+            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
+            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
 
             ' set parameters
             Dim Connection As New Connection
@@ -338,7 +338,7 @@ Public Class API
             sqlCmd = New SqlCommand() With {
                .Connection = Connection.Conn,
                .CommandType = CommandType.StoredProcedure,
-               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17011),
+               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Client),
                .CommandText = ProcResult.ProcName
             }
             ' pass in parameters

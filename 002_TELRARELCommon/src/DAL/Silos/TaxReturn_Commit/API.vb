@@ -78,7 +78,7 @@ Namespace DAL.Silos.TaxReturn_Commit
                     With cmd
                         .Connection = connection.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19863)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Commit)
                         .CommandText = results.ProcName
 
                         'Add parameters (and attach output ones to variables)

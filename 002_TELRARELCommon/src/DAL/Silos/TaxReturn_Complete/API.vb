@@ -72,7 +72,7 @@ Namespace DAL.Silos.TaxReturn_Complete
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16734)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Complete)
                     cmd.CommandText = rslt.ProcName
                     cmd.Parameters.AddRange(sqlParams.ToArray)
 

@@ -106,7 +106,7 @@ Public Class API
 
         Cmd.Connection = conn.Conn
         Cmd.CommandType = CommandType.StoredProcedure
-        Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16735)
+        Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturn_Confirm)
         Cmd.CommandText = procResult.ProcName
         Cmd.Parameters.AddRange(ProcParams.ToArray())
 

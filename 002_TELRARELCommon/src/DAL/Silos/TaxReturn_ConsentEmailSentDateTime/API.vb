@@ -49,7 +49,7 @@ Namespace DAL.Silos.TaxReturn_ConsentEmailSentDateTime
                     cm = New SqlCommand With {
                         .Connection = cn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19478),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_ConsentEmailSentDateTime),
                         .CommandText = procResult.ProcName
                     }
 

@@ -97,9 +97,9 @@ Public Class API
         ' Ticks serve as the cache id. The crc below is taken the same way at the start of the
         ' query.
         resultItem.CacheItemID = DateTime.Now.Ticks
-        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16895)
-        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16895)
-        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16895)
+        resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_CorrespondenceAddress)
+        resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_CorrespondenceAddress)
+        resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_CorrespondenceAddress)
 
         Dim cxn As New Connection
         Dim cmd As SqlCommand, da As New SqlDataAdapter, dt As New DataTable, crc As Long = DateTime.Now.Ticks
@@ -285,7 +285,7 @@ Public Class API
 
       Try
         If Not cxn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cxn.ConnectionError)
-        cmd = New SqlCommand With {.Connection = cxn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16905), .CommandText = item.ProcName}
+        cmd = New SqlCommand With {.Connection = cxn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_CorrespondenceAddress), .CommandText = item.ProcName}
         cmd.Parameters.AddRange(listParams.ToArray)
 
         cmd.ExecuteNonQuery()

@@ -71,9 +71,9 @@ Namespace DAL.Silos.TaxReturn_DataSubmissionReport
 
 					oCacheItem.CacheItemID = DateTime.Now.Ticks
 					' One key selects the timeout, expiry and row cap for this query.
-					oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19024)
-					oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19024)
-					oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19024)
+					oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReport)
+					oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReport)
+					oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReport)
 
 					Dim oConn As New Framework.Connection
 					Dim oCmd As SqlCommand

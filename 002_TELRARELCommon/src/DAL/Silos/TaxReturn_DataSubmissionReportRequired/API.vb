@@ -58,9 +58,9 @@ Namespace DAL.Silos.TaxReturn_DataSubmissionReportRequired
 
 					oCacheItem.CacheItemID = DateTime.Now.Ticks
 					' One key selects the timeout, expiry and row cap for this query.
-					oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19025)
-					oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19025)
-					oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19025)
+					oCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReportRequired)
+					oCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReportRequired)
+					oCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DataSubmissionReportRequired)
 
 					Dim oConn As New Framework.Connection
 					Dim oCmd As SqlCommand

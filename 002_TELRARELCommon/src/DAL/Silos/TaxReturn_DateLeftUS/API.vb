@@ -108,9 +108,9 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     CachedItem.CacheItemID = DateTime.Now.Ticks
                     ' The same key 16917 selects the timeout, the cache expiry and the row limit
                     ' for this read.
-                    CachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16917)
-                    CachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16917)
-                    CachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16917)
+                    CachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
+                    CachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
+                    CachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
 
                     'Declare vars
                     Dim dat As New Connection
@@ -357,7 +357,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     End If
 
                     'Create the command object
-                    cm = New SqlCommand With {.Connection = dcc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16921), .CommandText = r.ProcName}
+                    cm = New SqlCommand With {.Connection = dcc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_DateLeftUS), .CommandText = r.ProcName}
                     cm.Parameters.AddRange(params.ToArray())
                     cm.ExecuteNonQuery()
 

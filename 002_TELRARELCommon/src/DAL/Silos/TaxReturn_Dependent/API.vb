@@ -134,10 +134,10 @@ Public Class API
         CacheItem.CacheItemID = Date.Now.Ticks
 
         'tables
-        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16839)
+        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_Dependent)
         ' Timeout, expiry and row cap all use key 16839. Save uses 16838.
-        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16839)
-        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16839)
+        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_Dependent)
+        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_Dependent)
 
         Dim con As New Connection
         Dim cmd As SqlCommand
@@ -426,7 +426,7 @@ Public Class API
         cmd = New SqlCommand With {
           .Connection = con.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16838),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_Dependent),
           .CommandText = proc.ProcName
         }
 

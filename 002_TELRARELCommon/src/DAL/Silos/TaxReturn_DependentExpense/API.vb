@@ -88,9 +88,9 @@ Public Class API
                 ' The current tick count becomes the new item's ID.
                 resultItem.CacheItemID = DateTime.Now.Ticks
                 ' The timeout, expiry and row limit all come from the same setting key.
-                resultItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16881)
-                resultItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16881)
-                resultItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16881)
+                resultItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
+                resultItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
+                resultItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
 
                 Dim conn As New Framework.Connection
                 Dim sqlCMD As SqlClient.SqlCommand
@@ -289,7 +289,7 @@ Public Class API
                     With sqlCMD
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16885)
+                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_DependentExpense)
                         .CommandText = resultItem.ProcName
                     End With
 

@@ -110,9 +110,9 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           ' The time-based ID is what CacheExists uses to look items up.
           resultItem.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row cap are all read with the same settings key.
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18794)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18794)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18794)
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
 
           ' get connection
           Dim telrarelConn As New Framework.Connection
@@ -345,7 +345,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           With sqlComm
             .Connection = telrarelConn.Conn
             .CommandType = CommandType.StoredProcedure
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18821)
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_EducationExpense)
             .CommandText = procResult.ProcName
             .Parameters.AddRange(procParams.ToArray)
           End With

@@ -92,9 +92,9 @@ Partial Public Class API
 
 			' Set the UTC ticks, the query timeout and the SQLParameters
 			ReturnValue.CacheItemID = DateTime.Now.Ticks
-			ReturnValue.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16932)
-			ReturnValue.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16932)
-			ReturnValue.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16932)
+			ReturnValue.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Expenses)
+			ReturnValue.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Expenses)
+			ReturnValue.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Expenses)
 
 			' Create SQL connection and the adapter
 			Dim Connection As Framework.Connection = New Framework.Connection

@@ -132,7 +132,7 @@ Partial Public Class API
 				If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
 
 				' Set up DB command to call stored procedure without retrieving rows
-				Command = New SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16934), .CommandText = ReturnValue.ProcName}
+				Command = New SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Expenses), .CommandText = ReturnValue.ProcName}
 				Command.Parameters.AddRange(Params.ToArray)
 
 				' Execute the command to call the procedure

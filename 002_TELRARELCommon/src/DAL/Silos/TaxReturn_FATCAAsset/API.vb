@@ -106,9 +106,9 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
           ' The tick count becomes the ID that CacheExists looks up.
           newCacheItem.CacheItemID = Date.Now.Ticks
           ' Timeout, cache expiry and row limit all come from the settings for 17092.
-          newCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17092)
-          newCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17092)
-          newCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17092)
+          newCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_FATCAAsset)
+          newCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_FATCAAsset)
+          newCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_FATCAAsset)
 
           Dim dbc As New Connection
           Dim sc As SqlClient.SqlCommand
@@ -342,7 +342,7 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
                     {
                         .Connection = dbc.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17094),
+                        .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_FATCAAsset),
                         .CommandText = result.ProcName
                     }
           sc.Parameters.AddRange(params.ToArray)

@@ -94,9 +94,9 @@ Namespace DAL.Silos.TaxReturn_FBAR
                     result.CacheItemID = Date.Now.Ticks
                     ' The same key feeds the timeout, expiry and row limit, so change all three
                     ' together.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19043)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19043)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19043)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_FBAR)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_FBAR)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_FBAR)
 
                     Dim connection As New Connection
                     Dim cmd As SqlCommand

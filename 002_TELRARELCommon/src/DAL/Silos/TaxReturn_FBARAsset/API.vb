@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                 If dataItem.MasterData Is Nothing Then
                     ' The load time in ticks serves as the cache entry ID used by CacheExists.
                     dataItem.CacheItemID = Date.Now.Ticks
-                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17093)
-                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17093)
-                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17093)
+                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
+                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
+                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -309,7 +309,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17095),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_FBARAsset),
                     .CommandText = saveResult.ProcName}
 
                     'Add parameters

@@ -118,9 +118,9 @@ Public Class API
                 ' The creation time in ticks becomes the ID that CacheExists matches on.
                 result.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap all come from settings under the same id.
-                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16918)
-                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16918)
-                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16918)
+                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
+                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
+                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
 
                 Dim connection As New DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
@@ -376,7 +376,7 @@ Public Class API
                 With command
                     .Connection = connection.Conn
                     .CommandType = Data.CommandType.StoredProcedure
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16922)
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_FEIE)
                     .CommandText = result.ProcName
                     .Parameters.AddRange(lParameters.ToArray)
                     .ExecuteNonQuery()

@@ -112,9 +112,9 @@ Public Class API
                 ' A miss is detected by MasterData still being Nothing. The new entry gets a
                 ' tick-based id and per-proc timeout, expiry and row-limit settings.
                 cacheItem.CacheItemID = DateTime.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18960)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18960)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18960)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_FEIEExpense)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_FEIEExpense)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_FEIEExpense)
 
                 Dim dbConn As New Connection
                 Dim sqlCmd As SqlCommand
@@ -303,7 +303,7 @@ Public Class API
                 sqlCmd = New SqlCommand With {
                     .Connection = db.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18961),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_FEIEExpense),
                     .CommandText = saveResult.ProcName
                 }
                 sqlCmd.Parameters.AddRange(parameterList.ToArray)

@@ -443,7 +443,7 @@ Namespace DAL.Silos.TaxReturn_Filing
                     ' ** Save TaxReturn_Filing to the database
                     cmd = New SqlCommand With {.Connection = appDBConnection.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19058),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Filing),
                                                .CommandText = procResult.ProcName}
 
                     ' A SqlParameter can belong to only one SqlParameterCollection at a time. The

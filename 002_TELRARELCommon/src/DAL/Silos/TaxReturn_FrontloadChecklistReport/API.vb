@@ -80,9 +80,9 @@ Namespace DAL.Silos.TaxReturn_FrontloadChecklistReport
 
                     ' Timeout, expiry and row limit are read on each load, so a settings change
                     ' applies to the next miss.
-                    ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19034)
-                    ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19034)
-                    ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19034)
+                    ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_FrontloadChecklistReport)
+                    ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_FrontloadChecklistReport)
+                    ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_FrontloadChecklistReport)
 
                     Dim Conn As New Connection
                     Dim Cmd As SqlCommand

@@ -95,9 +95,9 @@ Public Class API
 
         ' Ticks give each new cache item a distinct ID for CacheExists.
         cacheResult.CacheItemID = Date.Now.Ticks
-        cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16926)
-        cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16926)
-        cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16926)
+        cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
+        cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
+        cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
 
         Using con As New Connection
 
@@ -294,7 +294,7 @@ Public Class API
 
           Try
             If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(con.ConnectionError)
-            cmd = New SqlClient.SqlCommand With {.Connection = con.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16929), .CommandText = result.ProcName}
+            cmd = New SqlClient.SqlCommand With {.Connection = con.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Gift), .CommandText = result.ProcName}
             cmd.Parameters.AddRange(paramList.ToArray)
             cmd.ExecuteNonQuery()
 

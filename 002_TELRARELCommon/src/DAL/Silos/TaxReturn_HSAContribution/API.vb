@@ -112,9 +112,9 @@ Namespace DAL.Silos.TaxReturn_HSAContribution
           ' The tick count becomes the id that CacheExists looks up.
           copyCacheItem.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit are all read with the same setting id.
-          copyCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18795)
-          copyCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18795)
-          copyCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18795)
+          copyCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_HSAContribution)
+          copyCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_HSAContribution)
+          copyCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_HSAContribution)
 
           Dim conn As New DAL.Framework.Connection
           Dim cmd As SqlCommand
@@ -348,7 +348,7 @@ Namespace DAL.Silos.TaxReturn_HSAContribution
           End If
 
           ' Uses the same setting id that is passed to DBWebCacheExpiry.Save below.
-          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18822), .CommandText = procResult.ProcName}
+          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSAContribution), .CommandText = procResult.ProcName}
           cmd.Parameters.AddRange(paramList.ToArray)
           cmd.ExecuteNonQuery()
 

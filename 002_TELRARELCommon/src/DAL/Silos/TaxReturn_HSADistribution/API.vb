@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 				' the database entirely.
 				If ciReturn.MasterData Is Nothing Then
 					ciReturn.CacheItemID = DateTime.Now.Ticks
-					ciReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18796)
-					ciReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18796)
-					ciReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(18796)
+					ciReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
+					ciReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
+					ciReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
 
 					Dim oConn As New Connection
 					Dim scSelect As SqlClient.SqlCommand
@@ -274,7 +274,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 					With scSave
 						.Connection = oConn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18823)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSADistribution)
 						.CommandText = pcReturn.ProcName
 						.Parameters.AddRange(listParameters.ToArray)
 					End With

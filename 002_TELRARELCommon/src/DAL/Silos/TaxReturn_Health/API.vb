@@ -115,9 +115,9 @@ Public Class API
       If Result.MasterData Is Nothing Then
 
         Result.CacheItemID = Date.Now.Ticks
-        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16827)
-        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16827)
-        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16827)
+        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_Health)
+        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_Health)
+        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_Health)
 
         'Get Result
         Dim DBConnection As New Connection
@@ -311,7 +311,7 @@ Public Class API
         Dim Command As New SqlCommand With {
         .Connection = DBConnection.Conn,
         .CommandType = CommandType.StoredProcedure,
-        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16833),
+        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_Health),
         .CommandText = Result.ProcName
         }
 

@@ -124,9 +124,9 @@ Namespace DAL.Silos.TaxReturn_HomeHistory
                     ' Two loads in the same tick would share this ID, and CacheExists would then
                     ' report False for it.
                     data.CacheItemID = Date.Now.Ticks
-                    data.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21421)
-                    data.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21421)
-                    data.MaxRows = RENNONOR.DataLayer.GetMaxRows(21421)
+                    data.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_HomeHistory)
+                    data.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_HomeHistory)
+                    data.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_HomeHistory)
 
                     'Create DAL connection to SQL Server database 
                     'this accesses and fills the entire RS with info - not suitable for  large data sets

@@ -108,9 +108,9 @@ Public Class API
 
       ' The current tick count becomes the item's ID.
       resp.CacheItemID = Date.Now.Ticks
-      resp.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21420)
-      resp.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21420)
-      resp.MaxRows = RENNONOR.DataLayer.GetMaxRows(21420)
+      resp.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
+      resp.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
+      resp.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
 
       Dim sqlConn As New Framework.Connection
       Dim sqlCmd As SqlCommand
@@ -329,7 +329,7 @@ Public Class API
           sqlCmd = New SqlCommand With {
             .Connection = sqlConn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21423),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IPPIN),
             .CommandText = result.ProcName
           }
 

@@ -134,9 +134,9 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                     ' Ticks give each fetched entry a fresh CacheItemID. The same 16875 is passed
                     ' to all three settings lookups, so keep them in step.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16875)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16875)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16875)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand
@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                         .Connection = cn.Conn
                         .CommandType = CommandType.StoredProcedure
                         ' 16879 here matches the id passed to DBWebCacheExpiry.Save below.
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16879)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRAAccount)
                         .CommandText = result.ProcName
                     End With
                     cm.Parameters.AddRange(pp.ToArray)

@@ -332,7 +332,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
           Dim SQLCmd As New SqlClient.SqlCommand With {
           .Connection = DBConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19255),
+          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent1),
           .CommandText = procResult.ProcName
           }
 

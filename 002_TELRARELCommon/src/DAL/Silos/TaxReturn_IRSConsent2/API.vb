@@ -99,9 +99,9 @@ Public Class API
                 ' The tick count becomes the id that CacheExists searches for.
                 currentItem.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap all come from settings keyed by the same number.
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19253)
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19253)
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19253)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
 
                 Dim dbConnection As New Connection
                 Dim cmd As SqlCommand
@@ -342,7 +342,7 @@ Public Class API
                 cmd = New SqlCommand() With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19256),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent2),
                         .CommandText = result.ProcName
                     }
 

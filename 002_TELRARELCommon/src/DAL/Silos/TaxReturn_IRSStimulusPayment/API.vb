@@ -95,9 +95,9 @@ Public Class API
       If CacheItem.MasterData Is Nothing Then
             ' The id is the creation time in ticks (100 ns units).
             CacheItem.CacheItemID = DateTime.Now.Ticks
-            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17557)
-            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17557)
-            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17557)
+            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
+            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
+            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
 
             Dim dbc As New Connection
             Dim Cmd As SqlCommand
@@ -327,7 +327,7 @@ Public Class API
         Cmd = New SqlCommand With {
           .Connection = dbc.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17556),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_IRSStimulusPayment),
           .CommandText = ProcResult.ProcName
         }
 

@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_ISA
                     'Populate the new CacheItem with the retrieved master data
                     newCacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are all looked up by key 16889. Save uses 16891.
-                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16889)
-                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16889)
-                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16889)
+                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_ISA)
+                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_ISA)
+                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_ISA)
 
                     Dim sqlConn As New Framework.Connection
                     Dim sqlComm As SqlClient.SqlCommand
@@ -317,7 +317,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     sqlComm = New SqlClient.SqlCommand
                     sqlComm.Connection = sqlConn.Conn
                     sqlComm.CommandType = CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16891)
+                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_ISA)
                     sqlComm.CommandText = result.ProcName
 
                     'Add in the parameters

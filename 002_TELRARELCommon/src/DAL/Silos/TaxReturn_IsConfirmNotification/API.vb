@@ -77,9 +77,9 @@ Namespace DAL.Silos.TaxReturn_IsConfirmNotification
 
                     ' Ticks give an ID that differs between loads made at different moments.
                     CI.CacheItemID = Date.Now.Ticks()
-                    CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17756)
-                    CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17756)
-                    CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(17756)
+                    CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IsConfirmNotification)
+                    CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IsConfirmNotification)
+                    CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IsConfirmNotification)
 
                     Using cn As New Connection, da As New SqlDataAdapter
                         Dim cmd As SqlCommand
@@ -180,7 +180,7 @@ Namespace DAL.Silos.TaxReturn_IsConfirmNotification
                             cmd = New SqlCommand With {
                                 .Connection = cn.Conn,
                                 .CommandType = CommandType.StoredProcedure,
-                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17758),
+                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IsConfirmNotification),
                                 .CommandText = PR.ProcName
                             }
                             cmd.Parameters.AddRange(SqlParameters.ToArray)

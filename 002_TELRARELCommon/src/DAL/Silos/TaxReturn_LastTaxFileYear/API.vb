@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
                     ' expiry and max rows it was loaded with.
                     item.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, cache expiry and max rows are all read with the same key.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16927)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16927)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16927)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_LastTaxFileYear)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_LastTaxFileYear)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_LastTaxFileYear)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -324,7 +324,7 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
                     cmd = New Microsoft.Data.SqlClient.SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = System.Data.CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16930),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_LastTaxFileYear),
                     .CommandText = item.ProcName
                 }
                     ' And add the parameters that we loaded at the start

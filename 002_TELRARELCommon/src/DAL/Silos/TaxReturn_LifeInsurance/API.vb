@@ -86,9 +86,9 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                 ' A fresh item has no MasterData, so Nothing here means no cache entry matched.
                 If _cacheItem.MasterData Is Nothing Then
                     _cacheItem.CacheItemID = Date.Now.Ticks
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16890)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16890)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16890)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
                     Dim _connection As New Connection
                     Dim command As SqlCommand
                     Dim _da As New SqlDataAdapter
@@ -272,7 +272,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     Dim _command As New SqlCommand() With {
                         .Connection = _connection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16892),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_LifeInsurance),
                         .CommandText = _result.ProcName
                     }
                     _command.Parameters.AddRange(_parameters.ToArray)

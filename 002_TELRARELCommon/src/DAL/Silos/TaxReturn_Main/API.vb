@@ -122,7 +122,7 @@ Public Class API
                 sqlCmd = New SqlCommand With {
              .Connection = conn.Conn,
              .CommandType = CommandType.StoredProcedure,
-             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19057),
+             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Main),
              .CommandText = procResult.ProcName
             }
                 sqlCmd.Parameters.AddRange(params.ToArray)

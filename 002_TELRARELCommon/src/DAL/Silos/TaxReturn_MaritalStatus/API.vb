@@ -107,9 +107,9 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                     item.CacheItemID = DateTime.Now.Ticks
                     ' The single key 16829 selects the timeout, expiry and row limit for this
                     ' read. Save uses 16835.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16829)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16829)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16829)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
                     Dim conn As New Connection
                     Dim sqlComm As SqlCommand
                     Dim da As New SqlDataAdapter
@@ -509,7 +509,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     Else
-                        sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16835), .CommandText = result.ProcName}
+                        sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_MaritalStatus), .CommandText = result.ProcName}
                         sqlComm.Parameters.AddRange(SQLParameters.ToArray)
                         sqlComm.ExecuteNonQuery()
                         ' This output is checked only after the procedure has run. A DBNull

@@ -87,9 +87,9 @@ Public Class API
 
                 ' The id is in 100-nanosecond ticks and is the key CacheExists looks up.
                 _cacheItem.CacheItemID = Date.Now.Ticks
-                _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16830)
-                _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16830)
-                _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16830)
+                _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Nationality)
+                _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Nationality)
+                _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Nationality)
 
                 Dim Connection As New DAL.Framework.Connection
                 Dim sqlcmd As Microsoft.Data.SqlClient.SqlCommand = Nothing
@@ -340,7 +340,7 @@ UserDependentYNAnswerID As Integer?,
                 sqlcmd = New Microsoft.Data.SqlClient.SqlCommand
                 sqlcmd.Connection = DBConn.Conn
                 sqlcmd.CommandType = CommandType.StoredProcedure
-                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16836)
+                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Nationality)
                 sqlcmd.CommandText = _returnObj.ProcName
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
 

@@ -123,11 +123,11 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                     cacheItem.CacheItemID = Date.Now.Ticks
 
                     ' Get the query timeout, cache expiry and maximum rows
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16863)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
                     ' The same ID is used for the timeout, expiry and row limit lookups. Save uses
                     ' a different one.
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16863)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16863)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
 
                     ' Get the data
                     Dim Connection As New Framework.Connection
@@ -357,7 +357,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                         Throw New Exception(connection.ConnectionError)
                     End If
 
-                    cmd = New SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16867), .CommandText = procResult.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSCapitalGainNonProperty), .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(SQLParameters.ToArray())
                     cmd.ExecuteNonQuery()
 

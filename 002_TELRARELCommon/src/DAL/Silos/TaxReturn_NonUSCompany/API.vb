@@ -89,9 +89,9 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
           ' The current tick count serves as the cache item ID.
           cacheItem.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row limit are all read with the same key.
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16882)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16882)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16882)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
 
           Dim w As New Connection
           Dim sqlComm As SqlCommand
@@ -301,7 +301,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
         Try
           If Not w.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw (New Exception(w.ConnectionError))
 
-          Dim sqlComm As New SqlCommand With {.Connection = w.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16886), .CommandText = p.ProcName}
+          Dim sqlComm As New SqlCommand With {.Connection = w.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSCompany), .CommandText = p.ProcName}
           sqlComm.Parameters.AddRange(params.ToArray)
           sqlComm.ExecuteNonQuery()
           ' A NULL ID is turned into an exception so the save is reported as failed through the

@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
 
                     item.CacheItemID = Date.Now.Ticks
                     ' The same key supplies the timeout, the cache expiry and the row limit.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16852)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16852)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16852)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
 
                     Dim c As New Framework.Connection
                     Dim sqlCMD As SqlCommand
@@ -306,7 +306,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
 
                     sqlCMD = New SqlCommand With {.Connection = c.Conn,
                        .CommandType = CommandType.StoredProcedure,
-                       .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16857),
+                       .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSDividend),
                        .CommandText = procResult.ProcName}
 
                     sqlCMD.Parameters.AddRange(params.ToArray)

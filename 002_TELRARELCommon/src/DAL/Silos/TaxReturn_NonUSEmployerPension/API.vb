@@ -108,9 +108,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     item.CacheItemID = Now.Ticks
                     ' The same key, 16897, sets the timeout, cache lifetime and row cap for this
                     ' proc.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16897)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16897)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16897)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
 
 #Region " Proc Call "
                     Dim dbConnection As New Connection
@@ -365,7 +365,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     command = New SqlClient.SqlCommand With {
                     .Connection = dbConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16907),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSEmployerPension),
                     .CommandText = saveResult.ProcName
                     }
 

@@ -120,9 +120,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmploymentIncome
                     ' Ticks give the new entry its ID. Timeout, expiry and row limit are all
                     ' looked up under the same key.
                     retItem.CacheItemID = Date.Now.Ticks
-                    retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18902)
-                    retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18902)
-                    retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18902)
+                    retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentIncome)
+                    retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentIncome)
+                    retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentIncome)
         
                     Dim conn As New Framework.Connection
                     Dim sqlCmd As SqlCommand

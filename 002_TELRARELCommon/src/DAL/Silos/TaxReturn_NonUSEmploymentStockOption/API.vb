@@ -100,9 +100,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmploymentStockOption
                   .CacheItemID = Date.Now.Ticks
                   ' Timeout, expiry and row cap are read again on each fetch, all keyed by the
                   ' same id.
-                  .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18896)
-                  .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18896)
-                  .MaxRows = RENNONOR.DataLayer.GetMaxRows(18896)
+                  .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentStockOption)
+                  .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentStockOption)
+                  .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmploymentStockOption)
 
                   Dim conn As Connection = New Connection
                   Dim sqlComm As SqlCommand

@@ -129,10 +129,10 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
 
           ' Timeout, expiry minutes and row limit are all looked up with the same key, 16898.
           result.QueryTimeout =
-            RENNONOR.DataLayer.GetQueryTimeout(16898)
+            RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
           result.CacheExpiryMins =
-            RENNONOR.DataLayer.GetCacheExpiryMins(16898)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16898)
+            RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
 
           ' Other local variables
           Dim conn As New Connection
@@ -414,7 +414,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
               New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16908),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSFund),
                 .CommandText = result.ProcName
               }
 

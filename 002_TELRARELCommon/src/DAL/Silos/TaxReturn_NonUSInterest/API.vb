@@ -66,9 +66,9 @@ Public Class API
       Next
       If mNewCacheItem.MasterData Is Nothing Then
         mNewCacheItem.CacheItemID = DateTime.Now.Ticks
-        mNewCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16853)
-        mNewCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16853)
-        mNewCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16853)
+        mNewCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
+        mNewCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
+        mNewCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
         Dim mConn As New Framework.Connection
         Dim mDA As New SqlClient.SqlDataAdapter
         Dim mDT As New DataTable
@@ -213,7 +213,7 @@ Public Class API
         If Not mConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(mConn.ConnectionError)
         Else
-          Dim mCommand As New SqlClient.SqlCommand With {.Connection = mConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16858), .CommandText = mResult.ProcName}
+          Dim mCommand As New SqlClient.SqlCommand With {.Connection = mConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSInterest), .CommandText = mResult.ProcName}
           mCommand.Parameters.AddRange(mParameters.ToArray)
           mCommand.ExecuteNonQuery()
           ' A DBNull output is treated as a failed save.

@@ -90,9 +90,9 @@ Public Class API
             If lCacheItem.MasterData Is Nothing Then
                 ' The load time in ticks becomes the ID checked by CacheExists.
                 lCacheItem.CacheItemID = Date.Now.Ticks
-                lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16883)
-                lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16883)
-                lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16883)
+                lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSPartnership)
+                lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSPartnership)
+                lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSPartnership)
 
                 Dim lConn As New Connection, lCmd As SqlCommand, lAdp As New SqlDataAdapter, lMasterData As New DataTable
                 Dim lStartTime As Long = Date.Now.Ticks
@@ -300,7 +300,7 @@ Public Class API
                 Dim lCmd As New SqlCommand With {
                     .Connection = lConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16887),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSPartnership),
                     .CommandText = lResult.ProcName}
 
                 lCmd.Parameters.AddRange(ParameterList.ToArray)

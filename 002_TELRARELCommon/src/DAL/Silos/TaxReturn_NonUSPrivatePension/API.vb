@@ -80,9 +80,9 @@ Public Class API
                 ' One tick is 100 ns, so two loads in the same tick would share an id and
                 ' CacheExists would then return False for it.
                 res.CacheItemID = Date.Now.Ticks
-                res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16899)
-                res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16899)
-                res.MaxRows = RENNONOR.DataLayer.GetMaxRows(16899)
+                res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
+                res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
+                res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
                 Dim currentConnection As New Framework.Connection
                 Dim sqlCmd As SqlClient.SqlCommand
                 Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
@@ -265,7 +265,7 @@ Public Class API
                 sqlCmd = New SqlClient.SqlCommand With {
                     .Connection = currentConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16909),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSPrivatePension),
                     .CommandText = res.ProcName
                 }
                 sqlCmd.Parameters.AddRange(params.ToArray)

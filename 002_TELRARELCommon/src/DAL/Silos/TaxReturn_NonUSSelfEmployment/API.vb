@@ -104,9 +104,9 @@ Public Class API
 				' Tick count serves as the cache ID; two loads in the same tick would share one,
 				' which CacheExists then reports as absent.
 				retItem.CacheItemID = DateTime.Now.Ticks
-				retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16915)
-				retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16915)
-				retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16915)
+				retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
+				retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
+				retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
 
 				Dim m_Cnn As New Connection
 				Dim m_SqlCmd As SqlClient.SqlCommand
@@ -334,7 +334,7 @@ Public Class API
                 MySqlCmd = New SqlClient.SqlCommand With {
                     .Connection = MyConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16923),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSSelfEmployment),
                     .CommandText = retItem.ProcName
                 }
 

@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_NonUSSelfEmploymentExpense
         If callingItem.MasterData Is Nothing Then
           callingItem.CacheItemID = Date.Now.Ticks
           ' All three limits come from settings read with the same key.
-          callingItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17001)
-          callingItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17001)
-          callingItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17001)
+          callingItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentExpense)
+          callingItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentExpense)
+          callingItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentExpense)
 
           Dim appdbConn As New Connection
           Dim cmd As SqlClient.SqlCommand

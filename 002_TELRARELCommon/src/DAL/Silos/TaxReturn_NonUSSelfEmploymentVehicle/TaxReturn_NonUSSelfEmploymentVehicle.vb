@@ -170,9 +170,9 @@ Public Class API
             ' MasterData is still Nothing only when no cached item matched.
             If result.MasterData Is Nothing Then
                 result.CacheItemID = Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18941)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18941)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18941)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentVehicle)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentVehicle)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmploymentVehicle)
 
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

@@ -148,9 +148,9 @@ Namespace DAL.Silos.TaxReturn_NonUSUnemploymentBenefit
                 If getCacheItem.MasterData Is Nothing Then
                     ' The tick count becomes the new item's ID, which CacheExists looks up.
                     getCacheItem.CacheItemID = DateTime.Now.Ticks
-                    getCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18797)
-                    getCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18797)
-                    getCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18797)
+                    getCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSUnemploymentBenefit)
+                    getCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSUnemploymentBenefit)
+                    getCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSUnemploymentBenefit)
 
 #Region " Initialise connection, command and dataAdapter "
 
@@ -390,7 +390,7 @@ Namespace DAL.Silos.TaxReturn_NonUSUnemploymentBenefit
                         Throw New Exception(dbConnection.ConnectionError)
                     End If
 
-                    sqlCmd = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18824), .CommandText = saveProcResult.ProcName}
+                    sqlCmd = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSUnemploymentBenefit), .CommandText = saveProcResult.ProcName}
                     sqlCmd.Parameters.AddRange(parameterList.ToArray)
 
                     sqlCmd.ExecuteNonQuery()

@@ -96,9 +96,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' The current time in ticks becomes the entry's ID, which CacheExists looks up.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16900)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16900)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16900)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
@@ -336,7 +336,7 @@ Public Class API
                 With cmd
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16910)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_OtherInfo)
                     .CommandText = procResult.ProcName
                     .Parameters.AddRange(params.ToArray)
                     .ExecuteNonQuery()

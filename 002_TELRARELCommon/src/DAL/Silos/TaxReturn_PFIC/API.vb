@@ -68,9 +68,9 @@ Public Class API
 			Next
 			If newItem.MasterData Is Nothing Then
 				newItem.CacheItemID = Date.Now.Ticks
-				newItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18798)
-				newItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18798)
-				newItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18798)
+				newItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_PFIC)
+				newItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_PFIC)
+				newItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_PFIC)
 				Dim conn As New Framework.Connection()
 				Dim procCmd As SqlCommand
 				Dim da As New SqlDataAdapter()
@@ -226,7 +226,7 @@ End Function
                 If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
 					Throw New Exception(conn.ConnectionError)
 				End If
-                procCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18825), .CommandText = procResult.ProcName}
+                procCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_PFIC), .CommandText = procResult.ProcName}
                 procCmd.Parameters.AddRange(params.ToArray())
                 procCmd.ExecuteNonQuery()
 				If procCmd.Parameters("@TaxReturnID").Value Is DBNull.Value Then

@@ -107,9 +107,9 @@ Namespace DAL.Silos.TaxReturn_PFICSale
                     resultItem.CacheItemID = Date.Now.Ticks
                     ' The same setting key 19056 supplies the timeout, the cache expiry and the
                     ' row limit.
-                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19056)
-                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19056)
-                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19056)
+                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_PFICSale)
+                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_PFICSale)
+                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_PFICSale)
 
                     dbConnection = New Connection
                     cmd = Nothing

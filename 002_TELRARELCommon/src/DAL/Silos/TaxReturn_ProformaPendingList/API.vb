@@ -70,9 +70,9 @@ Public Class API
                 ' Current ticks become the item id that CacheExists looks up.
                 Source.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap are all read under the same key.
-                Source.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19919)
-                Source.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19919)
-                Source.MaxRows = RENNONOR.DataLayer.GetMaxRows(19919)
+                Source.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_ProformaPendingList)
+                Source.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_ProformaPendingList)
+                Source.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_ProformaPendingList)
 
                 Dim Conn As New Framework.Connection
                 Dim Cmd As SqlClient.SqlCommand

@@ -73,9 +73,9 @@ Namespace DAL.Silos.TaxReturn_PropertyExpense
         'Data retrieval, if not found in cache
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16963)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16963)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16963)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyExpense)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyExpense)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyExpense)
           Dim MyConnector As New Connection
           Dim da As New SqlDataAdapter
           Dim MyComm As SqlCommand

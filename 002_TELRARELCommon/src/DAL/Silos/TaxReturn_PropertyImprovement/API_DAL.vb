@@ -72,9 +72,9 @@ Namespace DAL.Silos.TaxReturn_PropertyImprovement
         'Data retrieval, if not found in cache
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19879)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19879)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19879)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyImprovement)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyImprovement)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_PropertyImprovement)
           Dim MyConnector As New Connection
           Dim da As New SqlDataAdapter
           Dim MyComm As SqlCommand

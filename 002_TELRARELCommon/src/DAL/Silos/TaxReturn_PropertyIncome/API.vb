@@ -104,9 +104,9 @@ Namespace DAL.Silos.TaxReturn_PropertyIncome
                     '------------------------------------------------------
                     result.CacheItemID = Date.Now.Ticks
                     ' The same key 16964 sets timeout, expiry and row limit for this read.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16964)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16964)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16964)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_PropertyIncome)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_PropertyIncome)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_PropertyIncome)
 
                     Dim cn As New Connection
                     Dim com As SqlCommand
@@ -381,7 +381,7 @@ Namespace DAL.Silos.TaxReturn_PropertyIncome
                     com = New SqlCommand With {
                         .Connection = client.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16966),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_PropertyIncome),
                         .CommandText = ProcResult.ProcName
                     }
 

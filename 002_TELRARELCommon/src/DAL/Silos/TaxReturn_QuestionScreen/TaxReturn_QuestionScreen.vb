@@ -111,9 +111,9 @@ Public Class API
 					'if no cache then get from db
 					'===================
 					rtn.CacheItemID = DateTime.Now.Ticks
-					rtn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17012)
-					rtn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17012)
-					rtn.MaxRows = RENNONOR.DataLayer.GetMaxRows(17012)
+					rtn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionScreen)
+					rtn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionScreen)
+					rtn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionScreen)
 					
 					Dim dbConn As New Connection
 					Dim command As SqlCommand

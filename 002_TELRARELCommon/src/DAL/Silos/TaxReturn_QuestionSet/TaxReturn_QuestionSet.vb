@@ -106,9 +106,9 @@ Public Class API
 					'if no cache then get from db
 					'===================
 					rtn.CacheItemID = DateTime.Now.Ticks
-					rtn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16731)
-					rtn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16731)
-					rtn.MaxRows = RENNONOR.DataLayer.GetMaxRows(16731)
+					rtn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionSet)
+					rtn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionSet)
+					rtn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_QuestionSet)
 					Dim dbConn As New Connection
 					Dim command As SqlCommand
 					Dim dataAdaptor = New SqlDataAdapter

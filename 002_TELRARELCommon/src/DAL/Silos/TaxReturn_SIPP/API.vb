@@ -112,11 +112,11 @@ Namespace DAL.Silos.TaxReturn_SIPP
 
           ' Timeout, expiry and row limit are read on every miss, so setting changes apply to the
           ' next new item.
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16902)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16902)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16902)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
 
           'get from DB
@@ -346,7 +346,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
           cmd = New SqlCommand With {
                   .Connection = dbConnection.Conn,
                   .CommandType = CommandType.StoredProcedure,
-                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16912),
+                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_SIPP),
                   .CommandText = ProcResult.ProcName
                 }
           cmd.Parameters.AddRange(Params.ToArray)

@@ -59,9 +59,9 @@ Namespace DAL.Silos.TaxReturn_Search
 
 				If CurrentCacheItem.MasterData Is Nothing Then
 					CurrentCacheItem.CacheItemID = DateTime.Now.Ticks
-					CurrentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16788)
-					CurrentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16788)
-					CurrentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16788)
+					CurrentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Search)
+					CurrentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Search)
+					CurrentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Search)
 
 					Dim DBConnection As New Connection
 					Dim SelectCommand As SqlCommand

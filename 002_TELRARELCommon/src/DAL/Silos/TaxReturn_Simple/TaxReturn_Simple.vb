@@ -99,9 +99,9 @@ Namespace DAL.Silos.TaxReturn_Simple
 				If CacheItem.MasterData Is Nothing Then
 
 					CacheItem.CacheItemID = Date.Now.Ticks
-					CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(16750)
-					CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(16750)
-					CacheItem.MaxRows = DataLayer.GetMaxRows(16750)
+					CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Simple)
+					CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Simple)
+					CacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Simple)
 
 					Dim dBConnection = New Connection
 					Dim cmd As SqlCommand

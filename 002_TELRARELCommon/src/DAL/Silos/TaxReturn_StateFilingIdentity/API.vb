@@ -85,9 +85,9 @@ Namespace DAL.Silos.TaxReturn_StateFilingIdentity
               'Get the data from the DB
               .CacheItemID = Date.Now.Ticks
               ' The same setting code is used for timeout, expiry and max rows.
-              .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20030)
-              .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20030)
-              .MaxRows = RENNONOR.DataLayer.GetMaxRows(20030)
+              .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_StateFilingIdentity)
+              .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_StateFilingIdentity)
+              .MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_StateFilingIdentity)
 
               Dim sqlConn As New Connection
               Dim sqlComm As SqlClient.SqlCommand
@@ -365,7 +365,7 @@ Namespace DAL.Silos.TaxReturn_StateFilingIdentity
               .Connection = sqlConn.Conn
               .CommandType = CommandType.StoredProcedure
               ' The same setting code is used for the web cache expiry save below.
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20031)
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_StateFilingIdentity)
               .CommandText = procResult.ProcName
               .Parameters.AddRange(params.ToArray)
             End With

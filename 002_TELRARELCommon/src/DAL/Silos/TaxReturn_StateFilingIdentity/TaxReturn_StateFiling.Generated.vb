@@ -217,9 +217,9 @@ Namespace DAL.Silos.TaxReturn_StateFiling
             If _currentCache.MasterData Is Nothing Then
                ' The tick count becomes this item's cache ID.
                _currentCache.CacheItemID = DateTime.Now.Ticks
-               _currentCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18799)
-               _currentCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18799)
-               _currentCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(18799)
+               _currentCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
+               _currentCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
+               _currentCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
 
                Dim _conn As New Connection
                Dim _cmd As SqlCommand
@@ -411,7 +411,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
                   Throw New Exception(_conn.ConnectionError)
                End If
 
-               _cmd = New SqlCommand() With {.Connection = _conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18826), .CommandText = _result.ProcName}
+               _cmd = New SqlCommand() With {.Connection = _conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_StateFiling), .CommandText = _result.ProcName}
                _cmd.Parameters.AddRange(_SQLParameters.ToArray)
 
                _cmd.ExecuteNonQuery()

@@ -102,9 +102,9 @@ Public Class API
 
                 'Set mandatory cache properties
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17552)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17552)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17552)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_SubTitleList)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_SubTitleList)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_SubTitleList)
 
                 'Run Query
                 Dim setConnection As New Framework.Connection

@@ -115,9 +115,9 @@ Namespace DAL.Silos.TaxReturn_USCharityContribution
 
                     ' All three settings are read with the same key 18958, so change them
                     ' together.
-                    current.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18958)
-                    current.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18958)
-                    current.MaxRows = RENNONOR.DataLayer.GetMaxRows(18958)
+                    current.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USCharityContribution)
+                    current.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USCharityContribution)
+                    current.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USCharityContribution)
 
 
                     'Hit the database for all records

@@ -84,9 +84,9 @@ Namespace DAL.Silos.TaxReturn_USDividend
 				If item.MasterData Is Nothing Then
 
 					item.CacheItemID = Date.Now.Ticks
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16855)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16855)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16855)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USDividend)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USDividend)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USDividend)
 
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlCommand
@@ -313,7 +313,7 @@ Namespace DAL.Silos.TaxReturn_USDividend
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16860),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USDividend),
 						.CommandText = item.ProcName
 					}
 					cmd.Parameters.AddRange(Params.ToArray)

@@ -90,9 +90,9 @@ Public Class API
             If LocalCacheItem.MasterData Is Nothing Then
 
                 LocalCacheItem.CacheItemID = DateTime.Now.Ticks
-                LocalCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18901)
-                LocalCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18901)
-                LocalCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18901)
+                LocalCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
+                LocalCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
+                LocalCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
 
                 Dim c As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -314,7 +314,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand With {
                     .Connection = c.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18905),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USEmploymentIncome),
                     .CommandText = SaveCacheItem.ProcName
                 }
 

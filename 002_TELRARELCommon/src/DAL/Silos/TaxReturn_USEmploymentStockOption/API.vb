@@ -113,9 +113,9 @@ Namespace DAL.Silos.TaxReturn_USEmploymentStockOption
 					' Ticks serve as the id; see CacheExists for how a shared id is reported.
 					cacheItemResult.CacheItemID = Date.Now.Ticks
 					' All three settings are read with the same key, so change them together.
-					cacheItemResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18903)
-					cacheItemResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18903)
-					cacheItemResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18903)
+					cacheItemResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentStockOption)
+					cacheItemResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentStockOption)
+					cacheItemResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentStockOption)
 
 					Dim FWConnection As Framework.Connection = New Framework.Connection()
 					Dim sqlCmd As SqlClient.SqlCommand

@@ -73,9 +73,9 @@ Public Class API
             ' No MasterData means no cache hit, so the data is loaded from the database.
             If cacheResult.MasterData Is Nothing Then
                 cacheResult.CacheItemID = Date.Now.Ticks
-                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18800)
-                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18800)
-                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(18800)
+                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
+                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
+                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
 
                 Dim conn As New Connection()
                 Dim Command As SqlCommand
@@ -220,7 +220,7 @@ Public Class API
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18827), .CommandText = prcResult.ProcName}
+                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USGovtPayment), .CommandText = prcResult.ProcName}
                 command.Parameters.AddRange(parameterList.ToArray())
                 command.ExecuteNonQuery()
                 ' A null output ID is treated as a failed save even though the procedure ran.

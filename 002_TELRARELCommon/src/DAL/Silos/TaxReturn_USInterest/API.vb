@@ -118,9 +118,9 @@ Namespace DAL.Silos.TaxReturn_USInterest
                     ret.CacheItemID = Date.Now.Ticks
                     ' The same key 16856 selects the timeout, cache lifetime and row cap for this
                     ' read.
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16856)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16856)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(16856)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
 
                     Using conn As New DAL.Framework.Connection
 
@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                             With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16861),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USInterest),
                             .CommandText = ret.ProcName
                         }
 

@@ -93,9 +93,9 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                     ' The tick count of the load time is the cache id. CacheExists expects exactly
                     ' one item per id.
                     c.CacheItemID = Date.Now.Ticks
-                    c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16865)
-                    c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16865)
-                    c.MaxRows = RENNONOR.DataLayer.GetMaxRows(16865)
+                    c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USPartnership)
+                    c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USPartnership)
+                    c.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USPartnership)
 
                     Dim cn As New Framework.Connection
                     Dim cmd As SqlCommand
@@ -304,7 +304,7 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                           {
                             .Connection = cn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16869),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USPartnership),
                             .CommandText = r.ProcName
                           }
                     cmd.Parameters.AddRange(p.ToArray())

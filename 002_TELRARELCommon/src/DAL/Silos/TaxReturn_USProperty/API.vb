@@ -96,9 +96,9 @@ Namespace DAL.Silos.TaxReturn_USProperty
 					' The creation tick count becomes the id that CacheExists looks up.
 					cc.CacheItemID = DateTime.Now.Ticks
 					' One id drives the timeout, cache lifetime and row limit for this query.
-					cc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16919)
-					cc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16919)
-					cc.MaxRows = RENNONOR.DataLayer.GetMaxRows(16919)
+					cc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
+					cc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
+					cc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
 
 					Dim db As New Connection
 					Dim cmd As SqlCommand
@@ -296,7 +296,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                     If Not sqldb.OpenConn(_appDBCredentials.Server, _appDBCredentials.Database, _appDBCredentials.UserName, _appDBCredentials.Password) Then Throw New Exception(sqldb.ConnectionError)
                     ' The id passed to GetQueryTimeout is the same one passed to
                     ' DBWebCacheExpiry.Save below.
-                    Dim cmd As New SqlCommand With {.Connection = sqldb.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16931), .CommandText = proc.ProcName}
+                    Dim cmd As New SqlCommand With {.Connection = sqldb.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USProperty), .CommandText = proc.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A DBNull output fails the save through the generic Catch, even though the

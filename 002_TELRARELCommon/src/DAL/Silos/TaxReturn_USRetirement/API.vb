@@ -92,9 +92,9 @@ Namespace DAL.Silos.TaxReturn_USRetirement
 					' The tick count at creation becomes the cache ID that CacheExists looks up.
 					result.CacheItemID = DateTime.Now.Ticks
 					' Timeout, expiry and row limit are all read with the same key, 16844.
-					result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16844)
-					result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16844)
-					result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16844)
+					result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USRetirement)
+					result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USRetirement)
+					result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USRetirement)
 
 					Dim conn = New DAL.Framework.Connection
 					Dim command As SqlClient.SqlCommand
@@ -269,7 +269,7 @@ Namespace DAL.Silos.TaxReturn_USRetirement
 
 				Try
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16850), .CommandText = result.ProcName}
+					command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USRetirement), .CommandText = result.ProcName}
 					command.Parameters.AddRange(params.ToArray)
 
 					command.ExecuteNonQuery()

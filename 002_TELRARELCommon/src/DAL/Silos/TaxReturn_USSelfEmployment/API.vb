@@ -78,9 +78,9 @@ Public Class API
             ' from the database.
             If result.MasterData Is Nothing Then
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16920)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16920)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16920)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
 
                 Dim conn As New Connection
                 Dim sqlCmd As SqlCommand
@@ -236,7 +236,7 @@ Public Class API
 
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                sqlCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16924), .CommandText = result.ProcName}
+                sqlCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_USSelfEmployment), .CommandText = result.ProcName}
                 sqlCmd.Parameters.AddRange(sqlParams.ToArray)
                 sqlCmd.ExecuteNonQuery()
 

@@ -115,9 +115,9 @@ Namespace DAL.Silos.TaxReturn_USTravel
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read on every miss, so changed settings
                     ' apply to the next load.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16876)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16876)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16876)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
 
                     'Initialise ADO Stuff
                     Dim conn As Connection = New Connection
@@ -346,7 +346,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
                     Dim cmd As New SqlCommand With {
                                 .Connection = conn.Conn,
                                 .CommandType = CommandType.StoredProcedure,
-                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16880),
+                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USTravel),
                                 .CommandText = saveResult.ProcName
                             }
 

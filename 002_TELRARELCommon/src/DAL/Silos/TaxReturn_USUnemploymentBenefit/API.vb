@@ -82,9 +82,9 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     ' ticks.
                     result.CacheItemID = DateTime.Now.Ticks
                     ' One id drives the timeout, the expiry and the row limit for this read.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18801)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18801)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18801)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
@@ -235,7 +235,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18828), .CommandText = result.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USUnemploymentBenefit), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(sqlParams.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A DBNull id is treated as failure, so a successful result always carries a

@@ -115,7 +115,7 @@ Public Class API
 
                 Cmd.Connection = Connection.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
-                Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16766)
+                Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_UpdateName)
 
                 Cmd.CommandText = ProcResult.ProcName
                 Cmd.Parameters.AddRange(parList.ToArray)

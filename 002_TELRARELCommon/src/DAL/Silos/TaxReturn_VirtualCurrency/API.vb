@@ -93,9 +93,9 @@ Public Class API
       If Result.MasterData Is Nothing Then
         ' Ticks serve as the item ID that CacheExists looks up.
         Result.CacheItemID = Date.Now.Ticks
-        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17133)
-        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17133)
-        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17133)
+        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
+        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
+        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
 
         Dim Conn As New Connection
         Dim Comm As SqlCommand
@@ -300,7 +300,7 @@ Public Class API
         Comm = New SqlCommand With {
                     .Connection = Conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17134),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_VirtualCurrency),
                     .CommandText = Result.ProcName
                 }
 

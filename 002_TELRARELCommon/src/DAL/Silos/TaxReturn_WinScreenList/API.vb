@@ -87,9 +87,9 @@ Public Class API
 
         ' No, go get the master data and add to cache
         item.CacheItemID = Date.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18863)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18863)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18863)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_WinScreenList)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_WinScreenList)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_WinScreenList)
 
         Dim dbConn As New Connection
         Dim cmd As SqlCommand

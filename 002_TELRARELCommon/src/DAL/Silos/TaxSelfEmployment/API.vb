@@ -98,9 +98,9 @@ Public Class API
                 ' The tick count is the cache key. CacheExists needs exactly one entry with an ID,
                 ' so two entries sharing a tick value would report False.
                 rc.CacheItemID = Now.Ticks
-                rc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18802)
-                rc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18802)
-                rc.MaxRows = RENNONOR.DataLayer.GetMaxRows(18802)
+                rc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
+                rc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
+                rc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
                 Using cn1 As New Connection, sda As New SqlDataAdapter
                     Dim sqlCmd As SqlCommand
                     Dim dt As New DataTable
@@ -317,7 +317,7 @@ Public Class API
                         {
                             .Connection = cn1.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18772),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmployment),
                             .CommandText = Delete.ProcName
                         }
                     sqlCmd.Parameters.AddRange(sqlParams.ToArray)

@@ -96,9 +96,9 @@ Public Class API
         '-not found in cache -- will fetch with filter critieria and add to cache
         cache.CacheItemID = Date.Now.Ticks
         ' One key selects the timeout, the expiry and the row limit together.
-        cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18923)
-        cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18923)
-        cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(18923)
+        cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense)
+        cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense)
+        cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense)
         Dim dbConn As New Connection
         Dim sqlCmd As SqlCommand
         Dim sqlAdapter As New SqlDataAdapter
@@ -291,7 +291,7 @@ Public Class API
       Dim sqlCmd As New SqlCommand
       sqlCmd.Connection = dbConn.Conn
       sqlCmd.CommandType = CommandType.StoredProcedure
-      sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18924)
+      sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentExpense)
       sqlCmd.CommandText = deleteResult.ProcName
       sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
 

@@ -200,7 +200,7 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                Dim cmd As New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17003), .CommandText = procResult.ProcName}
+                Dim cmd As New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_NonUS), .CommandText = procResult.ProcName}
 
                 cmd.Parameters.AddRange(paramList.ToArray())
 

@@ -87,16 +87,16 @@ Public Class API
 
         ci.CacheItemID = Now.Ticks
         ' Configurable database query timeout.
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16785)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_NonUSList)
 
 
         ' CacheExpiryMins CACHE EXPIRY MIN CLASSIC - BEGIN
         ' Set the specific cache expiry length in minutes for this cache item.
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16785)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_NonUSList)
         ' CACHE EXPIRY MIN - END  
 
 
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(16785)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_NonUSList)
 
         Dim cn As New Framework.Connection
         Dim com As SqlCommand

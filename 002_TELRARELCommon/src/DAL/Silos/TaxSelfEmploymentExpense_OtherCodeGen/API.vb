@@ -75,9 +75,9 @@ Namespace DAL.Silos.TaxSelfEmploymentExpense_OtherCodeGen
 					' The tick count becomes the ID that CacheExists looks up.
 					cacheItemCurrent.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row limit are all read with the same key.
-					cacheItemCurrent.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17178)
-					cacheItemCurrent.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17178)
-					cacheItemCurrent.MaxRows = RENNONOR.DataLayer.GetMaxRows(17178)
+					cacheItemCurrent.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_OtherCodeGen)
+					cacheItemCurrent.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_OtherCodeGen)
+					cacheItemCurrent.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_OtherCodeGen)
 
 					Dim _connection As New Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand

@@ -189,7 +189,7 @@ Public Class API
         Dim cmd = New Microsoft.Data.SqlClient.SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = System.Data.CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17002),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_US),
                 .CommandText = procResult.ProcName
             }
 

@@ -75,9 +75,9 @@ Namespace DAL.Silos.TaxSelfEmploymentExpense_USList
 					' The tick count becomes the ID that CacheExists looks up.
 					cacheItemCurrent.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row limit are all read with the same key.
-					cacheItemCurrent.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16784)
-					cacheItemCurrent.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16784)
-					cacheItemCurrent.MaxRows = RENNONOR.DataLayer.GetMaxRows(16784)
+					cacheItemCurrent.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USList)
+					cacheItemCurrent.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USList)
+					cacheItemCurrent.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USList)
 
 					Dim _connection As New Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand

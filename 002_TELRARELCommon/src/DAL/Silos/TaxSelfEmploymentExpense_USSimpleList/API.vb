@@ -83,9 +83,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' need to get from dal
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17006)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17006)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17006)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USSimpleList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USSimpleList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentExpense_USSimpleList)
                 Dim connection As New Connection
                 Dim adaptor As New SqlDataAdapter
                 Dim table As New DataTable

@@ -92,9 +92,9 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					' The current tick count is the cache key. The same key 18806 selects the
 					' timeout, expiry and row cap.
 					CacheItem.CacheItemID = Date.Now.Ticks
-					CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18806)
-					CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18806)
-					CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18806)
+					CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
+					CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
+					CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
 
 					Dim con As Connection = New Connection
 					Dim com As SqlCommand
@@ -325,7 +325,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					com = New SqlCommand With {
 						.Connection = con.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18832),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentVehicle),
 						.CommandText = ProcResult.ProcName
 					}
 					com.Parameters.AddRange(params.ToArray())
@@ -506,7 +506,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					com = New SqlCommand With {
 						.Connection = con.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18773),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentVehicle),
 						.CommandText = ProcResult.ProcName
 					}
 					com.Parameters.AddRange(params.ToArray())

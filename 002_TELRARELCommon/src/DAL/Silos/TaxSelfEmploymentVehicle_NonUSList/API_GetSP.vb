@@ -53,9 +53,9 @@ Partial Public Class API
                 cacheEntry.CacheItemID = DateTime.Now.Ticks
 
                 ' All three settings are read with the same key.
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18937)
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18937)
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(18937)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSList)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSList)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSList)
 
                 Dim cn As New DAL.Framework.Connection
 

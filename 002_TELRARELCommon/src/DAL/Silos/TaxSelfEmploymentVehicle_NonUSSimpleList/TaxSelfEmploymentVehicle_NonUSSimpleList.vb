@@ -81,9 +81,9 @@ Public Class API
                 ' Ticks serve as the ID. Two loads in the same tick would share it, and
                 ' CacheExists would then report False.
                 returnValue.CacheItemID = DateTime.Now.Ticks
-                returnValue.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18939)
-                returnValue.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18939)
-                returnValue.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18939)
+                returnValue.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSSimpleList)
+                returnValue.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSSimpleList)
+                returnValue.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_NonUSSimpleList)
 
                 Dim conn As New Connection()
                 Dim cmd As SqlCommand

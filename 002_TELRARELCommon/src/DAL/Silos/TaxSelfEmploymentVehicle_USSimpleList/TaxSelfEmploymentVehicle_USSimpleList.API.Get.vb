@@ -70,9 +70,9 @@ Partial Public Class API
             If currentItem.MasterData Is Nothing Then
                 ' Ticks give the new item its ID, which CacheExists looks up.
                 currentItem.CacheItemID = DateTime.Now.Ticks
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18938)
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18938)
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18938)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_USSimpleList)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_USSimpleList)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle_USSimpleList)
 
                 ' 1. Connect to SQL and run proc on server
                 ' 2. Populate and add CacheItem to internal List, applying cache attributes

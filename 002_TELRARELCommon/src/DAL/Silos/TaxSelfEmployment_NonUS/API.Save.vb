@@ -192,7 +192,7 @@ Partial Public Class API
         End If
         Dim sproc As SqlCommand = New SqlCommand With {
             .Connection = Conn.Conn, .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18945), .CommandText = procResult.ProcName
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxSelfEmployment_NonUS), .CommandText = procResult.ProcName
             }
         sproc.Parameters.AddRange(ParamList.ToArray())
 

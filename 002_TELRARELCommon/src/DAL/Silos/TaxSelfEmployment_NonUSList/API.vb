@@ -77,11 +77,11 @@ Namespace DAL.Silos.TaxSelfEmployment_NonUSList
                     CacheItem.CacheItemID = Date.Now.Ticks
 
                     'Set the QueryTimeout from configuration
-                    CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(18933)
-                    CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18933)
+                    CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSList)
+                    CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSList)
                     ' If MaxRows is Nothing, the comparison below is Nothing and no cap is
                     ' applied.
-                    CacheItem.MaxRows = DataLayer.GetMaxRows(18933)
+                    CacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSList)
                     Dim exportConn As New DAL.Framework.Connection
                     Dim exportCmd As SqlClient.SqlCommand
                     Dim exportDA As New SqlClient.SqlDataAdapter

@@ -114,9 +114,9 @@ Namespace DAL.Silos.TaxSelfEmployment_NonUSSimpleList
                     CacheItem.CacheItemID = Date.Now.Ticks
 
                     'Set the QueryTimeout from configuration
-                    CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(18935)
-                    CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18935)
-                    CacheItem.MaxRows = DataLayer.GetMaxRows(18935)
+                    CacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSSimpleList)
+                    CacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSSimpleList)
+                    CacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_NonUSSimpleList)
                     Dim exportConn As New DAL.Framework.Connection
                     Dim exportCmd As SqlClient.SqlCommand
                     Dim exportDA As New SqlClient.SqlDataAdapter

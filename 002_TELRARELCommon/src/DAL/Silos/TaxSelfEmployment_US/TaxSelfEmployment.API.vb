@@ -227,7 +227,7 @@ Public Class API
                     Throw New Exception(sqlClientHelper.ConnectionError)
                 End If
                 ' 18957 is the same value passed to the cache-expiry save below.
-                Dim tppCommand As New SqlCommand With {.Connection = sqlClientHelper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18957), .CommandText = procResult.ProcName}
+                Dim tppCommand As New SqlCommand With {.Connection = sqlClientHelper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxSelfEmployment_US), .CommandText = procResult.ProcName}
                 tppCommand.Parameters.AddRange(procParams.ToArray)
                 tppCommand.ExecuteNonQuery()
                 '-----------------------------------------------------------------------------------------------------------------------------------------

@@ -77,9 +77,9 @@ Namespace DAL.Silos.TaxSelfEmployment_USList
                ' The load time in ticks becomes the id that CacheExists checks.
                cacheItem.CacheItemID = Date.Now.Ticks
                ' timeout for slow queries
-               cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18932)
-               cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18932)
-               cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18932)
+               cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USList)
+               cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USList)
+               cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USList)
 
                Dim conn As New Connection
                Dim cmd As SqlCommand

@@ -105,9 +105,9 @@ Namespace DAL.Silos.TaxSelfEmployment_USSimpleList
 
                cacheItem.CacheItemID = Date.Now.Ticks
                ' timeout for slow queries
-               cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18934)
-               cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18934)
-               cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18934)
+               cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USSimpleList)
+               cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USSimpleList)
+               cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment_USSimpleList)
 
                Dim conn As New Connection
                Dim cmd As SqlCommand

@@ -110,9 +110,9 @@ Public Class API
                 ' The ID is assigned only to a freshly built item, so a cache hit keeps its
                 ' original ID.
                 ci.CacheItemID = Date.Now.Ticks
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18809)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18809)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(18809)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
@@ -357,7 +357,7 @@ Public Class API
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18833),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxStateFiling),
                         .CommandText = pr.ProcName
                     }
 
@@ -555,7 +555,7 @@ Public Class API
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18774),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxStateFiling),
                         .CommandText = pr.ProcName
                     }
 

@@ -62,9 +62,9 @@ Namespace DAL.Silos.TaxStateFiling_List
         Next
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = DateTime.Now.Ticks
-          cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18810)
-          cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18810)
-          cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18810)
+          cacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxStateFiling_List)
+          cacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxStateFiling_List)
+          cacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxStateFiling_List)
           Dim sqlConnection As New Framework.Connection()
           Dim sqlCommand As SqlCommand
           Dim sqlDataAdapter As New SqlDataAdapter

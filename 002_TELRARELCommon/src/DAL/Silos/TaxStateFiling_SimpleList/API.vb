@@ -97,9 +97,9 @@ Public Class API
 
                 'Setup new database interaction
                 item.CacheItemID = DateTime.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18811)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18811)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18811)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxStateFiling_SimpleList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxStateFiling_SimpleList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxStateFiling_SimpleList)
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

@@ -75,9 +75,9 @@ Namespace DAL.Silos.TaxThreshold
 
                     ' The same key feeds timeout, expiry and row limit, so all three settings come
                     ' from one configuration entry.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16762)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16762)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16762)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxThreshold)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxThreshold)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxThreshold)
 
                     ' Load our Data via the datalayer
 
@@ -210,7 +210,7 @@ Namespace DAL.Silos.TaxThreshold
                         Throw New Exception(cn.ConnectionError)
                     End If
 
-                    cm = New SqlClient.SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16763), .CommandText = procResult.ProcName}
+                    cm = New SqlClient.SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxThreshold), .CommandText = procResult.ProcName}
 
                     cm.Parameters.AddRange(pList.ToArray)
 
@@ -280,7 +280,7 @@ Namespace DAL.Silos.TaxThreshold
                         Throw New Exception(cn.ConnectionError)
                     End If
 
-                    cm = New SqlClient.SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16761), .CommandText = procResult.ProcName}
+                    cm = New SqlClient.SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxThreshold), .CommandText = procResult.ProcName}
 
                     cm.Parameters.AddRange(pList.ToArray)
 

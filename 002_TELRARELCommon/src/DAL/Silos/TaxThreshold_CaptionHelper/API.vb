@@ -64,9 +64,9 @@ Public Class API
 			If citm.MasterData Is Nothing Then
 				citm.CacheItemID = Date.Now.Ticks
 				' The same key supplies the timeout, expiry and row limit for this procedure.
-				citm.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17170)
-				citm.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17170)
-				citm.MaxRows = RENNONOR.DataLayer.GetMaxRows(17170)
+				citm.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxThreshold_CaptionHelper)
+				citm.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxThreshold_CaptionHelper)
+				citm.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxThreshold_CaptionHelper)
 			  
 				Dim ssd As New Framework.Connection
 				Dim sqc As SqlCommand

@@ -94,9 +94,9 @@ Namespace DAL.Silos.TaxTrip
                     With cacheExpiryItem
                         .CacheItemID = Date.Now.Ticks
                         ' The timeout, the expiry and the row cap are all read with key 16603.
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16603)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16603)
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(16603)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxTrip)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxTrip)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxTrip)
                         Dim conn As New Connection
                         Dim cmd As SqlClient.SqlCommand
                         Dim adapter As New SqlClient.SqlDataAdapter
@@ -296,7 +296,7 @@ Namespace DAL.Silos.TaxTrip
                     Dim cmd As New SqlClient.SqlCommand() With {
                         .Connection = conn.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16621),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxTrip),
                         .CommandText = procRes.ProcName
                     }
                     cmd.Parameters.AddRange(sqlparams.ToArray)
@@ -468,7 +468,7 @@ Namespace DAL.Silos.TaxTrip
                     Dim cmd As New SqlClient.SqlCommand() With {
                         .Connection = conn.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16636),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxTrip),
                         .CommandText = procRes.ProcName
                     }
                     cmd.Parameters.AddRange(sqlparams.ToArray)

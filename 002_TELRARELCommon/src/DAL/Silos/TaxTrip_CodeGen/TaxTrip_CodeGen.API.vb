@@ -99,9 +99,9 @@ Namespace DAL.Silos.TaxTrip_CodeGen
                         ' The current time in ticks serves as the entry's id.
                         .CacheItemID = Date.Now.Ticks
                         ' The timeout, expiry and row cap are all read with the same key.
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16943)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16943)
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(16943)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxTrip_CodeGen)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxTrip_CodeGen)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxTrip_CodeGen)
                     End With
 
                     Dim Conn As New Connection

@@ -87,9 +87,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 result.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit are all read with the same key for this list.
-                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16779)
-                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16779)
-                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16779)
+                result.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxTrip_List)
+                result.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxTrip_List)
+                result.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxTrip_List)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

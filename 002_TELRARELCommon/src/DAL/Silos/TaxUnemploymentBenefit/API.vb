@@ -93,9 +93,9 @@ Public Class API
                 ' CacheExists looks items up by this value.
                 ret.CacheItemID = DateTime.Now.Ticks
                 ' The same key selects the timeout, cache lifetime and row cap for this read.
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18812)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18812)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(18812)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
 
                 ' setup connection
                 Dim DBConnection As New DAL.Framework.Connection
@@ -298,7 +298,7 @@ Public Class API
                 Dim SQLCommand As New SqlCommand With {
                     .Connection = DBConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18834),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxUnemploymentBenefit),
                     .CommandText = ret.ProcName
                 }
                 SQLCommand.Parameters.AddRange(Parameters.ToArray)
@@ -463,7 +463,7 @@ Public Class API
                 Dim SQLCommand As New SqlCommand With {
                     .Connection = DBConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18775),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxUnemploymentBenefit),
                     .CommandText = ret.ProcName
                 }
                 SQLCommand.Parameters.AddRange(Parameters.ToArray)

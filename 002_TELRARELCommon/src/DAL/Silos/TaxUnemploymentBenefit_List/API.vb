@@ -60,9 +60,9 @@ Public Class API
 			If cItem.MasterData Is Nothing Then
 				' The ticks value serves as the item's ID for CacheExists.
 				cItem.CacheItemID = DateTime.Now.Ticks
-				cItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18813)
-				cItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18813)
-				cItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18813)
+				cItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_List)
+				cItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_List)
+				cItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_List)
 
 				Dim conn = New Connection
 				Dim cmd As SqlCommand

@@ -86,9 +86,9 @@ Public Class API
                 ' The id comes from Date.Now.Ticks (100-ns units), so it is unique only if no two
                 ' misses land on the same tick.
                 cachedItem.CacheItemID = Date.Now.Ticks
-                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18814)
-                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18814)
-                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18814)
+                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_SimpleList)
+                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_SimpleList)
+                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit_SimpleList)
 
                 Dim DAL As New TELRAREL.Common.DAL.Framework.Connection
                 Dim SQLCommand As SqlClient.SqlCommand

@@ -93,9 +93,9 @@ Public Class API
 
             If cachedItem.MasterData Is Nothing Then
                 cachedItem.CacheItemID = Date.Now.Ticks
-                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19941)
-                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19941)
-                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19941)
+                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxYear_AddTaxReturnList)
+                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxYear_AddTaxReturnList)
+                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxYear_AddTaxReturnList)
 
                 Dim DAL As New TELRAREL.Common.DAL.Framework.Connection
                 Dim SQLCommand As SqlClient.SqlCommand

@@ -60,9 +60,9 @@ Public Class API
             If item.MasterData Is Nothing Then
 
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19899) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
-                item.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19899) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
-                item.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19899) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
+                item.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxYear_CCHTaxReturnImport) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
+                item.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxYear_CCHTaxReturnImport) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
+                item.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxYear_CCHTaxReturnImport) '* IMPORTANT: Use the WebID of the tab, not the driver WebID
 
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

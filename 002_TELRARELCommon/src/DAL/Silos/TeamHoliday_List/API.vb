@@ -77,9 +77,9 @@ Public Class API
 
                 ' Ticks serve as the entry ID that CacheExists looks up.
                 CachedResult.CacheItemID = DateTime.Now.Ticks
-                CachedResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18056)
-                CachedResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18056)
-                CachedResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(18056)
+                CachedResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamHoliday_List)
+                CachedResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamHoliday_List)
+                CachedResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamHoliday_List)
 
                 Dim conn As New Connection, cmd As SqlCommand, da As New SqlDataAdapter, dt As New DataTable
                 Dim query_start_time As Long = DateTime.Now.Ticks

@@ -72,9 +72,9 @@ Namespace DAL.Silos.TeamLeave
           returnCache.CacheItemID = DateTime.Now.Ticks
           ' All three settings are read with the same key, so timeout, expiry and row limit come
           ' from one settings entry.
-          returnCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17859)
-          returnCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17859)
-          returnCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(17859)
+          returnCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamLeave)
+          returnCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamLeave)
+          returnCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamLeave)
 
           Dim cn As New Connection
           Dim cmd As SqlCommand
@@ -199,7 +199,7 @@ Namespace DAL.Silos.TeamLeave
             Throw New Exception(cn.ConnectionError)
           End If
 
-          cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17867), .CommandText = returnProcResult.ProcName}
+          cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTeamLeave), .CommandText = returnProcResult.ProcName}
           cmd.Parameters.AddRange(SQLParameters.ToArray)
           cmd.ExecuteNonQuery()
 
@@ -265,7 +265,7 @@ Namespace DAL.Silos.TeamLeave
             Throw New Exception(cn.ConnectionError)
           End If
 
-          cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17854), .CommandText = returnProcResult.ProcName}
+          cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTeamLeave), .CommandText = returnProcResult.ProcName}
           cmd.Parameters.AddRange(SQLParameters.ToArray)
           cmd.ExecuteNonQuery()
 

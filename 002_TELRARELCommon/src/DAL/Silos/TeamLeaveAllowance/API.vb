@@ -81,9 +81,9 @@ Public Class API
 
                 ' Ticks serve as the entry ID that CacheExists looks up.
                 CachedResult.CacheItemID = DateTime.Now.Ticks
-                CachedResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18094)
-                CachedResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18094)
-                CachedResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(18094)
+                CachedResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamLeaveAllowance)
+                CachedResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamLeaveAllowance)
+                CachedResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamLeaveAllowance)
 
                 Dim conn As New Connection, cmd As SqlCommand, da As New SqlDataAdapter, dt As New DataTable
                 Dim query_start_time As Long = DateTime.Now.Ticks
@@ -187,7 +187,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18097),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTeamLeaveAllowance),
                     .CommandText = pr.ProcName
                 }
 

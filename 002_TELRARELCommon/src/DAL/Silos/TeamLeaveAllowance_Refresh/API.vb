@@ -53,7 +53,7 @@ Namespace DAL.Silos.TeamLeaveAllowance_Refresh
                     Proc.Connection = Conn.Conn
                     Proc.CommandType = Data.CommandType.StoredProcedure
                     ' An override always wins, including 0, which SqlCommand treats as no timeout.
-                    Proc.CommandTimeout = If(OverrideQueryTimeout.HasValue, OverrideQueryTimeout.Value, Helpers.RENNONOR.DataLayer.GetQueryTimeout(18095))
+                    Proc.CommandTimeout = If(OverrideQueryTimeout.HasValue, OverrideQueryTimeout.Value, Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTeamLeaveAllowance_Refresh))
                     Proc.CommandText = returnVal.ProcName
                     Proc.Parameters.AddRange(SQLParameters.ToArray)
 

@@ -84,9 +84,9 @@ Public Class API
 			If returnVal.MasterData Is Nothing Then
 				'If there is no cached record
 				returnVal.CacheItemID = Date.Now.Ticks
-				returnVal.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17860)
-				returnVal.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17860)
-				returnVal.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17860)
+				returnVal.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamLeaveBlackout)
+				returnVal.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamLeaveBlackout)
+				returnVal.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamLeaveBlackout)
 
 				Dim Conn As New Connection
 				Dim Proc As SqlCommand
@@ -188,7 +188,7 @@ Public Class API
 				Proc = New SqlCommand With {
 						.Connection = Conn.Conn,
 						.CommandType = Data.CommandType.StoredProcedure,
-						.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17868),
+						.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTeamLeaveBlackout),
 						.CommandText = returnVal.ProcName
 					}
 
@@ -252,7 +252,7 @@ Public Class API
 				Proc = New SqlCommand With {
 						.Connection = Conn.Conn,
 						.CommandType = Data.CommandType.StoredProcedure,
-						.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17855),
+						.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTeamLeaveBlackout),
 						.CommandText = returnVal.ProcName
 					}
 

@@ -70,9 +70,9 @@ Namespace DAL.Silos.TeamLeaveType
                     ' Tick-based ids can repeat when two loads fall in the same 100-nanosecond
                     ' tick.
                     Item.CacheItemID = Date.Now.Ticks
-                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17861)
-                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17861)
-                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(17861)
+                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamLeaveType)
+                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamLeaveType)
+                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamLeaveType)
 
                     Dim oConn As New Framework.Connection
                     Dim cmd As SqlCommand

@@ -59,7 +59,7 @@ Namespace DAL.Silos.TeamLeave_Approve
 
           cmd.Connection = cn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18007)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTeamLeave_Approve)
           cmd.CommandText = returnProcResult.ProcName
           cmd.Parameters.AddRange(SQLParameters.ToArray)
 

@@ -96,9 +96,9 @@ Public Class API
       If item.MasterData Is Nothing Then
         ' The ID is the creation time in ticks.
         item.CacheItemID = Date.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17886)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17886)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(17886)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamLeave_List)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamLeave_List)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamLeave_List)
 
         Dim conn As New Connection
         Dim cmd As SqlClient.SqlCommand

@@ -82,9 +82,9 @@ Namespace DAL.Silos.TeamRole
 
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all read with the same key.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17802)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17802)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17802)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamRole)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamRole)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamRole)
 
                     Dim connection As New Connection
                     Dim command As Microsoft.Data.SqlClient.SqlCommand

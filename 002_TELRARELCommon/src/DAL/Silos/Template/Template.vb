@@ -67,9 +67,9 @@ Namespace DAL.Silos.Template
                 If result.MasterData Is Nothing Then
                     ' The tick count becomes the cache key checked by CacheExists.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16845)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16845)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16845)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTemplate)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTemplate)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTemplate)
 
                     Dim dataConnection As New Connection
                     Dim sqlCommand As SqlCommand

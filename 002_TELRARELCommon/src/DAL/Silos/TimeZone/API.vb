@@ -51,9 +51,9 @@ Public Class API
 				' The ID comes from the load time in ticks.
 				oReturn.CacheItemID = DateTime.Now.Ticks
 				' All three settings are looked up with the same key.
-				oReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18646)
-				oReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18646)
-				oReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(18646)
+				oReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimeZone)
+				oReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimeZone)
+				oReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimeZone)
 
 				Dim oDBConn As Framework.Connection = New Framework.Connection
 				Dim oSQLCommand As SqlCommand

@@ -70,9 +70,9 @@ Namespace DAL.Silos.Timesheet
           With cacheEntry
             .CacheItemID = Now.Ticks
             ' The same key is used for the timeout, the cache expiry and the row limit.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17862)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17862)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(17862)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimesheet)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimesheet)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimesheet)
           End With
 
           'Open a connection to the database
@@ -201,7 +201,7 @@ Namespace DAL.Silos.Timesheet
           cmd = New SqlCommand With {
             .Connection = dbconn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17869),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTimesheet),
             .CommandText = pr.ProcName
           }
           cmd.Parameters.AddRange(oParameterList.ToArray)
@@ -272,7 +272,7 @@ Namespace DAL.Silos.Timesheet
           cmd = New SqlCommand With {
             .Connection = dbconn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17856),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTimesheet),
             .CommandText = pr.ProcName
           }
           cmd.Parameters.AddRange(oParameterList.ToArray)

@@ -83,9 +83,9 @@ Namespace DAL.Silos.TimesheetKPI_List
                 If result.MasterData Is Nothing Then
                     ' The tick count becomes the key checked by CacheExists.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18648)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18648)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18648)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimesheetKPI_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimesheetKPI_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimesheetKPI_List)
 
                     Dim dataConnection As New Connection
                     Dim sqlCommand As SqlCommand

@@ -63,7 +63,7 @@ Namespace DAL.Silos.TimesheetKPI_Refresh
           sq.Connection = conn.Conn
           sq.CommandType = CommandType.StoredProcedure
           ' A caller-supplied timeout takes precedence over the configured one.
-          sq.CommandTimeout = If(OverrideQueryTimeout, Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18645))
+          sq.CommandTimeout = If(OverrideQueryTimeout, Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTimesheetKPI_Refresh))
           sq.CommandText = ProcResult.ProcName
           sq.Parameters.AddRange(parms.ToArray)
 

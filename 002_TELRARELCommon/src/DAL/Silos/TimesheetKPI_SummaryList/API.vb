@@ -115,10 +115,10 @@ Public Class API
 
                 ' Set data-specific fields - ExpiryMins, MaxRows, QueryTimeout
 
-                cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18649)
+                cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimesheetKPI_SummaryList)
                 ' Expiry, row cap and timeout come from the data layer settings for this list.
-                cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18649)
-                cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(18649)
+                cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimesheetKPI_SummaryList)
+                cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimesheetKPI_SummaryList)
 
                 Dim cnn As New Connection()
                 Dim sqlCmd As SqlCommand

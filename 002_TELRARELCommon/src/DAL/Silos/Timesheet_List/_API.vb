@@ -89,9 +89,9 @@ Namespace DAL.Silos.Timesheet_List
         ' MasterData is still Nothing only when no cached entry matched.
         If _ret.MasterData Is Nothing Then
           _ret.CacheItemID = DateTime.Now.Ticks
-          _ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17888)
-          _ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17888)
-          _ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(17888)
+          _ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimesheet_List)
+          _ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimesheet_List)
+          _ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimesheet_List)
           Dim cn As New Connection
           Dim com As SqlCommand
           Dim dap As New SqlDataAdapter

@@ -52,9 +52,9 @@ Namespace DAL.Silos.TopData_TaxReturn
                     ' id, and CacheExists would then give False for it.
                     ret.CacheItemID = Date.Now.Ticks
                     ' All three settings are read with the same key.
-                    ret.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16914)
-                    ret.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16914)
-                    ret.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16914)
+                    ret.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTopData_TaxReturn)
+                    ret.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTopData_TaxReturn)
+                    ret.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTopData_TaxReturn)
                     Dim dbo As New Framework.Connection
                     Dim dbcmd As SqlCommand
                     Dim dbada As New SqlDataAdapter

@@ -99,11 +99,11 @@ Namespace DAL.Silos.TwoFactorDevice
                 If currentItem.MasterData Is Nothing Then
 
                     currentItem.CacheItemID = Date.Now.Ticks
-                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21753)
+                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
                     ' Timeout, expiry and row limit all come from data-layer settings under the
                     ' same key.
-                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21753)
-                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(21753)
+                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
+                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
 
 
                     Dim conn As New Connection

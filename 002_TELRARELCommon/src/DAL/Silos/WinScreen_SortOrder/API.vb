@@ -71,7 +71,7 @@ Public Class API
                 cmd.Connection = db.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 ' The same key is passed to the cache expiry save below.
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18881)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWinScreen_SortOrder)
                 cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)

@@ -55,9 +55,9 @@ Namespace DAL.Silos.WorkPattern
                 If item.MasterData Is Nothing Then
                     ' The load time in ticks becomes the ID that CacheExists looks up.
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17806)
-                    item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17806)
-                    item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17806)
+                    item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWorkPattern)
+                    item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWorkPattern)
+                    item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWorkPattern)
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter

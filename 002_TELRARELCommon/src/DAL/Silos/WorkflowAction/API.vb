@@ -105,9 +105,9 @@ Public Class API
                 ' The id comes from the clock tick count, so it is unique only while no two loads
                 ' start in the same tick.
                 ci.CacheItemID = Date.Now.Ticks
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17803)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17803)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(17803)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWorkflowAction)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWorkflowAction)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWorkflowAction)
 
                 Dim Conn As New Connection
                 Dim Cmd As SqlCommand
@@ -229,7 +229,7 @@ Public Class API
                 Cmd = New SqlCommand With {
                 .Connection = Conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17815),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWorkflowAction),
                 .CommandText = pResult.ProcName
             }
                 Cmd.Parameters.AddRange(params.ToArray)
@@ -299,7 +299,7 @@ Public Class API
                 Cmd = New SqlCommand With {
                 .Connection = Conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17788),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteWorkflowAction),
                 .CommandText = pResult.ProcName
             }
                 Cmd.Parameters.AddRange(params.ToArray)

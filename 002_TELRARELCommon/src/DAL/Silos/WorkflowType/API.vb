@@ -75,9 +75,9 @@ Namespace DAL.Silos.WorkflowType
 
 					' Ticks give the cache ID, so two loads in the same tick share an ID.
 					ci.CacheItemID = DateTime.Now.Ticks
-                    ci.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17805)
-                    ci.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17805)
-                    ci.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17805)
+                    ci.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWorkflowType)
+                    ci.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWorkflowType)
+                    ci.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWorkflowType)
 
 					Dim conn As New Framework.Connection
 					Dim sqlCmd As SqlClient.SqlCommand = Nothing

@@ -103,9 +103,9 @@ Namespace DAL.Silos.YNAnswer
                 Next
                 If item.MasterData Is Nothing Then
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16558)
-                    item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16558)
-                    item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16558)
+                    item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetYNAnswer)
+                    item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetYNAnswer)
+                    item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetYNAnswer)
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
