@@ -321,7 +321,7 @@ Namespace DAL.Silos.Address
                             result.ReturnValue = cmd.Parameters("@AddressID").Value 'return the value from the SP.  e.g. the new ID
                         End If
                         ' Outside the web, a cache expiry entry is saved for this key.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16727)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveAddress)
                         result.Finalise(currentUsername, qstart)
                     Else
                         Dim potentialError As String = conn.ConnectionError

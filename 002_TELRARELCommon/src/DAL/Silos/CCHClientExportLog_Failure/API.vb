@@ -78,7 +78,7 @@ Namespace DAL.Silos.CCHClientExportLog_Failure
                         cmd.ExecuteNonQuery()
 
                         ' The web cache expiry is saved only when not running on the web.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19970%)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessCCHClientExportLog_Failure)
                         result.Finalise(methodToCache, startTimeTicks, Nothing, Nothing, Nothing, False)
 
                     Else

@@ -87,7 +87,7 @@ Public Class API
 
                 ' Runs only after ExecuteNonQuery returns without error, and only outside the web
                 ' host; it uses the same key passed to GetQueryTimeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19971)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessCCHClientExportLog_Sent)
 
                 result.Finalise(errorInfo, startTicks)
 

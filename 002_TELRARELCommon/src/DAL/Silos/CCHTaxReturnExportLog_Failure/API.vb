@@ -79,7 +79,7 @@ Public Class API
                 End If
 
                 ' The cache-expiry record is saved only outside the web host.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19972)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Failure)
 
                 result.Finalise(user, sw)
             Catch sqlex As SqlException

@@ -83,7 +83,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
 
                ' Runs only off the web path, and only when the procedure completed without
                ' throwing.
-               If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19973)
+               If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Sent)
 
                result.Finalise(Request, Start, Nothing, Nothing, Nothing, False)
                Return result

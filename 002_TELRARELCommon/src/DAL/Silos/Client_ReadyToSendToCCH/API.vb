@@ -208,7 +208,7 @@ Public Class API
                 DatabaseCommand.ExecuteNonQuery()
 
                 ' update web timestamp
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18076)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessClient_ReadyToSendToCCH)
 
                 ' finalise
                 result.Finalise(SourceString, ProcTicks, Nothing, Nothing, Nothing, False)

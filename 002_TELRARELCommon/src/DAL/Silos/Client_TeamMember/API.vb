@@ -87,7 +87,7 @@ Namespace DAL.Silos.Client_TeamMember
           ' Expire cache...
           If Not Helpers.RENNONOR.IsWeb Then
             ' Only when not running as web is an expiry recorded for this procedure's id.
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(id:=19959)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(id:=Constants.Enums.DBProcData.usp_ProcessClient_TeamMember)
           End If
 
           result.Finalise(_errorNo, startTicks)

@@ -105,7 +105,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 ' Web cache expiry is recorded only when not running as web.
-                If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18078)
+                If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessClient_UpdateName)
 
                 pr.Finalise(compositeUserName, start, Nothing, Nothing, Nothing, False)
 

@@ -96,7 +96,7 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
 
                     ' Save Web Cache expiry
                     If TELRAREL.Common.Helpers.RENNONOR.IsWeb = False Then
-                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(21967)
+                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
                     End If
 
                     procResult.Finalise(sessionCode, startTicks, Nothing, Nothing, Nothing, False)

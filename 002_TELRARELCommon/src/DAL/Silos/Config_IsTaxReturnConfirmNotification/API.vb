@@ -83,7 +83,7 @@ Public Class API
         AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
         sqlCommand.ExecuteNonQuery()
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(17757)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessConfig_IsTaxReturnConfirmNotification)
         End If
         procResult.Finalise(errorMessage, stamp)
       Catch sqlEXP As SqlException

@@ -238,7 +238,7 @@ Namespace DAL.Silos.DBUser
                     SaveProcresult_.ReturnValue = cm.Parameters("@DBUserID").Value
                     ' Web clients skip this step. The key passed here is the same number used for
                     ' this procedure's query timeout.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16503)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_SaveDBUser)
                     SaveProcresult_.Finalise(SaveProcResult, startTicks, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
                     SaveProcresult_.Finalise(SaveProcResult, startTicks, Nothing, Nothing, exSQL, False)
@@ -292,7 +292,7 @@ Namespace DAL.Silos.DBUser
                     }
                     cm.Parameters.AddRange(SQLParameters.ToArray)
                     cm.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16541)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_DeleteDBUser)
                     DeleteProcresult_.Finalise(DeleteProcResult, startTicks, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
                     DeleteProcresult_.Finalise(DeleteProcResult, startTicks, Nothing, Nothing, exSQL, False)

@@ -73,7 +73,7 @@ Partial Public Class API
                 End If
 
                 ' The web cache expiry is recorded only when not running as web.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16700)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_SaveDBUser_Options)
 
                 result.Finalise(currentUsername, queryStart, Nothing, Nothing, Nothing, False)
             Catch ex2 As SqlException

@@ -61,7 +61,7 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 
 					If Not Common.Helpers.RENNONOR.IsWeb Then
 						'Save the cache expiry date/time to the database
-						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18359)
+						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
 					End If
 					' Errors are not rethrown. SqlException and other exceptions go into separate
 					' Finalise arguments for the caller to read from the result.

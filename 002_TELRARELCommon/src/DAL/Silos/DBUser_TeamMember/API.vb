@@ -78,7 +78,7 @@ Namespace DAL.Silos.DBUser_TeamMember
 
                     ' This runs only after the procedure succeeds and only outside web hosting.
                     ' Any exception skips it.
-                    If Not RENNONOR.IsWeb Then Call RENNONOR.DataLayer.DBWebCacheExpiry.Save(19979)
+                    If Not RENNONOR.IsWeb Then Call RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessDBUser_TeamMember)
 
                     result.Finalise(exitFunction, startTicksCount)
 

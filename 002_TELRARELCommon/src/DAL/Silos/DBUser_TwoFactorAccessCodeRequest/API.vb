@@ -78,7 +78,7 @@ Namespace DAL.Silos.DBUser_TwoFactorAccessCodeRequest
 
 					' Only non-web callers record the expiry mark.
 					If Common.Helpers.RENNONOR.IsWeb = False Then
-						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(21755)
+						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_TwoFactorAccessCodeRequest)
 					End If
 
 					ProcResult.Finalise(ErrorMessage, refTicks, Nothing, Nothing, Nothing, False)

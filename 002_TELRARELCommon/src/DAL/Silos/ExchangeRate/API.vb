@@ -224,7 +224,7 @@ Namespace DAL.Silos.ExchangeRate
 					'no need to refresh Web DB cache as not applicable
 					If Not RENNONOR.IsWeb Then
 						' The web cache expiry is only recorded from non-web clients.
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(16760)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveExchangeRate)
 					End If
 
 					item.Finalise(paramString, profileID, Nothing, Nothing, Nothing, False)
@@ -293,7 +293,7 @@ Namespace DAL.Silos.ExchangeRate
 					'no need to refresh Web DB cache as not applicable
 					If Not RENNONOR.IsWeb Then
 						' The web cache expiry is only recorded from non-web clients.
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(16757)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteExchangeRate)
 					End If
 
 					item.Finalise(paramString, profileID, Nothing, Nothing, Nothing, False)

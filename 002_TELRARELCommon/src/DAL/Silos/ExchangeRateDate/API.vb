@@ -256,7 +256,7 @@ Namespace DAL.Silos.ExchangeRateDate
                     End If
 
                     ' Post a customer cache expiry message to the backplane for both this processes cache and the web servers cache (if this Is the windows client)
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21379)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveExchangeRateDate)
 
                     returnValue.Finalise(successMessage, startTick)
 
@@ -331,7 +331,7 @@ Namespace DAL.Silos.ExchangeRateDate
                     cmd.ExecuteNonQuery()
 
                     ' Post a customer cache expiry message to the backplane for both this processes cache and the web servers cache (if this Is the windows client)
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21377)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteExchangeRateDate)
 
                     returnValue.Finalise(successMessage, startTick)
 

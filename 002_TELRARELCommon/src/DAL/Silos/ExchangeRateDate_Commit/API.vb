@@ -68,7 +68,7 @@ Public Class API
                 AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 command.ExecuteNonQuery()
                 ' Only reached when ExecuteNonQuery did not throw, and never on web.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(21388)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessExchangeRateDate_Commit)
                 procResult.Finalise(errorInfo, timeStarted)
 
             Catch ex As SqlClient.SqlException

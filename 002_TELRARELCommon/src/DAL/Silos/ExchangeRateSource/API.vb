@@ -210,7 +210,7 @@ Namespace DAL.Silos.ExchangeRateSource
 
                     ' Only non-web callers record the change through DBWebCacheExpiry; web callers
                     ' skip it.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21409)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveExchangeRateSource)
 
                     ProcResult.Finalise(ExpectedReturnDataTableName, _
                                          startquerytimer, _
@@ -291,7 +291,7 @@ Namespace DAL.Silos.ExchangeRateSource
                     comm.ExecuteNonQuery()
 
                     ' As with Save, only non-web callers record the change.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21405)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteExchangeRateSource)
 
                     ProcResult.Finalise(ExpectedReturnDataTableName, _
                                          startquerytimer, _

@@ -230,7 +230,7 @@ Public Class API
                 res.ReturnValue = command.Parameters("@HelpTextID").Value
 
                 ' The web cache expiry is recorded only when not running as web.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19320)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveHelpText)
 
                 res.Finalise(function_name, function_id, Nothing, Nothing, Nothing, False)
 
@@ -294,7 +294,7 @@ Public Class API
                 ' as success.
                 command.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19321)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteHelpText)
 
                 res.Finalise(function_name, function_id, Nothing, Nothing, Nothing, False)
 

@@ -73,7 +73,7 @@ Namespace DAL.Silos.LegacyProject_CanNotBeConverted
                         If Not RENNONOR.IsWeb Then
                             ' Only outside the web host is the shared cache expiry stamped for
                             ' this key.
-                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18346)
+                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessLegacyProject_CanNotBeConverted)
                         End If
                         Response.Finalise(infoMessage, startDateTime)
                     Else

@@ -219,7 +219,7 @@ Public Class API
                     Throw New Exception("No value was returned for LocationID")
                 End If
                 procResult.ReturnValue = cmd.Parameters("@LocationID").Value
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17810)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveLocation)
                 procResult.Finalise(userName, startTicks)
             Catch ex As SqlException
                 procResult.Finalise(userName, startTicks, , , ex)
@@ -298,7 +298,7 @@ Public Class API
                 cmd.Parameters.AddRange(parameterList.ToArray)
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17783)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteLocation)
                 ' The action code 3 marks a delete.
                 If hasChangeLog AndAlso changeLog.HasChanges Then
                     RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, LocationID, itemName, Nothing, Nothing, 17783, Nothing, Nothing)

@@ -199,7 +199,7 @@ Public Class API
 
             ' The web cache expiry is recorded only when not running as web.
             If Not RENNONOR.IsWeb Then
-               RENNONOR.DataLayer.DBWebCacheExpiry.Save(18717)
+               RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveOffice)
             End If
 
             procResult.Finalise(user, queryStart, Nothing, Nothing, Nothing, False)

@@ -72,7 +72,7 @@ Public Class API
 
                 ' Immediately reset the persistent table cache tmestamp table, so the 1 minute timer isn't knocked out of sync
                 If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(20218)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
                 End If
 
                 ' Success!

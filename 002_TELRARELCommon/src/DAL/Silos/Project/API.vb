@@ -270,7 +270,7 @@ Public Class API
                 End If
                 result.ReturnValue = CType(cmd.Parameters("@ProjectID").Value, Integer?)
                 ' Only non-web callers save this key, the same one used for the command timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17811)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveProject)
                 result.Finalise(SQL, StartTime)
 
             Catch sql_ex As Microsoft.Data.SqlClient.SqlException
@@ -340,7 +340,7 @@ Public Class API
 
                 cmd.Parameters.AddRange(params.ToArray())
                 cmd.ExecuteNonQuery()
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17784)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteProject)
                 result.Finalise(SQL, StartTime)
 
             Catch sql_ex As Microsoft.Data.SqlClient.SqlException

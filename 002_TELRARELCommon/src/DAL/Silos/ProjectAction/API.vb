@@ -171,7 +171,7 @@ Namespace DAL.Silos.ProjectAction
                     If dbCommand.Parameters("@ProjectActionID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ProjectActionID")
                     result.ReturnValue = DirectCast(dbCommand.Parameters("@ProjectActionID").Value, Integer?)
                     ' Only a non-web process expires the web cache.
-                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(17820) 'ProcID=17820 expire web cache after save
+                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveProjectAction) 'ProcID=17820 expire web cache after save
 
                     result.Finalise(msg, procStartTicks, Nothing, Nothing, Nothing, False)
 
@@ -219,7 +219,7 @@ Namespace DAL.Silos.ProjectAction
                     dbCommand.ExecuteNonQuery()
 
                     ' Only a non-web process expires the web cache.
-                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18398) 'ProcID=18398 expire web cache after save
+                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteProjectAction) 'ProcID=18398 expire web cache after save
 
                     result.Finalise(msg, procStartTicks, Nothing, Nothing, Nothing, False)
 

@@ -211,7 +211,7 @@ Namespace DAL.Silos.ProjectType
             result.ReturnValue = SQLCommand.Parameters("@ProjectTypeID").Value
 
             ' Outside the web app, the change is also recorded for web cache expiry.
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17812)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveProjectType)
             result.Finalise(UserThemeCode, begin)
 
           Catch ex As SqlException
@@ -262,7 +262,7 @@ Namespace DAL.Silos.ProjectType
             SQLCommand.Parameters.AddRange(parameters.ToArray)
             SQLCommand.ExecuteNonQuery()
 
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17785)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteProjectType)
             result.Finalise(UserThemeCode, begin)
 
           Catch ex As SqlException

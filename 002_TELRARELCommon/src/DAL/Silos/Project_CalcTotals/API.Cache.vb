@@ -68,7 +68,7 @@ Public Class API
         cmd.ExecuteNonQuery()
         ' Reached only after ExecuteNonQuery succeeds, and only when IsWeb is false.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18385)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessProject_CalcTotals)
         End If
         st.Finalise(app, ticks, Nothing, Nothing, Nothing, False)
       Catch ex As SqlException

@@ -84,7 +84,7 @@ Namespace DAL.Silos.Project_Copy
           ' The cache expiry save runs only outside the web host.
           If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
             'Save any cache expiry details
-            TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18121)
+            TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessProject_Copy)
           End If
 
           procResult.Finalise(userMessage, tickStart)

@@ -193,7 +193,7 @@ Namespace DAL.Silos.QuestionScreen
             If sqlcmd.Parameters("@QuestionScreenID").Value Is DBNull.Value Then Throw New Exception("No value was returned for QuestionScreenID")
             returnObj.ReturnValue = DirectCast(sqlcmd.Parameters("@QuestionScreenID").Value, Integer?)
 
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18871)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveQuestionScreen)
 
             returnObj.Finalise(CurrentUserID, ProcCallID)
 
@@ -253,7 +253,7 @@ Namespace DAL.Silos.QuestionScreen
             sqlcmd.Parameters.AddRange(ParameterList.ToArray)
             sqlcmd.ExecuteNonQuery()
 
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18866)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteQuestionScreen)
 
             returnObj.Finalise(CurrentUserID, ProcCallID)
 

@@ -88,7 +88,7 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
                     ' Only non-web runs record the change through DBWebCacheExpiry, under the same
                     ' id used for the query timeout.
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18880)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessQuestionScreen_SortOrder)
                     End If
 
                     ' Errors are not rethrown; SqlException and other exceptions go to separate

@@ -233,7 +233,7 @@ Namespace DAL.Silos.QuestionSet
                     ' Only non-web runs record the change through DBWebCacheExpiry, under the same
                     ' id used for the query timeout.
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18872)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveQuestionSet)
                     End If
                     procResult.Finalise(procName, procStart, Nothing, Nothing, Nothing, False)
 
@@ -311,7 +311,7 @@ Namespace DAL.Silos.QuestionSet
                     cmd.ExecuteNonQuery()
 
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18867)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteQuestionSet)
                     End If
                     procResult.Finalise(procName, procStart, Nothing, Nothing, Nothing, False)
 

@@ -242,7 +242,7 @@ Namespace DAL.Silos.ServiceLine
                     result.ReturnValue = DirectCast(sqlCo.Parameters("@ServiceLineID").Value, Integer?)
 
                     'Update the web cache expiry if not a web service call
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17864)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveServiceLine)
 
                     'Set datetimes etc
                     result.Finalise(startCode, startTicks, Nothing, Nothing, Nothing, False)

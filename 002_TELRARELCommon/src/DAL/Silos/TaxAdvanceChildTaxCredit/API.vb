@@ -328,7 +328,7 @@ Quit:
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@TaxAdvanceChildTaxCreditID").Value, Nullable(Of Integer))
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18815)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxAdvanceChildTaxCredit)
                 End If
 
                 procResult.Finalise(silentUser, processedDate, Nothing, Nothing, Nothing, False)
@@ -499,7 +499,7 @@ Quit:
                 cmd.ExecuteNonQuery()
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18767)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxAdvanceChildTaxCredit)
                 End If
 
                 ' AndAlso matters here because originalData is still Nothing when hasChangeLog is

@@ -376,7 +376,7 @@ Namespace DAL.Silos.TaxAlimony
 
 					' Only non-web runs record this key in DBWebCacheExpiry.
 					If RENNONOR.IsWeb = False Then
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(18942)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxAlimony)
 					End If
 
 					If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldValues.Data) Then

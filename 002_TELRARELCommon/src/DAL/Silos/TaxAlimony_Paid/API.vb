@@ -196,7 +196,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                     ' failed save.
                     If Command.Parameters("@TaxAlimonyID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxAlimonyID")
                     procResult.ReturnValue = DirectCast(Command.Parameters("@TaxAlimonyID").Value, Integer?)
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18944)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxAlimony_Paid)
                     procResult.Finalise(compositeUserName, startTick)
                 Catch ex As SqlException
                     ' SQL errors go to a separate Finalise argument from other exceptions.

@@ -152,7 +152,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                         Throw New Exception("No value was returned for TaxAlimonyID")
                     End If
                     ' Outside the web host, the cache expiry is also recorded in the database.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18943)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxAlimony_Received)
                     result.Finalise(currUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sex As Microsoft.Data.SqlClient.SqlException
                     result.Finalise(currUserName, startTicks, Nothing, Nothing, sex, False)

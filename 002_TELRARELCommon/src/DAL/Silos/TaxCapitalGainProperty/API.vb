@@ -456,7 +456,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     ' This call sits inside the Try after the write. If it throws, the save is
                     ' reported as failed although the row was already written.
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16604)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCapitalGainProperty)
                     End If
 
                     result.Finalise(usernameToFinalise, queryStart, Nothing, Nothing, Nothing, False)
@@ -707,7 +707,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.ExecuteNonQuery()
 
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16605)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCapitalGainProperty)
                     End If
 
                     ' AndAlso stops currentData_.Data from being read when capture is off, because

@@ -412,7 +412,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
           ' Only non-web callers record a cache expiry after the save.
           If Not Helpers.RENNONOR.IsWeb Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19886)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxCapitalGainPropertyImprovement)
           End If
 
           procResult.Finalise(user, dtStart, Nothing, Nothing, Nothing, False)
@@ -671,7 +671,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
           ' Only non-web callers record a cache expiry after the delete.
           If Not Helpers.RENNONOR.IsWeb Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19884)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyImprovement)
           End If
 
           ' AndAlso matters here: oldData is only assigned when changeLog is on, so oldData.Data

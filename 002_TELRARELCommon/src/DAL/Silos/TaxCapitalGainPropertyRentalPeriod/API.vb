@@ -353,7 +353,7 @@ Public Class API
                 Else
 
                     ' The 19897 cache-expiry record is saved only outside the web.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19897)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCapitalGainPropertyRentalPeriod)
 
                 End If
 
@@ -551,7 +551,7 @@ Public Class API
                 Else
 
                     ' The 19893 cache-expiry record is saved only outside the web.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19893)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyRentalPeriod)
 
                 End If
 

@@ -328,7 +328,7 @@ Public Class API
         ' Outside the web app, a save records cache expiry under 18816, the same key that supplies
         ' the timeout.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18816) '-webcacheexpiry-
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCharityContribution) '-webcacheexpiry-
         End If
 
         ReturnSet.Finalise(Username, tick, Nothing, Nothing, Nothing, False)
@@ -500,7 +500,7 @@ Public Class API
         sCmd.Parameters.AddRange(params.ToArray)
         sCmd.ExecuteNonQuery()
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18768) '-webcacheexpiry-
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCharityContribution) '-webcacheexpiry-
         End If
         ' This runs inside the Try after the proc has already deleted the row. An exception from
         ' ChangeLog.Save therefore lands in the Catch and marks the result unsuccessful. Nothing

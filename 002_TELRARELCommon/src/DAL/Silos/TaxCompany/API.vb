@@ -354,7 +354,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry for this entity.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18817)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxCompany)
                 End If
                 result.Finalise(ext_userName, startTime, Nothing, Nothing, Nothing, False)
 
@@ -540,7 +540,7 @@ Public Class API
                 sqlCommand.ExecuteNonQuery()
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18769)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxCompany)
                 End If
                 ' The AndAlso guard matters because taxCompanyCache stays Nothing when logChanges
                 ' is False. This runs inside the Try after ExecuteNonQuery, so an exception here

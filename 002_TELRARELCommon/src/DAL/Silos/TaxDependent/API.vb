@@ -409,7 +409,7 @@ Namespace DAL.Silos.TaxDependent
 
                     ' Only non-web callers record this cache-expiry stamp.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16612)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDependent)
                     End If
 
                     result.Finalise(compositeUsername, executeStart, Nothing, Nothing, Nothing, False)
@@ -607,7 +607,7 @@ Namespace DAL.Silos.TaxDependent
 
                     ' As in Save, only non-web callers record the stamp.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16626)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxDependent)
                     End If
 
                     ' AndAlso keeps deleteCacheItem.Data from being read when logging is off and

@@ -337,7 +337,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                 ' Only non-web hosts record the cache expiry for 16613, the same key used for this
                 ' command's timeout.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16613)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxDependentExpense)
 
                 ProcResult.Finalise(compositeUsername, startTick, Nothing, Nothing, Nothing, False)
 
@@ -510,7 +510,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                 ' Only non-web hosts record the cache expiry for 16627, the same key used for this
                 ' command's timeout.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16627)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxDependentExpense)
 
                 ' AndAlso short-circuits, so ExpenseData, which is Nothing when hasChangeLog is
                 ' False, is not touched then.

@@ -369,7 +369,7 @@ Public Class API
                     ' The web cache expiry record is saved only when the code is not running as
                     ' the web application.
                     If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19999)
+                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDependentProvider)
                     End If
                 End If
 
@@ -563,7 +563,7 @@ Public Class API
                 sqlComm.ExecuteNonQuery()
 
                 If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(20001)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxDependentProvider)
                 End If
 
                 ' This runs after the delete has executed but before Finalise. An exception here

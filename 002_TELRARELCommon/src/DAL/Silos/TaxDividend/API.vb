@@ -302,7 +302,7 @@ Namespace DAL.Silos.TaxDividend
 					'Update the cachebust records
 					If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
 						' Cache-bust records are written only outside the web interface.
-						TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18926)
+						TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxDividend)
 					End If
 
 					' HasChangeLog True means OriginalDataSet was loaded above, so AndAlso keeps

@@ -198,7 +198,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
 
           ' Only non-web callers record the cache expiry in the database.
           If RENNONOR.IsWeb = False Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18878)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDividend_NonUS)
           End If
           result.Finalise(lastUserName, exStartTicks, updateCache:=False)
         Catch ex As SqlException

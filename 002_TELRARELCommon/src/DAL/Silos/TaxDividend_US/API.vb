@@ -218,7 +218,7 @@ Namespace DAL.Silos.TaxDividend_US
 
                     ' trigger off DBWebCacheExpiry.DateExpired for the next 'DataLayer.PollWebCache' run ...
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18879)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxDividend_US)
                     End If
 
                     procResult.Finalise(UserCompositeName, procResultStart, Nothing, Nothing, Nothing, False)

@@ -377,7 +377,7 @@ Namespace DAL.Silos.TaxEmployer
                     ' for inserts where TaxEmployerID was Nothing.
                     procResult.ReturnValue = DirectCast(dbCommand.Parameters("@TaxEmployerID").Value, Integer?)
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16989)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxEmployer)
 
                     procResult.Finalise(UserName, lSilotimestamp, Nothing, Nothing, Nothing, False)
 
@@ -574,7 +574,7 @@ Namespace DAL.Silos.TaxEmployer
                     dbCommand.Parameters.AddRange(ParameterList.ToArray)
                     dbCommand.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16987)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxEmployer)
 
                     'Save the Change Log
                     If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(dt.Data) Then

@@ -322,7 +322,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption
 
                     ' Outside the web app, an expiry is also saved under this method's key.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18921)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxEmploymentStockOption)
                     End If
 
                     ' Save Change Log

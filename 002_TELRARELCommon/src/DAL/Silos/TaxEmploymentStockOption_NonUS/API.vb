@@ -213,7 +213,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_NonUS
                     End If
 
                     'expire related items
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18898)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_NonUS)
                     Result.Finalise(RV, t, Nothing, Nothing, Nothing, False)
 
 

@@ -238,7 +238,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 
 					' The expiry is saved only outside the web context.
 					If Not Common.Helpers.RENNONOR.IsWeb Then
-						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18897)
+						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_US)
 					End If
 
 					mResult.Finalise(mCompositeUserName, timestamp, Nothing, Nothing, Nothing, False)

@@ -317,7 +317,7 @@ Namespace DAL.Silos.TaxExpense
           End If
           ' Outside the web host, the save is also recorded through DBWebCacheExpiry.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16668)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxExpense)
           End If
           ' We've got our data
           result.Finalise(currentUser, timeStart, Nothing, Nothing, Nothing, False)
@@ -469,7 +469,7 @@ Namespace DAL.Silos.TaxExpense
           dbCommand.Parameters.AddRange(parameters.ToArray)
           dbCommand.ExecuteNonQuery()
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16660)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxExpense)
           End If
 
           ' The log entry is written only after ExecuteNonQuery returns without error, and only

@@ -497,7 +497,7 @@ Public Class API
                 result.ReturnValue = DirectCast(cmd.Parameters("@TaxFBARID").Value, Integer?)
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19036)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxFBAR)
                 End If
 
                 result.Finalise(compositeUserName, msStart, Nothing, Nothing, Nothing, False)
@@ -732,7 +732,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19037)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxFBAR)
                 End If
 
                 ' The log entry is written inside the Try, after the delete and before Finalise.

@@ -112,7 +112,7 @@ Public Class API
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
 				If Not RENNONOR.IsWeb Then
-					RENNONOR.DataLayer.DBWebCacheExpiry.Save(19068)
+					RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxFBAR_CalcTotals)
 				End If
 				result.Finalise(userName, startTicks)
 			Catch sqlEx As SqlException

@@ -323,7 +323,7 @@ Namespace DAL.Silos.TaxGift
                         result.ReturnValue = DirectCast(sqlcmd.Parameters.Item("@TaxGiftID").Value, Integer?)
                     End If
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(20126)         'for remove from web cache
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift)         'for remove from web cache
 
                     result.Finalise(compositeUsername, procStarted, Nothing, Nothing, Nothing, False)
 
@@ -525,7 +525,7 @@ Namespace DAL.Silos.TaxGift
 
                     sqlcmd.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16661)         'for remove from web cache
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxGift)         'for remove from web cache
 
                     ' oldItem is set only when hasChangeLog is True, and AndAlso keeps its Data
                     ' from being read otherwise. The log is written only after the delete itself

@@ -199,7 +199,7 @@ Public Class API
                 End If
                 ' Only non-web callers record a cache expiry in the database.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18971)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_FromCorp)
                 End If
                 result.Finalise(CompositeUserName, startdate, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException

@@ -227,7 +227,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 					procResult.ReturnValue = DirectCast(cmd.Parameters("@TaxGiftID").Value, Integer?)
 
 					'update the dbwebcacheexpiry table only if we are not WEB based
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18972)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_FromPerson)
 
 					'finalise and return proc result
 					procResult.Finalise(compositeUserName, timer, Nothing, Nothing, Nothing, False)

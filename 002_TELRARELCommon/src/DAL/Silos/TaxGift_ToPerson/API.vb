@@ -267,7 +267,7 @@ Public Class API
                 ' Expire the Database Web Cache Master
                 If Not RENNONOR.IsWeb Then
                     ' The shared web cache is expired only when the caller is not the web tier.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18973)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_ToPerson)
                 End If
 
                 procResult.Finalise(compositeUsername, startTicks)

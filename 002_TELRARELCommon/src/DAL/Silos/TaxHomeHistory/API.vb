@@ -302,7 +302,7 @@ Public Class API
                 ' The output value is a boxed Integer, which DirectCast unboxes to Integer?.
                 saveResult.ReturnValue = DirectCast(cmd.Parameters("@TaxHomeHistoryID").Value, Integer?)
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21417)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxHomeHistory)
 
                 saveResult.Finalise(userName, queryTimeTicks, Nothing, Nothing, Nothing, False)
 
@@ -453,7 +453,7 @@ Public Class API
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21415)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxHomeHistory)
 
                 ' AndAlso matters here: dsTaxHomeHistory is Nothing when change logging is off.
                 ' The log is written inside the Try after the proc has run, so an error here

@@ -349,7 +349,7 @@ Public Class API
                result.ReturnValue = DirectCast(.Parameters("@TaxHouseholdID").Value, Integer?)
 
                'Because this proc has succeeded it means any cached versions we have are now out of date. So we need to expire the cache for this proc for ALL users
-               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(16617)
+               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxHousehold)
 
             End With
 
@@ -513,7 +513,7 @@ Public Class API
                .ExecuteNonQuery()
 
                'Because this proc has succeeded it means any cached versions we have are now out of date. So we need to expire the cache for this proc for ALL users
-               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(16631)
+               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxHousehold)
 
                ' The entry is written only after the proc ran without throwing, and only when a
                ' row was found beforehand.

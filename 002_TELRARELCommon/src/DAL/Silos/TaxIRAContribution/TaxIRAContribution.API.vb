@@ -282,7 +282,7 @@ Namespace DAL.Silos.TaxIRAContribution
 
 					' Outside the web app, the web cache expiry for this object is stamped after
 					' each save.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18819)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxIRAContribution)
 
 					result.Finalise(compositeUserName, executionStart)
 				Catch sqlEx As SqlClient.SqlException
@@ -429,7 +429,7 @@ Namespace DAL.Silos.TaxIRAContribution
 
 					cmd.ExecuteNonQuery()
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18771)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxIRAContribution)
 
 					' The log entry needs the original row, so nothing is logged when the id did
 					' not exist. This runs inside the Try, so a failure in the log save is

@@ -336,7 +336,7 @@ Namespace DAL.Silos.TaxInterest
 
                     ' The cache expiry is recorded only outside the web context.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(20125)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxInterest)
                     End If
 
                     item.Finalise(CompositeUserName, startTicks)
@@ -570,7 +570,7 @@ Namespace DAL.Silos.TaxInterest
                     command.Parameters.AddRange(Parameters.ToArray())
                     command.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18925)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxInterest)
 
                     ' An exception thrown while writing the change log lands in the Catch blocks
                     ' below, so the result reports failure although the delete has already been

@@ -186,7 +186,7 @@ Public Class API
                 _BlResult.ReturnValue = DirectCast(_SqlCommand.Parameters("@TaxInterestID").Value, Integer?)
                 ' Only a non-web process records the expiry, under the same id used for the
                 ' timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18889)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxInterest_NonUS)
                 _BlResult.Finalise(_CompositeUserName, _ProcStartTicks, Nothing, Nothing, Nothing, False)
             Catch _SqlException As SqlException
                 ' This Catch must stay ahead of the general one. SqlException derives from

@@ -190,7 +190,7 @@ Namespace DAL.Silos.TaxInterest_US
 
           'Expire Web Cache
           If (Not RENNONOR.IsWeb) Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18890)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxInterest_US)
           End If
 
           ' Finalise the ProcResult

@@ -723,7 +723,7 @@ Namespace DAL.Silos.TaxPFIC
                     ' The web cache expiry is recorded only when not running in the web
                     ' application.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(19047)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxPFIC)
                     End If
 
                     prResult.Finalise(compositeUsername, startDT, Nothing, Nothing, Nothing, False)
@@ -1213,7 +1213,7 @@ Namespace DAL.Silos.TaxPFIC
                     sqlCom.ExecuteNonQuery()
 
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(19045)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxPFIC)
                     End If
 
                     ' The log entry is written inside the Try, after ExecuteNonQuery has returned

@@ -280,7 +280,7 @@ Namespace DAL.Silos.TaxPFICSale
                     ' result as failed.
                     If Command.Parameters("@TaxPFICSaleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxPFICSaleID")
                     ProcResult.ReturnValue = Command.Parameters("@TaxPFICSaleID").Value
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19054)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPFICSale)
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, ex, False)
@@ -419,7 +419,7 @@ Namespace DAL.Silos.TaxPFICSale
                     Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPFICSale), .CommandText = ProcResult.ProcName}
                     Command.Parameters.AddRange(Parameters.ToArray)
                     Command.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19048)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxPFICSale)
                     ' Here the log is written inside the Try after the delete. A failure while
                     ' logging is reported as a failed result even though the row is already gone.
                     ' Action 3 is logged whenever a stored row was found, whether or not

@@ -156,7 +156,7 @@ Public Class API
         'Set the max web change date/time
         If Not RENNONOR.IsWeb Then
           ' Only non-web callers record the web cache change time.
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(19067)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxPFIC_CalcTotals)
         End If
 
         'Output message and responsible user

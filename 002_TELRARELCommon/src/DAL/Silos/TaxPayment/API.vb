@@ -305,7 +305,7 @@ Public Class API
                 proc.ReturnValue = CType(cmd.Parameters("@TaxPaymentID").Value, Integer?)
                 ' Only non-web callers record a cache expiry, using the same key as the timeout
                 ' lookup.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19271)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment)
 
                 proc.Finalise(UID, start, Nothing, Nothing, Nothing)
 
@@ -498,7 +498,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 'cache expiry
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16662)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxPayment)
 
                 'change log
                 If blnHasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then

@@ -168,7 +168,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                     ' A boxed Integer unboxes directly to Integer?.
                     result.ReturnValue = DirectCast(command.Parameters("@TaxPaymentID").Value, Integer?)
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18968)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_IRS)
                     End If
                     result.Finalise(userLoginName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlExc As SqlException

@@ -192,7 +192,7 @@ Public Class API
 
                 ' Web cache expiry is saved only when not running as web.
                 If Not Helpers.RENNONOR.IsWeb Then
-                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18970)
+                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_NonUS)
                 End If
 
                 procRes.Finalise(err, begin, Nothing, Nothing, Nothing, False)

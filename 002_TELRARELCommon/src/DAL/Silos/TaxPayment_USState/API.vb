@@ -252,7 +252,7 @@ Public Class API
 
           ' The cache expiry record is written only when not running under the web host.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18969)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_USState)
           End If
 
           result.Finalise(UserFullName, ExecutionTicks, Nothing, Nothing, Nothing, False)

@@ -498,7 +498,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           ' The cache-expiry record is written only outside the web host, and uses the same key as
           ' the timeout above.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16638)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxProperty)
           End If
 
           ProcResult.Finalise(CompositeUserName, started, Nothing, Nothing, Nothing, False)
@@ -774,7 +774,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           If Not RENNONOR.IsWeb Then
             ' The cache-expiry record is written only outside the web host, and uses the same key
             ' as the timeout above.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16634)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxProperty)
           End If
 
           'Insert ChangeLog

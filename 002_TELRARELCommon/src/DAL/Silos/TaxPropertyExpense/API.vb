@@ -418,7 +418,7 @@ Public Class API
                     End If
 
                     ' The same 16620 key is used for the command timeout.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16620)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPropertyExpense)
 
                     result.Finalise(CurrentUserName, startTime, Nothing, Nothing, Nothing, False)
 
@@ -642,7 +642,7 @@ Public Class API
                     ' log is written.
                     cmd.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16635)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxPropertyExpense)
 
                     ' Save change log
 

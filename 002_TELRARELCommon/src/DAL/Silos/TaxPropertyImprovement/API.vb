@@ -385,7 +385,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     procOutcome.ReturnValue = cmd.Parameters("@TaxPropertyImprovementID").Value
 
                     ' The expiry record is saved only outside the web host.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19881)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxPropertyImprovement)
 
                     procOutcome.Finalise(userName, queryStartTicks, Nothing, Nothing, Nothing, False)
 
@@ -554,7 +554,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
 
                     cmd.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19875)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxPropertyImprovement)
 
                     ' The log is written inside the Try, after the delete has run. An exception
                     ' from ChangeLog.Save therefore marks the outcome as failed even though the

@@ -187,7 +187,7 @@ Public Class API
                 sqlCommand.ExecuteNonQuery()
 
                 REM Expire DBWebID for this DALID
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16607)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxReturn)
 
                 pr_Result.Finalise(ErrorMessage, MasterStart, Nothing, Nothing, Nothing, False)
 

@@ -113,7 +113,7 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 					End With
 
 					' Reached only when execution succeeds. Web callers skip this save.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19131)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturnComplexity_Refresh)
 					procStatus.Finalise(composite_username, start_ts, Nothing, Nothing, Nothing, False)
 
 				Catch ex As Microsoft.Data.SqlClient.SqlException

@@ -338,7 +338,7 @@ Public Class API
                 End If
 
                 If Not Common.Helpers.RENNONOR.IsWeb Then
-                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16749)
+                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturnFile)
                 End If
 
                 newItem.Finalise(UID, stopwatchStarted)
@@ -500,7 +500,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 If Not Common.Helpers.RENNONOR.IsWeb Then
-                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16746)
+                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxReturnFile)
                 End If
 
                 ' Inside the Try, after the procedure has run, so a failure while logging

@@ -125,7 +125,7 @@ Namespace DAL.Silos.TaxReturnType
           ' A DBNull ID is turned into an exception, so the result is finalised as a failure.
           If sc.Parameters("@TaxReturnTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnTypeID")
           pr.ReturnValue = DirectCast(sc.Parameters("@TaxReturnTypeID").Value, Integer?)
-          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17152)
+          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnType)
           pr.Finalise(errorMessage, timeStart, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlException
           pr.Finalise(errorMessage, timeStart, Nothing, Nothing, sqlEx, False)
@@ -163,7 +163,7 @@ Namespace DAL.Silos.TaxReturnType
           sc = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxReturnType), .CommandText = pr.ProcName}
           sc.Parameters.AddRange(parameters.ToArray)
           sc.ExecuteNonQuery()
-          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17148)
+          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxReturnType)
           pr.Finalise(errorMessage, timeStart, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlException
           pr.Finalise(errorMessage, timeStart, Nothing, Nothing, sqlEx, False)

@@ -88,7 +88,7 @@ Public Class API
         End If
 
         ' Only non-web callers record this expiry.
-        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17153)
+        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnTypeCaption)
 
         objProcResult.Finalise(RecordDescForEventLog, startTicksCondition)
 
@@ -151,7 +151,7 @@ Public Class API
 
         cmd.ExecuteNonQuery()
 
-        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17154)
+        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxReturnTypeCaption)
 
         objProcResult.Finalise(RecordDescForEventLog, startTicksCondition)
 

@@ -79,7 +79,7 @@ Public Class API
 
                 ' Web-cache expiry is recorded only when IsWeb is False, under the same setting
                 ' key as the timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17166)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnTypeCountry)
                 result.Finalise(strSecureName, startTicks,,,, False)
 
             Catch ex As SqlException

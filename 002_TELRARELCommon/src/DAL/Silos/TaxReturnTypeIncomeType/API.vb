@@ -235,7 +235,7 @@ Public Class API
 
                 ' Web-cache expiry is recorded only when IsWeb is False, under the same key as the
                 ' timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17164)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnTypeIncomeType)
                 result.Finalise(strSecureName, startTicks,,,, False)
 
             Catch ex As SqlException

@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
 
                     ' Only non-web clients record a cache expiry for this data.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18820)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_AdvanceChildTaxCredit)
                     End If
 
                     result.Finalise(currentUserName, startTime)

@@ -291,7 +291,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18951)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_AlimonyPaid)
 
                     procResult.Finalise(UserName, dtStart, Nothing, Nothing, Nothing, False)
 

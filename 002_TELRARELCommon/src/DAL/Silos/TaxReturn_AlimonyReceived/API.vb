@@ -354,7 +354,7 @@ Public Class API
                 'reset the web's view of the database data expiry datetime
                 If Not Helpers.RENNONOR.IsWeb Then
                     ' Only non-web callers reset the web's view of the data expiry.
-                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18950)
+                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_AlimonyReceived)
                 End If
 
                 'successful save

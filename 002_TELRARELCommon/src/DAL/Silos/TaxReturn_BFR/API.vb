@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_BFR
           End If
 
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16877)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_BFR)
           End If
 
           result.Finalise(_compositeUsername, start, Nothing, Nothing, Nothing, False)

@@ -303,7 +303,7 @@ Public Class API
                 ProcResult.ReturnValue = DirectCast(Command.Parameters("@TaxReturnID").Value, Integer?)
                 ' The shared cache expiry record is written only outside the web host.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16840)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_BankAccount)
                 End If
                 ProcResult.Finalise(CompositeUsername, ExecutionStartTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException

@@ -186,7 +186,7 @@ Public Class API
 
                 ' Only non-web callers record the cache expiry here.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16736)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturn_CalcTotals)
                 End If
 
                 procResult.Finalise(overrideWebUID, ticks, Nothing, Nothing, Nothing, False)

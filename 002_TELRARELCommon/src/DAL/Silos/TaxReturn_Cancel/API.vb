@@ -99,7 +99,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
 
                     ' Reached only after a successful execute, and skipped when running on the
                     ' web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16794)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Cancel)
 
                     dbResult.Finalise(seed, timeTaken, Nothing, Nothing, Nothing, False)
 

@@ -349,7 +349,7 @@ Public Class API
 
                 'update the cache expiry for this entity
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16866)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_CapitalGainProperty)
                 End If
 
                 oResult.Finalise(cacheUserName, queryStartDateTime, Nothing, Nothing, Nothing, False)

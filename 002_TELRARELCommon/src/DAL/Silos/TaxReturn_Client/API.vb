@@ -350,7 +350,7 @@ Public Class API
             ' Set the ReturnValue (this is the proposed new TaxReturnID, if the save succeeded, it will become teh TaxReturnID for this record)
             ProcResult.ReturnValue = DirectCast(sqlCmd.Parameters("@TaxReturnID").Value, Integer?)
             ' Track / update all cache expiries
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17011)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Client)
             ' Finalse the process as successful
             ProcResult.Finalise(CompositeUserName, StartTime, Nothing, Nothing, Nothing, False)
 

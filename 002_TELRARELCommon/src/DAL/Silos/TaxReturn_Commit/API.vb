@@ -102,7 +102,7 @@ Namespace DAL.Silos.TaxReturn_Commit
                     End If
 
                     ' Only non-web callers save the cache expiry entry.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19863)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Commit)
 
                     results.Finalise(
                         msg,

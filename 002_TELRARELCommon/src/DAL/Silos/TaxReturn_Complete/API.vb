@@ -80,7 +80,7 @@ Namespace DAL.Silos.TaxReturn_Complete
                     cmd.ExecuteNonQuery()
 
                     ' Reached only when ExecuteNonQuery did not throw.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16734)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Complete)
 
                     rslt.Finalise(userCode, start, Nothing, Nothing, Nothing, False)
 

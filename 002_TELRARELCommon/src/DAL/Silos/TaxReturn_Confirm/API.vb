@@ -114,7 +114,7 @@ Public Class API
         Cmd.ExecuteNonQuery()
 
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(16735)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturn_Confirm)
         End If
 
         procResult.Finalise(compositeUserName, processLog, Nothing, Nothing, Nothing, False)

@@ -65,7 +65,7 @@ Namespace DAL.Silos.TaxReturn_ConsentEmailSentDateTime
                     End If
 
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(19478)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_ConsentEmailSentDateTime)
                     End If
 
                     procResult.Finalise(outReadError, t)

@@ -296,7 +296,7 @@ Public Class API
         item.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
         ' The cache expiry row for this file type is saved only outside the web host.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16905)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_CorrespondenceAddress)
         item.Finalise(strCompositeUserName, crc, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException

@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     r.ReturnValue = cm.Parameters("@TaxReturnID").Value
 
                     'Update the DBWebCacheExpiry for the associated Parent record for WCF API
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16921)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_DateLeftUS)
 
                     'Serve the results
                     r.Finalise(username, fd, Nothing, Nothing, Nothing, False)

@@ -445,7 +445,7 @@ Public Class API
 
         ' Only non-web callers run this.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(16838)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_Dependent)
         End If
 
         proc.Finalise(currentWebUser, proccallduration, Nothing, Nothing, Nothing)

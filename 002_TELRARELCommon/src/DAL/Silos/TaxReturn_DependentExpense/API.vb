@@ -306,7 +306,7 @@ Public Class API
                     End If
 
                     ' Cache expiry for this setting key is saved only when not running as web.
-                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16885)
+                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_DependentExpense)
 
                     resultItem.Finalise(SecurityCompositeUsername, sqlDateTime, Nothing, Nothing, Nothing, False)
                 End With

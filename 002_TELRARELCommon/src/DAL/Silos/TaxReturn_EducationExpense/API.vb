@@ -363,7 +363,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           'remove users web cache records
           If Not RENNONOR.IsWeb Then
             ' The web cache records are cleared only when not running as web.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18821)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_EducationExpense)
           End If
 
           ' complete

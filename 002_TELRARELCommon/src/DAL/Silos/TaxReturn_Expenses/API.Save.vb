@@ -147,7 +147,7 @@ Partial Public Class API
 				' Added cache expiration logic for web
 				If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
 					' Only non-web hosts call DBWebCacheExpiry.Save; the web host skips it.
-					TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16934)
+					TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Expenses)
 				End If
 
 				ReturnValue.Finalise(CompositeUserName, SpanStart, Nothing, Nothing, Nothing, False)

@@ -358,7 +358,7 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
           End If
 
           ' Runs only outside the web, for setting 17094.
-          If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(17094)
+          If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_FATCAAsset)
 
           result.Finalise(userName, initTime, Nothing, Nothing, Nothing, False)
 

@@ -328,7 +328,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                     End If
 
                     'Only need to expire the cache table that is being saved to as the sprocs expire any related cache
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17095)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_FBARAsset)
 
                     saveResult.Finalise(userName, startTicks, Nothing, Nothing, Nothing, False)
 

@@ -389,7 +389,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry under this id through
                 ' DBWebCacheExpiry.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16922)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_FEIE)
                 result.Finalise(lCompositeUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException

@@ -319,7 +319,7 @@ Public Class API
 
                 ' This uses the same settings key as the timeout above.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18961)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_FEIEExpense)
                 End If
 
                 saveResult.Finalise(compositeUserName, startDateTime, Nothing, Nothing, Nothing, False)

@@ -463,7 +463,7 @@ Namespace DAL.Silos.TaxReturn_Filing
 
                     ' Only non-web callers record the cache expiry. The same key is used for the
                     ' command timeout above.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19058)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Filing)
                     ' Reaching here means the procedure ran and returned an ID. customProcessName
                     ' is still Nothing at this point.
                     procResult.Finalise(customProcessName, sw, Nothing, Nothing, Nothing, False)

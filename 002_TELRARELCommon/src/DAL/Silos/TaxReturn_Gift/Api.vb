@@ -305,7 +305,7 @@ Public Class API
             .ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
             ' The same key sets the command timeout above.
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16929)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Gift)
             .Finalise(currentUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException

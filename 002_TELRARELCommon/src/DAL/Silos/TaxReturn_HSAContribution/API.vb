@@ -360,7 +360,7 @@ Namespace DAL.Silos.TaxReturn_HSAContribution
           End If
 
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18822)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSAContribution)
           End If
 
           procResult.Finalise(CompositeUsername, startTicks)

@@ -285,7 +285,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 					If scSave.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
 					pcReturn.ReturnValue = scSave.Parameters("@TaxReturnID").Value
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18823)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSADistribution)
 
 					pcReturn.Finalise(strCompositeUserName, lngStartTicks, Nothing, Nothing, Nothing, False)
 

@@ -324,7 +324,7 @@ Public Class API
         If Command.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
         Result.ReturnValue = Command.Parameters("@TaxReturnID").Value
         ' Web-side cache expiry is recorded only when not running as web.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16833)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_Health)
 
         ' ReturnValue is set before Finalise, so a successful result always carries the saved ID.
         Result.Finalise(CompositeUserName, Start, Nothing, Nothing, Nothing, False)

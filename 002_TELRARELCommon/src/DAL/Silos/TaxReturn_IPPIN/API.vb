@@ -345,7 +345,7 @@ Public Class API
 
           If Not RENNONOR.IsWeb Then
             ' Only non-web callers record the cache expiry for this save.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(21423)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IPPIN)
           End If
 
           result.Finalise(changeUserName, start, Nothing, Nothing, Nothing, False)

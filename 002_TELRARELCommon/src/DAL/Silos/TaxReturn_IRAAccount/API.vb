@@ -380,7 +380,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                     result.ReturnValue = DirectCast(cm.Parameters("@TaxReturnID").Value, Integer?)
 
                     ' Inform any other servers within a Web farm that Cache Expiry action is required
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16879)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRAAccount)
                     ' Reached only after the proc ran and returned an ID.
                     result.Finalise(CompositeUsername, ms, Nothing, Nothing, Nothing, False)
                 Catch sex As SqlException

@@ -349,7 +349,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
           End If
 
           If Helpers.RENNONOR.IsWeb = False Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19255)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent1)
           End If
 
           procResult.Finalise(WebUser, executionTicks, Nothing, Nothing, Nothing, False)

@@ -355,7 +355,7 @@ Public Class API
                 result.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
                 ' Only non-web callers record a web cache expiry for this object.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19256)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent2)
                 result.Finalise(currentUser, spStartTime, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
                 result.Finalise(currentUser, spStartTime, Nothing, Nothing, ex, False)

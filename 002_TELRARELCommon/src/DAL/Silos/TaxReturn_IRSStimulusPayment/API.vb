@@ -342,7 +342,7 @@ Public Class API
         End If
 
         ' Only non-web callers record cache expiry here.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17556)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_IRSStimulusPayment)
 
         ProcResult.Finalise(CompositeUserName, StartTicks, Nothing, Nothing, Nothing, False)
 

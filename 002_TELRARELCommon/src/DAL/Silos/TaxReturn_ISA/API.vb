@@ -335,7 +335,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     End If
 
                     ' Only non-web callers record the expiry for 16891.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16891)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_ISA)
 
                     'Finalise
                     result.Finalise(_dbuser_composite_username, queryStart, Nothing, Nothing, Nothing, False)

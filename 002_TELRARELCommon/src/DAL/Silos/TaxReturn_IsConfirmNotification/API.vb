@@ -192,7 +192,7 @@ Namespace DAL.Silos.TaxReturn_IsConfirmNotification
 
                             PR.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
                             ' The web cache expiry is only recorded when not running as web.
-                            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17758)
+                            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IsConfirmNotification)
                             PR.Finalise(ExLog, StartTicks, Nothing, Nothing, Nothing, False)
 
                         Else

@@ -344,7 +344,7 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
 
                     ' Only non-web callers write the cache-expiry entry for this key.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16930)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_LastTaxFileYear)
                     End If
 
                     ' Set Success to 1 (successful)

@@ -284,7 +284,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     Else
                         _result.ReturnValue = CType(_command.Parameters("@TaxReturnID").Value, Integer?)
                     End If
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16892)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_LifeInsurance)
                     _result.Finalise(_compositeUsername, _connectionTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     _result.Finalise(_compositeUsername, _connectionTime, Nothing, Nothing, ex, False)

@@ -135,7 +135,7 @@ Public Class API
                 End If
                 procResult.ReturnValue = DirectCast(sqlCmd.Parameters("@TaxReturnID").Value, Integer?)
                 ' This uses the same value that was given to GetQueryTimeout above.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19057)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Main)
 
                 procResult.Finalise(sRemarks, lTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException

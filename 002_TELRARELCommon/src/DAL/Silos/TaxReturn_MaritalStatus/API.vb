@@ -524,7 +524,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
 
                         ' Only non-web callers record a cache expiry for key 16835. Web callers
                         ' skip it.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16835)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_MaritalStatus)
 
                         result.Finalise(compositeUser, start, Nothing, Nothing, Nothing, False)
 

@@ -356,7 +356,7 @@ UserDependentYNAnswerID As Integer?,
 
 
                 ' The cache-expiry record is written only outside the web host.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16836)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Nationality)
 
                 _returnObj.Finalise(userNameOfLoggedOnUser, startTime, Nothing, Nothing, Nothing, False)
             Catch SQLExp As Microsoft.Data.SqlClient.SqlException

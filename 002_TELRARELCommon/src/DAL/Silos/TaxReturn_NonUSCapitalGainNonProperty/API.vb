@@ -369,7 +369,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                     procResult.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                     ' Only non-web processes record a cache expiry here.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16867)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSCapitalGainNonProperty)
 
                     procResult.Finalise(UserName, FetchDateTimeTicks, Nothing, Nothing, Nothing, False)
 

@@ -311,7 +311,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
           End If
           p.ReturnValue = DirectCast(sqlComm.Parameters("@TaxReturnID").Value, Integer?)
           ' The cache expiry is recorded only outside the web host.
-          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16886)
+          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSCompany)
 
           p.Finalise(useloginname, startTiming, Nothing, Nothing, Nothing, False)
         Catch e As SqlException

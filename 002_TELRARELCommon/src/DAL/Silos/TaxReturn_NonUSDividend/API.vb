@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
                     End If
 
                     ' Expiry for this key is recorded only when not running as web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16857)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSDividend)
 
                     procResult.Finalise(CurrentUserCompositeUserName, start, Nothing, Nothing, Nothing, False)
 

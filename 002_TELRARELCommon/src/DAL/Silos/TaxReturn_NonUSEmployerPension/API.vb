@@ -385,7 +385,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     'Update Cache Expiry if not Web App
                     If Not RENNONOR.IsWeb Then
                         ' Only non-web apps record a cache expiry here, under key 16907.
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16907)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSEmployerPension)
                     End If
 
                     'We have succeeded

@@ -439,7 +439,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
           If Not RENNONOR.IsWeb Then
             ' Only the non-web side writes the web cache expiry, keyed by 16908, which is also the
             ' command timeout key.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16908)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSFund)
           End If
 
 

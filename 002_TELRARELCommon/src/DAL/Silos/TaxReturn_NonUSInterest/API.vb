@@ -220,7 +220,7 @@ Public Class API
           If mCommand.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
           mResult.ReturnValue = DirectCast(mCommand.Parameters("@TaxReturnID").Value, Integer?)
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16858)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSInterest)
           End If
           mResult.Finalise(mWebUserName, mExecutionMilliseconds, Nothing, Nothing, Nothing, False)
         End If

@@ -317,7 +317,7 @@ Public Class API
                 ' The web cache expiry is saved only when running outside the web.
                 If Not RENNONOR.IsWeb Then
 
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16887)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSPartnership)
 
                 End If
 

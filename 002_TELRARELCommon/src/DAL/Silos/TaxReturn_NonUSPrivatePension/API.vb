@@ -279,7 +279,7 @@ Public Class API
                 res.ReturnValue = sqlCmd.Parameters("@TaxReturnID").Value
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16909)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSPrivatePension)
                 End If
                 res.Finalise(CompositeUsername, executionMS, Nothing, Nothing, Nothing, False)
             Catch e1 As SqlClient.SqlException

@@ -351,7 +351,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry for this save.
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16923)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSSelfEmployment)
                 End If
 
                 retItem.Finalise(comUser, startTime, Nothing, Nothing, Nothing, False)

@@ -406,7 +406,7 @@ Namespace DAL.Silos.TaxReturn_NonUSUnemploymentBenefit
                     End If
 
                     If Not Helpers.RENNONOR.IsWeb Then
-                        Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18824)
+                        Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSUnemploymentBenefit)
 
                     End If
 

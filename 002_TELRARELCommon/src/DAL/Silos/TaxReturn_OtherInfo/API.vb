@@ -349,7 +349,7 @@ Public Class API
                 End With
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16910)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_OtherInfo)
                 End If
 
                 procResult.Finalise(CompositeUserName, sw, Nothing, Nothing, Nothing)

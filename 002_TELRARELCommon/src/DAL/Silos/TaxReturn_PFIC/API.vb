@@ -234,7 +234,7 @@ End Function
 				End If
 				procResult.ReturnValue = CType(procCmd.Parameters("@TaxReturnID").Value, Integer?)
                 If Helpers.RENNONOR.IsWeb = False Then
-                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18825)
+                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_PFIC)
                 End If
                 procResult.Finalise(compositeUserName, stpTicks,,,,false)
 

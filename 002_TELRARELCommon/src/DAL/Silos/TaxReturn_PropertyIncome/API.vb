@@ -399,7 +399,7 @@ Namespace DAL.Silos.TaxReturn_PropertyIncome
                     '-----------------------------------------
                     'Cache expiry: 
                     '-----------------------------------------
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16966)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_PropertyIncome)
 
                     '-----------------------------------------
                     'Finalise 

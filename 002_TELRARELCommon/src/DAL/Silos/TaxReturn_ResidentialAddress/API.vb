@@ -291,7 +291,7 @@ Namespace DAL.Silos.TaxReturn_ResidentialAddress
                     ' rather than returning no ID.
                     If cmd.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                     result.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16911)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_ResidentialAddress)
                     result.Finalise(usrEmailAddress, started, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
                     result.Finalise(usrEmailAddress, started, Nothing, Nothing, exSQL, False)

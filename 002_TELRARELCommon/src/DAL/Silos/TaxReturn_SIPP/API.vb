@@ -360,7 +360,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
 
           If Not RENNONOR.IsWeb Then
             'Log that the cache for this silo is out of date (it will be updated next time the data is requested
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16912)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_SIPP)
           End If
 
           ProcResult.Finalise(compositeUsername,

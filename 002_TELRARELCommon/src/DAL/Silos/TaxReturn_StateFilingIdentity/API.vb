@@ -378,7 +378,7 @@ Namespace DAL.Silos.TaxReturn_StateFilingIdentity
             procResult.ReturnValue = sqlComm.Parameters("@TaxReturnID").Value
 
             ' The web cache expiry row is saved only from the non web side.
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(20031)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_StateFilingIdentity)
 
             procResult.Finalise(userRowSecurityCompositeUserName, start)
 

@@ -422,7 +422,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
 
                ' The cache expiry is only saved here when the host is not the web host.
                If Not RENNONOR.IsWeb Then
-                  RENNONOR.DataLayer.DBWebCacheExpiry.Save(18826)
+                  RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_StateFiling)
                End If
 
                _result.Finalise(_userName, _start, Nothing, Nothing, Nothing, False)

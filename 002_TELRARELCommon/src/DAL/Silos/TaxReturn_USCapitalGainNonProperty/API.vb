@@ -256,7 +256,7 @@ Public Class API
                     Throw New Exception("No value was returned for TaxReturnID")
                 End If
                 procResult.ReturnValue = cmd.Parameters("@TaxReturnID").Value
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16868)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_USCapitalGainNonProperty)
                 procResult.Finalise(userName, startTicks)
             Catch ex As SqlException
                 procResult.Finalise(userName, startTicks, , , ex)

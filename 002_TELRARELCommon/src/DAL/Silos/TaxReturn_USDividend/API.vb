@@ -328,7 +328,7 @@ Namespace DAL.Silos.TaxReturn_USDividend
 					End If
 
 					If Not RENNONOR.IsWeb Then
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(16860)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USDividend)
 					End If
 
 					item.Finalise(uname, t)

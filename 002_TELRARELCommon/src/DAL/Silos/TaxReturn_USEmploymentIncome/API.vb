@@ -328,7 +328,7 @@ Public Class API
                 SaveCacheItem.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                 ' Only outside the web app is a cache expiry recorded through DBWebCacheExpiry.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18905)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USEmploymentIncome)
 
                 SaveCacheItem.Finalise(loggedinuser:=currentuser, queryExecutionTime:=queryStartTime, rowSecurityErrorMessage:=Nothing, exception:=Nothing, sqlException:=Nothing, isSecurityError:=False)
 

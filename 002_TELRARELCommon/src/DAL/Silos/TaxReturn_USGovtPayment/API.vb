@@ -227,7 +227,7 @@ Public Class API
                 If command.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                 prcResult.ReturnValue = command.Parameters("@TaxReturnID").Value
                 ' Only non-web callers record the cache expiry for this data.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18827)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USGovtPayment)
                 prcResult.Finalise(websecUsername, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlException

@@ -334,7 +334,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                         ret.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                         ' Only non-web callers record a web cache expiry here.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16861)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USInterest)
 
                         ret.Finalise(DBUsername, startTime, Nothing, Nothing, Nothing, False)
 

@@ -319,7 +319,7 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                     End If
 
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16869)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USPartnership)
                     End If
                     r.Finalise(lDBUser, ts, Nothing, Nothing, Nothing, False)
 

@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                         proc.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
                     End If
                     ' Only non-web callers record this cache expiry.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16931)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USProperty)
                     proc.Finalise(CompositeUserName, procStartTickCount)
                 Catch sqlex As SqlException
                     proc.Finalise(CompositeUserName, procStartTickCount, , , sqlex)

@@ -284,7 +284,7 @@ Namespace DAL.Silos.TaxReturn_USRetirement
 
 					' Outside the web app, the cache expiry for key 16850 is recorded after a
 					' save.
-					If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16850)
+					If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USRetirement)
 
 					result.Finalise(CompositeUsername, exceptionTicks, Nothing, Nothing, Nothing, False)
 

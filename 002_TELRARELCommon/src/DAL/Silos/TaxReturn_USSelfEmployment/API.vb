@@ -245,7 +245,7 @@ Public Class API
                 If sqlCmd.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                 result.ReturnValue = sqlCmd.Parameters("@TaxReturnID").Value
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16924)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_USSelfEmployment)
                 result.Finalise(compositeUsername, start)
 
             Catch ex As SqlException

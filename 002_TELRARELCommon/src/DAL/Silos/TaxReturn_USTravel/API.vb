@@ -360,7 +360,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
 
                     '6a. Update APSUser with cache expiry datetime
                     If Not RENNONOR.IsWeb Then _
-                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16880)
+                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USTravel)
 
                     saveResult.Finalise(WebLogon, procStart, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException

@@ -246,7 +246,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     result.ReturnValue = CType(cmd.Parameters("@TaxReturnID").Value, Integer?)
                     ' Only non-web hosts record the cache expiry for this save.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18828)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USUnemploymentBenefit)
                     End If
                     result.Finalise(username, startDate, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException

@@ -125,7 +125,7 @@ Public Class API
                 Cmd.ExecuteNonQuery()
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16766) ' << sets a flag for the web server to expire cache for this cache name
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_UpdateName) ' << sets a flag for the web server to expire cache for this cache name
                 End If
 
                 ProcResult.Finalise(UserName, ProcStartTicks, Nothing, Nothing, Nothing, False)

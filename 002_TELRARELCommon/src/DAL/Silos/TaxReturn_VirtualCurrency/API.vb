@@ -316,7 +316,7 @@ Public Class API
         Result.ReturnValue = Comm.Parameters("@TaxReturnID").Value
 
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(17134)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_VirtualCurrency)
         End If
 
         Result.Finalise(CompositeUsername, SignInTicks, Nothing, Nothing, Nothing, False)

@@ -324,7 +324,7 @@ Public Class API
                     sqlCmd.ExecuteNonQuery()
                     ' Cache expiry is only recorded for non-web callers. Web callers rely on the
                     ' cache expiry in Finally.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18772)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmployment)
                     ' rcCurrent stays Nothing when logging is off, so AndAlso must short-circuit
                     ' before rcCurrent.Data is read. The log is written only after ExecuteNonQuery
                     ' succeeds. A failure in ChangeLog.Save is caught below, but by then the row

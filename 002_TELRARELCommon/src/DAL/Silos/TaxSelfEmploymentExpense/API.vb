@@ -297,7 +297,7 @@ Public Class API
 
       sqlCmd.ExecuteNonQuery()
 
-      If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18924)
+      If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentExpense)
 
       ' The log is written only after ExecuteNonQuery succeeds. A failed delete leaves no log
       ' entry.

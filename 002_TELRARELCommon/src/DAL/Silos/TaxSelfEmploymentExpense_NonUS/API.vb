@@ -223,7 +223,7 @@ Public Class API
                 ' The web cache expiry for 17003 is saved only outside the web host. The same key
                 ' is passed as the query timeout above.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(17003)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_NonUS)
                 End If
 
                 procResult.Finalise(compositeUsername, sqlStartDate, Nothing, Nothing, Nothing, False)

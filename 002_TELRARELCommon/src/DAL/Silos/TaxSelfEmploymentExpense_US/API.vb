@@ -205,7 +205,7 @@ Public Class API
         End If
 
         ' Only non-web callers record the cache expiry.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17002)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_US)
         procResult.Finalise(CompositeUserName, timer, Nothing, Nothing, Nothing, False)
 
       Catch ex As Microsoft.Data.SqlClient.SqlException

@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					ProcResult.ReturnValue = CType(com.Parameters("@TaxSelfEmploymentVehicleID").Value, Integer?)
 
 					' The cache expiry for key 18832 is recorded only when not running as web.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18832)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentVehicle)
 					ProcResult.Finalise(CompositeUserName, t1, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
@@ -512,7 +512,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					com.Parameters.AddRange(params.ToArray())
 					com.ExecuteNonQuery()
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18773)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentVehicle)
 
 					' AndAlso is required here: when HasChangeLog is False, item is still Nothing
 					' and item.Data must not be touched. Only a row that existed before the delete

@@ -208,7 +208,7 @@ Partial Public Class API
 
         ' The web cache expiry record is written only for non-web callers.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18945)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxSelfEmployment_NonUS)
         End If
 
         ' SQL errors and all other errors go into separate Finalise arguments, so callers can tell

@@ -235,7 +235,7 @@ Public Class API
                 '-----------------------------------------------------------------------------------------------------------------------------------------
                 procResult.ReturnValue = tppCommand.Parameters("@TaxSelfEmploymentID").Value
                 '-----------------------------------------------------------------------------------------------------------------------------------------
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18957)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxSelfEmployment_US)
 
                 '-----------------------------------------------------------------------------------------------------------------------------------------
                 procResult.Finalise(userName, datalayerStartTicks, Nothing, Nothing, Nothing)

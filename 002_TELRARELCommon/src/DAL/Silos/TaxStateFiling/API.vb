@@ -374,7 +374,7 @@ Public Class API
 
                 ' Cache expiry is recorded here only outside the web context.
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18833)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxStateFiling)
                 End If
 
                 pr.Finalise(sql, startTime)
@@ -563,7 +563,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18774)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxStateFiling)
                 End If
 
                 ' Save change log record 

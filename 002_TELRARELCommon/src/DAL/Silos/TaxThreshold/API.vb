@@ -228,7 +228,7 @@ Namespace DAL.Silos.TaxThreshold
                     ' The web cache expiry is recorded only from non-web callers, under the same
                     ' key used for the timeout.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16763)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxThreshold)
                     End If
 
                     ' The related cache is expired in the Finally below, whether or not the save
@@ -289,7 +289,7 @@ Namespace DAL.Silos.TaxThreshold
                     ' The web cache expiry is recorded only from non-web callers, under the same
                     ' key used for the timeout.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16761)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxThreshold)
                     End If
 
                     ' The related cache is expired in the Finally below, even when the delete

@@ -309,7 +309,7 @@ Namespace DAL.Silos.TaxTrip
                         procRes.ReturnValue = cmd.Parameters("@TaxTripID").Value
                     End If
                     ' DBWebCacheExpiry is saved with key 16621 only when not running as web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16621)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxTrip)
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, Nothing, False)
                 Catch sqlex As SqlClient.SqlException
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, sqlex, False)
@@ -473,7 +473,7 @@ Namespace DAL.Silos.TaxTrip
                     }
                     cmd.Parameters.AddRange(sqlparams.ToArray)
                     cmd.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16636)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxTrip)
                     ' The log is written only when the old row was found. It is written after the
                     ' procedure and before Finalise, so an exception from ChangeLog.Save is
                     ' recorded as a failed delete.

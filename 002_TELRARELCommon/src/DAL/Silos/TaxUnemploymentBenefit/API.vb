@@ -307,7 +307,7 @@ Public Class API
                 ' back. DBNull means no ID came back, and it is treated as a failure.
                 If SQLCommand.Parameters("@TaxUnemploymentBenefitID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxUnemploymentBenefitID")
                 ret.ReturnValue = SQLCommand.Parameters("@TaxUnemploymentBenefitID").Value
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18834)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxUnemploymentBenefit)
                 ret.Finalise(centralisedUserName, Start, Nothing, Nothing, Nothing, False)
             Catch ex1 As SqlException
                 ret.Finalise(centralisedUserName, Start, Nothing, Nothing, ex1, False)
@@ -468,7 +468,7 @@ Public Class API
                 }
                 SQLCommand.Parameters.AddRange(Parameters.ToArray)
                 SQLCommand.ExecuteNonQuery()
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18775)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxUnemploymentBenefit)
                 ' The log is written only after ExecuteNonQuery returns, so a failed delete logs
                 ' nothing. AndAlso short-circuits, so oldData, which stays Nothing without a
                 ' change log, is never read here.

@@ -67,7 +67,7 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21758)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_System_ProcessTwoFactorDevice_Overnight)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

@@ -83,7 +83,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 ' The expiry save runs only outside the web host.
-                If RENNONOR.IsWeb = False Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18881)
+                If RENNONOR.IsWeb = False Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessWinScreen_SortOrder)
 
                 result.Finalise(errorMessage, startTicks)
 
