@@ -350,7 +350,7 @@ Namespace DAL.Silos.Address
                             End If
                             ' The action code is 2 for a modify and 1 for an insert, and
                             ' taxreturnfullname stays Nothing when the row has no tax return ID.
-                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isModify, 2, 1), clHelper.ChangeText, result.ReturnValue, .Data.SafeRows(0)?.Field(Of String)(Fields.SHORTADDRESS), taxreturnid, taxreturnfullname, 9126, WebUID)
+                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isModify, 2, 1), clHelper.ChangeText, result.ReturnValue, .Data.SafeRows(0)?.Field(Of String)(Fields.SHORTADDRESS), taxreturnid, taxreturnfullname, Enums.DBChangeLogKey.Address, WebUID)
                         End With
                     End If
                     If conn IsNot Nothing Then

@@ -353,7 +353,7 @@ Quit:
                         newTaxReturnID_Text = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(newTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' Action is 2 for an update and 1 for an insert.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXADVANCECHILDTAXCREDITFULLNAME), newTaxReturnID, newTaxReturnID_Text, 10774, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXADVANCECHILDTAXCREDITFULLNAME), newTaxReturnID, newTaxReturnID_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()
@@ -507,7 +507,7 @@ Quit:
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(originalData.Data) Then
                     ' Action 3 marks a delete. The entry uses values captured before the delete,
                     ' because the row no longer exists.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, 10774, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                 End If
 
                 procResult.Finalise(silentUser, processedDate, Nothing, Nothing, Nothing, False)

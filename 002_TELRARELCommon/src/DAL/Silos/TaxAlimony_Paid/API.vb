@@ -229,7 +229,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                                 newTaxAlimonyCache.Data.SafeRows(0)?.Field(Of String)(TaxAlimony.Fields.ALIMONYFULLNAME),
                                 newTaxReturnID,
                                 taxReturnFullName,
-                                10895,
+                                Constants.Enums.DBChangeLogKey.TaxAlimony_Paid,
                                 WebUID,
                                 Nothing,
                                 Nothing

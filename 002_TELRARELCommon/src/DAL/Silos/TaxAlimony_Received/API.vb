@@ -170,7 +170,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                             curOtherTaxReturnName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(cTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                         End If
                         ' The action code is 2 for an edit and 1 for an insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(cc.Data, 0)?.Field(Of String)(Silos.TaxAlimony.Fields.ALIMONYFULLNAME), cTaxReturnID, curOtherTaxReturnName, 10896, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(cc.Data, 0)?.Field(Of String)(Silos.TaxAlimony.Fields.ALIMONYFULLNAME), cTaxReturnID, curOtherTaxReturnName, Enums.DBChangeLogKey.TaxAlimony_Received, WebUID, Nothing, Nothing)
                     End If
                     If cn IsNot Nothing Then
                         cn.CloseConn()

@@ -487,7 +487,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
 
                         ' The second argument is 1 for a new record and 2 for an update. Delete
                         ' passes 3 for the same log.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate = True, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TaxCapitalGainPropertyResult.Data, 0)?.Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, 9044, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate = True, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TaxCapitalGainPropertyResult.Data, 0)?.Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
                     End If
                     If conn IsNot Nothing Then
                         conn.CloseConn()
@@ -716,7 +716,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     ' therefore caught and reported as a failed result even though the row is
                     ' already gone.
                     If capturingChangeLog AndAlso GeneralHelpers.IsNotEmpty(currentData_.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, 9044, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(usernameToFinalise, queryStart, Nothing, Nothing, Nothing, False)

@@ -450,7 +450,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
                 newData.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME),
                 newTaxReturnID,
                 newTaxReturnFullName,
-                11640,
+                Constants.Enums.DBChangeLogKey.TaxCapitalGainPropertyImprovement,
                 WebUID,
                 Nothing,
                 Nothing)
@@ -686,7 +686,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
               oldData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME),
               oldTaxReturnID,
               oldTaxReturnFullName,
-              11640,
+              Constants.Enums.DBChangeLogKey.TaxCapitalGainPropertyImprovement,
               WebUID,
               Nothing,
               Nothing)

@@ -389,7 +389,7 @@ Public Class API
                     ' Action 2 is written for an update and 1 for an insert, and Delete uses 3.
                     ' The result of ChangeLog.Save is not checked, so it does not change
                     ' returnProcResult.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, returnProcResult.ReturnValue, GeneralHelpers.SafeRows(changeLogItem.Data, 0)?.Field(Of String)(Fields.RENTALPERIODFULLNAME), taxreturnID, taxReturnText, 11645, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, returnProcResult.ReturnValue, GeneralHelpers.SafeRows(changeLogItem.Data, 0)?.Field(Of String)(Fields.RENTALPERIODFULLNAME), taxreturnID, taxReturnText, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()
@@ -558,7 +558,7 @@ Public Class API
                 ' The log is written inside the Try after the delete has run, so an exception here
                 ' is reported as a failed delete although the row is already gone.
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, 11645, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
                 End If
 
                 returnProcResult.Finalise(secureUserName, sw0, Nothing, Nothing, Nothing, False)

@@ -350,7 +350,7 @@ Public Class API
           If TaxReturnID_c.HasValue Then
             TaxReturn = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(TaxReturnID_c, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), sl.ChangeText, ReturnSet.ReturnValue, GeneralHelpers.SafeRows(cg_changeLog.Data, 0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_c, TaxReturn, 10779, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), sl.ChangeText, ReturnSet.ReturnValue, GeneralHelpers.SafeRows(cg_changeLog.Data, 0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_c, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
         End If
         dbConn?.CloseConn() : dbConn.Dispose()
       End Try
@@ -506,7 +506,7 @@ Public Class API
         ' ChangeLog.Save therefore lands in the Catch and marks the result unsuccessful. Nothing
         ' is logged when no row was found before the delete.
         If HasChangeLog AndAlso IsNotEmpty(cg.Data) Then
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, 10779, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
         End If
         ReturnSet.Finalise(Username, tick, Nothing, Nothing, Nothing, False)
 

@@ -377,7 +377,7 @@ Public Class API
                     If old_taxReturnID.HasValue Then
                         old_taxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(old_taxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ext_isNew, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, master.Data.SafeRows(0)?.Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, 10782, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ext_isNew, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, master.Data.SafeRows(0)?.Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then
@@ -546,7 +546,7 @@ Public Class API
                 ' is False. This runs inside the Try after ExecuteNonQuery, so an exception here
                 ' marks the result failed even though the delete has already run.
                 If logChanges AndAlso taxCompanyCache.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, 10782, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
                 End If
                 result.Finalise(ext_userName, startTime, Nothing, Nothing, Nothing, False)
 

@@ -441,7 +441,7 @@ Namespace DAL.Silos.TaxDependent
 
                         ' The second argument is 2 for an update and 1 for an insert. Delete
                         ' passes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changes.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newValueCacheItem.Data, 0)?.Field(Of String)(Fields.DEPENDENTFULLNAME), newTaxReturnID, newTaxReturnID_FullName, 9046, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changes.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newValueCacheItem.Data, 0)?.Field(Of String)(Fields.DEPENDENTFULLNAME), newTaxReturnID, newTaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
                     End If
                     dbConnection?.CloseConn()
                     dbConnection.Dispose()
@@ -615,7 +615,7 @@ Namespace DAL.Silos.TaxDependent
                     ' ExecuteNonQuery. An exception here is therefore reported as a failed delete,
                     ' even though the procedure has already run.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(deleteCacheItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, 9046, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, executeStart, Nothing, Nothing, Nothing, False)

@@ -363,7 +363,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                     ' The action code is 2 for an existing record and 1 otherwise; Delete passes
                     ' 3.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(existingRecord, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, ExpenseData.Data.SafeRows(0)?.Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, 9047, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(existingRecord, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, ExpenseData.Data.SafeRows(0)?.Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
                 End If
 
                 ' The connection is closed only after the change log is written, still inside
@@ -515,7 +515,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 ' AndAlso short-circuits, so ExpenseData, which is Nothing when hasChangeLog is
                 ' False, is not touched then.
                 If hasChangeLog AndAlso Helpers.GeneralHelpers.IsNotEmpty(ExpenseData.Data) Then
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, 9047, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
                 End If
 
                 ProcResult.Finalise(compositeUsername, startTick, Nothing, Nothing, Nothing, False)

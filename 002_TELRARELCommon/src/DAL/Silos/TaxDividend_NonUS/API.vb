@@ -227,7 +227,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
             ' if the row was gone beforehand.
             RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), cl.ChangeText, result.ReturnValue, afterData.Data.SafeRows(0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME),
                                           afterTaxReturnID, afterTaxReturnFullName,
-                                          10850, WebUID, Nothing, Nothing)
+                                          Enums.DBChangeLogKey.TaxDividend_NonUS, WebUID, Nothing, Nothing)
           End If
           If Not conn Is Nothing Then conn.CloseConn()
           conn.Dispose()

@@ -247,7 +247,7 @@ Namespace DAL.Silos.TaxDividend_US
                         End If
 
                         ' Entry type 2 is used for an existing record and 1 for a new one.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExisting, 2, 1), logging.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newDataResult.Data, 0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), LogTaxReturnID, LogTaxReturnFullName, 10851, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExisting, 2, 1), logging.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newDataResult.Data, 0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), LogTaxReturnID, LogTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDividend_US, WebUID, Nothing, Nothing)
                     End If
 
                     If dbConnection IsNot Nothing Then dbConnection.CloseConn()

@@ -401,7 +401,7 @@ Namespace DAL.Silos.TaxEmployer
                         End If
 
                         ' The action code is 2 for an update and 1 for an insert. Delete uses 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), dbChangeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(record.Data, 0)?.Field(Of String)(Fields.EMPLOYERNAME), LinkTaxReturnID, TaxReturnFullName, 9310, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), dbChangeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(record.Data, 0)?.Field(Of String)(Fields.EMPLOYERNAME), LinkTaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
                     End If
 
                     If DBObj IsNot Nothing Then DBObj.CloseConn()
@@ -581,7 +581,7 @@ Namespace DAL.Silos.TaxEmployer
                         ' This runs inside the Try after the delete has executed, so an exception
                         ' from the change-log write reaches the catches below and is reported as a
                         ' failed result.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, 9310, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
                     End If
 
                     procResult.Finalise(UserName, lSilotimestamp, Nothing, Nothing, Nothing, False)

@@ -233,7 +233,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_NonUS
                                 cresultChild = RENNONOR.DataLayer.TaxEmploymentStockOption.Get(Result.ReturnValue, WebUID)
                                 TaxReturnID = GeneralHelpers.SafeRows(cresultChild.Data, 0)?.Field(Of Integer?)(Silos.TaxEmploymentStockOption.Fields.TAXRETURNID)
                                 If TaxReturnID.HasValue Then dRowChild = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(TaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveIsEdit, 2, 1), cLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(cresultChild.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), TaxReturnID, dRowChild, 10865, WebUID, Nothing, Nothing)
+                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveIsEdit, 2, 1), cLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(cresultChild.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), TaxReturnID, dRowChild, Constants.Enums.DBChangeLogKey.TaxEmploymentStockOption_NonUS, WebUID, Nothing, Nothing)
                             End If
                         End If
                     End If

@@ -271,7 +271,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 						' This only runs after a successful save that produced changes. The saved
 						' row is read back so the log can record the entry's full name and its tax
 						' return's full name, which the caller never passes in.
-						Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsNewRecord, ChangeType.Update, ChangeType.Create), changeHelper.ChangeText, mResult.ReturnValue, Common.Helpers.GeneralHelpers.SafeRows(saveResultCacheItem.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), saveTaxReturnID, saveTaxReturnFullName, 10866, WebUID, Nothing, Nothing)
+						Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsNewRecord, ChangeType.Update, ChangeType.Create), changeHelper.ChangeText, mResult.ReturnValue, Common.Helpers.GeneralHelpers.SafeRows(saveResultCacheItem.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), saveTaxReturnID, saveTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxEmploymentStockOption_US, WebUID, Nothing, Nothing)
 					End If
 
 					If connection IsNot Nothing Then

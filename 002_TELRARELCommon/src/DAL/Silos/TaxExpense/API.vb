@@ -342,7 +342,7 @@ Namespace DAL.Silos.TaxExpense
             End If
 
             ' The action code differs for update and insert, and Delete passes a third value.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, saved_Rec.Data.SafeRows(0)?.Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, 9080, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, saved_Rec.Data.SafeRows(0)?.Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
           End If
 
           If dbConnection IsNot Nothing Then dbConnection.CloseConn()
@@ -475,7 +475,7 @@ Namespace DAL.Silos.TaxExpense
           ' The log entry is written only after ExecuteNonQuery returns without error, and only
           ' when the row was found beforehand. Unlike Save, it is written inside the Try, so a
           ' logging error is reported through Finalise.
-          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, 9080, WebUID, Nothing, Nothing)
+          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
 
           ' We've got our data
           result.Finalise(currentUser, timeStart, Nothing, Nothing, Nothing, False)

@@ -526,7 +526,7 @@ Public Class API
                     End If
                     ' Action code 2 is for an update and 1 for an insert; Delete writes 3. The
                     ' number 10984 is the same one Delete passes.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isSave, 2, 1), diffList.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newCacheItem.Data, 0)?.Field(Of String)(Fields.FBARFULLNAME), newTaxReturnID, newTaxReturnName, 10984, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isSave, 2, 1), diffList.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newCacheItem.Data, 0)?.Field(Of String)(Fields.FBARFULLNAME), newTaxReturnID, newTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()
@@ -742,7 +742,7 @@ Public Class API
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldCacheItem.Data) Then
                     ' The logged id comes from the row read earlier, not from the TaxFBARID
                     ' argument.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, 10984, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
                 End If
 
                 result.Finalise(compositeUserName, msStart, Nothing, Nothing, Nothing, False)

@@ -351,7 +351,7 @@ Namespace DAL.Silos.TaxGift
                         End If
 
                         ' The action code is 1 for an insert and 2 for an update. Delete writes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), logHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.GiftFullName), newData_TaxReturnID, newDataDelivery, 9081, Nothing, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), logHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.GiftFullName), newData_TaxReturnID, newDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, Nothing, Nothing, Nothing)
                     End If
 
                     sqlConn?.CloseConn()
@@ -531,7 +531,7 @@ Namespace DAL.Silos.TaxGift
                     ' from being read otherwise. The log is written only after the delete itself
                     ' ran without an exception.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, 9081, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, procStarted, Nothing, Nothing, Nothing, False)

@@ -219,7 +219,7 @@ Public Class API
                     ' The return name is looked up only when the saved row yields a TaxReturnID.
                     ' Otherwise it is logged as Nothing.
                     If _TaxReturnID.HasValue Then _TaxReturnName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(_TaxReturnID, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, 10920, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, Constants.Enums.DBChangeLogKey.TaxGift_FromCorp, WebUID, Nothing, Nothing)
                 End If
                 connX?.CloseConn()
                 connX.Dispose()

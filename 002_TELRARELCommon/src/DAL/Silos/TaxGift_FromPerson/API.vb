@@ -252,7 +252,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 						Dim newRecord = RENNONOR.DataLayer.TaxGift.Get(procResult.ReturnValue, WebUID)
 						LKP_TaxReturnID = GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of Integer?)(Silos.TaxGift.Fields.TAXRETURNID)
 						If LKP_TaxReturnID IsNot Nothing Then LKP_TSJTypeText = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(LKP_TaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-						RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of String)(Silos.TaxGift.Fields.GIFTFULLNAME), LKP_TaxReturnID, LKP_TSJTypeText, 10921, WebUID, Nothing, Nothing)
+						RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of String)(Silos.TaxGift.Fields.GIFTFULLNAME), LKP_TaxReturnID, LKP_TSJTypeText, Constants.Enums.DBChangeLogKey.TaxGift_FromPerson, WebUID, Nothing, Nothing)
 					End If
 
 					'make sure we close the connec

@@ -306,7 +306,7 @@ Public Class API
                                 parentRecordName,
                                 parentTaxReturnID,
                                 parentTaxReturnName,
-                                10922,
+                                Constants.Enums.DBChangeLogKey.TaxGift_ToPerson,
                                 WebUID,
                                 Nothing,
                                 Nothing)

@@ -323,7 +323,7 @@ Public Class API
                         TaxReturnFullNameLoadOnly = RENNONOR.DataLayer.TaxReturn_Simple.Get(TaxReturnIDLoadOnly, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' Action code 1 is used for an insert and 2 for an update. Delete uses 3.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), changeLogger.ChangeText, saveResult.ReturnValue, dtTaxHomeHistory.Data.SafeRows(0)?.Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, 12919, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), changeLogger.ChangeText, saveResult.ReturnValue, dtTaxHomeHistory.Data.SafeRows(0)?.Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
@@ -459,7 +459,7 @@ Public Class API
                 ' The log is written inside the Try after the proc has run, so an error here
                 ' finalises the result as failed even though the delete already completed.
                 If hasChangeLog AndAlso dsTaxHomeHistory.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, 12919, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
                 End If
 
                 deleteResult.Finalise(userName, queryTimeTicks, Nothing, Nothing, Nothing, False)

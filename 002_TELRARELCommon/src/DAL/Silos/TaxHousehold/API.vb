@@ -367,7 +367,7 @@ Public Class API
                Dim c As CacheItem = DataLayer.TaxHousehold.Get(result.ReturnValue, WebUID)
                p_TaxReturnID = c.Data.SafeRows(0)?.Field(Of Integer?)(TaxHousehold.Fields.TAXRETURNID)
                If p_TaxReturnID.HasValue Then p_Label_TaxReturn = DataLayer.TaxReturn_Simple.Get(p_TaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-               DataLayer.ChangeLog.Save(Nothing, If(isSend, ChangeLogAction.Edit, ChangeLogAction.Add), cl.ChangeText, result.ReturnValue, c.Data.SafeRows(0)?.Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, 9051, WebUID, Nothing, Nothing)
+               DataLayer.ChangeLog.Save(Nothing, If(isSend, ChangeLogAction.Edit, ChangeLogAction.Add), cl.ChangeText, result.ReturnValue, c.Data.SafeRows(0)?.Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, Constants.Enums.DBChangeLogKey.TaxHousehold, WebUID, Nothing, Nothing)
             End If
             cn?.CloseConn()
             cn.Dispose()
@@ -518,7 +518,7 @@ Public Class API
                ' The entry is written only after the proc ran without throwing, and only when a
                ' row was found beforehand.
                If useChangeLog AndAlso GeneralHelpers.IsNotEmpty(i.Data) Then
-                  DataLayer.ChangeLog.Save(Nothing, ChangeLogAction.Delete, cl.ChangeText, p_TaxHouseholdID, i.Data.Rows(0).Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, 9051, WebUID, Nothing, Nothing)
+                  DataLayer.ChangeLog.Save(Nothing, ChangeLogAction.Delete, cl.ChangeText, p_TaxHouseholdID, i.Data.Rows(0).Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, Constants.Enums.DBChangeLogKey.TaxHousehold, WebUID, Nothing, Nothing)
                End If
 
             End With

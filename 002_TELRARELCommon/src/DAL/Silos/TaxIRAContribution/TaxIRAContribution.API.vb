@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					result.ReturnValue,
 					newData.Data.SafeRows(0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME),
 					parentTaxReturnID, parentTaxReturnFullName,
-					10788, WebUID, Nothing, Nothing)
+					Constants.Enums.DBChangeLogKey.TaxIRAContribution, WebUID, Nothing, Nothing)
 					End If
 					If conn IsNot Nothing Then conn.CloseConn()
 					conn.Dispose()
@@ -437,7 +437,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					If hasChangeLog AndAlso originalData.Data.IsNotEmpty Then
 						RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, originaloldTaxIRAContributionID,
 				   originalData.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME),
-					parentTaxReturnID, parentTaxReturnFullName, 10788, WebUID, Nothing, Nothing)
+					parentTaxReturnID, parentTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxIRAContribution, WebUID, Nothing, Nothing)
 					End If
 
 					result.Finalise(compositeUserName, executionStart)

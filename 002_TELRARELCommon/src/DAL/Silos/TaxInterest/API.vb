@@ -380,7 +380,7 @@ Namespace DAL.Silos.TaxInterest
                                                              ItemName:=savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXINTERESTFULLNAME),
                                                              ParentItemID:=SaveRelatedlTaxReturnID,
                                                              ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                             ProcRootID:=10879)
+                                                             ProcRootID:=Enums.DBChangeLogKey.TaxInterest)
                             End If
                         End If
                     End If
@@ -585,7 +585,7 @@ Namespace DAL.Silos.TaxInterest
                                                          ItemName:=existingItem.Data.Rows(0).Field(Of String)(Fields.TAXINTERESTFULLNAME),
                                                          ParentItemID:=SaveRelatedlTaxReturnID,
                                                          ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                         ProcRootID:=10879, WebUID:=WebUID)
+                                                         ProcRootID:=Enums.DBChangeLogKey.TaxInterest, WebUID:=WebUID)
                         End If
                     End If
 

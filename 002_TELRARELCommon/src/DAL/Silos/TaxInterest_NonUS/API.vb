@@ -212,7 +212,7 @@ Public Class API
                     End If
                     ' The history entry only needs the save to have succeeded. _BlResult keeps the
                     ' save's outcome whatever this call returns.
-                    Call RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_StateChange, 2, 1), _ChangeLogHelper.ChangeText, _BlResult.ReturnValue, _CurrentCache.Data.SafeRows(0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), _TaxReturnID, _TaxReturnFullName, 10859, WebUID, Nothing, Nothing)
+                    Call RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_StateChange, 2, 1), _ChangeLogHelper.ChangeText, _BlResult.ReturnValue, _CurrentCache.Data.SafeRows(0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), _TaxReturnID, _TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxInterest_NonUS, WebUID, Nothing, Nothing)
                 End If
                 If _Connection IsNot Nothing Then _Connection.CloseConn()
                 _Connection.Dispose()

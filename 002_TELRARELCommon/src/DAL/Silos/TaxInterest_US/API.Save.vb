@@ -220,7 +220,7 @@ Namespace DAL.Silos.TaxInterest_US
               newTaxReturnFullName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(newTaxReturnID, WebUID:=WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
             ' Type 2 is logged for an edit and type 1 for a new row.
-            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ItemID:=pr.ReturnValue, ItemName:=GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentItemID:=newTaxReturnID, ParentItemName:=newTaxReturnFullName, ProcRootID:=10861, FileRefID:=Nothing, WebUID:=WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing, ChangeLogTypeID:=If(IsEditMode, 2, 1), ChangeText:=ChangeLog.ChangeText, ItemID:=pr.ReturnValue, ItemName:=GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), ParentItemID:=newTaxReturnID, ParentItemName:=newTaxReturnFullName, ProcRootID:=Enums.DBChangeLogKey.TaxInterest_US, FileRefID:=Nothing, WebUID:=WebUID)
           End If
 
           If (Conn IsNot Nothing) Then Conn.CloseConn()

@@ -759,7 +759,7 @@ Namespace DAL.Silos.TaxPFIC
                                                           GeneralHelpers.SafeRows(previousCCI.Data, 0)?.Field(Of String)(Fields.TAXPFICFULLNAME),
                                                           compared_TaxReturnID,
                                                           compared_TaxReturn_Desc,
-                                                          10992,
+                                                          Enums.DBChangeLogKey.TaxPFIC,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)
@@ -1230,7 +1230,7 @@ Namespace DAL.Silos.TaxPFIC
                                                           compareTaxPFIC.Data.Rows(0).Field(Of String)(Fields.TAXPFICFULLNAME),
                                                           compared_TaxReturnID,
                                                           compared_TaxReturn_Desc,
-                                                          10992,
+                                                          Enums.DBChangeLogKey.TaxPFIC,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)

@@ -298,7 +298,7 @@ Namespace DAL.Silos.TaxPFICSale
                         Dim cacheItem2 = RENNONOR.DataLayer.TaxPFICSale.Get(ProcResult.ReturnValue, WebUID)
                         DBTaxReturnID = cacheItem2.Data.SafeRows(0)?.Field(Of Integer?)(Fields.TAXRETURNID)
                         If DBTaxReturnID.HasValue Then DBTaxReturnEntityName = RENNONOR.DataLayer.TaxReturn_Simple.Get(DBTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Inserting, 2, 1), CH.ChangeText, ProcResult.ReturnValue, cacheItem2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, 10995, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Inserting, 2, 1), CH.ChangeText, ProcResult.ReturnValue, cacheItem2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
                     End If
                     If Connection IsNot Nothing Then Connection.CloseConn()
                     Connection.Dispose()
@@ -424,7 +424,7 @@ Namespace DAL.Silos.TaxPFICSale
                     ' logging is reported as a failed result even though the row is already gone.
                     ' Action 3 is logged whenever a stored row was found, whether or not
                     ' CH.HasChanges.
-                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, 10995, WebUID, Nothing, Nothing)
+                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, ex, False)

@@ -339,7 +339,7 @@ Public Class API
                         End If
 
                         ' The action code is 2 for an update and 1 for an insert. Delete writes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), helper.ChangeText, proc.ReturnValue, item.Data.SafeRows(0)?.Field(Of String)(TaxPayment.Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, 9082)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), helper.ChangeText, proc.ReturnValue, item.Data.SafeRows(0)?.Field(Of String)(TaxPayment.Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment)
 
                     End If
 
@@ -504,7 +504,7 @@ Public Class API
                 If blnHasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
                     ' Written only after ExecuteNonQuery returns, so a failed delete leaves no log
                     ' entry.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, 9082, WebUID)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment, WebUID)
                 End If
 
                 proc.Finalise(UID, start)

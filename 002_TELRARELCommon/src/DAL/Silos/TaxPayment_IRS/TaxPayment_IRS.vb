@@ -193,7 +193,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                                 ' The action is 2 for an update and 1 for an insert. The log entry
                                 ' is written only for a successful save that changed at least one
                                 ' compared field.
-                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(currentRecord.Data, 0)?.Field(Of String)(DAL.Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), savedTaxReturnID, currentTaxReturnFullname, 10917, WebUID, Nothing, Nothing)
+                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(currentRecord.Data, 0)?.Field(Of String)(DAL.Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), savedTaxReturnID, currentTaxReturnFullname, Constants.Enums.DBChangeLogKey.TaxPayment_IRS, WebUID, Nothing, Nothing)
                             End If
                         End If
                     End If

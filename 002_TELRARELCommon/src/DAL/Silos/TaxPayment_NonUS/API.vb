@@ -214,7 +214,7 @@ Public Class API
                     End If
 
                     ' The action code is 2 for an update and 1 for an insert.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procRes.ReturnValue, res.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), _ReturnConcatenated, _CompanyName, 10918, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procRes.ReturnValue, res.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), _ReturnConcatenated, _CompanyName, Constants.Enums.DBChangeLogKey.TaxPayment_NonUS, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

@@ -280,7 +280,7 @@ Public Class API
             If SavedTaxReturnID.HasValue Then
               OLDTaxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(SavedTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, ChangeLogActivityType.Edit, ChangeLogActivityType.Add), ChangeLogHelper.ChangeText, result.ReturnValue, cacheSavedTaxPayment.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), SavedTaxReturnID, OLDTaxReturnFullName, 10919, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, ChangeLogActivityType.Edit, ChangeLogActivityType.Add), ChangeLogHelper.ChangeText, result.ReturnValue, cacheSavedTaxPayment.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), SavedTaxReturnID, OLDTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxPayment_USState, WebUID, Nothing, Nothing)
           End If
 
           If conn IsNot Nothing Then conn.CloseConn()

@@ -531,7 +531,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
               ChangeTaxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(changeTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
             ' ChangeTaxReturnFullName stays Nothing when the saved row has no tax return ID.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ChangeLogAdd, 2, 1), changelog.ChangeText, ProcResult.ReturnValue, SavedInstanceResult.Data.SafeRows(0)?.Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, ChangeTaxReturnFullName, 9054, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ChangeLogAdd, 2, 1), changelog.ChangeText, ProcResult.ReturnValue, SavedInstanceResult.Data.SafeRows(0)?.Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, ChangeTaxReturnFullName, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
           End If
 
           If cn IsNot Nothing Then
@@ -780,7 +780,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           'Insert ChangeLog
           If ChangeLogYN AndAlso
              ChangeLogResult.Data.IsNotEmpty Then
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, 9054, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
           End If
 
           ProcResult.Finalise(CompositeUserName, started, Nothing, Nothing, Nothing, False)

@@ -459,7 +459,7 @@ Public Class API
                                                           newData.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYEXPENSEFULLNAME),
                                                           oldTaxReturnID,
                                                           oldTaxReturnFullName,
-                                                          9055,
+                                                          Constants.Enums.DBChangeLogKey.TaxPropertyExpense,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)
@@ -655,7 +655,7 @@ Public Class API
                                                            oldData.Data.Rows(0).Field(Of String)(Fields.PROPERTYEXPENSEFULLNAME),
                                                            oldTaxReturnID,
                                                            oldTaxReturnFullName,
-                                                           9055,
+                                                           Constants.Enums.DBChangeLogKey.TaxPropertyExpense,
                                                            WebUID,
                                                            Nothing,
                                                            Nothing)

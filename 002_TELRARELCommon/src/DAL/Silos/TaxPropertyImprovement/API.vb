@@ -406,7 +406,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                         Dim taxReturnID As Integer? = savedImprovement.Data.SafeRows(0)?.Field(Of Integer?)(Fields.TAXRETURNID)
                         Dim taxReturnName As String = Nothing
                         If taxReturnID.HasValue Then taxReturnName = RENNONOR.DataLayer.TaxReturn_Simple.[Get](taxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdating, 2, 1), changeLog.ChangeText, procOutcome.ReturnValue, savedImprovement.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), taxReturnID, taxReturnName, 11633, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdating, 2, 1), changeLog.ChangeText, procOutcome.ReturnValue, savedImprovement.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), taxReturnID, taxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
                     End If
                     If openConnection IsNot Nothing Then
                         openConnection.CloseConn()
@@ -560,7 +560,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     ' from ChangeLog.Save therefore marks the outcome as failed even though the
                     ' row is gone.
                     If audit AndAlso GeneralHelpers.IsNotEmpty(currentData.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, 11633, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
                     End If
 
                     procOutcome.Finalise(userName, queryStartTicks, Nothing, Nothing, Nothing, False)

@@ -366,7 +366,7 @@ Public Class API
                         original_TaxReturnSubType = Common.Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get(original_TaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' 1 marks an insert and 2 an update. Delete uses 3.
-                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Insert, 1, 2), changeLog.ChangeText, newItem.ReturnValue, newRow.Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, 9147, WebUID, FileRefID, Nothing)
+                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Insert, 1, 2), changeLog.ChangeText, newItem.ReturnValue, newRow.Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, FileRefID, Nothing)
                 End If
 
                 ' Closed only after the change-log writes in this block.
@@ -508,7 +508,7 @@ Public Class API
                 If HasChangeLog AndAlso Common.Helpers.GeneralHelpers.IsNotEmpty(existingRow.Data) Then
                     ' 3 marks a delete. The row captured before deletion supplies the display
                     ' name.
-                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, 9147, WebUID, original_FileRefID_, Nothing)
+                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, original_FileRefID_, Nothing)
                 End If
 
                 newItem.Finalise(UID, stopwatchStarted)

@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                     ' is written only for a successful save with actual changes.
                     If hasChangeLog AndAlso result.Success AndAlso changeLog.HasChanges Then
                         Dim TestResult As CacheItem = RENNONOR.DataLayer.TaxReturn_AdvanceChildTaxCredit.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isNew, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TestResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TestTaxReturnID, TestUsername, 10791, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isNew, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TestResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TestTaxReturnID, TestUsername, Constants.Enums.DBChangeLogKey.TaxReturn_AdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                     End If
 
 

@@ -305,7 +305,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                     'Add change log
                     If HasChangeLog AndAlso procResult.Success AndAlso ch.HasChanges Then
                         Dim newData = RENNONOR.DataLayer.TaxReturn_AlimonyPaid.Get(procResult.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), ch.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ExistingClientID, ExistingClientName, 10902, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), ch.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ExistingClientID, ExistingClientName, Enums.DBChangeLogKey.TaxReturn_AlimonyPaid, WebUID, Nothing, Nothing)
                     End If
                     dAl?.CloseConn()
                     dAl.Dispose()

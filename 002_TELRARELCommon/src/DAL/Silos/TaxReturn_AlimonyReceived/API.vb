@@ -375,7 +375,7 @@ Public Class API
 
                     ' Written only after a successful save with detected changes. Change type is 1
                     ' when no TaxReturnID was supplied and 2 otherwise.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Not isUpdate, 1, 2), changeAudit.ChangeText, Save.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(new_TaxReturn_AlimonyReceived_CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), db_TaxReturn_AlimonyReceived_TaxYear, db_TaxReturn_AlimonyReceived_TaxReturnFullName, 10903, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Not isUpdate, 1, 2), changeAudit.ChangeText, Save.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(new_TaxReturn_AlimonyReceived_CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), db_TaxReturn_AlimonyReceived_TaxYear, db_TaxReturn_AlimonyReceived_TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxReturn_AlimonyReceived, WebUID, Nothing, Nothing)
                 End If
 
                 If DBConn IsNot Nothing Then DBConn.CloseConn()

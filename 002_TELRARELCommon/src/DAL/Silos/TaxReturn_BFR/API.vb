@@ -344,7 +344,7 @@ Namespace DAL.Silos.TaxReturn_BFR
           If hasChangeLog AndAlso result.Success Then
             If cl.HasChanges Then
               Dim afterState = RENNONOR.DataLayer.TaxReturn_BFR.[Get](result.ReturnValue, WebUID)
-              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cl.ChangeText, result.ReturnValue, afterState.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TaxReturnStateID, LogicalState, 9233, WebUID, Nothing, Nothing)
+              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cl.ChangeText, result.ReturnValue, afterState.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TaxReturnStateID, LogicalState, Constants.Enums.DBChangeLogKey.TaxReturn_BFR, WebUID, Nothing, Nothing)
             End If
           End If
 

@@ -319,7 +319,7 @@ Public Class API
                     Dim SavedTaxReturn_BankAccountResult = RENNONOR.DataLayer.TaxReturn_BankAccount.Get(ProcResult.ReturnValue, WebUID)
                     ' The action code is 2 when an existing TaxReturnID was passed and 1 when it
                     ' was not.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxReturnIDIsNotNull, 2, 1), ChangeLog.ChangeText, ProcResult.ReturnValue, GeneralHelpers.SafeRows(SavedTaxReturn_BankAccountResult.Data, 0)?.Field(Of String)(silos.TaxReturn_BankAccount.Fields.TAXRETURNFULLNAME), Nothing, Nothing, 9213, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxReturnIDIsNotNull, 2, 1), ChangeLog.ChangeText, ProcResult.ReturnValue, GeneralHelpers.SafeRows(SavedTaxReturn_BankAccountResult.Data, 0)?.Field(Of String)(silos.TaxReturn_BankAccount.Fields.TAXRETURNFULLNAME), Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_BankAccount, WebUID, Nothing, Nothing)
                 End If
                 If Connection IsNot Nothing Then
                     Connection.CloseConn()

@@ -126,7 +126,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
                                                                                                 selectResult.Data.SafeRows(0)?.Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
                                                                                                 WC_ID,
                                                                                                 Assignment,
-                                                                                                9180,
+                                                                                                Constants.Enums.DBChangeLogKey.TaxReturn_Cancel,
                                                                                                 Nothing,
                                                                                                 Nothing,
                                                                                                 Nothing)

@@ -375,7 +375,7 @@ Public Class API
                     ' ReturnValue holds the procedure's id, so an insert is re-read by its new id
                     ' to get the full name for the log
                     Dim savedCacheItem As CacheItem = RENNONOR.DataLayer.TaxReturn_CapitalGainProperty.Get(oResult.ReturnValue, WebUID)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), oChangeLogHelper.ChangeText, oResult.ReturnValue, GeneralHelpers.SafeRows(savedCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), From_TaxReturnFriendlyTitlePersonID, From_TaxReturnFriendlyTitlePersonName, 9227, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), oChangeLogHelper.ChangeText, oResult.ReturnValue, GeneralHelpers.SafeRows(savedCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), From_TaxReturnFriendlyTitlePersonID, From_TaxReturnFriendlyTitlePersonName, Constants.Enums.DBChangeLogKey.TaxReturn_CapitalGainProperty, WebUID, Nothing, Nothing)
 
                 End If
 

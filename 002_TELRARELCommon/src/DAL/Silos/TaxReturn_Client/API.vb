@@ -382,7 +382,7 @@ Public Class API
                                                   cl.ChangeText,
                                                   ProcResult.ReturnValue,
                                                   GeneralHelpers.SafeRows(ciWebPage.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                                  Nothing, Nothing, 9327, WebUID, Nothing, Nothing)
+                                                  Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_Client, WebUID, Nothing, Nothing)
                ' ---------------------
                ' END: Save changelog entry
                ' ---------------------

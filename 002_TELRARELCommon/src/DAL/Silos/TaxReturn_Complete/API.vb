@@ -112,7 +112,7 @@ Namespace DAL.Silos.TaxReturn_Complete
                                                       chgLogger.ChangeText,
                                                       TaxReturnID,
                                                       tofield.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME),
-                                                      sendToClientID, subPageCode, 9134, Nothing, Nothing, Nothing)
+                                                      sendToClientID, subPageCode, Constants.Enums.DBChangeLogKey.TaxReturn_Complete, Nothing, Nothing, Nothing)
                     End If
 
                     If Not conn Is Nothing Then conn.CloseConn()

@@ -132,7 +132,7 @@ Public Class API
         CacheExpiry.ExpireProcessRelatedCache()
 
         If hasChangeLog AndAlso procResult.Success Then
-          RENNONOR.DataLayer.ChangeLog().Save(Nothing, 4, changeLogHelper.ChangeText, TaxReturnID, taxReturnResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME), changeLogUserID, changeLogUsername, 9135, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog().Save(Nothing, 4, changeLogHelper.ChangeText, TaxReturnID, taxReturnResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME), changeLogUserID, changeLogUsername, Enums.DBChangeLogKey.TaxReturn_Confirm, WebUID, Nothing, Nothing)
         End If
 
         If conn IsNot Nothing Then

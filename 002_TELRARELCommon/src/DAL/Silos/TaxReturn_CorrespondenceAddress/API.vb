@@ -312,7 +312,7 @@ Public Class API
         ' difference. On insert, ReturnValue holds the new id.
         If (blnHasChangeLog AndAlso item.Success AndAlso clh.HasChanges) Then
           Dim cacheItemNew As CacheItem = RENNONOR.DataLayer.TaxReturn_CorrespondenceAddress.Get(item.ReturnValue, WebUID)
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, ChangeLogChangeTypeIDs.Update, ChangeLogChangeTypeIDs.Insert), clh.ChangeText, item.ReturnValue, GeneralHelpers.SafeRows(cacheItemNew.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDLast, TaxReturnFullNameLast, 9245, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, ChangeLogChangeTypeIDs.Update, ChangeLogChangeTypeIDs.Insert), clh.ChangeText, item.ReturnValue, GeneralHelpers.SafeRows(cacheItemNew.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDLast, TaxReturnFullNameLast, Constants.Enums.DBChangeLogKey.TaxReturn_CorrespondenceAddress, WebUID, Nothing, Nothing)
         End If
         cxn?.CloseConn()
         cxn.Dispose()

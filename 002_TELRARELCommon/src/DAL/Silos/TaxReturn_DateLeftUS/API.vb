@@ -383,7 +383,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                         ' This read comes after the cache expiry, so it loads the saved row fresh
                         ' to get the full name for the log entry.
                         Dim cci As CacheItem = RENNONOR.DataLayer.TaxReturn_DateLeftUS.Get(r.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, r.ReturnValue, GeneralHelpers.SafeRows(cci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentID, ParentName, 9257, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, r.ReturnValue, GeneralHelpers.SafeRows(cci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentID, ParentName, Constants.Enums.DBChangeLogKey.TaxReturn_DateLeftUS, WebUID, Nothing, Nothing)
                     End If
                     ' The connection closes only after the change-log work above has finished.
                     If dcc IsNot Nothing Then dcc.CloseConn()

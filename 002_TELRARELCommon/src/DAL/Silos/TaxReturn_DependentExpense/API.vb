@@ -323,7 +323,7 @@ Public Class API
                 ' successful save.
                 If HASCHANGELOG AndAlso resultItem.Success AndAlso changeLog.HasChanges Then
                     Dim SavedTaxReturn As CacheItem = Helpers.RENNONOR.DataLayer.TaxReturn_DependentExpense.Get(resultItem.ReturnValue, WebUID)
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.UPDATE, Constants.Enums.ChangeType.INSERT), changeLog.ChangeText, resultItem.ReturnValue, SavedTaxReturn.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_DependentExpense.Fields.TAXRETURNFULLNAME), ParentID, ParentName, 9237, WebUID)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.UPDATE, Constants.Enums.ChangeType.INSERT), changeLog.ChangeText, resultItem.ReturnValue, SavedTaxReturn.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_DependentExpense.Fields.TAXRETURNFULLNAME), ParentID, ParentName, Constants.Enums.DBChangeLogKey.TaxReturn_DependentExpense, WebUID)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()

@@ -384,7 +384,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
             ' The saved record is read again only to label the log entry with its full name; ?.
             ' gives Nothing when no row comes back.
             Dim getSaved = RENNONOR.DataLayer.TaxReturn_EducationExpense.Get(procResult.ReturnValue, WebUID)
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(useChangeLog, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(getSaved.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), relatedSiloPrimaryKey, relatedSiloLabel, 10792, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(useChangeLog, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(getSaved.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), relatedSiloPrimaryKey, relatedSiloLabel, Constants.Enums.DBChangeLogKey.TaxReturn_EducationExpense, WebUID, Nothing, Nothing)
           End If
           If telrarelConn IsNot Nothing Then telrarelConn.CloseConn()
           telrarelConn.Dispose()

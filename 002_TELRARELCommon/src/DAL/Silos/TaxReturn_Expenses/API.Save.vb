@@ -169,7 +169,7 @@ Partial Public Class API
 				' the returned ID to get TAXRETURNFULLNAME for the log entry.
 				If HasChangeLog AndAlso ReturnValue.Success AndAlso ChangeLogHelper.HasChanges Then
 					Dim NewResult As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Expenses.Get(ReturnValue.ReturnValue, WebUID)
-					TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNew, 2, 1), ChangeLogHelper.ChangeText, ReturnValue.ReturnValue, GeneralHelpers.SafeRows(NewResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDescription, 9265, WebUID, Nothing, Nothing)
+					TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNew, 2, 1), ChangeLogHelper.ChangeText, ReturnValue.ReturnValue, GeneralHelpers.SafeRows(NewResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDescription, Constants.Enums.DBChangeLogKey.TaxReturn_Expenses, WebUID, Nothing, Nothing)
 				End If
 				If Connection IsNot Nothing Then
 					Connection.CloseConn()

@@ -388,7 +388,7 @@ Namespace DAL.Silos.TaxReturn_FATCAAsset
                                                TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(keyName.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                rtnID,
                                                parentName,
-                                               9402,
+                                               Constants.Enums.DBChangeLogKey.TaxReturn_FATCAAsset,
                                                WebUID,
                                                Nothing,
                                                Nothing

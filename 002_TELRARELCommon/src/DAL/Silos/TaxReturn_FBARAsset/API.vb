@@ -349,7 +349,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                         Dim dataCache As CacheItem = RENNONOR.DataLayer.TaxReturn_FBARAsset.Get(saveResult.ReturnValue, WebUID) 'Do not pass in clientID here, count not be used say for UserClients update
                         ' Action code 2 is used for an edit (TaxReturnID supplied) and 1 for an
                         ' insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(editMode, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(dataCache.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogParentID, changeLogParentName, 9403, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(editMode, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(dataCache.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogParentID, changeLogParentName, Enums.DBChangeLogKey.TaxReturn_FBARAsset, WebUID, Nothing, Nothing)
                     End If
 
                     'Release the connection

@@ -410,7 +410,7 @@ Public Class API
                     Helpers.RENNONOR.DataLayer.ChangeLog.Save(
                     Nothing, If(inserting, 1, 2),
                     ChangeLog.ChangeText, result.ReturnValue, [new].Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                    oldClientID, oldClientCode, 9258, WebUID, Nothing, Nothing)
+                    oldClientID, oldClientCode, Constants.Enums.DBChangeLogKey.TaxReturn_FEIE, WebUID, Nothing, Nothing)
                 End If
                 If connection IsNot Nothing Then connection.CloseConn()
                 connection.Dispose()

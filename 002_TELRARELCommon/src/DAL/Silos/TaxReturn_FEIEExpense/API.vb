@@ -349,7 +349,7 @@ Public Class API
                                                   GeneralHelpers.SafeRows(saveresultChangeLog.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                   changeLogParentID,
                                                   changeLogParentName,
-                                                  10910,
+                                                  Enums.DBChangeLogKey.TaxReturn_FEIEExpense,
                                                   WebUID,
                                                   Nothing,
                                                   Nothing)

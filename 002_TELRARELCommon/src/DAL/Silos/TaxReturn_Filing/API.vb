@@ -504,7 +504,7 @@ Namespace DAL.Silos.TaxReturn_Filing
                                     SafeRows(TaxReturn_AfterData.Data, 0)?.Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
                                     ChangeLogParentID,
                                     ChangeLogParentName,
-                                    11001,
+                                    Constants.Enums.DBChangeLogKey.TaxReturn_Filing,
                                     Nothing,
                                     Nothing,
                                     Nothing)

@@ -318,7 +318,7 @@ Public Class API
             'if the cache has been refreshed by the save then get the updated cache to grab the new DESCRIPTIONs
             If hasChangeLog AndAlso .Success AndAlso CL.HasChanges Then
               Dim newItem As CacheItem = RENNONOR.DataLayer.TaxReturn_Gift.[Get](.ReturnValue, WebUID)
-              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(hasRowID, 2, 1), CL.ChangeText, .ReturnValue, newItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), linkedToRowID1, linkedToText1, 9262, WebUID, Nothing, Nothing)
+              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(hasRowID, 2, 1), CL.ChangeText, .ReturnValue, newItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), linkedToRowID1, linkedToText1, Constants.Enums.DBChangeLogKey.TaxReturn_Gift, WebUID, Nothing, Nothing)
             End If
             con.CloseConn()
           End Try

@@ -383,7 +383,7 @@ Namespace DAL.Silos.TaxReturn_HSAContribution
 
             ' Save changelog
             ' ===============================================================================================================
-            RENNONOR.DataLayer.ChangeLog.Save(, If(IsInsert, 1, 2), changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(updatedRowResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeRuleID, changeText, 10793, WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(, If(IsInsert, 1, 2), changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(updatedRowResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeRuleID, changeText, Constants.Enums.DBChangeLogKey.TaxReturn_HSAContribution, WebUID)
             ' ===============================================================================================================
 
           End If

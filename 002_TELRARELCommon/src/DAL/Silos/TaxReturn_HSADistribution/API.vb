@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 													  ciNew.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
 													  lngTaxYear,
 													  strTaxReturnTypeName,
-													  10794,
+													  Constants.Enums.DBChangeLogKey.TaxReturn_HSADistribution,
 													  WebUID,
 													  Nothing,
 													  Nothing)

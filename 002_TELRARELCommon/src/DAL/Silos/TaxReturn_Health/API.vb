@@ -342,7 +342,7 @@ Public Class API
         If HasChangeLog AndAlso Result.Success AndAlso ChangeLog.HasChanges Then
           ' Written only after a successful save that has changes: 1 marks an insert and 2 an
           ' edit. The full name is read back through Get after the cache expiry above has run.
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 1, 2), ChangeLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Health.Get(Result.ReturnValue, WebUID).Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDForLogging, ParentFullStringForLogging, 9208, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 1, 2), ChangeLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Health.Get(Result.ReturnValue, WebUID).Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDForLogging, ParentFullStringForLogging, Enums.DBChangeLogKey.TaxReturn_Health, WebUID, Nothing, Nothing)
         End If
 
         If DBConnection IsNot Nothing Then DBConnection.CloseConn()

@@ -372,7 +372,7 @@ Namespace DAL.Silos.TaxReturn_Household
                                                 GeneralHelpers.SafeRows(CurrentCache.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                 ParentID,
                                                 ParentFullName,
-                                                9234,
+                                                Enums.DBChangeLogKey.TaxReturn_Household,
                                                 WebUID,
                                                 Nothing,
                                                 Nothing)

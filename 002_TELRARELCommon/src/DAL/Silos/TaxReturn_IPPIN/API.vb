@@ -371,7 +371,7 @@ Public Class API
                 Dim new_taxReturn_IPPIN As CacheItem = RENNONOR.DataLayer.TaxReturn_IPPIN.Get(result.ReturnValue, WebUID)
                 ' 2 is passed for an edit and 1 for a new record. The saved record is read back to
                 ' get its type name.
-                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(new_taxReturn_IPPIN.Data, 0)?.Field(Of String)(Fields.TAXRETURNTYPEFULLNAME), old_TaxReturnType, old_TaxReturnFullName, 12923, WebUID, Nothing, Nothing)
+                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(new_taxReturn_IPPIN.Data, 0)?.Field(Of String)(Fields.TAXRETURNTYPEFULLNAME), old_TaxReturnType, old_TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxReturn_IPPIN, WebUID, Nothing, Nothing)
 #End Region
 
               End If

@@ -403,7 +403,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                         Dim newEntities As CacheItem = RENNONOR.DataLayer.TaxReturn_IRAAccount.Get(result.ReturnValue, WebUID)
                         ' Change type is 2 for an update and 1 for an insert. The ChangeLog.Save
                         ' result is not checked.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newEntities.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDatabaseID, 9235, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newEntities.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDatabaseID, Constants.Enums.DBChangeLogKey.TaxReturn_IRAAccount, WebUID, Nothing, Nothing)
                     End If
                     ' ***********************************************************************************************************************************************
                     ' END: Partial code to handle changelog

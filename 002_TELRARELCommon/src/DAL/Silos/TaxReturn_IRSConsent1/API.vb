@@ -379,7 +379,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
                 GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                 relatedKeyID,
                 relatedKeyDisplay,
-                11159,
+                Constants.Enums.DBChangeLogKey.TaxReturn_IRSConsent1,
                 WebUID,
                 Nothing,
                 Nothing

@@ -378,7 +378,7 @@ Public Class API
                             GeneralHelpers.SafeRows(savedTaxReturn_IRSConsent2CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                             existingClientID,
                             existingClientName,
-                            11160,
+                            Constants.Enums.DBChangeLogKey.TaxReturn_IRSConsent2,
                             WebUID,
                             Nothing,
                             Nothing)

@@ -366,7 +366,7 @@ Public Class API
                       P = RENNONOR.DataLayer.TaxReturn_IRSStimulusPayment.Get(ProcResult.ReturnValue, WebUID)
             ' The action is 2 for an edit and 1 for an insert. ParentID and ParentName are always
             ' Nothing here.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, (P.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME)), ParentID, ParentName, 9776, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, (P.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME)), ParentID, ParentName, Enums.DBChangeLogKey.TaxReturn_IRSStimulusPayment, WebUID, Nothing, Nothing)
           End If
         If dbc IsNot Nothing Then
           dbc.CloseConn()

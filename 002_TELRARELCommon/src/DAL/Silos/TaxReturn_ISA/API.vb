@@ -354,7 +354,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     ' is re-read to get TAXRETURNFULLNAME, which is Nothing if no row comes back.
                     If _hasChangeLog AndAlso result.Success AndAlso cl.HasChanges Then
                         Dim savedItem As CacheItem = RENNONOR.DataLayer.TaxReturn_ISA.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isInsert, 2, 1), cl.ChangeText, result.ReturnValue, savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), cl_ParentID, cl_ParentName, 9241, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isInsert, 2, 1), cl.ChangeText, result.ReturnValue, savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), cl_ParentID, cl_ParentName, Enums.DBChangeLogKey.TaxReturn_ISA, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log is written.

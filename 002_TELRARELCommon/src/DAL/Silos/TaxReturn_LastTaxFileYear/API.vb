@@ -366,7 +366,7 @@ Namespace DAL.Silos.TaxReturn_LastTaxFileYear
                         Dim returnItem As CacheItem = RENNONOR.DataLayer.TaxReturn_LastTaxFileYear.Get(item.ReturnValue, WebUID)
                         ' The change type is 1 for a new record and 2 for an update.
                         RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isNew, 1, 2), changeLog.ChangeText, item.ReturnValue, GeneralHelpers.SafeRows(returnItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                                      itemLastTaxReturnPreparedByID, itemTaxFileByNotes, 9263, WebUID, Nothing, Nothing)
+                                                      itemLastTaxReturnPreparedByID, itemTaxFileByNotes, Enums.DBChangeLogKey.TaxReturn_LastTaxFileYear, WebUID, Nothing, Nothing)
                     End If
 
                     ' Cleanup and remove the connection object

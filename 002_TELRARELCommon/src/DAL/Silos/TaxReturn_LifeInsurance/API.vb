@@ -298,7 +298,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     ' re-read for its full name, and 2 is passed for an update, 1 for an insert.
                     If _hasChangeLog AndAlso _result.Success AndAlso _changeLog.HasChanges Then
                         Dim _savedItem As CacheItem = RENNONOR.DataLayer.TaxReturn_LifeInsurance.[Get](_result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _changeLog.ChangeText, _result.ReturnValue, GeneralHelpers.SafeRows(_savedItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _parentRecordID, _parentRecordName, 9242, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _changeLog.ChangeText, _result.ReturnValue, GeneralHelpers.SafeRows(_savedItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _parentRecordID, _parentRecordName, Constants.Enums.DBChangeLogKey.TaxReturn_LifeInsurance, WebUID, Nothing, Nothing)
                     End If
                     If _connection IsNot Nothing Then
                         _connection.CloseConn()

@@ -551,7 +551,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                         ' Action code 2 is passed for an update and 1 for an insert.
                         RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, CType(result.ReturnValue, Integer?),
                                                       getResultAfter.Data.SafeRows(0)?.Field(Of String)(Fields.TaxReturnFullName),
-                                                      subjectID, subjectText, 9210, WebUID, Nothing, Nothing)
+                                                      subjectID, subjectText, Constants.Enums.DBChangeLogKey.TaxReturn_MaritalStatus, WebUID, Nothing, Nothing)
                     End If
 
                     If conn IsNot Nothing Then

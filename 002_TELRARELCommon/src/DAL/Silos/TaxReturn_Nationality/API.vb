@@ -385,7 +385,7 @@ UserDependentYNAnswerID As Integer?,
                         GeneralHelpers.SafeRows(savedData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                         contextKeyValue,
                         contextName,
-                        9211,
+                        Constants.Enums.DBChangeLogKey.TaxReturn_Nationality,
                         WebUID,
                         Nothing,
                         Nothing)

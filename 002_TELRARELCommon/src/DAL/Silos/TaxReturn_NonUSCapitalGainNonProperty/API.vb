@@ -392,7 +392,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                         ' comes from current data. If that row is not visible, the name is logged
                         ' as Nothing.
                         Dim currentData2 = RENNONOR.DataLayer.TaxReturn_NonUSCapitalGainNonProperty.[Get](procResult.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, procResult.ReturnValue, currentData2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), taxReturnID_Int, taxReturnType_Text, 9228, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, procResult.ReturnValue, currentData2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), taxReturnID_Int, taxReturnType_Text, Enums.DBChangeLogKey.TaxReturn_NonUSCapitalGainNonProperty, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection is closed after the change log is written, whether or not the

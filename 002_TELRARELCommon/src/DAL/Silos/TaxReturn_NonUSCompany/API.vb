@@ -333,7 +333,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
             Dim cacheItemReload As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSCompany.Get(p.ReturnValue, WebUID)
             ' If the reload returns no row, SafeRows(0)? yields Nothing and the entry is logged
             ' without a name. parentID and parentName are always Nothing here.
-            RENNONOR.DataLayer.ChangeLog.Save(, If(isInsert, 1, 2), changeLogHelper.ChangeText, p.ReturnValue, cacheItemReload.Data.SafeRows(0)?.Field(Of String)(TaxReturn_NonUSCompany.Fields.TAXRETURNFULLNAME), parentID, parentName, 9238, WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(, If(isInsert, 1, 2), changeLogHelper.ChangeText, p.ReturnValue, cacheItemReload.Data.SafeRows(0)?.Field(Of String)(TaxReturn_NonUSCompany.Fields.TAXRETURNFULLNAME), parentID, parentName, Constants.Enums.DBChangeLogKey.TaxReturn_NonUSCompany, WebUID)
           End If
           w?.CloseConn()
           w.Dispose()

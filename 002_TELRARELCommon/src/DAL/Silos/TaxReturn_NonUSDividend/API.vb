@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
                     If HasChangeLog AndAlso procResult.Success AndAlso CL.HasChanges Then
                         Dim taxreturnexCacheItem As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSDividend.Get(procResult.ReturnValue, WebUID)
 
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), CL.ChangeText, procResult.ReturnValue, taxreturnexCacheItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ClientID_EX, ClientName_EX, 9222, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), CL.ChangeText, procResult.ReturnValue, taxreturnexCacheItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ClientID_EX, ClientName_EX, Enums.DBChangeLogKey.TaxReturn_NonUSDividend, WebUID, Nothing, Nothing)
                     End If
 
                     If c IsNot Nothing Then c.CloseConn()

@@ -405,7 +405,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                         Dim coRowCur As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSEmployerPension.Get(saveResult.ReturnValue, WebUID)
                         ' 2 is logged when a TaxReturnID was passed in, otherwise 1. The full name
                         ' comes from the row re-read after the save.
-                        RENNONOR.DataLayer.ChangeLog.Save(, If(IsUpdate, 2, 1), cl.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(coRowCur.Data, 0)?.Field(Of String)(Silos.TaxReturn_NonUSEmployerPension.Fields.TAXRETURNFULLNAME), , , 9247, WebUID, , )
+                        RENNONOR.DataLayer.ChangeLog.Save(, If(IsUpdate, 2, 1), cl.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(coRowCur.Data, 0)?.Field(Of String)(Silos.TaxReturn_NonUSEmployerPension.Fields.TAXRETURNFULLNAME), , , Constants.Enums.DBChangeLogKey.TaxReturn_NonUSEmployerPension, WebUID, , )
                     End If
 
                     If dbConnection IsNot Nothing Then

@@ -467,7 +467,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
             ' created.
             RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(bIsDataRecord, 2, 1), oCL.ChangeText,
               result.ReturnValue, GeneralHelpers.SafeRows(crSelfAfter.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oldClientID, oldClientFullName,
-              9248, WebUID)
+              Constants.Enums.DBChangeLogKey.TaxReturn_NonUSFund, WebUID)
 
           End If
 

@@ -235,7 +235,7 @@ Public Class API
         ' get the return's full name.
         If mHasChangeLog AndAlso mResult.Success AndAlso cl.HasChanges Then
           Dim mNewData As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSInterest.Get(mResult.ReturnValue, WebUID)
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsInsert, 2, 1), cl.ChangeText, mResult.ReturnValue, GeneralHelpers.SafeRows(mNewData.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_NonUSInterest.Fields.TAXRETURNFULLNAME), mOldClientID, mOldClientName, 9223, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsInsert, 2, 1), cl.ChangeText, mResult.ReturnValue, GeneralHelpers.SafeRows(mNewData.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_NonUSInterest.Fields.TAXRETURNFULLNAME), mOldClientID, mOldClientName, Constants.Enums.DBChangeLogKey.TaxReturn_NonUSInterest, WebUID, Nothing, Nothing)
         End If
         If mConn IsNot Nothing Then
           mConn.CloseConn()

@@ -344,7 +344,7 @@ Public Class API
                                                   GeneralHelpers.SafeRows(res2.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                   ParentRecordID,
                                                   DocumentNumber,
-                                                  9239,
+                                                  Constants.Enums.DBChangeLogKey.TaxReturn_NonUSPartnership,
                                                   WebUID,
                                                   Nothing,
                                                   Nothing)

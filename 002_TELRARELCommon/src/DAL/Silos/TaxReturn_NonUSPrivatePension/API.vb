@@ -294,7 +294,7 @@ Public Class API
                 ' call passes 2 for an edit and 1 for an insert.
                 If HasChangeLog AndAlso res.Success AndAlso changeLog.HasChanges Then
                     Dim changeLogCurrentTaxReturn_NonUSPrivatePensionData As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSPrivatePension.Get(res.ReturnValue, WebUID)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLog.ChangeText, res.ReturnValue, GeneralHelpers.SafeRows(changeLogCurrentTaxReturn_NonUSPrivatePensionData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), CurrentClientID, CurrentClientPropID, 9249, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLog.ChangeText, res.ReturnValue, GeneralHelpers.SafeRows(changeLogCurrentTaxReturn_NonUSPrivatePensionData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), CurrentClientID, CurrentClientPropID, Enums.DBChangeLogKey.TaxReturn_NonUSPrivatePension, WebUID, Nothing, Nothing)
                 End If
                 If currentConnection IsNot Nothing Then currentConnection.CloseConn()
                 currentConnection.Dispose()

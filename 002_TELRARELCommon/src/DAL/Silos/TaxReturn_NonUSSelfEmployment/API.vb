@@ -374,7 +374,7 @@ Public Class API
 
                     Dim newTaxReturnItem As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSSelfEmployment.Get(retItem.ReturnValue, WebUID)
 
-					RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isInsert, 2, 1), changeLogHelper.ChangeText, retItem.ReturnValue, GeneralHelpers.SafeRows(newTaxReturnItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oidChangeClientID, changeClientDescription, 9255, WebUID, Nothing, Nothing)
+					RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isInsert, 2, 1), changeLogHelper.ChangeText, retItem.ReturnValue, GeneralHelpers.SafeRows(newTaxReturnItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oidChangeClientID, changeClientDescription, Enums.DBChangeLogKey.TaxReturn_NonUSSelfEmployment, WebUID, Nothing, Nothing)
 
 				End If
 

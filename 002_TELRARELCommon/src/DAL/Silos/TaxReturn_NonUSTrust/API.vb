@@ -449,7 +449,7 @@ Namespace DAL.Silos.TaxReturn_NonUSTrust
                                           ItemName:=GeneralHelpers.SafeRows(ci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                           ParentItemID:=_ClientID,
                                           ParentItemName:=_TaxReturn_NonUSTrustName,
-                                          ProcRootID:=9240,
+                                          ProcRootID:=Constants.Enums.DBChangeLogKey.TaxReturn_NonUSTrust,
                                           WebUID:=WebUID,
                                           FileRefID:=Nothing)
           End If

@@ -431,7 +431,7 @@ Namespace DAL.Silos.TaxReturn_NonUSUnemploymentBenefit
                         Dim trustCacheItem As CacheItem = Helpers.RENNONOR.DataLayer.TaxReturn_NonUSUnemploymentBenefit.Get([TaxReturnID]:=saveProcResult.ReturnValue, [WebUID]:=WebUID)
                         ' Action code 2 is used for edits and 1 for inserts. The full name comes
                         ' from reading back the row just saved.
-                        Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEditMode, 2, 1), changelogHelper.ChangeText, saveProcResult.ReturnValue, Helpers.GeneralHelpers.SafeRows(trustCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), clientCompanyID, trustName, 10795, WebUID, Nothing, Nothing)
+                        Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEditMode, 2, 1), changelogHelper.ChangeText, saveProcResult.ReturnValue, Helpers.GeneralHelpers.SafeRows(trustCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), clientCompanyID, trustName, Constants.Enums.DBChangeLogKey.TaxReturn_NonUSUnemploymentBenefit, WebUID, Nothing, Nothing)
                     End If
 
                     If dbConnection IsNot Nothing Then dbConnection.CloseConn()

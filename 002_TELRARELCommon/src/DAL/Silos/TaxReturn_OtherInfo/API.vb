@@ -371,7 +371,7 @@ Public Class API
                     ' The action code follows EditMode, so inserts and edits are logged under
                     ' different codes. ParentRowID and ParentRowName are always Nothing here.
                     RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(EditMode, 2, 1), cl.ChangeText, procResult.ReturnValue, dc.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                                  ParentRowID, ParentRowName, 9250, WebUID)
+                                                  ParentRowID, ParentRowName, Constants.Enums.DBChangeLogKey.TaxReturn_OtherInfo, WebUID)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

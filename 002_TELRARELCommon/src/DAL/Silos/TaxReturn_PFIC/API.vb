@@ -254,7 +254,7 @@ End Function
                                                           TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(savedItem.Data,0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                                           changeLogParentID,
                                                           changeLogParentName,
-                                                          10796,
+                                                          Constants.Enums.DBChangeLogKey.TaxReturn_PFIC,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)

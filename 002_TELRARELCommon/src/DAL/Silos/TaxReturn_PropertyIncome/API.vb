@@ -443,7 +443,7 @@ Namespace DAL.Silos.TaxReturn_PropertyIncome
                             SafeRows(TaxReturnPropertyIncomeCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                             oClientID,
                             oClientName,
-                            9289,
+                            Enums.DBChangeLogKey.TaxReturn_PropertyIncome,
                             WebUID,
                             Nothing,
                             Nothing

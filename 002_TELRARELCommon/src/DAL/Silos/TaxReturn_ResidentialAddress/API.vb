@@ -306,7 +306,7 @@ Namespace DAL.Silos.TaxReturn_ResidentialAddress
                     If hasChangeLog AndAlso result.Success AndAlso ch.HasChanges Then
                         Dim ciReturn = RENNONOR.DataLayer.TaxReturn_ResidentialAddress.Get(result.ReturnValue, WebUID)
 
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExistingRecord, Enums.SaveMode.UPDATE, Enums.SaveMode.INSERT), ch.ChangeText, result.ReturnValue, ciReturn.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), parentRecordID, parentRecordName, 9251, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExistingRecord, Enums.SaveMode.UPDATE, Enums.SaveMode.INSERT), ch.ChangeText, result.ReturnValue, ciReturn.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), parentRecordID, parentRecordName, Enums.DBChangeLogKey.TaxReturn_ResidentialAddress, WebUID, Nothing, Nothing)
                     End If
 
                     db?.CloseConn()

@@ -404,7 +404,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
                                             lookup.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                             Nothing,
                                             Nothing,
-                                            9252,
+                                            Constants.Enums.DBChangeLogKey.TaxReturn_SIPP,
                                             WebUID,
                                             Nothing,
                                             Nothing)

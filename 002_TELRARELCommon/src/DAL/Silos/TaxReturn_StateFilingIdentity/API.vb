@@ -404,7 +404,7 @@ Namespace DAL.Silos.TaxReturn_StateFilingIdentity
                 dataForChangeLog.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                 linkedRecordID,
                 linkedRecordName,
-                11761,
+                Enums.DBChangeLogKey.TaxReturn_StateFilingIdentity,
                 WebUID)
             End If
 

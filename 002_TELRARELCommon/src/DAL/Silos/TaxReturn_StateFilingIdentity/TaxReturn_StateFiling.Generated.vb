@@ -439,7 +439,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
                'Save change
                If _hasChangeLog AndAlso _result.Success AndAlso _cl.HasChanges Then
                   Dim _latest As CacheItem = RENNONOR.DataLayer.TaxReturn_StateFiling.Get(_result.ReturnValue, WebUID)
-                  RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _cl.ChangeText, _result.ReturnValue, _latest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _tableTaskID, _tableName, 10797, WebUID, Nothing, Nothing)
+                  RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _cl.ChangeText, _result.ReturnValue, _latest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _tableTaskID, _tableName, Enums.DBChangeLogKey.TaxReturn_StateFiling, WebUID, Nothing, Nothing)
                End If
 
                ' The connection is closed after the change log step.

@@ -354,7 +354,7 @@ Namespace DAL.Silos.TaxReturn_USDividend
 							GeneralHelpers.SafeRows(cacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
 							ParentFKValue_Existing,
 							TaxReturnFullName_Existing,
-							9225,
+							Constants.Enums.DBChangeLogKey.TaxReturn_USDividend,
 							WebUID,
 							Nothing,
 							Nothing

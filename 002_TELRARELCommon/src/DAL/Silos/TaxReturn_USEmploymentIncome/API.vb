@@ -353,7 +353,7 @@ Public Class API
                         ItemID:=SaveCacheItem.ReturnValue,
                         ItemName:=GeneralHelpers.SafeRows(TaxReturnWobble.Data, 0)?.Field(Of String)(Silos.TaxReturn_USEmploymentIncome.Fields.TAXRETURNFULLNAME),
                         ClientID:=param_ClientID,
-                        ProcRootID:=10868,
+                        ProcRootID:=Constants.Enums.DBChangeLogKey.TaxReturn_USEmploymentIncome,
                         WebUID:=WebUID)
                 End If
                 If Not c Is Nothing Then c.CloseConn()

@@ -243,7 +243,7 @@ Public Class API
                     Dim savedResult As CacheItem = RENNONOR.DataLayer.TaxReturn_USGovtPayment.Get(prcResult.ReturnValue, WebUID)
                     ' The action code is 2 for an update and 1 for an insert. The record is
                     ' re-read with the returned ID to get its display name.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cLog.ChangeText, prcResult.ReturnValue, GeneralHelpers.SafeRows(savedResult.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_USGovtPayment.Fields.TAXRETURNFULLNAME), parentID, parentName, 10798, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cLog.ChangeText, prcResult.ReturnValue, GeneralHelpers.SafeRows(savedResult.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_USGovtPayment.Fields.TAXRETURNFULLNAME), parentID, parentName, Constants.Enums.DBChangeLogKey.TaxReturn_USGovtPayment, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

@@ -352,7 +352,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                             ' after the save to get TAXRETURNFULLNAME, and the entry type is 2 for
                             ' update and 1 for insert.
                             Dim curr_TaxReturn_USInterest = RENNONOR.DataLayer.TaxReturn_USInterest.Get(ret.ReturnValue, WebUID)
-                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), safeChangeLog.ChangeText, ret.ReturnValue, curr_TaxReturn_USInterest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prior_ClientID, prior_TaxReturnName, 9226, WebUID, Nothing, Nothing)
+                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), safeChangeLog.ChangeText, ret.ReturnValue, curr_TaxReturn_USInterest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prior_ClientID, prior_TaxReturnName, Constants.Enums.DBChangeLogKey.TaxReturn_USInterest, WebUID, Nothing, Nothing)
                         End If
 
                         conn.CloseConn()

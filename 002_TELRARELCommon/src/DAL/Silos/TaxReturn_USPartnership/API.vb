@@ -343,7 +343,7 @@ Namespace DAL.Silos.TaxReturn_USPartnership
                                                             cl.ChangeText,
                                                             r.ReturnValue,
                                                             GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                             existingClientID, existingClientName, 9230, WebUID)
+                                             existingClientID, existingClientName, Constants.Enums.DBChangeLogKey.TaxReturn_USPartnership, WebUID)
                         End If
                     End If
 

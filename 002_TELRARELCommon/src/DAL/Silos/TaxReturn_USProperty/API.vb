@@ -324,7 +324,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                         Dim ciTaxReturn_USProperty As CacheItem = RENNONOR.DataLayer.TaxReturn_USProperty.Get(proc.ReturnValue, WebUID)
                         ' The full name comes from re-reading the saved row. If no row comes back,
                         ' it is logged as Nothing.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(HasData, 2, 1), ChangeLogHelper.ChangeText, proc.ReturnValue, ciTaxReturn_USProperty.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), Nothing, Nothing, 9259, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(HasData, 2, 1), ChangeLogHelper.ChangeText, proc.ReturnValue, ciTaxReturn_USProperty.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_USProperty, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log is written, and is closed

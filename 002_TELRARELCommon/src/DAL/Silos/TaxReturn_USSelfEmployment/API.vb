@@ -260,7 +260,7 @@ Public Class API
                 If hasChangeLog AndAlso result.Success AndAlso changeLogHelper.HasChanges Then
                     Dim ChangeLogResult As CacheItem = RENNONOR.DataLayer.TaxReturn_USSelfEmployment.Get(result.ReturnValue, WebUID)
                     ' The action is 2 for an edit and 1 for an insert, following isEdit.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(ChangeLogResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ChangeLogMasterRecordID, changeLogDescription, 9260, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(ChangeLogResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ChangeLogMasterRecordID, changeLogDescription, Enums.DBChangeLogKey.TaxReturn_USSelfEmployment, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()

@@ -352,7 +352,7 @@ Public Class API
                         Dim ql_record_details As CacheItem = Helpers.RENNONOR.DataLayer.TaxReturn_USTaxPaid.Get(ql_results.ReturnValue,WebUID)
                         ' The action code depends on whether a TaxReturnID was supplied to the
                         ' save.
-                        Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ql_has_identifier, 2, 1), ql_changelog.ChangeText,ql_results.ReturnValue,ql_record_details.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),ParentID_from_TAXRETURN_USTAXPAID,ParentName_from_TAXRETURN_USTAXPAID, 9266, WebUID, Nothing, Nothing)
+                        Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ql_has_identifier, 2, 1), ql_changelog.ChangeText,ql_results.ReturnValue,ql_record_details.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),ParentID_from_TAXRETURN_USTAXPAID,ParentName_from_TAXRETURN_USTAXPAID, Constants.Enums.DBChangeLogKey.TaxReturn_USTaxPaid, WebUID, Nothing, Nothing)
                     End If
 
 

@@ -379,7 +379,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
                         ' save that has changes.
                         Dim TaxReturn_USTravel As CacheItem = RENNONOR.DataLayer.TaxReturn_USTravel.Get(saveResult.ReturnValue, WebUID)
                         'Change log save
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(dataExists, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, TaxReturn_USTravel.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogClientID, changeLogClientName, 9236, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(dataExists, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, TaxReturn_USTravel.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogClientID, changeLogClientName, Constants.Enums.DBChangeLogKey.TaxReturn_USTravel, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log has been written.

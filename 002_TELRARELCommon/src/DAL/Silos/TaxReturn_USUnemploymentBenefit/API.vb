@@ -261,7 +261,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     ' insert logs 1.
                     If withChangeLog AndAlso result.Success AndAlso changeLog.HasChanges Then
                         Dim NewDO As CacheItem = RENNONOR.DataLayer.TaxReturn_USUnemploymentBenefit.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveCommand, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(NewDO.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prevClientID, prevWinScreenID, 10799, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveCommand, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(NewDO.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prevClientID, prevWinScreenID, Constants.Enums.DBChangeLogKey.TaxReturn_USUnemploymentBenefit, WebUID, Nothing, Nothing)
                     End If
                     ' The connection stays open until the change-log work above has finished.
                     If conn IsNot Nothing Then

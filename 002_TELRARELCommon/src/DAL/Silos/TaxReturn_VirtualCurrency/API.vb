@@ -333,7 +333,7 @@ Public Class API
           ' The record is re-read to get its full name.
           If Result.Success AndAlso CL.HasChanges Then
             Dim CurrentTaxReturn_VirtualCurrency As CacheItem = RENNONOR.DataLayer.TaxReturn_VirtualCurrency.Get(Result.ReturnValue, WebUID)
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNewRecord, 2, 1), CL.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(CurrentTaxReturn_VirtualCurrency.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentRecordID, ParentRecordName, 9439, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNewRecord, 2, 1), CL.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(CurrentTaxReturn_VirtualCurrency.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentRecordID, ParentRecordName, Enums.DBChangeLogKey.TaxReturn_VirtualCurrency, WebUID, Nothing, Nothing)
           End If
         End If
 

@@ -310,7 +310,7 @@ Public Class API
           TaxSelfEmploymentExpense_Cache.Data.Rows(0).Field(Of String)(Common.DAL.Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME),
           TaxReturnID,
           TaxReturnFullName,
-          10804,
+          Constants.Enums.DBChangeLogKey.TaxSelfEmploymentExpense,
           WebUID,
           Nothing,
           Nothing

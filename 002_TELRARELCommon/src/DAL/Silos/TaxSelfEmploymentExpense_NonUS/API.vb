@@ -258,7 +258,7 @@ Public Class API
                     End If
 
                    ' The action is 2 for an update and 1 for an insert.
-                   RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procResult.ReturnValue, updatedResults.Data.SafeRows(0)?.Field(Of String)(TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), topDataTaxReturnID, topDataTaxReturnFullName, 9323, WebUID, Nothing, Nothing)
+                   RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procResult.ReturnValue, updatedResults.Data.SafeRows(0)?.Field(Of String)(TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), topDataTaxReturnID, topDataTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxSelfEmploymentExpense_NonUS, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then

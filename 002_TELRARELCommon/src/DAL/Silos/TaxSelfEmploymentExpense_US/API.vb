@@ -227,7 +227,7 @@ Public Class API
             htmlResult = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(_parentTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
 
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsChild, 2, 1), _changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), _parentTaxReturnID, htmlResult, 9324, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsChild, 2, 1), _changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), _parentTaxReturnID, htmlResult, Constants.Enums.DBChangeLogKey.TaxSelfEmploymentExpense_US, WebUID, Nothing, Nothing)
         End If
 
         If conn IsNot Nothing Then

@@ -371,7 +371,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 							item.Data.SafeRows(0)?.Field(Of String)(Fields.SELFEMPLOYMENTVEHICLEFULLNAME),
 							TaxReturnID,
 							TaxReturnFullName,
-							10805,
+							Constants.Enums.DBChangeLogKey.TaxSelfEmploymentVehicle,
 							WebUID,
 							Nothing,
 							Nothing
@@ -528,7 +528,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 							item.Data.Rows(0).Field(Of String)(Fields.SELFEMPLOYMENTVEHICLEFULLNAME),
 							prevTaxReturnID,
 							prevTaxReturnFullName,
-							10805,
+							Constants.Enums.DBChangeLogKey.TaxSelfEmploymentVehicle,
 							WebUID,
 							Nothing,
 							Nothing

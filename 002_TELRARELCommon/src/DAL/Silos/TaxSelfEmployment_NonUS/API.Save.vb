@@ -233,7 +233,7 @@ Partial Public Class API
             logTaxReturnIDName = RENNONOR.DataLayer.TaxReturn_Simple.Get(logTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
           ' The action code is 2 for an edit and 1 for an insert.
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLog.ChangeText, procResult.ReturnValue, changeLogResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), logTaxReturnID, logTaxReturnIDName, 10901, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLog.ChangeText, procResult.ReturnValue, changeLogResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), logTaxReturnID, logTaxReturnIDName, Enums.DBChangeLogKey.TaxSelfEmployment_NonUS, WebUID, Nothing, Nothing)
         End If
 
         If Conn IsNot Nothing Then

@@ -412,7 +412,7 @@ Public Class API
                                                   ciNew.Data.SafeRows(0)?.Field(Of String)(Silos.TaxStateFiling.Fields.TAXSTATEFILINGFULLNAME),
                                                   currentTaxReturnID,
                                                   currentTaxReturnFullName,
-                                                  10808,
+                                                  Constants.Enums.DBChangeLogKey.TaxStateFiling,
                                                   WebUID)
                 End If
 
@@ -575,7 +575,7 @@ Public Class API
                                                   ciCurrent.Data.Rows(0).Field(Of String)(Silos.TaxStateFiling.Fields.TAXSTATEFILINGFULLNAME),
                                                   currentTaxReturnID,
                                                   currentTaxReturnFullName,
-                                                  10808,
+                                                  Constants.Enums.DBChangeLogKey.TaxStateFiling,
                                                   WebUID)
                 End If
 

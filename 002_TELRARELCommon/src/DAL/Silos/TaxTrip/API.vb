@@ -330,7 +330,7 @@ Namespace DAL.Silos.TaxTrip
                             cacheFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(tcacheTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                         End If
                         ' The action code is 2 when TaxTripID was supplied and 1 otherwise.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxTrip_Insert, 2, 1), clh.ChangeText, procRes.ReturnValue, cache1.Data.SafeRows(0)?.Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, cacheFullName, 9056, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxTrip_Insert, 2, 1), clh.ChangeText, procRes.ReturnValue, cache1.Data.SafeRows(0)?.Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, cacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
                     End If
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
@@ -478,7 +478,7 @@ Namespace DAL.Silos.TaxTrip
                     ' procedure and before Finalise, so an exception from ChangeLog.Save is
                     ' recorded as a failed delete.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cache.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, 9056, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
                     End If
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, Nothing, False)
                 Catch sqlex As SqlClient.SqlException
