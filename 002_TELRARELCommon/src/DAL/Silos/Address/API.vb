@@ -94,9 +94,9 @@ Namespace DAL.Silos.Address
                 If addressItem.MasterData Is Nothing Then
                     ' The current tick count becomes the new item's cache ID.
                     addressItem.CacheItemID = Date.Now.Ticks
-                    addressItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16724)
-                    addressItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16724)
-                    addressItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16724)
+                    addressItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetAddress)
+                    addressItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetAddress)
+                    addressItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetAddress)
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
@@ -307,7 +307,7 @@ Namespace DAL.Silos.Address
                         cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16727),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveAddress),
                             .CommandText = result.ProcName
                         }
                         cmd.Parameters.AddRange(params.ToArray)
@@ -321,7 +321,7 @@ Namespace DAL.Silos.Address
                             result.ReturnValue = cmd.Parameters("@AddressID").Value 'return the value from the SP.  e.g. the new ID
                         End If
                         ' Outside the web, a cache expiry entry is saved for this key.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16727)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveAddress)
                         result.Finalise(currentUsername, qstart)
                     Else
                         Dim potentialError As String = conn.ConnectionError
@@ -350,7 +350,7 @@ Namespace DAL.Silos.Address
                             End If
                             ' The action code is 2 for a modify and 1 for an insert, and
                             ' taxreturnfullname stays Nothing when the row has no tax return ID.
-                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isModify, 2, 1), clHelper.ChangeText, result.ReturnValue, .Data.SafeRows(0)?.Field(Of String)(Fields.SHORTADDRESS), taxreturnid, taxreturnfullname, 9126, WebUID)
+                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isModify, 2, 1), clHelper.ChangeText, result.ReturnValue, .Data.SafeRows(0)?.Field(Of String)(Fields.SHORTADDRESS), taxreturnid, taxreturnfullname, Enums.DBChangeLogKey.Address, WebUID)
                         End With
                     End If
                     If conn IsNot Nothing Then

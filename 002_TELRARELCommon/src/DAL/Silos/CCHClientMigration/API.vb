@@ -60,14 +60,14 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18163)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHClientMigration)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18163)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessCCHClientMigration)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

@@ -61,7 +61,7 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19972)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Failure)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
 
@@ -79,7 +79,7 @@ Public Class API
                 End If
 
                 ' The cache-expiry record is saved only outside the web host.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19972)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Failure)
 
                 result.Finalise(user, sw)
             Catch sqlex As SqlException

@@ -67,7 +67,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
 
                cmd.Connection = conn.Conn
                cmd.CommandType = CommandType.StoredProcedure
-               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19973)
+               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Sent)
                cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(Params.ToArray)
 
@@ -83,7 +83,7 @@ Namespace DAL.Silos.CCHTaxReturnExportLog_Sent
 
                ' Runs only off the web path, and only when the procedure completed without
                ' throwing.
-               If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19973)
+               If Not IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessCCHTaxReturnExportLog_Sent)
 
                result.Finalise(Request, Start, Nothing, Nothing, Nothing, False)
                Return result

@@ -76,7 +76,7 @@ Namespace DAL.Silos.Client_TeamMember
           End If
           cmd.Connection = con.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=19959)
+          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(id:=Constants.Enums.DBProcData.usp_ProcessClient_TeamMember)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(params.ToArray)
           ' Attached before execution so messages raised during the call are captured; the handler
@@ -87,7 +87,7 @@ Namespace DAL.Silos.Client_TeamMember
           ' Expire cache...
           If Not Helpers.RENNONOR.IsWeb Then
             ' Only when not running as web is an expiry recorded for this procedure's id.
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(id:=19959)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(id:=Constants.Enums.DBProcData.usp_ProcessClient_TeamMember)
           End If
 
           result.Finalise(_errorNo, startTicks)

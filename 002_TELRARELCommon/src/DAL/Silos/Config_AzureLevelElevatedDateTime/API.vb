@@ -80,7 +80,7 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
                     sqlComm.CommandType = CommandType.StoredProcedure
 
                     ' set timeout
-                    sqlComm.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21967)
+                    sqlComm.CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
 
                     ' S.P name
                     sqlComm.CommandText = procResult.ProcName
@@ -96,7 +96,7 @@ Namespace DAL.Silos.Config_AzureLevelElevatedDateTime
 
                     ' Save Web Cache expiry
                     If TELRAREL.Common.Helpers.RENNONOR.IsWeb = False Then
-                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(21967)
+                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
                     End If
 
                     procResult.Finalise(sessionCode, startTicks, Nothing, Nothing, Nothing, False)

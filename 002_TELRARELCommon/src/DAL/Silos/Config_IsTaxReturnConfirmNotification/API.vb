@@ -75,7 +75,7 @@ Public Class API
         End If
         sqlCommand.Connection = conn.Conn
         sqlCommand.CommandType = CommandType.StoredProcedure
-        sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17757)
+        sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsTaxReturnConfirmNotification)
         sqlCommand.CommandText = procResult.ProcName
         sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
         ' The handler is attached before running the procedure so every message it raises is
@@ -83,7 +83,7 @@ Public Class API
         AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
         sqlCommand.ExecuteNonQuery()
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(17757)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessConfig_IsTaxReturnConfirmNotification)
         End If
         procResult.Finalise(errorMessage, stamp)
       Catch sqlEXP As SqlException

@@ -75,9 +75,9 @@ Namespace DAL.Silos.DBUser
                 If resultItem.MasterData Is Nothing Then
                     ' The ID comes from the clock tick count, so IDs grow with creation time.
                     resultItem.CacheItemID = Now().Ticks
-                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16494)
-                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16494)
-                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16494)
+                    resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_GetDBUser)
+                    resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_Permissions_GetDBUser)
+                    resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_Permissions_GetDBUser)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand
@@ -227,7 +227,7 @@ Namespace DAL.Silos.DBUser
                     Dim cm As New SqlCommand With {
                         .Connection = cn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16503),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_SaveDBUser),
                         .CommandText = SaveProcresult_.ProcName
                     }
                     cm.Parameters.AddRange(SQLParameters.ToArray)
@@ -238,7 +238,7 @@ Namespace DAL.Silos.DBUser
                     SaveProcresult_.ReturnValue = cm.Parameters("@DBUserID").Value
                     ' Web clients skip this step. The key passed here is the same number used for
                     ' this procedure's query timeout.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16503)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_SaveDBUser)
                     SaveProcresult_.Finalise(SaveProcResult, startTicks, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
                     SaveProcresult_.Finalise(SaveProcResult, startTicks, Nothing, Nothing, exSQL, False)
@@ -287,12 +287,12 @@ Namespace DAL.Silos.DBUser
                     Dim cm As New SqlCommand With {
                         .Connection = cn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16541),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_DeleteDBUser),
                         .CommandText = DeleteProcresult_.ProcName
                     }
                     cm.Parameters.AddRange(SQLParameters.ToArray)
                     cm.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16541)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_DeleteDBUser)
                     DeleteProcresult_.Finalise(DeleteProcResult, startTicks, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
                     DeleteProcresult_.Finalise(DeleteProcResult, startTicks, Nothing, Nothing, exSQL, False)

@@ -61,14 +61,14 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18353)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Permissions_ProcessDBUser_ForcedLogOutDateTime)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18353)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Permissions_ProcessDBUser_ForcedLogOutDateTime)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

@@ -50,7 +50,7 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 					CM.CommandType = CommandType.StoredProcedure
 					' The same value is passed to DBWebCacheExpiry.Save below. Keep the two in
 					' step.
-					CM.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18359)
+					CM.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
 					CM.CommandText = result.ProcName
 					CM.Parameters.AddRange(parameters.ToArray())
 					
@@ -61,7 +61,7 @@ Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
 
 					If Not Common.Helpers.RENNONOR.IsWeb Then
 						'Save the cache expiry date/time to the database
-						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18359)
+						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
 					End If
 					' Errors are not rethrown. SqlException and other exceptions go into separate
 					' Finalise arguments for the caller to read from the result.

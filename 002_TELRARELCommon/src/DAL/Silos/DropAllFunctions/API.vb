@@ -60,14 +60,14 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17298)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17298)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

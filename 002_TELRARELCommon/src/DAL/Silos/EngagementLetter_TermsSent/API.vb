@@ -61,14 +61,14 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20129)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessEngagementLetter_TermsSent)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(20129)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessEngagementLetter_TermsSent)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

@@ -60,14 +60,14 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(20070))
+                cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_System_ProcessErrorLog_Overnight))
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(20070)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_System_ProcessErrorLog_Overnight)
 
                 procResult.Finalise(Nothing, startTicks, Nothing)
             Catch sex As SqlException

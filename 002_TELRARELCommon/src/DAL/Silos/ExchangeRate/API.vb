@@ -86,9 +86,9 @@ Namespace DAL.Silos.ExchangeRate
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row cap all come from the data layer settings under the
 					' same key.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16739)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16739)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16739)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetExchangeRate)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetExchangeRate)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetExchangeRate)
 
 					Dim conn As New DAL.Framework.Connection
 					Dim cmd As Microsoft.Data.SqlClient.SqlCommand
@@ -206,7 +206,7 @@ Namespace DAL.Silos.ExchangeRate
 					cmd = New Microsoft.Data.SqlClient.SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16760),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveExchangeRate),
 						.CommandText = item.ProcName
 					}
 					cmd.Parameters.AddRange(params.ToArray)
@@ -224,7 +224,7 @@ Namespace DAL.Silos.ExchangeRate
 					'no need to refresh Web DB cache as not applicable
 					If Not RENNONOR.IsWeb Then
 						' The web cache expiry is only recorded from non-web clients.
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(16760)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveExchangeRate)
 					End If
 
 					item.Finalise(paramString, profileID, Nothing, Nothing, Nothing, False)
@@ -283,7 +283,7 @@ Namespace DAL.Silos.ExchangeRate
 					cmd = New Microsoft.Data.SqlClient.SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16757),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteExchangeRate),
 						.CommandText = item.ProcName
 					}
 					cmd.Parameters.AddRange(params.ToArray)
@@ -293,7 +293,7 @@ Namespace DAL.Silos.ExchangeRate
 					'no need to refresh Web DB cache as not applicable
 					If Not RENNONOR.IsWeb Then
 						' The web cache expiry is only recorded from non-web clients.
-						RENNONOR.DataLayer.DBWebCacheExpiry.Save(16757)
+						RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteExchangeRate)
 					End If
 
 					item.Finalise(paramString, profileID, Nothing, Nothing, Nothing, False)

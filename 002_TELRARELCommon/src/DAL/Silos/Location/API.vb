@@ -69,9 +69,9 @@ Public Class API
             If result.MasterData Is Nothing Then
 
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17794)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17794)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17794)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetLocation)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetLocation)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetLocation)
                 Dim cn As New Connection()
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -209,7 +209,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17810),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveLocation),
                     .CommandText = procResult.ProcName
                 }
                 cmd.Parameters.AddRange(parameterList.ToArray)
@@ -219,7 +219,7 @@ Public Class API
                     Throw New Exception("No value was returned for LocationID")
                 End If
                 procResult.ReturnValue = cmd.Parameters("@LocationID").Value
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17810)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveLocation)
                 procResult.Finalise(userName, startTicks)
             Catch ex As SqlException
                 procResult.Finalise(userName, startTicks, , , ex)
@@ -292,13 +292,13 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17783),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteLocation),
                     .CommandText = procResult.ProcName
                 }
                 cmd.Parameters.AddRange(parameterList.ToArray)
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17783)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteLocation)
                 ' The action code 3 marks a delete.
                 If hasChangeLog AndAlso changeLog.HasChanges Then
                     RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, LocationID, itemName, Nothing, Nothing, 17783, Nothing, Nothing)

@@ -58,7 +58,7 @@ Public Class API
                 ' want to execute.
                 cmd.Connection = clsADO.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = If(OverrideQueryTimeout Is Nothing, TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20218), OverrideQueryTimeout.Value)
+                cmd.CommandTimeout = If(OverrideQueryTimeout Is Nothing, TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight), OverrideQueryTimeout.Value)
 
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
@@ -72,7 +72,7 @@ Public Class API
 
                 ' Immediately reset the persistent table cache tmestamp table, so the 1 minute timer isn't knocked out of sync
                 If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(20218)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
                 End If
 
                 ' Success!

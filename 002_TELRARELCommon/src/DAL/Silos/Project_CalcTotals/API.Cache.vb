@@ -61,14 +61,14 @@ Public Class API
         cmd.CommandType = Data.CommandType.StoredProcedure
         ' A caller value wins whenever it has one, and 0 means no time limit for SqlCommand. The
         ' same number is passed to the cache save below.
-        cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(18385))
+        cmd.CommandTimeout = If(OverrideQueryTimeout, RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessProject_CalcTotals))
         cmd.CommandText = st.ProcName
         cmd.Parameters.AddRange(pl.ToArray)
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
         ' Reached only after ExecuteNonQuery succeeds, and only when IsWeb is false.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18385)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessProject_CalcTotals)
         End If
         st.Finalise(app, ticks, Nothing, Nothing, Nothing, False)
       Catch ex As SqlException

@@ -75,7 +75,7 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18880)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessQuestionScreen_SortOrder)
                     cmd.CommandText = procResult.ProcName
                     ' The list is empty, so the procedure is called without parameters.
                     cmd.Parameters.AddRange(procParams.ToArray)
@@ -88,7 +88,7 @@ Namespace DAL.Silos.QuestionScreen_SortOrder
                     ' Only non-web runs record the change through DBWebCacheExpiry, under the same
                     ' id used for the query timeout.
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18880)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessQuestionScreen_SortOrder)
                     End If
 
                     ' Errors are not rethrown; SqlException and other exceptions go to separate

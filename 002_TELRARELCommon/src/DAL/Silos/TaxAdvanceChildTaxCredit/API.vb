@@ -100,9 +100,9 @@ Public Class API
                 ' Ticks count 100-nanosecond intervals, so two loads in the same tick would share
                 ' an ID and CacheExists would then be False for both.
                 cachei.CacheItemID = Date.Now.Ticks
-                cachei.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18776)
-                cachei.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18776)
-                cachei.MaxRows = RENNONOR.DataLayer.GetMaxRows(18776)
+                cachei.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
+                cachei.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
+                cachei.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxAdvanceChildTaxCredit)
 
 
                 Dim conn = New Connection
@@ -313,7 +313,7 @@ Quit:
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18815),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxAdvanceChildTaxCredit),
                         .CommandText = procResult.ProcName
                      }
                 cmd.Parameters.AddRange(parameterList.ToArray)
@@ -328,7 +328,7 @@ Quit:
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@TaxAdvanceChildTaxCreditID").Value, Nullable(Of Integer))
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18815)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxAdvanceChildTaxCredit)
                 End If
 
                 procResult.Finalise(silentUser, processedDate, Nothing, Nothing, Nothing, False)
@@ -353,7 +353,7 @@ Quit:
                         newTaxReturnID_Text = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(newTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' Action is 2 for an update and 1 for an insert.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXADVANCECHILDTAXCREDITFULLNAME), newTaxReturnID, newTaxReturnID_Text, 10774, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXADVANCECHILDTAXCREDITFULLNAME), newTaxReturnID, newTaxReturnID_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()
@@ -492,14 +492,14 @@ Quit:
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18767),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxAdvanceChildTaxCredit),
                         .CommandText = procResult.ProcName
                      }
                 cmd.Parameters.AddRange(parameterList.ToArray)
                 cmd.ExecuteNonQuery()
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18767)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxAdvanceChildTaxCredit)
                 End If
 
                 ' AndAlso matters here because originalData is still Nothing when hasChangeLog is
@@ -507,7 +507,7 @@ Quit:
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(originalData.Data) Then
                     ' Action 3 marks a delete. The entry uses values captured before the delete,
                     ' because the row no longer exists.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, 10774, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                 End If
 
                 procResult.Finalise(silentUser, processedDate, Nothing, Nothing, Nothing, False)

@@ -187,7 +187,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                     Dim Command As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18944),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxAlimony_Paid),
                         .CommandText = procResult.ProcName
                     }
                     Command.Parameters.AddRange(paramList.ToArray)
@@ -196,7 +196,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                     ' failed save.
                     If Command.Parameters("@TaxAlimonyID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxAlimonyID")
                     procResult.ReturnValue = DirectCast(Command.Parameters("@TaxAlimonyID").Value, Integer?)
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18944)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxAlimony_Paid)
                     procResult.Finalise(compositeUserName, startTick)
                 Catch ex As SqlException
                     ' SQL errors go to a separate Finalise argument from other exceptions.
@@ -229,7 +229,7 @@ Namespace DAL.Silos.TaxAlimony_Paid
                                 newTaxAlimonyCache.Data.SafeRows(0)?.Field(Of String)(TaxAlimony.Fields.ALIMONYFULLNAME),
                                 newTaxReturnID,
                                 taxReturnFullName,
-                                10895,
+                                Constants.Enums.DBChangeLogKey.TaxAlimony_Paid,
                                 WebUID,
                                 Nothing,
                                 Nothing

@@ -140,7 +140,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                     Dim cmd As New Microsoft.Data.SqlClient.SqlCommand() With {
                         .Connection = cn.Conn,
                         .CommandType = Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18943),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxAlimony_Received),
                         .CommandText = result.ProcName
                         }
                     cmd.Parameters.AddRange(parameters.ToArray)
@@ -152,7 +152,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                         Throw New Exception("No value was returned for TaxAlimonyID")
                     End If
                     ' Outside the web host, the cache expiry is also recorded in the database.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18943)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxAlimony_Received)
                     result.Finalise(currUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sex As Microsoft.Data.SqlClient.SqlException
                     result.Finalise(currUserName, startTicks, Nothing, Nothing, sex, False)
@@ -170,7 +170,7 @@ Namespace DAL.Silos.TaxAlimony_Received
                             curOtherTaxReturnName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(cTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                         End If
                         ' The action code is 2 for an edit and 1 for an insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(cc.Data, 0)?.Field(Of String)(Silos.TaxAlimony.Fields.ALIMONYFULLNAME), cTaxReturnID, curOtherTaxReturnName, 10896, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(cc.Data, 0)?.Field(Of String)(Silos.TaxAlimony.Fields.ALIMONYFULLNAME), cTaxReturnID, curOtherTaxReturnName, Enums.DBChangeLogKey.TaxAlimony_Received, WebUID, Nothing, Nothing)
                     End If
                     If cn IsNot Nothing Then
                         cn.CloseConn()

@@ -116,9 +116,9 @@ Namespace DAL.Silos.TaxCapitalGainProperty
 
                     result.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, cache lifetime and row limit all come from the same key, 16591.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16591)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16591)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16591)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCapitalGainProperty)
 
                     Dim conn As New Connection
                     Dim sqlCommand As SqlCommand
@@ -436,7 +436,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.CommandType = CommandType.StoredProcedure
                     ' The same key, 16604, sets this timeout and is passed to
                     ' DBWebCacheExpiry.Save below.
-                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16604)
+                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCapitalGainProperty)
                     sqlCommand.CommandText = result.ProcName
 
                     sqlCommand.Parameters.AddRange(listOfParams.ToArray)
@@ -456,7 +456,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     ' This call sits inside the Try after the write. If it throws, the save is
                     ' reported as failed although the row was already written.
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16604)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCapitalGainProperty)
                     End If
 
                     result.Finalise(usernameToFinalise, queryStart, Nothing, Nothing, Nothing, False)
@@ -487,7 +487,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
 
                         ' The second argument is 1 for a new record and 2 for an update. Delete
                         ' passes 3 for the same log.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate = True, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TaxCapitalGainPropertyResult.Data, 0)?.Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, 9044, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate = True, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TaxCapitalGainPropertyResult.Data, 0)?.Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
                     End If
                     If conn IsNot Nothing Then
                         conn.CloseConn()
@@ -697,7 +697,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.CommandType = CommandType.StoredProcedure
                     ' The same key, 16605, sets this timeout and is passed to
                     ' DBWebCacheExpiry.Save below.
-                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16605)
+                    sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCapitalGainProperty)
                     sqlCommand.CommandText = result.ProcName
 
                     sqlCommand.Parameters.AddRange(listOfParams.ToArray)
@@ -707,7 +707,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     sqlCommand.ExecuteNonQuery()
 
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16605)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCapitalGainProperty)
                     End If
 
                     ' AndAlso stops currentData_.Data from being read when capture is off, because
@@ -716,7 +716,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     ' therefore caught and reported as a failed result even though the row is
                     ' already gone.
                     If capturingChangeLog AndAlso GeneralHelpers.IsNotEmpty(currentData_.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, 9044, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(usernameToFinalise, queryStart, Nothing, Nothing, Nothing, False)

@@ -99,9 +99,9 @@ Namespace DAL.Silos.TaxCapitalGainPropertyImprovement
 
           ' start the timer. item will be populated from the sp. assume it was successful
           item.CacheItemID = Date.Now.Ticks
-          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19885)
-          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19885)
-          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(19885)
+          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
+          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
+          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCapitalGainPropertyImprovement)
 
           Dim connection As New Framework.Connection
           Dim sqlCmd As SqlCommand
@@ -395,7 +395,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
           sqlCmd = New SqlCommand With {
               .Connection = connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19886),
+              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxCapitalGainPropertyImprovement),
               .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(params.ToArray)
@@ -412,7 +412,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
           ' Only non-web callers record a cache expiry after the save.
           If Not Helpers.RENNONOR.IsWeb Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19886)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxCapitalGainPropertyImprovement)
           End If
 
           procResult.Finalise(user, dtStart, Nothing, Nothing, Nothing, False)
@@ -450,7 +450,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
                 newData.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME),
                 newTaxReturnID,
                 newTaxReturnFullName,
-                11640,
+                Constants.Enums.DBChangeLogKey.TaxCapitalGainPropertyImprovement,
                 WebUID,
                 Nothing,
                 Nothing)
@@ -663,7 +663,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
           Dim sqlCmd As New SqlCommand With {
               .Connection = connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19884),
+              .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyImprovement),
               .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(params.ToArray)
@@ -671,7 +671,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
 
           ' Only non-web callers record a cache expiry after the delete.
           If Not Helpers.RENNONOR.IsWeb Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19884)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyImprovement)
           End If
 
           ' AndAlso matters here: oldData is only assigned when changeLog is on, so oldData.Data
@@ -686,7 +686,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
               oldData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME),
               oldTaxReturnID,
               oldTaxReturnFullName,
-              11640,
+              Constants.Enums.DBChangeLogKey.TaxCapitalGainPropertyImprovement,
               WebUID,
               Nothing,
               Nothing)

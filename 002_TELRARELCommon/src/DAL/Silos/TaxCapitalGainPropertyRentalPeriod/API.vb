@@ -114,9 +114,9 @@ Public Class API
                 ' The ticks of the current time become the cache key that CacheExists looks up.
                 returnCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The same key 19894 selects the timeout, expiry and row cap for this read.
-                returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19894)
-                returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19894)
-                returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19894)
+                returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
+                returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
+                returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCapitalGainPropertyRentalPeriod)
 
                 Dim conn As New Connection
                 Dim sda As New SqlDataAdapter
@@ -338,7 +338,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' Create the command
-                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19897), .CommandText = returnProcResult.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCapitalGainPropertyRentalPeriod), .CommandText = returnProcResult.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -353,7 +353,7 @@ Public Class API
                 Else
 
                     ' The 19897 cache-expiry record is saved only outside the web.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19897)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCapitalGainPropertyRentalPeriod)
 
                 End If
 
@@ -389,7 +389,7 @@ Public Class API
                     ' Action 2 is written for an update and 1 for an insert, and Delete uses 3.
                     ' The result of ChangeLog.Save is not checked, so it does not change
                     ' returnProcResult.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, returnProcResult.ReturnValue, GeneralHelpers.SafeRows(changeLogItem.Data, 0)?.Field(Of String)(Fields.RENTALPERIODFULLNAME), taxreturnID, taxReturnText, 11645, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, returnProcResult.ReturnValue, GeneralHelpers.SafeRows(changeLogItem.Data, 0)?.Field(Of String)(Fields.RENTALPERIODFULLNAME), taxreturnID, taxReturnText, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()
@@ -541,7 +541,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' Create the command
-                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19893), .CommandText = returnProcResult.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyRentalPeriod), .CommandText = returnProcResult.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
 
                 cmd.ExecuteNonQuery()
@@ -551,14 +551,14 @@ Public Class API
                 Else
 
                     ' The 19893 cache-expiry record is saved only outside the web.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19893)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCapitalGainPropertyRentalPeriod)
 
                 End If
 
                 ' The log is written inside the Try after the delete has run, so an exception here
                 ' is reported as a failed delete although the row is already gone.
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, 11645, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
                 End If
 
                 returnProcResult.Finalise(secureUserName, sw0, Nothing, Nothing, Nothing, False)

@@ -91,9 +91,9 @@ Public Class API
         ReturnSet.CacheItemID = Date.Now.Ticks
         ' All three settings use the same key, 18781, so timeout, expiry and row limit come from
         ' one definition.
-        ReturnSet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18781)
-        ReturnSet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18781)
-        ReturnSet.MaxRows = RENNONOR.DataLayer.GetMaxRows(18781)
+        ReturnSet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxCharityContribution)
+        ReturnSet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxCharityContribution)
+        ReturnSet.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxCharityContribution)
 
         Dim dbConn As New Framework.Connection,
           sCmd As SqlCommand, sDA As New SqlDataAdapter, dt As New DataTable, tick As Long = Date.Now.Ticks
@@ -313,7 +313,7 @@ Public Class API
                                _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
         sCmd = New SqlCommand With {.Connection = dbConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18816),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxCharityContribution),
           .CommandText = ReturnSet.ProcName
         }
 
@@ -328,7 +328,7 @@ Public Class API
         ' Outside the web app, a save records cache expiry under 18816, the same key that supplies
         ' the timeout.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18816) '-webcacheexpiry-
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxCharityContribution) '-webcacheexpiry-
         End If
 
         ReturnSet.Finalise(Username, tick, Nothing, Nothing, Nothing, False)
@@ -350,7 +350,7 @@ Public Class API
           If TaxReturnID_c.HasValue Then
             TaxReturn = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(TaxReturnID_c, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), sl.ChangeText, ReturnSet.ReturnValue, GeneralHelpers.SafeRows(cg_changeLog.Data, 0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_c, TaxReturn, 10779, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), sl.ChangeText, ReturnSet.ReturnValue, GeneralHelpers.SafeRows(cg_changeLog.Data, 0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_c, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
         End If
         dbConn?.CloseConn() : dbConn.Dispose()
       End Try
@@ -493,20 +493,20 @@ Public Class API
                                _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
         sCmd = New SqlCommand With {.Connection = dbConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18768),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxCharityContribution),
           .CommandText = ReturnSet.ProcName
         }
 
         sCmd.Parameters.AddRange(params.ToArray)
         sCmd.ExecuteNonQuery()
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18768) '-webcacheexpiry-
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxCharityContribution) '-webcacheexpiry-
         End If
         ' This runs inside the Try after the proc has already deleted the row. An exception from
         ' ChangeLog.Save therefore lands in the Catch and marks the result unsuccessful. Nothing
         ' is logged when no row was found before the delete.
         If HasChangeLog AndAlso IsNotEmpty(cg.Data) Then
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, 10779, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
         End If
         ReturnSet.Finalise(Username, tick, Nothing, Nothing, Nothing, False)
 

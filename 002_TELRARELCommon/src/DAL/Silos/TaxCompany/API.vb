@@ -100,9 +100,9 @@ Public Class API
                 ' The id comes from the clock ticks, and it has to stay unique for CacheExists to
                 ' find the item.
                 cacheItemFound.CacheItemID = Now.Ticks
-                cacheItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18784)
-                cacheItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18784)
-                cacheItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(18784)
+                cacheItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxCompany)
+                cacheItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxCompany)
+                cacheItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxCompany)
 
                 Dim conn = New Connection
                 Dim da As New SqlDataAdapter
@@ -337,7 +337,7 @@ Public Class API
                 Dim sqlCommand As New SqlCommand
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18817)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxCompany)
                 sqlCommand.CommandText = result.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
 
@@ -354,7 +354,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry for this entity.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18817)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxCompany)
                 End If
                 result.Finalise(ext_userName, startTime, Nothing, Nothing, Nothing, False)
 
@@ -377,7 +377,7 @@ Public Class API
                     If old_taxReturnID.HasValue Then
                         old_taxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(old_taxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ext_isNew, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, master.Data.SafeRows(0)?.Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, 10782, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ext_isNew, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, master.Data.SafeRows(0)?.Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then
@@ -533,20 +533,20 @@ Public Class API
                 Dim sqlCommand As New SqlCommand
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18769)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxCompany)
                 sqlCommand.CommandText = result.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
 
                 sqlCommand.ExecuteNonQuery()
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18769)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxCompany)
                 End If
                 ' The AndAlso guard matters because taxCompanyCache stays Nothing when logChanges
                 ' is False. This runs inside the Try after ExecuteNonQuery, so an exception here
                 ' marks the result failed even though the delete has already run.
                 If logChanges AndAlso taxCompanyCache.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, 10782, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
                 End If
                 result.Finalise(ext_userName, startTime, Nothing, Nothing, Nothing, False)
 

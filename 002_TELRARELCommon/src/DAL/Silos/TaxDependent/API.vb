@@ -100,9 +100,9 @@ Namespace DAL.Silos.TaxDependent
                     ' Ticks are 100-nanosecond units. CacheExists expects this ID to be held by
                     ' exactly one entry.
                     returnCacheItem.CacheItemID = Date.Now.Ticks
-                    returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16593)
-                    returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16593)
-                    returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16593)
+                    returnCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxDependent)
+                    returnCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxDependent)
+                    returnCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxDependent)
 
                     Dim dbConnection As New Connection
                     Dim command As SqlCommand
@@ -392,7 +392,7 @@ Namespace DAL.Silos.TaxDependent
                     Dim command As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16612),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDependent),
                         .CommandText = result.ProcName
                     }
                     command.Parameters.AddRange(sqlParameters.ToArray)
@@ -409,7 +409,7 @@ Namespace DAL.Silos.TaxDependent
 
                     ' Only non-web callers record this cache-expiry stamp.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16612)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDependent)
                     End If
 
                     result.Finalise(compositeUsername, executeStart, Nothing, Nothing, Nothing, False)
@@ -441,7 +441,7 @@ Namespace DAL.Silos.TaxDependent
 
                         ' The second argument is 2 for an update and 1 for an insert. Delete
                         ' passes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changes.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newValueCacheItem.Data, 0)?.Field(Of String)(Fields.DEPENDENTFULLNAME), newTaxReturnID, newTaxReturnID_FullName, 9046, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changes.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newValueCacheItem.Data, 0)?.Field(Of String)(Fields.DEPENDENTFULLNAME), newTaxReturnID, newTaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
                     End If
                     dbConnection?.CloseConn()
                     dbConnection.Dispose()
@@ -598,7 +598,7 @@ Namespace DAL.Silos.TaxDependent
                     Dim command As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16626),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxDependent),
                         .CommandText = result.ProcName
                     }
                     command.Parameters.AddRange(sqlParameters.ToArray)
@@ -607,7 +607,7 @@ Namespace DAL.Silos.TaxDependent
 
                     ' As in Save, only non-web callers record the stamp.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16626)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxDependent)
                     End If
 
                     ' AndAlso keeps deleteCacheItem.Data from being read when logging is off and
@@ -615,7 +615,7 @@ Namespace DAL.Silos.TaxDependent
                     ' ExecuteNonQuery. An exception here is therefore reported as a failed delete,
                     ' even though the procedure has already run.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(deleteCacheItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, 9046, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, executeStart, Nothing, Nothing, Nothing, False)

@@ -97,10 +97,10 @@ Public Class API
             If cacheResult.MasterData Is Nothing Then
                 ' Ticks are 100 ns units, so IDs grow with load time.
                 cacheResult.CacheItemID = Date.Now.Ticks
-                cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16594)
+                cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
                 ' Timeout, expiry and row cap all come from the same key, 16594.
-                cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16594)
-                cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16594)
+                cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
+                cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDependentExpense)
                 Dim connection As New DAL.Framework.Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -324,7 +324,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 cmd = New SqlCommand With {
                     .Connection = connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16613),
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxDependentExpense),
                     .CommandText = ProcResult.ProcName
                 }
 
@@ -337,7 +337,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                 ' Only non-web hosts record the cache expiry for 16613, the same key used for this
                 ' command's timeout.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16613)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxDependentExpense)
 
                 ProcResult.Finalise(compositeUsername, startTick, Nothing, Nothing, Nothing, False)
 
@@ -363,7 +363,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                     ' The action code is 2 for an existing record and 1 otherwise; Delete passes
                     ' 3.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(existingRecord, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, ExpenseData.Data.SafeRows(0)?.Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, 9047, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(existingRecord, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, ExpenseData.Data.SafeRows(0)?.Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
                 End If
 
                 ' The connection is closed only after the change log is written, still inside
@@ -501,7 +501,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 cmd = New SqlCommand With {
                     .Connection = connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16627),
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxDependentExpense),
                     .CommandText = ProcResult.ProcName
                 }
 
@@ -510,12 +510,12 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
 
                 ' Only non-web hosts record the cache expiry for 16627, the same key used for this
                 ' command's timeout.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16627)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxDependentExpense)
 
                 ' AndAlso short-circuits, so ExpenseData, which is Nothing when hasChangeLog is
                 ' False, is not touched then.
                 If hasChangeLog AndAlso Helpers.GeneralHelpers.IsNotEmpty(ExpenseData.Data) Then
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, 9047, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
                 End If
 
                 ProcResult.Finalise(compositeUsername, startTick, Nothing, Nothing, Nothing, False)

@@ -93,9 +93,9 @@ Public Class API
                 ci.CacheItemID = DateTime.Now.Ticks
                 ' All three lookups here use the key 20000; Save passes 19999 and Delete passes
                 ' 20001 to the same helpers.
-                ci.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20000)
-                ci.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(20000)
-                ci.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(20000)
+                ci.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxDependentProvider)
+                ci.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxDependentProvider)
+                ci.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxDependentProvider)
 
                 Dim dbConn As New TELRAREL.Common.DAL.Framework.Connection
                 Dim sqlConnection As Microsoft.Data.SqlClient.SqlConnection
@@ -352,7 +352,7 @@ Public Class API
                     .CommandType = CommandType.StoredProcedure
                     ' Save uses its own timeout key, 19999, which is also the key passed to
                     ' DBWebCacheExpiry.Save below.
-                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19999)
+                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDependentProvider)
                     .CommandText = pr.ProcName
                 End With
 
@@ -369,7 +369,7 @@ Public Class API
                     ' The web cache expiry record is saved only when the code is not running as
                     ' the web application.
                     If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19999)
+                        TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDependentProvider)
                     End If
                 End If
 
@@ -394,7 +394,7 @@ Public Class API
                     If intTaxReturnID.HasValue Then
                         strTaxReturnFullName = TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get(intTaxReturnID, WebUID).Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), cl.ChangeText, pr.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(ciTaxDependentProviderParent.Data, 0)?.Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, 11741, WebUID, Nothing, Nothing)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), cl.ChangeText, pr.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(ciTaxDependentProviderParent.Data, 0)?.Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, Enums.DBChangeLogKey.TaxDependentProvider, WebUID, Nothing, Nothing)
                 End If
 
                 If dbConn IsNot Nothing Then
@@ -555,7 +555,7 @@ Public Class API
                     .CommandType = CommandType.StoredProcedure
                     ' Delete uses the key 20001 both for the timeout and for DBWebCacheExpiry.Save
                     ' below.
-                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20001)
+                    .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxDependentProvider)
                     .CommandText = pr.ProcName
                 End With
 
@@ -563,13 +563,13 @@ Public Class API
                 sqlComm.ExecuteNonQuery()
 
                 If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(20001)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxDependentProvider)
                 End If
 
                 ' This runs after the delete has executed but before Finalise. An exception here
                 ' is therefore reported through pr even though the row has already been removed.
                 If blnHasChangeLog AndAlso TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(ciTaxDependentProvider.Data) Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, cl.ChangeText, intTaxDependentProviderID, ciTaxDependentProvider.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, 11741, WebUID, Nothing, Nothing)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, cl.ChangeText, intTaxDependentProviderID, ciTaxDependentProvider.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, Enums.DBChangeLogKey.TaxDependentProvider, WebUID, Nothing, Nothing)
                 End If
 
                 pr.Finalise(strCompositeUserName, dblBegin, Nothing, Nothing, Nothing, False)

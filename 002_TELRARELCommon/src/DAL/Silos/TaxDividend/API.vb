@@ -91,9 +91,9 @@ Namespace DAL.Silos.TaxDividend
 					' 100-nanosecond intervals, so the ID is the fetch time, and CacheExists
 					' relies on it being unique.
 					returnCacheItem.CacheItemID = (DateTime.Now.Ticks)
-					returnCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18922)
-					returnCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18922)
-					returnCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18922)
+					returnCacheItem.QueryTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxDividend)
+					returnCacheItem.CacheExpiryMins = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxDividend)
+					returnCacheItem.MaxRows = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxDividend)
 					Dim connection As New DAL.Framework.Connection
 					'Declarations
 					Dim cmd As SqlClient.SqlCommand
@@ -293,7 +293,7 @@ Namespace DAL.Silos.TaxDividend
 				Try
 					'Open database connection and send delete command
 					If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
-					Dim cmd = New SqlClient.SqlCommand() With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18926), .CommandText = returnCacheItem.ProcName}
+					Dim cmd = New SqlClient.SqlCommand() With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxDividend), .CommandText = returnCacheItem.ProcName}
 					cmd.Parameters.AddRange(cmdParameters.ToArray)
 					' The cache-bust and change-log steps follow here, so they happen only if the
 					' delete did not throw.
@@ -302,14 +302,14 @@ Namespace DAL.Silos.TaxDividend
 					'Update the cachebust records
 					If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
 						' Cache-bust records are written only outside the web interface.
-						TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18926)
+						TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxDividend)
 					End If
 
 					' HasChangeLog True means OriginalDataSet was loaded above, so AndAlso keeps
 					' Data from being read on Nothing. If this save throws, the row is already
 					' gone but the result reports an error.
 					If HasChangeLog AndAlso TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(OriginalDataSet.Data) Then
-						TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, original_TAXDIVIDENDID, OriginalDataSet.Data.Rows(0).Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), Parent_REFID_Value, Parent_REFID_FullName, 10877, WebUID, Nothing, Nothing)
+						TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, original_TAXDIVIDENDID, OriginalDataSet.Data.Rows(0).Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), Parent_REFID_Value, Parent_REFID_FullName, Constants.Enums.DBChangeLogKey.TaxDividend, WebUID, Nothing, Nothing)
 					End If
 
 					'Update the returnCacheItem state

@@ -186,7 +186,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
           Dim cmd As New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18878), .CommandText = result.ProcName}
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxDividend_NonUS), .CommandText = result.ProcName}
           cmd.Parameters.AddRange(SPParams.ToArray)
           cmd.ExecuteNonQuery()
 
@@ -198,7 +198,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
 
           ' Only non-web callers record the cache expiry in the database.
           If RENNONOR.IsWeb = False Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18878)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxDividend_NonUS)
           End If
           result.Finalise(lastUserName, exStartTicks, updateCache:=False)
         Catch ex As SqlException
@@ -227,7 +227,7 @@ Namespace DAL.Silos.TaxDividend_NonUS
             ' if the row was gone beforehand.
             RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), cl.ChangeText, result.ReturnValue, afterData.Data.SafeRows(0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME),
                                           afterTaxReturnID, afterTaxReturnFullName,
-                                          10850, WebUID, Nothing, Nothing)
+                                          Enums.DBChangeLogKey.TaxDividend_NonUS, WebUID, Nothing, Nothing)
           End If
           If Not conn Is Nothing Then conn.CloseConn()
           conn.Dispose()

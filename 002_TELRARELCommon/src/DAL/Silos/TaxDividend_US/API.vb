@@ -201,7 +201,7 @@ Namespace DAL.Silos.TaxDividend_US
                     Dim dbCommand As New SqlCommand With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18879),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxDividend_US),
                         .CommandText = procResult.ProcName
                     }
 
@@ -218,7 +218,7 @@ Namespace DAL.Silos.TaxDividend_US
 
                     ' trigger off DBWebCacheExpiry.DateExpired for the next 'DataLayer.PollWebCache' run ...
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18879)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxDividend_US)
                     End If
 
                     procResult.Finalise(UserCompositeName, procResultStart, Nothing, Nothing, Nothing, False)
@@ -247,7 +247,7 @@ Namespace DAL.Silos.TaxDividend_US
                         End If
 
                         ' Entry type 2 is used for an existing record and 1 for a new one.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExisting, 2, 1), logging.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newDataResult.Data, 0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), LogTaxReturnID, LogTaxReturnFullName, 10851, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isExisting, 2, 1), logging.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newDataResult.Data, 0)?.Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), LogTaxReturnID, LogTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDividend_US, WebUID, Nothing, Nothing)
                     End If
 
                     If dbConnection IsNot Nothing Then dbConnection.CloseConn()

@@ -109,9 +109,9 @@ Namespace DAL.Silos.TaxEmployer
                     ' CacheExists expects that value. Two entries created in the same tick share
                     ' an ID, and CacheExists then reports False for it.
                     CacheItem.CacheItemID = DateTime.Now.Ticks
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16988)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16988)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16988)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxEmployer)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxEmployer)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxEmployer)
 
                     Dim DBObj As New Connection
                     Dim AICommand As SqlCommand
@@ -364,7 +364,7 @@ Namespace DAL.Silos.TaxEmployer
                     dbCommand = New SqlCommand
                     dbCommand.Connection = DBObj.Conn
                     dbCommand.CommandType = CommandType.StoredProcedure
-                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16989)
+                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxEmployer)
                     dbCommand.CommandText = procResult.ProcName
                     dbCommand.Parameters.AddRange(ParameterList.ToArray)
                     dbCommand.ExecuteNonQuery()
@@ -377,7 +377,7 @@ Namespace DAL.Silos.TaxEmployer
                     ' for inserts where TaxEmployerID was Nothing.
                     procResult.ReturnValue = DirectCast(dbCommand.Parameters("@TaxEmployerID").Value, Integer?)
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16989)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxEmployer)
 
                     procResult.Finalise(UserName, lSilotimestamp, Nothing, Nothing, Nothing, False)
 
@@ -401,7 +401,7 @@ Namespace DAL.Silos.TaxEmployer
                         End If
 
                         ' The action code is 2 for an update and 1 for an insert. Delete uses 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), dbChangeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(record.Data, 0)?.Field(Of String)(Fields.EMPLOYERNAME), LinkTaxReturnID, TaxReturnFullName, 9310, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), dbChangeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(record.Data, 0)?.Field(Of String)(Fields.EMPLOYERNAME), LinkTaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
                     End If
 
                     If DBObj IsNot Nothing Then DBObj.CloseConn()
@@ -569,19 +569,19 @@ Namespace DAL.Silos.TaxEmployer
                     dbCommand = New SqlCommand
                     dbCommand.Connection = DBObj.Conn
                     dbCommand.CommandType = CommandType.StoredProcedure
-                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16987)
+                    dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxEmployer)
                     dbCommand.CommandText = procResult.ProcName
                     dbCommand.Parameters.AddRange(ParameterList.ToArray)
                     dbCommand.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16987)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxEmployer)
 
                     'Save the Change Log
                     If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(dt.Data) Then
                         ' This runs inside the Try after the delete has executed, so an exception
                         ' from the change-log write reaches the catches below and is reported as a
                         ' failed result.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, 9310, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
                     End If
 
                     procResult.Finalise(UserName, lSilotimestamp, Nothing, Nothing, Nothing, False)

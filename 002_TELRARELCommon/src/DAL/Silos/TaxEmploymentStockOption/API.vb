@@ -106,9 +106,9 @@ Namespace DAL.Silos.TaxEmploymentStockOption
                     resultCacheItem.CacheItemID = Now.Ticks
                     ' Timeout, expiry and row cap are looked up on each miss, all under the same
                     ' key.
-                    resultCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18920)
-                    resultCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18920)
-                    resultCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18920)
+                    resultCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
+                    resultCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
+                    resultCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxEmploymentStockOption)
                     Dim dbConnection As New TELRAREL.Common.DAL.Framework.Connection
                     Dim command As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter
@@ -313,7 +313,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption
                     Dim command As New SqlCommand With {
                             .Connection = dbConnection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18921),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxEmploymentStockOption),
                             .CommandText = deleteResult.ProcName
                     }
                     command.Parameters.AddRange(parameterCollection.ToArray)
@@ -322,12 +322,12 @@ Namespace DAL.Silos.TaxEmploymentStockOption
 
                     ' Outside the web app, an expiry is also saved under this method's key.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18921)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxEmploymentStockOption)
                     End If
 
                     ' Save Change Log
                     If resultHasChangeLog AndAlso cacheItemResult.Data.IsNotEmpty Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogBuilder.ChangeText, TaxEmploymentStockOptionID_Original, cacheItemResult.Data.Rows(0).Field(Of String)(Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), cacheItemTaxReturnID, cacheItemTaxReturnFullName, 10878, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogBuilder.ChangeText, TaxEmploymentStockOptionID_Original, cacheItemResult.Data.Rows(0).Field(Of String)(Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), cacheItemTaxReturnID, cacheItemTaxReturnFullName, Enums.DBChangeLogKey.TaxEmploymentStockOption, WebUID, Nothing, Nothing)
                     End If
                     deleteResult.Finalise(compositeUsername, startDateTime, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlException

@@ -220,7 +220,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 					Dim cmd = New SqlCommand With {
 								.Connection = connection.Conn,
 								.CommandType = CommandType.StoredProcedure,
-								.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18897),
+								.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_US),
 								.CommandText = mResult.ProcName
 							}
 
@@ -238,7 +238,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 
 					' The expiry is saved only outside the web context.
 					If Not Common.Helpers.RENNONOR.IsWeb Then
-						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18897)
+						Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxEmploymentStockOption_US)
 					End If
 
 					mResult.Finalise(mCompositeUserName, timestamp, Nothing, Nothing, Nothing, False)
@@ -271,7 +271,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption_US
 						' This only runs after a successful save that produced changes. The saved
 						' row is read back so the log can record the entry's full name and its tax
 						' return's full name, which the caller never passes in.
-						Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsNewRecord, ChangeType.Update, ChangeType.Create), changeHelper.ChangeText, mResult.ReturnValue, Common.Helpers.GeneralHelpers.SafeRows(saveResultCacheItem.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), saveTaxReturnID, saveTaxReturnFullName, 10866, WebUID, Nothing, Nothing)
+						Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsNewRecord, ChangeType.Update, ChangeType.Create), changeHelper.ChangeText, mResult.ReturnValue, Common.Helpers.GeneralHelpers.SafeRows(saveResultCacheItem.Data, 0)?.Field(Of String)(Silos.TaxEmploymentStockOption.Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), saveTaxReturnID, saveTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxEmploymentStockOption_US, WebUID, Nothing, Nothing)
 					End If
 
 					If connection IsNot Nothing Then

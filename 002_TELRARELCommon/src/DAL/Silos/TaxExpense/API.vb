@@ -94,9 +94,9 @@ Namespace DAL.Silos.TaxExpense
           ' The current tick count is used as the cache key, so two items created within the same
           ' tick share an id.
           result.CacheItemID = Date.Now.Ticks
-          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16665)
-          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16665)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16665)
+          result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxExpense)
+          result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxExpense)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxExpense)
 
           Dim dbConnection As New Connection()
           Dim dbCommand As SqlClient.SqlCommand
@@ -303,7 +303,7 @@ Namespace DAL.Silos.TaxExpense
           dbCommand = New SqlClient.SqlCommand With {
             .Connection = dbConnection.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16668),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxExpense),
             .CommandText = result.ProcName
           }
           dbCommand.Parameters.AddRange(parameters.ToArray)
@@ -317,7 +317,7 @@ Namespace DAL.Silos.TaxExpense
           End If
           ' Outside the web host, the save is also recorded through DBWebCacheExpiry.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16668)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxExpense)
           End If
           ' We've got our data
           result.Finalise(currentUser, timeStart, Nothing, Nothing, Nothing, False)
@@ -342,7 +342,7 @@ Namespace DAL.Silos.TaxExpense
             End If
 
             ' The action code differs for update and insert, and Delete passes a third value.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, saved_Rec.Data.SafeRows(0)?.Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, 9080, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, saved_Rec.Data.SafeRows(0)?.Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
           End If
 
           If dbConnection IsNot Nothing Then dbConnection.CloseConn()
@@ -463,19 +463,19 @@ Namespace DAL.Silos.TaxExpense
           Dim dbCommand As New SqlClient.SqlCommand With {
             .Connection = dbConnection.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16660),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxExpense),
             .CommandText = result.ProcName
           }
           dbCommand.Parameters.AddRange(parameters.ToArray)
           dbCommand.ExecuteNonQuery()
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16660)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxExpense)
           End If
 
           ' The log entry is written only after ExecuteNonQuery returns without error, and only
           ' when the row was found beforehand. Unlike Save, it is written inside the Try, so a
           ' logging error is reported through Finalise.
-          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, 9080, WebUID, Nothing, Nothing)
+          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
 
           ' We've got our data
           result.Finalise(currentUser, timeStart, Nothing, Nothing, Nothing, False)

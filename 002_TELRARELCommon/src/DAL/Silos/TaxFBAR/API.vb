@@ -114,9 +114,9 @@ Public Class API
                 item.CacheItemID = DateTime.Now.Ticks
                 ' One key, 19035, selects the timeout, the cache expiry and the row cap for this
                 ' fetch. Save uses 19036 and Delete 19037.
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19035)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19035)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(19035)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxFBAR)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxFBAR)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxFBAR)
 
                 'Now we execute the proc to get the result set
                 Dim conn As New Connection
@@ -479,7 +479,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19036),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxFBAR),
                     .CommandText = result.ProcName
                 }
                 ' Parameters are bound by name to a stored procedure, so their names must match
@@ -497,7 +497,7 @@ Public Class API
                 result.ReturnValue = DirectCast(cmd.Parameters("@TaxFBARID").Value, Integer?)
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19036)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxFBAR)
                 End If
 
                 result.Finalise(compositeUserName, msStart, Nothing, Nothing, Nothing, False)
@@ -526,7 +526,7 @@ Public Class API
                     End If
                     ' Action code 2 is for an update and 1 for an insert; Delete writes 3. The
                     ' number 10984 is the same one Delete passes.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isSave, 2, 1), diffList.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newCacheItem.Data, 0)?.Field(Of String)(Fields.FBARFULLNAME), newTaxReturnID, newTaxReturnName, 10984, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isSave, 2, 1), diffList.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newCacheItem.Data, 0)?.Field(Of String)(Fields.FBARFULLNAME), newTaxReturnID, newTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()
@@ -724,7 +724,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19037),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxFBAR),
                     .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(pList.ToArray)
@@ -732,7 +732,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(19037)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxFBAR)
                 End If
 
                 ' The log entry is written inside the Try, after the delete and before Finalise.
@@ -742,7 +742,7 @@ Public Class API
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldCacheItem.Data) Then
                     ' The logged id comes from the row read earlier, not from the TaxFBARID
                     ' argument.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, 10984, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
                 End If
 
                 result.Finalise(compositeUserName, msStart, Nothing, Nothing, Nothing, False)

@@ -100,7 +100,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				' The same id goes to DBWebCacheExpiry.Save below, so keep the two in step.
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19068)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxFBAR_CalcTotals)
 				cmd.CommandText = result.ProcName
 
 				' Load parameters
@@ -112,7 +112,7 @@ Public Class API
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
 				If Not RENNONOR.IsWeb Then
-					RENNONOR.DataLayer.DBWebCacheExpiry.Save(19068)
+					RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxFBAR_CalcTotals)
 				End If
 				result.Finalise(userName, startTicks)
 			Catch sqlEx As SqlException

@@ -93,9 +93,9 @@ Namespace DAL.Silos.TaxGift
                     ' The cache item id is the load time in ticks.
                     cacheResult.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are all read with the same key.
-                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16666)
-                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16666)
-                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16666)
+                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxGift)
+                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxGift)
+                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxGift)
 
                     Dim sqlConn As New Connection
                     Dim sqlcmd As SqlCommand
@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxGift
                         .CommandType = CommandType.StoredProcedure
                         ' The same key is used for the timeout and for the web cache expiry save
                         ' below.
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20126)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift)
                         .CommandText = result.ProcName
                         .Parameters.AddRange(params.ToArray)
                     End With
@@ -323,7 +323,7 @@ Namespace DAL.Silos.TaxGift
                         result.ReturnValue = DirectCast(sqlcmd.Parameters.Item("@TaxGiftID").Value, Integer?)
                     End If
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(20126)         'for remove from web cache
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift)         'for remove from web cache
 
                     result.Finalise(compositeUsername, procStarted, Nothing, Nothing, Nothing, False)
 
@@ -351,7 +351,7 @@ Namespace DAL.Silos.TaxGift
                         End If
 
                         ' The action code is 1 for an insert and 2 for an update. Delete writes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), logHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.GiftFullName), newData_TaxReturnID, newDataDelivery, 9081, Nothing, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), logHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.GiftFullName), newData_TaxReturnID, newDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, Nothing, Nothing, Nothing)
                     End If
 
                     sqlConn?.CloseConn()
@@ -518,20 +518,20 @@ Namespace DAL.Silos.TaxGift
                     With sqlcmd
                         .Connection = sqlConn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16661)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxGift)
                         .CommandText = result.ProcName
                         .Parameters.AddRange(params.ToArray)
                     End With
 
                     sqlcmd.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16661)         'for remove from web cache
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxGift)         'for remove from web cache
 
                     ' oldItem is set only when hasChangeLog is True, and AndAlso keeps its Data
                     ' from being read otherwise. The log is written only after the delete itself
                     ' ran without an exception.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, 9081, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, procStarted, Nothing, Nothing, Nothing, False)

@@ -185,7 +185,7 @@ Public Class API
                     Throw New Exception(connX.ConnectionError)
                 End If
                 ' The same key, 18971, is also passed to DBWebCacheExpiry.Save below.
-                Dim command = New SqlCommand With {.Connection = connX.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18971), .CommandText = result.ProcName}
+                Dim command = New SqlCommand With {.Connection = connX.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_FromCorp), .CommandText = result.ProcName}
 
                 command.Parameters.AddRange(parameterList.ToArray)
                 command.ExecuteNonQuery()
@@ -199,7 +199,7 @@ Public Class API
                 End If
                 ' Only non-web callers record a cache expiry in the database.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18971)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_FromCorp)
                 End If
                 result.Finalise(CompositeUserName, startdate, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
@@ -219,7 +219,7 @@ Public Class API
                     ' The return name is looked up only when the saved row yields a TaxReturnID.
                     ' Otherwise it is logged as Nothing.
                     If _TaxReturnID.HasValue Then _TaxReturnName = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(_TaxReturnID, WebUID).Data, 0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, 10920, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.Update, Constants.Enums.ChangeType.Insert), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(oldData.Data, 0)?.Field(Of String)(TaxGift.Fields.GIFTFULLNAME), _TaxReturnID, _TaxReturnName, Constants.Enums.DBChangeLogKey.TaxGift_FromCorp, WebUID, Nothing, Nothing)
                 End If
                 connX?.CloseConn()
                 connX.Dispose()

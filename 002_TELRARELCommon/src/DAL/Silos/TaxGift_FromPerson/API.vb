@@ -212,7 +212,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 					'create command object
-					Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18972), .CommandText = procResult.ProcName}
+					Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_FromPerson), .CommandText = procResult.ProcName}
 
 					'add parameters to command
 					cmd.Parameters.AddRange(parameters.ToArray)
@@ -227,7 +227,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 					procResult.ReturnValue = DirectCast(cmd.Parameters("@TaxGiftID").Value, Integer?)
 
 					'update the dbwebcacheexpiry table only if we are not WEB based
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18972)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_FromPerson)
 
 					'finalise and return proc result
 					procResult.Finalise(compositeUserName, timer, Nothing, Nothing, Nothing, False)
@@ -252,7 +252,7 @@ Namespace DAL.Silos.TaxGift_FromPerson
 						Dim newRecord = RENNONOR.DataLayer.TaxGift.Get(procResult.ReturnValue, WebUID)
 						LKP_TaxReturnID = GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of Integer?)(Silos.TaxGift.Fields.TAXRETURNID)
 						If LKP_TaxReturnID IsNot Nothing Then LKP_TSJTypeText = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(LKP_TaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-						RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of String)(Silos.TaxGift.Fields.GIFTFULLNAME), LKP_TaxReturnID, LKP_TSJTypeText, 10921, WebUID, Nothing, Nothing)
+						RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newRecord.Data, 0)?.Field(Of String)(Silos.TaxGift.Fields.GIFTFULLNAME), LKP_TaxReturnID, LKP_TSJTypeText, Constants.Enums.DBChangeLogKey.TaxGift_FromPerson, WebUID, Nothing, Nothing)
 					End If
 
 					'make sure we close the connec

@@ -248,7 +248,7 @@ Public Class API
                         {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18973),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxGift_ToPerson),
                             .CommandText = procResult.ProcName
                         }
 
@@ -267,7 +267,7 @@ Public Class API
                 ' Expire the Database Web Cache Master
                 If Not RENNONOR.IsWeb Then
                     ' The shared web cache is expired only when the caller is not the web tier.
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18973)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxGift_ToPerson)
                 End If
 
                 procResult.Finalise(compositeUsername, startTicks)
@@ -306,7 +306,7 @@ Public Class API
                                 parentRecordName,
                                 parentTaxReturnID,
                                 parentTaxReturnName,
-                                10922,
+                                Constants.Enums.DBChangeLogKey.TaxGift_ToPerson,
                                 WebUID,
                                 Nothing,
                                 Nothing)

@@ -86,9 +86,9 @@ Public Class API
                 cachedMetaData.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row cap for reads all come from key 21416. Save uses 21417
                 ' and Delete uses 21415.
-                cachedMetaData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21416)
-                cachedMetaData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21416)
-                cachedMetaData.MaxRows = RENNONOR.DataLayer.GetMaxRows(21416)
+                cachedMetaData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
+                cachedMetaData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
+                cachedMetaData.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHomeHistory)
 
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -287,7 +287,7 @@ Public Class API
 
                 Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                                  .CommandType = CommandType.StoredProcedure,
-                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21417),
+                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxHomeHistory),
                                                                                  .CommandText = saveResult.ProcName}
 
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
@@ -302,7 +302,7 @@ Public Class API
                 ' The output value is a boxed Integer, which DirectCast unboxes to Integer?.
                 saveResult.ReturnValue = DirectCast(cmd.Parameters("@TaxHomeHistoryID").Value, Integer?)
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21417)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxHomeHistory)
 
                 saveResult.Finalise(userName, queryTimeTicks, Nothing, Nothing, Nothing, False)
 
@@ -323,7 +323,7 @@ Public Class API
                         TaxReturnFullNameLoadOnly = RENNONOR.DataLayer.TaxReturn_Simple.Get(TaxReturnIDLoadOnly, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' Action code 1 is used for an insert and 2 for an update. Delete uses 3.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), changeLogger.ChangeText, saveResult.ReturnValue, dtTaxHomeHistory.Data.SafeRows(0)?.Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, 12919, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), changeLogger.ChangeText, saveResult.ReturnValue, dtTaxHomeHistory.Data.SafeRows(0)?.Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
@@ -447,19 +447,19 @@ Public Class API
 
                 Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                                                  .CommandType = CommandType.StoredProcedure,
-                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21415),
+                                                                                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxHomeHistory),
                                                                                  .CommandText = deleteResult.ProcName}
 
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(21415)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxHomeHistory)
 
                 ' AndAlso matters here: dsTaxHomeHistory is Nothing when change logging is off.
                 ' The log is written inside the Try after the proc has run, so an error here
                 ' finalises the result as failed even though the delete already completed.
                 If hasChangeLog AndAlso dsTaxHomeHistory.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, 12919, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
                 End If
 
                 deleteResult.Finalise(userName, queryTimeTicks, Nothing, Nothing, Nothing, False)

@@ -121,9 +121,9 @@ Public Class API
                result.CacheItemID = Date.Now.Ticks
                ' The same key, 16598, selects the timeout, expiry and row cap, so all three stay
                ' in step for this proc.
-               result.QueryTimeout = DataLayer.GetQueryTimeout(16598)
-               result.CacheExpiryMins = DataLayer.GetCacheExpiryMins(16598)
-               result.MaxRows = DataLayer.GetMaxRows(16598)
+               result.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxHousehold)
+               result.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxHousehold)
+               result.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxHousehold)
                Dim cn As New Connection
                Dim da As New SqlDataAdapter
                Dim dt As New DataTable
@@ -336,7 +336,7 @@ Public Class API
 
                .Connection = cn.Conn
                .CommandType = CommandType.StoredProcedure
-               .CommandTimeout = DataLayer.GetQueryTimeout(16617)
+               .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxHousehold)
                .CommandText = result.ProcName
 
                .Parameters.AddRange(params.ToArray)
@@ -349,7 +349,7 @@ Public Class API
                result.ReturnValue = DirectCast(.Parameters("@TaxHouseholdID").Value, Integer?)
 
                'Because this proc has succeeded it means any cached versions we have are now out of date. So we need to expire the cache for this proc for ALL users
-               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(16617)
+               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxHousehold)
 
             End With
 
@@ -367,7 +367,7 @@ Public Class API
                Dim c As CacheItem = DataLayer.TaxHousehold.Get(result.ReturnValue, WebUID)
                p_TaxReturnID = c.Data.SafeRows(0)?.Field(Of Integer?)(TaxHousehold.Fields.TAXRETURNID)
                If p_TaxReturnID.HasValue Then p_Label_TaxReturn = DataLayer.TaxReturn_Simple.Get(p_TaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-               DataLayer.ChangeLog.Save(Nothing, If(isSend, ChangeLogAction.Edit, ChangeLogAction.Add), cl.ChangeText, result.ReturnValue, c.Data.SafeRows(0)?.Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, 9051, WebUID, Nothing, Nothing)
+               DataLayer.ChangeLog.Save(Nothing, If(isSend, ChangeLogAction.Edit, ChangeLogAction.Add), cl.ChangeText, result.ReturnValue, c.Data.SafeRows(0)?.Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, Constants.Enums.DBChangeLogKey.TaxHousehold, WebUID, Nothing, Nothing)
             End If
             cn?.CloseConn()
             cn.Dispose()
@@ -506,19 +506,19 @@ Public Class API
 
                .Connection = cn.Conn
                .CommandType = CommandType.StoredProcedure
-               .CommandTimeout = DataLayer.GetQueryTimeout(16631)
+               .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxHousehold)
                .CommandText = result.ProcName
 
                .Parameters.AddRange(params.ToArray)
                .ExecuteNonQuery()
 
                'Because this proc has succeeded it means any cached versions we have are now out of date. So we need to expire the cache for this proc for ALL users
-               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(16631)
+               If Not IsWeb Then DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxHousehold)
 
                ' The entry is written only after the proc ran without throwing, and only when a
                ' row was found beforehand.
                If useChangeLog AndAlso GeneralHelpers.IsNotEmpty(i.Data) Then
-                  DataLayer.ChangeLog.Save(Nothing, ChangeLogAction.Delete, cl.ChangeText, p_TaxHouseholdID, i.Data.Rows(0).Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, 9051, WebUID, Nothing, Nothing)
+                  DataLayer.ChangeLog.Save(Nothing, ChangeLogAction.Delete, cl.ChangeText, p_TaxHouseholdID, i.Data.Rows(0).Field(Of String)(TaxHousehold.Fields.COMPOSITERELATIONSHIPTEXT), p_TaxReturnID, p_Label_TaxReturn, Constants.Enums.DBChangeLogKey.TaxHousehold, WebUID, Nothing, Nothing)
                End If
 
             End With

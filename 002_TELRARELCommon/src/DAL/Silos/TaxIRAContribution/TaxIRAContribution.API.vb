@@ -76,9 +76,9 @@ Namespace DAL.Silos.TaxIRAContribution
 					' return False for it.
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, cache lifetime and row cap all come from the same settings key.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18790)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18790)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18790)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxIRAContribution)
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlClient.SqlCommand
 					Dim da As New SqlClient.SqlDataAdapter
@@ -266,7 +266,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					Dim cmd As New SqlClient.SqlCommand With {
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18819),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxIRAContribution),
 					.CommandText = result.ProcName
 				}
 					cmd.Parameters.AddRange(params.ToArray())
@@ -282,7 +282,7 @@ Namespace DAL.Silos.TaxIRAContribution
 
 					' Outside the web app, the web cache expiry for this object is stamped after
 					' each save.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18819)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxIRAContribution)
 
 					result.Finalise(compositeUserName, executionStart)
 				Catch sqlEx As SqlClient.SqlException
@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					result.ReturnValue,
 					newData.Data.SafeRows(0)?.Field(Of String)(Fields.CONTRIBUTIONFULLNAME),
 					parentTaxReturnID, parentTaxReturnFullName,
-					10788, WebUID, Nothing, Nothing)
+					Constants.Enums.DBChangeLogKey.TaxIRAContribution, WebUID, Nothing, Nothing)
 					End If
 					If conn IsNot Nothing Then conn.CloseConn()
 					conn.Dispose()
@@ -422,14 +422,14 @@ Namespace DAL.Silos.TaxIRAContribution
 					Dim cmd As New SqlClient.SqlCommand With {
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18771),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxIRAContribution),
 					.CommandText = result.ProcName
 				}
 					cmd.Parameters.AddRange(params.ToArray())
 
 					cmd.ExecuteNonQuery()
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18771)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxIRAContribution)
 
 					' The log entry needs the original row, so nothing is logged when the id did
 					' not exist. This runs inside the Try, so a failure in the log save is
@@ -437,7 +437,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					If hasChangeLog AndAlso originalData.Data.IsNotEmpty Then
 						RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, originaloldTaxIRAContributionID,
 				   originalData.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME),
-					parentTaxReturnID, parentTaxReturnFullName, 10788, WebUID, Nothing, Nothing)
+					parentTaxReturnID, parentTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxIRAContribution, WebUID, Nothing, Nothing)
 					End If
 
 					result.Finalise(compositeUserName, executionStart)

@@ -93,9 +93,9 @@ Namespace DAL.Silos.TaxInterest
                     item.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, expiry and row limit are all read under 18919. Change them
                     ' together.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18919)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18919)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18919)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxInterest)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxInterest)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxInterest)
 
                     Dim connection As New Connection
                     Dim command As SqlCommand
@@ -316,7 +316,7 @@ Namespace DAL.Silos.TaxInterest
                     command = New SqlCommand With {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20125),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxInterest),
                             .CommandText = item.ProcName
                         }
 
@@ -336,7 +336,7 @@ Namespace DAL.Silos.TaxInterest
 
                     ' The cache expiry is recorded only outside the web context.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(20125)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxInterest)
                     End If
 
                     item.Finalise(CompositeUserName, startTicks)
@@ -380,7 +380,7 @@ Namespace DAL.Silos.TaxInterest
                                                              ItemName:=savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXINTERESTFULLNAME),
                                                              ParentItemID:=SaveRelatedlTaxReturnID,
                                                              ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                             ProcRootID:=10879)
+                                                             ProcRootID:=Enums.DBChangeLogKey.TaxInterest)
                             End If
                         End If
                     End If
@@ -563,14 +563,14 @@ Namespace DAL.Silos.TaxInterest
                     command = New SqlCommand With {
                             .Connection = connection.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18925),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxInterest),
                             .CommandText = item.ProcName
                         }
 
                     command.Parameters.AddRange(Parameters.ToArray())
                     command.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18925)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxInterest)
 
                     ' An exception thrown while writing the change log lands in the Catch blocks
                     ' below, so the result reports failure although the delete has already been
@@ -585,7 +585,7 @@ Namespace DAL.Silos.TaxInterest
                                                          ItemName:=existingItem.Data.Rows(0).Field(Of String)(Fields.TAXINTERESTFULLNAME),
                                                          ParentItemID:=SaveRelatedlTaxReturnID,
                                                          ParentItemName:=SaveRelatedlTaxReturnTaxReturnFullName,
-                                                         ProcRootID:=10879, WebUID:=WebUID)
+                                                         ProcRootID:=Enums.DBChangeLogKey.TaxInterest, WebUID:=WebUID)
                         End If
                     End If
 

@@ -175,7 +175,7 @@ Public Class API
                 Dim _SqlCommand As New SqlCommand With {
                   .Connection = _Connection.Conn,
                   .CommandType = CommandType.StoredProcedure,
-                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18889),
+                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxInterest_NonUS),
                   .CommandText = _BlResult.ProcName
                 }
                 _SqlCommand.Parameters.AddRange(_SqlParameters.ToArray)
@@ -186,7 +186,7 @@ Public Class API
                 _BlResult.ReturnValue = DirectCast(_SqlCommand.Parameters("@TaxInterestID").Value, Integer?)
                 ' Only a non-web process records the expiry, under the same id used for the
                 ' timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18889)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxInterest_NonUS)
                 _BlResult.Finalise(_CompositeUserName, _ProcStartTicks, Nothing, Nothing, Nothing, False)
             Catch _SqlException As SqlException
                 ' This Catch must stay ahead of the general one. SqlException derives from
@@ -212,7 +212,7 @@ Public Class API
                     End If
                     ' The history entry only needs the save to have succeeded. _BlResult keeps the
                     ' save's outcome whatever this call returns.
-                    Call RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_StateChange, 2, 1), _ChangeLogHelper.ChangeText, _BlResult.ReturnValue, _CurrentCache.Data.SafeRows(0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), _TaxReturnID, _TaxReturnFullName, 10859, WebUID, Nothing, Nothing)
+                    Call RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_StateChange, 2, 1), _ChangeLogHelper.ChangeText, _BlResult.ReturnValue, _CurrentCache.Data.SafeRows(0)?.Field(Of String)(TaxInterest.Fields.TAXINTERESTFULLNAME), _TaxReturnID, _TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxInterest_NonUS, WebUID, Nothing, Nothing)
                 End If
                 If _Connection IsNot Nothing Then _Connection.CloseConn()
                 _Connection.Dispose()

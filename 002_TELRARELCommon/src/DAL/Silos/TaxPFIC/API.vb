@@ -130,9 +130,9 @@ Namespace DAL.Silos.TaxPFIC
                     ' then returns False for it.
                     cci.CacheItemID = Date.Now.Ticks
                     ' The timeout, cache lifetime and row cap all come from the same key, 19046.
-                    cci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19046)
-                    cci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19046)
-                    cci.MaxRows = RENNONOR.DataLayer.GetMaxRows(19046)
+                    cci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxPFIC)
+                    cci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxPFIC)
+                    cci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxPFIC)
 
                     Dim sqlCon As New Connection
                     Dim sqlCom As SqlCommand
@@ -703,7 +703,7 @@ Namespace DAL.Silos.TaxPFIC
                     sqlCom = New SqlCommand With {
                         .Connection = sqlCon.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19047),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxPFIC),
                         .CommandText = prResult.ProcName
                     }
                     sqlCom.Parameters.AddRange(lpSQLParameters.ToArray)
@@ -723,7 +723,7 @@ Namespace DAL.Silos.TaxPFIC
                     ' The web cache expiry is recorded only when not running in the web
                     ' application.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(19047)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxPFIC)
                     End If
 
                     prResult.Finalise(compositeUsername, startDT, Nothing, Nothing, Nothing, False)
@@ -759,7 +759,7 @@ Namespace DAL.Silos.TaxPFIC
                                                           GeneralHelpers.SafeRows(previousCCI.Data, 0)?.Field(Of String)(Fields.TAXPFICFULLNAME),
                                                           compared_TaxReturnID,
                                                           compared_TaxReturn_Desc,
-                                                          10992,
+                                                          Enums.DBChangeLogKey.TaxPFIC,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)
@@ -1204,7 +1204,7 @@ Namespace DAL.Silos.TaxPFIC
                     Dim sqlCom As New SqlCommand With {
                         .Connection = sqlCon.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19045),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxPFIC),
                         .CommandText = prResult.ProcName
                     }
 
@@ -1213,7 +1213,7 @@ Namespace DAL.Silos.TaxPFIC
                     sqlCom.ExecuteNonQuery()
 
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(19045)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxPFIC)
                     End If
 
                     ' The log entry is written inside the Try, after ExecuteNonQuery has returned
@@ -1230,7 +1230,7 @@ Namespace DAL.Silos.TaxPFIC
                                                           compareTaxPFIC.Data.Rows(0).Field(Of String)(Fields.TAXPFICFULLNAME),
                                                           compared_TaxReturnID,
                                                           compared_TaxReturn_Desc,
-                                                          10992,
+                                                          Enums.DBChangeLogKey.TaxPFIC,
                                                           WebUID,
                                                           Nothing,
                                                           Nothing)

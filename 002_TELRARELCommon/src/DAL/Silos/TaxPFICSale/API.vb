@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxPFICSale
                     ' The tick count becomes the cache ID. CacheExists requires exactly one item
                     ' with that ID.
                     result.CacheItemID = DateTime.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19051)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19051)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(19051)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPFICSale)
                     Dim Connection As New Framework.Connection
                     Dim Command As SqlCommand
                     Dim DataAdapter As New SqlDataAdapter
@@ -273,14 +273,14 @@ Namespace DAL.Silos.TaxPFICSale
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19054), .CommandText = ProcResult.ProcName}
+                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPFICSale), .CommandText = ProcResult.ProcName}
                     Command.Parameters.AddRange(Parameters.ToArray)
                     Command.ExecuteNonQuery()
                     ' The procedure has already run by this point. The exception only marks the
                     ' result as failed.
                     If Command.Parameters("@TaxPFICSaleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxPFICSaleID")
                     ProcResult.ReturnValue = Command.Parameters("@TaxPFICSaleID").Value
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19054)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPFICSale)
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, ex, False)
@@ -298,7 +298,7 @@ Namespace DAL.Silos.TaxPFICSale
                         Dim cacheItem2 = RENNONOR.DataLayer.TaxPFICSale.Get(ProcResult.ReturnValue, WebUID)
                         DBTaxReturnID = cacheItem2.Data.SafeRows(0)?.Field(Of Integer?)(Fields.TAXRETURNID)
                         If DBTaxReturnID.HasValue Then DBTaxReturnEntityName = RENNONOR.DataLayer.TaxReturn_Simple.Get(DBTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Inserting, 2, 1), CH.ChangeText, ProcResult.ReturnValue, cacheItem2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, 10995, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Inserting, 2, 1), CH.ChangeText, ProcResult.ReturnValue, cacheItem2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
                     End If
                     If Connection IsNot Nothing Then Connection.CloseConn()
                     Connection.Dispose()
@@ -416,15 +416,15 @@ Namespace DAL.Silos.TaxPFICSale
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19048), .CommandText = ProcResult.ProcName}
+                    Dim Command As New SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPFICSale), .CommandText = ProcResult.ProcName}
                     Command.Parameters.AddRange(Parameters.ToArray)
                     Command.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19048)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxPFICSale)
                     ' Here the log is written inside the Try after the delete. A failure while
                     ' logging is reported as a failed result even though the row is already gone.
                     ' Action 3 is logged whenever a stored row was found, whether or not
                     ' CH.HasChanges.
-                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, 10995, WebUID, Nothing, Nothing)
+                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, ex, False)

@@ -141,7 +141,7 @@ Public Class API
         command.Connection = conn.Conn
         command.CommandType = CommandType.StoredProcedure
         ' 19067 is used here and in DBWebCacheExpiry.Save, so keep both in step.
-        command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19067)
+        command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxPFIC_CalcTotals)
         command.CommandText = processResult.ProcName
         command.Parameters.AddRange(params.ToArray)
 
@@ -156,7 +156,7 @@ Public Class API
         'Set the max web change date/time
         If Not RENNONOR.IsWeb Then
           ' Only non-web callers record the web cache change time.
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(19067)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxPFIC_CalcTotals)
         End If
 
         'Output message and responsible user

@@ -97,9 +97,9 @@ Public Class API
                 ' This tick value is also the key that CacheExists looks up.
                 item.CacheItemID = DateTime.Now.Ticks 'set this Id so we know it originated from this cache (for linq operations)
 
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16667)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16667)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16667)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxPayment)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxPayment)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxPayment)
 
                 ' start is taken before the connection opens and is passed to every Finalise
                 ' below.
@@ -296,7 +296,7 @@ Public Class API
 
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
-                cmd = New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19271), .CommandText = proc.ProcName}
+                cmd = New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment), .CommandText = proc.ProcName}
                 cmd.Parameters.AddRange(params.ToArray())
                 cmd.ExecuteNonQuery()
                 ' A DBNull in the InputOutput key means the procedure produced no id. Throwing
@@ -305,7 +305,7 @@ Public Class API
                 proc.ReturnValue = CType(cmd.Parameters("@TaxPaymentID").Value, Integer?)
                 ' Only non-web callers record a cache expiry, using the same key as the timeout
                 ' lookup.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19271)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment)
 
                 proc.Finalise(UID, start, Nothing, Nothing, Nothing)
 
@@ -339,7 +339,7 @@ Public Class API
                         End If
 
                         ' The action code is 2 for an update and 1 for an insert. Delete writes 3.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), helper.ChangeText, proc.ReturnValue, item.Data.SafeRows(0)?.Field(Of String)(TaxPayment.Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, 9082)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(blnIsUpdate, 2, 1), helper.ChangeText, proc.ReturnValue, item.Data.SafeRows(0)?.Field(Of String)(TaxPayment.Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment)
 
                     End If
 
@@ -492,19 +492,19 @@ Public Class API
 
             Try
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
-                Dim cmd As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16662), .CommandText = proc.ProcName}
+                Dim cmd As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxPayment), .CommandText = proc.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray())
                 cmd.ExecuteNonQuery()
 
                 'cache expiry
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16662)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxPayment)
 
                 'change log
                 If blnHasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
                     ' Written only after ExecuteNonQuery returns, so a failed delete leaves no log
                     ' entry.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, 9082, WebUID)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment, WebUID)
                 End If
 
                 proc.Finalise(UID, start)

@@ -155,7 +155,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                         Throw New Exception(connection.ConnectionError)
                     End If
 
-                    Dim command As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18968), .CommandText = result.ProcName}
+                    Dim command As New SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_IRS), .CommandText = result.ProcName}
                     command.Parameters.AddRange(parameters.ToArray)
 
                     command.ExecuteNonQuery()
@@ -168,7 +168,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                     ' A boxed Integer unboxes directly to Integer?.
                     result.ReturnValue = DirectCast(command.Parameters("@TaxPaymentID").Value, Integer?)
                     If RENNONOR.IsWeb = False Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18968)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_IRS)
                     End If
                     result.Finalise(userLoginName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlExc As SqlException
@@ -193,7 +193,7 @@ Namespace DAL.Silos.TaxPayment_IRS
                                 ' The action is 2 for an update and 1 for an insert. The log entry
                                 ' is written only for a successful save that changed at least one
                                 ' compared field.
-                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(currentRecord.Data, 0)?.Field(Of String)(DAL.Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), savedTaxReturnID, currentTaxReturnFullname, 10917, WebUID, Nothing, Nothing)
+                                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(currentRecord.Data, 0)?.Field(Of String)(DAL.Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), savedTaxReturnID, currentTaxReturnFullname, Constants.Enums.DBChangeLogKey.TaxPayment_IRS, WebUID, Nothing, Nothing)
                             End If
                         End If
                     End If

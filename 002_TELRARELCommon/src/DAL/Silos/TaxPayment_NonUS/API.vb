@@ -175,7 +175,7 @@ Public Class API
                 Dim sqlComm As New SqlClient.SqlCommand
                 sqlComm.Connection = conn.Conn
                 sqlComm.CommandType = CommandType.StoredProcedure
-                sqlComm.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18970)
+                sqlComm.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_NonUS)
                 sqlComm.CommandText = procRes.ProcName
 
                 sqlComm.Parameters.AddRange(params.ToArray())
@@ -192,7 +192,7 @@ Public Class API
 
                 ' Web cache expiry is saved only when not running as web.
                 If Not Helpers.RENNONOR.IsWeb Then
-                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18970)
+                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_NonUS)
                 End If
 
                 procRes.Finalise(err, begin, Nothing, Nothing, Nothing, False)
@@ -214,7 +214,7 @@ Public Class API
                     End If
 
                     ' The action code is 2 for an update and 1 for an insert.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procRes.ReturnValue, res.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), _ReturnConcatenated, _CompanyName, 10918, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procRes.ReturnValue, res.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), _ReturnConcatenated, _CompanyName, Constants.Enums.DBChangeLogKey.TaxPayment_NonUS, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

@@ -230,7 +230,7 @@ Public Class API
           dbCmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18969),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxPayment_USState),
             .CommandText = result.ProcName
           }
 
@@ -252,7 +252,7 @@ Public Class API
 
           ' The cache expiry record is written only when not running under the web host.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18969)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxPayment_USState)
           End If
 
           result.Finalise(UserFullName, ExecutionTicks, Nothing, Nothing, Nothing, False)
@@ -280,7 +280,7 @@ Public Class API
             If SavedTaxReturnID.HasValue Then
               OLDTaxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(SavedTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, ChangeLogActivityType.Edit, ChangeLogActivityType.Add), ChangeLogHelper.ChangeText, result.ReturnValue, cacheSavedTaxPayment.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), SavedTaxReturnID, OLDTaxReturnFullName, 10919, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, ChangeLogActivityType.Edit, ChangeLogActivityType.Add), ChangeLogHelper.ChangeText, result.ReturnValue, cacheSavedTaxPayment.Data.SafeRows(0)?.Field(Of String)(Silos.TaxPayment.Fields.TAXPAYMENTFULLNAME), SavedTaxReturnID, OLDTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxPayment_USState, WebUID, Nothing, Nothing)
           End If
 
           If conn IsNot Nothing Then conn.CloseConn()

@@ -112,9 +112,9 @@ Namespace DAL.Silos.TaxProperty
           ' carries a given ID.
           CacheItem.CacheItemID = Date.Now.Ticks
           ' All three settings are read with the same key, so change them together.
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16601)
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16601)
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16601)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxProperty)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxProperty)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxProperty)
 
           Dim cn As New Connection   'define here so we can finally this in all instances
           Dim cmd As SqlCommand
@@ -475,7 +475,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           {
             .Connection = cn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16638),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxProperty),
             .CommandText = ProcResult.ProcName
           }
 
@@ -498,7 +498,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           ' The cache-expiry record is written only outside the web host, and uses the same key as
           ' the timeout above.
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16638)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxProperty)
           End If
 
           ProcResult.Finalise(CompositeUserName, started, Nothing, Nothing, Nothing, False)
@@ -531,7 +531,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
               ChangeTaxReturnFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(changeTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
             End If
             ' ChangeTaxReturnFullName stays Nothing when the saved row has no tax return ID.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ChangeLogAdd, 2, 1), changelog.ChangeText, ProcResult.ReturnValue, SavedInstanceResult.Data.SafeRows(0)?.Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, ChangeTaxReturnFullName, 9054, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(ChangeLogAdd, 2, 1), changelog.ChangeText, ProcResult.ReturnValue, SavedInstanceResult.Data.SafeRows(0)?.Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, ChangeTaxReturnFullName, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
           End If
 
           If cn IsNot Nothing Then
@@ -764,7 +764,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           {
             .Connection = cn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16634),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxProperty),
             .CommandText = ProcResult.ProcName
           }
 
@@ -774,13 +774,13 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           If Not RENNONOR.IsWeb Then
             ' The cache-expiry record is written only outside the web host, and uses the same key
             ' as the timeout above.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16634)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxProperty)
           End If
 
           'Insert ChangeLog
           If ChangeLogYN AndAlso
              ChangeLogResult.Data.IsNotEmpty Then
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, 9054, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
           End If
 
           ProcResult.Finalise(CompositeUserName, started, Nothing, Nothing, Nothing, False)

@@ -129,9 +129,9 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     ' CacheItemID is the key that CacheExists looks up.
                     cachedItem.CacheItemID = DateTime.Now.Ticks
                     ' The same key selects the timeout, expiry and row cap for this read.
-                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19880)
-                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19880)
-                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19880)
+                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxPropertyImprovement)
+                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxPropertyImprovement)
+                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxPropertyImprovement)
 
                     Dim openConnection = New Connection()
 
@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     Dim cmd = New SqlCommand() With {
                         .Connection = openConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19881),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxPropertyImprovement),
                         .CommandText = procOutcome.ProcName
                     }
 
@@ -385,7 +385,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     procOutcome.ReturnValue = cmd.Parameters("@TaxPropertyImprovementID").Value
 
                     ' The expiry record is saved only outside the web host.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19881)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxPropertyImprovement)
 
                     procOutcome.Finalise(userName, queryStartTicks, Nothing, Nothing, Nothing, False)
 
@@ -406,7 +406,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                         Dim taxReturnID As Integer? = savedImprovement.Data.SafeRows(0)?.Field(Of Integer?)(Fields.TAXRETURNID)
                         Dim taxReturnName As String = Nothing
                         If taxReturnID.HasValue Then taxReturnName = RENNONOR.DataLayer.TaxReturn_Simple.[Get](taxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdating, 2, 1), changeLog.ChangeText, procOutcome.ReturnValue, savedImprovement.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), taxReturnID, taxReturnName, 11633, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdating, 2, 1), changeLog.ChangeText, procOutcome.ReturnValue, savedImprovement.Data.SafeRows(0)?.Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), taxReturnID, taxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
                     End If
                     If openConnection IsNot Nothing Then
                         openConnection.CloseConn()
@@ -546,7 +546,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     Dim cmd = New SqlCommand() With {
                                 .Connection = openConnection.Conn,
                                 .CommandType = CommandType.StoredProcedure,
-                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19875),
+                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxPropertyImprovement),
                                 .CommandText = procOutcome.ProcName
                     }
 
@@ -554,13 +554,13 @@ Namespace DAL.Silos.TaxPropertyImprovement
 
                     cmd.ExecuteNonQuery()
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19875)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxPropertyImprovement)
 
                     ' The log is written inside the Try, after the delete has run. An exception
                     ' from ChangeLog.Save therefore marks the outcome as failed even though the
                     ' row is gone.
                     If audit AndAlso GeneralHelpers.IsNotEmpty(currentData.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, 11633, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
                     End If
 
                     procOutcome.Finalise(userName, queryStartTicks, Nothing, Nothing, Nothing, False)

@@ -104,7 +104,7 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 					With cmd
 						.Connection = dbConn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19131)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturnComplexity_Refresh)
 						.CommandText = procStatus.ProcName
 						.Parameters.AddRange(parameters.ToArray())
 
@@ -113,7 +113,7 @@ Namespace DAL.Silos.TaxReturnComplexity_Refresh
 					End With
 
 					' Reached only when execution succeeds. Web callers skip this save.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19131)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturnComplexity_Refresh)
 					procStatus.Finalise(composite_username, start_ts, Nothing, Nothing, Nothing, False)
 
 				Catch ex As Microsoft.Data.SqlClient.SqlException

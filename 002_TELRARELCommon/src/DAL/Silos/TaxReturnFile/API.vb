@@ -110,9 +110,9 @@ Public Class API
 
                 ' The same key is used for the timeout, the expiry and the row limit, so they must
                 ' stay in step.
-                newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16747)
-                newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16747)
-                newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(16747)
+                newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
+                newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
+                newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturnFile)
 
                 Dim newConnection As New Framework.Connection, da As New SqlClient.SqlDataAdapter
                 Dim cmd As SqlClient.SqlCommand
@@ -317,7 +317,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand With {
                     .Connection = newConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16749),
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturnFile),
                     .CommandText = newItem.ProcName
                     }
                 cmd.Parameters.AddRange(pList.ToArray)
@@ -338,7 +338,7 @@ Public Class API
                 End If
 
                 If Not Common.Helpers.RENNONOR.IsWeb Then
-                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16749)
+                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturnFile)
                 End If
 
                 newItem.Finalise(UID, stopwatchStarted)
@@ -366,7 +366,7 @@ Public Class API
                         original_TaxReturnSubType = Common.Helpers.RENNONOR.DataLayer.TaxReturn_Simple.Get(original_TaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                     End If
                     ' 1 marks an insert and 2 an update. Delete uses 3.
-                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Insert, 1, 2), changeLog.ChangeText, newItem.ReturnValue, newRow.Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, 9147, WebUID, FileRefID, Nothing)
+                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Insert, 1, 2), changeLog.ChangeText, newItem.ReturnValue, newRow.Data.SafeRows(0)?.Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, FileRefID, Nothing)
                 End If
 
                 ' Closed only after the change-log writes in this block.
@@ -493,14 +493,14 @@ Public Class API
                 Dim cmd As New SqlClient.SqlCommand With {
                     .Connection = newConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16746),
+                    .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxReturnFile),
                     .CommandText = newItem.ProcName
                 }
                 cmd.Parameters.AddRange(pList.ToArray)
                 cmd.ExecuteNonQuery()
 
                 If Not Common.Helpers.RENNONOR.IsWeb Then
-                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16746)
+                    Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxReturnFile)
                 End If
 
                 ' Inside the Try, after the procedure has run, so a failure while logging
@@ -508,7 +508,7 @@ Public Class API
                 If HasChangeLog AndAlso Common.Helpers.GeneralHelpers.IsNotEmpty(existingRow.Data) Then
                     ' 3 marks a delete. The row captured before deletion supplies the display
                     ' name.
-                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, 9147, WebUID, original_FileRefID_, Nothing)
+                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, original_FileRefID_, Nothing)
                 End If
 
                 newItem.Finalise(UID, stopwatchStarted)

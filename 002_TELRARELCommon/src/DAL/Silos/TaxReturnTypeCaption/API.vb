@@ -74,7 +74,7 @@ Public Class API
         Dim cmd As New SqlClient.SqlCommand
         cmd.Connection = Connection.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17153)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnTypeCaption)
         cmd.CommandText = objProcResult.ProcName
         cmd.Parameters.AddRange(Params.ToArray)
 
@@ -88,7 +88,7 @@ Public Class API
         End If
 
         ' Only non-web callers record this expiry.
-        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17153)
+        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnTypeCaption)
 
         objProcResult.Finalise(RecordDescForEventLog, startTicksCondition)
 
@@ -145,13 +145,13 @@ Public Class API
         Dim cmd As New SqlClient.SqlCommand
         cmd.Connection = Connection.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17154)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxReturnTypeCaption)
         cmd.CommandText = objProcResult.ProcName
         cmd.Parameters.AddRange(Params.ToArray)
 
         cmd.ExecuteNonQuery()
 
-        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17154)
+        If Not (RENNONOR.IsWeb) Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxReturnTypeCaption)
 
         objProcResult.Finalise(RecordDescForEventLog, startTicksCondition)
 

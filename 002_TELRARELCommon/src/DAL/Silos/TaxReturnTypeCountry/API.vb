@@ -66,7 +66,7 @@ Public Class API
                 dbCommand = New SqlCommand With {
                     .Connection = dbFramework.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17166),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturnTypeCountry),
                     .CommandText = result.ProcName
                 }
                 dbCommand.Parameters.AddRange(params.ToArray)
@@ -79,7 +79,7 @@ Public Class API
 
                 ' Web-cache expiry is recorded only when IsWeb is False, under the same setting
                 ' key as the timeout.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17166)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnTypeCountry)
                 result.Finalise(strSecureName, startTicks,,,, False)
 
             Catch ex As SqlException

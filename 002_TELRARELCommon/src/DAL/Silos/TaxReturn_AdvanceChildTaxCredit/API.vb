@@ -101,9 +101,9 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
 
                     ' Found no cache record so create one and load
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18793)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18793)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18793)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_AdvanceChildTaxCredit)
 
                     Dim connection As New Framework.Connection()
                     Dim cmd As SqlCommand
@@ -304,7 +304,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                     command = New SqlCommand() With {
                         .Connection = connection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18820),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_AdvanceChildTaxCredit),
                         .CommandText = result.ProcName
                     }
 
@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
 
                     ' Only non-web clients record a cache expiry for this data.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18820)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_AdvanceChildTaxCredit)
                     End If
 
                     result.Finalise(currentUserName, startTime)
@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxReturn_AdvanceChildTaxCredit
                     ' is written only for a successful save with actual changes.
                     If hasChangeLog AndAlso result.Success AndAlso changeLog.HasChanges Then
                         Dim TestResult As CacheItem = RENNONOR.DataLayer.TaxReturn_AdvanceChildTaxCredit.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isNew, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TestResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TestTaxReturnID, TestUsername, 10791, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isNew, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(TestResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), TestTaxReturnID, TestUsername, Constants.Enums.DBChangeLogKey.TaxReturn_AdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                     End If
 
 

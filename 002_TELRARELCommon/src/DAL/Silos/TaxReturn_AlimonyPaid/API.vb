@@ -94,11 +94,11 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                         .CacheItemID = Date.Now.Ticks
                         ' Timeout, expiry and max rows for the read all come from ID 18952. The
                         ' save's timeout and expiry record use 18951.
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18952)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18952)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
 
                         'Go invoke the db data proc ...
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(18952)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_AlimonyPaid)
                         ' These are created only inside the load branch, so a cache hit opens no
                         ' connection.
                         Dim dAl As New Connection 'This used for sql data access
@@ -279,7 +279,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
 
                     'Create the Sql command
                     Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand() With {.Connection = dAl.Conn, .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18951), .CommandText = procResult.ProcName}
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_AlimonyPaid), .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
 
                     'Execute the proc which is expected to return a write
@@ -291,7 +291,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18951)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_AlimonyPaid)
 
                     procResult.Finalise(UserName, dtStart, Nothing, Nothing, Nothing, False)
 
@@ -305,7 +305,7 @@ Namespace DAL.Silos.TaxReturn_AlimonyPaid
                     'Add change log
                     If HasChangeLog AndAlso procResult.Success AndAlso ch.HasChanges Then
                         Dim newData = RENNONOR.DataLayer.TaxReturn_AlimonyPaid.Get(procResult.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), ch.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ExistingClientID, ExistingClientName, 10902, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 2, 1), ch.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ExistingClientID, ExistingClientName, Enums.DBChangeLogKey.TaxReturn_AlimonyPaid, WebUID, Nothing, Nothing)
                     End If
                     dAl?.CloseConn()
                     dAl.Dispose()

@@ -121,9 +121,9 @@ Public Class API
                 [Get].CacheItemID = DateTime.Now.Ticks
                 ' All three settings use the same key, so timeout, expiry and row limit are
                 ' configured together.
-                [Get].QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18953)
-                [Get].CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18953)
-                [Get].MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18953)
+                [Get].QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
+                [Get].CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
+                [Get].MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_AlimonyReceived)
 
                 Dim DBConn As New DAL.Framework.Connection
                 Dim dbComm As SqlCommand
@@ -336,7 +336,7 @@ Public Class API
                 If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBConn.ConnectionError)
                 ' This key differs from the one Get uses and is the one passed to DBWebCacheExpiry
                 ' below.
-                Dim comm As New SqlCommand With {.Connection = DBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18950), .CommandText = Save.ProcName}
+                Dim comm As New SqlCommand With {.Connection = DBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_AlimonyReceived), .CommandText = Save.ProcName}
                 comm.Parameters.AddRange(paramList.ToArray())
                 comm.ExecuteNonQuery()
 
@@ -354,7 +354,7 @@ Public Class API
                 'reset the web's view of the database data expiry datetime
                 If Not Helpers.RENNONOR.IsWeb Then
                     ' Only non-web callers reset the web's view of the data expiry.
-                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(18950)
+                    Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_AlimonyReceived)
                 End If
 
                 'successful save
@@ -375,7 +375,7 @@ Public Class API
 
                     ' Written only after a successful save with detected changes. Change type is 1
                     ' when no TaxReturnID was supplied and 2 otherwise.
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Not isUpdate, 1, 2), changeAudit.ChangeText, Save.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(new_TaxReturn_AlimonyReceived_CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), db_TaxReturn_AlimonyReceived_TaxYear, db_TaxReturn_AlimonyReceived_TaxReturnFullName, 10903, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(Not isUpdate, 1, 2), changeAudit.ChangeText, Save.ReturnValue, TELRAREL.Common.Helpers.GeneralHelpers.SafeRows(new_TaxReturn_AlimonyReceived_CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), db_TaxReturn_AlimonyReceived_TaxYear, db_TaxReturn_AlimonyReceived_TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxReturn_AlimonyReceived, WebUID, Nothing, Nothing)
                 End If
 
                 If DBConn IsNot Nothing Then DBConn.CloseConn()

@@ -87,9 +87,9 @@ Public Class API
             If CacheItem.MasterData Is Nothing Then
                 CacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The same setting key supplies the timeout, cache lifetime and row cap.
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16841)
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16841)
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16841)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_BankAccount)
                 
                 Dim Connection As New Connection
                 Dim Command As SqlClient.SqlCommand = Nothing
@@ -292,7 +292,7 @@ Public Class API
                 Command = New SqlClient.SqlCommand With {
                     .Connection = Connection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16840),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_BankAccount),
                     .CommandText = ProcResult.ProcName
                 }
                 Command.Parameters.AddRange(SQLParameters.ToArray)
@@ -303,7 +303,7 @@ Public Class API
                 ProcResult.ReturnValue = DirectCast(Command.Parameters("@TaxReturnID").Value, Integer?)
                 ' The shared cache expiry record is written only outside the web host.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16840)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_BankAccount)
                 End If
                 ProcResult.Finalise(CompositeUsername, ExecutionStartTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
@@ -319,7 +319,7 @@ Public Class API
                     Dim SavedTaxReturn_BankAccountResult = RENNONOR.DataLayer.TaxReturn_BankAccount.Get(ProcResult.ReturnValue, WebUID)
                     ' The action code is 2 when an existing TaxReturnID was passed and 1 when it
                     ' was not.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxReturnIDIsNotNull, 2, 1), ChangeLog.ChangeText, ProcResult.ReturnValue, GeneralHelpers.SafeRows(SavedTaxReturn_BankAccountResult.Data, 0)?.Field(Of String)(silos.TaxReturn_BankAccount.Fields.TAXRETURNFULLNAME), Nothing, Nothing, 9213, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxReturnIDIsNotNull, 2, 1), ChangeLog.ChangeText, ProcResult.ReturnValue, GeneralHelpers.SafeRows(SavedTaxReturn_BankAccountResult.Data, 0)?.Field(Of String)(silos.TaxReturn_BankAccount.Fields.TAXRETURNFULLNAME), Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_BankAccount, WebUID, Nothing, Nothing)
                 End If
                 If Connection IsNot Nothing Then
                     Connection.CloseConn()

@@ -175,7 +175,7 @@ Public Class API
 
                 sqlcmd.CommandType = CommandType.StoredProcedure
                 ' Uses the same key as the DBWebCacheExpiry.Save call below; keep the two in step.
-                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16736)
+                sqlcmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturn_CalcTotals)
                 sqlcmd.CommandText = procResult.ProcName
                 sqlcmd.Parameters.AddRange(sqlParameters.ToArray)
 
@@ -186,7 +186,7 @@ Public Class API
 
                 ' Only non-web callers record the cache expiry here.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16736)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturn_CalcTotals)
                 End If
 
                 procResult.Finalise(overrideWebUID, ticks, Nothing, Nothing, Nothing, False)

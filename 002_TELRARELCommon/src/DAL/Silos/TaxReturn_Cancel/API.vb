@@ -84,7 +84,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
 
                     cmd.Connection = dbc.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16794)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Cancel)
 
                     cmd.CommandText = dbResult.ProcName
                     cmd.Parameters.AddRange(inputParameters.ToArray)
@@ -99,7 +99,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
 
                     ' Reached only after a successful execute, and skipped when running on the
                     ' web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16794)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Cancel)
 
                     dbResult.Finalise(seed, timeTaken, Nothing, Nothing, Nothing, False)
 
@@ -126,7 +126,7 @@ Namespace DAL.Silos.TaxReturn_Cancel
                                                                                                 selectResult.Data.SafeRows(0)?.Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
                                                                                                 WC_ID,
                                                                                                 Assignment,
-                                                                                                9180,
+                                                                                                Constants.Enums.DBChangeLogKey.TaxReturn_Cancel,
                                                                                                 Nothing,
                                                                                                 Nothing,
                                                                                                 Nothing)

@@ -111,9 +111,9 @@ Public Class API
                 oResult.CacheItemID = Date.Now.Ticks
                 ' timeout, expiry and row limit all use the same key; keep them in step if it
                 ' changes
-                oResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16862)
-                oResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16862)
-                oResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16862)
+                oResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
+                oResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
+                oResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_CapitalGainProperty)
 
                 Dim oConn As New Framework.Connection
                 Dim oComm As SqlClient.SqlCommand
@@ -332,7 +332,7 @@ Public Class API
                 End If
 
                 'define command object and execute it ...
-                oComm = New SqlClient.SqlCommand With {.Connection = oConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16866), .CommandText = oResult.ProcName}
+                oComm = New SqlClient.SqlCommand With {.Connection = oConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_CapitalGainProperty), .CommandText = oResult.ProcName}
 
                 'add remaining params to the command object
                 oComm.Parameters.AddRange(procParameters.ToArray)
@@ -349,7 +349,7 @@ Public Class API
 
                 'update the cache expiry for this entity
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16866)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_CapitalGainProperty)
                 End If
 
                 oResult.Finalise(cacheUserName, queryStartDateTime, Nothing, Nothing, Nothing, False)
@@ -375,7 +375,7 @@ Public Class API
                     ' ReturnValue holds the procedure's id, so an insert is re-read by its new id
                     ' to get the full name for the log
                     Dim savedCacheItem As CacheItem = RENNONOR.DataLayer.TaxReturn_CapitalGainProperty.Get(oResult.ReturnValue, WebUID)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), oChangeLogHelper.ChangeText, oResult.ReturnValue, GeneralHelpers.SafeRows(savedCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), From_TaxReturnFriendlyTitlePersonID, From_TaxReturnFriendlyTitlePersonName, 9227, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), oChangeLogHelper.ChangeText, oResult.ReturnValue, GeneralHelpers.SafeRows(savedCacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), From_TaxReturnFriendlyTitlePersonID, From_TaxReturnFriendlyTitlePersonName, Constants.Enums.DBChangeLogKey.TaxReturn_CapitalGainProperty, WebUID, Nothing, Nothing)
 
                 End If
 

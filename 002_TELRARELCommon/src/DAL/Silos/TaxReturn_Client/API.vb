@@ -97,9 +97,9 @@ Public Class API
             CacheItem.CacheItemID = DateTime.Now.Ticks
             ' The same settings key, 17008, supplies the timeout, the cache expiry and the row
             ' limit.
-            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17008)
-            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17008)
-            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17008)
+            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
+            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
+            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Client)
 
             ' set parameters
             Dim Connection As New Connection
@@ -338,7 +338,7 @@ Public Class API
             sqlCmd = New SqlCommand() With {
                .Connection = Connection.Conn,
                .CommandType = CommandType.StoredProcedure,
-               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17011),
+               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Client),
                .CommandText = ProcResult.ProcName
             }
             ' pass in parameters
@@ -350,7 +350,7 @@ Public Class API
             ' Set the ReturnValue (this is the proposed new TaxReturnID, if the save succeeded, it will become teh TaxReturnID for this record)
             ProcResult.ReturnValue = DirectCast(sqlCmd.Parameters("@TaxReturnID").Value, Integer?)
             ' Track / update all cache expiries
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17011)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Client)
             ' Finalse the process as successful
             ProcResult.Finalise(CompositeUserName, StartTime, Nothing, Nothing, Nothing, False)
 
@@ -382,7 +382,7 @@ Public Class API
                                                   cl.ChangeText,
                                                   ProcResult.ReturnValue,
                                                   GeneralHelpers.SafeRows(ciWebPage.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                                  Nothing, Nothing, 9327, WebUID, Nothing, Nothing)
+                                                  Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_Client, WebUID, Nothing, Nothing)
                ' ---------------------
                ' END: Save changelog entry
                ' ---------------------

@@ -78,7 +78,7 @@ Namespace DAL.Silos.TaxReturn_Commit
                     With cmd
                         .Connection = connection.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19863)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Commit)
                         .CommandText = results.ProcName
 
                         'Add parameters (and attach output ones to variables)
@@ -102,7 +102,7 @@ Namespace DAL.Silos.TaxReturn_Commit
                     End If
 
                     ' Only non-web callers save the cache expiry entry.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19863)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Commit)
 
                     results.Finalise(
                         msg,

@@ -72,7 +72,7 @@ Namespace DAL.Silos.TaxReturn_Complete
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16734)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Complete)
                     cmd.CommandText = rslt.ProcName
                     cmd.Parameters.AddRange(sqlParams.ToArray)
 
@@ -80,7 +80,7 @@ Namespace DAL.Silos.TaxReturn_Complete
                     cmd.ExecuteNonQuery()
 
                     ' Reached only when ExecuteNonQuery did not throw.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16734)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessTaxReturn_Complete)
 
                     rslt.Finalise(userCode, start, Nothing, Nothing, Nothing, False)
 
@@ -112,7 +112,7 @@ Namespace DAL.Silos.TaxReturn_Complete
                                                       chgLogger.ChangeText,
                                                       TaxReturnID,
                                                       tofield.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME),
-                                                      sendToClientID, subPageCode, 9134, Nothing, Nothing, Nothing)
+                                                      sendToClientID, subPageCode, Constants.Enums.DBChangeLogKey.TaxReturn_Complete, Nothing, Nothing, Nothing)
                     End If
 
                     If Not conn Is Nothing Then conn.CloseConn()

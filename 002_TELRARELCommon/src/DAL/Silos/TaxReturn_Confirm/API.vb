@@ -106,7 +106,7 @@ Public Class API
 
         Cmd.Connection = conn.Conn
         Cmd.CommandType = CommandType.StoredProcedure
-        Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16735)
+        Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_ProcessTaxReturn_Confirm)
         Cmd.CommandText = procResult.ProcName
         Cmd.Parameters.AddRange(ProcParams.ToArray())
 
@@ -114,7 +114,7 @@ Public Class API
         Cmd.ExecuteNonQuery()
 
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(16735)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_ProcessTaxReturn_Confirm)
         End If
 
         procResult.Finalise(compositeUserName, processLog, Nothing, Nothing, Nothing, False)
@@ -132,7 +132,7 @@ Public Class API
         CacheExpiry.ExpireProcessRelatedCache()
 
         If hasChangeLog AndAlso procResult.Success Then
-          RENNONOR.DataLayer.ChangeLog().Save(Nothing, 4, changeLogHelper.ChangeText, TaxReturnID, taxReturnResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME), changeLogUserID, changeLogUsername, 9135, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog().Save(Nothing, 4, changeLogHelper.ChangeText, TaxReturnID, taxReturnResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn.Fields.TAXRETURNFULLNAME), changeLogUserID, changeLogUsername, Enums.DBChangeLogKey.TaxReturn_Confirm, WebUID, Nothing, Nothing)
         End If
 
         If conn IsNot Nothing Then

@@ -108,9 +108,9 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     CachedItem.CacheItemID = DateTime.Now.Ticks
                     ' The same key 16917 selects the timeout, the cache expiry and the row limit
                     ' for this read.
-                    CachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16917)
-                    CachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16917)
-                    CachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16917)
+                    CachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
+                    CachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
+                    CachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DateLeftUS)
 
                     'Declare vars
                     Dim dat As New Connection
@@ -357,7 +357,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     End If
 
                     'Create the command object
-                    cm = New SqlCommand With {.Connection = dcc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16921), .CommandText = r.ProcName}
+                    cm = New SqlCommand With {.Connection = dcc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_DateLeftUS), .CommandText = r.ProcName}
                     cm.Parameters.AddRange(params.ToArray())
                     cm.ExecuteNonQuery()
 
@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                     r.ReturnValue = cm.Parameters("@TaxReturnID").Value
 
                     'Update the DBWebCacheExpiry for the associated Parent record for WCF API
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16921)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_DateLeftUS)
 
                     'Serve the results
                     r.Finalise(username, fd, Nothing, Nothing, Nothing, False)
@@ -383,7 +383,7 @@ Namespace DAL.Silos.TaxReturn_DateLeftUS
                         ' This read comes after the cache expiry, so it loads the saved row fresh
                         ' to get the full name for the log entry.
                         Dim cci As CacheItem = RENNONOR.DataLayer.TaxReturn_DateLeftUS.Get(r.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, r.ReturnValue, GeneralHelpers.SafeRows(cci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentID, ParentName, 9257, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, r.ReturnValue, GeneralHelpers.SafeRows(cci.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentID, ParentName, Constants.Enums.DBChangeLogKey.TaxReturn_DateLeftUS, WebUID, Nothing, Nothing)
                     End If
                     ' The connection closes only after the change-log work above has finished.
                     If dcc IsNot Nothing Then dcc.CloseConn()

@@ -88,9 +88,9 @@ Public Class API
                 ' The current tick count becomes the new item's ID.
                 resultItem.CacheItemID = DateTime.Now.Ticks
                 ' The timeout, expiry and row limit all come from the same setting key.
-                resultItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16881)
-                resultItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16881)
-                resultItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16881)
+                resultItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
+                resultItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
+                resultItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_DependentExpense)
 
                 Dim conn As New Framework.Connection
                 Dim sqlCMD As SqlClient.SqlCommand
@@ -289,7 +289,7 @@ Public Class API
                     With sqlCMD
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16885)
+                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_DependentExpense)
                         .CommandText = resultItem.ProcName
                     End With
 
@@ -306,7 +306,7 @@ Public Class API
                     End If
 
                     ' Cache expiry for this setting key is saved only when not running as web.
-                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16885)
+                    If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_DependentExpense)
 
                     resultItem.Finalise(SecurityCompositeUsername, sqlDateTime, Nothing, Nothing, Nothing, False)
                 End With
@@ -323,7 +323,7 @@ Public Class API
                 ' successful save.
                 If HASCHANGELOG AndAlso resultItem.Success AndAlso changeLog.HasChanges Then
                     Dim SavedTaxReturn As CacheItem = Helpers.RENNONOR.DataLayer.TaxReturn_DependentExpense.Get(resultItem.ReturnValue, WebUID)
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.UPDATE, Constants.Enums.ChangeType.INSERT), changeLog.ChangeText, resultItem.ReturnValue, SavedTaxReturn.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_DependentExpense.Fields.TAXRETURNFULLNAME), ParentID, ParentName, 9237, WebUID)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, Constants.Enums.ChangeType.UPDATE, Constants.Enums.ChangeType.INSERT), changeLog.ChangeText, resultItem.ReturnValue, SavedTaxReturn.Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_DependentExpense.Fields.TAXRETURNFULLNAME), ParentID, ParentName, Constants.Enums.DBChangeLogKey.TaxReturn_DependentExpense, WebUID)
                 End If
 
                 If conn IsNot Nothing Then conn.CloseConn()

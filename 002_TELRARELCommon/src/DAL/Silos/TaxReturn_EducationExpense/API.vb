@@ -110,9 +110,9 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           ' The time-based ID is what CacheExists uses to look items up.
           resultItem.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row cap are all read with the same settings key.
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18794)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18794)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18794)
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_EducationExpense)
 
           ' get connection
           Dim telrarelConn As New Framework.Connection
@@ -345,7 +345,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           With sqlComm
             .Connection = telrarelConn.Conn
             .CommandType = CommandType.StoredProcedure
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18821)
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_EducationExpense)
             .CommandText = procResult.ProcName
             .Parameters.AddRange(procParams.ToArray)
           End With
@@ -363,7 +363,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
           'remove users web cache records
           If Not RENNONOR.IsWeb Then
             ' The web cache records are cleared only when not running as web.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(18821)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_EducationExpense)
           End If
 
           ' complete
@@ -384,7 +384,7 @@ Namespace DAL.Silos.TaxReturn_EducationExpense
             ' The saved record is read again only to label the log entry with its full name; ?.
             ' gives Nothing when no row comes back.
             Dim getSaved = RENNONOR.DataLayer.TaxReturn_EducationExpense.Get(procResult.ReturnValue, WebUID)
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(useChangeLog, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(getSaved.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), relatedSiloPrimaryKey, relatedSiloLabel, 10792, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(useChangeLog, 2, 1), changeLogHelper.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(getSaved.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), relatedSiloPrimaryKey, relatedSiloLabel, Constants.Enums.DBChangeLogKey.TaxReturn_EducationExpense, WebUID, Nothing, Nothing)
           End If
           If telrarelConn IsNot Nothing Then telrarelConn.CloseConn()
           telrarelConn.Dispose()

@@ -132,7 +132,7 @@ Partial Public Class API
 				If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
 
 				' Set up DB command to call stored procedure without retrieving rows
-				Command = New SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16934), .CommandText = ReturnValue.ProcName}
+				Command = New SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = TELRAREL.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Expenses), .CommandText = ReturnValue.ProcName}
 				Command.Parameters.AddRange(Params.ToArray)
 
 				' Execute the command to call the procedure
@@ -147,7 +147,7 @@ Partial Public Class API
 				' Added cache expiration logic for web
 				If Not TELRAREL.Common.Helpers.RENNONOR.IsWeb Then
 					' Only non-web hosts call DBWebCacheExpiry.Save; the web host skips it.
-					TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16934)
+					TELRAREL.Common.Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Expenses)
 				End If
 
 				ReturnValue.Finalise(CompositeUserName, SpanStart, Nothing, Nothing, Nothing, False)
@@ -169,7 +169,7 @@ Partial Public Class API
 				' the returned ID to get TAXRETURNFULLNAME for the log entry.
 				If HasChangeLog AndAlso ReturnValue.Success AndAlso ChangeLogHelper.HasChanges Then
 					Dim NewResult As CacheItem = TELRAREL.Common.Helpers.RENNONOR.DataLayer.TaxReturn_Expenses.Get(ReturnValue.ReturnValue, WebUID)
-					TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNew, 2, 1), ChangeLogHelper.ChangeText, ReturnValue.ReturnValue, GeneralHelpers.SafeRows(NewResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDescription, 9265, WebUID, Nothing, Nothing)
+					TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNew, 2, 1), ChangeLogHelper.ChangeText, ReturnValue.ReturnValue, GeneralHelpers.SafeRows(NewResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDescription, Constants.Enums.DBChangeLogKey.TaxReturn_Expenses, WebUID, Nothing, Nothing)
 				End If
 				If Connection IsNot Nothing Then
 					Connection.CloseConn()

@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                 If dataItem.MasterData Is Nothing Then
                     ' The load time in ticks serves as the cache entry ID used by CacheExists.
                     dataItem.CacheItemID = Date.Now.Ticks
-                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17093)
-                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17093)
-                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17093)
+                    dataItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
+                    dataItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
+                    dataItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_FBARAsset)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -309,7 +309,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17095),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_FBARAsset),
                     .CommandText = saveResult.ProcName}
 
                     'Add parameters
@@ -328,7 +328,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                     End If
 
                     'Only need to expire the cache table that is being saved to as the sprocs expire any related cache
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17095)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_FBARAsset)
 
                     saveResult.Finalise(userName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -349,7 +349,7 @@ Namespace DAL.Silos.TaxReturn_FBARAsset
                         Dim dataCache As CacheItem = RENNONOR.DataLayer.TaxReturn_FBARAsset.Get(saveResult.ReturnValue, WebUID) 'Do not pass in clientID here, count not be used say for UserClients update
                         ' Action code 2 is used for an edit (TaxReturnID supplied) and 1 for an
                         ' insert.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(editMode, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(dataCache.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogParentID, changeLogParentName, 9403, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(editMode, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(dataCache.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogParentID, changeLogParentName, Enums.DBChangeLogKey.TaxReturn_FBARAsset, WebUID, Nothing, Nothing)
                     End If
 
                     'Release the connection

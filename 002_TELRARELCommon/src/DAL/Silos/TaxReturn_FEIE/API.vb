@@ -118,9 +118,9 @@ Public Class API
                 ' The creation time in ticks becomes the ID that CacheExists matches on.
                 result.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap all come from settings under the same id.
-                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16918)
-                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(16918)
-                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(16918)
+                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
+                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
+                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_FEIE)
 
                 Dim connection As New DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
@@ -376,7 +376,7 @@ Public Class API
                 With command
                     .Connection = connection.Conn
                     .CommandType = Data.CommandType.StoredProcedure
-                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(16922)
+                    .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_FEIE)
                     .CommandText = result.ProcName
                     .Parameters.AddRange(lParameters.ToArray)
                     .ExecuteNonQuery()
@@ -389,7 +389,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry under this id through
                 ' DBWebCacheExpiry.
-                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(16922)
+                If Not Helpers.RENNONOR.IsWeb Then Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_FEIE)
                 result.Finalise(lCompositeUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
@@ -410,7 +410,7 @@ Public Class API
                     Helpers.RENNONOR.DataLayer.ChangeLog.Save(
                     Nothing, If(inserting, 1, 2),
                     ChangeLog.ChangeText, result.ReturnValue, [new].Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                    oldClientID, oldClientCode, 9258, WebUID, Nothing, Nothing)
+                    oldClientID, oldClientCode, Constants.Enums.DBChangeLogKey.TaxReturn_FEIE, WebUID, Nothing, Nothing)
                 End If
                 If connection IsNot Nothing Then connection.CloseConn()
                 connection.Dispose()

@@ -443,7 +443,7 @@ Namespace DAL.Silos.TaxReturn_Filing
                     ' ** Save TaxReturn_Filing to the database
                     cmd = New SqlCommand With {.Connection = appDBConnection.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19058),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Filing),
                                                .CommandText = procResult.ProcName}
 
                     ' A SqlParameter can belong to only one SqlParameterCollection at a time. The
@@ -463,7 +463,7 @@ Namespace DAL.Silos.TaxReturn_Filing
 
                     ' Only non-web callers record the cache expiry. The same key is used for the
                     ' command timeout above.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19058)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Filing)
                     ' Reaching here means the procedure ran and returned an ID. customProcessName
                     ' is still Nothing at this point.
                     procResult.Finalise(customProcessName, sw, Nothing, Nothing, Nothing, False)
@@ -504,7 +504,7 @@ Namespace DAL.Silos.TaxReturn_Filing
                                     SafeRows(TaxReturn_AfterData.Data, 0)?.Field(Of String)(TaxReturn.Fields.TAXRETURNFULLNAME),
                                     ChangeLogParentID,
                                     ChangeLogParentName,
-                                    11001,
+                                    Constants.Enums.DBChangeLogKey.TaxReturn_Filing,
                                     Nothing,
                                     Nothing,
                                     Nothing)

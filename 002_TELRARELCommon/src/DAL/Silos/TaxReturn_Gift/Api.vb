@@ -95,9 +95,9 @@ Public Class API
 
         ' Ticks give each new cache item a distinct ID for CacheExists.
         cacheResult.CacheItemID = Date.Now.Ticks
-        cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16926)
-        cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16926)
-        cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(16926)
+        cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
+        cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
+        cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_Gift)
 
         Using con As New Connection
 
@@ -294,7 +294,7 @@ Public Class API
 
           Try
             If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(con.ConnectionError)
-            cmd = New SqlClient.SqlCommand With {.Connection = con.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16929), .CommandText = result.ProcName}
+            cmd = New SqlClient.SqlCommand With {.Connection = con.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Gift), .CommandText = result.ProcName}
             cmd.Parameters.AddRange(paramList.ToArray)
             cmd.ExecuteNonQuery()
 
@@ -305,7 +305,7 @@ Public Class API
             .ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
             ' The same key sets the command timeout above.
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16929)
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Gift)
             .Finalise(currentUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException
@@ -318,7 +318,7 @@ Public Class API
             'if the cache has been refreshed by the save then get the updated cache to grab the new DESCRIPTIONs
             If hasChangeLog AndAlso .Success AndAlso CL.HasChanges Then
               Dim newItem As CacheItem = RENNONOR.DataLayer.TaxReturn_Gift.[Get](.ReturnValue, WebUID)
-              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(hasRowID, 2, 1), CL.ChangeText, .ReturnValue, newItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), linkedToRowID1, linkedToText1, 9262, WebUID, Nothing, Nothing)
+              RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(hasRowID, 2, 1), CL.ChangeText, .ReturnValue, newItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), linkedToRowID1, linkedToText1, Constants.Enums.DBChangeLogKey.TaxReturn_Gift, WebUID, Nothing, Nothing)
             End If
             con.CloseConn()
           End Try

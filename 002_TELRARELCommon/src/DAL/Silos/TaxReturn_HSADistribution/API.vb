@@ -83,9 +83,9 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 				' the database entirely.
 				If ciReturn.MasterData Is Nothing Then
 					ciReturn.CacheItemID = DateTime.Now.Ticks
-					ciReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18796)
-					ciReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18796)
-					ciReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(18796)
+					ciReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
+					ciReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
+					ciReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_HSADistribution)
 
 					Dim oConn As New Connection
 					Dim scSelect As SqlClient.SqlCommand
@@ -274,7 +274,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 					With scSave
 						.Connection = oConn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18823)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSADistribution)
 						.CommandText = pcReturn.ProcName
 						.Parameters.AddRange(listParameters.ToArray)
 					End With
@@ -285,7 +285,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 					If scSave.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
 					pcReturn.ReturnValue = scSave.Parameters("@TaxReturnID").Value
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18823)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_HSADistribution)
 
 					pcReturn.Finalise(strCompositeUserName, lngStartTicks, Nothing, Nothing, Nothing, False)
 
@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxReturn_HSADistribution
 													  ciNew.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
 													  lngTaxYear,
 													  strTaxReturnTypeName,
-													  10794,
+													  Constants.Enums.DBChangeLogKey.TaxReturn_HSADistribution,
 													  WebUID,
 													  Nothing,
 													  Nothing)

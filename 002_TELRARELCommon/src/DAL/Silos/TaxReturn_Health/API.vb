@@ -115,9 +115,9 @@ Public Class API
       If Result.MasterData Is Nothing Then
 
         Result.CacheItemID = Date.Now.Ticks
-        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16827)
-        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16827)
-        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16827)
+        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_Health)
+        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_Health)
+        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_Health)
 
         'Get Result
         Dim DBConnection As New Connection
@@ -311,7 +311,7 @@ Public Class API
         Dim Command As New SqlCommand With {
         .Connection = DBConnection.Conn,
         .CommandType = CommandType.StoredProcedure,
-        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16833),
+        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_Health),
         .CommandText = Result.ProcName
         }
 
@@ -324,7 +324,7 @@ Public Class API
         If Command.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
         Result.ReturnValue = Command.Parameters("@TaxReturnID").Value
         ' Web-side cache expiry is recorded only when not running as web.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16833)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_Health)
 
         ' ReturnValue is set before Finalise, so a successful result always carries the saved ID.
         Result.Finalise(CompositeUserName, Start, Nothing, Nothing, Nothing, False)
@@ -342,7 +342,7 @@ Public Class API
         If HasChangeLog AndAlso Result.Success AndAlso ChangeLog.HasChanges Then
           ' Written only after a successful save that has changes: 1 marks an insert and 2 an
           ' edit. The full name is read back through Get after the cache expiry above has run.
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 1, 2), ChangeLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Health.Get(Result.ReturnValue, WebUID).Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDForLogging, ParentFullStringForLogging, 9208, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsInsert, 1, 2), ChangeLog.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Health.Get(Result.ReturnValue, WebUID).Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentIDForLogging, ParentFullStringForLogging, Enums.DBChangeLogKey.TaxReturn_Health, WebUID, Nothing, Nothing)
         End If
 
         If DBConnection IsNot Nothing Then DBConnection.CloseConn()

@@ -108,9 +108,9 @@ Public Class API
 
       ' The current tick count becomes the item's ID.
       resp.CacheItemID = Date.Now.Ticks
-      resp.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21420)
-      resp.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21420)
-      resp.MaxRows = RENNONOR.DataLayer.GetMaxRows(21420)
+      resp.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
+      resp.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
+      resp.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IPPIN)
 
       Dim sqlConn As New Framework.Connection
       Dim sqlCmd As SqlCommand
@@ -329,7 +329,7 @@ Public Class API
           sqlCmd = New SqlCommand With {
             .Connection = sqlConn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21423),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IPPIN),
             .CommandText = result.ProcName
           }
 
@@ -345,7 +345,7 @@ Public Class API
 
           If Not RENNONOR.IsWeb Then
             ' Only non-web callers record the cache expiry for this save.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(21423)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IPPIN)
           End If
 
           result.Finalise(changeUserName, start, Nothing, Nothing, Nothing, False)
@@ -371,7 +371,7 @@ Public Class API
                 Dim new_taxReturn_IPPIN As CacheItem = RENNONOR.DataLayer.TaxReturn_IPPIN.Get(result.ReturnValue, WebUID)
                 ' 2 is passed for an edit and 1 for a new record. The saved record is read back to
                 ' get its type name.
-                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(new_taxReturn_IPPIN.Data, 0)?.Field(Of String)(Fields.TAXRETURNTYPEFULLNAME), old_TaxReturnType, old_TaxReturnFullName, 12923, WebUID, Nothing, Nothing)
+                RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(new_taxReturn_IPPIN.Data, 0)?.Field(Of String)(Fields.TAXRETURNTYPEFULLNAME), old_TaxReturnType, old_TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxReturn_IPPIN, WebUID, Nothing, Nothing)
 #End Region
 
               End If

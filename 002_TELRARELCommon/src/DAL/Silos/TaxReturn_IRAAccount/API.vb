@@ -134,9 +134,9 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                     ' Ticks give each fetched entry a fresh CacheItemID. The same 16875 is passed
                     ' to all three settings lookups, so keep them in step.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16875)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16875)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16875)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IRAAccount)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand
@@ -368,7 +368,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                         .Connection = cn.Conn
                         .CommandType = CommandType.StoredProcedure
                         ' 16879 here matches the id passed to DBWebCacheExpiry.Save below.
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16879)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRAAccount)
                         .CommandText = result.ProcName
                     End With
                     cm.Parameters.AddRange(pp.ToArray)
@@ -380,7 +380,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                     result.ReturnValue = DirectCast(cm.Parameters("@TaxReturnID").Value, Integer?)
 
                     ' Inform any other servers within a Web farm that Cache Expiry action is required
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16879)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRAAccount)
                     ' Reached only after the proc ran and returned an ID.
                     result.Finalise(CompositeUsername, ms, Nothing, Nothing, Nothing, False)
                 Catch sex As SqlException
@@ -403,7 +403,7 @@ Namespace DAL.Silos.TaxReturn_IRAAccount
                         Dim newEntities As CacheItem = RENNONOR.DataLayer.TaxReturn_IRAAccount.Get(result.ReturnValue, WebUID)
                         ' Change type is 2 for an update and 1 for an insert. The ChangeLog.Save
                         ' result is not checked.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newEntities.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDatabaseID, 9235, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(newEntities.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), OldClientID, OldDatabaseID, Constants.Enums.DBChangeLogKey.TaxReturn_IRAAccount, WebUID, Nothing, Nothing)
                     End If
                     ' ***********************************************************************************************************************************************
                     ' END: Partial code to handle changelog

@@ -332,7 +332,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
           Dim SQLCmd As New SqlClient.SqlCommand With {
           .Connection = DBConn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(19255),
+          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent1),
           .CommandText = procResult.ProcName
           }
 
@@ -349,7 +349,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
           End If
 
           If Helpers.RENNONOR.IsWeb = False Then
-            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(19255)
+            Helpers.RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent1)
           End If
 
           procResult.Finalise(WebUser, executionTicks, Nothing, Nothing, Nothing, False)
@@ -379,7 +379,7 @@ Namespace DAL.Silos.TaxReturn_IRSConsent1
                 GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                 relatedKeyID,
                 relatedKeyDisplay,
-                11159,
+                Constants.Enums.DBChangeLogKey.TaxReturn_IRSConsent1,
                 WebUID,
                 Nothing,
                 Nothing

@@ -99,9 +99,9 @@ Public Class API
                 ' The tick count becomes the id that CacheExists searches for.
                 currentItem.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row cap all come from settings keyed by the same number.
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19253)
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19253)
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19253)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_IRSConsent2)
 
                 Dim dbConnection As New Connection
                 Dim cmd As SqlCommand
@@ -342,7 +342,7 @@ Public Class API
                 cmd = New SqlCommand() With {
                         .Connection = dbConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19256),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent2),
                         .CommandText = result.ProcName
                     }
 
@@ -355,7 +355,7 @@ Public Class API
                 result.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
 
                 ' Only non-web callers record a web cache expiry for this object.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19256)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_IRSConsent2)
                 result.Finalise(currentUser, spStartTime, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
                 result.Finalise(currentUser, spStartTime, Nothing, Nothing, ex, False)
@@ -378,7 +378,7 @@ Public Class API
                             GeneralHelpers.SafeRows(savedTaxReturn_IRSConsent2CacheItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                             existingClientID,
                             existingClientName,
-                            11160,
+                            Constants.Enums.DBChangeLogKey.TaxReturn_IRSConsent2,
                             WebUID,
                             Nothing,
                             Nothing)

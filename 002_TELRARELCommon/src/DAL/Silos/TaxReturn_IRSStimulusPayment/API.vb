@@ -95,9 +95,9 @@ Public Class API
       If CacheItem.MasterData Is Nothing Then
             ' The id is the creation time in ticks (100 ns units).
             CacheItem.CacheItemID = DateTime.Now.Ticks
-            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17557)
-            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17557)
-            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17557)
+            CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
+            CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
+            CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_IRSStimulusPayment)
 
             Dim dbc As New Connection
             Dim Cmd As SqlCommand
@@ -327,7 +327,7 @@ Public Class API
         Cmd = New SqlCommand With {
           .Connection = dbc.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17556),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_IRSStimulusPayment),
           .CommandText = ProcResult.ProcName
         }
 
@@ -342,7 +342,7 @@ Public Class API
         End If
 
         ' Only non-web callers record cache expiry here.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17556)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_IRSStimulusPayment)
 
         ProcResult.Finalise(CompositeUserName, StartTicks, Nothing, Nothing, Nothing, False)
 
@@ -366,7 +366,7 @@ Public Class API
                       P = RENNONOR.DataLayer.TaxReturn_IRSStimulusPayment.Get(ProcResult.ReturnValue, WebUID)
             ' The action is 2 for an edit and 1 for an insert. ParentID and ParentName are always
             ' Nothing here.
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, (P.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME)), ParentID, ParentName, 9776, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLogHelper.ChangeText, ProcResult.ReturnValue, (P.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME)), ParentID, ParentName, Enums.DBChangeLogKey.TaxReturn_IRSStimulusPayment, WebUID, Nothing, Nothing)
           End If
         If dbc IsNot Nothing Then
           dbc.CloseConn()

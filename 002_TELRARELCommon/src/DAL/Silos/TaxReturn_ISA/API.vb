@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_ISA
                     'Populate the new CacheItem with the retrieved master data
                     newCacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are all looked up by key 16889. Save uses 16891.
-                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16889)
-                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16889)
-                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16889)
+                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_ISA)
+                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_ISA)
+                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_ISA)
 
                     Dim sqlConn As New Framework.Connection
                     Dim sqlComm As SqlClient.SqlCommand
@@ -317,7 +317,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     sqlComm = New SqlClient.SqlCommand
                     sqlComm.Connection = sqlConn.Conn
                     sqlComm.CommandType = CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16891)
+                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_ISA)
                     sqlComm.CommandText = result.ProcName
 
                     'Add in the parameters
@@ -335,7 +335,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     End If
 
                     ' Only non-web callers record the expiry for 16891.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16891)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_ISA)
 
                     'Finalise
                     result.Finalise(_dbuser_composite_username, queryStart, Nothing, Nothing, Nothing, False)
@@ -354,7 +354,7 @@ Namespace DAL.Silos.TaxReturn_ISA
                     ' is re-read to get TAXRETURNFULLNAME, which is Nothing if no row comes back.
                     If _hasChangeLog AndAlso result.Success AndAlso cl.HasChanges Then
                         Dim savedItem As CacheItem = RENNONOR.DataLayer.TaxReturn_ISA.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isInsert, 2, 1), cl.ChangeText, result.ReturnValue, savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), cl_ParentID, cl_ParentName, 9241, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isInsert, 2, 1), cl.ChangeText, result.ReturnValue, savedItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), cl_ParentID, cl_ParentName, Enums.DBChangeLogKey.TaxReturn_ISA, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log is written.

@@ -86,9 +86,9 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                 ' A fresh item has no MasterData, so Nothing here means no cache entry matched.
                 If _cacheItem.MasterData Is Nothing Then
                     _cacheItem.CacheItemID = Date.Now.Ticks
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16890)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16890)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16890)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_LifeInsurance)
                     Dim _connection As New Connection
                     Dim command As SqlCommand
                     Dim _da As New SqlDataAdapter
@@ -272,7 +272,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     Dim _command As New SqlCommand() With {
                         .Connection = _connection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16892),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_LifeInsurance),
                         .CommandText = _result.ProcName
                     }
                     _command.Parameters.AddRange(_parameters.ToArray)
@@ -284,7 +284,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     Else
                         _result.ReturnValue = CType(_command.Parameters("@TaxReturnID").Value, Integer?)
                     End If
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16892)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_LifeInsurance)
                     _result.Finalise(_compositeUsername, _connectionTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     _result.Finalise(_compositeUsername, _connectionTime, Nothing, Nothing, ex, False)
@@ -298,7 +298,7 @@ Namespace DAL.Silos.TaxReturn_LifeInsurance
                     ' re-read for its full name, and 2 is passed for an update, 1 for an insert.
                     If _hasChangeLog AndAlso _result.Success AndAlso _changeLog.HasChanges Then
                         Dim _savedItem As CacheItem = RENNONOR.DataLayer.TaxReturn_LifeInsurance.[Get](_result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _changeLog.ChangeText, _result.ReturnValue, GeneralHelpers.SafeRows(_savedItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _parentRecordID, _parentRecordName, 9242, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _changeLog.ChangeText, _result.ReturnValue, GeneralHelpers.SafeRows(_savedItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _parentRecordID, _parentRecordName, Constants.Enums.DBChangeLogKey.TaxReturn_LifeInsurance, WebUID, Nothing, Nothing)
                     End If
                     If _connection IsNot Nothing Then
                         _connection.CloseConn()

@@ -122,7 +122,7 @@ Public Class API
                 sqlCmd = New SqlCommand With {
              .Connection = conn.Conn,
              .CommandType = CommandType.StoredProcedure,
-             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19057),
+             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_Main),
              .CommandText = procResult.ProcName
             }
                 sqlCmd.Parameters.AddRange(params.ToArray)
@@ -135,7 +135,7 @@ Public Class API
                 End If
                 procResult.ReturnValue = DirectCast(sqlCmd.Parameters("@TaxReturnID").Value, Integer?)
                 ' This uses the same value that was given to GetQueryTimeout above.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(19057)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_Main)
 
                 procResult.Finalise(sRemarks, lTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException

@@ -107,9 +107,9 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                     item.CacheItemID = DateTime.Now.Ticks
                     ' The single key 16829 selects the timeout, expiry and row limit for this
                     ' read. Save uses 16835.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16829)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16829)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16829)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_MaritalStatus)
                     Dim conn As New Connection
                     Dim sqlComm As SqlCommand
                     Dim da As New SqlDataAdapter
@@ -509,7 +509,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     Else
-                        sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16835), .CommandText = result.ProcName}
+                        sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_MaritalStatus), .CommandText = result.ProcName}
                         sqlComm.Parameters.AddRange(SQLParameters.ToArray)
                         sqlComm.ExecuteNonQuery()
                         ' This output is checked only after the procedure has run. A DBNull
@@ -524,7 +524,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
 
                         ' Only non-web callers record a cache expiry for key 16835. Web callers
                         ' skip it.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16835)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_MaritalStatus)
 
                         result.Finalise(compositeUser, start, Nothing, Nothing, Nothing, False)
 
@@ -551,7 +551,7 @@ Namespace DAL.Silos.TaxReturn_MaritalStatus
                         ' Action code 2 is passed for an update and 1 for an insert.
                         RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLogHelper.ChangeText, result.ReturnValue,
                                                       getResultAfter.Data.SafeRows(0)?.Field(Of String)(Fields.TaxReturnFullName),
-                                                      subjectID, subjectText, 9210, WebUID, Nothing, Nothing)
+                                                      subjectID, subjectText, Constants.Enums.DBChangeLogKey.TaxReturn_MaritalStatus, WebUID, Nothing, Nothing)
                     End If
 
                     If conn IsNot Nothing Then

@@ -123,11 +123,11 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                     cacheItem.CacheItemID = Date.Now.Ticks
 
                     ' Get the query timeout, cache expiry and maximum rows
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16863)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
                     ' The same ID is used for the timeout, expiry and row limit lookups. Save uses
                     ' a different one.
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16863)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16863)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSCapitalGainNonProperty)
 
                     ' Get the data
                     Dim Connection As New Framework.Connection
@@ -357,7 +357,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                         Throw New Exception(connection.ConnectionError)
                     End If
 
-                    cmd = New SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16867), .CommandText = procResult.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSCapitalGainNonProperty), .CommandText = procResult.ProcName}
                     cmd.Parameters.AddRange(SQLParameters.ToArray())
                     cmd.ExecuteNonQuery()
 
@@ -369,7 +369,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                     procResult.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                     ' Only non-web processes record a cache expiry here.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16867)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSCapitalGainNonProperty)
 
                     procResult.Finalise(UserName, FetchDateTimeTicks, Nothing, Nothing, Nothing, False)
 
@@ -392,7 +392,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCapitalGainNonProperty
                         ' comes from current data. If that row is not visible, the name is logged
                         ' as Nothing.
                         Dim currentData2 = RENNONOR.DataLayer.TaxReturn_NonUSCapitalGainNonProperty.[Get](procResult.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, procResult.ReturnValue, currentData2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), taxReturnID_Int, taxReturnType_Text, 9228, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), cl.ChangeText, procResult.ReturnValue, currentData2.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), taxReturnID_Int, taxReturnType_Text, Enums.DBChangeLogKey.TaxReturn_NonUSCapitalGainNonProperty, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection is closed after the change log is written, whether or not the

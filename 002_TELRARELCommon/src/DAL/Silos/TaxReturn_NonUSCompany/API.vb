@@ -89,9 +89,9 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
           ' The current tick count serves as the cache item ID.
           cacheItem.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row limit are all read with the same key.
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16882)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16882)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16882)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSCompany)
 
           Dim w As New Connection
           Dim sqlComm As SqlCommand
@@ -301,7 +301,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
         Try
           If Not w.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw (New Exception(w.ConnectionError))
 
-          Dim sqlComm As New SqlCommand With {.Connection = w.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16886), .CommandText = p.ProcName}
+          Dim sqlComm As New SqlCommand With {.Connection = w.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSCompany), .CommandText = p.ProcName}
           sqlComm.Parameters.AddRange(params.ToArray)
           sqlComm.ExecuteNonQuery()
           ' A NULL ID is turned into an exception so the save is reported as failed through the
@@ -311,7 +311,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
           End If
           p.ReturnValue = DirectCast(sqlComm.Parameters("@TaxReturnID").Value, Integer?)
           ' The cache expiry is recorded only outside the web host.
-          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16886)
+          If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSCompany)
 
           p.Finalise(useloginname, startTiming, Nothing, Nothing, Nothing, False)
         Catch e As SqlException
@@ -333,7 +333,7 @@ Namespace DAL.Silos.TaxReturn_NonUSCompany
             Dim cacheItemReload As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSCompany.Get(p.ReturnValue, WebUID)
             ' If the reload returns no row, SafeRows(0)? yields Nothing and the entry is logged
             ' without a name. parentID and parentName are always Nothing here.
-            RENNONOR.DataLayer.ChangeLog.Save(, If(isInsert, 1, 2), changeLogHelper.ChangeText, p.ReturnValue, cacheItemReload.Data.SafeRows(0)?.Field(Of String)(TaxReturn_NonUSCompany.Fields.TAXRETURNFULLNAME), parentID, parentName, 9238, WebUID)
+            RENNONOR.DataLayer.ChangeLog.Save(, If(isInsert, 1, 2), changeLogHelper.ChangeText, p.ReturnValue, cacheItemReload.Data.SafeRows(0)?.Field(Of String)(TaxReturn_NonUSCompany.Fields.TAXRETURNFULLNAME), parentID, parentName, Constants.Enums.DBChangeLogKey.TaxReturn_NonUSCompany, WebUID)
           End If
           w?.CloseConn()
           w.Dispose()

@@ -98,9 +98,9 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
 
                     item.CacheItemID = Date.Now.Ticks
                     ' The same key supplies the timeout, the cache expiry and the row limit.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16852)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16852)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16852)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSDividend)
 
                     Dim c As New Framework.Connection
                     Dim sqlCMD As SqlCommand
@@ -306,7 +306,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
 
                     sqlCMD = New SqlCommand With {.Connection = c.Conn,
                        .CommandType = CommandType.StoredProcedure,
-                       .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16857),
+                       .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSDividend),
                        .CommandText = procResult.ProcName}
 
                     sqlCMD.Parameters.AddRange(params.ToArray)
@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
                     End If
 
                     ' Expiry for this key is recorded only when not running as web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16857)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSDividend)
 
                     procResult.Finalise(CurrentUserCompositeUserName, start, Nothing, Nothing, Nothing, False)
 
@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxReturn_NonUSDividend
                     If HasChangeLog AndAlso procResult.Success AndAlso CL.HasChanges Then
                         Dim taxreturnexCacheItem As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSDividend.Get(procResult.ReturnValue, WebUID)
 
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), CL.ChangeText, procResult.ReturnValue, taxreturnexCacheItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ClientID_EX, ClientName_EX, 9222, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsUpdate, 2, 1), CL.ChangeText, procResult.ReturnValue, taxreturnexCacheItem.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ClientID_EX, ClientName_EX, Enums.DBChangeLogKey.TaxReturn_NonUSDividend, WebUID, Nothing, Nothing)
                     End If
 
                     If c IsNot Nothing Then c.CloseConn()

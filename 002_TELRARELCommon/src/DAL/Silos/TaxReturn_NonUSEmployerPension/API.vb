@@ -108,9 +108,9 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     item.CacheItemID = Now.Ticks
                     ' The same key, 16897, sets the timeout, cache lifetime and row cap for this
                     ' proc.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16897)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16897)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16897)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSEmployerPension)
 
 #Region " Proc Call "
                     Dim dbConnection As New Connection
@@ -365,7 +365,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     command = New SqlClient.SqlCommand With {
                     .Connection = dbConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16907),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSEmployerPension),
                     .CommandText = saveResult.ProcName
                     }
 
@@ -385,7 +385,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                     'Update Cache Expiry if not Web App
                     If Not RENNONOR.IsWeb Then
                         ' Only non-web apps record a cache expiry here, under key 16907.
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(16907)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSEmployerPension)
                     End If
 
                     'We have succeeded
@@ -405,7 +405,7 @@ Namespace DAL.Silos.TaxReturn_NonUSEmployerPension
                         Dim coRowCur As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSEmployerPension.Get(saveResult.ReturnValue, WebUID)
                         ' 2 is logged when a TaxReturnID was passed in, otherwise 1. The full name
                         ' comes from the row re-read after the save.
-                        RENNONOR.DataLayer.ChangeLog.Save(, If(IsUpdate, 2, 1), cl.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(coRowCur.Data, 0)?.Field(Of String)(Silos.TaxReturn_NonUSEmployerPension.Fields.TAXRETURNFULLNAME), , , 9247, WebUID, , )
+                        RENNONOR.DataLayer.ChangeLog.Save(, If(IsUpdate, 2, 1), cl.ChangeText, saveResult.ReturnValue, GeneralHelpers.SafeRows(coRowCur.Data, 0)?.Field(Of String)(Silos.TaxReturn_NonUSEmployerPension.Fields.TAXRETURNFULLNAME), , , Constants.Enums.DBChangeLogKey.TaxReturn_NonUSEmployerPension, WebUID, , )
                     End If
 
                     If dbConnection IsNot Nothing Then

@@ -129,10 +129,10 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
 
           ' Timeout, expiry minutes and row limit are all looked up with the same key, 16898.
           result.QueryTimeout =
-            RENNONOR.DataLayer.GetQueryTimeout(16898)
+            RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
           result.CacheExpiryMins =
-            RENNONOR.DataLayer.GetCacheExpiryMins(16898)
-          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16898)
+            RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
+          result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSFund)
 
           ' Other local variables
           Dim conn As New Connection
@@ -414,7 +414,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
               New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16908),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSFund),
                 .CommandText = result.ProcName
               }
 
@@ -439,7 +439,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
           If Not RENNONOR.IsWeb Then
             ' Only the non-web side writes the web cache expiry, keyed by 16908, which is also the
             ' command timeout key.
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16908)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSFund)
           End If
 
 
@@ -467,7 +467,7 @@ Namespace DAL.Silos.TaxReturn_NonUSFund
             ' created.
             RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(bIsDataRecord, 2, 1), oCL.ChangeText,
               result.ReturnValue, GeneralHelpers.SafeRows(crSelfAfter.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oldClientID, oldClientFullName,
-              9248, WebUID)
+              Constants.Enums.DBChangeLogKey.TaxReturn_NonUSFund, WebUID)
 
           End If
 

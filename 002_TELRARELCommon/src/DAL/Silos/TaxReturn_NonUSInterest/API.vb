@@ -66,9 +66,9 @@ Public Class API
       Next
       If mNewCacheItem.MasterData Is Nothing Then
         mNewCacheItem.CacheItemID = DateTime.Now.Ticks
-        mNewCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16853)
-        mNewCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16853)
-        mNewCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16853)
+        mNewCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
+        mNewCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
+        mNewCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_NonUSInterest)
         Dim mConn As New Framework.Connection
         Dim mDA As New SqlClient.SqlDataAdapter
         Dim mDT As New DataTable
@@ -213,14 +213,14 @@ Public Class API
         If Not mConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(mConn.ConnectionError)
         Else
-          Dim mCommand As New SqlClient.SqlCommand With {.Connection = mConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16858), .CommandText = mResult.ProcName}
+          Dim mCommand As New SqlClient.SqlCommand With {.Connection = mConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSInterest), .CommandText = mResult.ProcName}
           mCommand.Parameters.AddRange(mParameters.ToArray)
           mCommand.ExecuteNonQuery()
           ' A DBNull output is treated as a failed save.
           If mCommand.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
           mResult.ReturnValue = DirectCast(mCommand.Parameters("@TaxReturnID").Value, Integer?)
           If Not RENNONOR.IsWeb Then
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16858)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_NonUSInterest)
           End If
           mResult.Finalise(mWebUserName, mExecutionMilliseconds, Nothing, Nothing, Nothing, False)
         End If
@@ -235,7 +235,7 @@ Public Class API
         ' get the return's full name.
         If mHasChangeLog AndAlso mResult.Success AndAlso cl.HasChanges Then
           Dim mNewData As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSInterest.Get(mResult.ReturnValue, WebUID)
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsInsert, 2, 1), cl.ChangeText, mResult.ReturnValue, GeneralHelpers.SafeRows(mNewData.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_NonUSInterest.Fields.TAXRETURNFULLNAME), mOldClientID, mOldClientName, 9223, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(mIsInsert, 2, 1), cl.ChangeText, mResult.ReturnValue, GeneralHelpers.SafeRows(mNewData.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_NonUSInterest.Fields.TAXRETURNFULLNAME), mOldClientID, mOldClientName, Constants.Enums.DBChangeLogKey.TaxReturn_NonUSInterest, WebUID, Nothing, Nothing)
         End If
         If mConn IsNot Nothing Then
           mConn.CloseConn()

@@ -80,9 +80,9 @@ Public Class API
                 ' One tick is 100 ns, so two loads in the same tick would share an id and
                 ' CacheExists would then return False for it.
                 res.CacheItemID = Date.Now.Ticks
-                res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16899)
-                res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16899)
-                res.MaxRows = RENNONOR.DataLayer.GetMaxRows(16899)
+                res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
+                res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
+                res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSPrivatePension)
                 Dim currentConnection As New Framework.Connection
                 Dim sqlCmd As SqlClient.SqlCommand
                 Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
@@ -265,7 +265,7 @@ Public Class API
                 sqlCmd = New SqlClient.SqlCommand With {
                     .Connection = currentConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16909),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSPrivatePension),
                     .CommandText = res.ProcName
                 }
                 sqlCmd.Parameters.AddRange(params.ToArray)
@@ -279,7 +279,7 @@ Public Class API
                 res.ReturnValue = sqlCmd.Parameters("@TaxReturnID").Value
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16909)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSPrivatePension)
                 End If
                 res.Finalise(CompositeUsername, executionMS, Nothing, Nothing, Nothing, False)
             Catch e1 As SqlClient.SqlException
@@ -294,7 +294,7 @@ Public Class API
                 ' call passes 2 for an edit and 1 for an insert.
                 If HasChangeLog AndAlso res.Success AndAlso changeLog.HasChanges Then
                     Dim changeLogCurrentTaxReturn_NonUSPrivatePensionData As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSPrivatePension.Get(res.ReturnValue, WebUID)
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLog.ChangeText, res.ReturnValue, GeneralHelpers.SafeRows(changeLogCurrentTaxReturn_NonUSPrivatePensionData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), CurrentClientID, CurrentClientPropID, 9249, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsEdit, 2, 1), changeLog.ChangeText, res.ReturnValue, GeneralHelpers.SafeRows(changeLogCurrentTaxReturn_NonUSPrivatePensionData.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), CurrentClientID, CurrentClientPropID, Enums.DBChangeLogKey.TaxReturn_NonUSPrivatePension, WebUID, Nothing, Nothing)
                 End If
                 If currentConnection IsNot Nothing Then currentConnection.CloseConn()
                 currentConnection.Dispose()

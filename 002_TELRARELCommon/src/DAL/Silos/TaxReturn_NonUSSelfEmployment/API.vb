@@ -104,9 +104,9 @@ Public Class API
 				' Tick count serves as the cache ID; two loads in the same tick would share one,
 				' which CacheExists then reports as absent.
 				retItem.CacheItemID = DateTime.Now.Ticks
-				retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16915)
-				retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16915)
-				retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16915)
+				retItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
+				retItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
+				retItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_NonUSSelfEmployment)
 
 				Dim m_Cnn As New Connection
 				Dim m_SqlCmd As SqlClient.SqlCommand
@@ -334,7 +334,7 @@ Public Class API
                 MySqlCmd = New SqlClient.SqlCommand With {
                     .Connection = MyConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16923),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_NonUSSelfEmployment),
                     .CommandText = retItem.ProcName
                 }
 
@@ -351,7 +351,7 @@ Public Class API
 
                 ' Only non-web callers record a cache expiry for this save.
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16923)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_NonUSSelfEmployment)
                 End If
 
                 retItem.Finalise(comUser, startTime, Nothing, Nothing, Nothing, False)
@@ -374,7 +374,7 @@ Public Class API
 
                     Dim newTaxReturnItem As CacheItem = RENNONOR.DataLayer.TaxReturn_NonUSSelfEmployment.Get(retItem.ReturnValue, WebUID)
 
-					RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isInsert, 2, 1), changeLogHelper.ChangeText, retItem.ReturnValue, GeneralHelpers.SafeRows(newTaxReturnItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oidChangeClientID, changeClientDescription, 9255, WebUID, Nothing, Nothing)
+					RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isInsert, 2, 1), changeLogHelper.ChangeText, retItem.ReturnValue, GeneralHelpers.SafeRows(newTaxReturnItem.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), oidChangeClientID, changeClientDescription, Enums.DBChangeLogKey.TaxReturn_NonUSSelfEmployment, WebUID, Nothing, Nothing)
 
 				End If
 

@@ -96,9 +96,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' The current time in ticks becomes the entry's ID, which CacheExists looks up.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16900)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16900)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16900)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_OtherInfo)
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
@@ -336,7 +336,7 @@ Public Class API
                 With cmd
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16910)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_OtherInfo)
                     .CommandText = procResult.ProcName
                     .Parameters.AddRange(params.ToArray)
                     .ExecuteNonQuery()
@@ -349,7 +349,7 @@ Public Class API
                 End With
 
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(16910)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_OtherInfo)
                 End If
 
                 procResult.Finalise(CompositeUserName, sw, Nothing, Nothing, Nothing)
@@ -371,7 +371,7 @@ Public Class API
                     ' The action code follows EditMode, so inserts and edits are logged under
                     ' different codes. ParentRowID and ParentRowName are always Nothing here.
                     RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(EditMode, 2, 1), cl.ChangeText, procResult.ReturnValue, dc.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
-                                                  ParentRowID, ParentRowName, 9250, WebUID)
+                                                  ParentRowID, ParentRowName, Constants.Enums.DBChangeLogKey.TaxReturn_OtherInfo, WebUID)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

@@ -112,11 +112,11 @@ Namespace DAL.Silos.TaxReturn_SIPP
 
           ' Timeout, expiry and row limit are read on every miss, so setting changes apply to the
           ' next new item.
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16902)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16902)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16902)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_SIPP)
 
 
           'get from DB
@@ -346,7 +346,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
           cmd = New SqlCommand With {
                   .Connection = dbConnection.Conn,
                   .CommandType = CommandType.StoredProcedure,
-                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16912),
+                  .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_SIPP),
                   .CommandText = ProcResult.ProcName
                 }
           cmd.Parameters.AddRange(Params.ToArray)
@@ -360,7 +360,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
 
           If Not RENNONOR.IsWeb Then
             'Log that the cache for this silo is out of date (it will be updated next time the data is requested
-            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16912)
+            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_SIPP)
           End If
 
           ProcResult.Finalise(compositeUsername,
@@ -404,7 +404,7 @@ Namespace DAL.Silos.TaxReturn_SIPP
                                             lookup.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME),
                                             Nothing,
                                             Nothing,
-                                            9252,
+                                            Constants.Enums.DBChangeLogKey.TaxReturn_SIPP,
                                             WebUID,
                                             Nothing,
                                             Nothing)

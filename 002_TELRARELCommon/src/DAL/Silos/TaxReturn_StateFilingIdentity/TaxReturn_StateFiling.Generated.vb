@@ -217,9 +217,9 @@ Namespace DAL.Silos.TaxReturn_StateFiling
             If _currentCache.MasterData Is Nothing Then
                ' The tick count becomes this item's cache ID.
                _currentCache.CacheItemID = DateTime.Now.Ticks
-               _currentCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18799)
-               _currentCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18799)
-               _currentCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(18799)
+               _currentCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
+               _currentCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
+               _currentCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_StateFiling)
 
                Dim _conn As New Connection
                Dim _cmd As SqlCommand
@@ -411,7 +411,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
                   Throw New Exception(_conn.ConnectionError)
                End If
 
-               _cmd = New SqlCommand() With {.Connection = _conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18826), .CommandText = _result.ProcName}
+               _cmd = New SqlCommand() With {.Connection = _conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_StateFiling), .CommandText = _result.ProcName}
                _cmd.Parameters.AddRange(_SQLParameters.ToArray)
 
                _cmd.ExecuteNonQuery()
@@ -422,7 +422,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
 
                ' The cache expiry is only saved here when the host is not the web host.
                If Not RENNONOR.IsWeb Then
-                  RENNONOR.DataLayer.DBWebCacheExpiry.Save(18826)
+                  RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_StateFiling)
                End If
 
                _result.Finalise(_userName, _start, Nothing, Nothing, Nothing, False)
@@ -439,7 +439,7 @@ Namespace DAL.Silos.TaxReturn_StateFiling
                'Save change
                If _hasChangeLog AndAlso _result.Success AndAlso _cl.HasChanges Then
                   Dim _latest As CacheItem = RENNONOR.DataLayer.TaxReturn_StateFiling.Get(_result.ReturnValue, WebUID)
-                  RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _cl.ChangeText, _result.ReturnValue, _latest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _tableTaskID, _tableName, 10797, WebUID, Nothing, Nothing)
+                  RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(_isUpdate, 2, 1), _cl.ChangeText, _result.ReturnValue, _latest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), _tableTaskID, _tableName, Enums.DBChangeLogKey.TaxReturn_StateFiling, WebUID, Nothing, Nothing)
                End If
 
                ' The connection is closed after the change log step.

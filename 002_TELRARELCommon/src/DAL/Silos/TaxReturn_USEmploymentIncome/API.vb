@@ -90,9 +90,9 @@ Public Class API
             If LocalCacheItem.MasterData Is Nothing Then
 
                 LocalCacheItem.CacheItemID = DateTime.Now.Ticks
-                LocalCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18901)
-                LocalCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18901)
-                LocalCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18901)
+                LocalCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
+                LocalCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
+                LocalCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USEmploymentIncome)
 
                 Dim c As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -314,7 +314,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand With {
                     .Connection = c.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18905),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USEmploymentIncome),
                     .CommandText = SaveCacheItem.ProcName
                 }
 
@@ -328,7 +328,7 @@ Public Class API
                 SaveCacheItem.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                 ' Only outside the web app is a cache expiry recorded through DBWebCacheExpiry.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18905)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USEmploymentIncome)
 
                 SaveCacheItem.Finalise(loggedinuser:=currentuser, queryExecutionTime:=queryStartTime, rowSecurityErrorMessage:=Nothing, exception:=Nothing, sqlException:=Nothing, isSecurityError:=False)
 
@@ -353,7 +353,7 @@ Public Class API
                         ItemID:=SaveCacheItem.ReturnValue,
                         ItemName:=GeneralHelpers.SafeRows(TaxReturnWobble.Data, 0)?.Field(Of String)(Silos.TaxReturn_USEmploymentIncome.Fields.TAXRETURNFULLNAME),
                         ClientID:=param_ClientID,
-                        ProcRootID:=10868,
+                        ProcRootID:=Constants.Enums.DBChangeLogKey.TaxReturn_USEmploymentIncome,
                         WebUID:=WebUID)
                 End If
                 If Not c Is Nothing Then c.CloseConn()

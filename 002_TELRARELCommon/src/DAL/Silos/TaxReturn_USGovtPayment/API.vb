@@ -73,9 +73,9 @@ Public Class API
             ' No MasterData means no cache hit, so the data is loaded from the database.
             If cacheResult.MasterData Is Nothing Then
                 cacheResult.CacheItemID = Date.Now.Ticks
-                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18800)
-                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18800)
-                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(18800)
+                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
+                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
+                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USGovtPayment)
 
                 Dim conn As New Connection()
                 Dim Command As SqlCommand
@@ -220,14 +220,14 @@ Public Class API
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18827), .CommandText = prcResult.ProcName}
+                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USGovtPayment), .CommandText = prcResult.ProcName}
                 command.Parameters.AddRange(parameterList.ToArray())
                 command.ExecuteNonQuery()
                 ' A null output ID is treated as a failed save even though the procedure ran.
                 If command.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                 prcResult.ReturnValue = command.Parameters("@TaxReturnID").Value
                 ' Only non-web callers record the cache expiry for this data.
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18827)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USGovtPayment)
                 prcResult.Finalise(websecUsername, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlException
@@ -243,7 +243,7 @@ Public Class API
                     Dim savedResult As CacheItem = RENNONOR.DataLayer.TaxReturn_USGovtPayment.Get(prcResult.ReturnValue, WebUID)
                     ' The action code is 2 for an update and 1 for an insert. The record is
                     ' re-read with the returned ID to get its display name.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cLog.ChangeText, prcResult.ReturnValue, GeneralHelpers.SafeRows(savedResult.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_USGovtPayment.Fields.TAXRETURNFULLNAME), parentID, parentName, 10798, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), cLog.ChangeText, prcResult.ReturnValue, GeneralHelpers.SafeRows(savedResult.Data, 0)?.Field(Of String)(DAL.Silos.TaxReturn_USGovtPayment.Fields.TAXRETURNFULLNAME), parentID, parentName, Constants.Enums.DBChangeLogKey.TaxReturn_USGovtPayment, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then
                     conn.CloseConn()

@@ -118,9 +118,9 @@ Namespace DAL.Silos.TaxReturn_USInterest
                     ret.CacheItemID = Date.Now.Ticks
                     ' The same key 16856 selects the timeout, cache lifetime and row cap for this
                     ' read.
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16856)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16856)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(16856)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USInterest)
 
                     Using conn As New DAL.Framework.Connection
 
@@ -321,7 +321,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                             With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16861),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USInterest),
                             .CommandText = ret.ProcName
                         }
 
@@ -334,7 +334,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                         ret.ReturnValue = cmd.Parameters("@TaxReturnID").Value
 
                         ' Only non-web callers record a web cache expiry here.
-                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16861)
+                        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USInterest)
 
                         ret.Finalise(DBUsername, startTime, Nothing, Nothing, Nothing, False)
 
@@ -352,7 +352,7 @@ Namespace DAL.Silos.TaxReturn_USInterest
                             ' after the save to get TAXRETURNFULLNAME, and the entry type is 2 for
                             ' update and 1 for insert.
                             Dim curr_TaxReturn_USInterest = RENNONOR.DataLayer.TaxReturn_USInterest.Get(ret.ReturnValue, WebUID)
-                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), safeChangeLog.ChangeText, ret.ReturnValue, curr_TaxReturn_USInterest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prior_ClientID, prior_TaxReturnName, 9226, WebUID, Nothing, Nothing)
+                            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), safeChangeLog.ChangeText, ret.ReturnValue, curr_TaxReturn_USInterest.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prior_ClientID, prior_TaxReturnName, Constants.Enums.DBChangeLogKey.TaxReturn_USInterest, WebUID, Nothing, Nothing)
                         End If
 
                         conn.CloseConn()

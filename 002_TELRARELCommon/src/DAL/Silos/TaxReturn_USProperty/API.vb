@@ -96,9 +96,9 @@ Namespace DAL.Silos.TaxReturn_USProperty
 					' The creation tick count becomes the id that CacheExists looks up.
 					cc.CacheItemID = DateTime.Now.Ticks
 					' One id drives the timeout, cache lifetime and row limit for this query.
-					cc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16919)
-					cc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16919)
-					cc.MaxRows = RENNONOR.DataLayer.GetMaxRows(16919)
+					cc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
+					cc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
+					cc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USProperty)
 
 					Dim db As New Connection
 					Dim cmd As SqlCommand
@@ -296,7 +296,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                     If Not sqldb.OpenConn(_appDBCredentials.Server, _appDBCredentials.Database, _appDBCredentials.UserName, _appDBCredentials.Password) Then Throw New Exception(sqldb.ConnectionError)
                     ' The id passed to GetQueryTimeout is the same one passed to
                     ' DBWebCacheExpiry.Save below.
-                    Dim cmd As New SqlCommand With {.Connection = sqldb.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16931), .CommandText = proc.ProcName}
+                    Dim cmd As New SqlCommand With {.Connection = sqldb.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USProperty), .CommandText = proc.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A DBNull output fails the save through the generic Catch, even though the
@@ -307,7 +307,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                         proc.ReturnValue = DirectCast(cmd.Parameters("@TaxReturnID").Value, Integer?)
                     End If
                     ' Only non-web callers record this cache expiry.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16931)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USProperty)
                     proc.Finalise(CompositeUserName, procStartTickCount)
                 Catch sqlex As SqlException
                     proc.Finalise(CompositeUserName, procStartTickCount, , , sqlex)
@@ -324,7 +324,7 @@ Namespace DAL.Silos.TaxReturn_USProperty
                         Dim ciTaxReturn_USProperty As CacheItem = RENNONOR.DataLayer.TaxReturn_USProperty.Get(proc.ReturnValue, WebUID)
                         ' The full name comes from re-reading the saved row. If no row comes back,
                         ' it is logged as Nothing.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(HasData, 2, 1), ChangeLogHelper.ChangeText, proc.ReturnValue, ciTaxReturn_USProperty.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), Nothing, Nothing, 9259, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(HasData, 2, 1), ChangeLogHelper.ChangeText, proc.ReturnValue, ciTaxReturn_USProperty.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), Nothing, Nothing, Constants.Enums.DBChangeLogKey.TaxReturn_USProperty, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log is written, and is closed

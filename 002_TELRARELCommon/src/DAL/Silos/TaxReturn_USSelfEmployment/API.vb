@@ -78,9 +78,9 @@ Public Class API
             ' from the database.
             If result.MasterData Is Nothing Then
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16920)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16920)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(16920)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_USSelfEmployment)
 
                 Dim conn As New Connection
                 Dim sqlCmd As SqlCommand
@@ -236,7 +236,7 @@ Public Class API
 
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                sqlCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16924), .CommandText = result.ProcName}
+                sqlCmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_USSelfEmployment), .CommandText = result.ProcName}
                 sqlCmd.Parameters.AddRange(sqlParams.ToArray)
                 sqlCmd.ExecuteNonQuery()
 
@@ -245,7 +245,7 @@ Public Class API
                 If sqlCmd.Parameters("@TaxReturnID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxReturnID")
                 result.ReturnValue = sqlCmd.Parameters("@TaxReturnID").Value
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16924)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_USSelfEmployment)
                 result.Finalise(compositeUsername, start)
 
             Catch ex As SqlException
@@ -260,7 +260,7 @@ Public Class API
                 If hasChangeLog AndAlso result.Success AndAlso changeLogHelper.HasChanges Then
                     Dim ChangeLogResult As CacheItem = RENNONOR.DataLayer.TaxReturn_USSelfEmployment.Get(result.ReturnValue, WebUID)
                     ' The action is 2 for an edit and 1 for an insert, following isEdit.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(ChangeLogResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ChangeLogMasterRecordID, changeLogDescription, 9260, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLogHelper.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(ChangeLogResult.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ChangeLogMasterRecordID, changeLogDescription, Enums.DBChangeLogKey.TaxReturn_USSelfEmployment, WebUID, Nothing, Nothing)
                 End If
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()

@@ -115,9 +115,9 @@ Namespace DAL.Silos.TaxReturn_USTravel
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read on every miss, so changed settings
                     ' apply to the next load.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16876)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16876)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16876)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USTravel)
 
                     'Initialise ADO Stuff
                     Dim conn As Connection = New Connection
@@ -346,7 +346,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
                     Dim cmd As New SqlCommand With {
                                 .Connection = conn.Conn,
                                 .CommandType = CommandType.StoredProcedure,
-                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16880),
+                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USTravel),
                                 .CommandText = saveResult.ProcName
                             }
 
@@ -360,7 +360,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
 
                     '6a. Update APSUser with cache expiry datetime
                     If Not RENNONOR.IsWeb Then _
-                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(16880)
+                            RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USTravel)
 
                     saveResult.Finalise(WebLogon, procStart, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
@@ -379,7 +379,7 @@ Namespace DAL.Silos.TaxReturn_USTravel
                         ' save that has changes.
                         Dim TaxReturn_USTravel As CacheItem = RENNONOR.DataLayer.TaxReturn_USTravel.Get(saveResult.ReturnValue, WebUID)
                         'Change log save
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(dataExists, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, TaxReturn_USTravel.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogClientID, changeLogClientName, 9236, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(dataExists, 2, 1), changeLogHelper.ChangeText, saveResult.ReturnValue, TaxReturn_USTravel.Data.SafeRows(0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), changeLogClientID, changeLogClientName, Constants.Enums.DBChangeLogKey.TaxReturn_USTravel, WebUID, Nothing, Nothing)
                     End If
 
                     ' The connection stays open until the change log has been written.

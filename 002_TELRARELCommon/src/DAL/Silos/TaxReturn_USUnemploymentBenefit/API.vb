@@ -82,9 +82,9 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     ' ticks.
                     result.CacheItemID = DateTime.Now.Ticks
                     ' One id drives the timeout, the expiry and the row limit for this read.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18801)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18801)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18801)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxReturn_USUnemploymentBenefit)
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
@@ -235,7 +235,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18828), .CommandText = result.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxReturn_USUnemploymentBenefit), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(sqlParams.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A DBNull id is treated as failure, so a successful result always carries a
@@ -246,7 +246,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     result.ReturnValue = CType(cmd.Parameters("@TaxReturnID").Value, Integer?)
                     ' Only non-web hosts record the cache expiry for this save.
                     If Not RENNONOR.IsWeb Then
-                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(18828)
+                        RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxReturn_USUnemploymentBenefit)
                     End If
                     result.Finalise(username, startDate, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
@@ -261,7 +261,7 @@ Namespace DAL.Silos.TaxReturn_USUnemploymentBenefit
                     ' insert logs 1.
                     If withChangeLog AndAlso result.Success AndAlso changeLog.HasChanges Then
                         Dim NewDO As CacheItem = RENNONOR.DataLayer.TaxReturn_USUnemploymentBenefit.Get(result.ReturnValue, WebUID)
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveCommand, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(NewDO.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prevClientID, prevWinScreenID, 10799, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(SaveCommand, 2, 1), changeLog.ChangeText, result.ReturnValue, GeneralHelpers.SafeRows(NewDO.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), prevClientID, prevWinScreenID, Constants.Enums.DBChangeLogKey.TaxReturn_USUnemploymentBenefit, WebUID, Nothing, Nothing)
                     End If
                     ' The connection stays open until the change-log work above has finished.
                     If conn IsNot Nothing Then

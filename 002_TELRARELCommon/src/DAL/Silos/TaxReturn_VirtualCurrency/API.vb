@@ -93,9 +93,9 @@ Public Class API
       If Result.MasterData Is Nothing Then
         ' Ticks serve as the item ID that CacheExists looks up.
         Result.CacheItemID = Date.Now.Ticks
-        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17133)
-        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17133)
-        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17133)
+        Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
+        Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
+        Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxReturn_VirtualCurrency)
 
         Dim Conn As New Connection
         Dim Comm As SqlCommand
@@ -300,7 +300,7 @@ Public Class API
         Comm = New SqlCommand With {
                     .Connection = Conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17134),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxReturn_VirtualCurrency),
                     .CommandText = Result.ProcName
                 }
 
@@ -316,7 +316,7 @@ Public Class API
         Result.ReturnValue = Comm.Parameters("@TaxReturnID").Value
 
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(17134)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturn_VirtualCurrency)
         End If
 
         Result.Finalise(CompositeUsername, SignInTicks, Nothing, Nothing, Nothing, False)
@@ -333,7 +333,7 @@ Public Class API
           ' The record is re-read to get its full name.
           If Result.Success AndAlso CL.HasChanges Then
             Dim CurrentTaxReturn_VirtualCurrency As CacheItem = RENNONOR.DataLayer.TaxReturn_VirtualCurrency.Get(Result.ReturnValue, WebUID)
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNewRecord, 2, 1), CL.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(CurrentTaxReturn_VirtualCurrency.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentRecordID, ParentRecordName, 9439, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsNewRecord, 2, 1), CL.ChangeText, Result.ReturnValue, GeneralHelpers.SafeRows(CurrentTaxReturn_VirtualCurrency.Data, 0)?.Field(Of String)(Fields.TAXRETURNFULLNAME), ParentRecordID, ParentRecordName, Enums.DBChangeLogKey.TaxReturn_VirtualCurrency, WebUID, Nothing, Nothing)
           End If
         End If
 

@@ -98,9 +98,9 @@ Public Class API
                 ' The tick count is the cache key. CacheExists needs exactly one entry with an ID,
                 ' so two entries sharing a tick value would report False.
                 rc.CacheItemID = Now.Ticks
-                rc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18802)
-                rc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18802)
-                rc.MaxRows = RENNONOR.DataLayer.GetMaxRows(18802)
+                rc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
+                rc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
+                rc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmployment)
                 Using cn1 As New Connection, sda As New SqlDataAdapter
                     Dim sqlCmd As SqlCommand
                     Dim dt As New DataTable
@@ -317,20 +317,20 @@ Public Class API
                         {
                             .Connection = cn1.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18772),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmployment),
                             .CommandText = Delete.ProcName
                         }
                     sqlCmd.Parameters.AddRange(sqlParams.ToArray)
                     sqlCmd.ExecuteNonQuery()
                     ' Cache expiry is only recorded for non-web callers. Web callers rely on the
                     ' cache expiry in Finally.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18772)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmployment)
                     ' rcCurrent stays Nothing when logging is off, so AndAlso must short-circuit
                     ' before rcCurrent.Data is read. The log is written only after ExecuteNonQuery
                     ' succeeds. A failure in ChangeLog.Save is caught below, but by then the row
                     ' is already deleted.
                     If bLogChanges AndAlso GeneralHelpers.IsNotEmpty(rcCurrent.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, lID, rcCurrent.Data.Rows(0).Field(Of String)(TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), iTaxReturnID, sTaxReturnFullName, 10800, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, lID, rcCurrent.Data.Rows(0).Field(Of String)(TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), iTaxReturnID, sTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxSelfEmployment, WebUID, Nothing, Nothing)
                     End If
                     Delete.Finalise(sUser, lStart, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException

@@ -200,7 +200,7 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                Dim cmd As New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17003), .CommandText = procResult.ProcName}
+                Dim cmd As New Microsoft.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_NonUS), .CommandText = procResult.ProcName}
 
                 cmd.Parameters.AddRange(paramList.ToArray())
 
@@ -223,7 +223,7 @@ Public Class API
                 ' The web cache expiry for 17003 is saved only outside the web host. The same key
                 ' is passed as the query timeout above.
                 If Not RENNONOR.IsWeb Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(17003)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_NonUS)
                 End If
 
                 procResult.Finalise(compositeUsername, sqlStartDate, Nothing, Nothing, Nothing, False)
@@ -258,7 +258,7 @@ Public Class API
                     End If
 
                    ' The action is 2 for an update and 1 for an insert.
-                   RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procResult.ReturnValue, updatedResults.Data.SafeRows(0)?.Field(Of String)(TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), topDataTaxReturnID, topDataTaxReturnFullName, 9323, WebUID, Nothing, Nothing)
+                   RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isUpdate, 2, 1), changeLog.ChangeText, procResult.ReturnValue, updatedResults.Data.SafeRows(0)?.Field(Of String)(TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), topDataTaxReturnID, topDataTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxSelfEmploymentExpense_NonUS, WebUID, Nothing, Nothing)
                 End If
 
                 If conn IsNot Nothing Then

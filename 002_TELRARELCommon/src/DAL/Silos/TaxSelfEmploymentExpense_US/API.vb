@@ -189,7 +189,7 @@ Public Class API
         Dim cmd = New Microsoft.Data.SqlClient.SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = System.Data.CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17002),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_US),
                 .CommandText = procResult.ProcName
             }
 
@@ -205,7 +205,7 @@ Public Class API
         End If
 
         ' Only non-web callers record the cache expiry.
-        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(17002)
+        If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentExpense_US)
         procResult.Finalise(CompositeUserName, timer, Nothing, Nothing, Nothing, False)
 
       Catch ex As Microsoft.Data.SqlClient.SqlException
@@ -227,7 +227,7 @@ Public Class API
             htmlResult = GeneralHelpers.SafeRows(RENNONOR.DataLayer.TaxReturn_Simple.Get(_parentTaxReturnID, WebUID).Data, 0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
 
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsChild, 2, 1), _changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), _parentTaxReturnID, htmlResult, 9324, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(IsChild, 2, 1), _changeLog.ChangeText, procResult.ReturnValue, GeneralHelpers.SafeRows(newItem.Data, 0)?.Field(Of String)(Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME), _parentTaxReturnID, htmlResult, Constants.Enums.DBChangeLogKey.TaxSelfEmploymentExpense_US, WebUID, Nothing, Nothing)
         End If
 
         If conn IsNot Nothing Then

@@ -92,9 +92,9 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					' The current tick count is the cache key. The same key 18806 selects the
 					' timeout, expiry and row cap.
 					CacheItem.CacheItemID = Date.Now.Ticks
-					CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18806)
-					CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18806)
-					CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18806)
+					CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
+					CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
+					CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxSelfEmploymentVehicle)
 
 					Dim con As Connection = New Connection
 					Dim com As SqlCommand
@@ -325,7 +325,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					com = New SqlCommand With {
 						.Connection = con.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18832),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentVehicle),
 						.CommandText = ProcResult.ProcName
 					}
 					com.Parameters.AddRange(params.ToArray())
@@ -340,7 +340,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					ProcResult.ReturnValue = CType(com.Parameters("@TaxSelfEmploymentVehicleID").Value, Integer?)
 
 					' The cache expiry for key 18832 is recorded only when not running as web.
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18832)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxSelfEmploymentVehicle)
 					ProcResult.Finalise(CompositeUserName, t1, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
@@ -371,7 +371,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 							item.Data.SafeRows(0)?.Field(Of String)(Fields.SELFEMPLOYMENTVEHICLEFULLNAME),
 							TaxReturnID,
 							TaxReturnFullName,
-							10805,
+							Constants.Enums.DBChangeLogKey.TaxSelfEmploymentVehicle,
 							WebUID,
 							Nothing,
 							Nothing
@@ -506,13 +506,13 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 					com = New SqlCommand With {
 						.Connection = con.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18773),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentVehicle),
 						.CommandText = ProcResult.ProcName
 					}
 					com.Parameters.AddRange(params.ToArray())
 					com.ExecuteNonQuery()
 
-					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18773)
+					If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxSelfEmploymentVehicle)
 
 					' AndAlso is required here: when HasChangeLog is False, item is still Nothing
 					' and item.Data must not be touched. Only a row that existed before the delete
@@ -528,7 +528,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 							item.Data.Rows(0).Field(Of String)(Fields.SELFEMPLOYMENTVEHICLEFULLNAME),
 							prevTaxReturnID,
 							prevTaxReturnFullName,
-							10805,
+							Constants.Enums.DBChangeLogKey.TaxSelfEmploymentVehicle,
 							WebUID,
 							Nothing,
 							Nothing

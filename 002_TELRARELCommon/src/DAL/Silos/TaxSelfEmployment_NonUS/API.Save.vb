@@ -192,7 +192,7 @@ Partial Public Class API
         End If
         Dim sproc As SqlCommand = New SqlCommand With {
             .Connection = Conn.Conn, .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18945), .CommandText = procResult.ProcName
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxSelfEmployment_NonUS), .CommandText = procResult.ProcName
             }
         sproc.Parameters.AddRange(ParamList.ToArray())
 
@@ -208,7 +208,7 @@ Partial Public Class API
 
         ' The web cache expiry record is written only for non-web callers.
         If Not RENNONOR.IsWeb Then
-          RENNONOR.DataLayer.DBWebCacheExpiry.Save(18945)
+          RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxSelfEmployment_NonUS)
         End If
 
         ' SQL errors and all other errors go into separate Finalise arguments, so callers can tell
@@ -233,7 +233,7 @@ Partial Public Class API
             logTaxReturnIDName = RENNONOR.DataLayer.TaxReturn_Simple.Get(logTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(Silos.TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
           End If
           ' The action code is 2 for an edit and 1 for an insert.
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLog.ChangeText, procResult.ReturnValue, changeLogResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), logTaxReturnID, logTaxReturnIDName, 10901, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(isEdit, 2, 1), changeLog.ChangeText, procResult.ReturnValue, changeLogResult.Data.SafeRows(0)?.Field(Of String)(Silos.TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), logTaxReturnID, logTaxReturnIDName, Enums.DBChangeLogKey.TaxSelfEmployment_NonUS, WebUID, Nothing, Nothing)
         End If
 
         If Conn IsNot Nothing Then

@@ -110,9 +110,9 @@ Public Class API
                 ' The ID is assigned only to a freshly built item, so a cache hit keeps its
                 ' original ID.
                 ci.CacheItemID = Date.Now.Ticks
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18809)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18809)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(18809)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxStateFiling)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
@@ -357,7 +357,7 @@ Public Class API
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18833),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxStateFiling),
                         .CommandText = pr.ProcName
                     }
 
@@ -374,7 +374,7 @@ Public Class API
 
                 ' Cache expiry is recorded here only outside the web context.
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18833)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxStateFiling)
                 End If
 
                 pr.Finalise(sql, startTime)
@@ -412,7 +412,7 @@ Public Class API
                                                   ciNew.Data.SafeRows(0)?.Field(Of String)(Silos.TaxStateFiling.Fields.TAXSTATEFILINGFULLNAME),
                                                   currentTaxReturnID,
                                                   currentTaxReturnFullName,
-                                                  10808,
+                                                  Constants.Enums.DBChangeLogKey.TaxStateFiling,
                                                   WebUID)
                 End If
 
@@ -555,7 +555,7 @@ Public Class API
                 Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18774),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxStateFiling),
                         .CommandText = pr.ProcName
                     }
 
@@ -563,7 +563,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 If RENNONOR.IsWeb = False Then
-                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(18774)
+                    RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxStateFiling)
                 End If
 
                 ' Save change log record 
@@ -575,7 +575,7 @@ Public Class API
                                                   ciCurrent.Data.Rows(0).Field(Of String)(Silos.TaxStateFiling.Fields.TAXSTATEFILINGFULLNAME),
                                                   currentTaxReturnID,
                                                   currentTaxReturnFullName,
-                                                  10808,
+                                                  Constants.Enums.DBChangeLogKey.TaxStateFiling,
                                                   WebUID)
                 End If
 

@@ -94,9 +94,9 @@ Namespace DAL.Silos.TaxTrip
                     With cacheExpiryItem
                         .CacheItemID = Date.Now.Ticks
                         ' The timeout, the expiry and the row cap are all read with key 16603.
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16603)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16603)
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(16603)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_GetTaxTrip)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.DBProcData.usp_GetTaxTrip)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.DBProcData.usp_GetTaxTrip)
                         Dim conn As New Connection
                         Dim cmd As SqlClient.SqlCommand
                         Dim adapter As New SqlClient.SqlDataAdapter
@@ -296,7 +296,7 @@ Namespace DAL.Silos.TaxTrip
                     Dim cmd As New SqlClient.SqlCommand() With {
                         .Connection = conn.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16621),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_SaveTaxTrip),
                         .CommandText = procRes.ProcName
                     }
                     cmd.Parameters.AddRange(sqlparams.ToArray)
@@ -309,7 +309,7 @@ Namespace DAL.Silos.TaxTrip
                         procRes.ReturnValue = cmd.Parameters("@TaxTripID").Value
                     End If
                     ' DBWebCacheExpiry is saved with key 16621 only when not running as web.
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16621)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxTrip)
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, Nothing, False)
                 Catch sqlex As SqlClient.SqlException
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, sqlex, False)
@@ -330,7 +330,7 @@ Namespace DAL.Silos.TaxTrip
                             cacheFullName = RENNONOR.DataLayer.TaxReturn_Simple.Get(tcacheTaxReturnID, WebUID).Data.SafeRows(0)?.Field(Of String)(TaxReturn_Simple.Fields.TAXRETURNFULLNAME)
                         End If
                         ' The action code is 2 when TaxTripID was supplied and 1 otherwise.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxTrip_Insert, 2, 1), clh.ChangeText, procRes.ReturnValue, cache1.Data.SafeRows(0)?.Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, cacheFullName, 9056, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, If(TaxTrip_Insert, 2, 1), clh.ChangeText, procRes.ReturnValue, cache1.Data.SafeRows(0)?.Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, cacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
                     End If
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
@@ -468,17 +468,17 @@ Namespace DAL.Silos.TaxTrip
                     Dim cmd As New SqlClient.SqlCommand() With {
                         .Connection = conn.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16636),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBProcData.usp_DeleteTaxTrip),
                         .CommandText = procRes.ProcName
                     }
                     cmd.Parameters.AddRange(sqlparams.ToArray)
                     cmd.ExecuteNonQuery()
-                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(16636)
+                    If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteTaxTrip)
                     ' The log is written only when the old row was found. It is written after the
                     ' procedure and before Finalise, so an exception from ChangeLog.Save is
                     ' recorded as a failed delete.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cache.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, 9056, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
                     End If
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, Nothing, False)
                 Catch sqlex As SqlClient.SqlException

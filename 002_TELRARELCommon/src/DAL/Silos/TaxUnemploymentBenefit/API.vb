@@ -93,9 +93,9 @@ Public Class API
                 ' CacheExists looks items up by this value.
                 ret.CacheItemID = DateTime.Now.Ticks
                 ' The same key selects the timeout, cache lifetime and row cap for this read.
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18812)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18812)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(18812)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTaxUnemploymentBenefit)
 
                 ' setup connection
                 Dim DBConnection As New DAL.Framework.Connection
@@ -298,7 +298,7 @@ Public Class API
                 Dim SQLCommand As New SqlCommand With {
                     .Connection = DBConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18834),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTaxUnemploymentBenefit),
                     .CommandText = ret.ProcName
                 }
                 SQLCommand.Parameters.AddRange(Parameters.ToArray)
@@ -307,7 +307,7 @@ Public Class API
                 ' back. DBNull means no ID came back, and it is treated as a failure.
                 If SQLCommand.Parameters("@TaxUnemploymentBenefitID").Value Is DBNull.Value Then Throw New Exception("No value was returned for TaxUnemploymentBenefitID")
                 ret.ReturnValue = SQLCommand.Parameters("@TaxUnemploymentBenefitID").Value
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18834)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_SaveTaxUnemploymentBenefit)
                 ret.Finalise(centralisedUserName, Start, Nothing, Nothing, Nothing, False)
             Catch ex1 As SqlException
                 ret.Finalise(centralisedUserName, Start, Nothing, Nothing, ex1, False)
@@ -463,12 +463,12 @@ Public Class API
                 Dim SQLCommand As New SqlCommand With {
                     .Connection = DBConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18775),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTaxUnemploymentBenefit),
                     .CommandText = ret.ProcName
                 }
                 SQLCommand.Parameters.AddRange(Parameters.ToArray)
                 SQLCommand.ExecuteNonQuery()
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18775)
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_DeleteTaxUnemploymentBenefit)
                 ' The log is written only after ExecuteNonQuery returns, so a failed delete logs
                 ' nothing. AndAlso short-circuits, so oldData, which stays Nothing without a
                 ' change log, is never read here.

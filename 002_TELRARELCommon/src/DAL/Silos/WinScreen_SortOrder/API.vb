@@ -71,7 +71,7 @@ Public Class API
                 cmd.Connection = db.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 ' The same key is passed to the cache expiry save below.
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18881)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWinScreen_SortOrder)
                 cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -83,7 +83,7 @@ Public Class API
                 cmd.ExecuteNonQuery()
 
                 ' The expiry save runs only outside the web host.
-                If RENNONOR.IsWeb = False Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(18881)
+                If RENNONOR.IsWeb = False Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Constants.Enums.DBProcData.usp_ProcessWinScreen_SortOrder)
 
                 result.Finalise(errorMessage, startTicks)
 
