@@ -301,7 +301,7 @@ Public Class API
                 If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteLocation)
                 ' The action code 3 marks a delete.
                 If hasChangeLog AndAlso changeLog.HasChanges Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, LocationID, itemName, Nothing, Nothing, 17783, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changeLog.ChangeText, LocationID, itemName, Nothing, Nothing, 17783, Nothing, Nothing)
                 End If
                 procResult.Finalise(userName, startTicks)
             Catch ex As SqlException

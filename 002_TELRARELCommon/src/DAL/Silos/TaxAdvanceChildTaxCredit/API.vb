@@ -507,7 +507,7 @@ Quit:
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(originalData.Data) Then
                     ' Action 3 marks a delete. The entry uses values captured before the delete,
                     ' because the row no longer exists.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogHelper.ChangeText, o_TaxAdvanceChildTaxCreditID, originalData.Data.Rows(0).Field(Of String)(Silos.TaxAdvanceChildTaxCredit.Fields.TAXADVANCECHILDTAXCREDITFULLNAME), o_TaxReturnID, o_TaxReturnId_Text, Constants.Enums.DBChangeLogKey.TaxAdvanceChildTaxCredit, WebUID, Nothing, Nothing)
                 End If
 
                 procResult.Finalise(silentUser, processedDate, Nothing, Nothing, Nothing, False)

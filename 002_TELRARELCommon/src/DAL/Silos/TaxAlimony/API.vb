@@ -382,7 +382,7 @@ Namespace DAL.Silos.TaxAlimony
 					If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldValues.Data) Then
 						' Written only after ExecuteNonQuery returns; a failed delete throws first
 						' and logs nothing.
-						RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, alimonyID, oldValues.Data.Rows(0).Field(Of String)(Fields.ALIMONYFULLNAME), taxReturnID, taxRetName, Constants.Enums.DBChangeLogKey.TaxAlimony, WebUID, Nothing, Nothing)
+						RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLog.ChangeText, alimonyID, oldValues.Data.Rows(0).Field(Of String)(Fields.ALIMONYFULLNAME), taxReturnID, taxRetName, Constants.Enums.DBChangeLogKey.TaxAlimony, WebUID, Nothing, Nothing)
 					End If
 
 					result.Finalise(userCompositeName, startTime, Nothing, Nothing, Nothing, False)

@@ -716,7 +716,7 @@ Namespace DAL.Silos.TaxCapitalGainProperty
                     ' therefore caught and reported as a failed result even though the row is
                     ' already gone.
                     If capturingChangeLog AndAlso GeneralHelpers.IsNotEmpty(currentData_.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changeLog.ChangeText, OldTaxCapitalGainPropertyID, currentData_.Data.Rows(0).Field(Of String)(Silos.TaxCapitalGainProperty.Fields.TaxCapitalGainPropertyFullName), ParentID, ParentFullName, Enums.DBChangeLogKey.TaxCapitalGainProperty, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(usernameToFinalise, queryStart, Nothing, Nothing, Nothing, False)

@@ -680,7 +680,7 @@ Optional      ClientID As Integer? = Nothing) As Framework.ProcResult
           If changeLog AndAlso Helpers.GeneralHelpers.IsNotEmpty(oldData.Data) Then
             Helpers.RENNONOR.DataLayer.ChangeLog.Save(
               Nothing,
-              3,
+              Constants.Enums.ChangeLogType.D,
               change.ChangeText,
               oldTaxCapitalGainPropertyImprovementID,
               oldData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME),

@@ -558,7 +558,7 @@ Public Class API
                 ' The log is written inside the Try after the delete has run, so an exception here
                 ' is reported as a failed delete although the row is already gone.
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changeLogHelper.ChangeText, Cache_TaxCapitalGainPropertyRentalPeriodID, item.Data.Rows(0).Field(Of String)(Fields.RENTALPERIODFULLNAME), ChangeLog_TaxReturnID, ChangeLog_TaxReturnFullName, Enums.DBChangeLogKey.TaxCapitalGainPropertyRentalPeriod, WebUID, Nothing, Nothing)
                 End If
 
                 returnProcResult.Finalise(secureUserName, sw0, Nothing, Nothing, Nothing, False)

@@ -506,7 +506,7 @@ Public Class API
         ' ChangeLog.Save therefore lands in the Catch and marks the result unsuccessful. Nothing
         ' is logged when no row was found before the delete.
         If HasChangeLog AndAlso IsNotEmpty(cg.Data) Then
-          RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
+          RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, sl.ChangeText, TaxCharityContributionID_l, cg.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME), TaxReturnID_l, TaxReturn, Enums.DBChangeLogKey.TaxCharityContribution, WebUID, Nothing, Nothing)
         End If
         ReturnSet.Finalise(Username, tick, Nothing, Nothing, Nothing, False)
 

@@ -546,7 +546,7 @@ Public Class API
                 ' is False. This runs inside the Try after ExecuteNonQuery, so an exception here
                 ' marks the result failed even though the delete has already run.
                 If logChanges AndAlso taxCompanyCache.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogHelper.ChangeText, old_taxCompanyID, taxCompanyCache.Data.Rows(0).Field(Of String)(Fields.TAXCOMPANYFULLNAME), old_taxReturnID, old_taxReturnFullName, Constants.Enums.DBChangeLogKey.TaxCompany, WebUID, Nothing, Nothing)
                 End If
                 result.Finalise(ext_userName, startTime, Nothing, Nothing, Nothing, False)
 

@@ -615,7 +615,7 @@ Namespace DAL.Silos.TaxDependent
                     ' ExecuteNonQuery. An exception here is therefore reported as a failed delete,
                     ' even though the procedure has already run.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(deleteCacheItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changes.ChangeText, del_TaxDependentID, deleteCacheItem.Data.Rows(0).Field(Of String)(Fields.DEPENDENTFULLNAME), del_TaxReturnID, del_TaxReturnID_FullName, Enums.DBChangeLogKey.TaxDependent, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, executeStart, Nothing, Nothing, Nothing, False)

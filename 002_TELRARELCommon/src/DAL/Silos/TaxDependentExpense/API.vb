@@ -515,7 +515,7 @@ Optional ByVal ClientID As Integer? = Nothing) As DAL.Framework.ProcResult
                 ' AndAlso short-circuits, so ExpenseData, which is Nothing when hasChangeLog is
                 ' False, is not touched then.
                 If hasChangeLog AndAlso Helpers.GeneralHelpers.IsNotEmpty(ExpenseData.Data) Then
-                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
+                    Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogHelper.ChangeText, TaxDependentExpenseIDOld, ExpenseData.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTEXPENSEFULLNAME), TaxReturnID, TaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxDependentExpense, WebUID, Nothing, Nothing)
                 End If
 
                 ProcResult.Finalise(compositeUsername, startTick, Nothing, Nothing, Nothing, False)

@@ -569,7 +569,7 @@ Public Class API
                 ' This runs after the delete has executed but before Finalise. An exception here
                 ' is therefore reported through pr even though the row has already been removed.
                 If blnHasChangeLog AndAlso TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(ciTaxDependentProvider.Data) Then
-                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, cl.ChangeText, intTaxDependentProviderID, ciTaxDependentProvider.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, Enums.DBChangeLogKey.TaxDependentProvider, WebUID, Nothing, Nothing)
+                    TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, cl.ChangeText, intTaxDependentProviderID, ciTaxDependentProvider.Data.Rows(0).Field(Of String)(Fields.TAXDEPENDENTPROVIDERFULLNAME), intTaxReturnID, strTaxReturnFullName, Enums.DBChangeLogKey.TaxDependentProvider, WebUID, Nothing, Nothing)
                 End If
 
                 pr.Finalise(strCompositeUserName, dblBegin, Nothing, Nothing, Nothing, False)

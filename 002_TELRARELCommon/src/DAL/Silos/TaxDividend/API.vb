@@ -309,7 +309,7 @@ Namespace DAL.Silos.TaxDividend
 					' Data from being read on Nothing. If this save throws, the row is already
 					' gone but the result reports an error.
 					If HasChangeLog AndAlso TELRAREL.Common.Helpers.GeneralHelpers.IsNotEmpty(OriginalDataSet.Data) Then
-						TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, original_TAXDIVIDENDID, OriginalDataSet.Data.Rows(0).Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), Parent_REFID_Value, Parent_REFID_FullName, Constants.Enums.DBChangeLogKey.TaxDividend, WebUID, Nothing, Nothing)
+						TELRAREL.Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogHelper.ChangeText, original_TAXDIVIDENDID, OriginalDataSet.Data.Rows(0).Field(Of String)(TaxDividend.Fields.TAXDIVIDENDFULLNAME), Parent_REFID_Value, Parent_REFID_FullName, Constants.Enums.DBChangeLogKey.TaxDividend, WebUID, Nothing, Nothing)
 					End If
 
 					'Update the returnCacheItem state

@@ -581,7 +581,7 @@ Namespace DAL.Silos.TaxEmployer
                         ' This runs inside the Try after the delete has executed, so an exception
                         ' from the change-log write reaches the catches below and is reported as a
                         ' failed result.
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, dbChangeLog.ChangeText, TaxEmployerID_deleted, dt.Data.Rows(0).Field(Of String)(Fields.EMPLOYERNAME), TaxReturnID, TaxReturnFullName, Enums.DBChangeLogKey.TaxEmployer, WebUID, Nothing, Nothing)
                     End If
 
                     procResult.Finalise(UserName, lSilotimestamp, Nothing, Nothing, Nothing, False)

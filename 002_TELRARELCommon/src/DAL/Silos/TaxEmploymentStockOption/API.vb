@@ -327,7 +327,7 @@ Namespace DAL.Silos.TaxEmploymentStockOption
 
                     ' Save Change Log
                     If resultHasChangeLog AndAlso cacheItemResult.Data.IsNotEmpty Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogBuilder.ChangeText, TaxEmploymentStockOptionID_Original, cacheItemResult.Data.Rows(0).Field(Of String)(Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), cacheItemTaxReturnID, cacheItemTaxReturnFullName, Enums.DBChangeLogKey.TaxEmploymentStockOption, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changeLogBuilder.ChangeText, TaxEmploymentStockOptionID_Original, cacheItemResult.Data.Rows(0).Field(Of String)(Fields.TAXEMPLOYMENTSTOCKOPTIONFULLNAME), cacheItemTaxReturnID, cacheItemTaxReturnFullName, Enums.DBChangeLogKey.TaxEmploymentStockOption, WebUID, Nothing, Nothing)
                     End If
                     deleteResult.Finalise(compositeUsername, startDateTime, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlException

@@ -475,7 +475,7 @@ Namespace DAL.Silos.TaxExpense
           ' The log entry is written only after ExecuteNonQuery returns without error, and only
           ' when the row was found beforehand. Unlike Save, it is written inside the Try, so a
           ' logging error is reported through Finalise.
-          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
+          If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(rec.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogHelper.ChangeText, current_TaxExpenseID, rec.Data.Rows(0).Field(Of String)(Fields.EXPENSETYPENAME), current_TaxReturnID, current_TaxReturn_FullName, Constants.Enums.DBChangeLogKey.TaxExpense, WebUID, Nothing, Nothing)
 
           ' We've got our data
           result.Finalise(currentUser, timeStart, Nothing, Nothing, Nothing, False)

@@ -742,7 +742,7 @@ Public Class API
                 If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldCacheItem.Data) Then
                     ' The logged id comes from the row read earlier, not from the TaxFBARID
                     ' argument.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, diffList.ChangeText, oldTaxFBARID, oldCacheItem.Data.Rows(0).Field(Of String)(Fields.FBARFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxFBAR, WebUID, Nothing, Nothing)
                 End If
 
                 result.Finalise(compositeUserName, msStart, Nothing, Nothing, Nothing, False)

@@ -531,7 +531,7 @@ Namespace DAL.Silos.TaxGift
                     ' from being read otherwise. The log is written only after the delete itself
                     ' ran without an exception.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldItem.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, logHelper.ChangeText, oldData_TaxGiftID, oldItem.Data.Rows.Item(0).Field(Of String)(Fields.GiftFullName), oldDataDelivery_TaxReturnID, oldDataDelivery, Constants.Enums.DBChangeLogKey.TaxGift, WebUID, Nothing, Nothing)
                     End If
 
                     result.Finalise(compositeUsername, procStarted, Nothing, Nothing, Nothing, False)

@@ -459,7 +459,7 @@ Public Class API
                 ' The log is written inside the Try after the proc has run, so an error here
                 ' finalises the result as failed even though the delete already completed.
                 If hasChangeLog AndAlso dsTaxHomeHistory.Data.IsNotEmpty Then
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLogger.ChangeText, TaxHomeHistoryIDStorage, dsTaxHomeHistory.Data.Rows(0).Field(Of String)(Fields.TAXHOMEHISTORYFULLNAME), TaxReturnIDLoadOnly, TaxReturnFullNameLoadOnly, Constants.Enums.DBChangeLogKey.TaxHomeHistory, WebUID, Nothing, Nothing)
                 End If
 
                 deleteResult.Finalise(userName, queryTimeTicks, Nothing, Nothing, Nothing, False)

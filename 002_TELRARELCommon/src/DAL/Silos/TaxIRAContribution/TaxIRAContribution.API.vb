@@ -435,7 +435,7 @@ Namespace DAL.Silos.TaxIRAContribution
 					' not exist. This runs inside the Try, so a failure in the log save is
 					' reported as a failed delete even though the row is already gone.
 					If hasChangeLog AndAlso originalData.Data.IsNotEmpty Then
-						RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, originaloldTaxIRAContributionID,
+						RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLog.ChangeText, originaloldTaxIRAContributionID,
 				   originalData.Data.Rows(0).Field(Of String)(Fields.CONTRIBUTIONFULLNAME),
 					parentTaxReturnID, parentTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxIRAContribution, WebUID, Nothing, Nothing)
 					End If

@@ -579,7 +579,7 @@ Namespace DAL.Silos.TaxInterest
                         ' A delete of an id with no stored row writes no change-log entry.
                         If GeneralHelpers.IsNotEmpty(existingItem.Data) Then
                             RENNONOR.DataLayer.ChangeLog.Save(ChangeLogID:=Nothing,
-                                                         ChangeLogTypeID:=3,
+                                                         ChangeLogTypeID:=Enums.ChangeLogType.D,
                                                          ChangeText:=changeLogHelper.ChangeText,
                                                          ItemID:=SaveSaveTaxInterestID,
                                                          ItemName:=existingItem.Data.Rows(0).Field(Of String)(Fields.TAXINTERESTFULLNAME),

@@ -1224,7 +1224,7 @@ Namespace DAL.Silos.TaxPFIC
                     If hasChangeLog Then
                         If GeneralHelpers.IsNotEmpty(compareTaxPFIC.Data) Then
                             RENNONOR.DataLayer.ChangeLog.Save(Nothing,
-                                                          3,
+                                                          Enums.ChangeLogType.D,
                                                           cl.ChangeText,
                                                           compared_TaxPFICID,
                                                           compareTaxPFIC.Data.Rows(0).Field(Of String)(Fields.TAXPFICFULLNAME),

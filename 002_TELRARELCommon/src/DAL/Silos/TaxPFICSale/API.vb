@@ -424,7 +424,7 @@ Namespace DAL.Silos.TaxPFICSale
                     ' logging is reported as a failed result even though the row is already gone.
                     ' Action 3 is logged whenever a stored row was found, whether or not
                     ' CH.HasChanges.
-                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
+                    If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cacheItem1.Data) Then RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, CH.ChangeText, DBTaxPFICSaleID, cacheItem1.Data.Rows(0).Field(Of String)(Fields.TAXPFICSALEFULLNAME), DBTaxReturnID, DBTaxReturnEntityName, Constants.Enums.DBChangeLogKey.TaxPFICSale, WebUID, Nothing, Nothing)
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ProcResult.Finalise(CompositeUsername, startTime, Nothing, Nothing, ex, False)

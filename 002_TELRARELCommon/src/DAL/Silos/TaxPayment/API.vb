@@ -504,7 +504,7 @@ Public Class API
                 If blnHasChangeLog AndAlso GeneralHelpers.IsNotEmpty(item.Data) Then
                     ' Written only after ExecuteNonQuery returns, so a failed delete leaves no log
                     ' entry.
-                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment, WebUID)
+                    RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, helper.ChangeText, OLDTaxPaymentID, item.Data.Rows(0).Field(Of String)(Fields.TAXPAYMENTFULLNAME), parentTaxReturnID, OLDTaxReturnName, Constants.Enums.DBChangeLogKey.TaxPayment, WebUID)
                 End If
 
                 proc.Finalise(UID, start)

@@ -780,7 +780,7 @@ WebUID? As Integer, Optional ClientID? As Integer = Nothing) As ProcResult
           'Insert ChangeLog
           If ChangeLogYN AndAlso
              ChangeLogResult.Data.IsNotEmpty Then
-            RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
+            RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changelog.ChangeText, Change_TaxPropertyID, ChangeLogResult.Data.Rows(0).Field(Of String)(TaxProperty.Fields.PROPERTYSHORTADDRESS), changeTaxReturnID, changeTaxReturnShortString, Enums.DBChangeLogKey.TaxProperty, WebUID, Nothing, Nothing)
           End If
 
           ProcResult.Finalise(CompositeUserName, started, Nothing, Nothing, Nothing, False)

@@ -649,7 +649,7 @@ Public Class API
                     If HasChangeLog AndAlso GeneralHelpers.IsNotEmpty(oldData.Data) Then
 
                         RENNONOR.DataLayer.ChangeLog.Save(Nothing,
-                                                           3,
+                                                           Constants.Enums.ChangeLogType.D,
                                                            changeLog.ChangeText,
                                                            oldTaxPropertyExpenseID,
                                                            oldData.Data.Rows(0).Field(Of String)(Fields.PROPERTYEXPENSEFULLNAME),

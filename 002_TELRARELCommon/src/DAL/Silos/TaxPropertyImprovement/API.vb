@@ -560,7 +560,7 @@ Namespace DAL.Silos.TaxPropertyImprovement
                     ' from ChangeLog.Save therefore marks the outcome as failed even though the
                     ' row is gone.
                     If audit AndAlso GeneralHelpers.IsNotEmpty(currentData.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, changeLog.ChangeText, oldTaxPropertyImprovementID, currentData.Data.Rows(0).Field(Of String)(Fields.PROPERTYIMPROVEMENTFULLNAME), oldTaxReturnID, oldTaxReturnName, Enums.DBChangeLogKey.TaxPropertyImprovement, WebUID, Nothing, Nothing)
                     End If
 
                     procOutcome.Finalise(userName, queryStartTicks, Nothing, Nothing, Nothing, False)

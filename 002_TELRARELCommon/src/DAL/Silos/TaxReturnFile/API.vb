@@ -508,7 +508,7 @@ Public Class API
                 If HasChangeLog AndAlso Common.Helpers.GeneralHelpers.IsNotEmpty(existingRow.Data) Then
                     ' 3 marks a delete. The row captured before deletion supplies the display
                     ' name.
-                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, original_FileRefID_, Nothing)
+                    Common.Helpers.RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLog.ChangeText, original_TaxReturnFileID, existingRow.Data.Rows(0).Field(Of String)(DAL.Silos.TaxReturnFile.Fields.FILEREFFULLNAME), original_TaxReturnID, original_TaxReturnSubType, Constants.Enums.DBChangeLogKey.TaxReturnFile, WebUID, original_FileRefID_, Nothing)
                 End If
 
                 newItem.Finalise(UID, stopwatchStarted)

@@ -330,7 +330,7 @@ Public Class API
                     ' succeeds. A failure in ChangeLog.Save is caught below, but by then the row
                     ' is already deleted.
                     If bLogChanges AndAlso GeneralHelpers.IsNotEmpty(rcCurrent.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, changeLog.ChangeText, lID, rcCurrent.Data.Rows(0).Field(Of String)(TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), iTaxReturnID, sTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxSelfEmployment, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Constants.Enums.ChangeLogType.D, changeLog.ChangeText, lID, rcCurrent.Data.Rows(0).Field(Of String)(TaxSelfEmployment.Fields.TAXSELFEMPLOYMENTFULLNAME), iTaxReturnID, sTaxReturnFullName, Constants.Enums.DBChangeLogKey.TaxSelfEmployment, WebUID, Nothing, Nothing)
                     End If
                     Delete.Finalise(sUser, lStart, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException

@@ -304,7 +304,7 @@ Public Class API
       If isChangeLog AndAlso TaxSelfEmploymentExpense_Cache.Data.IsNotEmpty Then
         RENNONOR.DataLayer.ChangeLog.Save(
           Nothing,
-          3,
+          Constants.Enums.ChangeLogType.D,
           chg.ChangeText,
           A1_TaxSelfEmploymentExpenseID,
           TaxSelfEmploymentExpense_Cache.Data.Rows(0).Field(Of String)(Common.DAL.Silos.TaxSelfEmploymentExpense.Fields.TAXSELFEMPLOYMENTEXPENSEFULLNAME),

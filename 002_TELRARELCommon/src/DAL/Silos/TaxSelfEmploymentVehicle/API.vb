@@ -522,7 +522,7 @@ Namespace DAL.Silos.TaxSelfEmploymentVehicle
 						' failed delete even though the procedure has already run.
 						RENNONOR.DataLayer.ChangeLog.Save(
 							Nothing,
-							3,
+							Constants.Enums.ChangeLogType.D,
 							changeLogHelper.ChangeText,
 							prevTaxSelfEmploymentVehicleID,
 							item.Data.Rows(0).Field(Of String)(Fields.SELFEMPLOYMENTVEHICLEFULLNAME),

@@ -478,7 +478,7 @@ Namespace DAL.Silos.TaxTrip
                     ' procedure and before Finalise, so an exception from ChangeLog.Save is
                     ' recorded as a failed delete.
                     If hasChangeLog AndAlso GeneralHelpers.IsNotEmpty(cache.Data) Then
-                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, 3, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
+                        RENNONOR.DataLayer.ChangeLog.Save(Nothing, Enums.ChangeLogType.D, clh.ChangeText, tcacheTaxTripID, cache.Data.Rows(0).Field(Of String)(Fields.TAXTRIPFULLNAME), tcacheTaxReturnID, tcacheFullName, Enums.DBChangeLogKey.TaxTrip, WebUID, Nothing, Nothing)
                     End If
                     procRes.Finalise(cacheUsername, ticks, Nothing, Nothing, Nothing, False)
                 Catch sqlex As SqlClient.SqlException
