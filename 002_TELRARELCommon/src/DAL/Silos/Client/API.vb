@@ -275,7 +275,7 @@ Public Class API
                     result.ReturnValue = sqlCmd.Parameters("@ClientID").Value
                 End If
 
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save((18079))
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveClient)
                 result.Finalise(userName, start, Nothing, Nothing, Nothing, False)
                 Return result
 
@@ -336,7 +336,7 @@ Public Class API
 
                 ' execute the delete statement
                 sqlCmd.ExecuteNonQuery()
-                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save((18081))
+                If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_DeleteClient)
                 result.Finalise(userName, start, Nothing, Nothing, Nothing, False)
                 Return result
 

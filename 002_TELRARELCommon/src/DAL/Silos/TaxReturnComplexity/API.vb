@@ -174,7 +174,7 @@ Public Class API
             procResult.ReturnValue = CType(command.Parameters("@TaxReturnComplexityID").Value, Integer?)
 
             ' Only non-web callers record the web cache expiry.
-            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(New Integer?(19130))
+            If Not RENNONOR.IsWeb Then RENNONOR.DataLayer.DBWebCacheExpiry.Save(Enums.DBProcData.usp_SaveTaxReturnComplexity)
             procResult.Finalise(moreInfo, callBeganAt)
 
          Catch SqlEx As SqlException
