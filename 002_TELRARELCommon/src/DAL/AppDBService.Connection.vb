@@ -103,7 +103,7 @@ Namespace DAL
 
             ' Procedure 18493 never reads _dbProcDataData, so it gets the default even before that
             ' table is loaded.
-            If ProcID = 18493 Then
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
                 Return DEFAULTQUERYTIMEOUT
             End If
 
@@ -121,7 +121,7 @@ Namespace DAL
             ' 900 minutes is 15 hours, used when no row or value exists.
             Const DEFAULTEXPIRYMINS = 900
 
-            If ProcID = 18493 Then
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
                 Return DEFAULTEXPIRYMINS
             End If
 
@@ -134,7 +134,7 @@ Namespace DAL
 
         Friend Function GetMaxRows(ProcID As Integer) As Integer?
 
-            If ProcID = 18493 Then
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
                 Return Nothing
             End If
 
