@@ -15,8 +15,7 @@ Public Class API
         Get
             ' True only when exactly one cached item carries this ID; no match and duplicate IDs
             ' both give False. IDs come from Date.Now.Ticks when an item is loaded.
-            Dim test = (From item In CacheItemList Where item.CacheItemID = id).Count = 1
-            Return test
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
         End Get
     End Property
 
@@ -158,8 +157,7 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Dim test = (From item In CacheItemList Where item.CacheItemID = id).Count = 1
-            Return test
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
         End Get
     End Property
 
