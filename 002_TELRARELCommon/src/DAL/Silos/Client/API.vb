@@ -314,6 +314,11 @@ Public Class API
                 .ProcType = Enums.ProcType.DELETE
             }
 
+            If RENNONOR.IsRowSecurity Then
+                result.Finalise(Nothing, Nothing, Nothing, Nothing, Nothing, True)
+                Return result
+            End If
+
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim db As New Connection
             Dim sqlCmd As SqlCommand
