@@ -7,12 +7,12 @@ Namespace DAL.Silos.Project_PipelinePerformanceByTeamRoleList
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_PipelinePerformanceByTeamRoleList)
 
   ''' <summary>
-  ''' AppDBService.Project_PipelinePerformanceByTeamRoleList calls this once per service object, on
-  ''' first read, and hands DBConnection.AppDbCredentials to the no-get base.
+  ''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+  ''' credentials themselves (API.Cache.vb).
   ''' </summary>
   Public Sub New(ByVal Credentials As DBConnection)
     MyBase.New(Credentials)
-
+    _appDbCredentials = Credentials.AppDbCredentials
   End Sub
 
 #Region "File-specific Properties and Features"
