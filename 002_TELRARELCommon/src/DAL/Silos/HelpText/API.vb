@@ -2,11 +2,12 @@ Namespace DAL.Silos.HelpText
 Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HelpText)
 
 ''' <summary>
-''' AppDBService.HelpText builds this once, on first read, passing DBConnection.AppDbCredentials
-''' straight to the static-list base.
+''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+''' credentials themselves (API.Cache.vb).
 ''' </summary>
 Public Sub New(ByVal cred As DBConnection)
   MyBase.New(cred)
+  _appDbCredentials = cred.AppDbCredentials
 End Sub
 
 #Region "File-specific Properties and Features"

@@ -6,11 +6,12 @@ Namespace DAL.Silos.HelpText_All
 Partial Public Class API : Inherits DALBaseStaticList(Of Common.LookupModels.HelpText_All)
 
 ''' <summary>
-''' AppDBService.HelpText_All creates this handler on its first read and hands
-''' DBConnection.AppDbCredentials to the static-list base unchanged.
+''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+''' credentials themselves (API.Cache.vb).
 ''' </summary>
 Public Sub New(ByVal cred As DBConnection)
   MyBase.New(cred)
+  _appDbCredentials = cred.AppDbCredentials
 End Sub
 
 #Region "File-specific Properties and Features"

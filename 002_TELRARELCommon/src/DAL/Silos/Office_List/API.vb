@@ -2,11 +2,12 @@ Namespace DAL.Silos.Office_List
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Office_List)
 
   ''' <summary>
-  ''' AppDBService.Office_List builds this on first access. The connection goes to the no-get base
-  ''' exactly as received.
+  ''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+  ''' credentials themselves (API.Cache.vb).
   ''' </summary>
   Public Sub New(Credentials As DBConnection)
     MyBase.New(Credentials)
+    _appDbCredentials = Credentials.AppDbCredentials
   End Sub
 
 #Region "File-specific Properties and Features"

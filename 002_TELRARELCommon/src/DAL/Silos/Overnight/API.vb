@@ -2,11 +2,12 @@ Namespace DAL.Silos.Overnight
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Overnight)
 
   ''' <summary>
-  ''' AppDBService.Overnight creates this lazily with the app credentials, which the base
-  ''' constructor receives as given.
+  ''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+  ''' credentials themselves (API.Cache.vb).
   ''' </summary>
   Public Sub New(cred As DBConnection)
     MyBase.New(cred)
+    _appDbCredentials = cred.AppDbCredentials
   End Sub
 
 #Region "File-specific Properties and Features"

@@ -2,11 +2,12 @@ Namespace DAL.Silos.Project_DIHKPIPerformanceByProjectComplexitySummaryList
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceByProjectComplexitySummaryList)
 
     ''' <summary>
-    ''' AppDBService creates one instance on the first read of its matching property and reuses it,
-    ''' so this runs once per service object.
+    ''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+    ''' credentials themselves (DIHKPIPerformanceByProjectComplexitySummaryListCache.vb).
     ''' </summary>
     Public Sub New(ByVal Credentials As DBConnection)
         MyBase.New(Credentials)
+        _appDbCredentials = Credentials.AppDbCredentials
 
     End Sub
 

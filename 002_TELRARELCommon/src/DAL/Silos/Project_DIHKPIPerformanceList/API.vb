@@ -7,11 +7,12 @@ Namespace DAL.Silos.Project_DIHKPIPerformanceList
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceList)
 
 	''' <summary>
-	''' AppDBService.Project_DIHKPIPerformanceList calls this only while its field is Nothing, so a
-	''' service object builds at most one of these.
+	''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+	''' credentials themselves (API.Cache.vb).
 	''' </summary>
 	Public Sub New(ByVal Credentials As DBConnection)
 		MyBase.New(Credentials)
+		_appDbCredentials = Credentials.AppDbCredentials
 
   End Sub
 

@@ -7,11 +7,12 @@ Namespace DAL.Silos.Project_DIHKPIPerformanceSummaryList
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_DIHKPIPerformanceSummaryList)
 
 	''' <summary>
-	''' Runs when AppDBService.Project_DIHKPIPerformanceSummaryList is first read. Later reads
-	''' return that same instance, so this does not run again.
+	''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+	''' credentials themselves (API.Cache.vb).
 	''' </summary>
 	Public Sub New(ByVal Credentials As DBConnection)
 		MyBase.New(Credentials)
+		_appDbCredentials = Credentials.AppDbCredentials
 
   End Sub
 

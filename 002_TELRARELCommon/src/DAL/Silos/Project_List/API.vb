@@ -2,11 +2,12 @@ Namespace DAL.Silos.Project_List
 Partial Public Class API : Inherits DALBaseNoGet(Of Common.LookupModels.Project_List)
 
   ''' <summary>
-  ''' AppDBService.Project_List builds this on first read with DBConnection.AppDbCredentials and
-  ''' then keeps reusing it.
+  ''' Builds the silo from a connection's AppDbCredentials; AppDBService builds it with the
+  ''' credentials themselves (API.Cache.vb).
   ''' </summary>
   Public Sub New(cred As DBConnection)
     MyBase.New(cred)
+    _appDbCredentials = cred.AppDbCredentials
   End Sub
   
 #Region "File-specific Properties and Features"
