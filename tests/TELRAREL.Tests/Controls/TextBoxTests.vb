@@ -48,6 +48,17 @@ Public Class TextBoxTests
     End Sub
 
     <Fact>
+    Public Sub NonMaskedTextBox_FilterRaisesEnterKeyPressedOncePerEnter()
+        Using box As New NonMaskedTextBox With {.IsFilter = True}
+            Dim count = 0
+            AddHandler box.EnterKeyPressed, Sub(s, e) count += 1
+            Dim onKeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            onKeyDown.Invoke(Editor(box), {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal(1, count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MaskedNumericTextBox_ParsesFormattedAndPercentText()
         Using amount As New MaskedNumericTextBox(Of Decimal) With {.FormatString = "n2"}, share As New MaskedNumericTextBox(Of Decimal) With {.FormatString = "p1"}
             amount.Value = 1234.5D

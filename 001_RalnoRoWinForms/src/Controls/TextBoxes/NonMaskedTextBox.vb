@@ -171,7 +171,6 @@ Namespace Controls.TextBoxes
 			MyBase.New()
 			InitializeComponent()
 			TelerikEditBox.Font = Helpers.StyleHelper.GetFont(8.25, False, False)
-			AddHandler TelerikEditBox.KeyDown, AddressOf Me.EditBox_GenericKeyDown
 		End Sub
 
 		Public Sub ResetPrevText()
