@@ -71,7 +71,7 @@ Public Class DataBinder
         SCREENDATA.CopyToTaxYearComboBox_CACHEITEM = RENNONOR.DataLayer.CalendarYear.Get(True, False, False, False, False, False, False, Nothing, False, True, Nothing)
         If Not SCREENDATA.CopyToTaxYearComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.CopyToTaxYearComboBox_CACHEITEM, False, False)
         fields.CopyToTaxYearComboBox.Initialize(SCREENDATA.CopyToTaxYearComboBox_CACHEITEM.Data, Common.DAL.Silos.CalendarYear.Fields.CALENDARYEAR, Common.DAL.Silos.CalendarYear.Fields.CALENDARYEAR)
-        If fields.ProjectID IsNot Nothing Then fields.CopyToTaxYearComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Project.Fields.TAXYEARFROM, True)
+        If fields.ProjectID IsNot Nothing Then fields.CopyToTaxYearComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Project.Fields.TAXYEARTO, True)
 
         WFSV.IsSuppressEvents = False
         ' Filling controls is not a user edit, so the screen starts clean.
