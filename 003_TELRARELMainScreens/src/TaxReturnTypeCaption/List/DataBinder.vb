@@ -56,12 +56,12 @@ Namespace TaxReturnTypeCaption.List
                     Dim missingRows As New List(Of String)
                     ' Show the previous CRUD errors for the last action in the system row error column
                     For Each dr As DataRow In screenFields.Grid.ErrorData.Rows
-                        Dim TaxReturnTypeID = dr.Field(Of Integer?)(Fields.Grid_Columns.TaxReturnTypeID.ColumnName)
-                        ' An error row with no TaxReturnTypeID was never saved. It goes to the
+                        Dim TaxReturnTypeCaptionID = dr.Field(Of Integer?)(Fields.Grid_Columns.TaxReturnTypeCaptionID.ColumnName)
+                        ' An error row with no TaxReturnTypeCaptionID was never saved. It goes to the
                         ' Else branch and is re-added as a new row.
-                        If TaxReturnTypeID IsNot Nothing AndAlso TaxReturnTypeID.HasValue Then
+                        If TaxReturnTypeCaptionID IsNot Nothing AndAlso TaxReturnTypeCaptionID.HasValue Then
                             Dim rows = From row As DataRow In dtResultSet.Rows
-                                       Where row.Field(Of Integer?)(Fields.Grid_Columns.TaxReturnTypeID.ColumnName) = TaxReturnTypeID
+                                       Where row.Field(Of Integer?)(Fields.Grid_Columns.TaxReturnTypeCaptionID.ColumnName) = TaxReturnTypeCaptionID
                                        Select row
                             If Not rows.Any Then
                                 Dim errorText As String = dr.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
@@ -69,7 +69,7 @@ Namespace TaxReturnTypeCaption.List
                                 ' therefore expected to contain a "*". Without one, IndexOf
                                 ' returns -1, Substring throws, and the outer Catch aborts the
                                 ' screen.
-                                missingRows.Add($"{Fields.Grid_Columns.TaxReturnTypeID.ColumnName}: {TaxReturnTypeID}{vbCrLf}{errorText.Substring(errorText.IndexOf("*"c)) + vbCrLf}")
+                                missingRows.Add($"{Fields.Grid_Columns.TaxReturnTypeCaptionID.ColumnName}: {TaxReturnTypeCaptionID}{vbCrLf}{errorText.Substring(errorText.IndexOf("*"c)) + vbCrLf}")
                             Else
                                 ' Replaces every value of the first matching row with the saved
                                 ' error row. This needs ErrorData to have the same columns, in the
