@@ -5,7 +5,7 @@ Imports TELRAREL.Main
 Imports Xunit
 Imports WebCaptionsList = TELRAREL.Main.Screens.TaxReturnTypeCaption.List
 
-''' <summary>Web Captions: a row kept from a failed save goes back onto its own caption when the list reloads.</summary>
+''' <summary>Web Captions: a reload keeps each caption's row apart from the other captions of its TDO version.</summary>
 Public Class WebCaptionsListTests
 
     Public Sub New()
@@ -51,5 +51,20 @@ Public Class WebCaptionsListTests
                        Assert.Equal(ids, rows.Select(Function(r) r.Field(Of Integer?)("TAXRETURNTYPECAPTIONID")).ToList())
                        Assert.Equal({False, False, True}, rows.Take(3).Select(Function(r) r.Field(Of Boolean)("COLUMN_ERRORFLAG")).ToArray())
                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Reload_KeepsTheChosenCaptionSelected()
+        Dim chosen, selected As Object
+        OnVersion4(Sub(screen, f)
+                       ' The third caption chosen, then the list reloads as it does after its editor saves.
+                       Dim v = f.Grid.Controls.OfType(Of DataGridView).Single
+                       v.CurrentCell = v.Rows(2).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
+                       chosen = f.Grid.CurrentRow.DataRow("TAXRETURNTYPECAPTIONID")
+                       f.Grid.IsDirty = True
+                       screen.Refresh()
+                       selected = f.Grid.CurrentRow.DataRow("TAXRETURNTYPECAPTIONID")
+                   End Sub)
+        Assert.Equal(chosen, selected)
     End Sub
 End Class

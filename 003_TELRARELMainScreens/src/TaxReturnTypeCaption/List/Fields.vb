@@ -266,7 +266,7 @@ Namespace TaxReturnTypeCaption.List
             ' The grid is given only the Grid_Columns type, not column instances. Every shared
             ' column property is assigned above this line, and a new column must also be assigned
             ' before this call.
-            Me.Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), TELRAREL.Common.DAL.Silos.TaxReturnTypeCaption_All.Fields.TAXRETURNTYPEID, RalnoRo.WinForms.Security.PermissionType.Show, False, False, True, False, False, False, "TDO Version and Captions", False, Nothing, Nothing, Nothing, False, False)
+            Me.Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), TELRAREL.Common.DAL.Silos.TaxReturnTypeCaption_All.Fields.TAXRETURNTYPECAPTIONID, RalnoRo.WinForms.Security.PermissionType.Show, False, False, True, False, False, False, "TDO Version and Captions", False, Nothing, Nothing, Nothing, False, False)
 
             Me.Tabs = New RalnoRo.WinForms.Layout.Tabs.TabStrip(New List(Of RalnoRo.WinForms.Layout.Tabs.Tab)({Me.GridTab}), "Grid")
             Me.Tabs.UseCustomKeyHandlers(_cfg)
