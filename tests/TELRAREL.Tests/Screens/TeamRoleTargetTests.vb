@@ -16,6 +16,7 @@ Imports PriceList = TELRAREL.Main.Screens.ProjectPrice.List
 ''' Standard Fees: letters typed into a fee while another change waits are held in the cell at Save, nothing
 ''' saved, until Esc gives back the fee and the waiting change saves. An emptied number cell is no value: the
 ''' new-row line entered there is dropped again once left, and a saved row's emptied figure is judged by its rule.
+''' Filter and Clear, pressed while a fee edit waits, keep it for Save.
 ''' </summary>
 Public Class TeamRoleTargetTests
     Private Class TestMainForm : Inherits MainFormBase
@@ -193,6 +194,40 @@ Public Class TeamRoleTargetTests
                 Assert.NotEqual("", v.CurrentCell.ErrorText)
                 Assert.Equal(0D, CDec(Scalar(price, id)))
                 GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Escape})
+                MouseClick(f.GridSaveButton)
+                Assert.Equal(5D, CDec(Scalar(price, id)))
+            Finally
+                App.MainForm = previous
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StandardFee_FilterOrClearWhileAnEditWaits_KeepsTheEdit()
+        Dim id = CInt(Scalar("INSERT INTO projectprice (calendaryear, currencyid, projectcomplexityid, projecttypeid, standardprice) VALUES (2026, 1, 1, 1, 0) RETURNING projectpriceid"))
+        Const price As String = "SELECT standardprice FROM projectprice WHERE projectpriceid = @p0"
+        Dim previous = App.MainForm
+        Using form As New TestMainForm
+            App.MainForm = form
+            form.Show()
+            Try
+                form.OpenScreen(GetType(PriceList.Configuration), New PriceList.SpawnParameters, False)
+                Dim f = DirectCast(form.ScreenDock.CurrentScreen.Configuration.Fields, PriceList.Fields)
+                f.CalendarYearFilterComboBox.SelectedValue = 2026
+                Click(f.FilterPanelFilterButton)
+                Dim v = f.Grid.Controls.OfType(Of DataGridView).Single
+                Dim cell = Function() v.Rows.Cast(Of DataGridViewRow).Single(Function(r) Equals(DirectCast(r.DataBoundItem, DataRowView)?.Row("PROJECTPRICEID"), id)).Cells("STANDARDPRICE")
+                v.CurrentCell = cell()
+                v.BeginEdit(True)
+                v.EditingControl.Text = "5"
+                GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v, {Keys.Tab})
+                Assert.True(f.Grid.IsDirty)
+                ' Filter and Clear are read-only while the edit waits: pressed, they reload nothing and clear nothing.
+                MouseClick(f.FilterPanelFilterButton)
+                Assert.Equal(5D, CDec(cell().Value))
+                MouseClick(f.FilterPanelClearButton)
+                Assert.Equal("2026", CStr(f.CalendarYearFilterComboBox.SelectedValue))
+                Assert.Equal(5D, CDec(cell().Value))
                 MouseClick(f.GridSaveButton)
                 Assert.Equal(5D, CDec(Scalar(price, id)))
             Finally

@@ -227,6 +227,9 @@ Namespace ProjectPrice.List
 
 		Public Sub FilterButton_Click(sender As Object, e As EventArgs)
 			Dim f As Fields = _cfg.Fields
+			' Filter is read-only while the grid holds unsaved edits or the filters are not valid. A
+			' read-only button still takes a click, which then reloads nothing, as Alt+F.
+			If f.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType <> PermissionType.Write Then Return
 
 			' Force refresh
 			Grid_DATA.CacheItem = Nothing
@@ -241,6 +244,9 @@ Namespace ProjectPrice.List
 
 		Public Sub ClearFilterButton_Click(sender As Object, e As EventArgs)
 			Dim f As Fields = _cfg.Fields
+			' Clear is read-only while the grid holds unsaved edits. A read-only button still takes a
+			' click, which then clears nothing, as Alt+L.
+			If f.FilterPanelClearButton.ControlPermissions.CurrentPermissionType <> PermissionType.Write Then Return
 
 			' Cache - clear
 			Grid_DATA.CacheItem = Nothing
