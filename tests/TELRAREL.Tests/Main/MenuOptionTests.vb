@@ -43,4 +43,29 @@ Public Class MenuOptionTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub F5_WhileAScreenHoldsUnsavedEdits_KeepsThem()
+        If RENNONOR.DataLayer Is Nothing Then Assert.Null(SignIn.OpenDataLayer("127.0.0.1", "telrarel", "telrarel", "telrarel"))
+        WFSV.CurrentUser = SignIn.LoadCurrentUser(1)
+        Dim previous = App.MainForm
+        Using form As New MainForm
+            App.MainForm = form
+            form.Show()
+            Try
+                form.OpenScreen(GetType(Screens.ProjectType.Details.Configuration), New Screens.ProjectType.Details.SpawnParameters With {.ProjectTypeID = 1}, False)
+                Dim f = DirectCast(form.ScreenDock.CurrentScreen.Configuration.Fields, Screens.ProjectType.Details.Fields)
+                Dim name = f.ProjectTypeNameTextBox.Value
+                f.ProjectTypeNameTextBox.Value = name & " (unsaved)"
+                Assert.True(form.IsModal)
+                ' F5 (Refresh Cache) is held with the menus, as their Refresh Cache is, until Save or Cancel.
+                GetType(MainForm).GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {New Message, Keys.F5})
+                Assert.Equal(name & " (unsaved)", f.ProjectTypeNameTextBox.Value)
+                Assert.True(form.IsModal)
+            Finally
+                form.CloseScreen(form.ScreenDock.CurrentScreen?.Configuration)
+                App.MainForm = previous
+            End Try
+        End Using
+    End Sub
 End Class

@@ -138,11 +138,12 @@ Namespace Global.TELRAREL.Main
 
         ''' <summary>
         ''' F5 is Refresh Cache's shortcut wherever the focus is in the main window, also where the
-        ''' menu strip does not pass shortcuts of its closed submenus on.
+        ''' menu strip does not pass shortcuts of its closed submenus on. Like the menu's own Refresh
+        ''' Cache, it does nothing while a screen with unsaved changes holds the menus.
         ''' </summary>
         Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
             If keyData = Keys.F5 Then
-                OpenMenuOption("RefreshCache")
+                If TopMenu.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then OpenMenuOption("RefreshCache")
                 Return True
             End If
             Return MyBase.ProcessCmdKey(msg, keyData)
